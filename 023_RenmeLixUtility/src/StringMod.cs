@@ -5,7 +5,7 @@ using RenmeLix.Utility.Properties;
 
 namespace RenmeLix.Utility
 {
-    public class StringMod
+    public static class StringMod
     {
         /// <summary>
         /// Returns a string with the last set of numbers in sString increased by 1.
@@ -375,7 +375,7 @@ namespace RenmeLix.Utility
             return sName;
         }
 
-        public static string ToHTML(string sText)
+        public static string ToHTML(this string sText)
         {
             sText = HttpUtility.HtmlEncode(sText);
             // Encoding comes first so the inserted tags are not escaped; double spaces keep one

@@ -63,7 +63,7 @@ Public Class CVAnalysis
     ''' <summary>
     ''' Properties marked XMLSerialize carry the analysis metadata.
     ''' </summary>
-    <XMLSerialize()> Public Property ID() As System.Guid
+    <XMLSerialize()> Public Property ID() As System.Guid Implements ICVAnalysis.ID
         Get
             Return _ID
         End Get
@@ -95,7 +95,7 @@ Public Class CVAnalysis
         End Set
     End Property
     Private _Path As String
-    <XMLSerialize()> Public Property Path() As String
+    <XMLSerialize()> Public Property Path() As String Implements ICVAnalysis.Path
         Get
             Return _Path
         End Get
@@ -142,7 +142,7 @@ Public Class CVAnalysis
         End Set
     End Property
     Private _CreateDate As DateTime
-    <XMLSerialize()> Public Property DateCreated() As DateTime
+    <XMLSerialize()> Public Property DateCreated() As DateTime Implements ICVAnalysis.DateCreated
         Get
             Return _CreateDate
         End Get
@@ -414,7 +414,7 @@ Public Class CVAnalysis
 #End Region
 
 #Region " ICVFormulaEngine "
-    Public Function NewValue(ByVal Value As Boolean) As CV2.Analysis.ICVValue Implements CV2.Analysis.ICVFormulaEngine.NewValue
+    Public Function NewValue(ByVal Value As Boolean) As CV2.Analysis.ICVValue Implements CV2.Analysis.ICVAnalysis.NewValue
         Return New CVValue(Value)
     End Function
 
@@ -447,23 +447,23 @@ Public Class CVAnalysis
     ''' <summary>
     ''' Range creation is delegated to the shared CVRanges instance.
     ''' </summary>
-    Public Function NewRange(ByVal RangeType As ecv_RangeType) As ICVRange Implements ICVFormulaEngine.NewRange
+    Public Function NewRange(ByVal RangeType As ecv_RangeType) As ICVRange Implements ICVAnalysis.NewRange
         Return CVRanges.Instance.NewRange(RangeType)
     End Function
 
-    Public Sub UpdateAnalysis(Optional ByVal ForceUpdate As Boolean = False) Implements ICVFormulaEngine.UpdateAnalysis
+    Public Sub UpdateAnalysis(Optional ByVal ForceUpdate As Boolean = False) Implements ICVAnalysis.UpdateAnalysis
 
     End Sub
 
-    Public Sub UpdateAnalysis(ByVal Scenario As ICVScenario, Optional ByVal ForceUpdate As Boolean = False) Implements ICVFormulaEngine.UpdateAnalysis
+    Public Sub UpdateAnalysis(ByVal Scenario As ICVScenario, Optional ByVal ForceUpdate As Boolean = False) Implements ICVAnalysis.UpdateAnalysis
 
     End Sub
 
-    Public Sub AssumptionChanged(ByVal Assumption As ICVAssumption, ByVal Scenario As ICVScenario) Implements ICVFormulaEngine.AssumptionChanged
+    Public Sub AssumptionChanged(ByVal Assumption As ICVAssumption, ByVal Scenario As ICVScenario) Implements ICVAnalysis.AssumptionChanged
 
     End Sub
 
-    Public Sub AssumptionsChanged(ByVal Assumptions As System.Collections.ArrayList, ByVal Scenario As ICVScenario) Implements ICVFormulaEngine.AssumptionsChanged
+    Public Sub AssumptionsChanged(ByVal Assumptions As System.Collections.ArrayList, ByVal Scenario As ICVScenario) Implements ICVAnalysis.AssumptionsChanged
 
     End Sub
 
@@ -471,7 +471,7 @@ Public Class CVAnalysis
     ''' The save is delegated to the shared manager, which writes the whole analysis to
     ''' FileName.
     ''' </summary>
-    Public Sub SaveAnalysis(ByVal FileName As String) Implements ICVFormulaEngine.SaveAnalysis
+    Public Sub SaveAnalysis(ByVal FileName As String) Implements ICVAnalysis.SaveAnalysis
         CVAnalysisManager.Instance.SaveAnalysis(FileName)
     End Sub
 
@@ -480,15 +480,15 @@ Public Class CVAnalysis
     ''' instance. That instance backs every collection property of this class, so they should
     ''' not be used afterwards.
     ''' </summary>
-    Public Sub Dispose() Implements CV2.Analysis.ICVFormulaEngine.Dispose, CV2.Analysis.ICVAnalysis.Dispose
+    Public Sub Dispose() Implements CV2.Analysis.ICVAnalysis.Dispose
         CVAnalysisManager.Instance.Dispose()
     End Sub
 
-    Public Sub ImportAssumptions(ByVal FileName As String) Implements ICVFormulaEngine.ImportAssumptions
+    Public Sub ImportAssumptions(ByVal FileName As String) Implements ICVAnalysis.ImportAssumptions
 
     End Sub
 
-    Public Function MakeLayerDynamic(ByVal Layer As ICVLayer, Optional ByVal Silent As Boolean = False) As Boolean Implements ICVFormulaEngine.MakeLayerDynamic
+    Public Function MakeLayerDynamic(ByVal Layer As ICVLayer, Optional ByVal Silent As Boolean = False) As Boolean Implements ICVAnalysis.MakeLayerDynamic
 
     End Function
 #End Region
@@ -498,103 +498,103 @@ Public Class CVAnalysis
     ''' synchronously on the calling thread, an exception from a handler reaches the caller, and
     ''' with no handlers attached nothing happens.
     ''' </summary>
-    Public Sub RaiseAfterAttributeUpdates(ByVal Scenario As ICVScenario)
+    Public Sub RaiseAfterAttributeUpdates(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseAfterAttributeUpdates
         RaiseEvent AfterAttributeUpdates(Scenario)
     End Sub
 
-    Public Sub RaiseAfterUpdates(ByVal Scenario As ICVScenario)
+    Public Sub RaiseAfterUpdates(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseAfterUpdates
         RaiseEvent AfterUpdates(Scenario)
     End Sub
 
-    Public Sub RaiseAlertAdded(ByVal Alert As ICVAlert)
+    Public Sub RaiseAlertAdded(ByVal Alert As ICVAlert) Implements ICVAnalysisEvents.RaiseAlertAdded
         RaiseEvent AlertAdded(Alert)
     End Sub
 
-    Public Sub RaiseAlertChanged(ByVal Alert As ICVAlert)
+    Public Sub RaiseAlertChanged(ByVal Alert As ICVAlert) Implements ICVAnalysisEvents.RaiseAlertChanged
         RaiseEvent AlertChanged(Alert)
     End Sub
 
-    Public Sub RaiseAlertRemoved(ByVal Alert As ICVAlert)
+    Public Sub RaiseAlertRemoved(ByVal Alert As ICVAlert) Implements ICVAnalysisEvents.RaiseAlertRemoved
         RaiseEvent AlertRemoved(Alert)
     End Sub
 
-    Public Sub RaiseAlertRenamed(ByVal OldName As String, ByVal Alert As ICVAlert)
+    Public Sub RaiseAlertRenamed(ByVal OldName As String, ByVal Alert As ICVAlert) Implements ICVAnalysisEvents.RaiseAlertRenamed
         RaiseEvent AlertRenamed(OldName, Alert)
     End Sub
 
-    Public Sub RaiseAlertsActivated(ByVal ActiveAlerts As System.Collections.ArrayList, ByVal InactiveAlerts As System.Collections.ArrayList, ByVal Scenario As ICVScenario)
+    Public Sub RaiseAlertsActivated(ByVal ActiveAlerts As System.Collections.ArrayList, ByVal InactiveAlerts As System.Collections.ArrayList, ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseAlertsActivated
         RaiseEvent AlertsActivated(ActiveAlerts, InactiveAlerts, Scenario)
     End Sub
 
-    Public Sub RaiseAlertsCleared(ByVal Scenario As ICVScenario)
+    Public Sub RaiseAlertsCleared(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseAlertsCleared
         RaiseEvent AlertsCleared(Scenario)
     End Sub
 
-    Public Sub RaiseAnalysisRenamed(ByVal NewName As String)
+    Public Sub RaiseAnalysisRenamed(ByVal NewName As String) Implements ICVAnalysisEvents.RaiseAnalysisRenamed
         RaiseEvent AnalysisRenamed(NewName)
     End Sub
 
-    Public Sub RaiseBeforeUpdates(ByVal Scenario As ICVScenario)
+    Public Sub RaiseBeforeUpdates(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseBeforeUpdates
         RaiseEvent BeforeUpdates(Scenario)
     End Sub
 
-    Public Sub RaiseCategoryAdded(ByVal Name As String)
+    Public Sub RaiseCategoryAdded(ByVal Name As String) Implements ICVAnalysisEvents.RaiseCategoryAdded
         RaiseEvent CategoryAdded(Name)
     End Sub
 
-    Public Sub RaiseCategoryRemoved(ByVal Name As String)
+    Public Sub RaiseCategoryRemoved(ByVal Name As String) Implements ICVAnalysisEvents.RaiseCategoryRemoved
         RaiseEvent CategoryRemoved(Name)
     End Sub
 
-    Public Sub RaiseCategoryRenamed(ByVal OldName As String, ByVal NewName As String)
+    Public Sub RaiseCategoryRenamed(ByVal OldName As String, ByVal NewName As String) Implements ICVAnalysisEvents.RaiseCategoryRenamed
         RaiseEvent CategoryRenamed(OldName, NewName)
     End Sub
 
-    Public Sub RaiseChartAdded(ByVal Chart As ICVChart)
+    Public Sub RaiseChartAdded(ByVal Chart As ICVChart) Implements ICVAnalysisEvents.RaiseChartAdded
         RaiseEvent ChartAdded(Chart)
     End Sub
 
-    Public Sub RaiseChartChanged(ByVal Chart As ICVChart)
+    Public Sub RaiseChartChanged(ByVal Chart As ICVChart) Implements ICVAnalysisEvents.RaiseChartChanged
         RaiseEvent ChartChanged(Chart)
     End Sub
 
-    Public Sub RaiseChartRemoved(ByVal Chart As ICVChart)
+    Public Sub RaiseChartRemoved(ByVal Chart As ICVChart) Implements ICVAnalysisEvents.RaiseChartRemoved
         RaiseEvent ChartRemoved(Chart)
     End Sub
 
-    Public Sub RaiseChartRenamed(ByVal OldName As String, ByVal Chart As ICVChart)
+    Public Sub RaiseChartRenamed(ByVal OldName As String, ByVal Chart As ICVChart) Implements ICVAnalysisEvents.RaiseChartRenamed
         RaiseEvent ChartRenamed(OldName, Chart)
     End Sub
 
-    Public Sub RaiseElementAdded(ByVal Element As ICVElement)
+    Public Sub RaiseElementAdded(ByVal Element As ICVElement) Implements ICVAnalysisEvents.RaiseElementAdded
         RaiseEvent ElementAdded(Element)
     End Sub
 
-    Public Sub RaiseElementChanged(ByVal Element As ICVElement)
+    Public Sub RaiseElementChanged(ByVal Element As ICVElement) Implements ICVAnalysisEvents.RaiseElementChanged
         RaiseEvent ElementChanged(Element)
     End Sub
 
-    Public Sub RaiseElementRemoved(ByVal Element As ICVElement)
+    Public Sub RaiseElementRemoved(ByVal Element As ICVElement) Implements ICVAnalysisEvents.RaiseElementRemoved
         RaiseEvent ElementRemoved(Element)
     End Sub
 
-    Public Sub RaiseElementRenamed(ByVal OldName As String, ByVal Element As ICVElement)
+    Public Sub RaiseElementRenamed(ByVal OldName As String, ByVal Element As ICVElement) Implements ICVAnalysisEvents.RaiseElementRenamed
         RaiseEvent ElementRenamed(OldName, Element)
     End Sub
 
-    Public Sub RaiseElementUpdated(ByVal Element As ICVElement, ByVal Scenario As ICVScenario)
+    Public Sub RaiseElementUpdated(ByVal Element As ICVElement, ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseElementUpdated
         RaiseEvent ElementUpdated(Element, Scenario)
     End Sub
 
-    Public Sub RaiseElementValueChanged(ByVal Element As ICVElement, ByVal Scenario As ICVScenario)
+    Public Sub RaiseElementValueChanged(ByVal Element As ICVElement, ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseElementValueChanged
         RaiseEvent ElementValueChanged(Element, Scenario)
     End Sub
 
-    Public Sub RaiseFormulaChanged(ByVal Element As ICVElement)
+    Public Sub RaiseFormulaChanged(ByVal Element As ICVElement) Implements ICVAnalysisEvents.RaiseFormulaChanged
         RaiseEvent FormulaChanged(Element)
     End Sub
 
-    Public Sub RaiseLayerAdded(ByVal Layer As ICVLayer)
+    Public Sub RaiseLayerAdded(ByVal Layer As ICVLayer) Implements ICVAnalysisEvents.RaiseLayerAdded
         RaiseEvent LayerAdded(Layer)
     End Sub
 
@@ -602,71 +602,71 @@ Public Class CVAnalysis
     ''' The event carries only the scenario's name, so a null Scenario throws before anything is
     ''' raised.
     ''' </summary>
-    Public Sub RaiseLayerAlertsActivated(ByVal LayerID As Integer, ByVal AlertQueries As System.Collections.ArrayList, ByVal AlertColors As System.Collections.ArrayList, ByVal Scenario As ICVScenario)
+    Public Sub RaiseLayerAlertsActivated(ByVal LayerID As Integer, ByVal AlertQueries As System.Collections.ArrayList, ByVal AlertColors As System.Collections.ArrayList, ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseLayerAlertsActivated
         RaiseEvent LayerAlertsActivated(LayerID, AlertQueries, AlertColors, Scenario.Name)
     End Sub
 
-    Public Sub RaiseLayerChanged(ByVal Layer As ICVLayer)
+    Public Sub RaiseLayerChanged(ByVal Layer As ICVLayer) Implements ICVAnalysisEvents.RaiseLayerChanged
         RaiseEvent LayerChanged(Layer)
     End Sub
 
-    Public Sub RaiseLayerRemoved(ByVal Layer As ICVLayer)
+    Public Sub RaiseLayerRemoved(ByVal Layer As ICVLayer) Implements ICVAnalysisEvents.RaiseLayerRemoved
         RaiseEvent LayerRemoved(Layer)
     End Sub
 
-    Public Sub RaiseLayerRenamed(ByVal OldName As String, ByVal Layer As ICVLayer)
+    Public Sub RaiseLayerRenamed(ByVal OldName As String, ByVal Layer As ICVLayer) Implements ICVAnalysisEvents.RaiseLayerRenamed
         RaiseEvent LayerRenamed(OldName, Layer)
     End Sub
 
-    Public Sub RaiseScenarioAdded(ByVal Scenario As ICVScenario)
+    Public Sub RaiseScenarioAdded(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseScenarioAdded
         RaiseEvent ScenarioAdded(Scenario)
     End Sub
 
-    Public Sub RaiseScenarioChanged(ByVal Scenario As ICVScenario)
+    Public Sub RaiseScenarioChanged(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseScenarioChanged
         RaiseEvent ScenarioChanged(Scenario)
     End Sub
 
-    Public Sub RaiseScenarioRemoved(ByVal Scenario As ICVScenario)
+    Public Sub RaiseScenarioRemoved(ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseScenarioRemoved
         RaiseEvent ScenarioRemoved(Scenario)
     End Sub
 
-    Public Sub RaiseScenarioRenamed(ByVal OldName As String, ByVal Scenario As ICVScenario)
+    Public Sub RaiseScenarioRenamed(ByVal OldName As String, ByVal Scenario As ICVScenario) Implements ICVAnalysisEvents.RaiseScenarioRenamed
         RaiseEvent ScenarioRenamed(OldName, Scenario)
     End Sub
 
-    Public Sub RaiseViewStateAdded(ByVal ViewState As ICVViewState)
+    Public Sub RaiseViewStateAdded(ByVal ViewState As ICVViewState) Implements ICVAnalysisEvents.RaiseViewStateAdded
         RaiseEvent ViewStateAdded(ViewState)
     End Sub
 
-    Public Sub RaiseViewStateChanged(ByVal ViewState As ICVViewState)
+    Public Sub RaiseViewStateChanged(ByVal ViewState As ICVViewState) Implements ICVAnalysisEvents.RaiseViewStateChanged
         RaiseEvent ViewStateChanged(ViewState)
     End Sub
 
-    Public Sub RaiseViewStateRemoved(ByVal ViewState As ICVViewState)
+    Public Sub RaiseViewStateRemoved(ByVal ViewState As ICVViewState) Implements ICVAnalysisEvents.RaiseViewStateRemoved
         RaiseEvent ViewStateRemoved(ViewState)
     End Sub
 
-    Public Sub RaiseViewStateRenamed(ByVal OldName As String, ByVal ViewState As ICVViewState)
+    Public Sub RaiseViewStateRenamed(ByVal OldName As String, ByVal ViewState As ICVViewState) Implements ICVAnalysisEvents.RaiseViewStateRenamed
         RaiseEvent ViewStateRenamed(OldName, ViewState)
     End Sub
 
-    Public Sub RaiseAnalysisClosed()
+    Public Sub RaiseAnalysisClosed() Implements ICVAnalysisEvents.RaiseAnalysisClosed
         RaiseEvent AnalysisClosed()
     End Sub
 
-    Public Sub RaiseAnalysisClosing()
+    Public Sub RaiseAnalysisClosing() Implements ICVAnalysisEvents.RaiseAnalysisClosing
         RaiseEvent AnalysisClosing()
     End Sub
 
-    Public Sub RaiseMapFrameAdded(ByVal DataFrameName As String)
+    Public Sub RaiseMapFrameAdded(ByVal DataFrameName As String) Implements ICVAnalysisEvents.RaiseMapFrameAdded
         RaiseEvent MapFrameAdded(DataFrameName)
     End Sub
 
-    Public Sub RaiseMapFrameDeleted(ByVal DataFrameName As String)
+    Public Sub RaiseMapFrameDeleted(ByVal DataFrameName As String) Implements ICVAnalysisEvents.RaiseMapFrameDeleted
         RaiseEvent MapFrameDeleted(DataFrameName)
     End Sub
 
-    Public Sub RaiseContentsChanged()
+    Public Sub RaiseContentsChanged() Implements ICVAnalysisEvents.RaiseContentsChanged
         RaiseEvent ContentsChanged()
     End Sub
 
@@ -712,7 +712,7 @@ Public Class CVAnalysis
         Else
             Dim P As New CVOpParen
             ' An unknown layer name is not caught here and reaches the caller.
-            P.LocalVariable("__layer") = Layers.Item(HostLayerName)
+            P.LocalVariable("__layer") = CVAnalysisManager.Instance.Layers(HostLayerName)
             P.Operand(0) = Formula
             FU = P.Units
             ' Detaches the caller's formula from the temporary wrapper after the units are
@@ -734,7 +734,7 @@ Public Class CVAnalysis
         Else
             Dim P As New CVOpNoOp
             ' The wrapper supplies the host layer through the "__layer" local variable.
-            P.LocalVariable("__layer") = Layers.Item(HostLayerName)
+            P.LocalVariable("__layer") = CVAnalysisManager.Instance.Layers(HostLayerName)
             P.Operand(0) = Formula
             S = P.EnglishString
             ' Detaches the caller's formula from the temporary wrapper once the text is built.
@@ -754,7 +754,7 @@ Public Class CVAnalysis
         Dim P As New CVOpParen
         If Not (HostLayerName Is Nothing OrElse HostLayerName.Length = 0) Then
             Try
-                Dim Lyr As ICVLayer = Layers.Item(HostLayerName)
+                Dim Lyr As ICVLayer = CVAnalysisManager.Instance.Layers(HostLayerName)
                 P.LocalVariable("__layer") = Lyr
             Catch ex As Exception
 

@@ -94,7 +94,7 @@ Public Class CVElements
 	''' Always returns a new ArrayList, so callers may add or remove items without touching the
 	''' stored lists. The elements themselves are shared.
 	''' </summary>
-	Public Function GetElements(ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType) As ArrayList
+	Public Function GetElements(ByVal ElementType As ecv_ElementType) As ArrayList
 		Dim cElements As New ArrayList
 		Select Case ElementType
 			Case ecv_ElementType.Assumption, ecv_ElementType.Indicator, ecv_ElementType.TagValue
@@ -144,7 +144,7 @@ Public Class CVElements
 		Return cElements
 	End Function
 
-	Public Function GetElements(ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType, ByVal LayerName As String) As ArrayList
+	Public Function GetElements(ByVal ElementType As ecv_ElementType, ByVal LayerName As String) As ArrayList
 		Dim cElements As New ArrayList
 		Select Case ElementType
 			Case ecv_ElementType.Attribute, ecv_ElementType.TagValue
@@ -167,7 +167,7 @@ Public Class CVElements
 	''' Returns the live list rather than a copy, so DeleteIt removes from the real store. For
 	''' TagValue, an empty LayerName selects the analysis-level tag values instead of a layer's.
 	''' </summary>
-	Private Function GetCollection(ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType, Optional ByVal LayerName As String = "") As ArrayList
+	Private Function GetCollection(ByVal ElementType As ecv_ElementType, Optional ByVal LayerName As String = "") As ArrayList
 		Select Case ElementType
 			Case ecv_ElementType.Assumption
 				Return _Assumptions
@@ -215,7 +215,7 @@ Public Class CVElements
 	''' <summary>
 	''' The lookup is case-insensitive through IndexOf, and a miss throws a Critical exception.
 	''' </summary>
-	Public Function GetElement(ByVal Name As String, ByVal Type As RenmeLix.CV2.General.ecv_ElementType) As RenmeLix.CV2.Analysis.ICVElement
+	Public Function GetElement(ByVal Name As String, ByVal Type As ecv_ElementType) As RenmeLix.CV2.Analysis.ICVElement
 		Dim cElements As ArrayList = GetElements(Type)
 		Dim iIndex As Integer = IndexOf(Name, cElements)
 		If iIndex < 0 Then
@@ -320,7 +320,7 @@ Public Class CVElements
 	''' </summary>
 	Private Function GetUniqueName(ByVal Name As String, ByVal theElements As ArrayList, Optional ByVal MaxLength As Integer = 0) As String
 		While (IndexOf(Name, theElements) >= 0)
-			Name = AppendNumber(Name, MaxLength)
+			Name = StringMod.AppendNumber(Name, MaxLength)
 		End While
 		Return Name
 	End Function
@@ -345,7 +345,7 @@ Public Class CVElements
 		Return iIndex
 	End Function
 
-	Public Sub DeleteElement(ByVal Name As String, ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType)
+	Public Sub DeleteElement(ByVal Name As String, ByVal ElementType As ecv_ElementType)
 		Dim theCol As ArrayList
 		Select Case ElementType
 			Case ecv_ElementType.Assumption
@@ -361,7 +361,7 @@ Public Class CVElements
 		DeleteIt(Name, theCol)
 	End Sub
 
-	Public Sub DeleteElement(ByVal Name As String, ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType, ByVal LayerName As String)
+	Public Sub DeleteElement(ByVal Name As String, ByVal ElementType As ecv_ElementType, ByVal LayerName As String)
 		Dim theCol As ArrayList
 		Dim layer As CVLayer = CvAnalysisManager.Instance.Layers.GetLayer(LayerName)
 		Select Case ElementType
@@ -408,12 +408,12 @@ Public Class CVElements
 		CVLinks.Instance.Unlink(Element, ecv_LinkType.All)
 	End Sub
 
-	Public Sub RenameElement(ByVal Name As String, ByVal NewName As String, ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType)
+	Public Sub RenameElement(ByVal Name As String, ByVal NewName As String, ByVal ElementType As ecv_ElementType)
 		Dim theCol As ArrayList = GetElements(ElementType)
 		RenameIt(Name, NewName, theCol)
 	End Sub
 
-	Public Sub RenameElement(ByVal Name As String, ByVal NewName As String, ByVal ElementType As RenmeLix.CV2.General.ecv_ElementType, ByVal LayerName As String)
+	Public Sub RenameElement(ByVal Name As String, ByVal NewName As String, ByVal ElementType As ecv_ElementType, ByVal LayerName As String)
 		Dim theCol As ArrayList = GetElements(ElementType, LayerName)
 		RenameIt(Name, NewName, theCol)
 	End Sub
@@ -538,7 +538,7 @@ Public Class CVAssumptionsHelper
 		_Elements.DeleteElement(Name, ecv_ElementType.Assumption)
 		Return True
 	End Function
-	Public Function NewAssumption(ByVal Name As String, ByVal RangeType As RenmeLix.CV2.General.ecv_RangeType, Optional ByVal Fixed As Boolean = False, Optional ByVal Category As String = "", Optional ByVal Description As String = "", Optional ByVal Units As String = "") As RenmeLix.CV2.Analysis.ICVAssumption Implements ICVAssumptionCollection.NewAssumption
+	Public Function NewAssumption(ByVal Name As String, ByVal RangeType As ecv_RangeType, Optional ByVal Fixed As Boolean = False, Optional ByVal Category As String = "", Optional ByVal Description As String = "", Optional ByVal Units As String = "") As RenmeLix.CV2.Analysis.ICVAssumption Implements ICVAssumptionCollection.NewAssumption
 	End Function
 	''' <summary>
 	''' Returns True even when OldName is not found or the name was altered to stay unique.
@@ -663,7 +663,7 @@ Public Class CVAttributesHelper
 			Return _Elements.GetElements(ecv_ElementType.Attribute)
 		End Get
 	End Property
-	Public Function GetValidName(ByVal Name As String) As String Implements ICVAttributeCollection.GetValidName
+	Public Function GetValidName(ByVal Name As String) As String Implements ICVCollection.GetValidName
 		Return Name
 	End Function
 	Public Function GetEnumerator() As System.Collections.IEnumerator Implements ICVAttributeCollection.GetEnumerator

@@ -284,7 +284,7 @@ Public MustInherit Class CVFormula
     ''' Setting an index beyond the end pads the list with Nothing. For example, setting index 3
     ''' on an empty list adds three Nothing entries first.
     ''' </summary>
-    Public Property Operand(ByVal iIndex As Integer) As ICVFormula
+    Public Property Operand(ByVal iIndex As Integer) As ICVFormula Implements ICVFormula.Operand
         Get
             Return DirectCast(_Operands(iIndex), CVFormula)
         End Get

@@ -234,7 +234,7 @@ Public Class CVFormulaKeyword
 
         ValidStates.AddRange(states)
         Me.PushState = pushState
-        PopStates.AddRange(popStates)
+        Me.PopStates.AddRange(popStates)
 
     End Sub
 

@@ -40,7 +40,7 @@ Public Class CVOpGet
                 Layer = CVAnalysisManager.Instance.Layers.GetLayer(CStr(l(1)))
                 AttName = CStr(l(2))
             Else
-                Layer = CType(get_LocalVariable("__layer"), ICVLayer)
+                Layer = CType(LocalVariable("__layer"), ICVLayer)
                 AttName = CStr(l(1))
             End If
             Att = Layer.GetAttribute(AttName)

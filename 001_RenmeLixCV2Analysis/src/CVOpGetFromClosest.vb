@@ -26,7 +26,7 @@ Public Class CVOpGetFromClosest
         _bDefault = True
         _Distance = 1
         ' The current row is read from the __currentrow local before Aggregate runs.
-        _Feature = get_LocalVariable("__currentrow")
+        _Feature = LocalVariable("__currentrow")
         Aggregate()
 
         ' When _bDefault is still set after Aggregate, a default suited to the attribute's field
@@ -46,7 +46,7 @@ Public Class CVOpGetFromClosest
                 Layer = CVAnalysisManager.Instance.Layers.GetLayer(CStr(l(1)))
                 AttName = CStr(l(2))
             Else
-                Layer = CType(get_LocalVariable("__layer"), ICVLayer)
+                Layer = CType(LocalVariable("__layer"), ICVLayer)
                 AttName = CStr(l(1))
             End If
             Att = Layer.GetAttribute(AttName)

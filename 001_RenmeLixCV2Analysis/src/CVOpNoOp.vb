@@ -49,7 +49,7 @@ Public Class CVOpNoOp
     End Property
 
 
-    Public Overrides Function DeepClone() As AnalysisInternal.ICVFormula
+    Public Overrides Function DeepClone() As ICVFormula
         ' A deep copy returns the inner operand's copy, so the wrapper itself is dropped. An empty
         ' wrapper copies itself.
         If _Operands.Count = 0 Then

@@ -620,7 +620,7 @@ Public Class CVContinuousRange
     End Property
 
 
-    Public Shadows Property ID() As Guid Implements ICVRange.ID
+    <XMLSerialize(-1)> Public Shadows Property ID() As Guid Implements ICVRange.ID
         Get
             Return MyBase.ID
         End Get
@@ -630,7 +630,7 @@ Public Class CVContinuousRange
     End Property
 
 
-    Public Shadows Property Units As String Implements ICVRange.Units
+    <XMLSerialize(-1)> Public Shadows Property Units As String Implements ICVRange.Units
         Get
             Return MyBase.Units
         End Get
@@ -640,7 +640,7 @@ Public Class CVContinuousRange
     End Property
 
 
-    Public Shadows Property Name() As String Implements ICVRange.Name
+    <XMLSerialize(-1)> Public Shadows Property Name() As String Implements ICVRange.Name
         Get
             Return MyBase.Name
         End Get
@@ -805,7 +805,7 @@ Public Class CVDiscreteRange
     End Property
 
 
-    Public Shadows Property ID() As Guid Implements ICVRange.ID
+    <XMLSerialize(-1)> Public Shadows Property ID() As Guid Implements ICVRange.ID
         Get
             Return MyBase.ID
         End Get
@@ -815,7 +815,7 @@ Public Class CVDiscreteRange
     End Property
 
 
-    Public Shadows Property Units As String Implements ICVRange.Units
+    <XMLSerialize(-1)> Public Shadows Property Units As String Implements ICVRange.Units
         Get
             Return MyBase.Units
         End Get
@@ -825,7 +825,7 @@ Public Class CVDiscreteRange
     End Property
 
 
-    Public Shadows Property Name() As String Implements ICVRange.Name
+    <XMLSerialize(-1)> Public Shadows Property Name() As String Implements ICVRange.Name
         Get
             Return MyBase.Name
         End Get

@@ -112,8 +112,8 @@ Friend Class CVScheduler
         Dim LoggerList As New ArrayList
         Dim NewElements As New ArrayList
         Dim CldSubList As ArrayList
-        Dim iFromLink As CV2.CVLink_DataAccess.ecv_LinkType
-        Dim iToLink As CV2.CVLink_DataAccess.ecv_LinkType
+        Dim iFromLink As ecv_LinkType
+        Dim iToLink As ecv_LinkType
         Dim Index As Integer
         Dim IterationCount As Integer  '< Potential infinite loop
         Dim oChld As ICVElement
@@ -135,11 +135,11 @@ Friend Class CVScheduler
         End If
 
         If bForward Then
-            iFromLink = CV2.CVLink_DataAccess.ecv_LinkType.Precedents
-            iToLink = CV2.CVLink_DataAccess.ecv_LinkType.Dependents
+            iFromLink = ecv_LinkType.Precedents
+            iToLink = ecv_LinkType.Dependents
         Else
-            iFromLink = CV2.CVLink_DataAccess.ecv_LinkType.Dependents
-            iToLink = CV2.CVLink_DataAccess.ecv_LinkType.Precedents
+            iFromLink = ecv_LinkType.Dependents
+            iToLink = ecv_LinkType.Precedents
         End If
 
         '<----- Sort input collection into primitives and complex (has links) ---->

@@ -51,7 +51,7 @@ End Interface
 Public Interface ICVAlertCollection
     Inherits ICVCollection
 
-    Function NewAlert(ByVal Name As String, ByVal RangeType As RenmeLix.Controls.ecv_RangeType, ByVal LinkElement As ICVElement, Optional ByVal Description As String = "") As ICVAlert
+    Function NewAlert(ByVal Name As String, ByVal RangeType As ecv_RangeType, ByVal LinkElement As ICVElement, Optional ByVal Description As String = "") As ICVAlert
     Function RenameAlert(ByVal OldName As String, ByVal NewName As String) As String
     Function DeleteAlert(ByVal Name As String) As Boolean
     Function GetByID(ByVal ID As System.Guid) As ICVAlert

@@ -16,6 +16,7 @@ Public Interface ICVFormula
     ReadOnly Property EnglishString() As String
     ReadOnly Property FormattedString() As String
 
+    Default Property Operand(ByVal iIndex As Integer) As ICVFormula
     Property Operands() As ArrayList
     Property Position() As Integer
     ''' <summary>

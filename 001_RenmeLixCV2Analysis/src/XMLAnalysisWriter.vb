@@ -65,7 +65,7 @@ Public Class XMLAnalysisWriter
         Dim CatNode As XML.XmlElement
         Dim CategoriesNode As XML.XmlElement = _Doc.CreateElement("Categories")
         ' Categories are plain strings, so each one is written as just a Name attribute.
-        For Each cat As String In Categories
+        For Each cat As String In Categories.Categories
             CatNode = _Doc.CreateElement("Category")
             CatNode.SetAttribute("Name", cat)
             CategoriesNode.AppendChild(CatNode)
@@ -216,7 +216,7 @@ Public Class XMLAnalysisWriter
         For Each Scenario As ICVScenario In _Analysis.Scenarios
             ' Indicator(Scenario) reads the default indexer and yields this indicator's value in
             ' that scenario. Scenarios are visited in collection order.
-            WriteValue(Indicator(Scenario), Scenario, ValuesNode)
+            WriteValue(CType(Indicator, CVIndicator).Value(Scenario), Scenario, ValuesNode)
         Next
         IndicatorNode.AppendChild(ValuesNode)
         Parent.AppendChild(IndicatorNode)
@@ -253,7 +253,7 @@ Public Class XMLAnalysisWriter
 
         Dim ValuesNode As XML.XmlElement = _Doc.CreateElement("Values")
         For Each Scenario As ICVScenario In _Analysis.Scenarios
-            WriteValue(Assumption(Scenario), Scenario, ValuesNode)
+            WriteValue(CType(Assumption, CVAssumption).Value(Scenario), Scenario, ValuesNode)
         Next
         AssumptionNode.AppendChild(ValuesNode)
 

@@ -10,5 +10,9 @@ Public Enum ecv_OperatorType
     [Function] = 4
     Enclosing = 8
     DontParseArguments = 16
+    ''' <summary>
+    ''' The list and lookup brackets: enclosing, with a bit of their own.
+    ''' </summary>
+    ListBrace = Enclosing Or 32
 
 End Enum

@@ -15,7 +15,8 @@ using System.Runtime.InteropServices;
 [assembly: AssemblyCopyright("")]
 [assembly: AssemblyTrademark("")]
 [assembly: AssemblyCulture("")]    
-[assembly: AssemblyKeyFile("..\\tsKEYS.snk")]
+// The strong-name key file tsKEYS.snk is not in the repository, so the assembly is built unsigned.
+// [assembly: AssemblyKeyFile("..\\tsKEYS.snk")]
 
 //
 // Version information for an assembly consists of the following four values:

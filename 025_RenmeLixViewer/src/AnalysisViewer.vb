@@ -170,7 +170,12 @@ Public Class AnalysisViewer
   End Property
 
   Private Sub Initialize()
-    InitCommonControls()
+    ' comctl32 and user32 are Windows DLLs; where they are missing (mono) the viewer goes on
+    ' without them.
+    Try
+      InitCommonControls()
+    Catch ex As TypeLoadException
+    End Try
 
     ' Create out Viewer Extension
     _Ext = New ViewerExtension
@@ -190,7 +195,12 @@ Public Class AnalysisViewer
     point.y = 10
     Dim hWndView As New IntPtr(Reader.hWnd)
 
-    Dim hWndTOC As IntPtr = FindWindowEx(Me.Handle, IntPtr.Zero, "STATIC", IntPtr.Zero)
+    Dim hWndTOC As IntPtr
+    Try
+      hWndTOC = FindWindowEx(Me.Handle, IntPtr.Zero, "STATIC", IntPtr.Zero)
+    Catch ex As TypeLoadException
+      Return IntPtr.Zero
+    End Try
 
     ' in AV 3.1, TOC is presented as nested list boxes at the upper left corner of the page layout view      
     hWndTOC = ChildWindowFromPoint(hWndView, point)

@@ -241,7 +241,7 @@ Friend Class CVAlert
         End Get
     End Property
     Private WithEvents _Analysis As ICVAnalysis
-    Public Property Analysis() As ICVAnalysis
+    Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get
@@ -686,7 +686,7 @@ Friend Class CVAlert
             Return Result
         End Get
     End Property
-    Public ReadOnly Property ComponentType() As ecv_ComponentType
+    Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return ecv_ComponentType.Alert
         End Get

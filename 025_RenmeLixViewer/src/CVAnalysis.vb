@@ -7,7 +7,6 @@ Imports System.ComponentModel
 Imports System.Xml
 Imports System.Windows
 Imports System.Windows.Forms
-Imports RenmeLix.Viewer.ICVAnalysis
 
 Friend Class CVAnalysis
        Implements ICVAnalysis
@@ -374,7 +373,7 @@ Friend Class CVAnalysis
            End Set
        End Property
 
-       Public Property Analysis() As ICVAnalysis
+       Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
            Get
                Analysis = Me
            End Get
@@ -383,7 +382,7 @@ Friend Class CVAnalysis
            End Set
        End Property
 
-       Public ReadOnly Property ComponentType() As ecv_ComponentType
+       Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
            Get
                Return ecv_ComponentType.Analysis
            End Get
@@ -612,7 +611,7 @@ Friend Class CVAnalysis
            Document.Tick()
        End Sub
 
-       Public Property ExtendedProperties(ByVal PropertyCategory As String) As Collections.IDictionary
+       Public Property ExtendedProperties(ByVal PropertyCategory As String) As Collections.IDictionary Implements ICVAnalysis.ExtendedProperties
            Get
                ' A missing category returns a new empty table that is not stored. Entries added
                ' to it are lost unless the table is assigned back through the setter.

@@ -225,7 +225,7 @@ Friend Class CVCategory
         End Set
     End Property
 
-    Public ReadOnly Property ComponentType() As ecv_ComponentType
+    Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return ecv_ComponentType.Category
         End Get
@@ -311,7 +311,7 @@ Friend Class CVCategory
 #End Region
 
 #Region "Private Properties"
-    Public Property Analysis() As ICVAnalysis
+    Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get

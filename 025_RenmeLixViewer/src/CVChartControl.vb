@@ -1150,7 +1150,7 @@ Partial Friend Class CVChartControl
                         If _ColorScheme Is Nothing Then
                             col = ci.Color 'v4
                         Else
-                            col = _ColorScheme.Item(i)
+                            col = _ColorScheme.Color(i)
                         End If
 
                         ' A ChartItemInfo is created only once per slot. Later redraws reuse its
@@ -1264,7 +1264,7 @@ Partial Friend Class CVChartControl
                                 ' fixed colors set up in Initialize, indexed by scenario position.
                                 col = _ScenarioColors.Item(iScen)
                             Else
-                                col = c.Item(iScen)
+                                col = c.Color(iScen)
                             End If
                         End If
 
@@ -1281,7 +1281,7 @@ Partial Friend Class CVChartControl
                             'v4
                             If _ChartMode = ecv_ChartMode.AllByScenario Then
 
-                                col = c.Item(iItem)
+                                col = c.Color(iItem)
                             End If
 
                             info = GetItemInfo(iScen, iItem)
@@ -1421,7 +1421,7 @@ Partial Friend Class CVChartControl
                             If c Is Nothing Then
                                 col = _ScenarioColors.Item(iScen)
                             Else
-                                col = c.Item(iScen)
+                                col = c.Color(iScen)
                             End If
 
                         Else
@@ -1681,7 +1681,7 @@ Partial Friend Class CVChartControl
         Return list
     End Function
 
-    Private Sub _AnalysisEvents_ClearAlerts(ByVal scenario As RenmeLix.Interop.ArcGIS.ICVScenario) Handles _Analysis.AlertsCleared
+    Private Sub _AnalysisEvents_ClearAlerts(ByVal scenario As ICVScenario) Handles _Analysis.AlertsCleared
 
         If scenario Is _Scenario Then
             ' Passing an empty active list and every analysis alert as inactive resets all item
@@ -1698,7 +1698,7 @@ Partial Friend Class CVChartControl
     ''' Applies the alert state of one scenario to the item colors and alert icons. In the
     ''' single-scenario modes, events for other scenarios are ignored.
     ''' </summary>
-    Private Sub _AnalysisEvents_AlertsActivated(ByVal alerts As System.Collections.ArrayList, ByVal inactiveAlerts As System.Collections.ArrayList, ByVal scenario As RenmeLix.Interop.ArcGIS.ICVScenario) Handles _Analysis.AlertsActivated
+    Private Sub _AnalysisEvents_AlertsActivated(ByVal alerts As System.Collections.ArrayList, ByVal inactiveAlerts As System.Collections.ArrayList, ByVal scenario As ICVScenario) Handles _Analysis.AlertsActivated
 
         ' A full-screen copy keeps the alert lists it was given by the source control.
         If Not NewChartWindow Then
@@ -1886,7 +1886,7 @@ Partial Friend Class CVChartControl
             For Each c As Integer In drange.Choices
                 _Chart.NewLine(alert, alert.Name, System.Drawing.Color.Red, c)
             Next
-        ElseIf r.Type = ecv_RangeType.Number Then
+        ElseIf r.Type = ecv_RangeType.Continuous Then
             Dim contrange As ICVContinuousRange = CType(r, ICVContinuousRange)
             If contrange.MinActive Then
                 _Chart.NewLine(alert, alert.Name, System.Drawing.Color.Red, CType(contrange, ICVContinuousRange).Minimum)

@@ -266,7 +266,7 @@ Friend Class CVChart
 
 #Region "properties"
 
-    Public ReadOnly Property ComponentType As ecv_ComponentType
+    Public ReadOnly Property ComponentType As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return ecv_ComponentType.Chart
         End Get
@@ -478,7 +478,7 @@ Friend Class CVChart
         End Set
     End Property
 
-    Public Property Analysis() As ICVAnalysis
+    Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get

@@ -31,7 +31,7 @@ Friend MustInherit Class CVElement
         End Set
     End Property
 
-    Public ReadOnly Property ComponentType() As ecv_ComponentType
+    Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return _Type
         End Get
@@ -216,7 +216,7 @@ Friend MustInherit Class CVElement
         End Set
     End Property
 
-    Public Property Analysis() As ICVAnalysis
+    Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get

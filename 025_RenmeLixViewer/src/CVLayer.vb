@@ -359,7 +359,7 @@ Friend Class CVLayer
     ''' type. Otherwise returns the first such attribute in collection order.
     ''' </summary>
     Public Function GetShapeAttribute() As ICVAttribute Implements ICVLayer.GetShapeAttribute
-        If (GeometryType = ecv_GeometryType.ecv_NO_GEOMETRY) Then
+        If (GeometryType = ecv_GeometryType.Null) Then
             Return Nothing
         End If
         Dim attr As ICVAttribute

@@ -15,7 +15,7 @@ Friend Class CVScenario
     ' scenario schedule
     Private _DelayedSchedule As New CVDependencyList
 
-    Public Property Analysis() As ICVAnalysis
+    Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get
@@ -35,7 +35,7 @@ Friend Class CVScenario
 
     ' Public Properties which are implemented by ICVScenario ======================================
 
-    Public ReadOnly Property ComponentType() As ecv_ComponentType
+    Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return ecv_ComponentType.Scenario
         End Get

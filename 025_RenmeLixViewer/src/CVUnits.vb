@@ -87,7 +87,7 @@ Friend Class CVUnits
             Return value * _Factor / unit.Factor
         End Function
 
-        Public Property Analysis() As ICVAnalysis
+        Public Property Analysis() As ICVAnalysis Implements ICVAnalysisComponent.Analysis
             Get
                 Return Nothing
             End Get
@@ -95,7 +95,7 @@ Friend Class CVUnits
             End Set
         End Property
 
-        Public ReadOnly Property ComponentType() As ecv_ComponentType
+        Public ReadOnly Property ComponentType() As ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
             Get
                 Return ecv_ComponentType.Unit
             End Get

@@ -14,4 +14,6 @@ Friend Interface ICVAlertCollection
     Sub EvaluateAll(ByVal Scenario As ICVScenario, ByVal Force As Boolean)
 
     Sub ClearAll()
+    Default ReadOnly Property Item(ByVal Key As Object) As ICVAlert
+    Function ItemByID(ByVal ID As Guid) As ICVAlert
 End Interface

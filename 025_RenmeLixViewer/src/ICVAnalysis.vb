@@ -50,6 +50,7 @@ Friend Interface ICVAnalysis
     ReadOnly Property Document() As ICVDocument
 
     ReadOnly Property ExtendedPropertyCategories() As ICollection
+    Property ExtendedProperties(ByVal PropertyCategory As String) As IDictionary
 
     ''' <summary>
     ''' ElementType defaults to All, so every component type is searched for the ID.

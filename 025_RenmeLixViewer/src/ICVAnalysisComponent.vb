@@ -10,6 +10,8 @@ Friend Interface ICVAnalysisComponent
     Property Description() As String
     ReadOnly Property Dependents() As CVDependencyList
     ReadOnly Property Precedents() As CVDependencyList
+    ReadOnly Property ComponentType() As ecv_ComponentType
+    Property Analysis() As ICVAnalysis
 #End Region
 
 End Interface

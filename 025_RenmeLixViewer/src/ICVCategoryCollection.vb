@@ -7,4 +7,5 @@ Friend Interface ICVCategoryCollection
     Function NewCategory(ByVal Name As String) As String
     ReadOnly Property CategoryNames() As ICollection
     ReadOnly Property EmptyName() As String
+    Default ReadOnly Property Item(ByVal Key As Object) As ICVCategory
 End Interface

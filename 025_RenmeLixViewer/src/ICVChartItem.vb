@@ -15,6 +15,7 @@ Friend Interface ICVChartItem
     Property TargetColor() As System.Drawing.Color
     Property TargetElement() As ICVElement
     Property TargetValue() As Double
+    ReadOnly Property Value(ByVal Scenario As ICVScenario) As Double
 #End Region
 
 End Interface

@@ -37,6 +37,7 @@ Friend Interface ICVDocument
     Function ActivateMap(ByVal sName As String) As Boolean
     ReadOnly Property ActiveMap() As ESRI.ArcGIS.PublisherControls.ARMap
 
+    ReadOnly Property Map(ByVal iIndex As Integer) As ESRI.ArcGIS.PublisherControls.ARMap
     ReadOnly Property MapCount() As Integer
 
     Function FindMap(ByVal sName As String) As ESRI.ArcGIS.PublisherControls.ARMap

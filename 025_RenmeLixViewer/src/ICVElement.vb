@@ -3,6 +3,8 @@ Friend Interface ICVElement
     Property Category() As String
     Property Units() As String
     Overloads Function ToString() As String
+    Property Value(ByVal Scenario As ICVScenario) As ICVValue
+    Default Property Item(ByVal Scenario As ICVScenario) As ICVValue
 #Region "Linker Methods"
     ''' <summary>
     ''' ComponentType defaults to All and OnlyNeighbors to False when omitted.

@@ -5,4 +5,5 @@ Friend Interface ICVLayerCollection
     ''' </summary>
     ReadOnly Property HasDynamicLayers() As Boolean
     ReadOnly Property DynamicLayers() As ICollection
+    Default ReadOnly Property Item(ByVal Key As Object) As ICVLayer
 End Interface

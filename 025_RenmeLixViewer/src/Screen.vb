@@ -345,7 +345,7 @@ Friend Class CVViewState
         Return "(ViewState) " & _Name
     End Function
 
-    Public Property Analysis() As Viewer.ICVAnalysis
+    Public Property Analysis() As Viewer.ICVAnalysis Implements ICVAnalysisComponent.Analysis
         Get
             Return _Analysis
         End Get
@@ -354,7 +354,7 @@ Friend Class CVViewState
         End Set
     End Property
 
-    Public ReadOnly Property ComponentType() As RenmeLix.Viewer.ecv_ComponentType
+    Public ReadOnly Property ComponentType() As RenmeLix.Viewer.ecv_ComponentType Implements ICVAnalysisComponent.ComponentType
         Get
             Return ecv_ComponentType.ViewState
         End Get

@@ -1,6 +1,6 @@
 Friend Class TSFindObject
 
-    Public Sub New(ByVal analysis As RenmeLix.ICVAnalysis)
+    Public Sub New(ByVal analysis As ICVAnalysis)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
@@ -13,11 +13,11 @@ Friend Class TSFindObject
 #Region " Class Variables "
 
     Private _Objects As System.Collections.ArrayList = New System.Collections.ArrayList
-    Private _Analysis As RenmeLix.ICVAnalysis
+    Private _Analysis As ICVAnalysis
     Private _bLoading As Boolean
     Private _ComponentTypes As System.Collections.ArrayList = New System.Collections.ArrayList
     Private _sOldName As String
-    Private _Component As RenmeLix.ICVAnalysisComponent
+    Private _Component As ICVAnalysisComponent
     Private _GraphEditor As CVGraphEditorControl
     Private _Owner As System.Windows.Forms.Form
 
@@ -25,7 +25,7 @@ Friend Class TSFindObject
 
 #Region " Properties "
 
-    Public ReadOnly Property Component() As RenmeLix.ICVAnalysisComponent
+    Public ReadOnly Property Component() As ICVAnalysisComponent
         Get
             Return _Component
         End Get
@@ -53,7 +53,7 @@ Friend Class TSFindObject
 
 #Region " Functions "
 
-    Private Sub Initialize(ByVal analysis As RenmeLix.ICVAnalysis)
+    Private Sub Initialize(ByVal analysis As ICVAnalysis)
         _Analysis = analysis
     End Sub ' Initialize
 

@@ -152,13 +152,13 @@ Partial Class TSLayoutView
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.TSEditor.catchAllKeys = False
         Me.TSEditor.disableWarningOnDelete = False
-        Me.TSEditor.DisplayFlags = RenmeLix.Kernel.ecv_GraphDisplayFlags.None
+        Me.TSEditor.DisplayFlags = ecv_GraphDisplayFlags.None
         Me.TSEditor.enableKeyEventsDuringDrag = False
         Me.TSEditor.FilterCategory = ""
         Me.TSEditor.licenseErrorText = ""
         Me.TSEditor.Location = New System.Drawing.Point(0, 50)
         Me.TSEditor.Name = "TSEditor"
-        Me.TSEditor.NodeViewMode = RenmeLix.Kernel.ecv_GraphNodeViewMode.Auto
+        Me.TSEditor.NodeViewMode = ecv_GraphNodeViewMode.Auto
         Me.TSEditor.ShowLegend = False
         Me.TSEditor.Size = New System.Drawing.Size(674, 448)
         Me.TSEditor.Smooth = True

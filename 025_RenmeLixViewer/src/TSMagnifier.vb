@@ -17,6 +17,13 @@ Friend Class TSMagnifier
     Private _bLoaded As Boolean
     Private _FormsMgr As ICVFormsManager
 
+    Public Sub New(ByVal formsmgr As ICVFormsManager)
+        MyBase.New()
+        _Analysis = formsmgr.Analysis
+        _FormsMgr = formsmgr
+        InitializeComponent()
+    End Sub
+
     Public ReadOnly Property Graph() As TomSawyer.TSGraph
         Get
             Return Me.TSEditor.graph

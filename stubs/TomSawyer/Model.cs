@@ -69,7 +69,7 @@ namespace TomSawyer
         }
 
         /// <summary>The node's box; with includeLabels its labels' boxes too.</summary>
-        public TSRect getBoundingRect(bool includeLabels)
+        public TSRect getBoundingRect(bool includeLabels = false)
         {
             var r = new TSRect(x - width / 2, y + height / 2, x + width / 2, y - height / 2);
             if (includeLabels) foreach (TSNodeLabel l in labelList) r.createUnion(l.getBoundingRect(false));
@@ -205,7 +205,7 @@ namespace TomSawyer
         public TSLabelView view { get; } = new TSLabelView();
         public bool visible { get; set; } = true;
 
-        public TSRect getBoundingRect(bool includeAll) => new TSRect(x - width / 2, y + height / 2, x + width / 2, y - height / 2);
+        public TSRect getBoundingRect(bool includeAll = false) => new TSRect(x - width / 2, y + height / 2, x + width / 2, y - height / 2);
 
         public void moveTo(double x, double y, bool redraw = false) { this.x = x; this.y = y; }
         public void move(double dx, double dy) { x += dx; y += dy; }

@@ -1,0 +1,19 @@
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Geoprocessing): the types part 004 uses, with the members
+// its callers use; a plain working replacement written from the callers, not the real library.
+using System;
+using System.Collections.Generic;
+
+namespace ESRI.ArcGIS.Geoprocessing
+{
+    public partial interface IGPMessages
+    {
+    }
+
+    public partial class GPMessagesClass
+    {
+    }
+
+    public partial interface IGeoProcessorResult
+    {
+    }
+}

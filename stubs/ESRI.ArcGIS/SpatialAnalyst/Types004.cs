@@ -1,0 +1,20 @@
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.SpatialAnalyst): the types part 004 uses, with the members
+// its callers use; a plain working replacement written from the callers, not the real library.
+using System;
+using System.Collections.Generic;
+
+namespace ESRI.ArcGIS.SpatialAnalyst
+{
+    public partial class RasterExtractionOpClass
+    {
+    }
+
+
+    public partial class RasterGeometryProcClass
+    {
+    }
+
+    public partial interface IRasterAnalysisProps
+    {
+    }
+}

@@ -1,0 +1,314 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports ESRI.ArcGIS.PublisherControls
+Imports RenmeLix.Viewer
+
+''' <summary>
+''' The viewer's jobs, each through the viewer's own window, toolbar and classes: open a
+''' published analysis or map, switch scenario, the map tools, the analysis windows with their
+''' Organize dialogs, the chart menu and close.
+''' </summary>
+Public Class ViewerTests
+
+    Private Shared Sub Invoke(ByVal target As Object, ByVal method As String, ParamArray args() As Object)
+        target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+    End Sub
+
+    Private Shared Function Analysis(ByVal viewer As AnalysisViewer) As ICVAnalysis
+        Return CType(GetType(AnalysisViewer).GetProperty("Analysis", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(viewer), ICVAnalysis)
+    End Function
+
+    ''' <summary>
+    ''' Opens the file the way the File > Open dialog and the command line both end, in
+    ''' LoadAnalysis.
+    ''' </summary>
+    Private Shared Function OpenViewer(ByVal file As String) As AnalysisViewer
+        ' The saved window size would carry over from one test to the next.
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\RenmeLix\Analysis Viewer", False)
+        Dim viewer As New AnalysisViewer
+        viewer.Show()
+        Application.DoEvents()
+        Invoke(viewer, "LoadAnalysis", file)
+        Application.DoEvents()
+        Return viewer
+    End Function
+
+    ''' <summary>
+    ''' Answers the first modal window that matches, with its OK button or the given result, and
+    ''' hands it back.
+    ''' </summary>
+    Private Shared Function AnswerDialog(ByVal match As Func(Of Form, Boolean), ByVal result As DialogResult) As List(Of Form)
+        Dim seen As New List(Of Form)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If f.Visible AndAlso match(f) Then
+                                           timer.Stop()
+                                           seen.Add(f)
+                                           Dim ok As Control() = f.Controls.Find("btnOK", True)
+                                           If result = DialogResult.OK AndAlso ok.Length > 0 Then
+                                               CType(ok(0), Button).PerformClick()
+                                           Else
+                                               f.DialogResult = result
+                                           End If
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Return seen
+    End Function
+
+    Private Shared Function Extent(ByVal viewer As AnalysisViewer) As Double()
+        Dim xMin, yMin, xMax, yMax As Double
+        viewer.Reader.ARPageLayout.FocusARMap.GetExtent(xMin, yMin, xMax, yMax)
+        Return New Double() {xMin, yMin, xMax, yMax}
+    End Function
+
+    Private Shared Function Canvas(ByVal viewer As AnalysisViewer) As Control
+        Return viewer.Reader.Controls(0)
+    End Function
+
+    Private Shared Sub Mouse(ByVal viewer As AnalysisViewer, ByVal method As String, ByVal p As Point)
+        Invoke(Canvas(viewer), method, New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+    End Sub
+
+    <Fact>
+    Public Sub OpenPublishedAnalysis_ShowsMapsAndAnalysis()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                Assert.NotNull(Analysis(viewer))
+                Assert.Equal("Demo Analysis - RenmeLix Analysis Viewer", viewer.Text)
+                Assert.Equal(2, viewer.Reader.ARPageLayout.ARMapCount)
+                Assert.Equal(New String() {"Baseline", "Growth"}, viewer.cboActiveScenario.Items.Cast(Of String)().ToArray())
+                Assert.Equal("Baseline", viewer.cboActiveScenario.Text)
+                Assert.True(viewer.btnAssumptions.Enabled)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenMapDocument_LoadsMapWithItsAnalysis()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PmfFile)
+                Assert.Equal(2, viewer.Reader.ARPageLayout.ARMapCount)
+                Assert.Equal(2, Analysis(viewer).Scenarios.Count)
+                Assert.Equal(esriARViewType.esriARViewTypeMap, viewer.Reader.CurrentViewType)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenMapDocumentWithoutAnalysis_ShowsMapOnly()
+        Using data As New TestAnalysis
+            File.Delete(Path.Combine(Path.GetDirectoryName(data.PmfFile), "CVAnalysisInfo.xml"))
+            Using viewer As AnalysisViewer = OpenViewer(data.PmfFile)
+                Assert.Equal(2, viewer.Reader.ARPageLayout.ARMapCount)
+                Assert.Null(Analysis(viewer))
+                Assert.False(viewer.btnAssumptions.Enabled)
+                Assert.False(viewer.cboActiveScenario.Enabled)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenFileThatIsNotAPublishedAnalysis_ShowsTheViewersMessage()
+        Using data As New TestAnalysis
+            Dim bad As String = Path.Combine(data.Folder, "NotAnalysis.psc")
+            Dim zip As New ICSharpCode.SharpZipLib.Zip.FastZip
+            File.WriteAllText(Path.Combine(data.Folder, "readme.txt"), "not an analysis")
+            zip.CreateZip(bad, data.Folder, False, "readme\.txt$")
+            Dim messages As List(Of Form) = AnswerDialog(Function(f) f.Text = "Error Loading Analysis", DialogResult.OK)
+            Using viewer As AnalysisViewer = OpenViewer(bad)
+                Assert.Single(messages)
+                Assert.Null(Analysis(viewer))
+                Assert.Null(viewer.Reader.ARPageLayout)
+                Assert.False(viewer.btnAssumptions.Enabled)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenAnalysisNewerThanTheViewer_IsRefused()
+        Using data As New TestAnalysis("9.0.0.0")
+            Dim messages As List(Of Form) = AnswerDialog(Function(f) f.Text = "Error Loading Analysis", DialogResult.OK)
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                Assert.Single(messages)
+                Assert.Null(Analysis(viewer))
+                Assert.Null(viewer.Reader.ARPageLayout)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SwitchScenario_ChangesFocusMapAndActiveScenario()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.cboActiveScenario.SelectedItem = "Growth"
+                Application.DoEvents()
+                Assert.Equal("Growth", viewer.Reader.ARPageLayout.FocusARMap.Name)
+                Assert.Equal("Growth", Analysis(viewer).ActiveMapName)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MapTools_ZoomPanFullExtentAndIdentify()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                Dim full As Double() = Extent(viewer)
+                viewer.btnFixedZoomIn.PerformClick()
+                Application.DoEvents()
+                Dim zoomed As Double() = Extent(viewer)
+                Assert.Equal((full(2) - full(0)) / 1.5, zoomed(2) - zoomed(0), 6)
+                Assert.True(viewer.btnPrevExtent.Enabled)
+
+                ' Pan is the tool a freshly opened analysis starts with.
+                Assert.Equal(esriARTool.esriARToolMapPan, viewer.Reader.CurrentARTool)
+                Assert.True(viewer.btnPan.Checked)
+                Mouse(viewer, "OnMouseDown", New Point(200, 150))
+                Mouse(viewer, "OnMouseMove", New Point(250, 150))
+                Mouse(viewer, "OnMouseUp", New Point(250, 150))
+                Dim panned As Double() = Extent(viewer)
+                Assert.True(panned(0) < zoomed(0))
+                Assert.Equal(zoomed(1), panned(1), 6)
+
+                viewer.btnZoomFull.PerformClick()
+                Assert.Equal(full, Extent(viewer))
+
+                viewer.btnIdentify.PerformClick()
+                Assert.Equal(esriARTool.esriARToolMapIdentify, viewer.Reader.CurrentARTool)
+                ' The parcels lie side by side from x 0 to 20; the left quarter of the map is North.
+                Dim c As Control = Canvas(viewer)
+                Dim p As New Point(CInt(c.Width / 2 - c.Height * 0.25), CInt(c.Height / 2))
+                Mouse(viewer, "OnMouseDown", p)
+                Mouse(viewer, "OnMouseUp", p)
+                Dim results As Form = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Text = "Identify Results")
+                Dim values As List(Of String) = CType(results.Controls(0), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(2).Text).ToList()
+                Assert.Contains("North", values)
+                Assert.DoesNotContain("South", values)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AssumptionsWindow_ListsValuesAndOrganizes()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnAssumptions.PerformClick()
+                Dim frm As ViewAssumptions = Application.OpenForms.OfType(Of ViewAssumptions)().Single()
+                Assert.True(viewer.btnAssumptions.Checked)
+                Assert.Equal("Growth Rate", frm.lstData.Items(0).Text)
+                Assert.Contains("1.5", frm.lstData.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))
+                Dim dialogs As List(Of Form) = AnswerDialog(Function(f) TypeOf f Is OrganizeAssumptions, DialogResult.OK)
+                frm.btnOrganize.PerformClick()
+                Assert.Single(dialogs)
+                Assert.Equal("Growth Rate", frm.lstData.Items(0).Text)
+                viewer.btnAssumptions.PerformClick()
+                Assert.False(viewer.btnAssumptions.Checked)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IndicatorsWindow_ListsValuesAndOrganizes()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.cboActiveScenario.SelectedItem = "Growth"
+                viewer.btnIndicators.PerformClick()
+                Dim frm As ViewIndicators = Application.OpenForms.OfType(Of ViewIndicators)().Single()
+                Assert.Equal("Population", frm.lstData.Items(0).Text)
+                Assert.Equal("260", frm.lstData.Items(0).SubItems(1).Text)
+                Dim dialogs As List(Of Form) = AnswerDialog(Function(f) TypeOf f Is OrganizeIndicators, DialogResult.OK)
+                frm.btnOrganize.PerformClick()
+                Assert.Single(dialogs)
+                Assert.Equal("Population", frm.lstData.Items(0).Text)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact(Skip:="mono's System.Windows.Forms.DataVisualization is an empty implementation (ChartArea.AxisX is Nothing), so no chart can be created under mono")>
+    Public Sub ChartsWindow_ShowsChartAndOrganizes()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnCharts.PerformClick()
+                Dim frm As ViewCharts = Application.OpenForms.OfType(Of ViewCharts)().Single()
+                Dim row As CVChartRow = frm.pnlCharts.Controls.OfType(Of CVChartRow)().Single()
+                Assert.Equal("Population Chart", row.Chart.Name)
+                Dim dialogs As List(Of Form) = AnswerDialog(Function(f) TypeOf f Is OrganizeCharts, DialogResult.OK)
+                frm.btnOrganize.PerformClick()
+                Assert.Single(dialogs)
+                Assert.Single(frm.pnlCharts.Controls.OfType(Of CVChartRow)())
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact(Skip:="mono's System.Windows.Forms.DataVisualization is an empty implementation (ChartArea.AxisX is Nothing), so no chart can be created under mono")>
+    Public Sub ChartMenu_SaveImagePropertiesAndValues()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnCharts.PerformClick()
+                Dim frm As ViewCharts = Application.OpenForms.OfType(Of ViewCharts)().Single()
+                Dim row As CVChartRow = frm.pnlCharts.Controls.OfType(Of CVChartRow)().Single()
+                Dim chart As CVChartControl = row.Controls.OfType(Of CVChartControl)().Single()
+
+                Dim png As String = Path.Combine(data.Folder, "chart.gif")
+                chart.SaveImage(png, Imaging.ImageFormat.Gif)
+                Using img As Image = Image.FromFile(png)
+                    Assert.True(img.Width > 0)
+                End Using
+
+                Dim dialogs As List(Of Form) = AnswerDialog(Function(f) TypeOf f Is ChartInfo, DialogResult.Cancel)
+                chart.mnuProperties.PerformClick()
+                Assert.Single(dialogs)
+
+                Assert.True(row.Chart.ShowValues)
+                chart.mnuShowValues.PerformClick()
+                Assert.False(row.Chart.ShowValues)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReportsWindow_ListsPublishedReports()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnReports.PerformClick()
+                Dim frm As ReportsGrid = Application.OpenForms.OfType(Of ReportsGrid)().Single()
+                Application.DoEvents()
+                Assert.Contains("Summary", frm.pnlRecent.Controls.OfType(Of LinkLabel)().Select(Function(l) l.Text))
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Close_ClearsAnalysisWindowsAndExtractedFiles()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnAssumptions.PerformClick()
+                Dim temp As String = CStr(GetType(AnalysisViewer).GetField("_TempFolder", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(viewer))
+                Assert.True(Directory.Exists(temp))
+                viewer.mnuClose.PerformClick()
+                Assert.Null(Analysis(viewer))
+                Assert.Null(viewer.Reader.ARPageLayout)
+                Assert.False(Directory.Exists(temp))
+                Assert.Empty(Application.OpenForms.OfType(Of ViewAssumptions)())
+                Assert.Equal(0, viewer.cboActiveScenario.Items.Count)
+                Assert.False(viewer.btnAssumptions.Checked)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+End Class

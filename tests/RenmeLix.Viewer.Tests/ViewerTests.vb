@@ -236,7 +236,7 @@ Public Class ViewerTests
         End Using
     End Sub
 
-    <Fact(Skip:="mono's System.Windows.Forms.DataVisualization is an empty implementation (ChartArea.AxisX is Nothing), so no chart can be created under mono")>
+    <Fact>
     Public Sub ChartsWindow_ShowsChartAndOrganizes()
         Using data As New TestAnalysis
             Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
@@ -253,7 +253,7 @@ Public Class ViewerTests
         End Using
     End Sub
 
-    <Fact(Skip:="mono's System.Windows.Forms.DataVisualization is an empty implementation (ChartArea.AxisX is Nothing), so no chart can be created under mono")>
+    <Fact>
     Public Sub ChartMenu_SaveImagePropertiesAndValues()
         Using data As New TestAnalysis
             Using viewer As AnalysisViewer = OpenViewer(data.PscFile)

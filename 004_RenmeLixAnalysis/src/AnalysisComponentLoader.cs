@@ -1122,7 +1122,7 @@ namespace RenmeLix.Analysis
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error Getting ILayer", ex, ecv_ErrorLevel.ecv_ErrorLevel_HIGH);
+                throw new ArcException("Error Getting ILayer", ex, ecv_ErrorLevel.Critical);
             }
         }
 

@@ -15,6 +15,8 @@ using ESRI.ArcGIS.Editor;
 
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 using MessageBox = RenmeLix.BasicUI.MessageBox;
 using ProgressBar = RenmeLix.BasicUI.ProgressBar;
@@ -26,7 +28,7 @@ namespace RenmeLix.Analysis
 	/// Manages relationship between ECV analysis and ESRI workspace
 	/// </summary>
 	
-	public class AnalysisWorkspace : IDisposable
+	public partial class AnalysisWorkspace : IDisposable
 	{
 		#region Member Variables
 		private IWorkspace _Wksp;
@@ -133,7 +135,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error creating analysis workspacename", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error creating analysis workspacename", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -166,7 +168,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Cannot create the specified personal geodatabase", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Cannot create the specified personal geodatabase", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -190,7 +192,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Cannot create the specified file geodatabase", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Cannot create the specified file geodatabase", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -357,7 +359,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error starting edit session on CVA workspace.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error starting edit session on CVA workspace.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -369,7 +371,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error starting edit operation on CVA workspace.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error starting edit operation on CVA workspace.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		public void StopOperation()
@@ -380,7 +382,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error stopping edit operation on CVA workspace.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error stopping edit operation on CVA workspace.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		public void AbortOperation()
@@ -391,7 +393,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error aborting edit operation on CVA workspace.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error aborting edit operation on CVA workspace.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		public void StopEditing(bool bSaveEdits)
@@ -402,7 +404,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error stopping edit session on CVA workspace.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error stopping edit session on CVA workspace.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		public void Compact()
@@ -447,7 +449,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error checking if CVA workspace contains data layer source.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error checking if CVA workspace contains data layer source.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -475,7 +477,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error checking if layer is dynamic", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error checking if layer is dynamic", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -573,7 +575,7 @@ namespace RenmeLix.Analysis
 				}
 				catch (Exception e)
 				{
-					throw new ArcException("Error creating fields", e, ecv_ErrorLevel.ecv_ErrorCritical);
+					throw new ArcException("Error creating fields", e, ecv_ErrorLevel.Critical);
 				} 	
 
 				UID         clsid       = new UIDClass();
@@ -596,7 +598,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't Create Feature Class", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Can't Create Feature Class", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -652,7 +654,7 @@ namespace RenmeLix.Analysis
 				} 
 				catch (Exception e)
 				{
-					throw new ArcException("Error creating fields", e, ecv_ErrorLevel.ecv_ErrorCritical);
+					throw new ArcException("Error creating fields", e, ecv_ErrorLevel.Critical);
 				}
 
 				UID clsid			= new UIDClass();
@@ -671,7 +673,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't Create Table Class", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Can't Create Table Class", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -786,7 +788,7 @@ namespace RenmeLix.Analysis
 						// The progress dialog is still closed by the finally block.
 						if (e.ErrorCode == -2147220979)
 							return null;
-						else throw new ArcException("Records Transfer Error", e, ecv_ErrorLevel.ecv_ErrorCritical);
+						else throw new ArcException("Records Transfer Error", e, ecv_ErrorLevel.Critical);
 					}
 
 					// Without a cancel tracker the load is treated as completed. A cancelled load
@@ -795,7 +797,7 @@ namespace RenmeLix.Analysis
 					{
 						string sErrs;
 						if (( sErrs = GetLoadErrors(LoadErrs)) != "")
-							throw new ArcException(sErrs, ecv_ErrorLevel.ecv_ErrorMessage);
+							throw new ArcException(sErrs, ecv_ErrorLevel.Information);
 						else
 						{
 							// retrieve created feature class and do some manipulation on it
@@ -830,7 +832,7 @@ namespace RenmeLix.Analysis
 				// aFeatClassName is still null when the failure happens before a name was built.
 				// CleanupAborted swallows the resulting error.
 				CleanupAborted(aFeatClassName);
-				throw new ArcException("Dataset Transfer Error", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Dataset Transfer Error", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -917,7 +919,7 @@ namespace RenmeLix.Analysis
 					{
 						if (e.ErrorCode == -2147220979)
 							return null;
-						else throw new ArcException("Records Transfer Error", e, ecv_ErrorLevel.ecv_ErrorCritical);
+						else throw new ArcException("Records Transfer Error", e, ecv_ErrorLevel.Critical);
 					}
 
 					if ((_CancelTracker == null) || _CancelTracker.Continue())
@@ -926,7 +928,7 @@ namespace RenmeLix.Analysis
 						
 						if ((sErrs = GetLoadErrors(aLoadErrs)) != "")
 						{
-							throw new ArcException(sErrs, ecv_ErrorLevel.ecv_ErrorMessage);
+							throw new ArcException(sErrs, ecv_ErrorLevel.Information);
 						}
 						else
 						{
@@ -957,7 +959,7 @@ namespace RenmeLix.Analysis
 			catch (Exception e)
 			{
 				CleanupAborted(aTblName);
-				throw new ArcException("Data Transfer Error", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Data Transfer Error", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -1064,7 +1066,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error: Adding Custom CV functionality to table", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error: Adding Custom CV functionality to table", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		public bool MakeLinkedDataset(IDataLayer dataLyr, string scenarioName)
@@ -1164,7 +1166,7 @@ namespace RenmeLix.Analysis
 			}
 			catch(Exception e)
 			{
-				throw new ArcException("Error updating scenario name in all classes.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error updating scenario name in all classes.", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -1191,7 +1193,7 @@ namespace RenmeLix.Analysis
 			}
 			catch(Exception e)
 			{
-				throw new ArcException("Error adding scenario to all classes.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error adding scenario to all classes.", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -1226,7 +1228,7 @@ namespace RenmeLix.Analysis
 			}
 			catch(Exception e)
 			{
-				throw new ArcException("Error deleting scenario from all classes.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error deleting scenario from all classes.", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -1347,7 +1349,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error listing registerd data classes.", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error listing registerd data classes.", e, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -1360,7 +1362,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.Critical);
 			}
 
 			if (intFldCol != -1)
@@ -1396,7 +1398,7 @@ namespace RenmeLix.Analysis
 				}
 				catch (Exception e)
 				{
-					throw new ArcException("Error updating scenario name for class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.ecv_ErrorCritical);
+					throw new ArcException("Error updating scenario name for class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.Critical);
 				}
 			}
 		}
@@ -1410,7 +1412,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.Critical);
 			}
 
 			if (intFldCol != -1)
@@ -1469,7 +1471,7 @@ namespace RenmeLix.Analysis
 				catch (Exception e)
 				{
 					try {AfterLayerUpdate(aTbl);} catch {}
-					throw new ArcException("Error adding new scenario records to class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.ecv_ErrorCritical);
+					throw new ArcException("Error adding new scenario records to class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.Critical);
 				}
 				finally
 				{
@@ -1497,7 +1499,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Can't find Scenario Field", e, ecv_ErrorLevel.Critical);
 			}
 
 			if (intFldCol != -1)
@@ -1526,7 +1528,7 @@ namespace RenmeLix.Analysis
 				}
 				catch (Exception e)
 				{
-					throw new ArcException("Error deleting scenario records from class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.ecv_ErrorCritical);
+					throw new ArcException("Error deleting scenario records from class: " + ArcHelper.GetObjName(aTbl) + ".", e, ecv_ErrorLevel.Critical);
 				}
 				finally
 				{
@@ -1555,7 +1557,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception)
 			{
-				throw new ArcException("Can't create default CV field for featureclass.", ecv_ErrorLevel.ecv_ErrorMessage);
+				throw new ArcException("Can't create default CV field for featureclass.", ecv_ErrorLevel.Information);
 			}
 		}
 
@@ -1715,7 +1717,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Error: setting up Progress Dialog", e, ecv_ErrorLevel.ecv_ErrorCritical);
+				throw new ArcException("Error: setting up Progress Dialog", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		private void TerminateProgressDialog()

@@ -24,6 +24,10 @@ using ESRI.ArcGIS.Editor;
 using ESRI.ArcGIS.DataSourcesOleDB;
 
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using Microsoft.VisualBasic;
 using RenmeLix.ExcelUtil;
 using ESRI.ArcGIS.ADF;
@@ -199,7 +203,7 @@ namespace RenmeLix.Analysis
                 errMsg += "that the datasource for each layer is correct.";
 
 				// A missing workspace is shown as a warning and does not throw.
-				CVError.ShowError(null, errMsg, wnave, ecv_ErrorLevel.ecv_ErrLevelWarning);
+				CVError.ShowError(null, errMsg, wnave, ecv_ErrorLevel.Warning);
 
 			}
 			catch (Exception e)
@@ -220,7 +224,7 @@ namespace RenmeLix.Analysis
 			{
 				// Failure to start editing becomes WorkspaceNotAvailableException, which callers
 				// treat as a warning.
-				throw new WorkspaceNotAvailableException("Can't start editing", e, ecv_ErrorLevel.ecv_ErrLevelWarning);
+				throw new WorkspaceNotAvailableException("Can't start editing", e, ecv_ErrorLevel.Warning);
 			}
 
             try
@@ -2292,7 +2296,7 @@ namespace RenmeLix.Analysis
 				DSProps.WorkspaceProperties.Database = sPath;
 				// NotSpecified keeps the layer's existing workspace type and changes only the
 				// database path.
-				if (workspaceType != ecv_WorkspaceType.NotSpecified)
+				if (workspaceType != ecv_WorkspaceType.Unknown)
 					DSProps.WorkspaceProperties.Type = workspaceType;
 
 				IDatasetName dsName = (IDatasetName)DSProps.AODatasetName;
@@ -3424,7 +3428,7 @@ namespace RenmeLix.Analysis
 				else if (lyr is ILayer)
 				{
 					if (lyr == null)           
-						throw new ArcException("Layer is Nothing", ecv_ErrorLevel.ecv_ErrLevelWarning);
+						throw new ArcException("Layer is Nothing", ecv_ErrorLevel.Warning);
 					else if (lyr is IRasterLayer)
 						return new System.Collections.Specialized.ListDictionary();
 					else if (lyr is ILayerFields)
@@ -3436,7 +3440,7 @@ namespace RenmeLix.Analysis
 				{
 					IStandaloneTable lt = (IStandaloneTable)lyr;
 					if (lt == null)
-						throw new ArcException("Table is Nothing", ecv_ErrorLevel.ecv_ErrLevelWarning);
+						throw new ArcException("Table is Nothing", ecv_ErrorLevel.Warning);
 					aFldsCol = (ITableFields)lt;
 				}
 				else
@@ -3465,7 +3469,7 @@ namespace RenmeLix.Analysis
 					}
 					catch(Exception e)
 					{
-						throw new ArcException("Field Property Error", e, ecv_ErrorLevel.ecv_ErrLevelWarning);
+						throw new ArcException("Field Property Error", e, ecv_ErrorLevel.Warning);
 					}
 				}
 				return hshFldCol;
@@ -3789,7 +3793,7 @@ namespace RenmeLix.Analysis
 			catch (Exception e)
 			{
 				// Toolbar errors are shown as warnings and not thrown.
-				RenmeLix.BasicUI.CVError.ShowError(new RenmeLix.BasicUI.Win32Window(app.hWnd), new ArcException("ShowToolbar error: " + sUID, e, ecv_ErrorLevel.ecv_ErrLevelWarning));
+				RenmeLix.BasicUI.CVError.ShowError(new RenmeLix.BasicUI.Win32Window(app.hWnd), new ArcException("ShowToolbar error: " + sUID, e, ecv_ErrorLevel.Warning));
 			}
 		}
 
@@ -4616,7 +4620,7 @@ namespace RenmeLix.Analysis
 				AnalysisWorkspace analysisWorkspace = null;
                 
 
-				if (eGeomType == ecv_GeometryType.NoGeometry)
+				if (eGeomType == ecv_GeometryType.Null)
 				{ //table
 					ITableName aTblName = new TableNameClass();
 					((IDatasetName)aTblName).Name = sName;
@@ -4865,7 +4869,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't set display units", e, ecv_ErrorLevel.ecv_ErrLevelWarning);
+				throw new ArcException("Can't set display units", e, ecv_ErrorLevel.Warning);
 			}
 		}
 
@@ -5061,7 +5065,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new ArcException("Can't set map units", e, ecv_ErrorLevel.ecv_ErrLevelWarning);
+				throw new ArcException("Can't set map units", e, ecv_ErrorLevel.Warning);
 			}
 		}
 

@@ -58,7 +58,7 @@ namespace RenmeLix.Analysis
       catch (Exception ex)
       {
         msg = "Cannot open file to read: " + FileName;
-        throw new CVApplicationException(msg, ex, ecv_ErrorLevel.ecv_ErrorSevere);
+        throw new CVApplicationException(msg, ex, ecv_ErrorLevel.Critical);
       }
       AssmpCount = 0;
       LineNum = 0;
@@ -298,7 +298,7 @@ namespace RenmeLix.Analysis
           msg = "Invalid or missing assumption value in text line";
         }
 
-        throw new CVApplicationException(msg, ecv_ErrorLevel.ecv_ErrorSevere);
+        throw new CVApplicationException(msg, ecv_ErrorLevel.Critical);
       }
 
       try
@@ -308,7 +308,7 @@ namespace RenmeLix.Analysis
       catch (Exception ex)
       {
         msg = "Could not create new assumption: " + Assmp.Name;
-        throw new CVApplicationException(msg, ex, ecv_ErrorLevel.ecv_ErrorSevere);
+        throw new CVApplicationException(msg, ex, ecv_ErrorLevel.Critical);
       }
     }
 
@@ -344,7 +344,7 @@ namespace RenmeLix.Analysis
       }
       else
       {
-        throw new CVApplicationException("Assumption name already exists: " + Assmp.Name, ecv_ErrorLevel.ecv_ErrorSevere);
+        throw new CVApplicationException("Assumption name already exists: " + Assmp.Name, ecv_ErrorLevel.Critical);
       }
     }
   }

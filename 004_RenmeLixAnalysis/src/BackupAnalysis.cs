@@ -84,9 +84,9 @@ namespace RenmeLix.Analysis {
           }
         } catch (Exception ex) {
           if (currFile != null) {
-            throw new CVApplicationException("Could not create backup for file: " + currFile.FullName, ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+            throw new CVApplicationException("Could not create backup for file: " + currFile.FullName, ex, ecv_ErrorLevel.Fatal);
           } else {
-            throw new CVApplicationException("Could not create backup for file: " + "<unknown file>", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+            throw new CVApplicationException("Could not create backup for file: " + "<unknown file>", ex, ecv_ErrorLevel.Fatal);
           }
         }
 
@@ -112,7 +112,7 @@ namespace RenmeLix.Analysis {
           try {
             CopyDir(sGDBFrom, sGDBTo);
           } catch (Exception ex) {
-            throw new CVApplicationException("Could not backup the file geodatabase folder.", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+            throw new CVApplicationException("Could not backup the file geodatabase folder.", ex, ecv_ErrorLevel.Fatal);
           }          
         }
       }
@@ -164,7 +164,7 @@ namespace RenmeLix.Analysis {
             }
           }
         } catch (Exception ex) {
-          throw new CVApplicationException("Could not rollback changes to: " + currFile.FullName, ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+          throw new CVApplicationException("Could not rollback changes to: " + currFile.FullName, ex, ecv_ErrorLevel.Fatal);
         }
 
         //this should take care of folders for virtual file geodatabases and folders in a standard file system
@@ -216,7 +216,7 @@ namespace RenmeLix.Analysis {
       DirectoryInfo diToDir = new DirectoryInfo(sToPath);
 
       if (!diFromDir.Exists) {
-        throw new CVApplicationException("From directory does not exist: " + sFromPath, ecv_ErrorLevel.ecv_ErrorLevel_HIGH);
+        throw new CVApplicationException("From directory does not exist: " + sFromPath, ecv_ErrorLevel.Critical);
       }
 
       if (!diToDir.Exists) {
@@ -239,12 +239,12 @@ namespace RenmeLix.Analysis {
         try {
           foreach (FileInfo currFile_loopVariable in arrFiles) {
             currFile = currFile_loopVariable;
-            if (!exemptExtensions.Contains(currFile.Extension) && !arrLogs.Contains(currFile.FullName, StringComparer.OrdinalIgnoreCase)) {
+            if (!exemptExtensions.Contains(currFile.Extension) && !arrLogs.Contains(currFile.FullName, System.StringComparer.OrdinalIgnoreCase)) {
               currFile.CopyTo(Path.Combine(diToDir.FullName, currFile.Name), true);
             }
           }
         } catch (Exception ex) {
-          throw new CVApplicationException("Could not copy file: " + currFile.FullName, ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+          throw new CVApplicationException("Could not copy file: " + currFile.FullName, ex, ecv_ErrorLevel.Fatal);
         }
         //now handle sub directories recursively
         DirectoryInfo[] subDirs = diFromDir.GetDirectories();
@@ -256,7 +256,7 @@ namespace RenmeLix.Analysis {
       } catch (Exception ex) {
         // Any failure, including the per-file exception thrown just above, is wrapped again as a
         // fatal error for this directory, so nested copies stack these wrappers.
-        throw new CVApplicationException("Could not copy directory to new path: " + sToPath, ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+        throw new CVApplicationException("Could not copy directory to new path: " + sToPath, ex, ecv_ErrorLevel.Fatal);
       }
     }
   }//end class

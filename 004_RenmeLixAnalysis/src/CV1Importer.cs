@@ -114,7 +114,7 @@ namespace RenmeLix.Analysis
 			if (!File.Exists(FileName))
 			{
 				throw new CVApplicationException("Could not find the xml document: " + 
-					FileName, ecv_ErrorLevel.ecv_ErrorLevel_Medium);
+					FileName, ecv_ErrorLevel.Warning);
 			}
 
 			try
@@ -137,7 +137,7 @@ namespace RenmeLix.Analysis
 			catch (System.SystemException innerExc)
 			{
 				throw new CVApplicationException("Could not load the xml document: " + 
-					FileName, innerExc, ecv_ErrorLevel.ecv_ErrorLevel_High);
+					FileName, innerExc, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -302,7 +302,7 @@ namespace RenmeLix.Analysis
 
 			ProgressBar.HideIfOpen();
 			MessageBox mBox = new MessageBox();
-			mBox.AddButton("OK", CVForms.ecv_MessageBoxResult.ecv_MessageBoxResult_OK, true, false);
+			mBox.AddButton("OK", RenmeLix.BasicUI.MessageBoxResult.OK, true, false);
 			mBox.Text = Title;
 			mBox.Message = Msg + System.Environment.NewLine + strTweak + System.Environment.NewLine +
 				System.Environment.NewLine;
@@ -566,7 +566,7 @@ namespace RenmeLix.Analysis
 				diag.Display(_anMgr.Application.FormsManager.AppWindow);
 				ProgressBar.ShowIfOpen();
 
-				if (diag.Result == ecv_ImportFindFileResult.ecv_Import_ChoiceChosen)
+				if (diag.Result == ecv_ImportFindFileResult.Found)
 				{
 					Found = true;
 					if (IsCoverage)
@@ -588,17 +588,17 @@ namespace RenmeLix.Analysis
 				}
 				else
 				{
-					if (diag.Result == ecv_ImportFindFileResult.ecv_Import_ChoiceSkipAll)
+					if (diag.Result == ecv_ImportFindFileResult.SkipAll)
 					{
 						SkipAll = true;
 					}
 					else
 					{
-						if (diag.Result == ecv_ImportFindFileResult.ecv_Import_ChoiceQuit)
+						if (diag.Result == ecv_ImportFindFileResult.Cancel)
 						{
 							throw new CVApplicationException(
 								"User cancelled CV1 Scenario import session",
-								ecv_ErrorLevel.ecv_ErrorLevel_Low);
+								ecv_ErrorLevel.Information);
 						}
 					}
 				}
@@ -1977,7 +1977,7 @@ namespace RenmeLix.Analysis
 					{
 						sThemeType = "??Non-captured case";
 						throw new CVApplicationException(sThemeType, 
-							ecv_ErrorLevel.ecv_ErrorLevel_High);
+							ecv_ErrorLevel.Critical);
 					}
 				}
 				else if (Theme.IsGridTheme)
@@ -2011,7 +2011,7 @@ namespace RenmeLix.Analysis
 				{
 					sThemeType = Theme.Type;
 					throw new CVApplicationException(sThemeType, 
-						ecv_ErrorLevel.ecv_ErrorLevel_High);
+						ecv_ErrorLevel.Critical);
 				}
 
 				ArcHelper.AddLayer(_anMgr, Theme.Name, cvDSet, Theme.AVLPath, 
@@ -2021,7 +2021,7 @@ namespace RenmeLix.Analysis
 			{
 				throw new CVApplicationException("Could not load (" + 
 					sThemeType + ") layer from: " + Theme.SrcPath, innerExc, 
-					ecv_ErrorLevel.ecv_ErrorLevel_High);
+					ecv_ErrorLevel.Critical);
 			}
 
 			try
@@ -2031,7 +2031,7 @@ namespace RenmeLix.Analysis
 			catch (System.Exception innerExc)
 			{
 				throw new CVApplicationException("??Could not locate loaded cvlayer: " + 
-					Theme.Name, innerExc, ecv_ErrorLevel.ecv_ErrorLevel_High);
+					Theme.Name, innerExc, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -2070,7 +2070,7 @@ namespace RenmeLix.Analysis
 			{
 				throw new CVApplicationException("Could not load (" + sTableType + 
 					") layer from: " + Table.FileName, innerExc,
-					ecv_ErrorLevel.ecv_ErrorLevel_High);
+					ecv_ErrorLevel.Critical);
 			}
 
 			// find recently loaded layer
@@ -2089,7 +2089,7 @@ namespace RenmeLix.Analysis
 			{
 				throw new CVApplicationException(
 					"??Could not find loaded (table) cvlayer: " + Table.Name,
-					innerExc, ecv_ErrorLevel.ecv_ErrorLevel_High);
+					innerExc, ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -2629,7 +2629,7 @@ namespace RenmeLix.Analysis
 
 			ProgressBar.HideIfOpen();
 			DialogResult rv = System.Windows.Forms.MessageBox.Show(Msg, "Copy Source Data?", 
-				MessageBoxButtons.YesNo, MessageBoxIcon.Question);
+				System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question);
 			ProgressBar.ShowIfOpen();
 
 			return (rv == DialogResult.Yes);
@@ -2732,7 +2732,7 @@ namespace RenmeLix.Analysis
 			{
 				// nothing to copy, just throw
 				throw new CVApplicationException("??Source path not found: " + Src,
-					ecv_ErrorLevel.ecv_ErrorLevel_High);
+					ecv_ErrorLevel.Critical);
 			}
 
 			// put in same subdir as cv1 scenario...
@@ -2874,7 +2874,7 @@ namespace RenmeLix.Analysis
 			{
 				// nothing to copy, just throw
 				throw new CVApplicationException("File not found: " + CopyFromPath,
-					ecv_ErrorLevel.ecv_ErrorLevel_High);
+					ecv_ErrorLevel.Critical);
 			}
 
 			// put in same subdir as cv1 scenario...

@@ -6,7 +6,6 @@ using ESRI.ArcGIS.Geodatabase;
 using System.Drawing;
 using RenmeLix.Utility;
 
-using ProgressTypes;
 
 namespace RenmeLix.Analysis
 {
@@ -445,8 +444,6 @@ namespace RenmeLix.Analysis
 			// then throw.
 			switch (RangeType)
 			{
-				case ecv_RangeType.Unknown:
-					break;
 				case ecv_RangeType.Continuous:
 					PRange = new CVContinuousRange(analysis);
 					break;
@@ -712,7 +709,7 @@ namespace RenmeLix.Analysis
 				return range.InRange(value) ^ (!_AlertInRange);
 			}
 			else
-				throw new AnalysisException("?Discrete range not allowed for Indicators", ecv_ErrorLevel.Error);
+				throw new AnalysisException("?Discrete range not allowed for Indicators", ecv_ErrorLevel.Critical);
 		}
 
 		private bool AttributeAlertActive(ICVScenario Scenario)

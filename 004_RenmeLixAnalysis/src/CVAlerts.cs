@@ -88,8 +88,8 @@ namespace RenmeLix.Analysis
 				{
 					// Only Stat, Labels and Attribute filter by the linked element's type. Any
 					// other value, All included, returns every alert.
-					if (Type == ecv_ComponentType.Stat
-						|| Type == ecv_ComponentType.Labels
+					if (Type == ecv_ComponentType.Indicator
+						|| Type == ecv_ComponentType.Assumption
 						|| Type == ecv_ComponentType.Attribute)
 					{
 						if (a.LinkElement.ComponentType == Type)

@@ -9,6 +9,8 @@ using System.Diagnostics;
 
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.SystemUI;
@@ -327,7 +329,7 @@ namespace RenmeLix.Analysis
 					}
 					catch (Exception)
 					{
-						throw new AnalysisException("The analysis is the incorrect version, but the update program could not be run automatically.  You should run AnalysisUpdate.exe from the Scenario 360 program directory and manually update this anaysis.", ecv_ErrorLevel.ecv_Error);
+						throw new AnalysisException("The analysis is the incorrect version, but the update program could not be run automatically.  You should run AnalysisUpdate.exe from the Scenario 360 program directory and manually update this anaysis.", ecv_ErrorLevel.Critical);
 					}
 					// Int32.MaxValue milliseconds is about 24.8 days (2147483647 / 86400000), so
 					// in practice this waits for the updater to finish.
@@ -337,11 +339,11 @@ namespace RenmeLix.Analysis
 					{
 						if (process.ExitCode == -2)
 						{
-							throw new AnalysisException("The analysis is the incorrect version, but there was a problem running the update program automatically.  You should run AnalysisUpdate.exe from the Scenario 360 program directory and manually update this anaysis.", ecv_ErrorLevel.ecv_Error);
+							throw new AnalysisException("The analysis is the incorrect version, but there was a problem running the update program automatically.  You should run AnalysisUpdate.exe from the Scenario 360 program directory and manually update this anaysis.", ecv_ErrorLevel.Critical);
 						}
 						else
 						{
-							throw new AnalysisException("Incorrect analysis version", ecv_ErrorLevel.ecv_Error);
+							throw new AnalysisException("Incorrect analysis version", ecv_ErrorLevel.Critical);
 						}
 					}
 					// sucessful running of AnalysisUpdater so reload
@@ -351,7 +353,7 @@ namespace RenmeLix.Analysis
 				// still fails here.
 				if (doc.FirstChild.Attributes["Version"] == null)
 					{
-						throw new AnalysisException("Incorrect analysis version", ecv_ErrorLevel.ecv_Error);
+						throw new AnalysisException("Incorrect analysis version", ecv_ErrorLevel.Critical);
 					}
 				CultureInfo originalCulture = CultureInfo.CurrentCulture;
 				try
@@ -386,7 +388,7 @@ namespace RenmeLix.Analysis
 					}
 					else
 					{
-						throw new AnalysisException("Invalid analysis version: " + doc.FirstChild.Attributes["Version"].Value, ecv_ErrorLevel.ecv_Error);
+						throw new AnalysisException("Invalid analysis version: " + doc.FirstChild.Attributes["Version"].Value, ecv_ErrorLevel.Critical);
 					}
 				}
 				catch (Exception)
@@ -948,7 +950,7 @@ namespace RenmeLix.Analysis
 				// On failure the conditions go back to None and the error is rethrown wrapped, so
 				// the scenario-wide update below does not run.
 				CurrentExecutionConditions = ecv_FormulaExecutionCondition.None;
-				throw new AnalysisException(message, e, ecv_ErrorLevel.ecv_Error);
+				throw new AnalysisException(message, e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -2314,7 +2316,7 @@ namespace RenmeLix.Analysis
 			// if needed, conform base to be sure to have complete source structure for new tables
 			if (ActiveMapName != Scenarios.BaseScenario.Name && ActiveMapIsScenario)
 			{
-				if (Layer.GeometryType == esriGeometryType.esriGeometryNull)
+				if (Layer.GeometryType == ecv_GeometryType.Null)
 					ArcHelper.ConformTables(this, Scenarios.BaseScenario.Map, Scenarios[ActiveMapName].Map);
 				else {
 					List<int> layersToZoomTo = new List<int>();
@@ -3061,7 +3063,7 @@ namespace RenmeLix.Analysis
 			}
 			catch (Exception e)
 			{
-				throw new AnalysisException("Cannot complete assumption update for: " + Scenario.Name, e, ecv_ErrorLevel.ecv_Error);
+				throw new AnalysisException("Cannot complete assumption update for: " + Scenario.Name, e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -3936,7 +3938,7 @@ namespace RenmeLix.Analysis
 		public ArrayList GetLookupStrings(string Lookup, string HostLayerName)
 		{
 			ArrayList returnVal = new ArrayList();
-			string[] returnVals = CVFormulaHelper.GetLookupStrings(this, Lookup, HostLayerName);
+			string[] returnVals = CVFormulaHelper.GetLookupStrings(this, Lookup, HostLayerName).ToArray();
 			foreach(string retVal in returnVals)
 				returnVal.Add(retVal);
 			return returnVal;

@@ -160,7 +160,7 @@ namespace RenmeLix.Analysis
             // Returns -1 when the key does not resolve, because IndexOf(null) finds nothing.
             return (_Items.IndexOf(this[Key]));
         }
-        private string AppendNumber(string inString)
+        protected string AppendNumber(string inString)
         {
             return AppendNumber(inString, 0);
         }

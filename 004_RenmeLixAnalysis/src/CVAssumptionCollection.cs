@@ -60,7 +60,7 @@ namespace RenmeLix.Analysis
             {
                 Range = new CVContinuousRange(Analysis);
             }
-            else if ((RangeType == ecv_RangeType.Binary) || (RangeType == ecv_RangeType.List) || (RangeType == ecv_RangeType.Radio))
+            else if ((RangeType == ecv_RangeType.ChoiceBoolean) || (RangeType == ecv_RangeType.ChoiceString) || (RangeType == ecv_RangeType.ChoiceNumber))
             {
                 Range = new CVDiscreteRange(Analysis, RangeType);
             }

@@ -6,6 +6,10 @@ using ESRI.ArcGIS.Geometry;
 using RenmeLix.ProgressMonitor;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 namespace RenmeLix.Analysis
 {
@@ -256,7 +260,7 @@ namespace RenmeLix.Analysis
                     }
                     catch (System.ApplicationException ex)
                     {
-                        throw new AnalysisException("Could not set Field Alias for: " + this.ToString(), ex, ecv_ErrorLevel.Error);
+                        throw new AnalysisException("Could not set Field Alias for: " + this.ToString(), ex, ecv_ErrorLevel.Critical);
                     }
 
                     _FieldAlias = AliasName;
@@ -454,7 +458,7 @@ namespace RenmeLix.Analysis
             {
                 throw new AnalysisException("?Cannot find row field (" + fieldName 
                     + ") for: " + this.ToString() + " in: " + this.Layer.Name, 
-                    ecv_ErrorLevel.Bug);
+                    ecv_ErrorLevel.Critical);
 			}
 
 			formula.SetLocalVariable("__hostrecord", Row);
@@ -573,7 +577,7 @@ namespace RenmeLix.Analysis
                     // run individual per-row spatial queries only when the table has at most 750
                     // rows and the aggregate-for-centroid mode is off. Above that limit an
                     // aggregate query is used.
-                    overlapFilter = CVFormulaHelper.CreateSpatialSearchFilter(overlapFormula, ROWS_FOR_SPATIAL_OVERLAP, 
+                    overlapFilter = (ISpatialFilter)CVFormulaHelper.CreateSpatialSearchFilter(overlapFormula, ROWS_FOR_SPATIAL_OVERLAP, 
                         out isUsingAggregateForCentroid);
                     if (overlapFilter != null)
                     {
@@ -643,7 +647,7 @@ namespace RenmeLix.Analysis
                 // Parent is detached before the error is rethrown; otherwise the formula would
                 // stay attached to this temporary wrapper.
                 this.Formula.Parent = null;
-                throw new AnalysisException("Could not get writeable data cursor for: " + this.ToString(), exError, ecv_ErrorLevel.Error);
+                throw new AnalysisException("Could not get writeable data cursor for: " + this.ToString(), exError, ecv_ErrorLevel.Critical);
             }
 
             ecv_FormulaErrorStatus bErrors = this.Analysis.FormulaErrorStatus;
@@ -659,7 +663,7 @@ namespace RenmeLix.Analysis
                 // run for this early exit.
                 if (updateCursor != null)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(updateCursor);
-				throw new AnalysisException(msg, ecv_ErrorLevel.Bug);
+				throw new AnalysisException(msg, ecv_ErrorLevel.Critical);
 			}
 
 			ProgressMonitorForm pMon = null;
@@ -993,7 +997,7 @@ namespace RenmeLix.Analysis
             {
                 // Build a geometry bag from any geometry that might be in the row
                 IGeometryCollection geometryBag = new GeometryBag();
-                object missing = Type.Missing;
+                object missing = System.Type.Missing;
                 CVRowValue rowVal = modifiedRow.GetChangedValue(modifiedRow.Layer.GetShapeAttribute().ID);
                 if (rowVal == null)
                     geometryBag.AddGeometry(((IFeature)modifiedRow.ArcRow).ShapeCopy, ref missing, ref missing);
@@ -1019,7 +1023,7 @@ namespace RenmeLix.Analysis
                 string msg = "Cannot find cursor field (" + fieldName + ") for: " + ToString() + " in: " +
                     Layer.Name;
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(updateCursor);
-                throw new AnalysisException(msg, ecv_ErrorLevel.Bug);
+                throw new AnalysisException(msg, ecv_ErrorLevel.Critical);
             }
 
             AnalysisWorkspace workspace = null;
@@ -1157,7 +1161,7 @@ namespace RenmeLix.Analysis
             catch (Exception exError)
             {
                 throw new AnalysisException("Could not get/access data cursor for: " 
-                    + this.ToString(), exError, ecv_ErrorLevel.Error);
+                    + this.ToString(), exError, ecv_ErrorLevel.Critical);
             }
             return retCount;
         }

@@ -136,7 +136,16 @@ namespace RenmeLix.Analysis
 
         public void Add(ICVAnalysisComponent Item)
         {
-            throw new AnalysisException("Can't add an item to the attributes collection", ecv_ErrorLevel.Error);
+            throw new AnalysisException("Can't add an item to the attributes collection", ecv_ErrorLevel.Critical);
+        }
+
+        /// <summary>
+        /// The order of attributes is kept by their layers, so this list of all of them can't be
+        /// reordered, as it can't be added to.
+        /// </summary>
+        public void SetIndex(object Key, int Index)
+        {
+            throw new AnalysisException("Can't reorder the attributes collection", ecv_ErrorLevel.Critical);
         }
 
         public ICVAttribute GetByID(Guid ID)

@@ -69,7 +69,7 @@ namespace RenmeLix.Analysis
         // category.
         if (cat.Name == "" | cat.Name == EMPTY_NAME)
         {
-          throw (new AnalysisException("Cannot delete the empty category", ecv_ErrorLevel.ecv_ErrorSevere));
+          throw (new AnalysisException("Cannot delete the empty category", ecv_ErrorLevel.Critical));
         }
         RenmeLix.Utility.LogFile.Log("Delete category (CVCategories::DeleteCategory)");
         base.Remove(cat);
@@ -108,7 +108,7 @@ namespace RenmeLix.Analysis
 
           if (oldName == "" | oldName == EMPTY_NAME)
           {
-            throw (new AnalysisException("Cannot rename the general category", ecv_ErrorLevel.ecv_ErrorSevere));
+            throw (new AnalysisException("Cannot rename the general category", ecv_ErrorLevel.Critical));
           }
 
           RenmeLix.Utility.LogFile.Log("Rename category (CVCategories::RenameCategory)");

@@ -4,7 +4,6 @@ namespace RenmeLix.Analysis
 	using System.Collections;
 	using System.Collections.Generic;
 
-	using Engine.ChartDefinition;
 
 	/// <summary>
 	/// Summary description for CVChart.

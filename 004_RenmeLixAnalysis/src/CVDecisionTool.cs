@@ -201,7 +201,7 @@ namespace RenmeLix.Analysis
 								// The interface is matched by its full name string, so a type
 								// implementing an interface of the same name from another assembly
 								// also matches.
-								if ( type.GetInterface("RenmeLix.ICVDecisionTool") != null ) 
+								if ( type.GetInterface(typeof(ICVDecisionTool).FullName) != null ) 
 								{
 									oTool = (ICVDecisionTool) oAssni.CreateInstance( type.FullName );
 									if ( !this.Contains( exclude, oTool ) )

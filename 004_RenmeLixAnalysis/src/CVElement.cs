@@ -4,6 +4,10 @@ using ESRI.ArcGIS.Geodatabase;
 
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using System.Collections;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;

@@ -364,7 +364,7 @@ namespace RenmeLix.Analysis
 				{
 					//check whether an attribute already exists for the field
 					attribute = _Layer.Attributes[field.InternalFieldName];
-					fieldType = field.DataType;
+					fieldType = (ecv_FieldType)field.DataType;
 					// A field mapped onto the layer's OID field always gets a new attribute, so
 					// file data never writes into the object ID.
 					if (attribute == null || string.Compare(field.InternalFieldName, oidFieldName, true) == 0)
@@ -387,7 +387,7 @@ namespace RenmeLix.Analysis
 								Layer.Attributes.DeleteAttribute(attribute);
 							}
 							//create the new attribute
-							fieldType = field.DataType;
+							fieldType = (ecv_FieldType)field.DataType;
 							attribute = _Layer.Attributes.NewAttribute(col.ColumnName, fieldType, null, field.FieldLength, true);
 							//update the field to point to the attribute
 							if (attribute != null)
@@ -456,7 +456,7 @@ namespace RenmeLix.Analysis
 					RenmeLix.BasicUI.MessageBox mb = new RenmeLix.BasicUI.MessageBox();
 					mb.Message = depString;
 					mb.Text = "Dependencies Affected";
-					mb.AddButton(CVResourceLoader.LoadString("str_ok"), (int)ecv_Result.OK);
+					mb.AddButton(CVResourceLoader.LoadString("str_ok"), (int)RenmeLix.BasicUI.MessageBoxResult.OK);
 					mb.LeftAlign = true;
 					mb.ForceWidth = 400;
 					mb.Display((_Analysis.Application.FormsManager.AppWindow));

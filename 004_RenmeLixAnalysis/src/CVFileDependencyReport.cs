@@ -405,7 +405,7 @@ namespace RenmeLix.Analysis
 			if (Element.ComponentType == ecv_ComponentType.Assumption)
 			{
 				var asn = (ICVAssumption)Element;
-				if (asn.Range.Type == ecv_RangeType.Number)
+				if (asn.Range.Type == ecv_RangeType.Continuous)
 				{
 					fValue = asn.GetValue(Scenario).AsNumber();
 					fValue = CVMath.Round(fValue, asn.Decimals);

@@ -1228,7 +1228,7 @@ namespace RenmeLix.Analysis
 				ICVLookup lookup = GetLookup(_minArg);
 				// Range bounds must not vary per row, so a lookup is limited to constant or
 				// indicator targets.
-				if (lookup.Type != ecv_LookupType.Constant && lookup.Type != ecv_LookupType.Indicator)
+				if (lookup.Type != ecv_LookupType.Assumption && lookup.Type != ecv_LookupType.Indicator)
 				{
 					this.MyThrow(new CVFormulaLookupTargetException(op_2.Position, "constant, assumption, or indicator"), ErrList);
 				}
@@ -1245,7 +1245,7 @@ namespace RenmeLix.Analysis
 			else if (op_3 is CVOpLookup)
 			{
 				ICVLookup lookup = GetLookup(_maxArg);
-				if (lookup.Type != ecv_LookupType.Constant && lookup.Type != ecv_LookupType.Indicator)
+				if (lookup.Type != ecv_LookupType.Assumption && lookup.Type != ecv_LookupType.Indicator)
 				{
 					this.MyThrow(new CVFormulaLookupTargetException(op_3.Position, "constant, assumption, or indicator"), ErrList);
 				}

@@ -253,7 +253,7 @@ namespace RenmeLix.Analysis
         {
             // A type carrying the Attribute flag is reported as List, so the message names a
             // general type rather than a flag combination.
-            if ((rType & ecv_FormulaReturnType.Attribute) != (ecv_FormulaReturnType)0)
+            if ((rType & ecv_FormulaReturnType.List) != (ecv_FormulaReturnType)0)
                 rType = ecv_FormulaReturnType.List;
             _sErrMsg = CVResourceLoader.CreateErrorString("err_formula_argumentreturntype", iArg.ToString(), rType.ToString(), expectedType.ToString());
         }

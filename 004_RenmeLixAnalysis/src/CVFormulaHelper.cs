@@ -74,14 +74,14 @@ namespace RenmeLix.Analysis
                 if (selectionFormula != null && AllLookupLayersMatchTarget(selectionFormula, targetLayer))
                 {
                     IFeatureCursor fc = null;
-                    string whereClause = RenmeLix.Utility.CVFormulaInfo.CreateWhereClause(selectionFormula);
+                    string whereClause = CVFormulaInfo.CreateWhereClause(selectionFormula);
                     if (!string.IsNullOrEmpty(whereClause))
                     {
                         IQueryFilter qf = new QueryFilterClass();
                         qf.WhereClause = whereClause;
                         try
                         {
-                            fc = (IFeatureCursor)RenmeLix.Utility.ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), qf, true);
+                            fc = (IFeatureCursor)ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), qf, true);
                         }
                         catch (Exception)
                         {
@@ -107,7 +107,7 @@ namespace RenmeLix.Analysis
                     }
                     else if (((ITable)targetLayer.GetArcLayer(scenarioName)).RowCount(null) < 2000)
                     {
-                        fc = (IFeatureCursor)RenmeLix.Utility.ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), true);
+                        fc = (IFeatureCursor)ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), true);
                         IFeature f = fc.NextFeature();
                         while (f != null)
                         {
@@ -168,7 +168,7 @@ namespace RenmeLix.Analysis
                     if (selectionOIDs == null)
                     {
                         if (targetLayer.IsDynamic)
-                            targetCursor = (IFeatureCursor)RenmeLix.Utility.ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), true);
+                            targetCursor = (IFeatureCursor)ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenarioName), true);
                     }
                     else
                     {
@@ -231,7 +231,7 @@ namespace RenmeLix.Analysis
                     // Falls back to all rows of a dynamic layer only when the selection query
                     // produced no cursor.
                     if (targetCursor == null && targetLayer.IsDynamic)
-                        targetCursor = (IFeatureCursor)RenmeLix.Utility.ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenario.Name), true);
+                        targetCursor = (IFeatureCursor)ArcHelper.QueryDataset(targetLayer.GetArcLayer(scenario.Name), true);
                 }
                 catch (Exception)
                 {
@@ -480,7 +480,7 @@ namespace RenmeLix.Analysis
                     if (lookupSearchLayer.IsDynamic && !lookupSearchLayer.IsLinked && lookupSearchLayer.Attributes.GetByFieldName(AnalysisWorkspace.ScenarioFieldName) != null)
                     {
                         qfSearch = new QueryFilterClass();
-                        qfSearch.WhereClause = RenmeLix.Utility.AnalysisWorkspace.GetScenarioDefinition(sScenarioName);
+                        qfSearch.WhereClause = AnalysisWorkspace.GetScenarioDefinition(sScenarioName);
                     }
 
                     // also create a filter for the selection if it uses only lookups 
@@ -1471,7 +1471,7 @@ namespace RenmeLix.Analysis
                     CVResourceLoader.CreateErrorString(
                     "err_formula_cantcreategeometrytype",
                     new String[] { type.ToString() }),
-                    ecv_ErrorLevel.ecv_ERRLEVEL_ERROR);
+                    ecv_ErrorLevel.Critical);
 
             return geom;
         }
@@ -1890,8 +1890,8 @@ namespace RenmeLix.Analysis
 
             switch (layer.SourceProps.GeometryType)
             {
-                case ecv_GeometryType.PolyPoint:
-                case ecv_GeometryType.SimplePoint:
+                case ecv_GeometryType.MultiPoint:
+                case ecv_GeometryType.Point:
                     // Point layers have no area unit, since their area is a count of features.
                     sUnits = "";
                     break;

@@ -170,7 +170,7 @@ namespace RenmeLix.Analysis
       {
         string msg = "Faulty formula in: " + this.ToString() + 
                             Environment.NewLine + "--> " + this.FormulaString;
-        ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.ecv_ErrorLevelFatal));
+        ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.Fatal));
       }
       else if (Formula.IsEmpty)
         return (ecv_UpdateResult.Failed);
@@ -249,7 +249,7 @@ namespace RenmeLix.Analysis
       {
         string msg = "Faulty formula in: " + this.ToString() + 
           System.Environment.NewLine + "--> " + this.FormulaString;
-        ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.ecv_ErrorLevelFatal));
+        ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.Fatal));
       }
       else if (Formula.IsEmpty)
         return (ecv_UpdateResult.Failed);

@@ -400,7 +400,7 @@ namespace RenmeLix.Analysis
                 {
                     // Errors are wrapped as Severe and shown in the application window; the caller
                     // never sees an exception.
-                    throw new CVApplicationException("Error aligning fields for layer " + this.Name, e, ecv_ErrorLevel.Severe);
+                    throw new CVApplicationException("Error aligning fields for layer " + this.Name, e, ecv_ErrorLevel.Critical);
                 }
                 catch (CVException cve)
                 {
@@ -579,7 +579,7 @@ namespace RenmeLix.Analysis
         {
             // A layer with no geometry has no shape attribute. Otherwise the first Geometry-typed
             // attribute is returned.
-            if (this.GeometryType == ecv_GeometryType.None)
+            if (this.GeometryType == ecv_GeometryType.Null)
             {
                 return null;
             }

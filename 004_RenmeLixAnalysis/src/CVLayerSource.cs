@@ -616,7 +616,7 @@ namespace RenmeLix.Analysis
 				// listeners are told.
 				base.Remove(att);
 				this.Analysis.Links.Unlink(att, ecv_LinkType.All);
-				this.Analysis.Alerts.DeleteLinkedAlerts( (ICVAlertDestination) att);
+				this.Analysis.Alerts.DeleteLinkedAlerts( (ICVElement) att);
 				this.Analysis.RaiseComponentRemoved(new ComponentEventArgs(att));
 				this.Analysis.Dirty = true;
 				return true;
@@ -703,7 +703,7 @@ namespace RenmeLix.Analysis
 					}
 					catch(Exception e)
 					{
-						throw new CVApplicationException("??No cvlayer matches the DatasetProps supplied for field added", ecv_ErrorLevel.ecv_ErrorLevelSevere);
+						throw new CVApplicationException("??No cvlayer matches the DatasetProps supplied for field added", ecv_ErrorLevel.Critical);
 					}
 					finally
 					{
@@ -732,7 +732,7 @@ namespace RenmeLix.Analysis
 				}
 				catch(Exception e)
 				{
-					throw new ExtensionException("??No cvlayer matches the DatasetProps supplied for field deleted", ecv_ErrorLevel.ecv_ErrorLevelSevere);
+					throw new ExtensionException("??No cvlayer matches the DatasetProps supplied for field deleted", ecv_ErrorLevel.Critical);
 				}
 			}
 			catch (Exception exception)
@@ -770,7 +770,7 @@ namespace RenmeLix.Analysis
 			{
 				CVDependencyList retVal = new CVDependencyList();
 				// Only the layers using this dataset are dependents.
-				retVal.AddComponents(this.Layers);
+				retVal.AddComponents(this.Layers, null);
 				// alerts don't have dependencies on datasets
 				return retVal;
 			}

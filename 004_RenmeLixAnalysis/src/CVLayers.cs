@@ -192,7 +192,7 @@ namespace RenmeLix.Analysis
 			// Every attribute but the last is removed with ActiveListChanged masked out, and the
 			// last is removed after the old flags return, so at most one list-changed event fires
 			// for the whole batch.
-			Analysis.ActiveDocumentEvents = Analysis.ActiveDocumentEvents & ~ecv_DocumentEvents.ActiveListChanged;
+			Analysis.ActiveDocumentEvents = Analysis.ActiveDocumentEvents & ~ecv_DocumentEvents.ContentsChanged;
 			for (int i = 0; i < AttrList.Count - 1; i ++)
 			{
 				Layer.Dataset.Attributes.RemoveAttributeWrapper((ICVAttribute)AttrList[i]);
@@ -573,7 +573,7 @@ namespace RenmeLix.Analysis
 				try{
 					throw new CVApplicationException("Error renaming layer: " + CVL.Name, 
 						                             e, 
-						                             ecv_ErrorLevel.ecv_Error);
+						                             ecv_ErrorLevel.Critical);
 				}catch (CVException newE){
 					CVError.ShowError(Analysis.Application.FormsManager.AppWindow, newE);
 				}

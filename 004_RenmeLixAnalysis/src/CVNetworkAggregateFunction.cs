@@ -875,7 +875,7 @@ namespace RenmeLix.Analysis
                     {
                         MyThrow(new CVFormulaInvalidLookupException(pForm.Position, ecv_InvalidLookupReason.SyntaxError, ""), ErrList);
                     }
-                    if (pLookup.Type != ecv_LookupType.Constant && pLookup.Type != ecv_LookupType.Indicator)
+                    if (pLookup.Type != ecv_LookupType.Assumption && pLookup.Type != ecv_LookupType.Indicator)
                     {
                         MyThrow(new CVFormulaLookupTargetException(pForm.Position, "constant, assumption, or indicator"), ErrList);
                     }
@@ -904,7 +904,7 @@ namespace RenmeLix.Analysis
                     {
                         MyThrow(new CVFormulaInvalidLookupException(pForm.Position, ecv_InvalidLookupReason.SyntaxError, ""), ErrList);
                     }
-                    if (pLookup.Type != ecv_LookupType.Constant && pLookup.Type != ecv_LookupType.Indicator)
+                    if (pLookup.Type != ecv_LookupType.Assumption && pLookup.Type != ecv_LookupType.Indicator)
                     {
                         MyThrow(new CVFormulaLookupTargetException(pForm.Position, "constant, assumption, or indicator"), ErrList);
                     }

@@ -1,6 +1,6 @@
 using System;
 using System.Collections;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
 

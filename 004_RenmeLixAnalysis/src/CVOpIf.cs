@@ -80,7 +80,7 @@ namespace RenmeLix.Analysis
             {
                 // The condition counts as boolean when it is Number or ExtendedNumeric, so boolean
                 // results must carry one of those flags.
-                if ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0)
+                if ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0)
                     MyThrow(new CVFormulaVerifyException(Position, OperatorName, Utility.CVResourceLoader.CreateErrorString("err_formula_mustbeboolean", new string[] { "1" })), ErrList);
 
                 // Checked only after base.Verify, which allows a variable number of arguments
@@ -183,7 +183,7 @@ namespace RenmeLix.Analysis
                 // The message reports i, which is the zero-based operand index of the condition
                 // that failed.
                 if ((GetOperand(i).ReturnType &
-                    (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0)
+                    (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0)
                     MyThrow(new CVFormulaVerifyException(Position, OperatorName,
                 Utility.CVResourceLoader.CreateErrorString("err_formula_mustbeboolean", new string[] { i.ToString() })),
                 ErrList);

@@ -92,13 +92,13 @@ namespace RenmeLix.Analysis
 
             // make sure the first formula is number
             if (fmla != null &&
-               ((fmla.ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0))
+               ((fmla.ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0))
                 MyThrow(new CVFormulaVerifyException(fmla.Position, fmla.OperatorName,
                     Utility.CVResourceLoader.LoadErrorString("err_formula_onlynumbers")), ErrList);
 
             // Each argument is checked only if present. The base check is relied on for the
             // argument count.
-            if (def != null && ((def.ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0))
+            if (def != null && ((def.ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0))
                 MyThrow(new CVFormulaInvalidArgumentException(def.Position, def.OperatorName, 
                     "argument must be a number"), ErrList); 
         }

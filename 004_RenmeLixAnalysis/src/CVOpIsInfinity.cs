@@ -52,7 +52,7 @@ namespace RenmeLix.Analysis
             base.Verify(ErrList);
             // Accepts both Number and ExtendedNumeric operands. The count guard keeps this check
             // from indexing a missing operand when base.Verify only collects errors.
-            if ((_Operands.Count >= 1) && ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0))
+            if ((_Operands.Count >= 1) && ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0))
             {
                 MyThrow(new CVFormulaArgumentTypeException(Position, OperatorName, 0,
                     GetOperand(0).ReturnType, ecv_FormulaReturnType.Number), ErrList);

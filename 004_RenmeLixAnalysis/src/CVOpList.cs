@@ -11,7 +11,7 @@ namespace RenmeLix.Analysis
 		/// This is a brace bracket whose value is the text of its first operand only.
 		/// </summary>
 		public CVOpList(ICVAnalysis analysis)
-			: base(analysis, "{", ecv_OperatorType.Bracket, 0, 4, ecv_FormulaReturnType.String, "}")
+			: base(analysis, "{", ecv_OperatorType.Enclosing, 0, 4, ecv_FormulaReturnType.String, "}")
 		{}
 
         public override ICVFormula Clone()

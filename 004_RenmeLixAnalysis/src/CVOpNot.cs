@@ -38,7 +38,7 @@ namespace RenmeLix.Analysis
         {
             base.Verify(ErrList);
 
-            if ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0)
+            if ((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0)
                 MyThrow(new CVFormulaVerifyException(Position, OperatorName,
                     Utility.CVResourceLoader.LoadErrorString("err_formula_onlyboolean")), ErrList);
         }

@@ -38,8 +38,8 @@ namespace RenmeLix.Analysis
 
             // Both sides must be Number or ExtendedNumeric, which is how boolean results are
             // typed.
-            if (((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0) ||
-                ((GetOperand(1).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.ExtendedNumeric)) == 0))
+            if (((GetOperand(0).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0) ||
+                ((GetOperand(1).ReturnType & (ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0))
                 MyThrow(new CVFormulaVerifyException(Position, OperatorName,
                     Utility.CVResourceLoader.LoadErrorString("err_formula_onlyboolean")), ErrList);
         }

@@ -236,7 +236,7 @@ namespace RenmeLix.Analysis
                 ICVLookup Lookup = GetLookup();
                 if (Lookup.Type == ecv_LookupType.Attribute || Lookup.Type == ecv_LookupType.Layer)
                 {
-                    if (Lookup.GetLayer().SourceProps.GeometryType == esriGeometryType.esriGeometryNull)
+                    if (Lookup.GetLayer().SourceProps.GeometryType == ecv_GeometryType.Null)
                     {
                         MyThrow(new CVFormulaNotFeatureLayerException(Position, OperatorName,
                             Lookup.LayerName), ErrList);

@@ -35,7 +35,7 @@ namespace RenmeLix.Analysis {
         ICVLookup lute = GetLookup();
         if (lute.Type == ecv_LookupType.Attribute || lute.Type == ecv_LookupType.Layer) {
           ICVLayer layer = lute.GetLayer();
-          if (layer.SourceProps.GeometryType == ecv_GeometryType.gtpNone) {
+          if (layer.SourceProps.GeometryType == ecv_GeometryType.Null) {
             MyThrow(new CVFormulaNotFeatureLayerException(Position, OperatorName, lute.LayerName), ErrList);
           }
         }

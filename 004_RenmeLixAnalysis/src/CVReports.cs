@@ -83,7 +83,7 @@ namespace RenmeLix.Analysis
 			}
 			else
 			{
-				throw new RenmeLix.Utility.AnalysisException("The report type '" + ReportType.ToString() + "' was not found.", RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_Severe);
+				throw new RenmeLix.Utility.AnalysisException("The report type '" + ReportType.ToString() + "' was not found.", RenmeLix.Utility.ecv_ErrorLevel.Critical);
 			}
 
 			return Report;

@@ -71,7 +71,7 @@ namespace RenmeLix.Analysis
 			ScenarioReport.AddMarkup("<title>" + _Name.ToHTML() + "</title>", "doctitle");
 			PrintScenarioReport.AddMarkup("<title>" + _Name.ToHTML() + "</title>", "doctitle");
 
-			ScenarioReport.AddMarkup(Path.Combine(ScenarioReport.ReportPath, _sPRINTNAME).JavaScriptPath(), "PrintURL");
+			ScenarioReport.AddMarkup(StringMod.JavaScriptPath(Path.Combine(ScenarioReport.ReportPath, _sPRINTNAME)), "PrintURL");
 
 			if (GetField("Summary").Trim() != "" && GetField("DateTime").Trim() != "")
 			{
@@ -748,7 +748,7 @@ namespace RenmeLix.Analysis
 				}
 				if (bIndicators)
 				{
-					sDescription += "\t<td>" + (((ICVAssumption)element).DefaultLabel).NumberAsFormattedString().ToHTML() + "</td>" + Environment.NewLine;
+					sDescription += "\t<td>" + StringMod.NumberAsFormattedString(((ICVAssumption)element).DefaultLabel).ToHTML() + "</td>" + Environment.NewLine;
 				}
 
 				foreach (ICVScenario scenario in Analysis.Scenarios)
@@ -1000,7 +1000,7 @@ namespace RenmeLix.Analysis
 				}
 				if (bIndicators)
 				{
-					sDescription += "\t<td>" + (((ICVAssumption)element).DefaultLabel).NumberAsFormattedString().ToHTML() + "</td>" + Environment.NewLine;
+					sDescription += "\t<td>" + StringMod.NumberAsFormattedString(((ICVAssumption)element).DefaultLabel).ToHTML() + "</td>" + Environment.NewLine;
 				}
 
 				foreach (ICVScenario scenario in Analysis.Scenarios)
@@ -1268,14 +1268,14 @@ namespace RenmeLix.Analysis
 					{
 						case _sREPORTNAME:
 							{
-								sFileName = (chart.Name + "_" + scenario.Name + ".png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_" + scenario.Name + ".png");
 								sFileName = capturer.SaveImage(scenario, Path.Combine(sFolder, sFileName), 375, 375, System.Drawing.Imaging.ImageFormat.Png);
 
 								break;
 							}
 						case _sPRINTNAME:
 							{
-								sFileName = (chart.Name + "_" + scenario.Name + "_print.png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_" + scenario.Name + "_print.png");
 								sFileName = capturer.SaveImage(scenario, Path.Combine(sFolder, sFileName), 300, 300, System.Drawing.Imaging.ImageFormat.Png);
 								break;
 							}
@@ -1295,7 +1295,7 @@ namespace RenmeLix.Analysis
 					{
 						case _sREPORTNAME:
 							{
-								sFileName = (chart.Name + "_AllScenarios.png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_AllScenarios.png");
 
 
 								sFileName = capturer.SaveImage(ecv_ChartMode.AllByScenario, Analysis.Scenarios, Path.Combine(sFolder, sFileName), 375, 375, System.Drawing.Imaging.ImageFormat.Png);
@@ -1304,7 +1304,7 @@ namespace RenmeLix.Analysis
 							}
 						case _sPRINTNAME:
 							{
-								sFileName = (chart.Name + "_AllScenarios_print.png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_AllScenarios_print.png");
 
 								sFileName = capturer.SaveImage(ecv_ChartMode.AllByScenario, Analysis.Scenarios, Path.Combine(sFolder, sFileName), 300, 300, System.Drawing.Imaging.ImageFormat.Png);
 
@@ -1323,13 +1323,13 @@ namespace RenmeLix.Analysis
 					{
 						case _sREPORTNAME:
 							{
-								sFileName = (chart.Name + "_" + scenario.Name + ".png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_" + scenario.Name + ".png");
 
 								break;
 							}
 						case _sPRINTNAME:
 							{
-								sFileName = (chart.Name + "_" + scenario.Name + "_print.png").ValidateName();
+								sFileName = StringMod.ValidateName(chart.Name + "_" + scenario.Name + "_print.png");
 
 								break;
 							}

@@ -14,6 +14,10 @@ using IWorkspaceFactory = ESRI.ArcGIS.Geodatabase.IWorkspaceFactory;
 using ESRI.ArcGIS.Display;
 
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 
 namespace RenmeLix.Analysis
@@ -125,7 +129,7 @@ namespace RenmeLix.Analysis
             // to the user.
             if (_target == null)
             {
-                throw new AnalysisException("Cannot find scenario with name: " + Name, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                throw new AnalysisException("Cannot find scenario with name: " + Name, ecv_ErrorLevel.Critical);
             }
 
             // A change of letter case alone keeps the name as given, so GetValidName does not
@@ -151,7 +155,7 @@ namespace RenmeLix.Analysis
             ICVScenario _target = this[ID];
             if (_target == null)
             {
-                throw new AnalysisException("Cannot find scenario with ID: " + ID.ToString(), ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                throw new AnalysisException("Cannot find scenario with ID: " + ID.ToString(), ecv_ErrorLevel.Critical);
             }
             string oldName = _target.Name;
 
@@ -174,7 +178,7 @@ namespace RenmeLix.Analysis
             string newName = scenario.Name;
             ICVFormula formula = null;
 
-            ICVAnalysisComponentCollection indicators = Analysis.Indicators;
+            ICVCollection indicators = Analysis.Indicators;
             foreach (ICVIndicator indicator in indicators)
             {
                 // This case-sensitive substring test is only a quick filter. RenameLookup decides
@@ -203,7 +207,7 @@ namespace RenmeLix.Analysis
                 }
             }
 
-            ICVAnalysisComponentCollection attributes = Analysis.Attributes;
+            ICVCollection attributes = Analysis.Attributes;
             foreach (ICVAttribute attribute in attributes)
             {
                 if (attribute.FormulaString.IndexOf(oldName) >= 0)
@@ -425,7 +429,7 @@ namespace RenmeLix.Analysis
                 {
                     // Wrapping and catching at once shows the error to the user, and the method
                     // returns false instead of throwing.
-                    throw new CVApplicationException("Error deleting scenario: " + Key.ToString(), e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                    throw new CVApplicationException("Error deleting scenario: " + Key.ToString(), e, ecv_ErrorLevel.Critical);
                 }
                 catch (CVException _gmerr)
                 {
@@ -486,7 +490,7 @@ namespace RenmeLix.Analysis
                         lstBase.Add(scenario.Name);
                     }
 
-                    dNewScenario.Mode = ecv_NewScenarioMode.ecv_NewScenarioMode_512PRODUCTION;
+                    dNewScenario.Mode = ecv_NewScenarioMode.NewScenario;
                     dNewScenario.ComboItems = lstBase;
                     dNewScenario.Scenarios = ArcHelper.GetDataFrames(Analysis);
                     dNewScenario.ScenarioName = Name;
@@ -519,7 +523,7 @@ namespace RenmeLix.Analysis
             {
                 string msg = "Error creating new scenario: " + Name;
                 RenmeLix.BasicUI.CVError.ShowError(Analysis.Application.FormsManager.AppWindow,
-                        new CVApplicationException(msg, e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION));
+                        new CVApplicationException(msg, e, ecv_ErrorLevel.Critical));
             }
             finally
             {
@@ -552,7 +556,7 @@ namespace RenmeLix.Analysis
                     // Clearing this flag keeps the frame rename below from coming back through
                     // DataFrameRenamed and renaming the scenario a second time. The saved flags
                     // are put back once the frame has been renamed.
-                    Analysis.ActiveDocumentEvents &= ~ecv_DocumentEvents.ecv_DocumentEvents_DATAFRAME_ONMAPNAMECHANGE; // we'll do this ourselves
+                    Analysis.ActiveDocumentEvents &= ~ecv_DocumentEvents.UpdateMapName; // we'll do this ourselves
 
                     // NewName may come back changed by GetValidName, so the frame and the name
                     // update below use the returned value, not the requested one.
@@ -576,7 +580,7 @@ namespace RenmeLix.Analysis
             {
                 try
                 {
-                    throw new CVApplicationException("Error renaming scenario: " + Key.ToString(), e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                    throw new CVApplicationException("Error renaming scenario: " + Key.ToString(), e, ecv_ErrorLevel.Critical);
                 }
                 catch (CVException _gmerr)
                 {
@@ -691,7 +695,7 @@ namespace RenmeLix.Analysis
                         }
 
                         NewScenario dNewScenario = new NewScenario(arrFrames);        // get the name, description, and base scenario from the user
-                        dNewScenario.Mode = ecv_NewScenarioMode.ecv_NewScenarioMode_512PRODUCTION;
+                        dNewScenario.Mode = ecv_NewScenarioMode.NewScenario;
                         dNewScenario.Scenarios = lstFrames;
                         dNewScenario.ComboItems = lstBase;
                         dNewScenario.ScenarioName = DataFrameName;
@@ -737,7 +741,7 @@ namespace RenmeLix.Analysis
                         }
                         catch (System.Exception e)
                         {
-                            throw new CVApplicationException("Error creating scenario from dataframe", e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                            throw new CVApplicationException("Error creating scenario from dataframe", e, ecv_ErrorLevel.Critical);
                         }
                     }
                 }
@@ -750,7 +754,7 @@ namespace RenmeLix.Analysis
                 string msg = "Error on data frame added";
                 RenmeLix.BasicUI.CVError.ShowError(
                     Analysis.Application.FormsManager.AppWindow,
-                    new CVApplicationException(msg, e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION));
+                    new CVApplicationException(msg, e, ecv_ErrorLevel.Critical));
             }
 
             // This becomes e.IsScenario. It is false when the user declined the prompt or
@@ -789,7 +793,7 @@ namespace RenmeLix.Analysis
             {
                 try
                 {
-                    throw new CVApplicationException("Error on rename data frame", e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                    throw new CVApplicationException("Error on rename data frame", e, ecv_ErrorLevel.Critical);
                 }
                 catch (CVException _gmerr)
                 {
@@ -823,7 +827,7 @@ namespace RenmeLix.Analysis
             {
                 try
                 {
-                    throw new CVApplicationException("Error on delete data frame", e, ecv_ErrorLevel.ecv_ErrorLevel_PRODUCTION);
+                    throw new CVApplicationException("Error on delete data frame", e, ecv_ErrorLevel.Critical);
                 }
                 catch (CVException _gmerr)
                 {

@@ -58,7 +58,7 @@ namespace RenmeLix.Analysis {
           return true;
         }
       }
-      else if ((_ComponentType & ecv_ComponentType.Value) == _ComponentType) {
+      else if ((_ComponentType & ecv_ComponentType.All) == _ComponentType) {
         return false;
       }
       return false;

@@ -157,7 +157,7 @@ namespace RenmeLix.Analysis {
             try {
                 RenmeLix.Analysis.ICVLookup lu = this.GetLookup();
                 if ((lu.Type == RenmeLix.Analysis.ecv_LookupType.Attribute)) {
-                    if ((lu.GetLayer().SourceProps.GeometryType == RenmeLix.Analysis.ecv_GeometryType.None)) {
+                    if ((lu.GetLayer().SourceProps.GeometryType == RenmeLix.Analysis.ecv_GeometryType.Null)) {
                         this.MyThrow(new RenmeLix.Analysis.CVFormulaNotFeatureLayerException(this.Position, this.OperatorName, lu.LayerName), ErrList);
                     }
                 }

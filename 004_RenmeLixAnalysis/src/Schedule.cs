@@ -6,6 +6,10 @@ using System.Windows.Forms;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using RenmeLix.ProgressMonitor;
 using RenmeLix.Utility;
 
@@ -435,7 +439,7 @@ namespace RenmeLix.Analysis
                                 if ((idxItemFound == 0) && (dependElement == embeddedLast))
                                 {
                                     // Circular.
-                                    throw new AnalysisException("Circular reference detected: " + embeddedLast.Name, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+                                    throw new AnalysisException("Circular reference detected: " + embeddedLast.Name, ecv_ErrorLevel.Fatal);
                                 }
                                 // Insert copy, removing prev reference.  Adjust index for 
                                 // insert/remove.
@@ -451,7 +455,7 @@ namespace RenmeLix.Analysis
                             else if (idxItemFound == nCurrentItem)
                             {
                                 // Self-reference.
-                                throw new AnalysisException("Self reference detected: " + thisElement.Name, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+                                throw new AnalysisException("Self reference detected: " + thisElement.Name, ecv_ErrorLevel.Fatal);
                             }
                         }
                     }
@@ -468,7 +472,7 @@ namespace RenmeLix.Analysis
                 if (nMoveRefs > (EXCESS_HITS_FOR_CIRCULAR_REF * cyclicItems.Count))
                 {
                     // Most likely loop.
-                    throw new AnalysisException("Circular reference detected (excess hits): " + thisElement.Name, ecv_ErrorLevel.ecv_ErrorLevel_FATAL);
+                    throw new AnalysisException("Circular reference detected (excess hits): " + thisElement.Name, ecv_ErrorLevel.Fatal);
                 }
 
             }
@@ -623,7 +627,7 @@ namespace RenmeLix.Analysis
                         if (obj == null)
                         {
                             object val = updatedRow.ArcRow.get_Value(nFieldIndex);
-                            CVNewRowField newField = updatedRow.Add(attr.Name, attr.Layer.Name, attr.ID);
+                            CVRowValue newField = updatedRow.Add(attr.Name, attr.Layer.Name, attr.ID);
                             newField.OriginalValue = val;
                         }
                         // Dictionary.Add throws if the same attribute ID appears twice in
@@ -640,7 +644,7 @@ namespace RenmeLix.Analysis
                 foreach (Guid guid in FieldIndexCache.Keys)
                 {
                     Object val = updatedRow.ArcRow.get_Value(FieldIndexCache[guid]);
-                    CVNewRowField newField = updatedRow.GetChangedValue(guid);
+                    CVRowValue newField = updatedRow.GetChangedValue(guid);
                     newField.Value = val;
                 }
             }
@@ -737,7 +741,7 @@ namespace RenmeLix.Analysis
                 }
                 catch (Exception ex)
                 {
-                    throw new AnalysisException("Analysis incremental update failed", ex, ecv_ErrorLevel.ecv_ErrorLevel_ERROR);
+                    throw new AnalysisException("Analysis incremental update failed", ex, ecv_ErrorLevel.Critical);
                 }
                 finally
                 {
@@ -913,7 +917,7 @@ namespace RenmeLix.Analysis
                             DialogResult result = System.Windows.Forms.MessageBox.Show("Are you sure you want to cancel this update?  "
                                                                                  + "Cancelling will not revert the values that have already been updated back to their previous values.  "
                                                                                  + "You may need to force an update later to correct this problem.",
-                                                                                 "Cancel Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
+                                                                                 "Cancel Update", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question);
                             if (result == DialogResult.Yes)
                             {
                                 cancelled = true;
@@ -992,7 +996,7 @@ namespace RenmeLix.Analysis
                     message = "Analysis update failed";
                 }
 
-                throw new AnalysisException(message, e, ecv_ErrorLevel.ecv_ErrorLevel_ERROR);
+                throw new AnalysisException(message, e, ecv_ErrorLevel.Critical);
             }
             finally
             {

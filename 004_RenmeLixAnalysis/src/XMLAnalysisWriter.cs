@@ -746,7 +746,7 @@ namespace RenmeLix.Analysis
 				{
 					foreach(ICVAssumption Assumption in _Analysis.Assumptions)
 					{
-						if( (Assumption.Range.Type == ecv_RangeType.Choice) ||
+						if( (Assumption.Range.Type == ecv_RangeType.ChoiceString) ||
 							(Assumption.Range.Type == ecv_RangeType.ChoiceNumber) )
 						{
 							ItemNode.AppendChild(NewTextNode("LinkType", Assumption.ComponentType.ToString()));

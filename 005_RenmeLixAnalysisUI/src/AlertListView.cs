@@ -9,6 +9,8 @@ using AO_Geometry = ESRI.ArcGIS.Geometry;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
 using RenmeLix.Analysis;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI {
 
@@ -608,15 +610,15 @@ namespace RenmeLix.AnalysisUI {
 			if (scenario != _scenario) {
 				cboScenario.Text = scenario.Name;
 			}
-			if (alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION) {
+			if (alert.LinkType == ecv_ComponentType.Assumption) {
 				if (!_expandAssumption) {
 					pctAsmpExpand_Click(pctAsmpExpand, EventArgs.Empty);
 				}
-			} else if (alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE) {
+			} else if (alert.LinkType == ecv_ComponentType.Attribute) {
 				if (!_expandAttribute) {
 					pctAttrExpand_Click(pctAttrExpand, EventArgs.Empty);
 				}
-			} else if (alert.LinkType == ecv_ComponentType.ecv_COMPONENT_INDICATOR) {
+			} else if (alert.LinkType == ecv_ComponentType.Indicator) {
 				if (!_expandIndicator) {
 					pctIndExpand_Click(pctIndExpand, EventArgs.Empty);
 				}
@@ -655,16 +657,16 @@ namespace RenmeLix.AnalysisUI {
 
 		private void RemoveRow(CVAlertRow row)
 		{
-			if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE) {
+			if (row.Alert.LinkType == ecv_ComponentType.Attribute) {
 				RenmeLix.Analysis.ICVAttribute attr = (Analysis.ICVAttribute)row.Alert.LinkElement;
 				pnlAttribute.Controls.Remove(row);
 				row.CheckedChanged -= AlertRow_CheckedChanged;
 				// Attribute rows are the only rows with a map highlight and a checked handler, so
 				// only they need both removed here.
 				AlertsDrawingManager.ClearAlert(row.Alert.ID, attr.Layer.ArcLayerID, _scenario.Name);
-			} else if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_INDICATOR) {
+			} else if (row.Alert.LinkType == ecv_ComponentType.Indicator) {
 				pnlIndicator.Controls.Remove(row);
-			} else if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION) {
+			} else if (row.Alert.LinkType == ecv_ComponentType.Assumption) {
 				pnlAssumption.Controls.Remove(row);
 			}
 
@@ -678,13 +680,13 @@ namespace RenmeLix.AnalysisUI {
 			_rows.Add(row);
 			row.HeightChanged += AlertRow_HeightChanged;
 
-			if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE) {
+			if (row.Alert.LinkType == ecv_ComponentType.Attribute) {
 				pnlAttribute.Controls.Add(row);
 				row.CheckedChanged += AlertRow_CheckedChanged;
 				row.Checked = rowChecked;
-			} else if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_INDICATOR) {
+			} else if (row.Alert.LinkType == ecv_ComponentType.Indicator) {
 				pnlIndicator.Controls.Add(row);
-			} else if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION) {
+			} else if (row.Alert.LinkType == ecv_ComponentType.Assumption) {
 				pnlAssumption.Controls.Add(row);
 			}
 		}
@@ -1146,7 +1148,7 @@ namespace RenmeLix.AnalysisUI {
 					AlertsDrawingManager.ClearAlert(alert.ID, attr.Layer.ArcLayerID, scenario.Name);
 				}
 			} catch (Exception evt) {
-				CVError.ShowError(this, new GuiException("Error drawing alerts", evt, ecv_ErrorLevel.ecv_ERRLVL_ERROR));
+				CVError.ShowError(this, new GuiException("Error drawing alerts", evt, ecv_ErrorLevel.Critical));
 			}
 		}
 
@@ -1407,11 +1409,11 @@ namespace RenmeLix.AnalysisUI {
 				foreach (CVAlertRow altRow in _rows) {
 					row = altRow;
 					if (altRow.ScrollValue == scrollValue) {
-						if (altRow.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION) {
+						if (altRow.Alert.LinkType == ecv_ComponentType.Assumption) {
 							c = pnlAssumption;
-						} else if (altRow.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE) {
+						} else if (altRow.Alert.LinkType == ecv_ComponentType.Attribute) {
 							c = pnlAttribute;
-						} else if (altRow.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_INDICATOR) {
+						} else if (altRow.Alert.LinkType == ecv_ComponentType.Indicator) {
 							c = pnlIndicator;
 						}
 
@@ -1528,7 +1530,7 @@ namespace RenmeLix.AnalysisUI {
 						}
 					}
 				} catch (Exception evt) {
-					CVError.ShowError(this, new GuiException("Error drawing alerts", evt, ecv_ErrorLevel.ecv_ERRLVL_ERROR));
+					CVError.ShowError(this, new GuiException("Error drawing alerts", evt, ecv_ErrorLevel.Critical));
 				}
 			}
 		}
@@ -1553,18 +1555,18 @@ namespace RenmeLix.AnalysisUI {
 
 		private void _Analysis_ComponentAdded(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMPONENT_SCENARIO) {
+			if (e.ComponentType == ecv_ComponentType.Scenario) {
 				cboScenario.Items.Add(e.Component.Name);
 			}
 		}
 
 		private void _Analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMPONENT_ALERT) {
+			if (e.ComponentType == ecv_ComponentType.Alert) {
 				ArrayList alerts = new ArrayList();
 				alerts.Add(e.Component);
 				RemoveAlerts(alerts, null, true);
-			} else if (e.ComponentType == ecv_ComponentType.ecv_COMPONENT_SCENARIO) {
+			} else if (e.ComponentType == ecv_ComponentType.Scenario) {
 				int idx = 0;
 				while (idx < cboScenario.Items.Count) {
 					if (Convert.ToString(cboScenario.Items[idx]) == e.Component.Name) {
@@ -1579,7 +1581,7 @@ namespace RenmeLix.AnalysisUI {
 
 		private void _Analysis_ComponentRenamed(object sender, RenmeLix.Analysis.ComponentRenamedEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMPONENT_SCENARIO) {
+			if (e.ComponentType == ecv_ComponentType.Scenario) {
 				string newName = null;
 				int idx = 0;
 				for (idx = 0; idx < cboScenario.Items.Count; idx++) {
@@ -1600,7 +1602,7 @@ namespace RenmeLix.AnalysisUI {
 			// redrawn from its current check state without changing AlertOn.
 			_setAlertOnState = false;
 			foreach (CVAlertRow row in _rows) {
-				if (row.Alert.LinkType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE) {
+				if (row.Alert.LinkType == ecv_ComponentType.Attribute) {
 					AlertRow_CheckedChanged(row, null);
 				}
 			}

@@ -7,6 +7,8 @@ using RenmeLix.BasicUI;
 using RenmeLix.Analysis;
 
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -190,7 +192,7 @@ namespace RenmeLix.AnalysisUI
 
     public static void NewAlert( ICVFormsManager formsmgr )
     {
-      NewAlert( formsmgr, ecv_ComponentType.ecv_CATAssumption, "", "" );
+      NewAlert( formsmgr, ecv_ComponentType.Assumption, "", "" );
     }
 
     /// <summary>
@@ -207,11 +209,11 @@ namespace RenmeLix.AnalysisUI
         {
           try
           {
-            if( type == ecv_ComponentType.ecv_CATAssumption )
+            if( type == ecv_ComponentType.Assumption )
               dlg.Element = formsmgr.Analysis.Assumptions[sElement];
-            else if( type == ecv_ComponentType.ecv_CATAttribute )
+            else if( type == ecv_ComponentType.Attribute )
               dlg.Element = formsmgr.Analysis.Layers[sLayer].Attributes[sElement];
-            else if( type == ecv_ComponentType.ecv_CATIndicator )
+            else if( type == ecv_ComponentType.Indicator )
               dlg.Element = formsmgr.Analysis.Indicators[sElement];
             dlg.AllowElementChange = false;
           }
@@ -256,15 +258,15 @@ namespace RenmeLix.AnalysisUI
 
       try
       {
-        if( info.AttachType == ecv_ComponentType.ecv_CATAssumption )
+        if( info.AttachType == ecv_ComponentType.Assumption )
           Element = analysis.Assumptions[info.AttachElement];
-        else if( info.AttachType == ecv_ComponentType.ecv_CATAttribute )
+        else if( info.AttachType == ecv_ComponentType.Attribute )
           Element = analysis.Layers[info.AttachLayer].Attributes[info.AttachElement]; //-- Get the attribute on the parent layer
-        else if( info.AttachType == ecv_ComponentType.ecv_CATIndicator )
+        else if( info.AttachType == ecv_ComponentType.Indicator )
           Element = analysis.Indicators[info.AttachElement];
 
         if( Element == null )
-          throw new AnalysisException( "Element not found: " + info.AttachElement, ecv_ErrorLevel.ecv_ERROR );
+          throw new AnalysisException( "Element not found: " + info.AttachElement, ecv_ErrorLevel.Critical );
       }
       catch( AnalysisException e )
       {
@@ -314,7 +316,7 @@ namespace RenmeLix.AnalysisUI
 
       try
       {
-        if( info.RangeType == ecv_RangeType.ecv_RTCONTINUOUS ) //-- Continuous Type
+        if( info.RangeType == ecv_RangeType.Continuous ) //-- Continuous Type
         {
           double dTmpMin = 0.0;
           double dTmpMax = 0.0;
@@ -420,7 +422,7 @@ namespace RenmeLix.AnalysisUI
           else
             Alert.AlertInRange = false;
 
-          if( info.RangeType == ecv_RangeType.ecv_RTYESNO )
+          if( info.RangeType == ecv_RangeType.ChoiceBoolean )
           {
             // A yes/no alert treats only the exact text "0" as false; any other value, including
             // an empty string, becomes true.
@@ -435,7 +437,7 @@ namespace RenmeLix.AnalysisUI
               Range.Default = new CVValue( true );
             }
           }
-          else if( info.RangeType == ecv_RangeType.ecv_RTCATEGORY )
+          else if( info.RangeType == ecv_RangeType.ChoiceNumber )
           {
             // Category values are stored as doubles, so a non-numeric Value throws here and is
             // reported by the outer catch.
@@ -700,7 +702,7 @@ namespace RenmeLix.AnalysisUI
 
     private void _Analysis_ComponentAdded( object sender, ComponentEventArgs e )
     {
-      if( e.ComponentType == ecv_ComponentType.ecv_CATAlert )
+      if( e.ComponentType == ecv_ComponentType.Alert )
       {
         try
         {
@@ -716,7 +718,7 @@ namespace RenmeLix.AnalysisUI
 
     private void _Analysis_ComponentChanged( object sender, ComponentEventArgs e )
     {
-      if( e.ComponentType == ecv_ComponentType.ecv_CATAlert )
+      if( e.ComponentType == ecv_ComponentType.Alert )
       {
         try
         {
@@ -732,7 +734,7 @@ namespace RenmeLix.AnalysisUI
 
     private void _Analysis_ComponentRemoved( object sender, ComponentEventArgs e)
     {
-      if( e.ComponentType == ecv_ComponentType.ecv_CATAlert )
+      if( e.ComponentType == ecv_ComponentType.Alert )
       {
         _Grid.RemoveDataItem( e.Component.Name );
       }
@@ -740,7 +742,7 @@ namespace RenmeLix.AnalysisUI
 
     private void _Analysis_ComponentRenamed( object sender, ComponentRenamedEventArgs e )
     {
-      if( e.ComponentType == ecv_ComponentType.ecv_CATAlert )
+      if( e.ComponentType == ecv_ComponentType.Alert )
       {
         try
         {

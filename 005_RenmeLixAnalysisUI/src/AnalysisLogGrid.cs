@@ -9,6 +9,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -23,7 +25,7 @@ namespace RenmeLix.AnalysisUI
         private SortableSearchableList<AnalysisEvent> _eventsBindingList;
         private SortableSearchableList<AnalysisEvent> _filteredBindingList;
 
-        public ecv_Form CVFormType { get { return ecv_Form.cvfResultsViewerGrid; } }
+        public ecv_Form CVFormType { get { return ecv_Form.AnalysisLog; } }
 
         public AnalysisLogGrid(ICVFormsManager formsmgr)
         {

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
+using CharacterRange = System.Drawing.CharacterRange;
 
 namespace RenmeLix.AnalysisUI
 {

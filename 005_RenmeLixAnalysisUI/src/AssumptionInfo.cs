@@ -369,7 +369,7 @@ namespace RenmeLix.AnalysisUI
 			// The two groups share one location. Number ranges are cast to ICVContinuousRange and
 			// show min, max, default and units. Every other type is treated as an ICVDiscreteRange
 			// and shows its list of choices.
-			if(_Assumption.Range.Type == ecv_RangeType.ecvr_Number)
+			if(_Assumption.Range.Type == ecv_RangeType.Continuous)
 			{
 				grpList.Visible = false;
 				grpNumber.Visible = true;
@@ -386,7 +386,7 @@ namespace RenmeLix.AnalysisUI
 				ICVDiscreteRange v = (ICVDiscreteRange)_Assumption.Range;
 				// Yes/No ranges list the two localized words rather than their Choices, and the
 				// default is shown in the same words.
-				if(v.Type == ecv_RangeType.ecvr_YesNo)
+				if(v.Type == ecv_RangeType.ChoiceBoolean)
 				{
 					// NOTE:  parse of yesno as string removes => string = true number = 1
 					lstChoices.Items.Add(CVResourceLoader.LoadString("str_yes"));
@@ -414,19 +414,19 @@ namespace RenmeLix.AnalysisUI
 			}
 
 			// A range type not named below leaves the format label empty.
-			if(_Assumption.Range.Type == ecv_RangeType.ecvr_YesNo)
+			if(_Assumption.Range.Type == ecv_RangeType.ChoiceBoolean)
 			{
 				lblType.Text = CVResourceLoader.LoadString("str_yesno");
 			}
-			else if(_Assumption.Range.Type == ecv_RangeType.ecvr_ListNumber)
+			else if(_Assumption.Range.Type == ecv_RangeType.ChoiceNumber)
 			{
 				lblType.Text = CVResourceLoader.LoadString("str_listofnumbers");
 			}
-			else if(_Assumption.Range.Type == ecv_RangeType.ecvr_ListString)
+			else if(_Assumption.Range.Type == ecv_RangeType.ChoiceString)
 			{
 				lblType.Text = CVResourceLoader.LoadString("str_listofstrings");
 			}
-			else if(_Assumption.Range.Type == ecv_RangeType.ecvr_Number)
+			else if(_Assumption.Range.Type == ecv_RangeType.Continuous)
 			{
 				lblType.Text = CVResourceLoader.LoadString("str_number");
 			}

@@ -8,6 +8,8 @@ using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
 using MessageBox = RenmeLix.BasicUI.MessageBox; // Use the BasicUI message box, which also takes a caption and details.
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI {
 
@@ -584,7 +586,7 @@ namespace RenmeLix.AnalysisUI {
 				{
 					ICVIndicator Indicator = Analysis.Indicators[cboSelectIndicator.Text];
 					if (Indicator != null)
-						_Grid.FilterLinked(Indicator, ecv_LinkType.ModelLink);
+						_Grid.FilterLinked(Indicator, ecv_LinkType.Precedents);
 				}
 				catch
 				{
@@ -627,7 +629,7 @@ namespace RenmeLix.AnalysisUI {
                         btnNewChart.Enabled = false;
                     else switch (pAssumption.Range.Type)
                         {
-                            case ecv_RangeType.NumericFixed: case ecv_RangeType.NumericVariable:
+                            case ecv_RangeType.Continuous: case ecv_RangeType.ChoiceNumber:
                                 btnNewChart.Enabled = true;
                                 break;
                             default:
@@ -786,7 +788,7 @@ namespace RenmeLix.AnalysisUI {
 
 			// The components that depend on this assumption through reverse model links are
 			// gathered so the user can see them before agreeing to delete it.
-			alComponents = asmp.GetLinked(ecv_LinkType.ReverseModelLink, null).GetComponentList();
+			alComponents = asmp.GetLinked(ecv_LinkType.Dependents, null).GetComponentList();
 			if (alComponents.Count > 0)
 			{
 
@@ -860,7 +862,7 @@ namespace RenmeLix.AnalysisUI {
 					// Only assumptions which have a numeric range can be charted.
 					if (Assumption != null)
 					{
-						if (Assumption.Range.Type == ecv_RangeType.NumericFixed || Assumption.Range.Type == ecv_RangeType.NumericVariable)
+						if (Assumption.Range.Type == ecv_RangeType.Continuous || Assumption.Range.Type == ecv_RangeType.ChoiceNumber)
 							Dialog.AddAssumption(Name);
 					}
 				}
@@ -985,7 +987,7 @@ namespace RenmeLix.AnalysisUI {
 			{
 				// The Contains check stops the same indicator being added twice when the cache is
 				// added to.
-				if (GUIHelper.HasLinks(Indicator, ecv_LinkType.ModelLink, ecv_ComponentType.GroupAssumption) && !(_linkedIndicators.Contains(Indicator)))
+				if (GUIHelper.HasLinks(Indicator, ecv_LinkType.Precedents, ecv_ComponentType.Assumption) && !(_linkedIndicators.Contains(Indicator)))
 					_linkedIndicators.Add(Indicator);
 			}
 
@@ -1184,7 +1186,7 @@ namespace RenmeLix.AnalysisUI {
 
 			// The new category is added at the end, so it is not sorted among the other category
 			// names.
-			if (e.ComponentType == ecv_ComponentType.AssumptionCategory)
+			if (e.ComponentType == ecv_ComponentType.Category)
 			{
 				cboSelectCategory.Items.Add(e.Component.Name);
 			}
@@ -1203,7 +1205,7 @@ namespace RenmeLix.AnalysisUI {
 			else if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
 
-				if (GUIHelper.HasLinks(e.Indicator, ecv_LinkType.ModelLink, ecv_ComponentType.GroupAssumption))
+				if (GUIHelper.HasLinks(e.Indicator, ecv_LinkType.Precedents, ecv_ComponentType.Assumption))
 				{
 
 					_linkedIndicators.Add(e.Indicator);
@@ -1234,7 +1236,7 @@ namespace RenmeLix.AnalysisUI {
 			else if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
 
-				bool bHasLinks = GUIHelper.HasLinks(e.Indicator, ecv_LinkType.ModelLink, ecv_ComponentType.GroupAssumption);
+				bool bHasLinks = GUIHelper.HasLinks(e.Indicator, ecv_LinkType.Precedents, ecv_ComponentType.Assumption);
 
 				bool bUpdateTabs = false;
 				// The list is rebuilt only when the indicator has gained or lost its links to
@@ -1269,7 +1271,7 @@ namespace RenmeLix.AnalysisUI {
 		private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
 		{
 
-			if (e.ComponentType == ecv_ComponentType.AssumptionCategory)
+			if (e.ComponentType == ecv_ComponentType.Category)
 			{
 
 				// If the removed category was the selected one, the list falls back to "All" and
@@ -1310,7 +1312,7 @@ namespace RenmeLix.AnalysisUI {
 
 		private void _Analysis_ComponentRenamed(object sender, ComponentRenamedEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.AssumptionCategory)
+			if (e.ComponentType == ecv_ComponentType.Category)
 			{
 
 				// Since assumptions reference categories by name, we need to take 

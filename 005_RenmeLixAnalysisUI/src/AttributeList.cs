@@ -47,13 +47,13 @@ namespace RenmeLix.AnalysisUI
 			/// </summary>
 			private bool DisplayAttribute(ICVAttribute attribute)
 			{
-				return (attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeDate ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeFloat ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeDouble ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeShort ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeInteger ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeOID ||
-					attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeString);
+				return (attribute.FieldProps.DataType == ecv_FieldType.Date ||
+					attribute.FieldProps.DataType == ecv_FieldType.Single ||
+					attribute.FieldProps.DataType == ecv_FieldType.Double ||
+					attribute.FieldProps.DataType == ecv_FieldType.SmallInteger ||
+					attribute.FieldProps.DataType == ecv_FieldType.Integer ||
+					attribute.FieldProps.DataType == ecv_FieldType.OID ||
+					attribute.FieldProps.DataType == ecv_FieldType.String);
 			}
 
 			/// <summary>

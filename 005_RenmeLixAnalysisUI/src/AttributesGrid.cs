@@ -6,6 +6,8 @@ using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -466,7 +468,7 @@ namespace RenmeLix.AnalysisUI
 			GUIHelper.SetOwnerWindow(this,_FormsMgr.AppWindowHandle);
 			this.Icon = CVResourceLoader.LoadIcon("CV.ico");
 			this.BackColor=CVResourceLoader.GetColor("formbg");
-			_Grid.DataType=RenmeLix.Analysis.ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE;
+			_Grid.DataType=RenmeLix.Analysis.ecv_ComponentType.Attribute;
 			_Grid.MultiSelect=true;
 			_Grid.AllowDrop=false;
 			_Grid.TabStop=true;
@@ -794,7 +796,7 @@ namespace RenmeLix.AnalysisUI
 					}
 				}
 
-				chtAutoStats = this.Analysis.Charts.NewChart(sChartTitle, sChartName, ecv_ChartType.ecv_CHART_TYPE_BAR);
+				chtAutoStats = this.Analysis.Charts.NewChart(sChartTitle, sChartName, ecv_ChartType.Bar);
 				chtAutoStats.YLabel = sCommonUnits;
 				// A single bar needs no legend.
 				if(alIndicators.Count==1)
@@ -918,9 +920,9 @@ namespace RenmeLix.AnalysisUI
 			bEnable=false;
 			foreach(ICVAttribute attr in _Grid.SelectedItems)
 			{
-				if(attr.DataType!=ecv_FieldType.ecv_FIELDTYPE_BLOB &&
-					attr.DataType!=ecv_FieldType.ecv_FIELDTYPE_DATE &&
-					attr.DataType!=ecv_FieldType.ecv_FIELDTYPE_STRING)
+				if(attr.DataType!=ecv_FieldType.Blob &&
+					attr.DataType!=ecv_FieldType.Date &&
+					attr.DataType!=ecv_FieldType.String)
 				{
 					bEnable=true;
 					break;
@@ -981,7 +983,7 @@ namespace RenmeLix.AnalysisUI
 			// The formula is set and then linked before the change event is raised, so listeners
 			// see a working statistic.
 			newStat=this.Analysis.Indicators.NewIndicator(sName,sCategory,sDescription);
-			newStat.FormulaConditions=ecv_FormulaExecutionCondition.ecv_FORMULAEXECUTIONCONDITION_ALL;
+			newStat.FormulaConditions=ecv_FormulaExecutionCondition.AlwaysExecute;
 			newStat.SetFormulaString(sFormulaString,true);
 			newStat.Units=sUnits;
 			newStat.Decimals=iDecimals;
@@ -1123,9 +1125,9 @@ namespace RenmeLix.AnalysisUI
 				foreach (object item in _Grid.SelectedItems)
 				{
 					anAttribute=item as ICVAttribute;
-					if(anAttribute.DataType!=ecv_FieldType.ecv_FIELDTYPE_BLOB &&
-						anAttribute.DataType!=ecv_FieldType.ecv_FIELDTYPE_DATE &&
-						anAttribute.DataType!=ecv_FieldType.ecv_FIELDTYPE_STRING)
+					if(anAttribute.DataType!=ecv_FieldType.Blob &&
+						anAttribute.DataType!=ecv_FieldType.Date &&
+						anAttribute.DataType!=ecv_FieldType.String)
 					{
 						alSelected.Add(anAttribute);
 					}
@@ -1330,10 +1332,10 @@ namespace RenmeLix.AnalysisUI
 			{
 				if(aTmpLayer.SourceProps!=null)
 				{
-					if(aTmpLayer.SourceType==ecv_DatasetType.ecv_DATASETTYPE_PERSONAL ||
-						aTmpLayer.SourceType==ecv_DatasetType.ecv_DATASETTYPE_OLEDB)
+					if(aTmpLayer.SourceType==ecv_DatasetType.Unknown ||
+						aTmpLayer.SourceType==ecv_DatasetType.Unknown)
 					{
-						if(aTmpLayer.SourceProps.WorkspaceProperties.Type!=ecv_WorkspaceType.ecv_WORKSPACETYPE_ARCSDE)
+						if(aTmpLayer.SourceProps.WorkspaceProperties.Type!=ecv_WorkspaceType.SDE)
 						{
 							return true;
 						}
@@ -1434,7 +1436,7 @@ namespace RenmeLix.AnalysisUI
 
 			/****** Check to see if the attribute is used by other components and display a different ******/
 			/****** Message if so ******/
-			alLinked=attr.GetLinked(ecv_LinkType.ecv_LINK_TYPE_DIRECT_EXTERNAL, null).GetComponentList();
+			alLinked=attr.GetLinked(ecv_LinkType.Dependents, null).GetComponentList();
 			if(alLinked.Count>0)
 			{
 				sConnectionMessage=CVResourceLoader.LoadString("str_attributedependencies")+Environment.NewLine;
@@ -1553,12 +1555,12 @@ namespace RenmeLix.AnalysisUI
 			{
 				return false;
 			}
-			if(attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_DATE ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_DOUBLE ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_INTEGER ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_FLOAT ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_SHORT ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_STRING)
+			if(attribute.FieldProps.DataType==ecv_FieldType.Date ||
+				attribute.FieldProps.DataType==ecv_FieldType.Double ||
+				attribute.FieldProps.DataType==ecv_FieldType.Integer ||
+				attribute.FieldProps.DataType==ecv_FieldType.Single ||
+				attribute.FieldProps.DataType==ecv_FieldType.SmallInteger ||
+				attribute.FieldProps.DataType==ecv_FieldType.String)
 			{
 				if(attribute.FieldProps.Editable)
 				{
@@ -1585,14 +1587,14 @@ namespace RenmeLix.AnalysisUI
 			// on the source type alone.
 			try
 			{
-				if(attribute.Layer.SourceProps.WorkspaceProperties.Type==ecv_WorkspaceType.ecv_WORKSPACETYPE_WEBSERVICE || RenmeLix.Analysis.ArcHelper.IsServiceLayer(attribute.Layer))
+				if(attribute.Layer.SourceProps.WorkspaceProperties.Type==ecv_WorkspaceType.AGS || RenmeLix.Analysis.ArcHelper.IsServiceLayer(attribute.Layer))
 				{
 					return false;
 				}
 			}
 			catch{}
-			if (attribute.Layer.SourceType==ecv_DatasetType.ecv_DATASETTYPE_PERSONAL ||
-				attribute.Layer.SourceType==ecv_DatasetType.ecv_DATASETTYPE_OLEDB)
+			if (attribute.Layer.SourceType==ecv_DatasetType.Unknown ||
+				attribute.Layer.SourceType==ecv_DatasetType.Unknown)
 			{
 				return true;
 			}
@@ -1614,11 +1616,11 @@ namespace RenmeLix.AnalysisUI
 			{
 				return false;
 			}
-			if(attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_DOUBLE ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_INTEGER ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_FLOAT ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_SHORT ||
-				attribute.FieldProps.DataType==ecv_FieldType.ecv_FIELDTYPE_STRING)
+			if(attribute.FieldProps.DataType==ecv_FieldType.Double ||
+				attribute.FieldProps.DataType==ecv_FieldType.Integer ||
+				attribute.FieldProps.DataType==ecv_FieldType.Single ||
+				attribute.FieldProps.DataType==ecv_FieldType.SmallInteger ||
+				attribute.FieldProps.DataType==ecv_FieldType.String)
 			{
 				if(attribute.Name!="SCENARIO")
 				{
@@ -1815,11 +1817,11 @@ namespace RenmeLix.AnalysisUI
 			// Any other add clears the marker, so only a change that directly follows an
 			// attribute's own add triggers a resort.
 			_lastAddedAttribute=null;
-			if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_CATEGORY)
+			if (e.ComponentType==ecv_ComponentType.Category)
 			{
 				this.cboSelectCategory.Items.Add(e.Component.Name);
 			}
-			else if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE)
+			else if (e.ComponentType==ecv_ComponentType.Attribute)
 			{
 				// The new row is filtered right away, so it may be hidden by the current filter.
 				this._Grid.MaintainSelection=true;
@@ -1828,7 +1830,7 @@ namespace RenmeLix.AnalysisUI
 				this._Grid.MaintainSelection=false;
 				_lastAddedAttribute=e.Component as ICVAttribute;
 			}
-			else if(e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_LAYER)
+			else if(e.ComponentType==ecv_ComponentType.Layer)
 			{
 				this.cboSelectLayer.Items.Add(e.Component.Name);
 				btnNewAttribute.Enabled=AttributesGrid.AllowNewAttribute(this.Analysis);
@@ -1837,7 +1839,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentChanged(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE)
+			if (e.ComponentType==ecv_ComponentType.Attribute)
 			{
 				this._Grid.MaintainSelection=true;
 				this._Grid.UpdateComponent(e.Component);
@@ -1854,7 +1856,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_CATEGORY)
+			if (e.ComponentType==ecv_ComponentType.Category)
 			{
 				// If the filtered category is removed, the filter resets to "All" before the list
 				// is rebuilt.
@@ -1865,11 +1867,11 @@ namespace RenmeLix.AnalysisUI
 				}
 				this.PopulateCategories();
 			}
-			else if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE)
+			else if (e.ComponentType==ecv_ComponentType.Attribute)
 			{
 				this._Grid.RemoveDataItem(e.Component);
 			}
-			else if(e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_LAYER)
+			else if(e.ComponentType==ecv_ComponentType.Layer)
 			{
 				if(this.cboSelectLayer.Text==e.Component.Name)
 				{
@@ -1885,12 +1887,12 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentRenamed(object sender, RenmeLix.Analysis.ComponentRenamedEventArgs e)
 		{
-			if (e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_CATEGORY)
+			if (e.ComponentType==ecv_ComponentType.Category)
 			{
 				this.PopulateCategories();
 				this.Filter();
 			}
-			else if(e.ComponentType==ecv_ComponentType.ecv_COMPONENT_TYPE_LAYER)
+			else if(e.ComponentType==ecv_ComponentType.Layer)
 			{
 				this.PopulateLayers();
 				this.Filter();

@@ -181,7 +181,7 @@ namespace RenmeLix.AnalysisUI
 			if(_Scenario == null || _Alert == null)
 				return;
 
-			if(_Alert.LinkType == ecv_ComponentType.ecv_ComponentTypeAttribute)
+			if(_Alert.LinkType == ecv_ComponentType.Attribute)
 			{
 				int iTot = 0;
 				int iAlert = 0;
@@ -218,7 +218,7 @@ namespace RenmeLix.AnalysisUI
 
 			// Attribute alerts always show a colour box, even when ColorOn is false; other alerts
 			// show the colour only when ColorOn is set.
-			if(_Alert.ColorOn || _Alert.LinkType == ecv_ComponentType.ecv_ComponentTypeAttribute)
+			if(_Alert.ColorOn || _Alert.LinkType == ecv_ComponentType.Attribute)
 			{
 				pctIcon.Image = null;
 				pctIcon.BorderStyle = BorderStyle.FixedSingle;
@@ -366,7 +366,7 @@ namespace RenmeLix.AnalysisUI
 			if(_Alert == null)
 				return;
 			
-			if(_Alert.LinkType == ecv_ComponentType.ecv_ComponentTypeAttribute)
+			if(_Alert.LinkType == ecv_ComponentType.Attribute)
 			{
 				// Updates from other scenarios are ignored; counts are only read for the scenario
 				// this row shows.

@@ -8,6 +8,8 @@ namespace RenmeLix.AnalysisUI
 	using RenmeLix.Analysis;
 	using RenmeLix.BasicUI;
 	using RenmeLix.Utility;
+	using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+	using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 	public class CVAssumptionControl : System.Windows.Forms.Panel
 	{
@@ -234,7 +236,7 @@ namespace RenmeLix.AnalysisUI
 					ToolTips.SetToolTip(chkLink, RenmeLix.Utility.CVResourceLoader.LoadString("tip_linkassumptions"));
 				}
 
-				if(_Assumption.Range.Type == ecv_RangeType.ecvContinuous)
+				if(_Assumption.Range.Type == ecv_RangeType.Continuous)
 				{
 					GetSliderValues((RenmeLix.Analysis.ICVContinuousRange)_Assumption.Range);
 					_Mode = AssumptionControlMode.Slider;
@@ -243,8 +245,8 @@ namespace RenmeLix.AnalysisUI
 					Controls.Add(_Slider);
 					Controls.Add(lblUnits);
 				}
-				else if(_Assumption.Range.Type == ecv_RangeType.ecvDiscrete ||
-					_Assumption.Range.Type == ecv_RangeType.ecvColorbrewer)
+				else if(_Assumption.Range.Type == ecv_RangeType.ChoiceNumber ||
+					_Assumption.Range.Type == ecv_RangeType.ChoiceString)
 				{
 					_Mode = AssumptionControlMode.Combo;
 					// Colorbrewer ranges are cast to the discrete range type here, so they must
@@ -256,7 +258,7 @@ namespace RenmeLix.AnalysisUI
 				{
 					// A range type that is none of continuous, discrete, colorbrewer or binary
 					// leaves _Mode as it was and adds no editor, only the link button.
-					if(_Assumption.Range.Type == ecv_RangeType.ecvBinary)
+					if(_Assumption.Range.Type == ecv_RangeType.ChoiceBoolean)
 					{
 						_Mode = AssumptionControlMode.Radio;
 						Controls.Add(_Yes);
@@ -763,16 +765,16 @@ namespace RenmeLix.AnalysisUI
 			// continues on the value.
 			switch(_Assumption.Range.Type)
 			{
-				case ecv_RangeType.ecvContinuous:
+				case ecv_RangeType.Continuous:
 					_Slider.Focus();
 					break;
 
-				case ecv_RangeType.ecvBinary:
+				case ecv_RangeType.ChoiceBoolean:
 					_Yes.Focus();
 					break;
 
-				case ecv_RangeType.ecvDiscrete:
-				case ecv_RangeType.ecvColorbrewer:
+				case ecv_RangeType.ChoiceNumber:
+				case ecv_RangeType.ChoiceString:
 					_Combo.Focus();
 					break;
 			}
@@ -850,7 +852,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				// A removed data table counts as a removed alert: its linked assumption colour is
 				// reset to black through the inactive list.
-				if(e.ComponentType == ecv_ComponentType.ecvDataTable)
+				if(e.ComponentType == ecv_ComponentType.Alert)
 				{
 					//Trap when a data alert is removed and remove the color markings
 					ArrayList inactiveAlerts = new ArrayList();

@@ -382,12 +382,12 @@ namespace RenmeLix.AnalysisUI
 		{
 			if(_Alert != null)
 			{
-				if(!_FormsMgr.IsFormVisible(ecv_Form.ecvf_AlertList))
+				if(!_FormsMgr.IsFormVisible(ecv_Form.Alerts))
 				{
-					_FormsMgr.ShowForm(ecv_Form.ecvf_AlertList);
+					_FormsMgr.ShowForm(ecv_Form.Alerts);
 				}
 
-				((AlertListView)(object)_FormsMgr.GetForm(ecv_Form.ecvf_AlertList)).EnsureVisible(_Alert,_Scenario);
+				((AlertListView)(object)_FormsMgr.GetForm(ecv_Form.Alerts)).EnsureVisible(_Alert,_Scenario);
 			}
 		}
 
@@ -421,7 +421,7 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
 		{
-			if(e.ComponentType == ecv_ComponentType.ecvct_Alert && _Alert == e.Alert)
+			if(e.ComponentType == ecv_ComponentType.Alert && _Alert == e.Alert)
 			{
 				ArrayList al = new ArrayList();
 				al.Add(e.Alert);

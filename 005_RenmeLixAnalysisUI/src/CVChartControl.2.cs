@@ -17,6 +17,8 @@ using RenmeLix.BasicUI;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.AnalysisUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -30,14 +32,14 @@ namespace RenmeLix.AnalysisUI
         {
             if (_selChartElement != null)
             {
-                if (_selChartElement.ComponentType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION)
+                if (_selChartElement.ComponentType == ecv_ComponentType.Assumption)
                 {
                     AssumptionInfo info = new AssumptionInfo();
                     info.Assumption = (ICVAssumption)_selChartElement;
                     info.ShowDialog(this._FormsMgr.AppWindow);
                 }
-                else if (_selChartElement.ComponentType == ecv_ComponentType.ecv_COMPONENT_INDICATOR ||
-                         _selChartElement.ComponentType == ecv_ComponentType.ecv_COMPONENT_ATTRIBUTE)
+                else if (_selChartElement.ComponentType == ecv_ComponentType.Indicator ||
+                         _selChartElement.ComponentType == ecv_ComponentType.Attribute)
                 {
                     IndicatorInfo info = new IndicatorInfo(_selChartElement, this._FormsMgr);
                     info.ShowDialog(this._FormsMgr.AppWindow);
@@ -67,8 +69,8 @@ namespace RenmeLix.AnalysisUI
             try
             {
                 ICVScenario scenario = null;
-                if (this._ChartMode == ecv_ChartMode.ecv_Compare_Scenarios ||
-                    this._ChartMode == ecv_ChartMode.ecv_Chart_Indicators)
+                if (this._ChartMode == ecv_ChartMode.ActiveScenario ||
+                    this._ChartMode == ecv_ChartMode.Scenario)
                 {
                     scenario = this._Scenario;
                 }
@@ -77,7 +79,7 @@ namespace RenmeLix.AnalysisUI
             }
             catch (Exception ex)
             {
-                GuiException gex = new GuiException("Error showing assumptions", ex, ecv_ErrorLevel.ecv_Critical);
+                GuiException gex = new GuiException("Error showing assumptions", ex, ecv_ErrorLevel.Critical);
                 CVError.ShowError(this, gex);
             }
         }
@@ -293,29 +295,29 @@ namespace RenmeLix.AnalysisUI
             System.Windows.Forms.DataVisualization.Charting.SeriesChartType ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Point;
             switch (ChartType)
             {
-                case ecv_ChartType.ecv_ChtTypBarClustered:
-                case ecv_ChartType.ecv_ChtTypBarStacked:
+                case ecv_ChartType.Bar:
+                case ecv_ChartType.Column:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Column;
                     break;
-                case ecv_ChartType.ecv_ChtTypPie:
+                case ecv_ChartType.Pie:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Pie;
                     break;
-                case ecv_ChartType.ecv_ChtTypScatter:
+                case ecv_ChartType.Point:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Point;
                     break;
-                case ecv_ChartType.ecv_ChtTypLine:
+                case ecv_ChartType.Line:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Line;
                     break;
-                case ecv_ChartType.ecv_ChtTypDoughnut:
+                case ecv_ChartType.Doughnut:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Doughnut;
                     break;
-                case ecv_ChartType.ecv_ChtTypStackedColumn:
+                case ecv_ChartType.Stacked:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.StackedColumn;
                     break;
-                case ecv_ChartType.ecv_ChtTypRangeColumn:
+                case ecv_ChartType.Range:
                     ChChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.RangeColumn;
                     break;
-                case ecv_ChartType.ecv_ChtTypUnknown:
+                case ecv_ChartType.None:
                     break;
             }
             return ChChartType;
@@ -403,11 +405,11 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         private double GetElementValue(ICVElement element, ICVScenario scenario)
         {
-            if (element.ComponentType == ecv_ComponentType.ecv_COMPONENT_ASSUMPTION)
+            if (element.ComponentType == ecv_ComponentType.Assumption)
             {
                 return ((ICVAssumption)element).GetValue(scenario).AsNumber();
             }
-            else if (element.ComponentType == ecv_ComponentType.ecv_COMPONENT_INDICATOR)
+            else if (element.ComponentType == ecv_ComponentType.Indicator)
             {
                 return ((ICVIndicator)element).GetValue(scenario).AsNumber();
             }
@@ -435,7 +437,7 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         private ChartItemInfo GetItemInfo(int iScenario, int iItem)
         {
-            if (_ChartMode == ecv_ChartMode.ecv_Compare_Scenarios || _ChartMode == ecv_ChartMode.ecv_Chart_Indicators)
+            if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
             {
                 if (_itemsInfo.Count > 0)
                 {
@@ -512,7 +514,7 @@ namespace RenmeLix.AnalysisUI
         private int GetScenarioDisplayCount()
         {
             int display = 0;
-            if (this._ChartMode == ecv_ChartMode.ecv_Play_Scenes)
+            if (this._ChartMode == ecv_ChartMode.AllBySelectedScenario)
             {
                 display = this._Scenarios.Count;
             }
@@ -537,18 +539,18 @@ namespace RenmeLix.AnalysisUI
             bool ret = false;
             switch (this._ChartMode)
             {
-                case ecv_ChartMode.ecv_Compare_Scenarios:
-                case ecv_ChartMode.ecv_Chart_Indicators:
+                case ecv_ChartMode.ActiveScenario:
+                case ecv_ChartMode.Scenario:
                     ret = (scenario == this._Scenario);
                     break;
-                case ecv_ChartMode.ecv_Play_Scenes:
+                case ecv_ChartMode.AllBySelectedScenario:
                     ret = true;
                     break;
-                case ecv_ChartMode.ecv_Show_Cumulative_Totals:
-                case ecv_ChartMode.ecv_Play_Toggles:
+                case ecv_ChartMode.AllByScenario:
+                case ecv_ChartMode.AllByItem:
                     ret = scenario.DisplayData;
                     break;
-                case ecv_ChartMode.ecv_Unknown:
+                case ecv_ChartMode.None:
                 default:
                     ret = false;
                     break;
@@ -627,40 +629,40 @@ namespace RenmeLix.AnalysisUI
             Color tempColor = Color.FromArgb(_transp, col);
             DataPoint fxPoint = null;
 
-            if (_Chart.Type == ecv_ChartType.ecv_ChtTypBarStacked ||
-                _Chart.Type == ecv_ChartType.ecv_ChtTypBarClustered || _Chart.Type == ecv_ChartType.ecv_ChtTypLine ||
-                _Chart.Type == ecv_ChartType.ecv_ChtTypScatter || _Chart.Type == ecv_ChartType.ecv_ChtTypStackedColumn || _Chart.Type == ecv_ChartType.ecv_ChtTypRangeColumn)
+            if (_Chart.Type == ecv_ChartType.Column ||
+                _Chart.Type == ecv_ChartType.Bar || _Chart.Type == ecv_ChartType.Line ||
+                _Chart.Type == ecv_ChartType.Point || _Chart.Type == ecv_ChartType.Stacked || _Chart.Type == ecv_ChartType.Range)
             {
-                if ((_ChartMode == ecv_ChartMode.ecv_Compare_Scenarios || _ChartMode == ecv_ChartMode.ecv_Chart_Indicators) &&
-                    _Chart.Type != ecv_ChartType.ecv_ChtTypStackedColumn)
+                if ((_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) &&
+                    _Chart.Type != ecv_ChartType.Stacked)
                 {
                     // GetDataPoint skips previous-value points, so the color lands on the current
                     // value. It returns null when out of range, which is checked below.
                     fxPoint = GetDataPoint(iScenario, iItem);
                 }
-                else if (_ChartMode == ecv_ChartMode.ecv_Show_Cumulative_Totals)
+                else if (_ChartMode == ecv_ChartMode.AllByScenario)
                 {
                     fxPoint = GetDataPoint(iScenario, iItem);
                 }
-                else if (_ChartMode == ecv_ChartMode.ecv_Play_Scenes || _ChartMode == ecv_ChartMode.ecv_Play_Toggles || _Chart.Type == ecv_ChartType.ecv_ChtTypStackedColumn)
+                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem || _Chart.Type == ecv_ChartType.Stacked)
                 {
                     fxPoint = GetDataPoint(iItem, iScenario);
                 }
                 if (fxPoint != null) { fxPoint.Color = tempColor; }
             }
-            else if (_Chart.Type == ecv_ChartType.ecv_ChtTypPie || _Chart.Type == ecv_ChartType.ecv_ChtTypDoughnut)
+            else if (_Chart.Type == ecv_ChartType.Pie || _Chart.Type == ecv_ChartType.Doughnut)
             {
-                if (_ChartMode == ecv_ChartMode.ecv_Compare_Scenarios || _ChartMode == ecv_ChartMode.ecv_Chart_Indicators)
+                if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
                 {
                     // Pie and doughnut indexing is not range-checked. An index out of range throws
                     // here.
                     _fxChart.Series[iScenario].Points[iItem].Color = tempColor;
                 }
-                else if (_ChartMode == ecv_ChartMode.ecv_Show_Cumulative_Totals)
+                else if (_ChartMode == ecv_ChartMode.AllByScenario)
                 {
                     _fxChart.Series[iItem].Points[iScenario].Color = tempColor;
                 }
-                else if (_ChartMode == ecv_ChartMode.ecv_Play_Scenes || _ChartMode == ecv_ChartMode.ecv_Play_Toggles)
+                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem)
                 {
                     _fxChart.Series[iScenario].Points[iItem].Color = tempColor;
                 }
@@ -673,7 +675,7 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         private void SetItemInfo(int iScenario, int iItem, ChartItemInfo info)
         {
-            if (_ChartMode == ecv_ChartMode.ecv_Compare_Scenarios || _ChartMode == ecv_ChartMode.ecv_Chart_Indicators)
+            if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
             {
                 ArrayList list;
                 if (_itemsInfo.Count == 0)

@@ -8,6 +8,8 @@ using System.Windows;
 using System.Windows.Forms.DataVisualization.Charting;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -128,17 +130,17 @@ namespace RenmeLix.AnalysisUI
 														// on with the next one.
 														try
 														{
-																if (item.Element.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																if (item.Element.ComponentType == ecv_ComponentType.Assumption)
 																{
 																		_bHasAssumptions = true;
 																		break;
 																}
 																else
 																{
-																		ICollection assumptions = item.Element.GetLinked(ecv_LinkType.ecv_LinkTypeAssumption, null).GetComponentList();
+																		ICollection assumptions = item.Element.GetLinked(ecv_LinkType.Precedents, null).GetComponentList();
 																		foreach (ICVAnalysisComponent assumption in assumptions)
 																		{
-																				if (assumption.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																				if (assumption.ComponentType == ecv_ComponentType.Assumption)
 																				{
 																						_bHasAssumptions = true;
 																						break;
@@ -153,17 +155,17 @@ namespace RenmeLix.AnalysisUI
 																		}
 																		else if (item.TargetElement != null)
 																		{
-																				if (item.TargetElement.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																				if (item.TargetElement.ComponentType == ecv_ComponentType.Assumption)
 																				{
 																						_bHasAssumptions = true;
 																						break;
 																				}
 																				else
 																				{
-																						 assumptions = item.TargetElement.GetLinked(ecv_LinkType.ecv_LinkTypeAssumption, null).GetComponentList();
+																						 assumptions = item.TargetElement.GetLinked(ecv_LinkType.Precedents, null).GetComponentList();
 																						foreach (ICVAnalysisComponent assumption in assumptions)
 																						{
-																								if (assumption.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																								if (assumption.ComponentType == ecv_ComponentType.Assumption)
 																								{
 																										_bHasAssumptions = true;
 																										break;
@@ -174,24 +176,24 @@ namespace RenmeLix.AnalysisUI
 																		// In a histogram the range position can be an
 																		// element. An assumption may therefore sit in the
 																		// range definition, not in the item itself.
-																		if ((_Chart.Type == ecv_ChartType.ecv_ChartType_Histogram) && 
+																		if ((_Chart.Type == ecv_ChartType.Column) && 
 																				item.RangePosition != null &&
 																				item.RangePosition.GetValueAsElement() != null)
 																		{
 																				// for histogram range is an element
 																				// Assumption may be in range definition
 																				
-																				if (firstItem.RangePosition.GetValueAsElement().ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																				if (firstItem.RangePosition.GetValueAsElement().ComponentType == ecv_ComponentType.Assumption)
 																				{
 																						_bHasAssumptions = true;
 																						break;
 																				}
 																				else
 																				{
-																						assumptions = item.RangePosition.GetValueAsElement().GetLinked(ecv_LinkType.ecv_LinkTypeAssumption, null, ecv_ComponentType.ecv_ComponentTypeAssumption).GetComponentList();
+																						assumptions = item.RangePosition.GetValueAsElement().GetLinked(ecv_LinkType.Precedents, null, ecv_ComponentType.Assumption).GetComponentList();
 																						foreach (ICVAnalysisComponent assumption in assumptions)
 																						{
-																								if (assumption.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																								if (assumption.ComponentType == ecv_ComponentType.Assumption)
 																								{
 																										_bHasAssumptions = true;
 																										break;
@@ -216,17 +218,17 @@ namespace RenmeLix.AnalysisUI
 														{
 																if (l.Element != null)
 																{
-																		if (l.Element.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																		if (l.Element.ComponentType == ecv_ComponentType.Assumption)
 																		{
 																				_bHasAssumptions = true;
 																				break;
 																		}
 																		else
 																		{
-																				ICollection assumptions = l.Element.GetLinked(ecv_LinkType.ecv_LinkTypeAssumption, null).GetComponentList();
+																				ICollection assumptions = l.Element.GetLinked(ecv_LinkType.Precedents, null).GetComponentList();
 																				foreach (ICVAnalysisComponent assumption in assumptions)
 																				{
-																						if (assumption.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																						if (assumption.ComponentType == ecv_ComponentType.Assumption)
 																						{
 																								_bHasAssumptions = true;
 																								break;
@@ -254,17 +256,17 @@ namespace RenmeLix.AnalysisUI
 																		ICVElement element = posValue.GetValueAsElement();
 																		if (element != null)
 																		{
-																				if (element.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																				if (element.ComponentType == ecv_ComponentType.Assumption)
 																				{
 																						_bHasAssumptions = true;
 																						break;
 																				}
 																				else
 																				{
-																						ICollection assumptions = element.GetLinked(ecv_LinkType.ecv_LinkTypeAssumption, null).GetComponentList();
+																						ICollection assumptions = element.GetLinked(ecv_LinkType.Precedents, null).GetComponentList();
 																						foreach (ICVAnalysisComponent assumption in assumptions)
 																						{
-																								if (assumption.ComponentType == ecv_ComponentType.ecv_ComponentTypeAssumption)
+																								if (assumption.ComponentType == ecv_ComponentType.Assumption)
 																								{
 																										_bHasAssumptions = true;
 																										break;
@@ -324,11 +326,11 @@ namespace RenmeLix.AnalysisUI
 						// doughnut charts.
 						if (_Chart != null &&
 								!_Chart.Chart3D &&
-								_Chart.Type != ecv_ChartType.ecv_ChartType_Pie &&
-								_Chart.Type != ecv_ChartType.ecv_ChartType_DoughnutCharts)
+								_Chart.Type != ecv_ChartType.Pie &&
+								_Chart.Type != ecv_ChartType.Doughnut)
 						{
 								id = 0;
-								if (_ChartMode != ecv_ChartMode.ecv_ChartModeNone)
+								if (_ChartMode != ecv_ChartMode.None)
 								{
 
 										// Without a scenario there are no values to place. The
@@ -481,7 +483,7 @@ namespace RenmeLix.AnalysisUI
 								double oldMin = 0;
 
 								// Do not display any values if SV mode is set and there's no Scenario view
-								if (_ChartMode == ecv_ChartMode.ecv_ChartModeNone)
+								if (_ChartMode == ecv_ChartMode.None)
 								{
 										// just return which will leave a blank plot area
 										return;
@@ -508,7 +510,7 @@ namespace RenmeLix.AnalysisUI
 										this._fxChart.Series.Add(new Series(((ICVAnalysisComponent)_Chart).Name));
 										this._fxChart.Series[0].ChartArea = this._chartArea.Name;
 										this._fxChart.Series[0].ChartType = this.ChartTypeToGallery(_Chart.Type);
-										if (_Chart.Type == ecv_ChartType.ecv_ChartType_ScatterPlot)
+										if (_Chart.Type == ecv_ChartType.Point)
 										{
 												_fxChart.Series[0].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
 												_fxChart.Series[0].MarkerStyle = CVChartCapturer.IntToMarkerStyle(0, false);
@@ -527,8 +529,8 @@ namespace RenmeLix.AnalysisUI
 								{
 										_itemsInfo.Clear();
 										ArrayList valuesinfo = null;
-										if (_ChartMode == ecv_ChartMode.ecv_ChartModeCompareConstituents_SingleScenario ||
-												_ChartMode == ecv_ChartMode.ecv_ChartModeSingleValue_SingleScenario)
+										if (_ChartMode == ecv_ChartMode.ActiveScenario ||
+												_ChartMode == ecv_ChartMode.Scenario)
 										{
 												// in Single scenario/single value mode, the chart will always have one series (plotting the scenario or constituent values)
 												valuesinfo = new ArrayList();
@@ -609,7 +611,7 @@ namespace RenmeLix.AnalysisUI
 										_chartArea.Area3DStyle.Enable3D = _Chart.Chart3D;
 										this._fxChart.Series[0].ChartArea = this._chartArea.Name;
 
-										if (_Chart.Type == ecv_ChartType.ecv_ChartType_XYScatterPlot)
+										if (_Chart.Type == ecv_ChartType.Line)
 										{
 												this._fxChart.Series[0].MarkerStyle = MarkerStyle.Diamond;
 												this._fxChart.Series[0].Color = Color.Black;
@@ -626,24 +628,24 @@ namespace RenmeLix.AnalysisUI
 										// The choice of layout depends on both mode and chart
 										// type. Grouped columns always take the by-item or
 										// multi-scenario path, even in single-scenario modes.
-										if ((_ChartMode == ecv_ChartMode.ecv_ChartModeCompareConstituents_SingleScenario ||
-												_ChartMode == ecv_ChartMode.ecv_ChartModeSingleValue_SingleScenario) &&
-												_Chart.Type != ecv_ChartType.ecv_ChartType_GroupedColumns)
+										if ((_ChartMode == ecv_ChartMode.ActiveScenario ||
+												_ChartMode == ecv_ChartMode.Scenario) &&
+												_Chart.Type != ecv_ChartType.Column)
 										{
 												// If there's 1 scenario single, plot compare scenario items on x axis
 												ShowValues_SingleScenario(chartItems, ref valueLabels);
 										}
-										else if ((_ChartMode == ecv_ChartMode.ecv_ChartModeCompareScenarios &&
-												(_Chart.Type == ecv_ChartType.ecv_ChartType_Bar ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_Column ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_XYScatterPlot ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_ScatterPlot ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_GroupedColumns ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_Histogram)) ||
-												((_ChartMode == ecv_ChartMode.ecv_ChartModeSingleValue_AllScenarios ||
-													_ChartMode == ecv_ChartMode.ecv_ChartModeCompareConstituents_AllScenarios) &&
-												(_Chart.Type == ecv_ChartType.ecv_ChartType_Pie ||
-													_Chart.Type == ecv_ChartType.ecv_ChartType_DoughnutCharts)))
+										else if ((_ChartMode == ecv_ChartMode.AllByScenario &&
+												(_Chart.Type == ecv_ChartType.Bar ||
+													_Chart.Type == ecv_ChartType.Column ||
+													_Chart.Type == ecv_ChartType.Line ||
+													_Chart.Type == ecv_ChartType.Point ||
+													_Chart.Type == ecv_ChartType.Column ||
+													_Chart.Type == ecv_ChartType.Column)) ||
+												((_ChartMode == ecv_ChartMode.AllByItem ||
+													_ChartMode == ecv_ChartMode.AllBySelectedScenario) &&
+												(_Chart.Type == ecv_ChartType.Pie ||
+													_Chart.Type == ecv_ChartType.Doughnut)))
 										{
 												// If there are more scenarios - plot items on x axis
 												ShowValues_ByItem(chartItems, ref valueLabels);
@@ -666,8 +668,8 @@ namespace RenmeLix.AnalysisUI
 										// and doughnut charts get "{P2}" and other charts get
 										// "N2".
 										string dataLabelFormat = "";
-										if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pie ||
-												_Chart.Type == ecv_ChartType.ecv_ChartType_DoughnutCharts)
+										if (_Chart.Type == ecv_ChartType.Pie ||
+												_Chart.Type == ecv_ChartType.Doughnut)
 										{
 												// for pie, create a custom format with percent sign and decimals
 												dataLabelFormat = "{P" + _Chart.Decimals + "}";
@@ -697,12 +699,12 @@ namespace RenmeLix.AnalysisUI
 														&& !_Chart.IsAttributeChart)
 												{
 														s.IsValueShownAsLabel = true;
-														if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pie ||
-																_Chart.Type == ecv_ChartType.ecv_ChartType_DoughnutCharts)
+														if (_Chart.Type == ecv_ChartType.Pie ||
+																_Chart.Type == ecv_ChartType.Doughnut)
 														{
 																s.Label = "#PERCENT" + dataLabelFormat;
 														}
-														else if ((_Chart.Type == ecv_ChartType.ecv_ChartType_Histogram) && (s.YValuesPerPoint == 2))
+														else if ((_Chart.Type == ecv_ChartType.Column) && (s.YValuesPerPoint == 2))
 														{
 																// this is a min-max graph
 																s.Label = "#VALY{" + dataLabelFormat + "} - \n#VALY2{" + dataLabelFormat + "}";
@@ -751,7 +753,7 @@ namespace RenmeLix.AnalysisUI
 										bool xShowLabels = _Chart.XShowValues;
 										// hack - don't ever show numeric labels for attribute charts in scenario mode - 
 										// because we aren't certain they are numeric.
-										if (_Chart.IsAttributeChart && _ChartMode == ecv_ChartMode.ecv_ChartModeCompareScenarios)
+										if (_Chart.IsAttributeChart && _ChartMode == ecv_ChartMode.AllByScenario)
 										{
 												xShowLabels = false;
 										}

@@ -81,7 +81,7 @@ namespace RenmeLix.AnalysisUI
                     SetItemInfo(0, numItems, itemInfo);
                 }
 
-                if (_Chart.Type == ecv_ChartType.ecv_ChartType_Doughnut || _Chart.Type == ecv_ChartType.ecv_ChartType_Pie)
+                if (_Chart.Type == ecv_ChartType.Doughnut || _Chart.Type == ecv_ChartType.Pie)
                 {
                     _fxChart.Series[0].ToolTip = _Scenario.Name;
                 }
@@ -102,7 +102,7 @@ namespace RenmeLix.AnalysisUI
                         // When the values cannot be computed, the item is drawn as zeros. A point
                         // chart gets two entries and other types get one, so the point is still
                         // added and its index stays in step.
-                        if (_Chart.Type == ecv_ChartType.ecv_ChartType_Point)
+                        if (_Chart.Type == ecv_ChartType.Point)
                         {
                             oValues = new double[2];
                         }
@@ -163,7 +163,7 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 customItem = new LegendItem();
-                if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pointline)
+                if (_Chart.Type == ecv_ChartType.Point)
                 {
                     _fxChart.Series[0].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                     _fxChart.Series[0].MarkerStyle = CVChartCapturer.IntToMarkerStyle(0, false);
@@ -173,7 +173,7 @@ namespace RenmeLix.AnalysisUI
                     customItem.MarkerSize = _fxChart.Series[0].MarkerSize * 2;
                     customItem.ImageStyle = LegendImageStyle.Marker;
                 }
-                else if (_Chart.Type == ecv_ChartType.ecv_ChartType_Line)
+                else if (_Chart.Type == ecv_ChartType.Line)
                 {
                     _fxChart.Series[0].MarkerStyle = MarkerStyle.Diamond;
 
@@ -384,11 +384,11 @@ namespace RenmeLix.AnalysisUI
                     if (sortValues != null && sortValues.Count > 0)
                     {
                         string numFormat;
-                        if (sortAttr.DataType == ecv_FieldType.ecv_FieldType_Date)
+                        if (sortAttr.DataType == ecv_FieldType.Date)
                         {
                             numFormat = "d";
                         }
-                        else if (sortAttr.DataType == ecv_FieldType.ecv_FieldType_String)
+                        else if (sortAttr.DataType == ecv_FieldType.String)
                         {
                             numFormat = "";
                         }
@@ -454,14 +454,14 @@ namespace RenmeLix.AnalysisUI
                 ICVScenario oScenario = s;
 
                 // Compare mode draws every scenario, even those not marked for display.
-                if (s.DisplayData || _ChartMode == ecv_ChartMode.ecv_ChartMode_Compare)
+                if (s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
                 {
                     _fxChart.Series.Add(new Series(oScenario.Name));
 
                     // Pie and doughnut comparisons get one chart area per scenario, titled with
                     // its name. _chartArea points to the first of these areas.
-                    if ((_ChartMode == ecv_ChartMode.ecv_ChartMode_Compare || _ChartMode == ecv_ChartMode.ecv_ChartMode_TeamComparison)
-                        && (_Chart.Type == ecv_ChartType.ecv_ChartType_Doughnut || _Chart.Type == ecv_ChartType.ecv_ChartType_Pie))
+                    if ((_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByScenario)
+                        && (_Chart.Type == ecv_ChartType.Doughnut || _Chart.Type == ecv_ChartType.Pie))
                     {
                         ChartArea chartArea = new ChartArea(oScenario.Name);
                         _fxChart.ChartAreas.Add(chartArea);
@@ -494,12 +494,12 @@ namespace RenmeLix.AnalysisUI
                     _fxChart.Series[oScenario.Name].ChartType = ChartTypeToGallery(_Chart.Type);
                     _fxChart.Series[oScenario.Name].IsXValueIndexed = false;
 
-                    if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pointline)
+                    if (_Chart.Type == ecv_ChartType.Point)
                     {
                         _fxChart.Series[oScenario.Name].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                         _fxChart.Series[oScenario.Name].MarkerStyle = CVChartCapturer.IntToMarkerStyle(_fxChart.Series.Count - 1, false);
                     }
-                    else if (_Chart.Type == ecv_ChartType.ecv_ChartType_Line)
+                    else if (_Chart.Type == ecv_ChartType.Line)
                     {
                         _fxChart.Series[oScenario.Name].MarkerStyle = MarkerStyle.Diamond;
                         _fxChart.Series[oScenario.Name].BorderWidth = CVChartDefaultSettings.DefaultLineSize;
@@ -511,8 +511,8 @@ namespace RenmeLix.AnalysisUI
 
                     // The legend is not cleared here. Capping entries at the scenario count keeps
                     // repeated scenario entries from being added.
-                    if (_Chart.Type != ecv_ChartType.ecv_ChartType_Pie
-                        && _Chart.Type != ecv_ChartType.ecv_ChartType_Doughnut
+                    if (_Chart.Type != ecv_ChartType.Pie
+                        && _Chart.Type != ecv_ChartType.Doughnut
                         && _fxChart.Legends[0].CustomItems.Count < _Scenarios.Count)
                     {
                         customItem = new LegendItem();
@@ -520,7 +520,7 @@ namespace RenmeLix.AnalysisUI
                         customItem.Name = oScenario.Name;
                         customItem.Color = oColor;
 
-                        if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pointline)
+                        if (_Chart.Type == ecv_ChartType.Point)
                         {
                             customItem.MarkerStyle = _fxChart.Series[oScenario.Name].MarkerStyle;
                             customItem.MarkerSize = _fxChart.Series[oScenario.Name].MarkerSize * 2;
@@ -541,7 +541,7 @@ namespace RenmeLix.AnalysisUI
                         }
                         else
                         {
-                            if (_ChartMode == ecv_ChartMode.ecv_ChartMode_Compare || _ChartMode == ecv_ChartMode.ecv_ChartMode_TeamComparison)
+                            if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByScenario)
                             {
                                 // Items are coloured by their item index, so the same item has the
                                 // same colour in every scenario.
@@ -556,7 +556,7 @@ namespace RenmeLix.AnalysisUI
                                     customItem.Name = item.Label;
                                     customItem.Color = oColor;
 
-                                    if (_Chart.Type == ecv_ChartType.ecv_ChartType_Pointline)
+                                    if (_Chart.Type == ecv_ChartType.Point)
                                     {
                                         // The marker is read from series numItem, because each
                                         // series got its marker style from its own index.
@@ -596,7 +596,7 @@ namespace RenmeLix.AnalysisUI
                             }
                             catch (Exception)
                             {
-                                if (_Chart.Type == ecv_ChartType.ecv_ChartType_Point)
+                                if (_Chart.Type == ecv_ChartType.Point)
                                 {
                                     oValues = new double[2];
                                 }
@@ -654,12 +654,12 @@ namespace RenmeLix.AnalysisUI
 
                     // In group mode the whole series takes the scenario's scheme colour, since
                     // oColor is only replaced per item in compare and team modes.
-                    if (_ChartMode == ecv_ChartMode.ecv_ChartMode_Group)
+                    if (_ChartMode == ecv_ChartMode.AllByItem)
                     {
                         _fxChart.Series[iIndex].Color = Color.FromArgb(_transp, oColor);
                     }
 
-                    if (_Chart.Type == ecv_ChartType.ecv_ChartType_Doughnut || _Chart.Type == ecv_ChartType.ecv_ChartType_Pie)
+                    if (_Chart.Type == ecv_ChartType.Doughnut || _Chart.Type == ecv_ChartType.Pie)
                     {
                         _fxChart.Series[iIndex].ToolTip = oScenario.Name;
                     }

@@ -51,7 +51,7 @@ namespace RenmeLix.AnalysisUI
                     _fxChart.Series.Add(series);
                     series.ChartType = ChartTypeToGallery(_Chart.Type);
 
-                    if (_Chart.Type == ecv_ChartType.ecv_ChartXY)
+                    if (_Chart.Type == ecv_ChartType.Line)
                     {
                         series.MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                         series.MarkerStyle = CVChartCapturer.IntToMarkerStyle(_fxChart.Series.Count - 1, false);
@@ -61,8 +61,8 @@ namespace RenmeLix.AnalysisUI
                 double[] blankVal;
                 // For pie and doughnut charts by chart item, each item gets its own chart area,
                 // because a pie can show only one series per area.
-                if (_ChartMode == ecv_ChartMode.ecv_ChartByChartItem &&
-                    (_Chart.Type == ecv_ChartType.ecv_ChartPie || _Chart.Type == ecv_ChartType.ecv_ChartDoughnut))
+                if (_ChartMode == ecv_ChartMode.AllByItem &&
+                    (_Chart.Type == ecv_ChartType.Pie || _Chart.Type == ecv_ChartType.Doughnut))
                 {
                     ChartArea ca2 = new ChartArea(item.Label);
                     ca2.Area3DStyle.Enable3D = _Chart.Chart3D;
@@ -110,9 +110,9 @@ namespace RenmeLix.AnalysisUI
                 // Bar charts in current-scenario and difference modes plot one value per item.
                 // Every other case reserves one slot per displayed scenario. The placeholder is
                 // what gets appended to values for each non-attribute item.
-                if (_Chart.Type == ecv_ChartType.ecv_ChartBar &&
-                    (_ChartMode == ecv_ChartMode.ecv_ChartCurrScen ||
-                     _ChartMode == ecv_ChartMode.ecv_ChartDiff))
+                if (_Chart.Type == ecv_ChartType.Bar &&
+                    (_ChartMode == ecv_ChartMode.ActiveScenario ||
+                     _ChartMode == ecv_ChartMode.Scenario))
                 {
                     blankVal = new double[1];
                 }
@@ -121,17 +121,17 @@ namespace RenmeLix.AnalysisUI
                     blankVal = new double[GetScenarioDisplayCount()];
                 }
 
-                if (_ChartMode != ecv_ChartMode.ecv_ChartByChartItem)
+                if (_ChartMode != ecv_ChartMode.AllByItem)
                 {
                     color = item.Color;
                 }
 
-                if (_Chart.Type == ecv_ChartType.ecv_ChartXY)
+                if (_Chart.Type == ecv_ChartType.Line)
                 {
                     _fxChart.Series[numSeries].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                     _fxChart.Series[numSeries].MarkerStyle = CVChartCapturer.IntToMarkerStyle(_fxChart.Series.Count - 1, false);
                 }
-                else if (_Chart.Type == ecv_ChartType.ecv_ChartScatterHard)
+                else if (_Chart.Type == ecv_ChartType.Point)
                 {
                     _fxChart.Series[numSeries].MarkerStyle = MarkerStyle.Diamond;
                     _fxChart.Series[numSeries].Color = color;
@@ -142,8 +142,8 @@ namespace RenmeLix.AnalysisUI
                 // Per-item legend entries are added only until there is one per item. This keeps
                 // repeated calls from duplicating them. Pie and doughnut legends list scenarios
                 // instead.
-                if (_Chart.Type != ecv_ChartType.ecv_ChartPie && 
-                    _Chart.Type != ecv_ChartType.ecv_ChartDoughnut &&
+                if (_Chart.Type != ecv_ChartType.Pie && 
+                    _Chart.Type != ecv_ChartType.Doughnut &&
                     _fxChart.Legends[0].CustomItems.Count < items.Count)
                 {
                     // add legend item for this chart item
@@ -152,13 +152,13 @@ namespace RenmeLix.AnalysisUI
                     leg.Color = color;
                     leg.BorderColor = Color.White;
 
-                    if (_Chart.Type == ecv_ChartType.ecv_ChartXY)
+                    if (_Chart.Type == ecv_ChartType.Line)
                     {
                         leg.MarkerStyle = _fxChart.Series[numSeries].MarkerStyle;
                         leg.MarkerSize = _fxChart.Series[numSeries].MarkerSize * 2;
                         leg.ImageStyle = LegendImageStyle.Marker;
                     }
-                    else if (_Chart.Type != ecv_ChartType.ecv_ChartScatterHard && 
+                    else if (_Chart.Type != ecv_ChartType.Point && 
                              _Chart.Chart3D == false)
                     {
                         if (item.IsGradientFill)
@@ -191,8 +191,8 @@ namespace RenmeLix.AnalysisUI
                     {
                         // One-vs-one mode includes only scenarios flagged for display.
                         // Multiple-scenario mode includes all of them.
-                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.ecv_ChartOneVsOne) ||
-                           (_ChartMode == ecv_ChartMode.ecv_ChartMultipleScenario))
+                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllByScenario) ||
+                           (_ChartMode == ecv_ChartMode.AllBySelectedScenario))
                         {
                             legScenarios.Add(scenario);
                             color = _colorScheme.GetColor(legendCt);
@@ -212,13 +212,13 @@ namespace RenmeLix.AnalysisUI
                             leg.Color = color;
                             leg.BorderColor = Color.White;
 
-                            if (_Chart.Type == ecv_ChartType.ecv_ChartXY)
+                            if (_Chart.Type == ecv_ChartType.Line)
                             {
                                 leg.MarkerStyle = _fxChart.Series[numSeries].MarkerStyle;
                                 leg.MarkerSize = _fxChart.Series[numSeries].MarkerSize * 2;
                                 leg.ImageStyle = LegendImageStyle.Marker;
                             }
-                            else if (_Chart.Type != ecv_ChartType.ecv_ChartScatterHard && 
+                            else if (_Chart.Type != ecv_ChartType.Point && 
                                      _Chart.Chart3D == false)
                             {
                                 if (item.IsGradientFill)
@@ -246,7 +246,7 @@ namespace RenmeLix.AnalysisUI
                         // Set only for the current scenario in current-scenario and difference
                         // modes. That scenario is then plotted alone.
                         bool prevScenario = false;
-                        if (_Chart.Type == ecv_ChartType.ecv_ChartPie || _Chart.Type == ecv_ChartType.ecv_ChartDoughnut) 
+                        if (_Chart.Type == ecv_ChartType.Pie || _Chart.Type == ecv_ChartType.Doughnut) 
                         {
                             color = _colorScheme.GetColor(legendCt);
 
@@ -261,8 +261,8 @@ namespace RenmeLix.AnalysisUI
                             }
                         }
 
-                        if (_ChartMode == ecv_ChartMode.ecv_ChartCurrScen ||
-                            _ChartMode == ecv_ChartMode.ecv_ChartDiff)
+                        if (_ChartMode == ecv_ChartMode.ActiveScenario ||
+                            _ChartMode == ecv_ChartMode.Scenario)
                         {
                             if (scenario == _Scenario)
                             {
@@ -270,9 +270,9 @@ namespace RenmeLix.AnalysisUI
                             }
                         }
 
-                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.ecv_ChartOneVsOne) ||
-                            _ChartMode == ecv_ChartMode.ecv_ChartByChartItem ||
-                            _ChartMode == ecv_ChartMode.ecv_ChartMultipleScenario
+                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllByScenario) ||
+                            _ChartMode == ecv_ChartMode.AllByItem ||
+                            _ChartMode == ecv_ChartMode.AllBySelectedScenario
                             || prevScenario)
                         {
                             double[] val;
@@ -284,7 +284,7 @@ namespace RenmeLix.AnalysisUI
                             }
                             catch (Exception)
                             {
-                                if (_Chart.Type == ecv_ChartType.ecv_ChartRange)
+                                if (_Chart.Type == ecv_ChartType.Range)
                                 {
                                     val = new double[2];
                                 }
@@ -362,7 +362,7 @@ namespace RenmeLix.AnalysisUI
                         }
                     }
 
-                    if (_Chart.Type == ecv_ChartType.ecv_ChartPie || _Chart.Type == ecv_ChartType.ecv_ChartDoughnut)
+                    if (_Chart.Type == ecv_ChartType.Pie || _Chart.Type == ecv_ChartType.Doughnut)
                     {
                         _fxChart.Series[numSeries].ToolTip = item.Label;
                     }
@@ -423,8 +423,8 @@ namespace RenmeLix.AnalysisUI
         private void AddTextAnnotLabel(string itemLabel, string scenarioName, double val, int series, int point)
         {
             // Pie and doughnut charts get no hover annotations.
-            if (_Chart.Type == ecv_ChartType.ecv_ChartPie ||
-                _Chart.Type == ecv_ChartType.ecv_ChartDoughnut)
+            if (_Chart.Type == ecv_ChartType.Pie ||
+                _Chart.Type == ecv_ChartType.Doughnut)
             {
                 return;
             }
@@ -474,11 +474,11 @@ namespace RenmeLix.AnalysisUI
 
             // Per-area titles exist only for pie and doughnut charts that have one area per chart
             // item. Current-scenario and difference modes draw a single area, so they get none.
-            if (_Chart.Type == ecv_ChartType.ecv_ChartPie ||
-                _Chart.Type == ecv_ChartType.ecv_ChartDoughnut)
+            if (_Chart.Type == ecv_ChartType.Pie ||
+                _Chart.Type == ecv_ChartType.Doughnut)
             {
-                if (_ChartMode != ecv_ChartMode.ecv_ChartCurrScen &&
-                    _ChartMode != ecv_ChartMode.ecv_ChartDiff)
+                if (_ChartMode != ecv_ChartMode.ActiveScenario &&
+                    _ChartMode != ecv_ChartMode.Scenario)
                 {
                     foreach (ChartArea ca in _fxChart.ChartAreas)
                     {
@@ -669,9 +669,9 @@ namespace RenmeLix.AnalysisUI
             // Other scenarios' clear events only matter in modes that show several scenarios at
             // once.
             if (scenario == _Scenario ||
-                _ChartMode == ecv_ChartMode.ecv_ChartOneVsOne ||
-                _ChartMode == ecv_ChartMode.ecv_ChartByChartItem ||
-                _ChartMode == ecv_ChartMode.ecv_ChartMultipleScenario)
+                _ChartMode == ecv_ChartMode.AllByScenario ||
+                _ChartMode == ecv_ChartMode.AllByItem ||
+                _ChartMode == ecv_ChartMode.AllBySelectedScenario)
             {
                 // An empty active list with every alert passed as inactive marks them all off for
                 // this scenario.
@@ -864,8 +864,8 @@ namespace RenmeLix.AnalysisUI
             // Single-scenario modes show only the current scenario's alerts. Other modes clear
             // everything and redraw the alerts for each displayed scenario, or for all scenarios
             // in multiple-scenario mode.
-            if (_ChartMode == ecv_ChartMode.ecv_ChartCurrScen ||
-                _ChartMode == ecv_ChartMode.ecv_ChartDiff)
+            if (_ChartMode == ecv_ChartMode.ActiveScenario ||
+                _ChartMode == ecv_ChartMode.Scenario)
             {
                 if (_Scenario != null)
                 {
@@ -881,7 +881,7 @@ namespace RenmeLix.AnalysisUI
                 ClearAlertAnnotations();
                 foreach (RenmeLix.Analysis.ICVScenario s in _Scenarios)
                 {
-                    if (s.DisplayData || _ChartMode == ecv_ChartMode.ecv_ChartMultipleScenario)
+                    if (s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
                     {
                         ShowAlerts(s);
                     }

@@ -36,7 +36,7 @@ namespace RenmeLix.AnalysisUI {
             if (_Chart.IsAttributeChart) {
                 return;
             }
-            if (_ChartMode == ecv_ChartMode.ecv_SingleScenario || _ChartMode == ecv_ChartMode.ecv_SingleScenarioAttribute) {
+            if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) {
                 // In single-scenario modes only the displayed scenario is handled, and its item
                 // info always lives at scenario index 0.
                 if (scenario != this._Scenario) {
@@ -49,7 +49,7 @@ namespace RenmeLix.AnalysisUI {
             // In attribute differences mode the scenario index is folded back to 0 when it is not
             // below the count of scenarios with DisplayData set. For example, with two of four
             // scenarios displayed, an index of 3 becomes 0.
-            if (_ChartMode == ecv_ChartMode.ecv_ChartDifferencesAttribute) {
+            if (_ChartMode == ecv_ChartMode.AllBySelectedScenario) {
                 int displayed = 0;
                 foreach (ICVScenario sc in _Scenarios) {
                     if (sc.DisplayData) {
@@ -65,7 +65,7 @@ namespace RenmeLix.AnalysisUI {
             ia = new ArrayList(_Chart.Items);
             // In single-scenario modes all alert icons are cleared up front, so icons from earlier
             // calls do not remain.
-            if (_ChartMode == ecv_ChartMode.ecv_SingleScenario || _ChartMode == ecv_ChartMode.ecv_SingleScenarioAttribute) { // single scenario
+            if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) { // single scenario
                 if (_AlertX != null) {
                     _AlertX.Clear();
                 }
@@ -154,12 +154,12 @@ namespace RenmeLix.AnalysisUI {
             int iScenario = _Scenarios.IndexOf(scenario);
             int iSeries = 0;
             int iPoint = iItem;
-            if (_Chart.Type == ecv_ChartType.ecv_Bar || _Chart.Type == ecv_ChartType.CV_CHART_TYPE_LINE || _Chart.Type == ecv_ChartType.ecv_Histogram || _Chart.Type == ecv_ChartType.ecv_Pie) {
-                if (_ChartMode == ecv_ChartMode.ecv_SingleScenario || _ChartMode == ecv_ChartMode.ecv_SingleScenarioAttribute) { // single scenario
+            if (_Chart.Type == ecv_ChartType.Bar || _Chart.Type == ecv_ChartType.Line || _Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Pie) {
+                if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) { // single scenario
                     iSeries = 0;
-                } else if (_ChartMode == ecv_ChartMode.ecv_MultipleScenarios) { // multiple scenarios
+                } else if (_ChartMode == ecv_ChartMode.AllByScenario) { // multiple scenarios
                     iSeries = iScenario;
-                } else if (_ChartMode == ecv_ChartMode.ecv_ChartDifferences || _ChartMode == ecv_ChartMode.ecv_ChartDifferencesAttribute) { // Changes
+                } else if (_ChartMode == ecv_ChartMode.AllByItem || _ChartMode == ecv_ChartMode.AllBySelectedScenario) { // Changes
                     iSeries = iItem;
                     iPoint = iScenario;
                 }
@@ -212,11 +212,11 @@ namespace RenmeLix.AnalysisUI {
             ICVRange range = null;
             ICVContinuousRange cr = null;
             range = alert.Range;
-            if (range.Type == ecv_RangeType.ecv_DiscreteRange) {
+            if (range.Type == ecv_RangeType.ChoiceNumber) {
                 foreach (int b in (((ICVDiscreteRange)range).Choices)) {
                     _Chart.NewLine(alert, alert.Name, Color.Red, (double)b);
                 }
-            } else if (range.Type == ecv_RangeType.ecv_ContinuousRange) {
+            } else if (range.Type == ecv_RangeType.Continuous) {
                 cr = (ICVContinuousRange)range;
                 // Draws the maximum line when MaxActive is set and either MaxInRange is set or the
                 // maximum is not exactly one increment above the minimum. Otherwise it falls back
@@ -278,7 +278,7 @@ namespace RenmeLix.AnalysisUI {
                         target.Alignment = ContentAlignment.MiddleCenter;
                         target.AnchorAlignment = ContentAlignment.MiddleCenter;
                         target.ToolTip = item.Label + "\nItem Target: " + y;
-                        if (_ChartMode == ecv_ChartMode.ecv_SingleScenario || _ChartMode == ecv_ChartMode.ecv_SingleScenarioAttribute) {
+                        if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) {
                             target.Width = 0.5;
                         } else {
                             target.Width = 0.3;
@@ -384,7 +384,7 @@ namespace RenmeLix.AnalysisUI {
         /// </summary>
         private void AddRangeMarkers() {
             ClearRangeMarkers();
-            if (_Chart.Type != ecv_ChartType.ecv_BoxPlot || !_Chart.RangeMarkers || _Chart.Chart3D) {
+            if (_Chart.Type != ecv_ChartType.Range || !_Chart.RangeMarkers || _Chart.Chart3D) {
                 return;
             }
             try {
@@ -500,10 +500,10 @@ namespace RenmeLix.AnalysisUI {
             DataPoint[] datapoints;
             List<ChartDashStyle> barLines = new List<ChartDashStyle>();
             int iLines = 1;
-            if (_Chart.Type == ecv_ChartType.ecv_StackedBar || _Chart.Type == ecv_ChartType.ecv_Scatter || _Chart.Type == ecv_ChartType.ecv_RadarChart || _Chart.Type == ecv_ChartType.ecv_BoxPlot) {
+            if (_Chart.Type == ecv_ChartType.Stacked || _Chart.Type == ecv_ChartType.Point || _Chart.Type == ecv_ChartType.Doughnut || _Chart.Type == ecv_ChartType.Range) {
                 ClearPreviousValues();
                 return;
-            } else if (_Chart.Type == ecv_ChartType.ecv_Histogram) {
+            } else if (_Chart.Type == ecv_ChartType.Column) {
                 barLines.Add(ChartDashStyle.Solid);
                 // Histograms always get a previous-value point. Each series gets its own border
                 // dash style, cycling through every style except NotSet and starting with Solid.
@@ -534,7 +534,7 @@ namespace RenmeLix.AnalysisUI {
                             dPrevVal = Convert.ToDouble(((ArrayList)this._PrevValues[iSeries])[iPoint]);
                             // Adds a point when the value changed, or for every histogram point.
                             // For bar charts, a previous value of 0 is skipped.
-                            if ((dCurrVal != dPrevVal && (dPrevVal != 0.0 || _Chart.Type != ecv_ChartType.ecv_Bar)) || _Chart.Type == ecv_ChartType.ecv_Histogram) {
+                            if ((dCurrVal != dPrevVal && (dPrevVal != 0.0 || _Chart.Type != ecv_ChartType.Bar)) || _Chart.Type == ecv_ChartType.Column) {
                                 if (this._fxChart.Series[iSeries].ChartType == SeriesChartType.Column || this._fxChart.Series[iSeries].ChartType == SeriesChartType.Point || this._fxChart.Series[iSeries].ChartType == SeriesChartType.Line) {
                                     DataPoint dp = new DataPoint(datapoints[iPoint].XValue, dPrevVal);
                                     dp.IsValueShownAsLabel = false;
@@ -550,7 +550,7 @@ namespace RenmeLix.AnalysisUI {
                                     // Turning off X indexing lets the inserted point share the X
                                     // value of the current point.
                                     _fxChart.Series[iSeries].IsXValueIndexed = false;
-                                    if (_Chart.Type == ecv_ChartType.ecv_Histogram) {
+                                    if (_Chart.Type == ecv_ChartType.Column) {
                                         if (_fxChart.Series[iSeries].BorderWidth > 1) {
                                             dp.BorderWidth = _fxChart.Series[iSeries].BorderWidth - 1;
                                         }
@@ -562,7 +562,7 @@ namespace RenmeLix.AnalysisUI {
                                         if (iPoint == datapoints.Length - 1) {
                                             datapoints[0].BorderWidth = 0;
                                         }
-                                    } else if (_Chart.Type == ecv_ChartType.ecv_Bar && Math.Abs(dPrevVal) < Math.Abs(dCurrVal)) {
+                                    } else if (_Chart.Type == ecv_ChartType.Bar && Math.Abs(dPrevVal) < Math.Abs(dCurrVal)) {
                                         _fxChart.Series[iSeries].Points.Add(dp);
                                     } else {
                                         _fxChart.Series[iSeries].Points.Insert(iPoint, dp);
@@ -612,7 +612,7 @@ namespace RenmeLix.AnalysisUI {
                                         } else {
                                             textAnno.AnchorAlignment = ContentAlignment.TopCenter;
                                         }
-                                        if (_Chart.Type == ecv_ChartType.ecv_Bar) {
+                                        if (_Chart.Type == ecv_ChartType.Bar) {
                                             textAnno.AnchorOffsetY = -3;
                                         } else {
                                             textAnno.AnchorOffsetY = -5;

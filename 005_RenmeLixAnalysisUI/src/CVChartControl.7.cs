@@ -9,6 +9,8 @@ using RenmeLix.Analysis;
 using RenmeLix.ExcelUtil;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {   /// <summary>
@@ -45,9 +47,9 @@ namespace RenmeLix.AnalysisUI
         {
           return;
         }
-        if (((_Chart.Type == ecv_ChartType.Bar) || (_Chart.Type == ecv_ChartType.Area)
-          || (_Chart.Type == ecv_ChartType.Scatterplot) || (_Chart.Type == ecv_ChartType.Line))
-          || (_Chart.Type == ecv_ChartType.Histogram))
+        if (((_Chart.Type == ecv_ChartType.Bar) || (_Chart.Type == ecv_ChartType.Column)
+          || (_Chart.Type == ecv_ChartType.Point) || (_Chart.Type == ecv_ChartType.Line))
+          || (_Chart.Type == ecv_ChartType.Stacked))
         {
           alChartItems = new ArrayList(_Chart.Items);
           if (alChartItems.Count <= 0)
@@ -55,11 +57,11 @@ namespace RenmeLix.AnalysisUI
             return;
           }
 
-          if (_ChartMode == ecv_ChartMode.singlescenariosingletheme ||
-              _ChartMode == ecv_ChartMode.singlescenariomultipletheme ||
-              _ChartMode == ecv_ChartMode.multiplescenariosingletheme ||
-              _ChartMode == ecv_ChartMode.multiplescenariomultipletheme ||
-              _ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+          if (_ChartMode == ecv_ChartMode.ActiveScenario ||
+              _ChartMode == ecv_ChartMode.Scenario ||
+              _ChartMode == ecv_ChartMode.AllByScenario ||
+              _ChartMode == ecv_ChartMode.AllBySelectedScenario ||
+              _ChartMode == ecv_ChartMode.AllByItem)
           {
             // determine the target lines, which scenario to do
             if (_Scenario != null)
@@ -85,9 +87,9 @@ namespace RenmeLix.AnalysisUI
               else
               {
                 // series is scenario
-                if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme ||
-                  _ChartMode == ecv_ChartMode.multiplescenariomultipletheme ||
-                  _ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+                if (_ChartMode == ecv_ChartMode.AllByScenario ||
+                  _ChartMode == ecv_ChartMode.AllBySelectedScenario ||
+                  _ChartMode == ecv_ChartMode.AllByItem)
                 {
                   // multiple specific scenarios with one or many attributes per element
                   scenario = this.GetScenarioItem(i);
@@ -116,9 +118,9 @@ namespace RenmeLix.AnalysisUI
                 }
                 else
                 {
-                  if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme ||
-                    _ChartMode == ecv_ChartMode.multiplescenariomultipletheme ||
-                    _ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+                  if (_ChartMode == ecv_ChartMode.AllByScenario ||
+                    _ChartMode == ecv_ChartMode.AllBySelectedScenario ||
+                    _ChartMode == ecv_ChartMode.AllByItem)
                   {
                     // multiple specific scenarios with one or many attributes per element
                     scenario = this.GetScenarioItem(p);
@@ -128,7 +130,7 @@ namespace RenmeLix.AnalysisUI
                 // routine, not just this point, so later series get no target lines.
                 if (scenario == null) return;
 
-                if (citem.TargetType == ecv_ChartItemTarget.TargetValue)
+                if (citem.TargetType == ecv_ChartItemTarget.ItemLine)
                 {
                   bShow = true;
 
@@ -142,11 +144,11 @@ namespace RenmeLix.AnalysisUI
                   }
                   if (bShow) { AddTargetDashLineAnnot(j, dTarget, i, Convert.ToDouble(this.Volume), citem, _TargetLines); }
                 }
-                else if (citem.TargetType == ecv_ChartItemTarget.ErrorBars)
+                else if (citem.TargetType == ecv_ChartItemTarget.ErrorLine)
                 {
                   // Error bars are drawn for Bar, Scatterplot and Line only, although Area and
                   // Histogram charts also reach this branch.
-                  if ((_Chart.Type == ecv_ChartType.Bar) || (_Chart.Type == ecv_ChartType.Scatterplot)
+                  if ((_Chart.Type == ecv_ChartType.Bar) || (_Chart.Type == ecv_ChartType.Point)
                     || (_Chart.Type == ecv_ChartType.Line))
                   {
                     dTarget = citem.GetTargetScenarioValue(scenario);
@@ -202,7 +204,7 @@ namespace RenmeLix.AnalysisUI
       try
       {
         //set the list of scenarios that display data
-        if (_ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+        if (_ChartMode == ecv_ChartMode.AllByItem)
         {
           foreach (ICVScenario sc in _Scenarios)
           {
@@ -224,7 +226,7 @@ namespace RenmeLix.AnalysisUI
           {
             bShow = false;
           }
-          else if (_ChartMode == ecv_ChartMode.singlescenariosingletheme || _ChartMode == ecv_ChartMode.singlescenariomultipletheme)
+          else if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
           {
             //these chart modes have a single scenario for all series.
             if (_ChangedScenario == null || _Scenario == _ChangedScenario)
@@ -232,11 +234,11 @@ namespace RenmeLix.AnalysisUI
               bShow = true;
             }
           }
-          else if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme)
+          else if (_ChartMode == ecv_ChartMode.AllByScenario)
           {
             // For Bar3D and StackedBar, series map to chart items; otherwise series map to
             // scenarios, so the test switches between element and scenario.
-            if (_Chart.Type == ecv_ChartType.Bar3D || _Chart.Type == ecv_ChartType.StackedBar)
+            if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
             {
               //rely on a changed element
               try
@@ -263,10 +265,10 @@ namespace RenmeLix.AnalysisUI
               }
             }
           }
-          else if ((_ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
-                || (_ChartMode == ecv_ChartMode.multiplescenariomultipletheme))
+          else if ((_ChartMode == ecv_ChartMode.AllByItem)
+                || (_ChartMode == ecv_ChartMode.AllBySelectedScenario))
           {
-            if (_Chart.Type == ecv_ChartType.Bar3D || _Chart.Type == ecv_ChartType.StackedBar)
+            if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
             {
               if (_Scenarios.Count > i)
               {
@@ -314,7 +316,7 @@ namespace RenmeLix.AnalysisUI
             for (j = 0; j < this._originalPtCount; j++)
             {
               bTest = false;
-              if (_ChartMode == ecv_ChartMode.singlescenariosingletheme || _ChartMode == ecv_ChartMode.singlescenariomultipletheme)
+              if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
               {
                 //if the element's value that has just changed is not actually one of the elements in the chart, skip it
                 if (chartItems.Count > j)
@@ -326,9 +328,9 @@ namespace RenmeLix.AnalysisUI
                   }
                 }
               }
-              else if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme)
+              else if (_ChartMode == ecv_ChartMode.AllByScenario)
               {
-                if (_Chart.Type == ecv_ChartType.Bar3D || _Chart.Type == ecv_ChartType.StackedBar)
+                if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
                 {
                   //if the scenario that has just changed is not actually one of the scenarios in the chart, skip it
                   if (_Scenarios.Count > j)
@@ -353,9 +355,9 @@ namespace RenmeLix.AnalysisUI
                   catch (Exception) { }
                 }
               }
-              else if (_ChartMode == ecv_ChartMode.multiplescenariomultipletheme || _ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+              else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem)
               {
-                if (_Chart.Type == ecv_ChartType.Bar3D || _Chart.Type == ecv_ChartType.StackedBar || _Chart.Type == ecv_ChartType.Scatterplot)
+                if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked || _Chart.Type == ecv_ChartType.Point)
                 {
                   if (chartItems.Count > j)
                   {
@@ -370,7 +372,7 @@ namespace RenmeLix.AnalysisUI
                 {
                   // In multiplescenariomultipleitem mode, point j maps to the j-th scenario with
                   // DisplayData set, because hidden scenarios have no points.
-                  if (_ChartMode == ecv_ChartMode.multiplescenariomultipletheme && _Scenarios.Count > j)
+                  if (_ChartMode == ecv_ChartMode.AllBySelectedScenario && _Scenarios.Count > j)
                   {
                     scenario = (ICVScenario)_Scenarios[j];
                   }
@@ -428,7 +430,7 @@ namespace RenmeLix.AnalysisUI
       catch (Exception ex)
       {
         CVError.ShowError(this,
-            new GuiException("Error storing previous values", ex, ecv_ErrorLevel.ecv_SEVERITY_HIGH));
+            new GuiException("Error storing previous values", ex, ecv_ErrorLevel.Critical));
       }
     }
 
@@ -604,11 +606,11 @@ namespace RenmeLix.AnalysisUI
         if (NewChartWindow) { this.ShowPrevValues(); }
         // Alerts are raised only for the single-scenario modes; in singlescenariomultipletheme
         // this needs a current scenario.
-        if (_ChartMode == ecv_ChartMode.singlescenariosingletheme)
+        if (_ChartMode == ecv_ChartMode.ActiveScenario)
         {
           Analysis.RaiseAlertsActivated(Alerts, InnactiveAlerts, this.ActiveScenario);
         }
-        else if (_ChartMode == ecv_ChartMode.singlescenariomultipletheme)
+        else if (_ChartMode == ecv_ChartMode.Scenario)
         {
           if (_Scenario != null)
           {
@@ -638,7 +640,7 @@ namespace RenmeLix.AnalysisUI
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.VerticalLabels, _Chart.AllowShowVerticalLabels);
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.OutsideLabels, _Chart.AllowShowOutsideLabels);
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.ShowValues, _Chart.AllowShowValues);
-      mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, _Chart.Type == ecv_ChartType.Histogram);
+      mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, _Chart.Type == ecv_ChartType.Stacked);
       mnuOptions.EnableMenuItem(ecv_ChartOptionsMenuItems.ShowAssumptions, _bHasAssumptions);
       System.Windows.Forms.CheckState cs = _Chart.ShowValues ? CheckState.Checked : CheckState.Unchecked;
       mnuOptions.SetItemCheckedState(ecv_ChartOptionsMenuItems.ShowValues, cs);
@@ -782,14 +784,14 @@ namespace RenmeLix.AnalysisUI
             }
             else
             {
-              if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme
-                && (_Chart.Type == ecv_ChartType.Bar3D || _Chart.Type == ecv_ChartType.StackedBar))
+              if (_ChartMode == ecv_ChartMode.AllByScenario
+                && (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked))
               {
                 iChartIndex = _iSeries;
               }
-              else if (_ChartMode == ecv_ChartMode.multiplescenariomultipletheme | _ChartMode == ecv_ChartMode.multiplescenariomultipleitem)
+              else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario | _ChartMode == ecv_ChartMode.AllByItem)
               {
-                if (_Chart.Type == ecv_ChartType.Bar3D | _Chart.Type == ecv_ChartType.StackedBar | _Chart.Type == ecv_ChartType.Scatterplot)
+                if (_Chart.Type == ecv_ChartType.Column | _Chart.Type == ecv_ChartType.Stacked | _Chart.Type == ecv_ChartType.Point)
                 {
                   iChartIndex = _iPoint;
                 }
@@ -798,7 +800,7 @@ namespace RenmeLix.AnalysisUI
                   iChartIndex = _iSeries;
                 }
               }
-              else if (_ChartMode == ecv_ChartMode.multiplescenariosingletheme)
+              else if (_ChartMode == ecv_ChartMode.AllByScenario)
               {
                 iChartIndex = _iPoint;
               }
@@ -854,8 +856,8 @@ namespace RenmeLix.AnalysisUI
           Sc = (ICVScenario)((object[])(((ImageAnnotation)annotation).Tag))[1];
           // The alerts form is shown first so GetForm returns an open list that can scroll to the
           // alert.
-          _FormsMgr.ShowForm(ecv_Form.AlertsForm);
-          gControl = _FormsMgr.GetForm(ecv_Form.AlertsForm);
+          _FormsMgr.ShowForm(ecv_Form.Alerts);
+          gControl = _FormsMgr.GetForm(ecv_Form.Alerts);
           AlertListView AllView;
           AllView = (AlertListView)gControl;
           AllView.EnsureVisible(Al, Sc);
@@ -1002,8 +1004,8 @@ namespace RenmeLix.AnalysisUI
             }
             // The new scenario becomes current when one is pending, none is set, or the mode shows
             // several scenarios.
-            if ((_bNewScenarioActive || _Scenario == null || _ChartMode == ecv_ChartMode.multiplescenariosingletheme ||
-              _ChartMode == ecv_ChartMode.multiplescenariomultipletheme | _ChartMode == ecv_ChartMode.multiplescenariomultipleitem))
+            if ((_bNewScenarioActive || _Scenario == null || _ChartMode == ecv_ChartMode.AllByScenario ||
+              _ChartMode == ecv_ChartMode.AllBySelectedScenario | _ChartMode == ecv_ChartMode.AllByItem))
             {
               // _bShown is reset before ShowValues so the chart is drawn again for the new
               // scenario.

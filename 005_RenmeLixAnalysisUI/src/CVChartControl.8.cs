@@ -33,15 +33,15 @@ namespace RenmeLix.AnalysisUI
 		private void _Analysis_ComponentChanged(object sender, ComponentEventArgs e)
 		{
 			try {
-				if (e.ComponentType == ecv_ComponentType.eCSLayer ||
-					e.ComponentType == ecv_ComponentType.eCSTable ||
-					e.ComponentType == ecv_ComponentType.eCSExpression) {
+				if (e.ComponentType == ecv_ComponentType.Assumption ||
+					e.ComponentType == ecv_ComponentType.Indicator ||
+					e.ComponentType == ecv_ComponentType.Attribute) {
 					if (_Chart != null && GUIHelper.ChartContains(_Chart, e.Element)) {
 						_bShown = false;
 						ShowChart();
 					}
 				}
-				else if (e.ComponentType == ecv_ComponentType.eCSClause) {
+				else if (e.ComponentType == ecv_ComponentType.Alert) {
 					bool bResult = false;
 					if (_Chart != null && GUIHelper.ChartContains(_Chart, e.Alert.LinkElement)) {
 						// Old lines for this alert are deleted and a single new line is added. A
@@ -57,17 +57,17 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (e.ComponentType == ecv_ComponentType.eCSChart) {
+				else if (e.ComponentType == ecv_ComponentType.Chart) {
 					if (e.Chart == _Chart) {
 						_bShown = false;
 						this.ShowChart();
 					}
 				}
-				else if (e.ComponentType == ecv_ComponentType.eCSScenario) {
-					if (_ChartMode == ecv_ChartMode.eCSTimeSeries ||
-						_ChartMode == ecv_ChartMode.eCSScenarios ||
-						_ChartMode == ecv_ChartMode.eCSSubset ||
-						((_ChartMode == ecv_ChartMode.eCSChart || _ChartMode == ecv_ChartMode.eCSRunVRise) && _Scenario == e.Scenario)) {
+				else if (e.ComponentType == ecv_ComponentType.Scenario) {
+					if (_ChartMode == ecv_ChartMode.AllByItem ||
+						_ChartMode == ecv_ChartMode.AllByScenario ||
+						_ChartMode == ecv_ChartMode.AllBySelectedScenario ||
+						((_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) && _Scenario == e.Scenario)) {
 
 						// Keeps the local scenario list in the same order as the analysis list. An
 						// index past the end of the local list is clamped so Insert appends
@@ -88,7 +88,7 @@ namespace RenmeLix.AnalysisUI
 						// restored afterwards.
 						bool oldPrev = _bPrevValues;
 						_bPrevValues = false;
-						if (_ChartMode == ecv_ChartMode.eCSSubset) {
+						if (_ChartMode == ecv_ChartMode.AllBySelectedScenario) {
 							_PrevValues.Clear();
 							_PrevValues.Add(new ArrayList());
 						}
@@ -97,7 +97,7 @@ namespace RenmeLix.AnalysisUI
 
 						// In subset mode the previous values are reset again after drawing, so
 						// values stored during this redraw are not reused.
-						if (_ChartMode == ecv_ChartMode.eCSSubset) {
+						if (_ChartMode == ecv_ChartMode.AllBySelectedScenario) {
 							_PrevValues.Clear();
 							_PrevValues.Add(new ArrayList());
 						}
@@ -114,9 +114,9 @@ namespace RenmeLix.AnalysisUI
 		{
 			try {
 				if (_Chart != null) {
-					if (e.ComponentType == ecv_ComponentType.eCSLayer ||
-						e.ComponentType == ecv_ComponentType.eCSTable ||
-						e.ComponentType == ecv_ComponentType.eCSExpression) {
+					if (e.ComponentType == ecv_ComponentType.Assumption ||
+						e.ComponentType == ecv_ComponentType.Indicator ||
+						e.ComponentType == ecv_ComponentType.Attribute) {
 						ArrayList remItems = new ArrayList();
 						ArrayList remTargetLines = new ArrayList();
 						bool bFound = false;
@@ -150,7 +150,7 @@ namespace RenmeLix.AnalysisUI
 					}
 				}
 
-				if (_Chart != null && e.ComponentType == ecv_ComponentType.eCSClause) {
+				if (_Chart != null && e.ComponentType == ecv_ComponentType.Alert) {
 					foreach (ICVChartLine line in _Chart.Lines) {
 						try {
 							if (line.Alert == e.Alert) {
@@ -185,7 +185,7 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (e.ComponentType == ecv_ComponentType.eCSScenario) {
+				else if (e.ComponentType == ecv_ComponentType.Scenario) {
 					if (_Scenarios.Contains(e.Component)) {
 						lock (_Scenarios) {
 							_Scenarios.Remove(e.Component);
@@ -196,9 +196,9 @@ namespace RenmeLix.AnalysisUI
 							_Scenario = Scenario.Analysis.Scenarios.BaseScenario;
 						}
 
-						if (_ChartMode == ecv_ChartMode.eCSTimeSeries ||
-							_ChartMode == ecv_ChartMode.eCSScenarios ||
-							_ChartMode == ecv_ChartMode.eCSSubset) {
+						if (_ChartMode == ecv_ChartMode.AllByItem ||
+							_ChartMode == ecv_ChartMode.AllByScenario ||
+							_ChartMode == ecv_ChartMode.AllBySelectedScenario) {
 							_bShown = false;
 							this.ShowValues();
 						}
@@ -214,7 +214,7 @@ namespace RenmeLix.AnalysisUI
 		private void _AnalysisEvents_ActiveMapChanged(string sCurrentMapName, string sLastMapName)
 		{
 			try {
-				if (_ChartMode == ecv_ChartMode.eCSChart &&
+				if (_ChartMode == ecv_ChartMode.ActiveScenario &&
 					this.Analysis != null) {
 					try {
 						// An indexer that throws means the new map has no scenario. The flag then
@@ -261,7 +261,7 @@ namespace RenmeLix.AnalysisUI
 				_ChangedScenario = scenario;
 				// Only elevation charts store values before updates, so changes can later be
 				// compared with them. The min and max outputs are not used here.
-				if (_Chart != null && _Chart.Type == ecv_ChartType.eCTElevation) {
+				if (_Chart != null && _Chart.Type == ecv_ChartType.Line) {
 					double dMin = 0.0;
 					double dMax = 0.0;
 					StorePrevValues(ref dMin, ref dMax);

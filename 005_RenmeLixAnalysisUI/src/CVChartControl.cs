@@ -15,6 +15,8 @@ using ESRI.ArcGIS.CatalogUI;
 using System.Windows.Forms.DataVisualization.Charting;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -427,7 +429,7 @@ namespace RenmeLix.AnalysisUI
             {
                 // In current-and-previous mode alerts are gathered for every scenario. In the
                 // other modes only scenarios flagged DisplayData are included.
-                if (scenario.DisplayData || _ChartMode == ecv_ChartMode.ecvCurrentAndPreviousScenario)
+                if (scenario.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
                 {
 
                     // Scenarios whose alert status is already cached are just redrawn; only
@@ -677,7 +679,7 @@ namespace RenmeLix.AnalysisUI
             {
                 // "NONE" means no target applies, either because no scenario is set or because the
                 // chart is in baseline mode.
-                if (this._Scenario == null || this._ChartMode == ecv_ChartMode.ecvBaseline)
+                if (this._Scenario == null || this._ChartMode == ecv_ChartMode.None)
                     return "NONE";
 
                 prevScenario = this._Scenario;
@@ -691,16 +693,16 @@ namespace RenmeLix.AnalysisUI
                 }
                 else
                 {
-                    if (this._ChartMode == ecv_ChartMode.ecvCurrentAndPreviousScenario |
-                        this._ChartMode == ecv_ChartMode.ecvAllScenarios | this._ChartMode == ecv_ChartMode.ecvAllScenariosCumByItem)
+                    if (this._ChartMode == ecv_ChartMode.AllBySelectedScenario |
+                        this._ChartMode == ecv_ChartMode.AllByScenario | this._ChartMode == ecv_ChartMode.AllByItem)
                         prevScenario = GetScenarioItem(iSeries);
                 }
 
 
                 if (this._bSeriesIsScenario)
                     chartItem = (RenmeLix.Analysis.ICVChartItem)items[iPoint];
-                else if (this._ChartMode == ecv_ChartMode.ecvCurrentAndPreviousScenario |
-                    this._ChartMode == ecv_ChartMode.ecvAllScenarios | this._ChartMode == ecv_ChartMode.ecvAllScenariosCumByItem)
+                else if (this._ChartMode == ecv_ChartMode.AllBySelectedScenario |
+                    this._ChartMode == ecv_ChartMode.AllByScenario | this._ChartMode == ecv_ChartMode.AllByItem)
                     prevScenario = GetScenarioItem(iPoint);
 
                 if (null != chartItem && chartItem.HasTarget)
@@ -859,9 +861,9 @@ namespace RenmeLix.AnalysisUI
                     // C# binds | tighter than && and || looser. The all-scenario modes therefore
                     // need DisplayData, current-and-previous mode takes every scenario, and the
                     // current-only modes take just the selected scenario.
-                    if ((_ChartMode == ecv_ChartMode.ecvAllScenariosCumByItem | _ChartMode == ecv_ChartMode.ecvAllScenarios)
-                        && s.DisplayData || _ChartMode == ecv_ChartMode.ecvCurrentAndPreviousScenario |
-                        ((_ChartMode == ecv_ChartMode.ecvCurrentScenario | _ChartMode == ecv_ChartMode.ecvCurrentScenarioCumByItem) && _Scenario == s))
+                    if ((_ChartMode == ecv_ChartMode.AllByItem | _ChartMode == ecv_ChartMode.AllByScenario)
+                        && s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario |
+                        ((_ChartMode == ecv_ChartMode.ActiveScenario | _ChartMode == ecv_ChartMode.Scenario) && _Scenario == s))
                     {
                         foreach (RenmeLix.Analysis.ICVChartItem chartItem in _Chart.Items)
                         {
@@ -886,7 +888,7 @@ namespace RenmeLix.AnalysisUI
                             if (chartItem.HasTarget)
                             {
                                 dblMin = chartItem.GetTargetScenarioValue(s);
-                                if (chartItem.TargetType == ecv_ChartItemTarget.eCVTargetConstant)
+                                if (chartItem.TargetType == ecv_ChartItemTarget.ItemLine)
                                 {
                                     if (dMin < dblMin) { dMin = dblMin; }
                                     if (dMax > dblMin) { dMax = dblMin; }

@@ -93,9 +93,9 @@ namespace RenmeLix.AnalysisUI
 		{
 			// Vertical labels are offered only for bar charts, and only while the show-values
 			// option is visible.
-			_infoForm.VerticalLabelsOptionVisible = selectedType == ecv_ChartType.ecv_ChartType_Bar && _infoForm.ShowValuesVisible;
-			_infoForm.OutsideLabelsOptionVisible = selectedType == ecv_ChartType.ecv_ChartType_Pie || selectedType == ecv_ChartType.ecv_ChartType_Doughnut;
-			_infoForm.RangeMarkersOptionVisible = selectedType == ecv_ChartType.ecv_ChartType_Scatter;
+			_infoForm.VerticalLabelsOptionVisible = selectedType == ecv_ChartType.Bar && _infoForm.ShowValuesVisible;
+			_infoForm.OutsideLabelsOptionVisible = selectedType == ecv_ChartType.Pie || selectedType == ecv_ChartType.Doughnut;
+			_infoForm.RangeMarkersOptionVisible = selectedType == ecv_ChartType.Point;
 		}
 
 		/// <summary>
@@ -120,11 +120,11 @@ namespace RenmeLix.AnalysisUI
 			ICVChartItem item = GetItemByID(_chartItems, selectedItemID);
 			if(item != null)
 			{
-				if (item.Element.ComponentType == ecv_ComponentType.ecv_ComponentType_Assumption)
+				if (item.Element.ComponentType == ecv_ComponentType.Assumption)
 				{
 					_infoForm.SetViewItemToolTip(CVResourceLoader.LoadString("tip_assumptionproperties"));
 				}
-				else if (item.Element.ComponentType == ecv_ComponentType.ecv_ComponentType_Indicator)
+				else if (item.Element.ComponentType == ecv_ComponentType.Indicator)
 				{
 					_infoForm.SetViewItemToolTip(CVResourceLoader.LoadString("tip_indicatorproperties"));
 				}
@@ -141,7 +141,7 @@ namespace RenmeLix.AnalysisUI
 				element = GetItemByID(_chartItems, selectedItemID).Element;
 
 				// if selected item is an assumption, show properties
-				if (element.ComponentType == ecv_ComponentType.ecv_ComponentType_Assumption)
+				if (element.ComponentType == ecv_ComponentType.Assumption)
 				{
 					AssumptionInfo properties =
 						new AssumptionInfo();
@@ -149,8 +149,8 @@ namespace RenmeLix.AnalysisUI
 					properties.ShowDialog(_formsMgr.AppWindow);
 				}
 				// or indicator, show indicator type properties
-				else if (element.ComponentType == ecv_ComponentType.ecv_ComponentType_Indicator ||
-					element.ComponentType == ecv_ComponentType.ecv_ComponentType_IndicatorCategory)
+				else if (element.ComponentType == ecv_ComponentType.Indicator ||
+					element.ComponentType == ecv_ComponentType.Category)
 				{
 					IndicatorInfo properties = new IndicatorInfo(element, _formsMgr);
 					// Abort from the indicator dialog closes the chart dialog as well.
@@ -250,7 +250,7 @@ namespace RenmeLix.AnalysisUI
 
 			// Unassigned means no type was picked, and a type is applied only when
 			// ChartTypeAllowed accepts it for this chart.
-			if (selectedType != ecv_ChartType.Unassigned && selectedType != chart.Type 
+			if (selectedType != ecv_ChartType.None && selectedType != chart.Type 
 				&& ChartTypeAllowed(chart, selectedType))
 			{
 				chart.Type = selectedType;
@@ -305,7 +305,7 @@ namespace RenmeLix.AnalysisUI
 			showBool = CVChartUIHelper.CheckStateToBool(_infoForm.RangeMarkers);
 			// This reads chart.Type after the possible type change above, so range markers apply
 			// only if the chart is scatter by now.
-			if (chart.Type == ecv_ChartType.ecv_ChartType_Scatter && chart.RangeMarkers != showBool && _infoForm.RangeMarkers != CheckState.Indeterminate)
+			if (chart.Type == ecv_ChartType.Point && chart.RangeMarkers != showBool && _infoForm.RangeMarkers != CheckState.Indeterminate)
 			{
 				if (_infoForm.RangeMarkersOptionVisible)
 				{
@@ -327,11 +327,11 @@ namespace RenmeLix.AnalysisUI
 		{
 			switch (type)
 			{
-				case ecv_ChartType.ecv_ChartType_Bar:
-				case ecv_ChartType.ecv_ChartType_Table:
+				case ecv_ChartType.Bar:
+				case ecv_ChartType.Column:
 					return true;
 				default:
-					if (type == ecv_ChartType.ecv_ChartType_Line)
+					if (type == ecv_ChartType.Line)
 						return true;
 					return !chart.IsAttributeChart;
 			}

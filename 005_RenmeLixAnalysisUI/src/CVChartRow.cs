@@ -171,7 +171,7 @@ namespace RenmeLix.AnalysisUI
             btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.OutsideLabels, chart.AllowShowOutsideLabels);
             btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.ShowValues, chart.AllowShowValues);
             // Range markers are offered only for column charts.
-            btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, chart.Type == ecv_ChartType.ecv_ColumnChart);
+            btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, chart.Type == ecv_ChartType.Column);
 
             // Set the state
             btnMenu.ChartOptionsMenu.EnableMenuItem(ecv_ChartOptionsMenuItems.ShowAssumptions, this.ChartHasAssumptions);

@@ -20,18 +20,18 @@ namespace RenmeLix.AnalysisUI
         // Static functions
 
         public static ecv_ChartType[] AllChartTypes = new ecv_ChartType[] {
-           ecv_ChartType.ecv_CHART_DOT,
-           ecv_ChartType.ecv_CHART_XY,
-           ecv_ChartType.ecv_CHART_PIE,
-           ecv_ChartType.ecv_CHART_BAR,
-           ecv_ChartType.ecv_CHART_CLUSTEREDBAR,
-           ecv_ChartType.ecv_CHART_STACKEDBAR,
-           ecv_ChartType.ecv_CHART_RANGE
+           ecv_ChartType.Point,
+           ecv_ChartType.Line,
+           ecv_ChartType.Pie,
+           ecv_ChartType.Bar,
+           ecv_ChartType.Column,
+           ecv_ChartType.Stacked,
+           ecv_ChartType.Range
         };
         public static ecv_ChartType[] AttributeChartTypes = new ecv_ChartType[] {
-           ecv_ChartType.ecv_CHART_DOT,
-           ecv_ChartType.ecv_CHART_XY,
-           ecv_ChartType.ecv_CHART_PIE};
+           ecv_ChartType.Point,
+           ecv_ChartType.Line,
+           ecv_ChartType.Pie};
 
         /// <summary>
         /// Matches by substring and is case-sensitive, so "x.PNG" returns null; checks run in
@@ -88,11 +88,11 @@ namespace RenmeLix.AnalysisUI
                         // An indicator value is added itself, while any other element contributes
                         // only the indicators linked to it, never itself.
                         if (el != null)
-                            if (el.ComponentType == ecv_ComponentType.ecv_COMP_INDICATOR)
+                            if (el.ComponentType == ecv_ComponentType.Indicator)
                                 list.Add(el);
                             else
-                                list.AddRange(el.GetLinked(ecv_LinkType.ecv_LINK_INDICATOR,
-                                    null, ecv_ComponentType.ecv_COMP_INDICATOR).GetComponentList());
+                                list.AddRange(el.GetLinked(ecv_LinkType.Precedents,
+                                    null, ecv_ComponentType.Indicator).GetComponentList());
                     }
                 }
             }
@@ -121,33 +121,33 @@ namespace RenmeLix.AnalysisUI
                     // that item are lost.
                     try
                     {
-                        if (item.Element.ComponentType == ecv_ComponentType.ecv_COMP_INDICATOR)
+                        if (item.Element.ComponentType == ecv_ComponentType.Indicator)
                             assumptions.Add(item.Element);
                         if (item.TargetElement != null)
                         {
-                            if (item.TargetElement.ComponentType == ecv_ComponentType.ecv_COMP_INDICATOR)
+                            if (item.TargetElement.ComponentType == ecv_ComponentType.Indicator)
                                 assumptions.Add(item.TargetElement);
-                            assumptions.AddRange(item.TargetElement.GetLinked(ecv_LinkType.ecv_LINK_INDICATOR,
-                                null, ecv_ComponentType.ecv_COMP_INDICATOR).GetComponentList());
+                            assumptions.AddRange(item.TargetElement.GetLinked(ecv_LinkType.Precedents,
+                                null, ecv_ComponentType.Indicator).GetComponentList());
                         }
                         // Range charts take a position value that can point to an indicator even
                         // when TargetElement is null, so it is read separately.
-                        if (item.Chart.Type == ecv_ChartType.ecv_CHART_RANGE)
+                        if (item.Chart.Type == ecv_ChartType.Range)
                         {    // Indicator used for a RangePosition even if its TargetElement is null
                             if (item.RangePosition != null)
                             {
                                 el = item.RangePosition.GetValueAsElement();
                                 if (el != null)
                                 {
-                                    if (el.ComponentType == ecv_ComponentType.ecv_COMP_INDICATOR)
+                                    if (el.ComponentType == ecv_ComponentType.Indicator)
                                         assumptions.Add(el);
-                                    assumptions.AddRange(el.GetLinked(ecv_LinkType.ecv_LINK_INDICATOR,
-                                        null, ecv_ComponentType.ecv_COMP_INDICATOR).GetComponentList());
+                                    assumptions.AddRange(el.GetLinked(ecv_LinkType.Precedents,
+                                        null, ecv_ComponentType.Indicator).GetComponentList());
                                 }
                             }
                         }
-                        assumptions.AddRange(item.Element.GetLinked(ecv_LinkType.ecv_LINK_INDICATOR,
-                            null, ecv_ComponentType.ecv_COMP_INDICATOR).GetComponentList());
+                        assumptions.AddRange(item.Element.GetLinked(ecv_LinkType.Precedents,
+                            null, ecv_ComponentType.Indicator).GetComponentList());
                     }
                     catch (Exception) { }
                 }
@@ -160,10 +160,10 @@ namespace RenmeLix.AnalysisUI
                     {
                         if (line.Element != null)
                         {
-                            if (line.Element.ComponentType == ecv_ComponentType.ecv_COMP_INDICATOR)
+                            if (line.Element.ComponentType == ecv_ComponentType.Indicator)
                                 assumptions.Add(line.Element);
-                            assumptions.AddRange(line.Element.GetLinked(ecv_LinkType.ecv_LINK_INDICATOR,
-                                null, ecv_ComponentType.ecv_COMP_INDICATOR).GetComponentList());
+                            assumptions.AddRange(line.Element.GetLinked(ecv_LinkType.Precedents,
+                                null, ecv_ComponentType.Indicator).GetComponentList());
                         }
                     }
                     catch (Exception) { }
@@ -188,8 +188,8 @@ namespace RenmeLix.AnalysisUI
         {
             try
             {
-                formsMgr.ShowForm(ecv_Form.ecv_FORM_ASSUMPTIONS);
-                AssumptionControlWindow assumptionWin = (AssumptionControlWindow)formsMgr.GetForm(ecv_Form.ecv_FORM_ASSUMPTIONS);
+                formsMgr.ShowForm(ecv_Form.AssumptionControl);
+                AssumptionControlWindow assumptionWin = (AssumptionControlWindow)formsMgr.GetForm(ecv_Form.AssumptionControl);
                 assumptionWin.ShowAssumptions(assumptions);
                 // With a null scenario only the assumptions are shown and the window's scenario is
                 // left as it was.

@@ -467,7 +467,7 @@ Namespace RenmeLix.AnalysisUI
             ' unless bIgnoreFoldNodes is set. Otherwise keys are compared by reference and the
             ' first match in _Nodes wins; a layer's own node is added before any fold node for it,
             ' so it is found first.
-            If obj.ComponentType = ecv_ComponentType.ecv_Layer AndAlso Me._Layers(obj) IsNot Nothing AndAlso Not bIgnoreFoldNodes Then Return CType(Me._Layers(obj), TSNode)
+            If obj.ComponentType = ecv_ComponentType.Layer AndAlso Me._Layers(obj) IsNot Nothing AndAlso Not bIgnoreFoldNodes Then Return CType(Me._Layers(obj), TSNode)
 
             For Each nd As TSNode In _Nodes
                 If TypeOf nd.userObject Is CVNodeInfo AndAlso DirectCast(nd.userObject, CVNodeInfo).Key Is obj Then Return nd
@@ -479,12 +479,12 @@ Namespace RenmeLix.AnalysisUI
             If obj Is Nothing Then Return Nothing
 
             ' Nothing and types not drawn in the diagram give Nothing.
-            If obj.ComponentType() = ecv_ComponentType.ecv_Alert Then Return AddAlertNode(CType(obj, ICVAlert))
-            If obj.ComponentType() = ecv_ComponentType.ecv_Assumption Then Return AddAssumptionNode(CType(obj, ICVAssumption))
-            If obj.ComponentType() = ecv_ComponentType.ecv_Attribute Then Return AddAttributeNode(CType(obj, ICVAttribute))
-            If obj.ComponentType() = ecv_ComponentType.ecv_Chart Then Return AddChartNode(CType(obj, ICVChart))
-            If obj.ComponentType() = ecv_ComponentType.ecv_Indicator Then Return AddIndicatorNode(CType(obj, ICVIndicator))
-            If obj.ComponentType = ecv_ComponentType.ecv_Layer Then Return AddLayerNode(CType(obj, ICVLayer))
+            If obj.ComponentType() = ecv_ComponentType.Alert Then Return AddAlertNode(CType(obj, ICVAlert))
+            If obj.ComponentType() = ecv_ComponentType.Assumption Then Return AddAssumptionNode(CType(obj, ICVAssumption))
+            If obj.ComponentType() = ecv_ComponentType.Attribute Then Return AddAttributeNode(CType(obj, ICVAttribute))
+            If obj.ComponentType() = ecv_ComponentType.Chart Then Return AddChartNode(CType(obj, ICVChart))
+            If obj.ComponentType() = ecv_ComponentType.Indicator Then Return AddIndicatorNode(CType(obj, ICVIndicator))
+            If obj.ComponentType = ecv_ComponentType.Layer Then Return AddLayerNode(CType(obj, ICVLayer))
             Return Nothing
 
         End Function
@@ -503,11 +503,11 @@ Namespace RenmeLix.AnalysisUI
         ''' </summary>
         Public Function AddElementNode(ByVal elem As ICVElement) As TSNode
             Dim node As TSNode = Nothing
-            If CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.ecv_Attribute Then
+            If CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.Attribute Then
                 node = AddAttributeNode(CType(elem, ICVAttribute))
-            ElseIf CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.ecv_Assumption Then
+            ElseIf CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.Assumption Then
                 node = AddAssumptionNode(CType(elem, ICVAssumption))
-            ElseIf CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.ecv_Indicator Then
+            ElseIf CType(elem, ICVAnalysisComponent).ComponentType = ecv_ComponentType.Indicator Then
                 node = AddIndicatorNode(CType(elem, ICVIndicator))
             End If
 
@@ -614,7 +614,7 @@ Namespace RenmeLix.AnalysisUI
             layerFold = graph.fold(nodeList, False, Nothing, Nothing, True)
             _Layers(layer) = layerFold
             Dim pict As TSEPictureView = Nothing
-            pict = GetPictureView(ecv_ComponentType.ecv_Layer, layer.IsDynamic)
+            pict = GetPictureView(ecv_ComponentType.Layer, layer.IsDynamic)
 
             'mark the layerInfo Object as appropriate
             layerFold.userObject = layerInfo
@@ -842,11 +842,11 @@ Namespace RenmeLix.AnalysisUI
             Dim attr As ICVAttribute
             Dim layer As ICVLayer
             Dim bDynamic As Boolean = False
-            If obj.ComponentType = ecv_ComponentType.ecv_Attribute Then
+            If obj.ComponentType = ecv_ComponentType.Attribute Then
                 attr = CType(obj, ICVAttribute)
                 ' An attribute counts as dynamic when it has a formula.
                 bDynamic = CType(attr, ICVFormulaElement).HasFormula
-            ElseIf obj.ComponentType = ecv_ComponentType.ecv_Layer Then
+            ElseIf obj.ComponentType = ecv_ComponentType.Layer Then
                 layer = CType(obj, ICVLayer)
                 bDynamic = layer.IsDynamic
             End If
@@ -865,17 +865,17 @@ Namespace RenmeLix.AnalysisUI
 
 
             view = CType(GraphEditor.factory.newNodeView("TomSawyer.DefaultExtFactory#TSEPictureView"), TSEPictureView)
-            If ComponentType = ecv_ComponentType.ecv_Alert Then
+            If ComponentType = ecv_ComponentType.Alert Then
                 GetPicture(view, _PctAlert)
-            ElseIf ComponentType = ecv_ComponentType.ecv_Assumption Then
+            ElseIf ComponentType = ecv_ComponentType.Assumption Then
                 GetPicture(view, _PctAsmp)
-            ElseIf ComponentType = ecv_ComponentType.ecv_Attribute Then
+            ElseIf ComponentType = ecv_ComponentType.Attribute Then
                 If bDynamic Then GetPicture(view, _PctDynAttr) Else GetPicture(view, _PctAttr)
-            ElseIf ComponentType = ecv_ComponentType.ecv_Chart Then
+            ElseIf ComponentType = ecv_ComponentType.Chart Then
                 GetPicture(view, _PctChart)
-            ElseIf ComponentType = ecv_ComponentType.ecv_Indicator Then
+            ElseIf ComponentType = ecv_ComponentType.Indicator Then
                 GetPicture(view, _PctInd)
-            ElseIf ComponentType = ecv_ComponentType.ecv_Layer Then
+            ElseIf ComponentType = ecv_ComponentType.Layer Then
                 If bDynamic Then GetPicture(view, _PctDynLayer) Else GetPicture(view, _PctLayer)
             End If
             Return view
@@ -939,12 +939,12 @@ Namespace RenmeLix.AnalysisUI
 
             Dim EdgeColor As Color = New Color, ArrowStyle As TSEArrowHeadStyle = CType(0, TSEArrowHeadStyle), EdgeStyle As TSEEdgeStyle = CType(0, TSEEdgeStyle)
 
-            If objFrom.ComponentType = ecv_ComponentType.ecv_Layer Then
+            If objFrom.ComponentType = ecv_ComponentType.Layer Then
                 EdgeColor = Color.FromArgb(255, 204, 0)
                 EdgeStyle = TSEEdgeStyle.esLine
                 ArrowStyle = TSEArrowHeadStyle.ahsSmallSolidArrowHead90
 
-            ElseIf objTo.ComponentType = ecv_ComponentType.ecv_Chart Then
+            ElseIf objTo.ComponentType = ecv_ComponentType.Chart Then
                 Dim chart As ICVChart = Nothing
                 Dim item As ICVChartItem = Nothing
                 EdgeStyle = TSEEdgeStyle.esPolyBezier
@@ -1300,7 +1300,7 @@ Namespace RenmeLix.AnalysisUI
         ''' only the kinds enabled in DisplayFlags.
         ''' </summary>
         Public Overloads Sub FeatureObject(ByVal obj As ICVAnalysisComponent, ByVal iDepth As Integer)
-            FeatureObject(obj, iDepth, ecv_LinkType.ecv_Either)
+            FeatureObject(obj, iDepth, ecv_LinkType.All)
         End Sub
 
         Public Overloads Sub FeatureObject(ByVal obj As ICVAnalysisComponent, ByVal iDepth As Integer, ByVal Relation As ecv_LinkType)
@@ -1679,17 +1679,17 @@ Namespace RenmeLix.AnalysisUI
             x = 24
             initialGraph = graph
 
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Layer, False, 0, 0)
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Layer, True, 0, w * -1)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Layer, False, 0, 0)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Layer, True, 0, w * -1)
 
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Attribute, False, 0, w * -2)
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Attribute, True, 0, w * -3)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Attribute, False, 0, w * -2)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Attribute, True, 0, w * -3)
 
 
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Assumption, False, 0, w * -4)
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Indicator, False, 0, w * -5)
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Chart, False, 0, w * -6)
-            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.ecv_Alert, False, 0, w * -7)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Assumption, False, 0, w * -4)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Indicator, False, 0, w * -5)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Chart, False, 0, w * -6)
+            AddLegendNode(graphComponents, initialGraph, ecv_ComponentType.Alert, False, 0, w * -7)
 
 
             ' Each sample edge runs between two small white nodes 32 pixels apart, 16 above and 16
@@ -2388,7 +2388,7 @@ Namespace RenmeLix.AnalysisUI
             Else
                 state("FeatureType") = _Featured.ComponentType.ToString
                 state("FeatureName") = _Featured.Name
-                If _Featured.ComponentType = ecv_ComponentType.ecv_Attribute Then
+                If _Featured.ComponentType = ecv_ComponentType.Attribute Then
                     state("FeatureLayer") = CType(_Featured, ICVAttribute).Layer.Name
 
                 End If
@@ -2422,7 +2422,7 @@ Namespace RenmeLix.AnalysisUI
 
                     state(optname & "Type") = info.Key.ComponentType.ToString
 
-                    If info.Key.ComponentType = ecv_ComponentType.ecv_Attribute Then
+                    If info.Key.ComponentType = ecv_ComponentType.Attribute Then
                         state(optname & "Layer") = CType(info.Key, ICVAttribute).Layer.Name
 
                     End If
@@ -2482,14 +2482,14 @@ Namespace RenmeLix.AnalysisUI
 
                 state(optname & "SourceName") = sinfo.Key.Name
                 state(optname & "SourceType") = sinfo.Key.ComponentType.ToString
-                If sinfo.Key.ComponentType = ecv_ComponentType.ecv_Attribute Then
+                If sinfo.Key.ComponentType = ecv_ComponentType.Attribute Then
                     state(optname & "SourceLayer") = CType(sinfo.Key, ICVAttribute).Layer.Name
 
                 End If
 
                 state(optname & "TargetName") = tinfo.Key.Name
                 state(optname & "TargetType") = tinfo.Key.ComponentType.ToString
-                If tinfo.Key.ComponentType = ecv_ComponentType.ecv_Attribute Then
+                If tinfo.Key.ComponentType = ecv_ComponentType.Attribute Then
                     state(optname & "TargetLayer") = CType(tinfo.Key, ICVAttribute).Layer.Name
 
                 End If
@@ -2566,17 +2566,17 @@ Namespace RenmeLix.AnalysisUI
 
                 End If
                 If state("ZoomRelation") Is Nothing Then
-                    _ZoomRelation = ecv_LinkType.ecv_Either
+                    _ZoomRelation = ecv_LinkType.All
                 Else
                     ' Only these three strings are recognised. Any other value leaves
                     ' _ZoomRelation as it was.
                     Select Case CStr(state("ZoomRelation"))
                         Case "All"
-                            _ZoomRelation = ecv_LinkType.ecv_Either
+                            _ZoomRelation = ecv_LinkType.All
                         Case "Dependents"
-                            _ZoomRelation = ecv_LinkType.ecv_Dependent
+                            _ZoomRelation = ecv_LinkType.Dependents
                         Case "Precendents"
-                            _ZoomRelation = ecv_LinkType.ecv_Precedent
+                            _ZoomRelation = ecv_LinkType.Precedents
                     End Select
                 End If
                 If state("Smooth") Is Nothing Then
@@ -3717,13 +3717,13 @@ Namespace RenmeLix.AnalysisUI
         ''' Only the six component types the diagram draws are passed on.
         ''' </summary>
         Private Sub _Analysis_ComponentAdded(ByVal sender As Object, ByVal e As ComponentEventArgs)
-            If e.ComponentType = ecv_ComponentType.ecv_Alert OrElse e.ComponentType = ecv_ComponentType.ecv_Chart OrElse e.ComponentType = ecv_ComponentType.ecv_Assumption OrElse e.ComponentType = ecv_ComponentType.ecv_Indicator OrElse e.ComponentType = ecv_ComponentType.ecv_Attribute OrElse e.ComponentType = ecv_ComponentType.ecv_Layer Then ObjectAdded(DirectCast(e.Component, ICVAnalysisComponent))
+            If e.ComponentType = ecv_ComponentType.Alert OrElse e.ComponentType = ecv_ComponentType.Chart OrElse e.ComponentType = ecv_ComponentType.Assumption OrElse e.ComponentType = ecv_ComponentType.Indicator OrElse e.ComponentType = ecv_ComponentType.Attribute OrElse e.ComponentType = ecv_ComponentType.Layer Then ObjectAdded(DirectCast(e.Component, ICVAnalysisComponent))
         End Sub
         ''' <summary>
         ''' The node is relabelled, the analysis graph is updated, and then the diagram is rebuilt.
         ''' </summary>
         Private Sub _Analysis_ComponentChanged(ByVal sender As Object, ByVal e As ComponentEventArgs)
-            If e.ComponentType = ecv_ComponentType.ecv_Alert OrElse e.ComponentType = ecv_ComponentType.ecv_Chart OrElse e.ComponentType = ecv_ComponentType.ecv_Assumption OrElse e.ComponentType = ecv_ComponentType.ecv_Indicator OrElse e.ComponentType = ecv_ComponentType.ecv_Attribute OrElse e.ComponentType = ecv_ComponentType.ecv_Layer Then
+            If e.ComponentType = ecv_ComponentType.Alert OrElse e.ComponentType = ecv_ComponentType.Chart OrElse e.ComponentType = ecv_ComponentType.Assumption OrElse e.ComponentType = ecv_ComponentType.Indicator OrElse e.ComponentType = ecv_ComponentType.Attribute OrElse e.ComponentType = ecv_ComponentType.Layer Then
                 ReLabelNode(e.Component)
                 Me._AnalysisGraph.Update(e.Component)
                 RefreshGraph()
@@ -3733,7 +3733,7 @@ Namespace RenmeLix.AnalysisUI
         End Sub
 
         Private Sub _Analysis_ComponentRemoved(ByVal sender As Object, ByVal e As ComponentEventArgs)
-            If e.ComponentType = ecv_ComponentType.ecv_Alert OrElse e.ComponentType = ecv_ComponentType.ecv_Chart OrElse e.ComponentType = ecv_ComponentType.ecv_Assumption OrElse e.ComponentType = ecv_ComponentType.ecv_Indicator OrElse e.ComponentType = ecv_ComponentType.ecv_Attribute OrElse e.ComponentType = ecv_ComponentType.ecv_Layer Then
+            If e.ComponentType = ecv_ComponentType.Alert OrElse e.ComponentType = ecv_ComponentType.Chart OrElse e.ComponentType = ecv_ComponentType.Assumption OrElse e.ComponentType = ecv_ComponentType.Indicator OrElse e.ComponentType = ecv_ComponentType.Attribute OrElse e.ComponentType = ecv_ComponentType.Layer Then
                 ObjectRemoved(e.Component)
             End If
         End Sub
@@ -3743,9 +3743,9 @@ Namespace RenmeLix.AnalysisUI
         ''' relabels its attributes too. Renames never rebuild the diagram.
         ''' </summary>
         Private Sub _Analysis_ComponentRenamed(ByVal sender As Object, ByVal e As ComponentRenamedEventArgs)
-            If e.ComponentType = ecv_ComponentType.ecv_Alert OrElse e.ComponentType = ecv_ComponentType.ecv_Chart OrElse e.ComponentType = ecv_ComponentType.ecv_Assumption OrElse e.ComponentType = ecv_ComponentType.ecv_Indicator OrElse e.ComponentType = ecv_ComponentType.ecv_Attribute Then
+            If e.ComponentType = ecv_ComponentType.Alert OrElse e.ComponentType = ecv_ComponentType.Chart OrElse e.ComponentType = ecv_ComponentType.Assumption OrElse e.ComponentType = ecv_ComponentType.Indicator OrElse e.ComponentType = ecv_ComponentType.Attribute Then
                 ReLabelNode(e.Component)
-            ElseIf e.ComponentType = ecv_ComponentType.ecv_Layer Then
+            ElseIf e.ComponentType = ecv_ComponentType.Layer Then
                 ReLabelNode(e.Component)
                 For Each attr As ICVAttribute In e.Layer.Attributes
                     ReLabelNode(attr)

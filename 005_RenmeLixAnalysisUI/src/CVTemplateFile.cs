@@ -8,6 +8,8 @@ using ESRI.ArcGIS.esriSystem;
 using System.Collections;
 using RenmeLix.BasicUI;
 using System.Windows.Forms;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 namespace RenmeLix.AnalysisUI
 {
     /// <summary>
@@ -62,7 +64,7 @@ namespace RenmeLix.AnalysisUI
             _Extension = ext;
             _sPath = FileName;
             _Mode = Mode;
-            if (_Mode == ecv_TemplateFileMode.ecv_TemplateFileMode_Read)
+            if (_Mode == ecv_TemplateFileMode.Open)
             {
                 if (! File.Exists(_sPath))
                     throw (new System.Exception("Template file does not exists."));
@@ -97,7 +99,7 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         public bool SaveTemplate()
         {
-            if (_Mode == ecv_TemplateFileMode.ecv_TemplateFileMode_Read)
+            if (_Mode == ecv_TemplateFileMode.Open)
                 return false;
 
             FileStream filestream=null;
@@ -201,7 +203,7 @@ namespace RenmeLix.AnalysisUI
         {
             string sFileName=null;
 
-            if  (_Mode != ecv_TemplateFileMode.ecv_TemplateFileMode_Read)
+            if  (_Mode != ecv_TemplateFileMode.Open)
                 return;
 
             try

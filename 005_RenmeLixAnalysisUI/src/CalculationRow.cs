@@ -225,8 +225,8 @@ namespace RenmeLix.AnalysisUI
 			// Only numeric field types are listed, because the formula does arithmetic.
 			foreach(ICVAttribute attr in this.Analysis.Layers[_sLayer].Attributes)
 			{
-				if (attr.FieldProps.DataType == ecv_FieldType.ecv_Double || attr.FieldProps.DataType == ecv_FieldType.ecv_Integer
-					|| attr.FieldProps.DataType == ecv_FieldType.ecv_Long || attr.FieldProps.DataType == ecv_FieldType.ecv_Short) 
+				if (attr.FieldProps.DataType == ecv_FieldType.Double || attr.FieldProps.DataType == ecv_FieldType.Integer
+					|| attr.FieldProps.DataType == ecv_FieldType.Integer || attr.FieldProps.DataType == ecv_FieldType.SmallInteger) 
 					cboValue.Items.Add(attr.Name);
 			}					
 			if (cboValue.Items.Count > 0)
@@ -239,13 +239,13 @@ namespace RenmeLix.AnalysisUI
 
 			cboValue.DropDownStyle = ComboBoxStyle.DropDownList;
 			
-			if (type == ecv_ComponentType.ecv_Assumption)
+			if (type == ecv_ComponentType.Assumption)
 			{
 				cboValue.Sorted = true;
 				foreach (ICVAssumption assumption in this.Analysis.Assumptions)
 				{
-					if (assumption.Range.Type == ecv_RangeType.ecv_Double 
-						|| assumption.Range.Type == ecv_RangeType.ecv_Categorical) 
+					if (assumption.Range.Type == ecv_RangeType.Continuous 
+						|| assumption.Range.Type == ecv_RangeType.ChoiceNumber) 
 						cboValue.Items.Add(assumption.Name);
 				}//foreach
 				// Sorting is switched off before the last item is added, so the create entry stays
@@ -253,12 +253,12 @@ namespace RenmeLix.AnalysisUI
 				cboValue.Sorted = false; //keep "Create New Assumption" at bottom
 				cboValue.Items.Add("Create New Assumption...");
 			}//if
-			else if (type == ecv_ComponentType.ecv_Attribute) 
+			else if (type == ecv_ComponentType.Attribute) 
 			{
 				foreach (ICVAttribute attr in this.Analysis.Attributes)
 					cboValue.Items.Add(attr.Layer.Name + " : " + attr.Name);						
 			}//else if
-			else if (type == ecv_ComponentType.ecv_Indicator) 
+			else if (type == ecv_ComponentType.Indicator) 
 			{
 				foreach (ICVIndicator indicator in this.Analysis.Indicators) 
 					cboValue.Items.Add(indicator.Name);
@@ -281,9 +281,9 @@ namespace RenmeLix.AnalysisUI
 			if (_bAttributes && cboValueType.SelectedIndex == _iAttribute)
 				PopulateAttributes();
 			else if (_bAssumptions && cboValueType.SelectedIndex == _iAssumption)
-				PopulateElements(ecv_ComponentType.ecv_Assumption);
+				PopulateElements(ecv_ComponentType.Assumption);
 			else if (_bIndicators && cboValueType.SelectedIndex == _iIndicator)
-				PopulateElements(ecv_ComponentType.ecv_Indicator);
+				PopulateElements(ecv_ComponentType.Indicator);
 			else
 			{
 				cboValue.DropDownStyle = ComboBoxStyle.DropDown;
@@ -300,7 +300,7 @@ namespace RenmeLix.AnalysisUI
 			//Bring up new assumption wizard when "Create New Assumption..." menu item is selected.
 			if (_bAssumptions && cboValueType.SelectedIndex == _iAssumption && cboValue.SelectedIndex == cboValue.Items.Count - 1)
 			{	
-				CVState.Instance().ContextItem = ecv_NewComponentType.ecv_NewAssumption;
+				CVState.Instance().ContextItem = ecv_NewComponentType.Assumption;
 				CVState.Instance().ContextFlags = null;
 				ArcHelper.ExecuteCommandItem(this.Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd");
 				// The timer defers the text update until after the wizard command returns. An
@@ -339,7 +339,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _AnalysisEvents_ElementAdded(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_Attribute)
+			if (e.ComponentType == ecv_ComponentType.Attribute)
 			{
 				if (_bAttributes && cboValueType.SelectedIndex == _iAttribute 
 					&& e.Attribute.Layer.Name == this.LayerName)
@@ -347,7 +347,7 @@ namespace RenmeLix.AnalysisUI
 					cboValue.Items.Add(e.Component.Name);
 				}//if
 			}
-			else if (e.ComponentType == ecv_ComponentType.ecv_Assumption)
+			else if (e.ComponentType == ecv_ComponentType.Assumption)
 			{
 				if (_bAssumptions && cboValueType.SelectedIndex == _iAssumption)
 				{
@@ -357,7 +357,7 @@ namespace RenmeLix.AnalysisUI
 					_sSetText = e.Component.Name;
 				}//if
 			}//else if
-			else if (e.ComponentType == ecv_ComponentType.ecv_Indicator)
+			else if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
 				if (_bIndicators && cboValueType.SelectedIndex == _iIndicator)
 					cboValue.Items.Add(e.Component.Name);

@@ -83,7 +83,7 @@ namespace RenmeLix.AnalysisUI
 			_infoForm.ShowValuesVisible = _chart.AllowShowValues;
 			// The range markers option is offered only when the chart is of the range markers
 			// type, unlike the other options, which follow the chart's Allow flags.
-			_infoForm.RangeMarkersOptionVisible = (_chart.Type == RenmeLix.Analysis.ecv_ChartType.ecv_RangeMarkers);
+			_infoForm.RangeMarkersOptionVisible = (_chart.Type == RenmeLix.Analysis.ecv_ChartType.Range);
 		}
 
 		/// <summary>
@@ -541,7 +541,7 @@ namespace RenmeLix.AnalysisUI
 					}
 					// Range markers are compared only among range-marker charts, and any such
 					// chart makes the option available.
-					if (theChart.Type == RenmeLix.Analysis.ecv_ChartType.ecv_RangeMarkers)
+					if (theChart.Type == RenmeLix.Analysis.ecv_ChartType.Range)
 					{
 						if (ctRangeMarkers == 0)
 						{

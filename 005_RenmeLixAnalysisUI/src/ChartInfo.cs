@@ -474,11 +474,11 @@ namespace RenmeLix.AnalysisUI
 				if(cboChartType.SelectedIndex >= 0)
 					return (ecv_ChartType) ComboItem.GetSelectedValue(cboChartType);
 				else
-					return ecv_ChartType.chart_invalid;
+					return ecv_ChartType.None;
 			}
 			set
 			{
-				if(value == ecv_ChartType.chart_invalid)
+				if(value == ecv_ChartType.None)
 				{
 					// The mixed entry goes at index 0 and is selected. Setting the index fires
 					// cboChartType_SelectedIndexChanged, which keeps the entry and raises
@@ -604,7 +604,7 @@ namespace RenmeLix.AnalysisUI
 
 			PopulateTypeOptions(CVChartUIHelper.AllChartTypes);
 			// The mixed entry is created but not added, so the list starts with real types only.
-			_nullTypeItem = new ComboItem(ecv_ChartType.chart_invalid, _mixedProperty + " type");
+			_nullTypeItem = new ComboItem(ecv_ChartType.None, _mixedProperty + " type");
 			// This needs AllChartTypes to be non-empty, or index 0 is out of range. It also fires
 			// the change handler before any caller has subscribed.
 			cboChartType.SelectedIndex = 0;
@@ -640,12 +640,12 @@ namespace RenmeLix.AnalysisUI
 				lvItem = lstItems.Items.Add(item.Element.Name);
 				// SelectedItemID casts Tag back to Guid, so every row must carry its item ID here.
 				lvItem.Tag = item.ID;
-				if(item.Element.ComponentType == ecv_ComponentType.comp_assumption)
+				if(item.Element.ComponentType == ecv_ComponentType.Assumption)
 				{
 					lvItem.SubItems.Add(CVResourceLoader.LoadString("str_assumption"));
 					btnModifyAssumptions.Enabled = true;
 				}
-				else if(item.Element.ComponentType == ecv_ComponentType.comp_indicator)
+				else if(item.Element.ComponentType == ecv_ComponentType.Indicator)
 				{
 					lvItem.SubItems.Add(CVResourceLoader.LoadString("str_indicator"));
 					// Once the button is enabled, the linked-driver lookup is skipped for the
@@ -653,17 +653,17 @@ namespace RenmeLix.AnalysisUI
 					if(btnModifyAssumptions.Enabled == false)
 					{
 						//** see if indicator has any assumptions drivers
-						if(item.Element.GetLinked(ecv_LinkType.Drivers, null, ecv_ComponentType.comp_assumption).Count > 0)
+						if(item.Element.GetLinked(ecv_LinkType.Precedents, null, ecv_ComponentType.Assumption).Count > 0)
 							btnModifyAssumptions.Enabled = true;
 					}
 				}
-				else if(item.Element.ComponentType == ecv_ComponentType.comp_variableAttribute)
+				else if(item.Element.ComponentType == ecv_ComponentType.Attribute)
 				{
 					lvItem.SubItems.Add(CVResourceLoader.LoadString("str_attribute"));
 					if(btnModifyAssumptions.Enabled == false)
 					{
 						//** see if attribute has any assumptions drivers
-						if(item.Element.GetLinked(ecv_LinkType.Drivers, null, ecv_ComponentType.comp_assumption).Count > 0)
+						if(item.Element.GetLinked(ecv_LinkType.Precedents, null, ecv_ComponentType.Assumption).Count > 0)
 							btnModifyAssumptions.Enabled = true;
 					}
 				}

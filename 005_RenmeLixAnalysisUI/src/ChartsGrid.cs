@@ -9,6 +9,8 @@ using System.Collections.Generic;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using RenmeLix.Analysis;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -17,7 +19,7 @@ namespace RenmeLix.AnalysisUI
 	/// </summary>
 	public class ChartsGrid : System.Windows.Forms.Form
 	{
-		private RenmeLix.Utility.CVGridControl _Grid;			// grid used to track analysis components
+		private CVGridControl _Grid;			// grid used to track analysis components
 		private RenmeLix.Analysis.ICVAnalysis _Analysis = null;
 		private RenmeLix.Analysis.ICVApplication _Extension = null;
 
@@ -75,17 +77,17 @@ namespace RenmeLix.AnalysisUI
 			_FormsMgr = formsmgr;
 
 			_Grid = new CVGridControl();
-			_Grid.ItemSelect += new RenmeLix.Utility.CVGridControl.ItemSelectEventHandler(this._Grid_ItemSelect);
-			_Grid.ItemDoubleClick += new RenmeLix.Utility.CVGridControl.ItemDoubleClickEventHandler(this._Grid_ItemDoubleClick);
+			_Grid.ItemSelect += new CVGridControl.ItemSelectEventHandler(this._Grid_ItemSelect);
+			_Grid.ItemDoubleClick += new CVGridControl.ItemDoubleClickEventHandler(this._Grid_ItemDoubleClick);
 			_Grid.ItemCountChanged += new CVGridControl.ItemCountChangedEventHandler(_Grid_ItemCountChanged);
 			_Grid.KeyDown += new KeyEventHandler(_Grid_KeyDown);
 
 			// One list per filterable type. AddElementToDictionary and RemoveElementFromDictionary
 			// skip any type that has no key here, and UpdateFilterComboboxes reads all three keys.
 			_chartedElements = new Dictionary<ecv_ComponentType, IList<ICVAnalysisComponent>>();
-			_chartedElements[ecv_ComponentType.ecvAssumption] = new List<ICVAnalysisComponent>();
-			_chartedElements[ecv_ComponentType.ecvIndicator] = new List<ICVAnalysisComponent>();
-			_chartedElements[ecv_ComponentType.ecvAttribute] = new List<ICVAnalysisComponent>();
+			_chartedElements[ecv_ComponentType.Assumption] = new List<ICVAnalysisComponent>();
+			_chartedElements[ecv_ComponentType.Indicator] = new List<ICVAnalysisComponent>();
+			_chartedElements[ecv_ComponentType.Attribute] = new List<ICVAnalysisComponent>();
 
 			//
 			// Required for Windows Form Designer support
@@ -125,8 +127,8 @@ namespace RenmeLix.AnalysisUI
 
 			if (_Grid != null)
 			{
-				_Grid.ItemSelect -= new RenmeLix.Utility.CVGridControl.ItemSelectEventHandler(this._Grid_ItemSelect);
-				_Grid.ItemDoubleClick -= new RenmeLix.Utility.CVGridControl.ItemDoubleClickEventHandler(this._Grid_ItemDoubleClick);
+				_Grid.ItemSelect -= new CVGridControl.ItemSelectEventHandler(this._Grid_ItemSelect);
+				_Grid.ItemDoubleClick -= new CVGridControl.ItemDoubleClickEventHandler(this._Grid_ItemDoubleClick);
 				_Grid.ItemCountChanged -= new CVGridControl.ItemCountChangedEventHandler(_Grid_ItemCountChanged);
 				_Grid.KeyDown -= new KeyEventHandler(_Grid_KeyDown);
 				_Grid.Dispose();
@@ -456,7 +458,7 @@ namespace RenmeLix.AnalysisUI
 			this.BackColor = CVResourceLoader.GetColor("formbg");
 
 			// Initialize the grid control
-			_Grid.DataType = RenmeLix.Utility.CVGridControlDataType.Chart;
+			_Grid.DataType = CVGridControlDataType.Chart;
 			// The grid is read-only, and multi-select is enabled so that Delete can act on several
 			// charts.
 			_Grid.AllowItemEdit = false;
@@ -466,8 +468,8 @@ namespace RenmeLix.AnalysisUI
 			_Grid.TabStop = true;
 			_Grid.TabIndex = 2;
 
-			_Grid.SetColumnField(0, RenmeLix.Utility.CVGridControlField.Name);
-			_Grid.SetColumnField(1, RenmeLix.Utility.CVGridControlField.Subtitle);
+			_Grid.SetColumnField(0, CVGridControlField.Name);
+			_Grid.SetColumnField(1, CVGridControlField.Subtitle);
 			// The grid is loaded here and loaded again in OnLoad, where a failure is reported to
 			// the user.
 			_Grid.Data = Analysis.Charts;
@@ -706,7 +708,7 @@ namespace RenmeLix.AnalysisUI
 				assumption = this.Analysis.Assumptions[this.cboSelectAssumption.Text] as ICVAssumption;
 				if (assumption != null)
 				{
-					_Grid.FilterLinked(assumption, ecv_LinkType.ecvLinkedToItem);
+					_Grid.FilterLinked(assumption, ecv_LinkType.All);
 				}
 			}
 
@@ -717,7 +719,7 @@ namespace RenmeLix.AnalysisUI
 				indicator = this.Analysis.Indicators[this.cboSelectIndicator.Text] as ICVIndicator;
 				if (indicator != null)
 				{
-					_Grid.FilterLinked(indicator, ecv_LinkType.ecvLinkedToItem);
+					_Grid.FilterLinked(indicator, ecv_LinkType.All);
 				}
 			}
 
@@ -730,7 +732,7 @@ namespace RenmeLix.AnalysisUI
 				if (this.cboSelectAttribute.SelectedItem is CVAttributeComboItem)
 				{
 					attribute = ((CVAttributeComboItem) this.cboSelectAttribute.SelectedItem).Attribute;
-					_Grid.FilterLinked(attribute, ecv_LinkType.ecvLinkedToItem);
+					_Grid.FilterLinked(attribute, ecv_LinkType.All);
 				}
 			}
 
@@ -794,16 +796,16 @@ namespace RenmeLix.AnalysisUI
 			}
 
 
-			if (oldCount[ecv_ComponentType.ecvIndicator] != _chartedElements[ecv_ComponentType.ecvIndicator].Count)
+			if (oldCount[ecv_ComponentType.Indicator] != _chartedElements[ecv_ComponentType.Indicator].Count)
 			{
 				PopulateIndicators();
 			}
 
-			if (oldCount[ecv_ComponentType.ecvAssumption] != _chartedElements[ecv_ComponentType.ecvAssumption].Count)
+			if (oldCount[ecv_ComponentType.Assumption] != _chartedElements[ecv_ComponentType.Assumption].Count)
 			{
 				PopulateAssumptions();
 			}
-			if (oldCount[ecv_ComponentType.ecvAttribute] != _chartedElements[ecv_ComponentType.ecvAttribute].Count)
+			if (oldCount[ecv_ComponentType.Attribute] != _chartedElements[ecv_ComponentType.Attribute].Count)
 			{
 				PopulateAttributes();
 			}
@@ -905,7 +907,7 @@ namespace RenmeLix.AnalysisUI
 				selName = cboSelectIndicator.Text;
 			}
 			PopulateFilterCombobox(cboSelectIndicator,
-				_chartedElements[ecv_ComponentType.ecvIndicator], 
+				_chartedElements[ecv_ComponentType.Indicator], 
 				selName);
 		}
 
@@ -917,7 +919,7 @@ namespace RenmeLix.AnalysisUI
 				selName = cboSelectAssumption.Text;
 			}
 			PopulateFilterCombobox(cboSelectAssumption,
-				_chartedElements[ecv_ComponentType.ecvAssumption], 
+				_chartedElements[ecv_ComponentType.Assumption], 
 				selName);
 		}
 
@@ -935,7 +937,7 @@ namespace RenmeLix.AnalysisUI
 			cboSelectAttribute.Items.Clear();
 			cboSelectAttribute.Items.Add(CVResourceLoader.LoadString("str_all"));
 			ArrayList sortList = new ArrayList();
-			foreach (ICVAnalysisComponent obj in _chartedElements[ecv_ComponentType.ecvAttribute])
+			foreach (ICVAnalysisComponent obj in _chartedElements[ecv_ComponentType.Attribute])
 			{
 				sortList.Add( new CVAttributeComboItem((ICVAttribute)obj) );
 			}
@@ -1159,7 +1161,7 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _AnalysisEvents_ComponentChanged(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecvChart)
+			if (e.ComponentType == ecv_ComponentType.Chart)
 			{
 				// Update the grid
 				_Grid.UpdateDataItem(e.Chart.Name, e.Chart);
@@ -1197,7 +1199,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _AnalysisEvents_ComponentAdded(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecvChart)
+			if (e.ComponentType == ecv_ComponentType.Chart)
 			{
 				// The new chart's elements are merged in, and a combobox refreshes only if it
 				// gained an entry.
@@ -1212,22 +1214,22 @@ namespace RenmeLix.AnalysisUI
 			// next no longer offers the removed element. For any type other than assumption,
 			// indicator or attribute, this call does nothing.
 			RemoveElementFromDictionary(e.Component as ICVElement);
-			if (e.ComponentType == ecv_ComponentType.ecvAssumption)
+			if (e.ComponentType == ecv_ComponentType.Assumption)
 			{
 				PopulateAssumptions();
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+			if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
 				PopulateIndicators();
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvAttribute)
+			if (e.ComponentType == ecv_ComponentType.Attribute)
 			{
 				PopulateAttributes();
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvChart)
+			if (e.ComponentType == ecv_ComponentType.Chart)
 			{
 				_Grid.RemoveDataItem(e.Chart.Name);
 				// Removing a chart cannot tell which elements other charts still use, so every
@@ -1242,7 +1244,7 @@ namespace RenmeLix.AnalysisUI
 			// Repopulating tries to restore the old name, fails to find it, and falls back to
 			// index 0. The new name is then selected explicitly.
 			bool matches = false;
-			if (e.ComponentType == ecv_ComponentType.ecvAssumption)
+			if (e.ComponentType == ecv_ComponentType.Assumption)
 			{
 				if (this.cboSelectAssumption.Text == e.OldName)
 				{
@@ -1256,7 +1258,7 @@ namespace RenmeLix.AnalysisUI
 				}
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+			if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
 				if (this.cboSelectIndicator.Text == e.OldName)
 				{
@@ -1270,7 +1272,7 @@ namespace RenmeLix.AnalysisUI
 				}
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvAttribute)
+			if (e.ComponentType == ecv_ComponentType.Attribute)
 			{
 				// Attributes are rebuilt only when the renamed attribute is already listed. This
 				// depends on how CVAttributeComboItem compares for equality, since a new instance
@@ -1281,7 +1283,7 @@ namespace RenmeLix.AnalysisUI
 				}
 				return;
 			}
-			if (e.ComponentType == ecv_ComponentType.ecvChart)
+			if (e.ComponentType == ecv_ComponentType.Chart)
 			{
 				// Grid rows are keyed by name, so the old name is needed to find the row.
 				_Grid.UpdateDataItem(e.OldName, e.Chart);

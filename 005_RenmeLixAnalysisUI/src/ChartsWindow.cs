@@ -13,6 +13,8 @@ using ESRI.ArcGIS.Framework;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -24,7 +26,7 @@ namespace RenmeLix.AnalysisUI
 		private bool							_twoRowHeader = false;
 		private int								_cntrlSpace = 5;
 		private ICVScenario						_Scenario;
-		private ecv_ChartMode					_ChartMode = ecv_ChartMode.Active;
+		private ecv_ChartMode					_ChartMode = ecv_ChartMode.ActiveScenario;
 		private ICVAnalysis						_Analysis;
 		private ICVApplication					_Extension;
 		private ICVFormsManager					_FormsMgr;
@@ -368,7 +370,7 @@ namespace RenmeLix.AnalysisUI
 			// Populate combo box with list of scenarios.
 			//
 			this.cboScenario.Items.Clear();
-			this.cboScenario.Items.Add(new ComboItem(ecv_ChartMode.Active, CVResourceLoader.LoadString("str_activescenario")));
+			this.cboScenario.Items.Add(new ComboItem(ecv_ChartMode.ActiveScenario, CVResourceLoader.LoadString("str_activescenario")));
 			this.cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllByScenario, CVResourceLoader.LoadString("str_allbyscenario")));
 			this.cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllBySelectedScenario, CVResourceLoader.LoadString("str_allbyselectedscenario")));
 			this.cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllByItem, CVResourceLoader.LoadString("str_allbyitem")));
@@ -450,7 +452,7 @@ namespace RenmeLix.AnalysisUI
 
 			if (result == DialogResult.Yes)
 			{
-				IWindowPosition IWinPos = _FormsMgr.GetDockableForm(ecv_Form.ChartsWindow) as IWindowPosition;
+				IWindowPosition IWinPos = _FormsMgr.GetDockableForm(ecv_Form.Charts) as IWindowPosition;
 				int left;
 				int width;
 				int top;
@@ -524,14 +526,14 @@ namespace RenmeLix.AnalysisUI
 			{
 				CVChartCollectionMembers members = new CVChartCollectionMembers(GetDisplayedCharts());
 				ICVScenario scenario = null;
-				if (_ChartMode == ecv_ChartMode.Active || _ChartMode == ecv_ChartMode.SelectedScenario)
+				if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario)
 					scenario = _Scenario;
 				ArrayList assumptions = CVChartUIHelper.GetChartAssumptions(members.ChartItems, members.ChartLines, members.ChartStrips);
 				CVChartUIHelper.ShowAssumptions(_FormsMgr, assumptions, scenario);
 			}
 			catch (Exception ex)
 			{
-				GuiException wrappedEx = new GuiException("Error showing assumptions", ex, ecv_ErrorLevel.ecv_Fatal);
+				GuiException wrappedEx = new GuiException("Error showing assumptions", ex, ecv_ErrorLevel.Fatal);
 				RenmeLix.BasicUI.CVError.ShowError(this, wrappedEx);
 			}
 		}
@@ -577,7 +579,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				foreach (CVChartRow row in _Rows)
 				{
-					if (row.Chart.Type == ecv_ChartType.BarChart)
+					if (row.Chart.Type == ecv_ChartType.Bar)
 						row.ShowChartRangeMarkers(visible);
 				}
 			}
@@ -1216,7 +1218,7 @@ namespace RenmeLix.AnalysisUI
 
 			if (this.Analysis != null)
 			{
-				cboScenario.Items.Add(new ComboItem(ecv_ChartMode.Active, CVResourceLoader.CreateString("str_activecomboitem", this.Analysis.ActiveMapName)));
+				cboScenario.Items.Add(new ComboItem(ecv_ChartMode.ActiveScenario, CVResourceLoader.CreateString("str_activecomboitem", this.Analysis.ActiveMapName)));
 				cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllByScenario, CVResourceLoader.LoadString("str_allbyscenario")));
 				cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllBySelectedScenario, CVResourceLoader.LoadString("str_allbyselectedscenario")));
 				cboScenario.Items.Add(new ComboItem(ecv_ChartMode.AllByItem, CVResourceLoader.LoadString("str_allbyitem")));
@@ -1228,7 +1230,7 @@ namespace RenmeLix.AnalysisUI
 						{
 							if (scenario.Name.ToLower() == scenName.ToLower())
 								index = cboScenario.Items.Count;
-							cboScenario.Items.Add(new ComboItem(ecv_ChartMode.SelectedScenario, scenario.Name));
+							cboScenario.Items.Add(new ComboItem(ecv_ChartMode.Scenario, scenario.Name));
 						}
 					}
 				}
@@ -1470,7 +1472,7 @@ namespace RenmeLix.AnalysisUI
 
 			GUIHelper.SaveWindowPos(this, state);
 
-			state["Visible"] = _FormsMgr.IsFormVisible(ecv_Form.ChartsWindow);
+			state["Visible"] = _FormsMgr.IsFormVisible(ecv_Form.Charts);
 
 			state["Scenario"] = this.cboScenario.Text;
 
@@ -1779,7 +1781,7 @@ namespace RenmeLix.AnalysisUI
 			if (cboScenario.SelectedIndex >= 0  && Analysis.Scenarios.Count > 0)
             {
 				_ChartMode = (ecv_ChartMode)((ComboItem)cboScenario.SelectedItem).Value;
-                if (_ChartMode == ecv_ChartMode.Active)
+                if (_ChartMode == ecv_ChartMode.ActiveScenario)
                 {
 					try
 					{
@@ -1790,7 +1792,7 @@ namespace RenmeLix.AnalysisUI
 						_Scenario = Analysis.Scenarios.BaseScenario;
 					}
                 }
-                else if (_ChartMode == ecv_ChartMode.SelectedScenario)
+                else if (_ChartMode == ecv_ChartMode.Scenario)
                 {
 					_Scenario = Analysis.Scenarios[cboScenario.Text];
                 }
@@ -1978,7 +1980,7 @@ namespace RenmeLix.AnalysisUI
 		private void _AnalysisEvents_ComponentRenamed(System.Object sender, ComponentRenamedEventArgs e)
 		{
 			int cnt = 0;
-			if (e.ComponentType == ecv_ComponentType.ecv_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				cnt = 3;
 				for (; cnt < cboScenario.Items.Count; cnt++)
@@ -2006,7 +2008,7 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _AnalysisEvents_ActiveMapChanged(string sCurrentMapName, string sLastMapName)
 		{
-			cboScenario.Items[0] = new ComboItem(ecv_ChartMode.Active, CVResourceLoader.CreateString("str_activecomboitem", sCurrentMapName));
+			cboScenario.Items[0] = new ComboItem(ecv_ChartMode.ActiveScenario, CVResourceLoader.CreateString("str_activecomboitem", sCurrentMapName));
 			if (cboScenario.SelectedIndex == 0 && cboScenario.Items.Contains(sCurrentMapName))
 			{
 				try
@@ -2021,13 +2023,13 @@ namespace RenmeLix.AnalysisUI
 
 		private void _AnalysisEvents_ComponentAdded(System.Object sender, ComponentEventArgs e)
 		{
-			if (e.Component.ComponentType == ecv_ComponentType.ecv_CHART)
+			if (e.Component.ComponentType == ecv_ComponentType.Chart)
 			{
 				AddChart((ICVChart)e.Component);
 				LayoutRows();
 				btnChartOptions.Enabled = _Rows.Count > 0;
 			}
-			else if (e.Component.ComponentType == ecv_ComponentType.ecv_SCENARIO)
+			else if (e.Component.ComponentType == ecv_ComponentType.Scenario)
 			{
 				SetScenarios();
 				PopulateScenarios();
@@ -2041,15 +2043,15 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _AnalysisEvents_ComponentRemoved(System.Object sender, ComponentEventArgs e)
 		{
-			if (e.Component.ComponentType == ecv_ComponentType.ecv_CHART)
+			if (e.Component.ComponentType == ecv_ComponentType.Chart)
 			{
 				RemoveChart((ICVChart)e.Component);
 			}
-			else if (e.Component.ComponentType == ecv_ComponentType.ecv_SCENARIO)
+			else if (e.Component.ComponentType == ecv_ComponentType.Scenario)
 			{
 				if ((_ChartMode == ecv_ChartMode.AllByItem) ||
 					(_ChartMode == ecv_ChartMode.AllByScenario) ||
-					((_ChartMode == ecv_ChartMode.Active || _ChartMode == ecv_ChartMode.SelectedScenario) && _Scenario == e.Scenario))
+					((_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) && _Scenario == e.Scenario))
 				{
 					if (_Scenario == e.Scenario)
 					{
@@ -2077,10 +2079,10 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _Analysis_ComponentChanged(System.Object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				ICVScenario affectedScenario = e.Scenario;
-				if ((_Scenario != affectedScenario) || _ChartMode != ecv_ChartMode.SelectedScenario)
+				if ((_Scenario != affectedScenario) || _ChartMode != ecv_ChartMode.Scenario)
 				{
 					_ignoreScenario = true;
 				}
@@ -2114,7 +2116,7 @@ namespace RenmeLix.AnalysisUI
 		#region ICVDockableWindowContent interface
 		public ecv_Form CVFormType
 		{
-			get { return ecv_Form.ChartsWindow; }
+			get { return ecv_Form.Charts; }
 		}
 
 		/// <summary>

@@ -10,6 +10,8 @@ using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -313,7 +315,7 @@ namespace RenmeLix.AnalysisUI
 		    this.BackColor = CVResourceLoader.GetColor("formbg");
 
 		    //Grid prep
-		    _Grid.DataType = ecv_ComponentType.ecv_ComponentDataset;
+		    _Grid.DataType = ecv_ComponentType.Layer;
 		    // Multi-selection is enabled because Remove works on every selected layer, while
 		    // Properties is enabled only when exactly one item is selected.
 		    _Grid.MultiSelect = true;
@@ -460,8 +462,8 @@ namespace RenmeLix.AnalysisUI
 			if(ArcHelper.IsServiceLayer(layer))
 				return false;
 
-			if (layer.SourceType == ecv_DatasetType.ecv_DatasetProjectionTable || 
-				layer.SourceType == ecv_DatasetType.ecv_DatasetAreaPolygonTable)
+			if (layer.SourceType == ecv_DatasetType.TableClass || 
+				layer.SourceType == ecv_DatasetType.TableClass)
 			{
 				return true;
 			}
@@ -501,15 +503,15 @@ namespace RenmeLix.AnalysisUI
 			if (layer.Analysis.IsEditing)
 				return false;
 
-			if (layer.SourceProps.WorkspaceProperties.Type == ecv_WorkspaceType.ecv_WorkspaceSde || 
+			if (layer.SourceProps.WorkspaceProperties.Type == ecv_WorkspaceType.SDE || 
 				ArcHelper.IsServiceLayer(layer))
 			{
 				return false;
 			}
 
-			if (layer.SourceType == ecv_DatasetType.ecv_DatasetProjectionTable || 
-				layer.SourceType == ecv_DatasetType.ecv_DatasetAreaPolygonTable || 
-				layer.SourceType == ecv_DatasetType.ecv_DatasetTransitionMatrix)
+			if (layer.SourceType == ecv_DatasetType.TableClass || 
+				layer.SourceType == ecv_DatasetType.TableClass || 
+				layer.SourceType == ecv_DatasetType.TableClass)
 			{
 				return true;
 			}
@@ -549,9 +551,9 @@ namespace RenmeLix.AnalysisUI
 				return false;
 
 			//only allow Attribute Table on PropTables, polygon/line/pt & Transition Matrix
-			if(layer.SourceType == ecv_DatasetType.ecv_DatasetTransitionMatrix || 
-				layer.SourceType == ecv_DatasetType.ecv_DatasetProjectionTable || 
-				layer.SourceType == ecv_DatasetType.ecv_DatasetAreaPolygonTable)
+			if(layer.SourceType == ecv_DatasetType.TableClass || 
+				layer.SourceType == ecv_DatasetType.TableClass || 
+				layer.SourceType == ecv_DatasetType.TableClass)
 			{
 				return true;
 			}
@@ -595,7 +597,7 @@ namespace RenmeLix.AnalysisUI
 
 				foreach (ICVAttribute attr in layer.Attributes)
 				{ 
-					dependentcomponents = attr.GetLinked(ecv_LinkType.ecv_LinkCalculation, null).GetComponentList();
+					dependentcomponents = attr.GetLinked(ecv_LinkType.Dependents, null).GetComponentList();
 					if (dependentcomponents.Count > 0)
 					{
 						bDependant = true;
@@ -628,7 +630,7 @@ namespace RenmeLix.AnalysisUI
 					MsgBox.Details =  sDependantComps;
 					MsgBox.LeftAlign = true;
 					MsgBox.ForceWidth = 400;
-					RenmeLix.BasicUI.MessageBoxResult eRV = MsgBox.Display(layer.Analysis.Application.FormsManager.AppWindow);
+					RenmeLix.BasicUI.MessageBoxResult eRV = (RenmeLix.BasicUI.MessageBoxResult)MsgBox.Display(layer.Analysis.Application.FormsManager.AppWindow);
 					if(eRV == RenmeLix.BasicUI.MessageBoxResult.OK)
 						layer.Analysis.Layers.RemoveLayer(LayerName, false);
 				}
@@ -746,15 +748,15 @@ namespace RenmeLix.AnalysisUI
 		{
 			switch (e.ComponentType)
 			{
-				case ecv_ComponentType.ecv_ComponentDataset:
+				case ecv_ComponentType.Layer:
 					// Adding the item with MaintainSelection set keeps the user's current
 					// selection intact.
 					_Grid.MaintainSelection = true;
 					_Grid.AddDataItem(e.Component);
 					_Grid.MaintainSelection = false;
 					break;
-				case ecv_ComponentType.ecv_ComponentAttribute:
-				case ecv_ComponentType.ecv_ComponentVariable:
+				case ecv_ComponentType.Attribute:
+				case ecv_ComponentType.Indicator:
 					// Attribute or variable changes can change whether a layer is referenced, so
 					// only that column is invalidated.
 					_Grid.InvalidateProperty(CVGridControlField.IsReferenced);
@@ -766,19 +768,19 @@ namespace RenmeLix.AnalysisUI
 		{
 			switch (e.ComponentType)
 			{
-				case ecv_ComponentType.ecv_ComponentDataset:
+				case ecv_ComponentType.Layer:
 					_Grid.MaintainSelection = true;
 					_Grid.UpdateComponent(e.Component);
 					_Grid.MaintainSelection = false;
 					break;
-				case ecv_ComponentType.ecv_ComponentAttribute:
+				case ecv_ComponentType.Attribute:
 					_Grid.MaintainSelection = true;
 					// A changed attribute refreshes its owning layer's row.
 					_Grid.UpdateComponent(((ICVAttribute)e.Component).Layer);
 					_Grid.MaintainSelection = false;
 					_Grid.InvalidateProperty(CVGridControlField.IsReferenced);
 					break;
-				case ecv_ComponentType.ecv_ComponentVariable:
+				case ecv_ComponentType.Indicator:
 					_Grid.InvalidateProperty(CVGridControlField.IsReferenced);
 					break;
 			}
@@ -789,11 +791,11 @@ namespace RenmeLix.AnalysisUI
 		{
 			switch (e.ComponentType)
 			{
-				case ecv_ComponentType.ecv_ComponentDataset:
+				case ecv_ComponentType.Layer:
 					_Grid.RemoveDataItem(e.Component);
 					break;
-				case ecv_ComponentType.ecv_ComponentAttribute:
-				case ecv_ComponentType.ecv_ComponentVariable:
+				case ecv_ComponentType.Attribute:
+				case ecv_ComponentType.Indicator:
 					_Grid.InvalidateProperty(CVGridControlField.IsReferenced);
 					break;
 			}
@@ -801,7 +803,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentRenamed(object sender, ComponentRenamedEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_ComponentDataset)
+			if (e.ComponentType == ecv_ComponentType.Layer)
 			{
 				_Grid.MaintainSelection = true;
 				_Grid.UpdateComponent(e.Component);

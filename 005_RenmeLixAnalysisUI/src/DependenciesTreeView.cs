@@ -45,8 +45,8 @@ namespace RenmeLix.AnalysisUI
 
         private ArrayList GetDependents(ICVElement element, bool immediateChildrenOnly)
         {
-            ArrayList listOfLinkedComponents = element.GetLinked(ecv_LinkType.ecvDependent, null,
-                ecv_ComponentType.ecvComponentTypeNotSet, immediateChildrenOnly).GetComponentList();
+            ArrayList listOfLinkedComponents = element.GetLinked(ecv_LinkType.Dependents, null,
+                ecv_ComponentType.All, immediateChildrenOnly).GetComponentList();
             // Sorting works on the display names, so children appear in name order. Lists with no
             // links come back empty rather than null.
             ArrayList dependents = new ArrayList();
@@ -71,8 +71,8 @@ namespace RenmeLix.AnalysisUI
 
         private ArrayList GetPrecendents(ICVElement element, bool immediateChildrenOnly)
         {
-            ArrayList listOfLinkedComponents = element.GetLinked(ecv_LinkType.ecvPrecedent, null,
-                ecv_ComponentType.ecvComponentTypeNotSet, immediateChildrenOnly).GetComponentList();
+            ArrayList listOfLinkedComponents = element.GetLinked(ecv_LinkType.Precedents, null,
+                ecv_ComponentType.All, immediateChildrenOnly).GetComponentList();
             ArrayList precedents = new ArrayList();
             //start fresh
             if (listOfLinkedComponents.Count > 0)
@@ -108,7 +108,7 @@ namespace RenmeLix.AnalysisUI
             {
                 // Component types other than these three leave the header texts and messages
                 // empty.
-                if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.ecvAttribute)
+                if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.Attribute)
                 {
                     parentNodeText0 = RenmeLix.Utility.CVResourceLoader.LoadString("str_attributedependencies");
                     parentNodeText1 = RenmeLix.Utility.CVResourceLoader.LoadString("str_attributeprecedents");
@@ -116,14 +116,14 @@ namespace RenmeLix.AnalysisUI
                     pcolNullMessage = "This attribute is used by no analysis components.";
                 }
 
-                else if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.ecvAssumption)
+                else if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.Assumption)
                 {
                     parentNodeText0 = RenmeLix.Utility.CVResourceLoader.LoadString("str_assumptiondependencies");
                     parentNodeText1 = RenmeLix.Utility.CVResourceLoader.LoadString("str_assumptionprecendents");
                     depNullMessage = "This assumption makes use of no analysis components.";
                     pcolNullMessage = "This assumption is used by no analysis components.";
                 }
-                else if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.ecvIndicator)
+                else if (((ICVAnalysisComponent)_rootElement).ComponentType == ecv_ComponentType.Indicator)
                 {
 
                     parentNodeText0 = RenmeLix.Utility.CVResourceLoader.LoadString("str_indicatordependencies");
@@ -147,7 +147,7 @@ namespace RenmeLix.AnalysisUI
                         // Root entries come from immediate links only. Their children are fetched
                         // with immediateChildrenOnly false, so that level may list more than one
                         // step of links.
-                        tvDependencies.Nodes[baseIndex].Nodes.Add(new TreeNode(dep, GetChildNodes(dep, ecv_LinkType.ecvDependent)));
+                        tvDependencies.Nodes[baseIndex].Nodes.Add(new TreeNode(dep, GetChildNodes(dep, ecv_LinkType.Dependents)));
                     }
 
                 }
@@ -159,7 +159,7 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 //SECOND - SHOW THE PRECEDENTS
-                if (((ICVAnalysisComponent)_rootElement).ComponentType != ecv_ComponentType.ecvAssumption)
+                if (((ICVAnalysisComponent)_rootElement).ComponentType != ecv_ComponentType.Assumption)
                 {
                     //second empty line of text in between precedents and dependents parents
                     tvDependencies.Nodes.Add(string.Empty);
@@ -176,14 +176,14 @@ namespace RenmeLix.AnalysisUI
 
                     foreach (string prec in RootPrecendents)
                         {
-                        tvDependencies.Nodes[baseIndex].Nodes.Add(new TreeNode(prec, GetChildNodes(prec, ecv_LinkType.ecvPrecedent)));
+                        tvDependencies.Nodes[baseIndex].Nodes.Add(new TreeNode(prec, GetChildNodes(prec, ecv_LinkType.Precedents)));
                         }
                     }
 
                 else
                 {
                     //assumptions do not show a "no precendents" message
-                    if (((ICVAnalysisComponent)_rootElement).ComponentType != ecv_ComponentType.ecvAssumption)
+                    if (((ICVAnalysisComponent)_rootElement).ComponentType != ecv_ComponentType.Assumption)
                     {
                        tvDependencies.Nodes.Add(new TreeNode(depNullMessage));
                     }
@@ -245,7 +245,7 @@ namespace RenmeLix.AnalysisUI
             {
                 int index = 0;
 
-                if (linkType == ecv_LinkType.ecvDependent)
+                if (linkType == ecv_LinkType.Dependents)
                 {
                     ArrayList deps = GetDependents(Element, false);
                     childNodes = new TreeNode[deps.Count];
@@ -258,7 +258,7 @@ namespace RenmeLix.AnalysisUI
                     }
                 }
 
-                else if (linkType == ecv_LinkType.ecvPrecedent)
+                else if (linkType == ecv_LinkType.Precedents)
                 {
                     ArrayList predecs = GetPrecendents(Element, false);
                     childNodes = new TreeNode[predecs.Count];

@@ -19,6 +19,8 @@ using System.Windows.Forms.DataVisualization.Charting;
 using System.Diagnostics.CodeAnalysis;
 
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 
 namespace RenmeLix.AnalysisUI
@@ -120,8 +122,8 @@ namespace RenmeLix.AnalysisUI
 
             cboTargetPosition.FormsManager = _FormsMgr;
             cboTargetPosition.ForceNumeric = true;
-            chkAddErrorLine.Tag = ecv_ChartItemTarget.ciTargetError;
-            chkAddItemLine.Tag = ecv_ChartItemTarget.ciTargetItem;
+            chkAddErrorLine.Tag = ecv_ChartItemTarget.ErrorLine;
+            chkAddItemLine.Tag = ecv_ChartItemTarget.ItemLine;
             cboTargetPosition.SelectValue("0");
 
             //  populate Type combo box
@@ -415,7 +417,7 @@ namespace RenmeLix.AnalysisUI
                 targetItem.Tag = item.GetTargetScenarioValue(currentScenario).ToString();
                 
                 // add tooltip to the item
-                if (item.TargetType != ecv_ChartItemTarget.ciTargetNone)
+                if (item.TargetType != ecv_ChartItemTarget.None)
                 {
                     targetItem.ToolTipText = CVResourceLoader.LoadString("str_value") + " = " + Convert.ToString(targetItem.Tag);
                 }
@@ -548,7 +550,7 @@ namespace RenmeLix.AnalysisUI
                 // The scenario field (case-insensitive match) and geometry fields are left out, so
                 // they cannot be chosen as sort keys.
                 if ((string.Compare(attribute.Name, AnalysisWorkspace.ScenarioFieldName, true) != 0)
-                    && (attribute.DataType != ecv_FieldType.cvFieldGeometry))
+                    && (attribute.DataType != ecv_FieldType.Geometry))
                 {
                     sortedNames.Add(attribute.Name);
                 }
@@ -653,7 +655,7 @@ namespace RenmeLix.AnalysisUI
                 // Series layout depends on chart type. A multi-line horizontal bar chart has one
                 // series per item, coloured through its first point. Every other type has a single
                 // series with one point per item.
-                if (_ChartType == ecv_ChartType.ciHorizontalBarMultiLine)
+                if (_ChartType == ecv_ChartType.Bar)
                     _TempChart.Series[iItem].Points[0].Color = color;
                 else
                     _TempChart.Series[0].Points[iItem].Color = color;
@@ -769,7 +771,7 @@ namespace RenmeLix.AnalysisUI
             // If we are creating a new chart and the user is backing out of the configuration,
             // then remove any indicators we added to the analysis so we can possibly clean up after.
             if (_Mode == EditElementMode.NewElement &&
-                guiItem.Element.ComponentType == ecv_ComponentType.cvTypeIndicator &&
+                guiItem.Element.ComponentType == ecv_ComponentType.Indicator &&
                 !_AffectedIndicators.Contains(guiItem.Element))
             {
                 _AffectedIndicators.Add(guiItem.Element);

@@ -8,6 +8,8 @@ using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
 using RenmeLix.TemplateUtil;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -23,7 +25,7 @@ namespace RenmeLix.AnalysisUI
                 this.Text = CVResourceLoader.LoadString("title_newchart");
                 lblScreenTitle.Text = CVResourceLoader.CreateString("title_newchartin", Analysis.Name);
 
-                if (_FormsMgr.IsFormVisible(ecv_Form.frmChartView))
+                if (_FormsMgr.IsFormVisible(ecv_Form.Charts))
                     chkOpenCharts.Enabled = false;
                 else
                     chkOpenCharts.Enabled = true;
@@ -60,7 +62,7 @@ namespace RenmeLix.AnalysisUI
                 this.cboType.SelectedIndex = IndexOfChartType(_Chart.Type);
 
                 // Vertical labels can only be set for bar charts that are not attribute charts.
-                if (this.cboType.SelectedIndex == IndexOfChartType( ecv_ChartType.ecvBarChart) && 
+                if (this.cboType.SelectedIndex == IndexOfChartType( ecv_ChartType.Bar) && 
                     !_Chart.IsAttributeChart)
                 {
                     chkVerticalLabels.Enabled = true;
@@ -72,10 +74,10 @@ namespace RenmeLix.AnalysisUI
 
                 // Outside labels only apply to pie and percent bar charts. Range markers only
                 // apply to range charts.
-                chkOutsideLabels.Enabled = (_Chart.Type == ecv_ChartType.ecvPieChart ||
-                    _Chart.Type == ecv_ChartType.ecvPercentBarChart) ? true : false;
+                chkOutsideLabels.Enabled = (_Chart.Type == ecv_ChartType.Pie ||
+                    _Chart.Type == ecv_ChartType.Stacked) ? true : false;
 
-                chkRangeMarkers.Enabled = (_Chart.Type == ecv_ChartType.ecvRangeChart) ? true : false;
+                chkRangeMarkers.Enabled = (_Chart.Type == ecv_ChartType.Range) ? true : false;
 
                 this.chkAutoAxis.Checked = _Chart.AutoYSize;
 
@@ -263,12 +265,12 @@ namespace RenmeLix.AnalysisUI
                     _TempChart.Series.RemoveAt(_TempChart.Series.Count - 1);
             }
             
-            if (_ChartType == ecv_ChartType.ecvLineChart)
+            if (_ChartType == ecv_ChartType.Line)
             {
                 _TempChart.Series[0].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
             }
 
-            if (_ChartType == ecv_ChartType.ecvAreaChart)
+            if (_ChartType == ecv_ChartType.Column)
             {
                 _TempChart.Series[0].BorderWidth = CVChartDefaultSettings.DefaultLineSize;
                 // The marker size follows the line size plus 4 but never goes over 10.
@@ -287,7 +289,7 @@ namespace RenmeLix.AnalysisUI
             }
             string format = "N" + xLabelType;
 
-            if (_ChartType == ecv_ChartType.ecvPercentBarChart || _ChartType == ecv_ChartType.ecvPieChart)
+            if (_ChartType == ecv_ChartType.Stacked || _ChartType == ecv_ChartType.Pie)
             {
                 format = "{P" + xLabelType + "}";
             }
@@ -320,7 +322,7 @@ namespace RenmeLix.AnalysisUI
                         // interval and labels are set on top of it.
                         _TempChart.ChartAreas[0].RecalculateAxesScale();
 
-                        if (item.SortAttribute.DataType == ecv_FieldType.ecvDate)
+                        if (item.SortAttribute.DataType == ecv_FieldType.Date)
                             format = "d";
                         else
                             format = "N" + xLabelType;
@@ -372,12 +374,12 @@ namespace RenmeLix.AnalysisUI
                 }
                 else
                 {   // Bound to power the scenario chart display
-                    vals = item.GetScenarioValues(scen, _ChartType == ecv_ChartType.ecvRangeChart);
+                    vals = item.GetScenarioValues(scen, _ChartType == ecv_ChartType.Range);
                     // In a stacked chart every item after the first gets its own StackedColumn
                     // series. Resetting i to 0 makes the item's single point index 0 of that new
                     // series. Other chart types keep s at 0, so all items share series 0 and i
                     // counts the points.
-                    if (_ChartType == ecv_ChartType.ecvStackedChart && s > 0)
+                    if (_ChartType == ecv_ChartType.Stacked && s > 0)
                     {
                         System.Windows.Forms.DataVisualization.Charting.Series series2 = new System.Windows.Forms.DataVisualization.Charting.Series();
                         series2.ChartType = System.Windows.Forms.DataVisualization.Charting.SeriesChartType.StackedColumn;
@@ -427,7 +429,7 @@ namespace RenmeLix.AnalysisUI
                         _TempChart.Series[s].Points[i].BackHatchStyle = item.HatchStyle;
                         _TempChart.Series[s].Points[i].BackSecondaryColor = Color.White;
                     }
-                    if (_ChartType == ecv_ChartType.ecvStackedChart)
+                    if (_ChartType == ecv_ChartType.Stacked)
                     {
                         _TempChart.Series[s].Points[i].AxisLabel = scen.Name;
                     }
@@ -495,7 +497,7 @@ namespace RenmeLix.AnalysisUI
             ClearLineAnnotations();
 
             // don't do 3d
-            if (_TempChartArea.Area3DStyle.Enable3D || _ChartType == ecv_ChartType.ecvPieChart || _ChartType == ecv_ChartType.ecvPercentBarChart)
+            if (_TempChartArea.Area3DStyle.Enable3D || _ChartType == ecv_ChartType.Pie || _ChartType == ecv_ChartType.Stacked)
                 return;
 
             string linename = "";
@@ -589,7 +591,7 @@ namespace RenmeLix.AnalysisUI
                         {
                             item = (GUIChartItem)_Items[i];
 
-                            if (item.TargetType == ecv_ChartItemTarget.ecvTargetItemElement)
+                            if (item.TargetType == ecv_ChartItemTarget.ItemLine)
                             {   // checking only when the target is some other element
                             bOk = true;
                             ICVScenario scen;
@@ -598,7 +600,7 @@ namespace RenmeLix.AnalysisUI
                             // LNCS-5537 - we hada problem where we were using the base scenario when it should have been
                             // the target scenario used
 
-                            ICVDataValue dataValue = item.Element.GetValue(scen);
+                            ICVValue dataValue = item.Element.GetValue(scen);
                             v1 = dataValue.AsNumber();
                             v2 = item.GetTargetScenarioValue(scen);
 
@@ -612,9 +614,9 @@ namespace RenmeLix.AnalysisUI
                                 AddTargetDashLineAnnot(i, v2, s, item.TargetColor, item.Label);
                             }
                             }
-                            else if(item.TargetType == ecv_ChartItemTarget.ecvTargetItemError)
+                            else if(item.TargetType == ecv_ChartItemTarget.ErrorLine)
                             {
-                                if(_ChartType == ecv_ChartType.ecvBarChart || _ChartType == ecv_ChartType.ecvLineChart || _ChartType == ecv_ChartType.ecvAreaChart)
+                                if(_ChartType == ecv_ChartType.Bar || _ChartType == ecv_ChartType.Line || _ChartType == ecv_ChartType.Column)
                                 {   // we just remove Target bars for the chart types not mapped to tartget line element end points
                                     v2 = item.GetTargetScenarioValue(DisplayScenario);
 
@@ -641,7 +643,7 @@ namespace RenmeLix.AnalysisUI
         private void ShowChartStrips()
         {
             // only do this bar, line, and area chart
-            if (_ChartType == ecv_ChartType.ecvPieChart || _ChartType == ecv_ChartType.ecvPercentBarChart || _TempChartArea.Area3DStyle.Enable3D)
+            if (_ChartType == ecv_ChartType.Pie || _ChartType == ecv_ChartType.Stacked || _TempChartArea.Area3DStyle.Enable3D)
             {
                 _TempChartArea.AxisY.StripLines.Clear();
                 // Pie, percent bar and 3D charts show no reference ranges, so any left from before
@@ -774,7 +776,7 @@ namespace RenmeLix.AnalysisUI
             {
                 item = (GUIChartItem)_Items[i];
                 // LNCS-8418
-                if (_ChartType == ecv_ChartType.ecvRangeChart && item.RangePosition.Element == null
+                if (_ChartType == ecv_ChartType.Range && item.RangePosition.Element == null
                     && double.IsNaN(item.RangePosition.Value))
                 {
                     RenmeLix.BasicUI.MessageBox.Show(this,
@@ -789,9 +791,9 @@ namespace RenmeLix.AnalysisUI
 
                 if (_ignoreBadErrorValue == false)
                 {
-                    if (item.TargetType == ecv_ChartItemTarget.ecvTargetItemError)
+                    if (item.TargetType == ecv_ChartItemTarget.ErrorLine)
                     {
-                        if ((_ChartType == ecv_ChartType.ecvBarChart || _ChartType == ecv_ChartType.ecvLineChart || _ChartType == ecv_ChartType.ecvAreaChart))
+                        if ((_ChartType == ecv_ChartType.Bar || _ChartType == ecv_ChartType.Line || _ChartType == ecv_ChartType.Column))
                         {
                             // check scenarios that they are within allowed range
                             foreach (ICVScenario scen in _Analysis.Scenarios)

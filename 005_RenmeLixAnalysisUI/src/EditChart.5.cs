@@ -6,6 +6,8 @@ using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -52,7 +54,7 @@ namespace RenmeLix.AnalysisUI
 
 					if (this._TempChart.Series[0].ChartType == System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Pie || this._TempChart.Series[0].ChartType == System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Doughnut)
 						aSeries.Label = "#PERCENT" + strFormat;
-					else if (this._ChartType == ecv_ChartType.ecv_ChartType_Range && this._TempChart.Series[0].YValuesPerPoint == 2)
+					else if (this._ChartType == ecv_ChartType.Range && this._TempChart.Series[0].YValuesPerPoint == 2)
 						aSeries.Label = "#VALY{" + strFormat + "} - \n#VALY2{" + strFormat + "}";
 					else
 						aSeries.Label = "";
@@ -325,7 +327,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			ClearRangeMarkers();
 
-			if (this._ChartType != ecv_ChartType.ecv_ChartType_Range || this.chkRangeMarkers.Checked == false || this.chk3D.Checked)
+			if (this._ChartType != ecv_ChartType.Range || this.chkRangeMarkers.Checked == false || this.chk3D.Checked)
 				return;
 
 			try
@@ -440,7 +442,7 @@ namespace RenmeLix.AnalysisUI
 			foreach (RenmeLix.Analysis.ICVAlert curAlert in this.Analysis.Alerts.GetAlerts(element))
 			{
 				range = curAlert.Range;
-				if (range.Type == ecv_RangeType.ecv_RangeType_Discrete)
+				if (range.Type == ecv_RangeType.ChoiceNumber)
 				{
 					foreach (double dVal in ((RenmeLix.Analysis.ICVDiscreteRange)range).Choices)
 					{
@@ -448,7 +450,7 @@ namespace RenmeLix.AnalysisUI
 						bAdded = true;
 					}
 				}
-				else if (range.Type == ecv_RangeType.ecv_RangeType_Continuous)
+				else if (range.Type == ecv_RangeType.Continuous)
 				{
 					contRange = ((RenmeLix.Analysis.ICVContinuousRange)range);
 					if (contRange.MinActive)
@@ -638,19 +640,19 @@ namespace RenmeLix.AnalysisUI
 					this._TempChart.Series[0].ChartType = GalleryOfIndex(cboType.SelectedIndex);
 
 					// for the range charts, we need to do VERY different stuff to the data if we switch to or from a range chart
-					if (this._ChartType == ecv_ChartType.ecv_ChartType_Range || old == ecv_ChartType.ecv_ChartType_Range)
+					if (this._ChartType == ecv_ChartType.Range || old == ecv_ChartType.Range)
 					{
 						this.ShowChartData();
 						this.AddRangeMarkers();
 					}
-					else if (this._ChartType == ecv_ChartType.ecv_ChartType_Radar || old == ecv_ChartType.ecv_ChartType_Radar)
+					else if (this._ChartType == ecv_ChartType.Doughnut || old == ecv_ChartType.Doughnut)
 					{
 						// not sure why this works but setting everything up explicitly doesn't
 						ShowChartData();
 					}
 				}
 
-				if ((this._ChartType == ecv_ChartType.ecv_ChartType_Bar) && !this._isAttrChart)
+				if ((this._ChartType == ecv_ChartType.Bar) && !this._isAttrChart)
 				{
 					this.chkVerticalLabels.Enabled = true;
 
@@ -661,13 +663,13 @@ namespace RenmeLix.AnalysisUI
 					this.chkVerticalLabels.Enabled = false;
 				}
 
-				chkOutsideLabels.Enabled = (this._ChartType == ecv_ChartType.ecv_ChartType_Pie || this._ChartType == ecv_ChartType.ecv_ChartType_Doughnut);
-				chkRangeMarkers.Enabled = (this._ChartType == ecv_ChartType.ecv_ChartType_Range);
+				chkOutsideLabels.Enabled = (this._ChartType == ecv_ChartType.Pie || this._ChartType == ecv_ChartType.Doughnut);
+				chkRangeMarkers.Enabled = (this._ChartType == ecv_ChartType.Range);
 
 				// set the marker size
-				if (this._ChartType == ecv_ChartType.ecv_ChartType_Scatter)
+				if (this._ChartType == ecv_ChartType.Point)
 					this._TempChart.Series[0].MarkerSize = RenmeLix.Analysis.CVChartDefaultSettings.DefaultMarkerSize;
-				else if (this._ChartType == ecv_ChartType.ecv_ChartType_Line)
+				else if (this._ChartType == ecv_ChartType.Line)
 				{
 					this._TempChart.Series[0].BorderWidth = RenmeLix.Analysis.CVChartDefaultSettings.DefaultLineSize;
 					// Line markers are four pixels larger than the line width, up to a limit of
@@ -675,8 +677,8 @@ namespace RenmeLix.AnalysisUI
 					this._TempChart.Series[0].MarkerSize = System.Math.Min((int)RenmeLix.Analysis.CVChartDefaultSettings.DefaultLineSize + 4, 10);
 				}
 
-				lblRangePosition.Enabled = (this._ChartType == ecv_ChartType.ecv_ChartType_Range);
-				cboElementRangePosition.Enabled = (this._ChartType == ecv_ChartType.ecv_ChartType_Range);
+				lblRangePosition.Enabled = (this._ChartType == ecv_ChartType.Range);
+				cboElementRangePosition.Enabled = (this._ChartType == ecv_ChartType.Range);
 
 				UpdateDisplayValues();
 
@@ -685,14 +687,14 @@ namespace RenmeLix.AnalysisUI
 				ClearTargetAnnotations();
 				ShowChartTargets();
 
-				if (this._ChartType == ecv_ChartType.ecv_ChartType_Doughnut || this._ChartType == ecv_ChartType.ecv_ChartType_Pie)
+				if (this._ChartType == ecv_ChartType.Doughnut || this._ChartType == ecv_ChartType.Pie)
 				{
 					this._TempChartArea.AxisY.StripLines.Clear();
 					this.tabAnnotation.Enabled = false;
 					this.tabTargets.Enabled = false;
 					this.tabAxes.Enabled = false;
 				}
-				else if (this._ChartType == ecv_ChartType.ecv_ChartType_Radar || this._isAttrChart)
+				else if (this._ChartType == ecv_ChartType.Doughnut || this._isAttrChart)
 				{
 					this.tabTargets.Enabled = false;
 					this.tabAnnotation.Enabled = true;
@@ -705,7 +707,7 @@ namespace RenmeLix.AnalysisUI
 					this.tabTargets.Enabled = true;
 					this.tabAxes.Enabled = true;
 
-					if ((this._ChartType == ecv_ChartType.ecv_ChartType_Bar) || (this._ChartType == ecv_ChartType.ecv_ChartType_Line) || (this._ChartType == ecv_ChartType.ecv_ChartType_Scatter))
+					if ((this._ChartType == ecv_ChartType.Bar) || (this._ChartType == ecv_ChartType.Line) || (this._ChartType == ecv_ChartType.Point))
 						this.chkAddErrorLine.Enabled = true;
 					else
 						this.chkAddErrorLine.Enabled = false;

@@ -49,13 +49,13 @@ namespace RenmeLix.AnalysisUI
                 // series 0.
                 if (_isAttrChart)
                     _TempChart.Series[0].Color = cboElementColor.SelectedColor;
-                else if (_ChartType == RenmeLix.Analysis.ecv_ChartType.SingleStackedBar)
+                else if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Column)
                     _TempChart.Series[_iSelectedElement].Points[0].Color = cboElementColor.SelectedColor;
                 else
                     _TempChart.Series[0].Points[_iSelectedElement].Color = cboElementColor.SelectedColor;
                 _TempChart.Refresh();
                 cboPattern.Refresh();
-                if ((_ChartType == RenmeLix.Analysis.ecv_ChartType.MultiStackedBar) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Normal) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.PlusMinusBar) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.XY))
+                if ((_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Bar) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Range) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Line))
                 {
                     _TempChart.Refresh();
                 }
@@ -72,7 +72,7 @@ namespace RenmeLix.AnalysisUI
                 System.Windows.Forms.DataVisualization.Charting.DataPoint dp = null;
 
                 // Set the selected pattern for the color item
-                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.SingleStackedBar)
+                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Column)
                     dp = _TempChart.Series[_iSelectedElement].Points[0];
                 else
                     dp = _TempChart.Series[0].Points[_iSelectedElement];
@@ -94,9 +94,9 @@ namespace RenmeLix.AnalysisUI
                     _TempChart.Series[0].BackGradientStyle = gItem.Gradient;
                     _TempChart.Series[0].BackHatchStyle = gItem.HatchStyle;
                 }
-                if ((_ChartType == RenmeLix.Analysis.ecv_ChartType.MultiStackedBar) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Normal) || 
-                    (_ChartType == RenmeLix.Analysis.ecv_ChartType.PlusMinusBar) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.XY) ||
-                    (_ChartType == RenmeLix.Analysis.ecv_ChartType.SingleStackedBar))
+                if ((_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Bar) || 
+                    (_ChartType == RenmeLix.Analysis.ecv_ChartType.Range) || (_ChartType == RenmeLix.Analysis.ecv_ChartType.Line) ||
+                    (_ChartType == RenmeLix.Analysis.ecv_ChartType.Column))
                 {
                     _TempChart.Refresh();
                 }
@@ -117,7 +117,7 @@ namespace RenmeLix.AnalysisUI
             {
                 // Only layouts with one point per element in series 0 carry per-point axis labels.
                 // Attribute and single stacked bar charts store the label on the item only.
-                if ((!_isAttrChart) && (_ChartType != RenmeLix.Analysis.ecv_ChartType.SingleStackedBar))
+                if ((!_isAttrChart) && (_ChartType != RenmeLix.Analysis.ecv_ChartType.Column))
                 {
                     _TempChart.Series[0].Points[_iSelectedElement].AxisLabel = txtElementLabel.Text;
                     _TempChart.Refresh();
@@ -613,7 +613,7 @@ namespace RenmeLix.AnalysisUI
             // Normal, XY and PlusMinusBar charts.
             if (!_ignoreBadErrorValue && item.TargetType == RenmeLix.Analysis.ecv_ChartItemTarget.ErrorLine)
             {
-                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Normal || _ChartType == RenmeLix.Analysis.ecv_ChartType.XY || _ChartType == RenmeLix.Analysis.ecv_ChartType.PlusMinusBar)
+                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Bar || _ChartType == RenmeLix.Analysis.ecv_ChartType.Line || _ChartType == RenmeLix.Analysis.ecv_ChartType.Range)
                 {
                     if (!ValidateErrorBarValue(item.GetTargetScenarioValue(DisplayScenario)))
                     {
@@ -648,7 +648,7 @@ namespace RenmeLix.AnalysisUI
                 item.UpdateTargetPosition(cboTargetPosition.SelectedItemAsElement, cboTargetPosition.SelectedItemAsNumber);
                 if (item.TargetType == RenmeLix.Analysis.ecv_ChartItemTarget.ErrorLine)
                 {
-                    if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Normal || _ChartType == RenmeLix.Analysis.ecv_ChartType.XY || _ChartType == RenmeLix.Analysis.ecv_ChartType.PlusMinusBar)
+                    if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Bar || _ChartType == RenmeLix.Analysis.ecv_ChartType.Line || _ChartType == RenmeLix.Analysis.ecv_ChartType.Range)
                     {
                         if (oldValue != item.GetTargetScenarioValue(DisplayScenario))
                             _ignoreBadErrorValue = false;

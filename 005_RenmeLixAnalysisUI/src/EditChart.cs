@@ -122,29 +122,7 @@ namespace RenmeLix.AnalysisUI
         private Color _rangeMarkerColor = Color.FromArgb(175, Color.Black);
         private Color _stripDefaultColor = SystemColors.ControlLight;
         private Boolean _isAttrChart = false;
-        #region "Interface"
-        private RenmeLix.Analysis.ICVAnalysis Analysis
-        {
-            get { return _Analysis; }
-        }
-        public RenmeLix.Analysis.ICVChart Chart
-        {
-            get { return _Chart; }
-	
-            set {
-                // The setter calls LoadChart, so a null value throws when ChartType is read. Set
-                // this property only once the form and the temp chart exist, because loading fills
-                // controls that InitializeComponent creates.
-                _Chart = value;
-                // The chart type is cached here before LoadChart runs, so loading can branch on it
-                // without asking the real chart again.
-                _ChartType = _Chart.ChartType;
-                LoadChart();
-            }
-     
-        }
 
-		#endregion
 
         public EditChart(RenmeLix.Analysis.ICVFormsManager formsmgr)
         {

@@ -43,8 +43,8 @@ namespace RenmeLix.AnalysisUI
 
             // by default, add types for Assumptions and Indicators (back-compatibility)
             // but clear the list in the constructor that provides FormsManager.
-            AddTypeOption(ecv_ComponentType.ASSUMPTION);
-            AddTypeOption (ecv_ComponentType.INDICATOR);
+            AddTypeOption(ecv_ComponentType.Assumption);
+            AddTypeOption (ecv_ComponentType.Indicator);
 
             _forceNumeric = false;
           }
@@ -125,14 +125,14 @@ namespace RenmeLix.AnalysisUI
                         ecv_ComponentType type = (ecv_ComponentType)Enum.Parse(typeof(ecv_ComponentType), item.Value.ToString());
                         switch (type)
                         {
-                            case ecv_ComponentType.ASSUMPTION:
+                            case ecv_ComponentType.Assumption:
                                 SelectAssumption sa = new SelectAssumption(_FormsMgr);
                                 
                                 sa.MultiSelect = false;
                                 sa.OnlyNumeric = true;
                                 if (sa.ShowDialog(_FormsMgr.AppWindow) == DialogResult.OK) el = sa.GetElement();
                                 break;
-                            case ecv_ComponentType.INDICATOR:
+                            case ecv_ComponentType.Indicator:
                                 SelectIndicator si = new SelectIndicator(_FormsMgr);
                                 si.MultiSelect = false;
                                 if (si.ShowDialog(this.FindForm()) == DialogResult.OK) el = si.GetElement();

@@ -14,6 +14,8 @@ using RenmeLix.Utility;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Carto;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -122,7 +124,7 @@ namespace RenmeLix.AnalysisUI
                         {
                                 // A table is linked across scenarios only when it is also dynamic,
                                 // so the link flag is ANDed with the dynamic flag.
-                                tableLayer = _Analysis.Layers.NewLayer(NewTableName, ecv_GeometryType.TABLE_GEOMETRY, this.chkMakeDynamic.Checked, this.chkLink.Checked && this.chkMakeDynamic.Checked);
+                                tableLayer = _Analysis.Layers.NewLayer(NewTableName, ecv_GeometryType.Null, this.chkMakeDynamic.Checked, this.chkLink.Checked && this.chkMakeDynamic.Checked);
                                 dynamicChanged = false;
                         }
                         else

@@ -147,21 +147,21 @@ namespace RenmeLix.AnalysisUI
 
                     // Numbers are shown in green, function names and attributes in blue, and
                     // commas in dark blue.
-                    if (token.Type == ecv_FormulaTokenType.LiteralNumber)
+                    if (token.Type == ecv_FormulaTokenType.Number)
                     {
                         col = Color.Green;
                     }
-                    else if (token.Type == ecv_FormulaTokenType.FunctionName
-                        || token.Type == ecv_FormulaTokenType.Attribute)
+                    else if (token.Type == ecv_FormulaTokenType.Function
+                        || token.Type == ecv_FormulaTokenType.Lookup)
                     {
                         col = Color.Blue;
                     }
-                    else if (token.Type == ecv_FormulaTokenType.OpenBrace
-                        || token.Type == ecv_FormulaTokenType.CloseBrace
+                    else if (token.Type == ecv_FormulaTokenType.OpenLookup
+                        || token.Type == ecv_FormulaTokenType.CloseLookup
                         || token.Type == ecv_FormulaTokenType.OpenParen
                         || token.Type == ecv_FormulaTokenType.CloseParen
-                        || token.Type == ecv_FormulaTokenType.OpenBracket
-                        || token.Type == ecv_FormulaTokenType.CloseBracket)
+                        || token.Type == ecv_FormulaTokenType.OpenLookup
+                        || token.Type == ecv_FormulaTokenType.CloseLookup)
                     {
                         // All bracket types, meaning braces, parentheses and square brackets, are
                         // shown in bold.

@@ -12,6 +12,8 @@ using ESRI.ArcGIS.Geometry;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -1293,7 +1295,7 @@ namespace RenmeLix.AnalysisUI
 			}
 			catch (Exception e)
 			{
-				CVError.ShowError(owner, new GuiException("Error editing formula", e, ecv_ErrorLevel.Error));
+				CVError.ShowError(owner, new GuiException("Error editing formula", e, ecv_ErrorLevel.Critical));
 				return DialogResult.Cancel;
 			}
 		}
@@ -1312,25 +1314,25 @@ namespace RenmeLix.AnalysisUI
 				{
 					HostElementType = value.ComponentType;
 					HostElementName = value.Name;
-					if (value.ComponentType == ecv_ComponentType.ecv_CI_Attribute)
+					if (value.ComponentType == ecv_ComponentType.Attribute)
 					{
 						ICVAttribute attr = (ICVAttribute) value;
 						HostElementDecimals = attr.Decimals;
 
 						_sHostLayer = attr.Layer.Name;
-						if (attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeDouble | 
-							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeInteger |
-							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeOID |
-							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeSingle |
-							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeSmallInteger)
+						if (attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.Double | 
+							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.Integer |
+							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.OID |
+							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.Single |
+							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.SmallInteger)
 						{
 							if (attr.IsBoolean)
 								HostDataType = ecv_DataType.Boolean;
 							else
 								HostDataType = ecv_DataType.Number;
 						}
-						else if (attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeString |
-							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.esriFieldTypeDate)
+						else if (attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.String |
+							attr.FieldProps.DataType == RenmeLix.Analysis.ecv_FieldType.Date)
 						{
 							HostDataType = ecv_DataType.String;
 						}
@@ -1339,7 +1341,7 @@ namespace RenmeLix.AnalysisUI
 							HostDataType = ecv_DataType.String;
 						}
 					}
-					else if (value.ComponentType == ecv_ComponentType.ecv_CI_Indicator)
+					else if (value.ComponentType == ecv_ComponentType.Indicator)
 					{
 						ICVIndicator attr = (ICVIndicator)value;
 						HostElementDecimals = attr.Decimals;
@@ -1375,9 +1377,9 @@ namespace RenmeLix.AnalysisUI
 			set 
 			{
 				_HostElementType = value;
-				if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+				if (_HostElementType == ecv_ComponentType.Attribute)
 					pctElementType.Image = CVResourceLoader.LoadBitmap("DynamicAttributes-32.gif");
-				else if (_HostElementType == ecv_ComponentType.ecv_CI_Indicator)
+				else if (_HostElementType == ecv_ComponentType.Indicator)
 					pctElementType.Image = CVResourceLoader.LoadBitmap("Indicators-32.gif");
 			}
 		}
@@ -1452,7 +1454,7 @@ namespace RenmeLix.AnalysisUI
 		private bool Verify() {return Verify(false, false);}
 		private bool Verify(bool bShowMsg, bool bRedisplay)
 		{
-			RenmeLix.Analysis.ecv_FormulaReturnType retType = RenmeLix.Analysis.ecv_FormulaReturnType.ecv_FRT_Undefined;
+			RenmeLix.Analysis.ecv_FormulaReturnType retType = RenmeLix.Analysis.ecv_FormulaReturnType.None;
 			string sReturnUnits = null;
 			bool ret = false;
 
@@ -1500,13 +1502,13 @@ namespace RenmeLix.AnalysisUI
 							// Attribute hosts restrict the return type. A number field accepts
 							// Number or Boolean results. A Boolean field accepts only Boolean.
 							// Empty formulas and LongText results are not checked.
-							if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute && 
+							if (_HostElementType == ecv_ComponentType.Attribute && 
 								! theFormula.IsEmpty && 
-								retType != ecv_FormulaReturnType.ecv_FRT_LongText)
+								retType != ecv_FormulaReturnType.String)
 							{
-								if (_HostDataType == ecv_DataType.Number && ! (retType == ecv_FormulaReturnType.ecv_FRT_Number) && ! (retType == ecv_FormulaReturnType.ecv_FRT_Boolean) ||
-									_HostDataType == ecv_DataType.Boolean && ! (retType == ecv_FormulaReturnType.ecv_FRT_Boolean))
-									_Errors.AddError(new CVFormulaReturnTypeException(_HostDataType, retType));
+								if (_HostDataType == ecv_DataType.Number && ! (retType == ecv_FormulaReturnType.Number) && ! (retType == ecv_FormulaReturnType.Boolean) ||
+									_HostDataType == ecv_DataType.Boolean && ! (retType == ecv_FormulaReturnType.Boolean))
+									_Errors.AddError(new CVFormulaReturnTypeException(_HostDataType == ecv_DataType.Boolean ? ecv_FormulaReturnType.Boolean : ecv_FormulaReturnType.Number, retType));
 							}
 						}
 						catch {}
@@ -1789,7 +1791,7 @@ namespace RenmeLix.AnalysisUI
                     {
                         if (_Parser.Formula.IsEmpty)
                         {
-                            if ((this._HostElement == null) || (_HostElementType == ecv_ComponentType.ecv_CI_Indicator))
+                            if ((this._HostElement == null) || (_HostElementType == ecv_ComponentType.Indicator))
                                 RenmeLix.BasicUI.MessageBox.ShowRes(this,
                                     "msg_emptyformulanoelement",
                                     "title_emptyformula", MessageBoxButtons.OK,
@@ -1884,12 +1886,12 @@ namespace RenmeLix.AnalysisUI
 		{
 			_Categories.Clear();
 			_Categories.AddRange(this.Analysis.FormulaEngine.FunctionCategories);
-			if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+			if (_HostElementType == ecv_ComponentType.Attribute)
 				_Categories.Remove("Common Indicator Functions");
-			else if (_HostElementType == ecv_ComponentType.ecv_CI_Indicator)
+			else if (_HostElementType == ecv_ComponentType.Indicator)
 				_Categories.Remove("Common Attribute Functions");
 
-			if (_HostElementType == ecv_ComponentType.ecv_CI_Indicator)
+			if (_HostElementType == ecv_ComponentType.Indicator)
 				_Categories.Remove("User Input");
 
 			_Categories.Sort();
@@ -2103,7 +2105,7 @@ namespace RenmeLix.AnalysisUI
 		{
             try
             {
-                if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+                if (_HostElementType == ecv_ComponentType.Attribute)
                 {
                     SelectCalculatedAttribute scattr = new SelectCalculatedAttribute(_FormsMgr);
                     {
@@ -2115,7 +2117,7 @@ namespace RenmeLix.AnalysisUI
                         }
                     }
                 }
-                else if (_HostElementType == ecv_ComponentType.ecv_CI_Indicator)
+                else if (_HostElementType == ecv_ComponentType.Indicator)
                 {
                     SelectIndicator sind = new SelectIndicator(_FormsMgr);
                     {
@@ -2323,9 +2325,9 @@ namespace RenmeLix.AnalysisUI
 			btnRevert.Enabled = false;
 			btnOK.Enabled = true;
 
-			if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+			if (_HostElementType == ecv_ComponentType.Attribute)
 				Tips.SetToolTip(btnImportFormula, RenmeLix.Utility.CVResourceLoader.LoadString("tip_copyfromattribute"));
-			else if (_HostElementType == ecv_ComponentType.ecv_CI_Indicator)
+			else if (_HostElementType == ecv_ComponentType.Indicator)
 				Tips.SetToolTip(btnImportFormula, RenmeLix.Utility.CVResourceLoader.LoadString("tip_copyfromindicator"));
 		}
 
@@ -2868,7 +2870,7 @@ namespace RenmeLix.AnalysisUI
 		private ActiproSoftware.SyntaxEditor.IntelliPromptMemberListItem MakeIPListItem(ICVAnalysisComponent comp, bool bFullLookup)
 		{
 			ActiproSoftware.SyntaxEditor.IntelliPromptMemberListItem ipListItem = null;
-			if (comp.ComponentType == ecv_ComponentType.ecv_CI_Assumption)
+			if (comp.ComponentType == ecv_ComponentType.Assumption)
 			{
 				ICVAssumption assump = (ICVAssumption)comp;
 				if (bFullLookup)
@@ -2884,7 +2886,7 @@ namespace RenmeLix.AnalysisUI
 						"[ Assumption:" + comp.Name + " ]",
 						"");
 			}
-			else if (comp.ComponentType == ecv_ComponentType.ecv_CI_Attribute)
+			else if (comp.ComponentType == ecv_ComponentType.Attribute)
 			{
 				ICVAttribute attr = (ICVAttribute)comp;
 				if (bFullLookup)
@@ -2900,7 +2902,7 @@ namespace RenmeLix.AnalysisUI
 						attr.Name + " ]",
 						"");
 			}
-			else if (comp.ComponentType == ecv_ComponentType.ecv_CI_Indicator)
+			else if (comp.ComponentType == ecv_ComponentType.Indicator)
 			{
 				ICVIndicator ind = (ICVIndicator)comp;
 				if (bFullLookup)
@@ -2916,7 +2918,7 @@ namespace RenmeLix.AnalysisUI
 						ind.Name + " ]",
 						"");
 			}
-			else if (comp.ComponentType == ecv_ComponentType.ecv_CI_Layer)
+			else if (comp.ComponentType == ecv_ComponentType.Layer)
 			{
 				ICVLayer lay = (ICVLayer)comp;
 				if (bFullLookup)
@@ -2945,17 +2947,17 @@ namespace RenmeLix.AnalysisUI
 			bool bFirst = true;
 			string details = null;
 			details = "(" + asmp.Category + ", ";
-			if (asmp.Range.Type == ecv_RangeType.ecv_RT_YesNo)
+			if (asmp.Range.Type == ecv_RangeType.ChoiceBoolean)
 			{
 				details += CVResourceLoader.LoadString("str_yesno");
 				ICVDiscreteRange numrange2 = (ICVDiscreteRange)asmp.Range;
 			}
-			else if (asmp.Range.Type == ecv_RangeType.ecv_RT_ListOfNumbers ||
-				asmp.Range.Type == ecv_RangeType.ecv_RT_ListOfStrings)
+			else if (asmp.Range.Type == ecv_RangeType.ChoiceNumber ||
+				asmp.Range.Type == ecv_RangeType.ChoiceString)
 			{
-				if (asmp.Range.Type == ecv_RangeType.ecv_RT_ListOfNumbers)
+				if (asmp.Range.Type == ecv_RangeType.ChoiceNumber)
 					details += CVResourceLoader.LoadString("str_listofnumbers");
-				else if (asmp.Range.Type == ecv_RangeType.ecv_RT_ListOfStrings)
+				else if (asmp.Range.Type == ecv_RangeType.ChoiceString)
 					details += CVResourceLoader.LoadString("str_listofstrings");
 				ICVDiscreteRange numrange2 = (ICVDiscreteRange)asmp.Range;
 				details = details + ", " + CVResourceLoader.LoadString("str_choices") + ": ";
@@ -2967,7 +2969,7 @@ namespace RenmeLix.AnalysisUI
 					details += theObject.ToString();
 				}
 			}
-			else if (asmp.Range.Type == ecv_RangeType.ecv_RT_Continuous)
+			else if (asmp.Range.Type == ecv_RangeType.Continuous)
 			{
 				details += CVResourceLoader.LoadString("str_number");
 				numrange = (ICVContinuousRange)asmp.Range;
@@ -3014,11 +3016,11 @@ namespace RenmeLix.AnalysisUI
 					if (
 						(
 						!bGrid && (
-						layer.SourceType == ecv_DatasetType.ecv_DT_Layer ||
-						layer.SourceType == ecv_DatasetType.ecv_DT_FeatureClass ||
-						layer.SourceType == ecv_DatasetType.ecv_DT_Table ||
-						layer.SourceType == ecv_DatasetType.ecv_DT_RasterDataset) 
-						) || (bGrid && layer.SourceType == ecv_DatasetType.ecv_DT_RasterCatalog)
+						layer.SourceType == ecv_DatasetType.FeatureClass ||
+						layer.SourceType == ecv_DatasetType.FeatureClass ||
+						layer.SourceType == ecv_DatasetType.TableClass ||
+						layer.SourceType == ecv_DatasetType.Raster) 
+						) || (bGrid && layer.SourceType == ecv_DatasetType.ImageService)
 						)
 					{
 						int imageIndex = -1;
@@ -3376,7 +3378,7 @@ namespace RenmeLix.AnalysisUI
 			_Parser.Parse(Editor.Text, false);
 			token = _Parser.GetTokenAt(iOffset);
 
-			if (token.Type == ecv_FormulaTokenType.ecv_FTT_Keyword)
+			if (token.Type == ecv_FormulaTokenType.Reserved)
 			{
 				// where, then, and else are keywords but are handled as functions...
 
@@ -3722,20 +3724,20 @@ namespace RenmeLix.AnalysisUI
 
 				if (arg != null)
 				{
-					if (arg.ComponentType == ecv_ComponentType.ecv_CI_Attribute)
+					if (arg.ComponentType == ecv_ComponentType.Attribute)
 					{
 						mnuSelectAttribute.Visible = true;
 					}
-					else if (arg.ComponentType == ecv_ComponentType.ecv_CI_Layer)
+					else if (arg.ComponentType == ecv_ComponentType.Layer)
 					{
 						mnuSelectLayer.Visible = true;
 					}
-					else if (arg.ComponentType == ecv_ComponentType.ecv_CI_RowSet)
+					else if (arg.ComponentType == ecv_ComponentType.Dataset)
 					{
 						// A row-set argument accepts a layer, and for attribute hosts also the
 						// host's own shape.
 						mnuSelectLayer.Visible = true;
-						if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+						if (_HostElementType == ecv_ComponentType.Attribute)
 							mnuHostShape.Visible = true;
 					}
 					else if (arg.WhereClause)
@@ -3764,7 +3766,7 @@ namespace RenmeLix.AnalysisUI
 								break;
 							case "{target}":
 								mnuSelectLayer.Visible = true;
-								if (_HostElementType == ecv_ComponentType.ecv_CI_Attribute)
+								if (_HostElementType == ecv_ComponentType.Attribute)
 									mnuHostShape.Visible = true;
 								break;
 							case "{where}":

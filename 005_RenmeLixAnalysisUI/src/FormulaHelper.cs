@@ -13,7 +13,7 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         public static String CreateElementString(System.Collections.ArrayList elements)
         {
-            return CreateElementString(elements, (Analysis.ecv_ComponentType)(-1));
+            return CreateElementString(elements, Analysis.ecv_ComponentType.All);
         }
 
         /// <summary>
@@ -36,18 +36,18 @@ namespace RenmeLix.AnalysisUI
 
                 // The -1 sentinel matches any type. Otherwise only elements of the requested type
                 // are written.
-                if (ElementType == (Analysis.ecv_ComponentType)(-1) ||
+                if (ElementType == Analysis.ecv_ComponentType.All ||
                     thisElement.ComponentType == ElementType)
                 {
-                    if (thisElement.ComponentType == Analysis.ecv_ComponentType.ecvAssumption)
+                    if (thisElement.ComponentType == Analysis.ecv_ComponentType.Assumption)
                     {
                         s = s + CVResourceLoader.LoadString("str_assumption") + ":" + thisElement.Name;
                     }
-                    else if (thisElement.ComponentType == Analysis.ecv_ComponentType.ecvAttribute)
+                    else if (thisElement.ComponentType == Analysis.ecv_ComponentType.Attribute)
                     {
                         s = s + CVResourceLoader.LoadString("str_attribute") + ":" + ((Analysis.ICVAttribute)thisElement).Layer.Name + " : " + thisElement.Name;
                     }
-                    else if (thisElement.ComponentType == Analysis.ecv_ComponentType.ecvIndicator)
+                    else if (thisElement.ComponentType == Analysis.ecv_ComponentType.Indicator)
                     {
                         s = s + CVResourceLoader.LoadString("str_indicator") + ":" + thisElement.Name;
                     }
@@ -87,9 +87,9 @@ namespace RenmeLix.AnalysisUI
         {
             // An attribute's description is worked out against its own layer. An indicator has no
             // host layer.
-            if (element.ComponentType == Analysis.ecv_ComponentType.ecvAttribute)
+            if (element.ComponentType == Analysis.ecv_ComponentType.Attribute)
                 return GetEnglishString(((Analysis.ICVAttribute)element).Formula, ((Analysis.ICVAttribute)element).Layer.Name);
-            if (element.ComponentType == Analysis.ecv_ComponentType.ecvIndicator)
+            if (element.ComponentType == Analysis.ecv_ComponentType.Indicator)
                 return GetEnglishString(((Analysis.ICVIndicator)element).Formula);
             // Assumptions and any other type have no formula, so they give an empty string.
             return "";

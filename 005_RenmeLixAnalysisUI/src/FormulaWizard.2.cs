@@ -94,15 +94,15 @@ namespace RenmeLix.AnalysisUI
 				HostElementName = _HostElement.Name;
 				OutputUnits = _HostElement.Units;
 
-				if (_HostElement.ComponentType == ecv_ComponentType.cvctAttribute)
+				if (_HostElement.ComponentType == ecv_ComponentType.Attribute)
 				{
 					ICVAttribute Attrib = (ICVAttribute) HostElement;
-					if (Attrib.FieldProps.DataType == ecv_FieldType.cvfdDouble || Attrib.FieldProps.DataType == ecv_FieldType.cvfdSingle)
+					if (Attrib.FieldProps.DataType == ecv_FieldType.Double || Attrib.FieldProps.DataType == ecv_FieldType.Single)
 					{
 						AttributeType = ecv_DataType.Number;
 					}
-					else if (Attrib.FieldProps.DataType == ecv_FieldType.cvfdShort || Attrib.FieldProps.DataType == ecv_FieldType.cvfdLong 
-						|| Attrib.FieldProps.DataType == ecv_FieldType.cvfdBoolean || Attrib.FieldProps.DataType == ecv_FieldType.cvfdCriteria)
+					else if (Attrib.FieldProps.DataType == ecv_FieldType.SmallInteger || Attrib.FieldProps.DataType == ecv_FieldType.Integer 
+						|| Attrib.FieldProps.DataType == ecv_FieldType.SmallInteger || Attrib.FieldProps.DataType == ecv_FieldType.SmallInteger)
 					{
 						if (Attrib.IsBoolean)
 							AttributeType = ecv_DataType.Boolean;
@@ -248,18 +248,18 @@ namespace RenmeLix.AnalysisUI
 			{
 				// Point, multipoint and line layers have no area to measure, so the measure choice
 				// is switched off and the method returns at once.
-				if (Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtMultipoint 
-					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtPoint 
-					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtLine)
+				if (Lyr.SourceProps.GeometryType == ecv_GeometryType.MultiPoint 
+					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.Point 
+					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.Polyline)
 				{
 					rdoMeasure.Enabled = false;
 					return;
 				}
 				// Line appears here too but never reaches this test, because the test above has
 				// already returned for it.
-				if (Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtLine 
-					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtPoly 
-					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.cvgtPolygon)
+				if (Lyr.SourceProps.GeometryType == ecv_GeometryType.Polyline 
+					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.Polygon 
+					|| Lyr.SourceProps.GeometryType == ecv_GeometryType.Polygon)
 				{
 					rdoMeasure.Enabled = true;
 				}

@@ -162,12 +162,12 @@ namespace RenmeLix.AnalysisUI {
 			ICVLayer _Layer = this.Analysis.Layers[_sLayer];
 			// Area layers allow area or perimeter, and line layers allow only length. For lines,
 			// length is checked here because the other two choices are disabled.
-			if (_Layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeomArea) {
+			if (_Layer.SourceProps.GeometryType == ecv_GeometryType.Polygon) {
 				rdoArea.Enabled = true;
 				rdoPerimeter.Enabled = true;
 				rdoLength.Enabled = false;
 			}
-			else if (_Layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeomLine) {
+			else if (_Layer.SourceProps.GeometryType == ecv_GeometryType.Polyline) {
 				rdoArea.Enabled = false;
 				rdoPerimeter.Enabled = false;
 				rdoLength.Enabled = true;
@@ -410,7 +410,7 @@ namespace RenmeLix.AnalysisUI {
 			AddIndicators(cboSelectIndicator);
 			AddConversions(cboSelectConversionFrom);
 
-			if (_AttributeType == ecv_DataType.Numeric) {
+			if (_AttributeType == ecv_DataType.Number) {
 				txtEnterValue.Text = "0";
 			}
 			else if (_AttributeType == ecv_DataType.Boolean) {
@@ -487,7 +487,7 @@ namespace RenmeLix.AnalysisUI {
 						_MyFormula = MakeVariable(false);
 					}
 				}
-				else if (_AttributeType == ecv_DataType.Numeric) {
+				else if (_AttributeType == ecv_DataType.Number) {
 					_MyFormula = MakeVariable(Convert.ToDouble(txtEnterValue.Text));
 				}
 				else if (_AttributeType == ecv_DataType.String) {
@@ -572,7 +572,7 @@ namespace RenmeLix.AnalysisUI {
 		/// </summary>
 		private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_Assumption) {
+			if (e.ComponentType == ecv_ComponentType.Assumption) {
 				cboSelectAssumption.Items.Add(e.Component.Name);
 				cboSelectAssumption.Text = e.Component.Name;
 				rdoCurrentAssumptionValue.Enabled = true;
@@ -712,8 +712,8 @@ namespace RenmeLix.AnalysisUI {
             // Point layers and layers of unknown geometry have no size to measure, so the check
             // moves on to proximity.
             ICVLayer _Layer = this.Analysis.Layers[_sLayer];
-            if (_Layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeomPoint
-                | _Layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeomUnknown) {
+            if (_Layer.SourceProps.GeometryType == ecv_GeometryType.Point
+                | _Layer.SourceProps.GeometryType == ecv_GeometryType.Null) {
                 rdoMeasureSize.Enabled = false;
                 if (rdoMeasureSize.Checked) {
                     rdoMeasureProx.Checked = true;

@@ -136,7 +136,7 @@ namespace RenmeLix.AnalysisUI
             // Measure Size is disabled for polygon and polyline layers; a checked Measure Size is
             // moved to Proximity/Overlap so no disabled option stays selected.
             ICVLayer layer = this.Analysis.Layers[_sLayer];
-            if ( layer.SourceProps.GeometryType == ecv_GeometryType.ecv_Polygon || layer.SourceProps.GeometryType == ecv_GeometryType.ecv_Polyline )
+            if ( layer.SourceProps.GeometryType == ecv_GeometryType.Polygon || layer.SourceProps.GeometryType == ecv_GeometryType.Polyline )
             {
                 rdoThenMeasureSize.Enabled = false;
                 if ( rdoThenMeasureSize.Checked )
@@ -443,12 +443,12 @@ namespace RenmeLix.AnalysisUI
             if (rdoDefaultYes.Checked)
             {
                 cboPreviewYesNo.SelectedIndex = 0;
-                _MyFormula.SetOperand(1, Engine.CreateConstant("Yes", true, ecv_FormulaReturnType.ecv_FormulaReturnType_Boolean));
+                _MyFormula.SetOperand(1, Engine.CreateConstant("Yes", true, ecv_FormulaReturnType.Boolean));
             }
             else
             {
                 cboPreviewYesNo.SelectedIndex = 1;
-                _MyFormula.SetOperand(1, Engine.CreateConstant("No", false, ecv_FormulaReturnType.ecv_FormulaReturnType_Boolean));
+                _MyFormula.SetOperand(1, Engine.CreateConstant("No", false, ecv_FormulaReturnType.Boolean));
             }
             InProgress(_BaseFormula);
         }
@@ -829,7 +829,7 @@ namespace RenmeLix.AnalysisUI
 				_Formula.SetOperand( _iArgNum + 1, Engine.CreateOperator( "Where" ) );
 				// The where string is passed as both the display text and the value of a string
 				// constant.
-				_Formula.GetOperand( _iArgNum + 1 ).SetOperand( 0, Engine.CreateConstant( grdIndicatorSelectLayerAndFeaturesWhere.WhereString, grdIndicatorSelectLayerAndFeaturesWhere.WhereString, ecv_FormulaReturnType.ecv_FormulaReturnType_String ) );
+				_Formula.GetOperand( _iArgNum + 1 ).SetOperand( 0, Engine.CreateConstant( grdIndicatorSelectLayerAndFeaturesWhere.WhereString, grdIndicatorSelectLayerAndFeaturesWhere.WhereString, ecv_FormulaReturnType.String ) );
 			}
 			else
 			{
@@ -844,7 +844,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				// Only Double and Integer fields are offered, since sum, average, max and min need
 				// numbers.
-				AddAttributes(cboSelectAttributeForFunction, cboSelectLayer.Text, new ecv_FieldType[] { ecv_FieldType.ecv_FieldType_Double, ecv_FieldType.ecv_FieldType_Integer} );
+				AddAttributes(cboSelectAttributeForFunction, cboSelectLayer.Text, new ecv_FieldType[] { ecv_FieldType.Double, ecv_FieldType.Integer} );
 				rdoAllFeatures.Text = CVResourceLoader.CreateString("str_wzd_rdoAllFeatures", Utility.StringMod.Capitalize(_sFunc), cboSelectLayer.Text);
 				rdoSelectedFeatures.Text = CVResourceLoader.CreateString("str_wzd_rdoSelectedFeatures", Utility.StringMod.Capitalize(_sFunc), cboSelectLayer.Text);
 				grdIndicatorSelectLayerAndFeaturesWhere.LayerName = cboSelectLayer.Text;
@@ -973,12 +973,12 @@ namespace RenmeLix.AnalysisUI
                 f.ElementName = _sElement;
                 if (_sLayer == null)
                 {
-                    f.ElementType = ecv_ComponentType.ecv_Sector;
+                    f.ElementType = ecv_ComponentType.Indicator;
                 }
                 else
                 {
                     f.LayerName = _sLayer;
-                    f.ElementType = ecv_ComponentType.ecv_AnalysisLayer;
+                    f.ElementType = ecv_ComponentType.Attribute;
                 }
             }
             else

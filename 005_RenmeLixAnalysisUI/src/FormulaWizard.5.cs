@@ -4,6 +4,8 @@ using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -135,9 +137,9 @@ namespace RenmeLix.AnalysisUI
                     fe.HostLayerName = _sLayer;
 
                     if (_sLayer == null)
-                        fe.HostElementType = ecv_ComponentType.ecvIndicator;
+                        fe.HostElementType = ecv_ComponentType.Indicator;
                     else
-                        fe.HostElementType = ecv_ComponentType.ecvAttribute;
+                        fe.HostElementType = ecv_ComponentType.Attribute;
 
                     fe.HostDataType = _AttributeType;
                 }
@@ -234,8 +236,8 @@ namespace RenmeLix.AnalysisUI
                     // String takes every assumption. Number takes both number ranges and
                     // assumption lists. Boolean takes only boolean ranges. Other types take none.
                     if (type == ecv_DataType.String || (type == ecv_DataType.Number &&
-                        a.Range.Type == ecv_RangeType.ecvNumberRange | a.Range.Type == ecv_RangeType.ecvAssumptionList) ||
-                        (type == ecv_DataType.Boolean & a.Range.Type == ecv_RangeType.ecvBooleanRange))
+                        a.Range.Type == ecv_RangeType.ChoiceNumber | a.Range.Type == ecv_RangeType.ChoiceNumber) ||
+                        (type == ecv_DataType.Boolean & a.Range.Type == ecv_RangeType.ChoiceBoolean))
                         list.Add(a.Name);
                 }
             }
@@ -343,7 +345,7 @@ namespace RenmeLix.AnalysisUI
         {
             // The lookup key is a string constant wrapped in a "[" operator. For example,
             // MakeConversionLookup("feet","meters") gives the key "Conversion:feet to meters".
-            RenmeLix.Analysis.ICVFormula var = Engine.CreateConstant(sLookup, sLookup, ecv_FormulaReturnType.ecvString);
+            RenmeLix.Analysis.ICVFormula var = Engine.CreateConstant(sLookup, sLookup, ecv_FormulaReturnType.String);
             RenmeLix.Analysis.ICVFormula lookup = Engine.CreateOperator("[");
             lookup.SetOperand(0, var);
             return lookup;
@@ -693,11 +695,11 @@ namespace RenmeLix.AnalysisUI
             }
             else if (var is Boolean)
             {
-                return Engine.CreateConstant(var.ToString(), Convert.ToBoolean(var), ecv_FormulaReturnType.ecvBoolean);
+                return Engine.CreateConstant(var.ToString(), Convert.ToBoolean(var), ecv_FormulaReturnType.Boolean);
             }
             else
             {
-                return Engine.CreateConstant(var.ToString(), Convert.ToDouble(var), ecv_FormulaReturnType.ecvDouble);
+                return Engine.CreateConstant(var.ToString(), Convert.ToDouble(var), ecv_FormulaReturnType.Number);
             }
         }
         #endregion
@@ -1117,7 +1119,7 @@ namespace RenmeLix.AnalysisUI
             ea.Alerts = tempAlerts;
             ea.ElementType = defaultType;
             ea.RangeType = format;
-            if (format == ecv_RangeType.ecvNumberRange | format == ecv_RangeType.ecvStringRange) { ea.Values = valueList; }
+            if (format == ecv_RangeType.ChoiceNumber | format == ecv_RangeType.ChoiceString) { ea.Values = valueList; }
             if (ea.ShowDialog(formsmgr.AppWindow) == DialogResult.OK)
             {
                 grid.UpdateDataItem(grid.SelectedItem.Text, ea.Alert);
@@ -1191,7 +1193,7 @@ namespace RenmeLix.AnalysisUI
             ea.RangeType = format;
             ea.AllowElementChange = false;
             // Value lists are passed on only for number and string ranges.
-            if (format == ecv_RangeType.ecvNumberRange | format == ecv_RangeType.ecvStringRange) { ea.Values = valueList; }
+            if (format == ecv_RangeType.ChoiceNumber | format == ecv_RangeType.ChoiceString) { ea.Values = valueList; }
             if (ea.ShowDialog(formsmgr.AppWindow) == DialogResult.OK)
             {
                 grid.AddDataItem(ea.Alert);

@@ -81,10 +81,10 @@ namespace RenmeLix.AnalysisUI
                 // ends up as 0.
                 switch (_elem.ComponentType)
                 {
-                    case (ecv_ComponentType.ecvCTypeAssumption):
+                    case (ecv_ComponentType.Assumption):
                         decimals = ((ICVAssumption)_elem).Decimals;
                         break;
-                    case (ecv_ComponentType.ecvCTypeIndicator):
+                    case (ecv_ComponentType.Indicator):
                         decimals = ((ICVIndicator)_elem).Decimals;
                         break;                                         
                     default:

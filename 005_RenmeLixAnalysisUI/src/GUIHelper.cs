@@ -17,9 +17,9 @@ using Microsoft.VisualBasic;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
-using RenmeLix.Wizards.CVWorkspace;
-using RenmeLix.Wizards.Organization;
-using RenmeLix.Wizards.Species;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
+using CVMath = RenmeLix.Utility.CVMath;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -92,13 +92,13 @@ namespace RenmeLix.AnalysisUI
 
 		public static string GetElementTypeString(ICVElement element)
 		{
-			if(element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+			if(element.ComponentType == ecv_ComponentType.Assumption)
 				return CVResourceLoader.LoadString("str_assumption");
 
-			if(element.ComponentType == ecv_ComponentType.ecvAttributeType)
+			if(element.ComponentType == ecv_ComponentType.Attribute)
 				return CVResourceLoader.LoadString("str_attribute");
 
-			if(element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+			if(element.ComponentType == ecv_ComponentType.Indicator)
 				return CVResourceLoader.LoadString("str_indicator");
 
 			// Types other than assumption, attribute and indicator return null.
@@ -122,28 +122,28 @@ namespace RenmeLix.AnalysisUI
 
 		public static string GetComponentTypeString(ecv_ComponentType type, bool bCapitalize)
 		{
-			if(type == ecv_ComponentType.ecvAlertType)
+			if(type == ecv_ComponentType.Alert)
 				return CVResourceLoader.LoadString("str_alert", bCapitalize);
                 
-			if(type == ecv_ComponentType.ecvAssumptionType)
+			if(type == ecv_ComponentType.Assumption)
 				return CVResourceLoader.LoadString("str_assumption", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvAttributeType)
+			if(type == ecv_ComponentType.Attribute)
 				return CVResourceLoader.LoadString("str_attribute", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvChartType)
+			if(type == ecv_ComponentType.Chart)
 				return CVResourceLoader.LoadString("str_chart", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvIndicatorType)
+			if(type == ecv_ComponentType.Indicator)
 				return CVResourceLoader.LoadString("str_indicator", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvLayerType)
+			if(type == ecv_ComponentType.Layer)
 				return CVResourceLoader.LoadString("str_layer", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvCategoryType)
+			if(type == ecv_ComponentType.Category)
 				return CVResourceLoader.LoadString("str_category", bCapitalize);
 
-			if(type == ecv_ComponentType.ecvScenarioType)
+			if(type == ecv_ComponentType.Scenario)
 				return CVResourceLoader.LoadString("str_scenario", bCapitalize);
             
 			// Unknown types produce a visible error string instead of null so a missing case shows
@@ -185,7 +185,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			// Attributes are qualified with their layer name because attribute names alone may
 			// repeat across layers.
-			if (element.ComponentType == ecv_ComponentType.ecvAttributeType)
+			if (element.ComponentType == ecv_ComponentType.Attribute)
 				return "Attribute:" + ((ICVAttribute)element).Layer.Name + ":" + element.Name;
 			else
 				return GetComponentTypeString(element, true) + ":" + element.Name;
@@ -235,13 +235,13 @@ namespace RenmeLix.AnalysisUI
 			}
 			try
 			{
-				if (element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+				if (element.ComponentType == ecv_ComponentType.Assumption)
 				{
 					ICVAssumption assump = (ICVAssumption) element;
 
 					// Continuous values are collected across all scenarios as formatted strings,
 					// so two values that format alike count as one entry.
-					if (assump.Range.Type == ecv_RangeType.ecvContinuousRangeType)
+					if (assump.Range.Type == ecv_RangeType.Continuous)
 					{
 						// get all scenarios and loop through adding values as we hit them.
 						foreach(ICVScenario scen2 in scenarios)
@@ -256,7 +256,7 @@ namespace RenmeLix.AnalysisUI
 						discreteRange = (ICVDiscreteRange) assump.Range;
 						// Boolean ranges yield the localized yes/no strings rather than the stored
 						// choices.
-						if (discreteRange.Type == ecv_RangeType.ecvBooleanRangeType)
+						if (discreteRange.Type == ecv_RangeType.ChoiceBoolean)
 						{
 							allValues.Add(CVResourceLoader.LoadString("str_yes"));
 							allValues.Add(CVResourceLoader.LoadString("str_no"));
@@ -273,7 +273,7 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+				else if (element.ComponentType == ecv_ComponentType.Indicator)
 				{
 					ICVIndicator indic = (ICVIndicator) element;
 
@@ -284,7 +284,7 @@ namespace RenmeLix.AnalysisUI
 						if (!allValues.Contains(key)) { allValues.Add(key); }
 					}
 				}
-				else if (element.ComponentType == ecv_ComponentType.ecvAttributeType)
+				else if (element.ComponentType == ecv_ComponentType.Attribute)
 				{
 					// Boolean? When mapping by attribute, we should only deal with actual boolean 
 					// attributes, not text and integer attributes which we want to treat as 
@@ -292,25 +292,25 @@ namespace RenmeLix.AnalysisUI
 					ICVAttribute attr = (ICVAttribute) element;
 					// Geometry and blob fields have no comparable values, so they produce an empty
 					// list.
-					if (attr.FieldProps.DataType != ecv_FieldType.ecvGeometryType
+					if (attr.FieldProps.DataType != ecv_FieldType.Geometry
 						&& 
-						attr.FieldProps.DataType != ecv_FieldType.ecvBlobType)
+						attr.FieldProps.DataType != ecv_FieldType.Blob)
 					{
 						// Add integer to allow comparisons of boolean attributes as we do to 
 						// assumptions when an indicator is mapped to a boolean assumption. :b
-						if (attr.FieldProps.DataType == ecv_FieldType.ecvDateType
+						if (attr.FieldProps.DataType == ecv_FieldType.Date
 							|| 
-							attr.FieldProps.DataType == ecv_FieldType.ecvDoubleType
+							attr.FieldProps.DataType == ecv_FieldType.Double
 							||
-							attr.FieldProps.DataType == ecv_FieldType.ecvSingleType
+							attr.FieldProps.DataType == ecv_FieldType.Single
 							||
-							attr.FieldProps.DataType == ecv_FieldType.ecvIntegerType
+							attr.FieldProps.DataType == ecv_FieldType.Integer
 							||
-							attr.FieldProps.DataType == ecv_FieldType.ecvSmallIntegerType
+							attr.FieldProps.DataType == ecv_FieldType.SmallInteger
 							||
-							attr.FieldProps.DataType == ecv_FieldType.ecvOIDType
+							attr.FieldProps.DataType == ecv_FieldType.OID
 							||
-							attr.FieldProps.DataType == ecv_FieldType.ecvTextType)
+							attr.FieldProps.DataType == ecv_FieldType.String)
 						{
 							// Boolean attributes return true and false as bool values so they
 							// compare like boolean assumptions.
@@ -395,12 +395,12 @@ namespace RenmeLix.AnalysisUI
 			string retVal = null;
 
 			// Assumptions
-			if (element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+			if (element.ComponentType == ecv_ComponentType.Assumption)
 			{
 				ICVAssumption assump = (ICVAssumption) element;
 
 				// Continuous or Discrete
-				if (assump.Range.Type == ecv_RangeType.ecvContinuousRangeType)
+				if (assump.Range.Type == ecv_RangeType.Continuous)
 				{
 					val = assump.GetValue(scenario).AsNumber();
 					val = CVMath.Round(val, assump.Decimals);
@@ -416,7 +416,7 @@ namespace RenmeLix.AnalysisUI
 
 			}
 			// Indicators
-			else if (element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+			else if (element.ComponentType == ecv_ComponentType.Indicator)
 			{
 				ICVIndicator indic = (ICVIndicator) element;
 				retVal = indic.GetValue(scenario).AsString();
@@ -447,12 +447,12 @@ namespace RenmeLix.AnalysisUI
 			string retVal = null;
 
 			// Assumptions
-			if (element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+			if (element.ComponentType == ecv_ComponentType.Assumption)
 			{
 				ICVAssumption assump = (ICVAssumption) element;
 
 				// Continuous or Discrete
-				if (assump.Range.Type == ecv_RangeType.ecvContinuousRangeType)
+				if (assump.Range.Type == ecv_RangeType.Continuous)
 				{
 					val = CVMath.Round(val, assump.Decimals);
 
@@ -464,7 +464,7 @@ namespace RenmeLix.AnalysisUI
 				else	// string
 					retVal = val.ToString();
 			}
-			else if (element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+			else if (element.ComponentType == ecv_ComponentType.Indicator)
 			{
 				ICVIndicator indic = (ICVIndicator)element;
 
@@ -474,7 +474,7 @@ namespace RenmeLix.AnalysisUI
 				else
 					retVal = Strings.FormatNumber(val, indic.Decimals, TriState.True, TriState.False, TriState.True);
 			}
-			else if (element.ComponentType == ecv_ComponentType.ecvAttributeType)
+			else if (element.ComponentType == ecv_ComponentType.Attribute)
 			{
 				ICVAttribute attr = (ICVAttribute)element;
 
@@ -511,24 +511,24 @@ namespace RenmeLix.AnalysisUI
 			string retVal = "str_unknown";			
 			try
 			{
-				if (layer.SourceType == ecv_DatasetType.ecvFeatureClass)
+				if (layer.SourceType == ecv_DatasetType.FeatureClass)
 				{
-					if (layer.SourceProps.GeometryType == ecv_GeometryType.ecvGeometryMultiPoint)
+					if (layer.SourceProps.GeometryType == ecv_GeometryType.MultiPoint)
 						retVal = "str_multipoint";
-					else if (layer.SourceProps.GeometryType == ecv_GeometryType.ecvGeometryPoint)
+					else if (layer.SourceProps.GeometryType == ecv_GeometryType.Point)
 						retVal = "str_point";
-					else if (layer.SourceProps.GeometryType == ecv_GeometryType.ecvGeometryPolygon)
+					else if (layer.SourceProps.GeometryType == ecv_GeometryType.Polygon)
 						retVal = "str_polygon";
-					else if (layer.SourceProps.GeometryType == ecv_GeometryType.ecvGeometryPolyline)
+					else if (layer.SourceProps.GeometryType == ecv_GeometryType.Polyline)
 						retVal = "str_polyline";
 				}
-				else if (layer.SourceType == ecv_DatasetType.ecvRasterDataset)
+				else if (layer.SourceType == ecv_DatasetType.Raster)
 					retVal = "str_raster";
-				else if (layer.SourceType == ecv_DatasetType.ecvTable)
+				else if (layer.SourceType == ecv_DatasetType.TableClass)
 					retVal = "str_table";
-				else if (layer.SourceType == ecv_DatasetType.ecvCADDrawing)
+				else if (layer.SourceType == ecv_DatasetType.CAD)
 					retVal = "str_cad";
-				else if (layer.SourceType == ecv_DatasetType.ecvTIN)
+				else if (layer.SourceType == ecv_DatasetType.TIN)
 					retVal = "str_tin";
 			}
 			catch {}
@@ -566,7 +566,7 @@ namespace RenmeLix.AnalysisUI
 				// Any error while enumerating layers is treated as no grid layers.
 				foreach(ICVLayer layer in analysis.Layers)
 				{
-					if (layer.SourceType == ecv_DatasetType.ecvRasterDataset)
+					if (layer.SourceType == ecv_DatasetType.Raster)
 						return true;
 				}
 			}
@@ -587,23 +587,23 @@ namespace RenmeLix.AnalysisUI
 
 		public static string GetDataTypeString(ecv_FieldType type)
 		{
-			if (type == ecv_FieldType.ecvBlobType)
+			if (type == ecv_FieldType.Blob)
 				return CVResourceLoader.LoadString("str_blob");
-			if (type == ecv_FieldType.ecvDateType)
+			if (type == ecv_FieldType.Date)
 				return CVResourceLoader.LoadString("str_date");
-			if (type == ecv_FieldType.ecvDoubleType)
+			if (type == ecv_FieldType.Double)
 				return CVResourceLoader.LoadString("str_double");
-			if (type == ecv_FieldType.ecvGeometryType)
+			if (type == ecv_FieldType.Geometry)
 				return CVResourceLoader.LoadString("str_geometry");
-			if (type == ecv_FieldType.ecvIntegerType)
+			if (type == ecv_FieldType.Integer)
 				return CVResourceLoader.LoadString("str_integer");
-			if (type == ecv_FieldType.ecvOIDType)
+			if (type == ecv_FieldType.OID)
 				return CVResourceLoader.LoadString("str_oid");
-			if (type == ecv_FieldType.ecvSingleType)
+			if (type == ecv_FieldType.Single)
 				return CVResourceLoader.LoadString("str_single");
-			if (type == ecv_FieldType.ecvSmallIntegerType)
+			if (type == ecv_FieldType.SmallInteger)
 				return CVResourceLoader.LoadString("str_smallinteger");
-			if (type == ecv_FieldType.ecvTextType)
+			if (type == ecv_FieldType.String)
 				return CVResourceLoader.LoadString("str_string");
 
 			// Types not listed return null.
@@ -642,16 +642,16 @@ namespace RenmeLix.AnalysisUI
 			double val;
 			bool bFirst = true;
 
-			if (elem.ComponentType == ecv_ComponentType.ecvAssumptionType)
+			if (elem.ComponentType == ecv_ComponentType.Assumption)
 			{
 				ICVAssumption assump = (ICVAssumption) elem;
                 
-				if (assump.Range.Type == ecv_RangeType.ecvContinuousRangeType)
+				if (assump.Range.Type == ecv_RangeType.Continuous)
 				{
 					ICVContinuousRange range = (ICVContinuousRange) assump.Range;
 					retVal = range.Maximum;
 				}
-				else if (assump.Range.Type == ecv_RangeType.ecvDiscreteRangeType)
+				else if (assump.Range.Type == ecv_RangeType.ChoiceNumber)
 				{
 					ICVDiscreteRange range = (ICVDiscreteRange) assump.Range;
 
@@ -668,7 +668,7 @@ namespace RenmeLix.AnalysisUI
 					}
 				}
 			}
-			else if (elem.ComponentType == ecv_ComponentType.ecvIndicatorType)
+			else if (elem.ComponentType == ecv_ComponentType.Indicator)
 			{
 				ICVIndicator indic = (ICVIndicator) elem;
 
@@ -695,16 +695,16 @@ namespace RenmeLix.AnalysisUI
 			double val;
 			bool bFirst = true;
 
-			if (elem.ComponentType == ecv_ComponentType.ecvAssumptionType)
+			if (elem.ComponentType == ecv_ComponentType.Assumption)
 			{
 				ICVAssumption assump = (ICVAssumption) elem;
                 
-				if (assump.Range.Type == ecv_RangeType.ecvContinuousRangeType)
+				if (assump.Range.Type == ecv_RangeType.Continuous)
 				{
 					ICVContinuousRange range = (ICVContinuousRange) assump.Range;
 					retVal = range.Minimum;
 				}
-				else if (assump.Range.Type == ecv_RangeType.ecvDiscreteRangeType)
+				else if (assump.Range.Type == ecv_RangeType.ChoiceNumber)
 				{
 					ICVDiscreteRange range = (ICVDiscreteRange) assump.Range;
 
@@ -721,7 +721,7 @@ namespace RenmeLix.AnalysisUI
 					}
 				}
 			}
-			else if (elem.ComponentType == ecv_ComponentType.ecvIndicatorType)
+			else if (elem.ComponentType == ecv_ComponentType.Indicator)
 			{
 				ICVIndicator indic = (ICVIndicator) elem;
 
@@ -839,22 +839,22 @@ namespace RenmeLix.AnalysisUI
 			ICVAttribute attr = null;
 
 			//	get any dynamic attributes
-			if (component.ComponentType == ecv_ComponentType.ecvLayerType)
+			if (component.ComponentType == ecv_ComponentType.Layer)
 			{
 				layer = (ICVLayer)component;
 
 				if (layer.GetDynamicAttributes().Count > 0 ||
-					layer.GetLinked(ecv_LinkType.ecvFilterLinked).Count > 0)
+					layer.GetLinked(ecv_LinkType.All).Count > 0)
 					return true;
 
 				return false;
 			}
-			else if (component.ComponentType == ecv_ComponentType.ecvAttributeType)
+			else if (component.ComponentType == ecv_ComponentType.Attribute)
 			{
 				attr = (ICVAttribute)component;
 
 				if (attr.HasFormula ||
-					attr.GetLinked(ecv_LinkType.ecvFilterLinked, null).Count > 0)
+					attr.GetLinked(ecv_LinkType.All, null).Count > 0)
 					return true;
 
 				return false;
@@ -1237,17 +1237,17 @@ namespace RenmeLix.AnalysisUI
 			// takes the simple yes/no confirmation path.
 			foreach (ICVElement element in elements)
 			{
-				if (element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+				if (element.ComponentType == ecv_ComponentType.Assumption)
 				{
 					hasAssumptions = true;
 					strComponentNames += GetFQElementName(element) + Environment.NewLine;
 				}
-				else if (element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+				else if (element.ComponentType == ecv_ComponentType.Indicator)
 				{
 					hasIndicators = true;
 					strComponentNames += GetFQElementName(element) + Environment.NewLine;
 				}
-				else if (element.ComponentType == ecv_ComponentType.ecvAttributeType)
+				else if (element.ComponentType == ecv_ComponentType.Attribute)
 				{
 					hasAttributes = true;
 					strComponentNames += GetFQElementName(element) + Environment.NewLine;
@@ -1318,11 +1318,11 @@ namespace RenmeLix.AnalysisUI
 						// of other types are left in place.
 						foreach (ICVElement element in elements)
 						{
-							if (element.ComponentType == ecv_ComponentType.ecvAssumptionType)
+							if (element.ComponentType == ecv_ComponentType.Assumption)
 								analysis.Assumptions.Remove(element);
-							else if (element.ComponentType == ecv_ComponentType.ecvAttributeType)
+							else if (element.ComponentType == ecv_ComponentType.Attribute)
 								analysis.Attributes.Remove(element);
-							else if (element.ComponentType == ecv_ComponentType.ecvIndicatorType)
+							else if (element.ComponentType == ecv_ComponentType.Indicator)
 								analysis.Indicators.Remove(element);
 						}
 					}
@@ -1380,16 +1380,16 @@ namespace RenmeLix.AnalysisUI
 			// collection.
 			switch (type)
 			{
-				case ecv_ComponentType.ecvAssumptionType:
-					elements = ((AssumptionControlWindow)formsMgr.GetForm(ecv_Form.ecvAssumpCtrlWindow)).DisplayedAssumptions;
+				case ecv_ComponentType.Assumption:
+					elements = ((AssumptionControlWindow)formsMgr.GetForm(ecv_Form.AssumptionControl)).DisplayedAssumptions;
 					break;
-				case ecv_ComponentType.ecvIndicatorType:
-					elements = ((IndicatorListView)formsMgr.GetForm(ecv_Form.ecvIndicListView)).DisplayedIndicators;
+				case ecv_ComponentType.Indicator:
+					elements = ((IndicatorListView)formsMgr.GetForm(ecv_Form.Indicators)).DisplayedIndicators;
 					break;
 
-				case ecv_ComponentType.ecvChartType:
+				case ecv_ComponentType.Chart:
 
-					IDockableWindow chartWindow = formsMgr.GetDockableForm(ecv_Form.ecvDockChartWindow);
+					IDockableWindow chartWindow = formsMgr.GetDockableForm(ecv_Form.Charts);
 					if (chartWindow != null)
 					{
 						elements = ((ChartsWindow)chartWindow.UserData).DisplayedCharts;
@@ -1404,11 +1404,11 @@ namespace RenmeLix.AnalysisUI
 		{
 			switch (type)
 			{
-				case ecv_ComponentType.ecvAssumptionType:
-					((AssumptionControlWindow)formsMgr.GetForm(ecv_Form.ecvAssumpCtrlWindow)).Organize();
+				case ecv_ComponentType.Assumption:
+					((AssumptionControlWindow)formsMgr.GetForm(ecv_Form.AssumptionControl)).Organize();
 					break;
-				case ecv_ComponentType.ecvIndicatorType:
-					((IndicatorListView)formsMgr.GetForm(ecv_Form.ecvIndicListView)).Organize();
+				case ecv_ComponentType.Indicator:
+					((IndicatorListView)formsMgr.GetForm(ecv_Form.Indicators)).Organize();
 					break;
 			}
 

@@ -57,7 +57,7 @@ namespace RenmeLix.AnalysisUI
             // setting the type first would be overwritten.
             TargetColor = Color.Empty;
             TargetPosition = null;
-            TargetType = ecv_ChartItemTarget.ecv_chartItemTargetNone;
+            TargetType = ecv_ChartItemTarget.None;
             // A new item starts with a fixed range value of 0, not null, so GetScenarioValues adds
             // a second value unless DeleteRangePosition has been called.
             _rangePosition = new GUIChartValue(0.0);
@@ -87,7 +87,7 @@ namespace RenmeLix.AnalysisUI
         public double GetTargetScenarioValue(ICVScenario CurrentScenario)
         {
             double retVal = 0;
-            if (_targetPosition != null && _sTargetType != ecv_ChartItemTarget.ecv_chartItemTargetNone)
+            if (_targetPosition != null && _sTargetType != ecv_ChartItemTarget.None)
             {
                 retVal = _targetPosition.GetScenarioValue(CurrentScenario);
             }
@@ -111,11 +111,11 @@ namespace RenmeLix.AnalysisUI
             {
                 switch (_sTargetType)
                 {
-                    case ecv_ChartItemTarget.ecv_chartItemTargetNone:
+                    case ecv_ChartItemTarget.None:
                         return "None";
-                    case ecv_ChartItemTarget.ecv_chartItemTargetLine:
+                    case ecv_ChartItemTarget.ItemLine:
                         return "Item Line";
-                    case ecv_ChartItemTarget.ecv_chartItemTargetErrorBar:
+                    case ecv_ChartItemTarget.ErrorLine:
                         return "Error Bar";
                     default:
                         return "None";
@@ -138,11 +138,11 @@ namespace RenmeLix.AnalysisUI
                 _targetPosition = value;
                 if (_targetPosition == null)
                 {
-                    _sTargetType = ecv_ChartItemTarget.ecv_chartItemTargetNone;
+                    _sTargetType = ecv_ChartItemTarget.None;
                 }
                 else
                 {
-                    _sTargetType = ecv_ChartItemTarget.ecv_chartItemTargetLine; // must set type somewhere...
+                    _sTargetType = ecv_ChartItemTarget.ItemLine; // must set type somewhere...
                 }
             }
         }
@@ -153,7 +153,7 @@ namespace RenmeLix.AnalysisUI
         /// </summary>
         public void ClearTarget()
         {
-            _sTargetType = ecv_ChartItemTarget.ecv_chartItemTargetNone;
+            _sTargetType = ecv_ChartItemTarget.None;
         }
 
         /// <summary>

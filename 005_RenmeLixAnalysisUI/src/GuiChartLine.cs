@@ -183,13 +183,13 @@ namespace RenmeLix.AnalysisUI
             if (AnalysisComponent != null)
             {
                 double retVal;
-                if (AnalysisComponent.ComponentType == ecv_ComponentType.ecvCTypeAssumption)
+                if (AnalysisComponent.ComponentType == ecv_ComponentType.Assumption)
                 {
                     retVal = ((ICVAssumption)AnalysisComponent).GetValue(CurrentScenario).AsNumber();
                     retVal = CVMath.Round(retVal, ((ICVAssumption)AnalysisComponent).Decimals);
                     return retVal;
                 }
-                else if (AnalysisComponent.ComponentType == ecv_ComponentType.ecvCTypeIndicator)
+                else if (AnalysisComponent.ComponentType == ecv_ComponentType.Indicator)
                 {
                     retVal = ((ICVIndicator)AnalysisComponent).GetValue(CurrentScenario).AsNumber();
                     retVal = CVMath.Round(retVal, ((ICVIndicator)AnalysisComponent).Decimals);
@@ -214,8 +214,8 @@ namespace RenmeLix.AnalysisUI
                 // attached.
                 if (AnalysisComponent != null)
                 {
-                    if (AnalysisComponent.ComponentType == ecv_ComponentType.ecvCTypeAssumption ||
-                        AnalysisComponent.ComponentType == ecv_ComponentType.ecvCTypeIndicator)
+                    if (AnalysisComponent.ComponentType == ecv_ComponentType.Assumption ||
+                        AnalysisComponent.ComponentType == ecv_ComponentType.Indicator)
                     {
                         _dValue = -1;
                     }

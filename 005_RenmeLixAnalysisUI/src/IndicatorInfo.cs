@@ -5,6 +5,8 @@ using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -341,8 +343,8 @@ namespace RenmeLix.AnalysisUI
 
 			try
 			{
-				grdAssumptions.Data = _element.GetLinked(ecv_LinkType.ecv_LinkType_Assume, null, 
-                    ecv_ComponentType.ecv_ComponentType_Analysis).GetComponentList();
+				grdAssumptions.Data = _element.GetLinked(ecv_LinkType.Precedents, null, 
+                    ecv_ComponentType.Assumption).GetComponentList();
 			
 			}
 			catch(Exception e)
@@ -366,8 +368,8 @@ namespace RenmeLix.AnalysisUI
 			// The dialog closes before the assumptions window is shown. ShowAssumptions re-queries
 			// the linked assumptions rather than reusing the grid data.
 			this.Close();
-			_FormsMgr.ShowForm(ecv_Form.ecv_Form_AssumptionControl);
-			((AssumptionControlWindow)_FormsMgr.GetForm(ecv_Form.ecv_Form_AssumptionControl)).ShowAssumptions(_element.GetLinked(ecv_LinkType.ecv_LinkType_Assume, null, ecv_ComponentType.ecv_ComponentType_Analysis).GetComponentList());
+			_FormsMgr.ShowForm(ecv_Form.AssumptionControl);
+			((AssumptionControlWindow)_FormsMgr.GetForm(ecv_Form.AssumptionControl)).ShowAssumptions(_element.GetLinked(ecv_LinkType.Precedents, null, ecv_ComponentType.Assumption).GetComponentList());
 		}	
 
 		private void OnOK()

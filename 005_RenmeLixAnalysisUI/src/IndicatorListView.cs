@@ -1178,7 +1178,7 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
         {
-            if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+            if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 // A new indicator is always appended and shown, even one that was never chosen in
                 // the organize dialog.
@@ -1187,7 +1187,7 @@ namespace RenmeLix.AnalysisUI
                 ShowIndicators();
                 _ignoreBlink = false;
             }
-            else if (e.ComponentType == ecv_ComponentType.ecvScenario)
+            else if (e.ComponentType == ecv_ComponentType.Scenario)
             {
                 // A new scenario is appended whether or not it has DisplayData set, and it goes at
                 // the end rather than at its position in the analysis.
@@ -1201,14 +1201,14 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentChanged(object sender, ComponentEventArgs e)
         {
-            if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+            if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 if (_Indicators.Contains(e.Component))
                 {
                     ShowIndicator(e.Indicator);
                 }
             }
-            else if (e.ComponentType == ecv_ComponentType.ecvScenario)
+            else if (e.ComponentType == ecv_ComponentType.Scenario)
             {
                 ICVScenario scenario = e.Scenario;
                 bool bShow = false;
@@ -1267,7 +1267,7 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
         {
-            if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+            if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 if (_Indicators.Contains(e.Component))
                 {
@@ -1277,7 +1277,7 @@ namespace RenmeLix.AnalysisUI
                     _ignoreBlink = false;
                 }
             }
-            else if (e.ComponentType == ecv_ComponentType.ecvScenario)
+            else if (e.ComponentType == ecv_ComponentType.Scenario)
             {
                 if (_Scenarios.Contains(e.Component))
                 {
@@ -1286,7 +1286,7 @@ namespace RenmeLix.AnalysisUI
                     _Scenarios.Remove(e.Component);
                 }
             }
-            else if (e.ComponentType == ecv_ComponentType.ecvAlert)
+            else if (e.ComponentType == ecv_ComponentType.Alert)
             {
                 bool bChanged = false;
                 foreach (ICVScenario scenario in _Scenarios)
@@ -1307,14 +1307,14 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentRenamed(object sender, ComponentRenamedEventArgs e)
         {
-            if (e.ComponentType == ecv_ComponentType.ecvIndicator)
+            if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 if (_Indicators.Contains(e.Component))
                 {
                     ShowIndicator(e.Indicator);
                 }
             }
-            else if (e.ComponentType == ecv_ComponentType.ecvScenario)
+            else if (e.ComponentType == ecv_ComponentType.Scenario)
             {
                 if (_Scenarios.Contains(e.Component))
                 {
@@ -1422,7 +1422,7 @@ namespace RenmeLix.AnalysisUI
                     {
                         // Inactive alerts are recorded only when they are linked to indicators,
                         // but every active alert is recorded.
-                        if (alert.LinkType == ecv_ComponentType.ecvIndicator)
+                        if (alert.LinkType == ecv_ComponentType.Indicator)
                         {
                             status = stati[alert];
                             if (status == null)
@@ -1467,7 +1467,7 @@ namespace RenmeLix.AnalysisUI
 
         public ecv_Form CVFormType
         {
-            get { return ecv_Form.ecvForm_IndicatorList; }
+            get { return ecv_Form.Indicators; }
         }
 
         public void ParentVisibilityChanged(bool visible)

@@ -8,6 +8,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using ESRI.ArcGIS.Framework;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -463,7 +465,7 @@ namespace RenmeLix.AnalysisUI
             this.BackColor = CVResourceLoader.GetColor("formbg");
 
             // Grid
-            _Grid.DataType = ecv_ComponentType.ecv_CT_Indicator;
+            _Grid.DataType = ecv_ComponentType.Indicator;
             _Grid.MultiSelect = true;
             _Grid.TabStop = true;
             _Grid.TabIndex = 3;
@@ -569,7 +571,7 @@ namespace RenmeLix.AnalysisUI
 					ICVAssumption assumption = Analysis.Assumptions[cboSelectAssumption.Text];
 					if (assumption != null) 
 					{
-						_Grid.FilterLinked(assumption, ecv_LinkType.ecv_LT_Indicator);
+						_Grid.FilterLinked(assumption, ecv_LinkType.Dependents);
 					}
 				}
 				catch {}
@@ -643,7 +645,7 @@ namespace RenmeLix.AnalysisUI
             // is wanted.
             foreach (ICVAssumption assumption in Analysis.Assumptions)
             {
-                if (GUIHelper.HasLinks(assumption, ecv_LinkType.ecv_LT_Indicator, ecv_ComponentType.ecv_CT_Indicator))
+                if (GUIHelper.HasLinks(assumption, ecv_LinkType.Dependents, ecv_ComponentType.Indicator))
                 {
                     if (!_linkedAssumptions.Contains(assumption))
                         _linkedAssumptions.Add(assumption);
@@ -662,7 +664,7 @@ namespace RenmeLix.AnalysisUI
 
             // Every linked item is cast to ICVAssumption; the filter argument asks only for
             // assumption components.
-            foreach (ICVAssumption assumption in indicator.GetLinked(ecv_LinkType.ecv_LT_Indicator, null, ecv_ComponentType.ecv_CT_Assumption))
+            foreach (ICVAssumption assumption in indicator.GetLinked(ecv_LinkType.Dependents, null, ecv_ComponentType.Assumption))
             {
 
                 // The list holds no duplicates; the return value is true only when at least one
@@ -715,11 +717,11 @@ namespace RenmeLix.AnalysisUI
             bool                            bResult         = false;
 
             ArrayList                       arReverse       = null;
-            ICVLinks                        links           = null;
+            CVDependencyList                links           = null;
 
 
             // get our incoming links
-            links           = ind.GetLinked(ecv_LinkType.ecv_LT_Indicator, null);
+            links           = ind.GetLinked(ecv_LinkType.Dependents, null);
             // Any component linked to the indicator turns the plain confirmation into one listing
             // those dependents.
             arReverse       = links.GetComponentList();
@@ -741,16 +743,16 @@ namespace RenmeLix.AnalysisUI
             {
                 MessageBox                         mb                              = new MessageBox();
 
-                mb.AddButton(CVResourceLoader.LoadString("btn_yes"), System.Windows.Forms.DialogResult.Yes, false, false);
+                mb.AddButton(CVResourceLoader.LoadString("btn_yes"), (int)System.Windows.Forms.DialogResult.Yes, false, false);
                 // No is passed the extra true flag; Yes is not.
-                mb.AddButton(CVResourceLoader.LoadString("btn_no"), System.Windows.Forms.DialogResult.No, false, true);
+                mb.AddButton(CVResourceLoader.LoadString("btn_no"), (int)System.Windows.Forms.DialogResult.No, false, true);
                 mb.DetailsCaption = CVResourceLoader.LoadString("str_viewdependencies");
                 mb.Message = CVResourceLoader.CreateString("msg_indicatorhasdependencies", ind.Name);
                 mb.Text = CVResourceLoader.LoadString("title_confirmdelete");
                 mb.Details = sMessage;
                 mb.LeftAlign = true;
                 mb.ForceWidth = 400;
-                bResult           = mb.Display(ind.Analysis.Application.FormsManager.AppWindow) == System.Windows.Forms.DialogResult.Yes;
+                bResult           = mb.Display(ind.Analysis.Application.FormsManager.AppWindow) == (int)System.Windows.Forms.DialogResult.Yes;
             } 
             else 
             {
@@ -1104,11 +1106,11 @@ namespace RenmeLix.AnalysisUI
 			// Cleared on every add so only an indicator added by this very event is matched in
 			// ComponentChanged; any other component type leaves it null.
 			_lastAddedIndicator = null;
-			if(e.ComponentType == ecv_ComponentType.ecv_CT_Category) 
+			if(e.ComponentType == ecv_ComponentType.Category) 
 			{
 				PopulateCategories();
 			} 
-            else if (e.ComponentType == ecv_ComponentType.ecv_CT_Indicator)
+            else if (e.ComponentType == ecv_ComponentType.Indicator)
 			{
                 //Rebuild these lists since we just added an indicator (which might form a new link to an assumption
                 if (AddLinkedAssumptions(e.Indicator))
@@ -1129,9 +1131,9 @@ namespace RenmeLix.AnalysisUI
 				// the list and keeps it in place; ComponentChanged always clears it again.
 				_lastAddedIndicator = e.Component as ICVIndicator;
 			} 
-            else if (e.ComponentType == ecv_ComponentType.ecv_CT_Assumption)
+            else if (e.ComponentType == ecv_ComponentType.Assumption)
             {
-                if (GUIHelper.HasLinks(e.Assumption, ecv_LinkType.ecv_LT_Indicator, ecv_ComponentType.ecv_CT_Indicator))
+                if (GUIHelper.HasLinks(e.Assumption, ecv_LinkType.Dependents, ecv_ComponentType.Indicator))
                 {
                     // Added without a Contains check.
                     _linkedAssumptions.Add(e.Assumption);
@@ -1147,12 +1149,12 @@ namespace RenmeLix.AnalysisUI
 		private void _Analysis_ComponentChanged(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
             _Grid.MaintainSelection = true;
-            if (e.ComponentType == ecv_ComponentType.ecv_CT_Assumption)
+            if (e.ComponentType == ecv_ComponentType.Assumption)
             {
                 // The link check here uses ecv_LT_ULink, while GetLinkedAssumptions and the
                 // ComponentAdded branch use ecv_LT_Indicator, so membership can be decided by two
                 // different link tests.
-                bool bHasLinks = GUIHelper.HasLinks(e.Assumption, ecv_LinkType.ecv_LT_ULink, ecv_ComponentType.ecv_CT_Indicator);
+                bool bHasLinks = GUIHelper.HasLinks(e.Assumption, ecv_LinkType.All, ecv_ComponentType.Indicator);
                 bool bUpdNeeded = false;
                 // The set changes only when link state and membership disagree: linked and missing
                 // is added, unlinked and present is removed; otherwise the drop-down is not
@@ -1180,7 +1182,7 @@ namespace RenmeLix.AnalysisUI
                 // change which indicators FilterLinked matches.
                 Filter();
             }
-            else if (e.ComponentType == ecv_ComponentType.ecv_CT_Indicator)
+            else if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 string sAssumptionName = cboSelectAssumption.SelectedItem.ToString();
                 // Rebuilt from scratch because an edited indicator may have dropped links as well
@@ -1210,7 +1212,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-            if (e.ComponentType == ecv_ComponentType.ecv_CT_Assumption)
+            if (e.ComponentType == ecv_ComponentType.Assumption)
             {
                 if (_linkedAssumptions.Contains(e.Assumption))
                 {
@@ -1229,7 +1231,7 @@ namespace RenmeLix.AnalysisUI
                 Filter();
                 _Grid.MaintainSelection = false;
             } 
-            else if (e.ComponentType == ecv_ComponentType.ecv_CT_Category) 
+            else if (e.ComponentType == ecv_ComponentType.Category) 
 			{
 				// this must be loaded after the current filter. Added SelectedIndex=0 so that the list defaults to "All"
 				// and does not appear to jump randomly (this was especially an issue when the user was attempting to delete the
@@ -1248,11 +1250,11 @@ namespace RenmeLix.AnalysisUI
                 // so "All" stays selected.
                 PopulateCategories();
             }
-            else if (e.ComponentType == ecv_ComponentType.ecv_CT_Indicator)
+            else if (e.ComponentType == ecv_ComponentType.Indicator)
             {
                 // Only indicators with assumption links trigger a rebuild, since only they can
                 // have kept an assumption in the drop-down.
-                if (GUIHelper.HasLinks(e.Indicator, ecv_LinkType.ecv_LT_ULink, ecv_ComponentType.ecv_CT_Assumption))
+                if (GUIHelper.HasLinks(e.Indicator, ecv_LinkType.All, ecv_ComponentType.Assumption))
                 {
                     string sAssumptionName = cboSelectAssumption.SelectedItem.ToString();
                     _linkedAssumptions.Clear();
@@ -1269,7 +1271,7 @@ namespace RenmeLix.AnalysisUI
         private void _Analysis_ComponentRenamed(object sender, RenmeLix.Analysis.ComponentRenamedEventArgs e)
         {
             _Grid.MaintainSelection = true;
-            if (e.ComponentType == ecv_ComponentType.ecv_CT_Assumption)
+            if (e.ComponentType == ecv_ComponentType.Assumption)
             {
                 if (_linkedAssumptions.Contains(e.Assumption))
                 {
@@ -1285,7 +1287,7 @@ namespace RenmeLix.AnalysisUI
 
                 Filter();
             }
-			else if (e.ComponentType == ecv_ComponentType.ecv_CT_Category)
+			else if (e.ComponentType == ecv_ComponentType.Category)
 			{
 				// needed for rename of category (change sort order)
 				PopulateCategories();

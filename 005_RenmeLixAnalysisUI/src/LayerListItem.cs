@@ -53,39 +53,39 @@ namespace RenmeLix.AnalysisUI
                 try
                 {
                     ecv_WorkspaceType type = _layer.SourceProps.WorkspaceProperties.Type;
-                    if (type == ecv_WorkspaceType.ecv_WorkspaceTypeCAD)
+                    if (type == ecv_WorkspaceType.CAD)
                         descrip = CVResourceLoader.LoadString("str_cad");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeCoverage)
+                    else if (type == ecv_WorkspaceType.Coverage)
                         descrip = CVResourceLoader.LoadString("str_coverage");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeInMemory)
+                    else if (type == ecv_WorkspaceType.Unknown)
                         descrip = CVResourceLoader.LoadString("str_ims");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeOLEDB)
+                    else if (type == ecv_WorkspaceType.OLEDB)
                         descrip = CVResourceLoader.LoadString("str_oledb");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypePGDB)
+                    else if (type == ecv_WorkspaceType.PGDB)
                         descrip = CVResourceLoader.LoadString("str_pgdb");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeFileGDB)
+                    else if (type == ecv_WorkspaceType.FileGDB)
                         descrip = CVResourceLoader.LoadString("str_filegdb");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeRaster)
+                    else if (type == ecv_WorkspaceType.Raster)
                         descrip = CVResourceLoader.LoadString("str_raster");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeSDE)
+                    else if (type == ecv_WorkspaceType.SDE)
                         descrip = CVResourceLoader.LoadString("str_sde");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeShapefile)
+                    else if (type == ecv_WorkspaceType.Shapefile)
                         descrip = CVResourceLoader.LoadString("str_shapefile");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeTIN)
+                    else if (type == ecv_WorkspaceType.TIN)
                         descrip = CVResourceLoader.LoadString("str_tin");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeUnknown)
+                    else if (type == ecv_WorkspaceType.Unknown)
                         descrip = CVResourceLoader.LoadString("str_unknown");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeXYTextFile)
+                    else if (type == ecv_WorkspaceType.Text)
                         descrip = CVResourceLoader.LoadString("str_text");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeNetworkAnalysisDataset)
+                    else if (type == ecv_WorkspaceType.NetworkAnalysis)
                         descrip = CVResourceLoader.LoadString("str_networkanalysis");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeMapServer)
+                    else if (type == ecv_WorkspaceType.AGS)
                         descrip = CVResourceLoader.LoadString("str_ags");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeWMS)
+                    else if (type == ecv_WorkspaceType.WMS)
                         descrip = CVResourceLoader.LoadString("str_wms");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeWCS)
+                    else if (type == ecv_WorkspaceType.WCS)
                         descrip = CVResourceLoader.LoadString("str_wcs");
-                    else if (type == ecv_WorkspaceType.ecv_WorkspaceTypeInternetServerLayer)
+                    else if (type == ecv_WorkspaceType.InternetLyr)
                         descrip = CVResourceLoader.LoadString("str_internetLyr");
                     else
                         descrip = CVResourceLoader.LoadString("str_unknown");
@@ -106,34 +106,34 @@ namespace RenmeLix.AnalysisUI
                 {
                     // Feature datasets are split further by geometry type. Every other dataset
                     // type maps to one string, and a failure while reading maps to unknown.
-                    if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeCAD)
+                    if (_layer.SourceType == ecv_DatasetType.CAD)
                         mode = CVResourceLoader.LoadString("str_cad");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeFeature)
+                    else if (_layer.SourceType == ecv_DatasetType.FeatureClass)
                     {
-                        if (_layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeometryTypeMultipoint)
+                        if (_layer.SourceProps.GeometryType == ecv_GeometryType.MultiPoint)
                             mode = CVResourceLoader.LoadString("str_multipoint");
-                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeometryTypePoint)
+                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.Point)
                             mode = CVResourceLoader.LoadString("str_point");
-                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeometryTypePolygon)
+                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.Polygon)
                             mode = CVResourceLoader.LoadString("str_polygon");
-                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.ecv_GeometryTypePolyline)
+                        else if (_layer.SourceProps.GeometryType == ecv_GeometryType.Polyline)
                             mode = CVResourceLoader.LoadString("str_polyline");
                         else
                             mode = CVResourceLoader.LoadString("str_other");
                     }
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeRaster)
+                    else if (_layer.SourceType == ecv_DatasetType.Raster)
                         mode = CVResourceLoader.LoadString("str_raster");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeTable)
+                    else if (_layer.SourceType == ecv_DatasetType.TableClass)
                         mode = CVResourceLoader.LoadString("str_table");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeTIN)
+                    else if (_layer.SourceType == ecv_DatasetType.TIN)
                         mode = CVResourceLoader.LoadString("str_tin");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeUnknown)
+                    else if (_layer.SourceType == ecv_DatasetType.Unknown)
                         mode = CVResourceLoader.LoadString("str_unknown");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeImageService)
+                    else if (_layer.SourceType == ecv_DatasetType.ImageService)
                         mode = CVResourceLoader.LoadString("str_imgservice");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeMapService)
+                    else if (_layer.SourceType == ecv_DatasetType.MapService)
                         mode = CVResourceLoader.LoadString("str_mapservice");
-                    else if (_layer.SourceType == ecv_DatasetType.ecv_DatasetTypeNetworkAnalysis)
+                    else if (_layer.SourceType == ecv_DatasetType.NetworkAnalysisClass)
                         mode = CVResourceLoader.LoadString("str_networkdataset");
                     else
                         mode = CVResourceLoader.LoadString("str_unknown");
@@ -164,13 +164,13 @@ namespace RenmeLix.AnalysisUI
                 // The second argument is Checked, and the same call pattern is used for all three
                 // condition columns.
                 return FormulaExecuteConditions.GetCheckState(FormulaExecuteConditions.GetLayerAttributesConditionStatus(_layer,
-                    ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOndynamicUpdate), CheckState.Checked);
+                    ecv_FormulaExecutionCondition.Automatic), CheckState.Checked);
             }
             set
             {
                 // Setting a condition writes it twice: once to the layer's own defined conditions,
                 // and once through UpdateAttributesFormulaCondition for the attributes.
-                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOndynamicUpdate };
+                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.Automatic };
                 Boolean[] values = { true };
                 // Indeterminate writes nothing. It only makes sure the ignore flag is cleared.
                 if (value == CheckState.Indeterminate) // no need to do anything
@@ -180,12 +180,12 @@ namespace RenmeLix.AnalysisUI
                 }
                 else if (value == CheckState.Checked)
                 {
-                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOndynamicUpdate;
+                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.Automatic;
                     values[0] = true;
                 }
                 else if (value == CheckState.Unchecked)
                 {
-                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOndynamicUpdate;
+                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.Automatic;
                     values[0] = false;
                 }
                 // The flag is raised only around the attribute update. Change notices that the
@@ -201,12 +201,12 @@ namespace RenmeLix.AnalysisUI
             get
             {
                 return FormulaExecuteConditions.GetCheckState(FormulaExecuteConditions.GetLayerAttributesConditionStatus(_layer,
-                    ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnForcedUpdate), CheckState.Checked);
+                    ecv_FormulaExecutionCondition.Forced), CheckState.Checked);
             }
             set
             {
                 // Same write sequence as OnDynamicUpdate, for the forced-update condition.
-                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnForcedUpdate };
+                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.Forced };
                 Boolean[] values = { true };
                 if (value == CheckState.Indeterminate) // no need to do anything
                 {
@@ -215,12 +215,12 @@ namespace RenmeLix.AnalysisUI
                 }
                 else if (value == CheckState.Checked)
                 {
-                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnForcedUpdate;
+                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.Forced;
                     values[0] = true;
                 }
                 else if (value == CheckState.Unchecked)
                 {
-                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnForcedUpdate;
+                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.Forced;
                     values[0] = false;
                 }
                 _ignoreUpdate = true;
@@ -233,12 +233,12 @@ namespace RenmeLix.AnalysisUI
             get
             {
                 return FormulaExecuteConditions.GetCheckState(FormulaExecuteConditions.GetLayerAttributesConditionStatus(_layer,
-                    ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnFormulaChanges), CheckState.Checked);
+                    ecv_FormulaExecutionCondition.FormulaChanged), CheckState.Checked);
             }
             set
             {
                 // Same write sequence as OnDynamicUpdate, for the formula-change condition.
-                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnFormulaChanges };
+                ecv_FormulaExecutionCondition[] conditions = { ecv_FormulaExecutionCondition.FormulaChanged };
                 Boolean[] values = { true };
                 if (value == CheckState.Indeterminate) // no need to do anything
                 {
@@ -247,12 +247,12 @@ namespace RenmeLix.AnalysisUI
                 }
                 else if (value == CheckState.Checked)
                 {
-                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnFormulaChanges;
+                    _layer.DefinedFormulaConditions |= ecv_FormulaExecutionCondition.FormulaChanged;
                     values[0] = true;
                 }
                 else if (value == CheckState.Unchecked)
                 {
-                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_FormulaExecutionConditionOnFormulaChanges;
+                    _layer.DefinedFormulaConditions &= ~ecv_FormulaExecutionCondition.FormulaChanged;
                     values[0] = false;
                 }
                 _ignoreUpdate = true;
@@ -270,9 +270,9 @@ namespace RenmeLix.AnalysisUI
                 {
                     // Only feature, table and CAD sources are counted. Raster, TIN, image service
                     // and map service stay blank, and any other type shows unknown.
-                    if (_layer.SourceProps.Type == ecv_DatasetType.ecv_DatasetTypeFeature ||
-                       _layer.SourceProps.Type == ecv_DatasetType.ecv_DatasetTypeTable ||
-                       _layer.SourceProps.Type == ecv_DatasetType.ecv_DatasetTypeCAD)
+                    if (_layer.SourceProps.Type == ecv_DatasetType.FeatureClass ||
+                       _layer.SourceProps.Type == ecv_DatasetType.TableClass ||
+                       _layer.SourceProps.Type == ecv_DatasetType.CAD)
                     {
                         // this gets a little strange. We don't care if the records are scenario by scenario
                         // so much, we just care if we're above or below 1000, you know.
@@ -288,10 +288,10 @@ namespace RenmeLix.AnalysisUI
                             nums = CVResourceLoader.LoadString("str_unknown");
                     }
                     // raster, tin, and services, do not have records
-                    else if (_layer.SourceProps.Type != ecv_DatasetType.ecv_DatasetTypeRaster &&
-                       _layer.SourceProps.Type != ecv_DatasetType.ecv_DatasetTypeTIN &&
-                        _layer.SourceProps.Type != ecv_DatasetType.ecv_DatasetTypeImageService &&
-                       _layer.SourceProps.Type != ecv_DatasetType.ecv_DatasetTypeMapService)
+                    else if (_layer.SourceProps.Type != ecv_DatasetType.Raster &&
+                       _layer.SourceProps.Type != ecv_DatasetType.TIN &&
+                        _layer.SourceProps.Type != ecv_DatasetType.ImageService &&
+                       _layer.SourceProps.Type != ecv_DatasetType.MapService)
                         nums = CVResourceLoader.LoadString("str_unknown");
                 }
                 catch (Exception)
@@ -319,7 +319,7 @@ namespace RenmeLix.AnalysisUI
                 // layer with no attributes shows no.
                 foreach (ICVAttribute attrib in _layer.Attributes)
                 {
-                    if (attrib.GetLinked(ecv_LinkType.ecv_LinkTypeAttribute, null, ecv_ComponentType.ecv_ComponentTypeAttributeDefinition, true).Count > 0)
+                    if (attrib.GetLinked(ecv_LinkType.Dependents, null, ecv_ComponentType.Attribute, true).Count > 0)
                     {
                         referenced = true;
                         break;

@@ -120,17 +120,17 @@ namespace RenmeLix.AnalysisUI
 				{
 					// Each setter below sets or clears only its own flag bit and leaves the other
 					// execution conditions unchanged.
-					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate) == ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate);
+					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.Automatic) == ecv_FormulaExecutionCondition.Automatic);
 				}
 				set
 				{
 					if(value == true)
 					{
-						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate;
+						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.Automatic;
 					}
 					else
 					{
-						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate;
+						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.Automatic;
 					}
 				}
 			}
@@ -138,17 +138,17 @@ namespace RenmeLix.AnalysisUI
 			{
 				get
 				{
-					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly) == ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly);
+					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.Forced) == ecv_FormulaExecutionCondition.Forced);
 				}
 				set
 				{
 					if(value)
 					{
-						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly;
+						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.Forced;
 					}
 					else
 					{
-						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly;
+						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.Forced;
 					}
 				}
 			}
@@ -156,17 +156,17 @@ namespace RenmeLix.AnalysisUI
 			{
 				get
 				{
-					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnFormulaChanges) == ecv_FormulaExecutionCondition.ecv_OnFormulaChanges);
+					return ((_Indicator.FormulaConditions & ecv_FormulaExecutionCondition.FormulaChanged) == ecv_FormulaExecutionCondition.FormulaChanged);
 				}
 				set
 				{
 					if(value == true)
 					{
-						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnFormulaChanges;
+						_Indicator.FormulaConditions |= ecv_FormulaExecutionCondition.FormulaChanged;
 					}
 					else
 					{
-						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnFormulaChanges;
+						_Indicator.FormulaConditions &= ~ecv_FormulaExecutionCondition.FormulaChanged;
 					}
 				}
 			}
@@ -261,14 +261,14 @@ namespace RenmeLix.AnalysisUI
 					// Blob and geometry branches can only be reached for items made outside
 					// AttributeList, because DisplayAttribute excludes those types; OID and string
 					// are the others it allows.
-					if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeDate)
+					if(_Attribute.FieldProps.DataType == ecv_FieldType.Date)
 					{
 						return CVResourceLoader.LoadString("str_date");
 					}
-					else if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeFloat ||
-						_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeDouble ||
-						_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeShort ||
-						_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeInteger)
+					else if(_Attribute.FieldProps.DataType == ecv_FieldType.Single ||
+						_Attribute.FieldProps.DataType == ecv_FieldType.Double ||
+						_Attribute.FieldProps.DataType == ecv_FieldType.SmallInteger ||
+						_Attribute.FieldProps.DataType == ecv_FieldType.Integer)
 					{
 						// A numeric field flagged as boolean is shown as yes/no instead of a
 						// number.
@@ -278,19 +278,19 @@ namespace RenmeLix.AnalysisUI
 						}
 						return CVResourceLoader.LoadString("str_number");
 					}
-					else if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeOID)
+					else if(_Attribute.FieldProps.DataType == ecv_FieldType.OID)
 					{
 						return CVResourceLoader.LoadString("str_oid");
 					}
-					else if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeBlob)
+					else if(_Attribute.FieldProps.DataType == ecv_FieldType.Blob)
 					{
 						return CVResourceLoader.LoadString("str_blob");
 					}
-					else if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeGeometry)
+					else if(_Attribute.FieldProps.DataType == ecv_FieldType.Geometry)
 					{
 						return CVResourceLoader.LoadString("str_geometry");
 					}
-					else if(_Attribute.FieldProps.DataType == ecv_FieldType.ecv_FieldTypeString)
+					else if(_Attribute.FieldProps.DataType == ecv_FieldType.String)
 					{
 						return CVResourceLoader.LoadString("str_string");
 					}
@@ -368,17 +368,17 @@ namespace RenmeLix.AnalysisUI
 				{
 					// Each setter sets or clears only its own flag bit and leaves the other
 					// execution conditions unchanged.
-					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate) == ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate);
+					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.Automatic) == ecv_FormulaExecutionCondition.Automatic);
 				}
 				set
 				{
 					if(value == true)
 					{
-						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate;
+						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.Automatic;
 					}
 					else
 					{
-						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnDynamicUpdate;
+						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.Automatic;
 					}
 			}
 			}
@@ -386,17 +386,17 @@ namespace RenmeLix.AnalysisUI
 			{
 				get
 				{
-					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly) == ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly);
+					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.Forced) == ecv_FormulaExecutionCondition.Forced);
 				}
 				set
 				{
 					if(value)
 					{
-						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly;
+						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.Forced;
 					}
 					else
 					{
-						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnForcedUpdateOnly;
+						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.Forced;
 							}
 						}
 			}
@@ -404,17 +404,17 @@ namespace RenmeLix.AnalysisUI
 			{
 				get
 				{
-					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.ecv_OnFormulaChanges) == ecv_FormulaExecutionCondition.ecv_OnFormulaChanges);
+					return ((_Attribute.FormulaConditions & ecv_FormulaExecutionCondition.FormulaChanged) == ecv_FormulaExecutionCondition.FormulaChanged);
                 }
 				set
 				{
 					if(value)
 					{
-						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.ecv_OnFormulaChanges;
+						_Attribute.FormulaConditions |= ecv_FormulaExecutionCondition.FormulaChanged;
 					}
 					else
 					{
-						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.ecv_OnFormulaChanges;
+						_Attribute.FormulaConditions &= ~ecv_FormulaExecutionCondition.FormulaChanged;
 				}
 			}
 		}

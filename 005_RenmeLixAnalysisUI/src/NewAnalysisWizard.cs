@@ -13,6 +13,8 @@ using ESRI.ArcGIS.Geoprocessing;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -90,7 +92,7 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private string _sIsAnalysis = CVResourceLoader.LoadString("str_CopyOpenAnalysis");
 		private string _sIsMap = CVResourceLoader.LoadString("str_CopyOpenMxd");
-		private ecv_NewAnalysisMethod _method = ecv_NewAnalysisMethod.ecv_CreateNewEmptyAnalysis;
+		private ecv_NewAnalysisMethod _method = ecv_NewAnalysisMethod.NewBlank;
 		private string _sAnalysisPath;
 		private string _sMapPath;
 		private bool _SaveAs;
@@ -826,7 +828,7 @@ namespace RenmeLix.AnalysisUI
 			// Method, IsAnalysis, Folder and the names must therefore be set before ShowDialog.
 			// For CreateFromCurrent the wizard opens on the properties page, titled "Save Analysis
 			// As".
-			if (_method == ecv_NewAnalysisMethod.ecv_CreateFromCurrent)
+			if (_method == ecv_NewAnalysisMethod.UseCurrentMap)
 			{
 				// The template option is checked first, so W2CoordControls enables the copy
 				// options before one of them is checked.
@@ -838,18 +840,18 @@ namespace RenmeLix.AnalysisUI
 				this.Text = "Save Analysis As";
 				this._SaveAs = true;
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateNewEmptyAnalysis)
+			else if (_method == ecv_NewAnalysisMethod.NewBlank)
 			{
 				this.rdoW2CreateNew.Checked = true;
 				this.rdoW2CreateNew.Focus();
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateFromAnalysis)
+			else if (_method == ecv_NewAnalysisMethod.CopyFromAnalysis)
 			{
 				this.rdoCreateFromTemplate.Checked = true;
 				this.rdoW2CopyAnalysis.Checked = true;
 				this.rdoW2CopyAnalysis.Focus();
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateFromMapDoc)
+			else if (_method == ecv_NewAnalysisMethod.CopyFromMapDoc)
 			{
 				this.rdoCreateFromTemplate.Checked = true;
 				this.rdoW2CopyMapDoc.Checked = true;
@@ -879,7 +881,7 @@ namespace RenmeLix.AnalysisUI
 
 		public new DialogResult ShowDialog(System.Windows.Forms.IWin32Window owner)
 		{
-			if (_method == ecv_NewAnalysisMethod.ecv_CreateFromCurrent)
+			if (_method == ecv_NewAnalysisMethod.UseCurrentMap)
 			{
 				this.rdoCreateFromTemplate.Checked = true;
 				this.rdoW2UseCurrent.Checked = true;
@@ -889,18 +891,18 @@ namespace RenmeLix.AnalysisUI
 				this.Text = "Save Analysis As";
 				this._SaveAs = true;
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateNewEmptyAnalysis)
+			else if (_method == ecv_NewAnalysisMethod.NewBlank)
 			{
 				this.rdoW2CreateNew.Checked = true;
 				this.rdoW2CreateNew.Focus();
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateFromAnalysis)
+			else if (_method == ecv_NewAnalysisMethod.CopyFromAnalysis)
 			{
 				this.rdoCreateFromTemplate.Checked = true;
 				this.rdoW2CopyAnalysis.Checked = true;
 				this.rdoW2CopyAnalysis.Focus();
 			}
-			else if (_method == ecv_NewAnalysisMethod.ecv_CreateFromMapDoc)
+			else if (_method == ecv_NewAnalysisMethod.CopyFromMapDoc)
 			{
 				this.rdoCreateFromTemplate.Checked = true;
 				this.rdoW2CopyMapDoc.Checked = true;
@@ -1101,7 +1103,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				folder = Sequencer.GetDefaultAnalysisFolder();
 			}
-			folder = FolderBrowser.Browse(this, folder, RenmeLix.BasicUI.ecv_FolderBrowserMode.ecv_FolderModeChooseAnalysis);
+			folder = FolderBrowser.Browse(this, folder, RenmeLix.BasicUI.ecv_FolderBrowserMode.Analyses);
 			if (folder != null)
 			{
 				txtW2AnalysisPath.Text = folder;
@@ -1140,7 +1142,7 @@ namespace RenmeLix.AnalysisUI
 			folder = txtW3Folder.Text;
 			// The browser starts at the current folder text. Null means cancelled, and the text is
 			// kept.
-			folder = FolderBrowser.Browse(this, folder, RenmeLix.BasicUI.ecv_FolderBrowserMode.ecv_FolderModeCreateAnalysis);
+			folder = FolderBrowser.Browse(this, folder, RenmeLix.BasicUI.ecv_FolderBrowserMode.WritableNonAnalysisFolders);
 			if (folder != null)
 			{
 				txtW3Folder.Text = folder;
@@ -1392,22 +1394,22 @@ namespace RenmeLix.AnalysisUI
 
 			if (rdoW2CreateNew.Checked == true)
 			{
-				_method = ecv_NewAnalysisMethod.ecv_CreateNewEmptyAnalysis;
+				_method = ecv_NewAnalysisMethod.NewBlank;
 			}
 			else if (rdoW2UseCurrent.Checked == true && rdoW2UseCurrent.Enabled == true)
 			{
-				_method = ecv_NewAnalysisMethod.ecv_CreateFromCurrent;
+				_method = ecv_NewAnalysisMethod.UseCurrentMap;
 			}
 			else if (rdoW2CopyAnalysis.Checked == true && rdoW2CopyAnalysis.Enabled == true)
 			{
-				_method = ecv_NewAnalysisMethod.ecv_CreateFromAnalysis;
+				_method = ecv_NewAnalysisMethod.CopyFromAnalysis;
 				// A path is stored only for the method that uses it. AnalysisPath and MapPath
 				// otherwise keep whatever they held before.
 				_sAnalysisPath = txtW2AnalysisPath.Text;
 			}
 			else if (rdoW2CopyMapDoc.Checked == true && rdoW2CopyMapDoc.Enabled == true)
 			{
-				_method = ecv_NewAnalysisMethod.ecv_CreateFromMapDoc;
+				_method = ecv_NewAnalysisMethod.CopyFromMapDoc;
 				_sMapPath = txtW2MapDocPath.Text;
 			}
 			//finally

@@ -656,9 +656,9 @@ namespace RenmeLix.AnalysisUI
                         rpt = analysis.Reports[info.Name];
                         // Only breakdown charts, general charts and paragraph reports can be
                         // edited.
-                        if (rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ecv_ReportType_BreakdownChart ||
-                            rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ecv_ReportType_GeneralChart ||
-                            rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ecv_ReportType_Paragraph)
+                        if (rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ScenarioDetail ||
+                            rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ScenarioDetail ||
+                            rpt.ReportType == RenmeLix.Analysis.ecv_ReportType.ScenarioDetail)
                             this.mnuEditReport.Enabled = true;
                         else
                             this.mnuEditReport.Enabled = false;
@@ -921,7 +921,7 @@ namespace RenmeLix.AnalysisUI
         {
             // Only report components trigger a refresh, but webshots are collected again too
             // because both share one panel.
-            if (e.ComponentType == RenmeLix.Analysis.ecv_ComponentType.ecv_ComponentType_Report)
+            if (e.ComponentType == RenmeLix.Analysis.ecv_ComponentType.Report)
             {
                 this.CollectReports();
                 this.CollectWebShots();
@@ -931,7 +931,7 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
         {
-            if (e.ComponentType == RenmeLix.Analysis.ecv_ComponentType.ecv_ComponentType_Report)
+            if (e.ComponentType == RenmeLix.Analysis.ecv_ComponentType.Report)
             {
                 this.CollectReports();
                 this.CollectWebShots();

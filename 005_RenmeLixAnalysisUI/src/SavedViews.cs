@@ -7,6 +7,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using System.Collections.Specialized;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {

@@ -324,7 +324,7 @@ namespace RenmeLix.AnalysisUI
 			this.BackColor = CVResourceLoader.GetColor("formbg");
 			
 			//Grid..
-			this._Grid.DataType=ecv_ComponentType.ecv_COMP_SCENARIO;
+			this._Grid.DataType=ecv_ComponentType.Scenario;
 			this._Grid.MultiSelect=false;
 			this._Grid.TabStop=true;
 			this._Grid.TabIndex=0;
@@ -622,28 +622,28 @@ namespace RenmeLix.AnalysisUI
 
 		private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMP_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				this._Grid.AddDataItem(e.Component);
 			}
 		}
 		private void _Analysis_ComponentChanged(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMP_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				this._Grid.UpdateComponent(e.Component);
 			}
 		}	
 		private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMP_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				this._Grid.RemoveDataItem(e.Component);
 			}
 		}
 		private void _Analysis_ComponentRenamed(object sender, ComponentRenamedEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecv_COMP_SCENARIO)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				this._Grid.UpdateComponent(e.Component);
 			}

@@ -350,7 +350,7 @@ namespace RenmeLix.AnalysisUI
                     oAssumption = Analysis.Assumptions[cboSelectAssumption.Text];
                 if (null != oAssumption)
                 {
-                    _Grid.FilterLinked(oAssumption, ecv_LinkType.ecv_TwoWayLink);
+                    _Grid.FilterLinked(oAssumption, ecv_LinkType.All);
                 }
             }
             if (cboSelectIndicator.SelectedIndex > 0)
@@ -359,7 +359,7 @@ namespace RenmeLix.AnalysisUI
                     oIndicator = Analysis.Indicators[cboSelectIndicator.Text];
                 if (null != oIndicator)
                 {
-                    _Grid.FilterLinked(oIndicator, ecv_LinkType.ecv_TwoWayLink);
+                    _Grid.FilterLinked(oIndicator, ecv_LinkType.All);
                 }
             }
         }
@@ -496,14 +496,14 @@ namespace RenmeLix.AnalysisUI
         {
             // The analysis raises these events for every component type; only charts are shown in
             // this grid.
-            if (RenmeLix.Analysis.ecv_ComponentType.ecv_COMPONENT_TYPE_CHART == e.ComponentType)
+            if (RenmeLix.Analysis.ecv_ComponentType.Chart == e.ComponentType)
             {
                 _Grid.AddDataItem(e.Component);
             }
         }
         private void _Analysis_ComponentChanged(object sender, RenmeLix.Analysis.ComponentEventArgs e)
         {
-            if (RenmeLix.Analysis.ecv_ComponentType.ecv_COMPONENT_TYPE_CHART == e.ComponentType)
+            if (RenmeLix.Analysis.ecv_ComponentType.Chart == e.ComponentType)
             {
                 // Rows are matched by name, so a chart whose contents change keeps its row.
                 _Grid.UpdateDataItem(e.Component.Name, e.Component);
@@ -511,14 +511,14 @@ namespace RenmeLix.AnalysisUI
         }
         private void _Analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
         {
-            if (RenmeLix.Analysis.ecv_ComponentType.ecv_COMPONENT_TYPE_CHART == e.ComponentType)
+            if (RenmeLix.Analysis.ecv_ComponentType.Chart == e.ComponentType)
             {
                 _Grid.RemoveDataItem(e.Component.Name);
             }
         }
         private void _Analysis_ComponentRenamed(object sender, RenmeLix.Analysis.ComponentRenamedEventArgs e)
         {
-            if (RenmeLix.Analysis.ecv_ComponentType.ecv_COMPONENT_TYPE_CHART == e.ComponentType)
+            if (RenmeLix.Analysis.ecv_ComponentType.Chart == e.ComponentType)
             {
                 // The renamed component is passed under its current Name, so the grid has to find
                 // the row by the object or by the new name.

@@ -7,6 +7,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using ESRI.ArcGIS.Framework;
 using ESRI.ArcGIS.Geometry;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -109,7 +111,7 @@ namespace RenmeLix.AnalysisUI
 								sPath = FolderBrowser.Browse(
 									extension.FormsManager.AppWindow,
 									sPath,
-									ecv_FolderBrowserMode.OpenSpecificFile);
+									ecv_FolderBrowserMode.Analyses);
 								if (sPath != null) 
 								{
 									Cursor.Current = Cursors.WaitCursor;
@@ -164,11 +166,11 @@ namespace RenmeLix.AnalysisUI
 					// SaveAnalysisAs always ends with Yes; NewAnalysisWizard takes whatever
 					// ResolveChanges returns, so the prior analysis is saved or discarded before
 					// the new one is created.
-					ecv_SaveAnalysis eSaveMode = ecv_SaveAnalysis.No;
+					ecv_SaveAnalysis eSaveMode = ecv_SaveAnalysis.NoState;
 					if (entryPt == CVUserEntryPoint.NewAnalysisWizard) 
 					{
 						eSaveMode = extension.ResolveChanges();
-						if (eSaveMode == ecv_SaveAnalysis.CommandCanceled) 
+						if (eSaveMode == ecv_SaveAnalysis.Cancel) 
 						{
 							// The user hit cancel -- cancel the whole New
 							// Analysis process.
@@ -179,7 +181,7 @@ namespace RenmeLix.AnalysisUI
 					{
 						if (extension.EditorEvents != null)
 						{
-							eSaveMode = ecv_SaveAnalysis.Yes;
+							eSaveMode = ecv_SaveAnalysis.Saved;
 
 							// if someone was editing cv features, stop
 							if (extension.EditorEvents.IsEditingCVWksp)
@@ -189,14 +191,14 @@ namespace RenmeLix.AnalysisUI
 								// and cancelling there aborts the whole save.
 								analysis.Document.StopEditing();
 							} 
-							else if (extension.ResolveEdits() == ecv_SaveAnalysis.CommandCanceled)
+							else if (extension.ResolveEdits() == ecv_SaveAnalysis.Cancel)
 							{
 								return DialogResult.Cancel;
 							}
 						} 
 						else
 						{
-							eSaveMode = ecv_SaveAnalysis.Yes;
+							eSaveMode = ecv_SaveAnalysis.Saved;
 						}
 					}
 
@@ -225,11 +227,11 @@ namespace RenmeLix.AnalysisUI
 
 					if (entryPt == CVUserEntryPoint.SaveAnalysisAs) 
 					{
-						dlg.Method = ecv_NewAnalysisMethod.AnalysisAs;
+						dlg.Method = ecv_NewAnalysisMethod.UseCurrentMap;
 					} 
 					else 
 					{
-						dlg.Method = ecv_NewAnalysisMethod.EmptyScratchAnalysis;
+						dlg.Method = ecv_NewAnalysisMethod.NewBlank;
 					}
 
 					DialogResult result = dlg.ShowDialog(extension.FormsManager.AppWindow);
@@ -254,19 +256,19 @@ namespace RenmeLix.AnalysisUI
 						string sCopyfromAnalysis = null;
 						// Only AnotherAnalysis and StandardMap supply a source path; the other two
 						// methods pass an empty string, and any other method leaves it null.
-						if (dlg.Method == ecv_NewAnalysisMethod.AnalysisAs) 
+						if (dlg.Method == ecv_NewAnalysisMethod.UseCurrentMap) 
 						{
 							sCopyfromAnalysis = "";
 						} 
-						else if (dlg.Method == ecv_NewAnalysisMethod.EmptyScratchAnalysis) 
+						else if (dlg.Method == ecv_NewAnalysisMethod.NewBlank) 
 						{
 							sCopyfromAnalysis = "";
 						} 
-						else if (dlg.Method == ecv_NewAnalysisMethod.AnotherAnalysis) 
+						else if (dlg.Method == ecv_NewAnalysisMethod.CopyFromAnalysis) 
 						{
 							sCopyfromAnalysis = dlg.AnalysisPath;
 						} 
-						else if (dlg.Method == ecv_NewAnalysisMethod.StandardMap) 
+						else if (dlg.Method == ecv_NewAnalysisMethod.CopyFromMapDoc) 
 						{
 							sCopyfromAnalysis = dlg.MapPath;
 						}

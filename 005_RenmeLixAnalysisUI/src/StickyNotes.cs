@@ -10,6 +10,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using System.IO;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -641,7 +643,7 @@ namespace RenmeLix.AnalysisUI
 
 		public ecv_Form CVFormType
 		{
-			get { return ecv_Form.Form_ProductTemplates; }
+			get { return ecv_Form.StickyNotes; }
 		}
 
 		public void ParentVisibilityChanged(bool visible)

@@ -98,12 +98,12 @@ namespace RenmeLix.AnalysisUI
 
             string fmlaValue = _uniqueVals[valueIndex].ToString();
             //format date or string values appropriately
-            if (_subsetAttribute.DataType == ecv_FieldType.ecv_Date)
+            if (_subsetAttribute.DataType == ecv_FieldType.Date)
             {
                 fmlaValue = Convert.ToDateTime(_uniqueVals[valueIndex]).ToString();
                 fmlaValue = "\"" + fmlaValue + "\"";
             }
-            else if (_subsetAttribute.DataType == ecv_FieldType.ecv_String)
+            else if (_subsetAttribute.DataType == ecv_FieldType.String)
                 fmlaValue = "\"" + fmlaValue + "\"";
 
             string indicatorWhereFmla = " [Attribute: " + _subsetAttribute.Layer.Name + ": " + _subsetAttribute.Name + " ] = " + fmlaValue;

@@ -95,31 +95,31 @@ Public Class TSFindObject
             .Items.Add("All Analysis Components")
             ' Index 0 means all types. GetObjects checks SelectedIndex > 0 and never reads this
             ' entry.
-            _ComponentTypes.Add(ecv_ComponentType.ctUndefined)
+            _ComponentTypes.Add(ecv_ComponentType.All)
 
             'Alerts
             .Items.Add("Alerts")
-            _ComponentTypes.Add(ecv_ComponentType.ctAlert)
+            _ComponentTypes.Add(ecv_ComponentType.Alert)
 
             'Assumptions
             .Items.Add("Assumptions")
-            _ComponentTypes.Add(ecv_ComponentType.ctAssumption)
+            _ComponentTypes.Add(ecv_ComponentType.Assumption)
 
             'Attributes
             .Items.Add("Attributes")
-            _ComponentTypes.Add(ecv_ComponentType.ctAttribute)
+            _ComponentTypes.Add(ecv_ComponentType.Attribute)
 
             'Charts
             .Items.Add("Charts")
-            _ComponentTypes.Add(ecv_ComponentType.ctChart)
+            _ComponentTypes.Add(ecv_ComponentType.Chart)
 
             'Layers
             .Items.Add("Layers")
-            _ComponentTypes.Add(ecv_ComponentType.ctLayer)
+            _ComponentTypes.Add(ecv_ComponentType.Layer)
 
             'Indicators
             .Items.Add("Indicators")
-            _ComponentTypes.Add(ecv_ComponentType.ctIndicator)
+            _ComponentTypes.Add(ecv_ComponentType.Indicator)
 
             'Select the first item, to be "generic".
             .SelectedIndex = 0
@@ -196,21 +196,21 @@ Public Class TSFindObject
             eFindType = _ComponentTypes(cboType.SelectedIndex)
 
             Select Case eFindType
-                Case ecv_ComponentType.ctAlert
+                Case ecv_ComponentType.Alert
                     oList = New ArrayList(_Analysis.Alerts)
-                Case ecv_ComponentType.ctAssumption
+                Case ecv_ComponentType.Assumption
                     oList = New ArrayList(_Analysis.Assumptions)
-                Case ecv_ComponentType.ctAttribute
+                Case ecv_ComponentType.Attribute
                     If cboLayer.SelectedIndex > 0 Then
                         oList = New ArrayList(_Analysis.Layers(cboLayer.Text).Attributes)
                     Else
                         oList = New ArrayList(_Analysis.Attributes)
                     End If
-                Case ecv_ComponentType.ctChart
+                Case ecv_ComponentType.Chart
                     oList = New ArrayList(_Analysis.Charts)
-                Case ecv_ComponentType.ctIndicator
+                Case ecv_ComponentType.Indicator
                     oList = New ArrayList(_Analysis.Indicators)
-                Case ecv_ComponentType.ctLayer
+                Case ecv_ComponentType.Layer
                     oList = New ArrayList(_Analysis.Layers)
             End Select
 

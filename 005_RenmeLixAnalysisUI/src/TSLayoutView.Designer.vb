@@ -164,10 +164,10 @@ Partial Class TSLayoutView
         Me.TSEditor.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                     Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.TSEditor.DisplayFlags = RenmeLix.Analysis.ecv_GraphDisplayFlags.None
+        Me.TSEditor.DisplayFlags = RenmeLix.AnalysisUI.ecv_GraphDisplayFlags.None
         Me.TSEditor.Location = New System.Drawing.Point(0, 50)
         Me.TSEditor.Name = "TSEditor"
-        Me.TSEditor.NodeViewMode = RenmeLix.Analysis.ecv_GraphNodeViewMode.Auto
+        Me.TSEditor.NodeViewMode = RenmeLix.AnalysisUI.ecv_GraphNodeViewMode.Auto
         Me.TSEditor.ShowLegend = False
         Me.TSEditor.Size = New System.Drawing.Size(674, 448)
         Me.TSEditor.Smooth = True

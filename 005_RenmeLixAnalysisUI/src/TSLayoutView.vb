@@ -519,7 +519,7 @@ Public Class TSLayoutView
         Try
             ' The link filter is reset so later In and Out steps follow all links. A distance of 1
             ' shows the component's direct neighbours.
-            _SelectionRelation = ecv_LinkType.None
+            _SelectionRelation = ecv_LinkType.All
             TSEditor.FeatureObject(_Selection, 1)
             TSEditor.DoLayout(TSLayoutStyle.GS_FLOWCHART)
             TSEditor.ZoomToCurrentGraph()
@@ -560,10 +560,10 @@ Public Class TSLayoutView
 
     Private Sub mnuPrecedents_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPrecedents.Click
         Try
-            _SelectionRelation = ecv_LinkType.InputTo
+            _SelectionRelation = ecv_LinkType.Precedents
             ' A distance of -1 is the same value that LayoutAnalysis uses to show the whole
             ' analysis.
-            TSEditor.FeatureObject(_Selection, -1, ecv_LinkType.InputTo)
+            TSEditor.FeatureObject(_Selection, -1, ecv_LinkType.Precedents)
             TSEditor.DoLayout(TSLayoutStyle.GS_FLOWCHART)
             TSEditor.ZoomToCurrentGraph()
             SetupMagnifier()
@@ -573,8 +573,8 @@ Public Class TSLayoutView
 
     Private Sub mnuDependents_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDependents.Click
         Try
-            _SelectionRelation = ecv_LinkType.OutputTo
-            TSEditor.FeatureObject(_Selection, -1, ecv_LinkType.OutputTo)
+            _SelectionRelation = ecv_LinkType.Dependents
+            TSEditor.FeatureObject(_Selection, -1, ecv_LinkType.Dependents)
             TSEditor.DoLayout(TSLayoutStyle.GS_FLOWCHART)
             TSEditor.ZoomToCurrentGraph()
             SetupMagnifier()
@@ -596,7 +596,7 @@ Public Class TSLayoutView
 
             fd = New CVChartWindow(_FormsMgr)
 
-            ctlChart.ChartMode = ecv_ChartMode.ReadOnly
+            ctlChart.ChartMode = ecv_ChartMode.AllByScenario
 
             CType(fd, CVChartWindow).ChartControl = ctlChart
         End If

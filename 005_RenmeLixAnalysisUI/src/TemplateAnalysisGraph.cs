@@ -79,7 +79,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.OutLinks)
 			{
-				if ((type==ecv_ComponentType.ecv_ComponentType_Any)||(node2.Component.ComponentType == ecv_ComponentType.ecv_ComponentType_Alert))
+				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == ecv_ComponentType.Alert))
 				{
 					if (!dependents.Contains(node2))
 						dependents.Add(node2);
@@ -114,7 +114,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.InLinks)
 			{
-				if ((type==ecv_ComponentType.ecv_ComponentType_Any)||(node2.Component.ComponentType == ecv_ComponentType.ecv_ComponentType_Alert))
+				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == ecv_ComponentType.Alert))
 				{
 					if (!precedents.Contains(node2))
 						precedents.Add(node2);
@@ -163,7 +163,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.ChildNodes)
 			{
-				if ((type==ecv_ComponentType.ecv_ComponentType_Any)||(node2.ComponentType == type))
+				if ((type==ecv_ComponentType.All)||(node2.ComponentType == type))
 				{
 					if (!children.Contains(node2))
 						children.Add(node2);
@@ -184,7 +184,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.CatChildNodes)
 			{
-				if ((type==ecv_ComponentType.ecv_ComponentType_Any)||(node2.ComponentType == type))
+				if ((type==ecv_ComponentType.All)||(node2.ComponentType == type))
 				{
 					if (!children.Contains(node2))
 						children.Add(node2);
@@ -203,7 +203,7 @@ namespace RenmeLix.AnalysisUI
 			TemplateGraphNode node=null;
 			TemplateGraphNode foundNode=null;
 
-			if ((type== ecv_ComponentType.ecv_ComponentType_Any)&&(category==null))
+			if ((type== ecv_ComponentType.All)&&(category==null))
 				return _BaseNode;
 
 			// find appropriate node in the tree
@@ -227,6 +227,11 @@ namespace RenmeLix.AnalysisUI
 			}
 
 			return node;
+		}
+
+		public TemplateGraphNode GetNode(ecv_ComponentType type)
+		{
+			return GetNode(type, null);
 		}
 
 		public TemplateGraphNode GetNode(TemplateNode treenode)
@@ -265,7 +270,7 @@ namespace RenmeLix.AnalysisUI
 				}
 			}
 
-			else if ((category!=null)&&(comp.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer))
+			else if ((category!=null)&&(comp.ComponentType == ecv_ComponentType.Layer))
 			{
 				// A layer with a category resolves to that category's group under the layer's
 				// normal node.
@@ -286,8 +291,8 @@ namespace RenmeLix.AnalysisUI
 				}
 			
 				// Theme fields have no node, so they resolve to their layer's node.
-				if ((comp.ComponentType==ecv_ComponentType.ecv_ComponentType_Attribute)&&
-					(((ICVAttribute) comp).DataType==ecv_FieldType.ecv_FieldType_LayerThemeField))
+				if ((comp.ComponentType==ecv_ComponentType.Attribute)&&
+					(((ICVAttribute) comp).DataType==ecv_FieldType.Geometry))
 				{
 					// theme fields will not be represented as nodes,
 					// find the layer instead
@@ -320,7 +325,7 @@ namespace RenmeLix.AnalysisUI
 				return GetNode(comp);
 			else if (comp==null)
 				return GetCatNode(category);
-			else if (comp.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+			else if (comp.ComponentType == ecv_ComponentType.Layer)
 			{
 				foreach (TemplateGraphNode node2 in _BaseNode.CatChildNodes)
 				{
@@ -328,7 +333,7 @@ namespace RenmeLix.AnalysisUI
 					{
 						foreach (TemplateGraphNode node in node2.CatChildNodes)
 						{
-							if (node.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+							if (node.ComponentType == ecv_ComponentType.Layer)
 							{
 								foreach (TemplateGraphNode node3 in node.CatChildNodes)
 								{
@@ -340,7 +345,7 @@ namespace RenmeLix.AnalysisUI
 					}
 				}
 			}
-			else if (comp.ComponentType == ecv_ComponentType.ecv_ComponentType_Category)
+			else if (comp.ComponentType == ecv_ComponentType.Category)
 			{
 				foreach (TemplateGraphNode node2 in _BaseNode.CatChildNodes)
 				{
@@ -383,7 +388,7 @@ namespace RenmeLix.AnalysisUI
 				{
 					foreach (TemplateGraphNode node in node2.CatChildNodes)
 					{
-						if (node.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+						if (node.ComponentType == ecv_ComponentType.Layer)
 						{
 							foreach (TemplateGraphNode node3 in node.CatChildNodes)
 							{
@@ -426,15 +431,15 @@ namespace RenmeLix.AnalysisUI
 
 			// set the independent nodes
 			if (flag == ecv_TemplateItemCreateFlag.DontCreate)
-				Intersect(relatedNodes, GetDependents(node, ecv_ComponentType.ecv_ComponentType_Any));
+				Intersect(relatedNodes, GetDependents(node, ecv_ComponentType.All));
 			else
-				Intersect(relatedNodes, GetPrecedents(node, ecv_ComponentType.ecv_ComponentType_Any));
+				Intersect(relatedNodes, GetPrecedents(node, ecv_ComponentType.All));
 
 			// set the descendents
 			if (flag != ecv_TemplateItemCreateFlag.Partial)
 			{
 				// Descendants are taken from the tree the user is acting in.
-				descendentNodes=GetChildren(node, ecv_ComponentType.ecv_ComponentType_Any, tree);
+				descendentNodes=GetChildren(node, ecv_ComponentType.All, tree);
 				foreach (TemplateGraphNode descendent in descendentNodes)
 				{
 					descendent.CreateFlag = flag;
@@ -456,21 +461,21 @@ namespace RenmeLix.AnalysisUI
 					
 					// for categories, need to also process their layer children
 					if (descendent.Component != null)
-						if (descendent.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+						if (descendent.ComponentType == ecv_ComponentType.Layer)
 							SetLayerFlag(descendent, flag, tree);
 
 					// need to process independent nodes of the descendents
 					// descendents in normal tree will be processed by default
 					// want to make sure the category tree attributes are processed, though
 					if (flag == ecv_TemplateItemCreateFlag.DontCreate)
-						Intersect(relatedNodes, GetDependents(descendent, ecv_ComponentType.ecv_ComponentType_Any));
+						Intersect(relatedNodes, GetDependents(descendent, ecv_ComponentType.All));
 					else
-						Intersect(relatedNodes, GetPrecedents(descendent, ecv_ComponentType.ecv_ComponentType_Any));
+						Intersect(relatedNodes, GetPrecedents(descendent, ecv_ComponentType.All));
 				}
 			}
 
 			// process layers if this is a layer node
-			if ((node.Component!=null)&&(node.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer))
+			if ((node.Component!=null)&&(node.ComponentType == ecv_ComponentType.Layer))
 			{
 				// for categories, components may appear multiple times in the category hierarchy
 				// need to check whether components occur in any category, only change create flag for
@@ -576,7 +581,7 @@ namespace RenmeLix.AnalysisUI
 					node.CreateFlag=ecv_TemplateItemCreateFlag.Create;
 				else if (childCount > 0)
 					node.CreateFlag=ecv_TemplateItemCreateFlag.Partial;
-				else if ((node.Component != null) && (node.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer))
+				else if ((node.Component != null) && (node.ComponentType == ecv_ComponentType.Layer))
 				{
 					if (node.CreateFlag != ecv_TemplateItemCreateFlag.DontCreate)
 						node.CreateFlag = ecv_TemplateItemCreateFlag.Partial;
@@ -605,7 +610,7 @@ namespace RenmeLix.AnalysisUI
 
 			if (align is string && (Convert.ToString(align)=="")) align = null;
 
-			if (node.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+			if (node.ComponentType == ecv_ComponentType.Layer)
 			{
 				layerNode = GetNode(node.Component);
 				layerNodes = GetLayerNodes((ICVLayer) node.Component, ecv_TemplateGraphTreeType.Category);
@@ -623,7 +628,7 @@ namespace RenmeLix.AnalysisUI
 				// counts as aligned when categories are recalculated.
 				if (align == null)
 				{
-					foreach (TemplateGraphNode node1 in GetChildren(layerNode, ecv_ComponentType.ecv_ComponentType_Attribute))
+					foreach (TemplateGraphNode node1 in GetChildren(layerNode, ecv_ComponentType.Attribute))
 					{
 						node1.AlignObject = "";
 						node1.IsAligned = true;
@@ -642,9 +647,9 @@ namespace RenmeLix.AnalysisUI
 			// field becomes Create.
 			if (!layerNode.ToBeCreated)
 			{
-				if (layerNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+				if (layerNode.ComponentType == ecv_ComponentType.Layer)
 					SetFlag(layerNode, ecv_TemplateItemCreateFlag.Partial, ecv_TemplateGraphTreeType.Normal);
-				else if (layerNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Attribute)
+				else if (layerNode.ComponentType == ecv_ComponentType.Attribute)
 					SetFlag(layerNode, ecv_TemplateItemCreateFlag.Create, ecv_TemplateGraphTreeType.Normal);
 					
 			}
@@ -668,11 +673,11 @@ namespace RenmeLix.AnalysisUI
 			int alignedChildCount = 0;
 
 			// only process categories
-			if (node.ComponentType == ecv_ComponentType.ecv_ComponentType_Category)
+			if (node.ComponentType == ecv_ComponentType.Category)
 			{
 				foreach (TemplateGraphNode childNode in node.ChildNodes)
 				{
-					if ((childNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Attribute)||(childNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer))
+					if ((childNode.ComponentType == ecv_ComponentType.Attribute)||(childNode.ComponentType == ecv_ComponentType.Layer))
 					{
 						childCount++;
 						if (childNode.IsAligned)
@@ -681,7 +686,7 @@ namespace RenmeLix.AnalysisUI
 				}
 				foreach (TemplateGraphNode childNode in node.CatChildNodes)
 				{
-					if ((childNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Attribute)||(childNode.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer))
+					if ((childNode.ComponentType == ecv_ComponentType.Attribute)||(childNode.ComponentType == ecv_ComponentType.Layer))
 					{
 						childCount++;
 						if (childNode.IsAligned)
@@ -763,7 +768,7 @@ namespace RenmeLix.AnalysisUI
 			ICVAttribute nodeAttr=null;
 			string field=null;
 
-			if ((node.ComponentType != ecv_ComponentType.ecv_ComponentType_Layer) ||
+			if ((node.ComponentType != ecv_ComponentType.Layer) ||
 				(node.Component == null))
 				return;
 
@@ -838,25 +843,25 @@ namespace RenmeLix.AnalysisUI
 		{
 			ArrayList datatypes = new ArrayList();
 
-			if ((type==ecv_FieldType.ecv_FieldType_String)||
-				(type==ecv_FieldType.ecv_FieldType_Integer)||
-				(type==ecv_FieldType.ecv_FieldType_Double)||
-				(type==ecv_FieldType.ecv_FieldType_Unknown))
+			if ((type==ecv_FieldType.String)||
+				(type==ecv_FieldType.Integer)||
+				(type==ecv_FieldType.Double)||
+				(type==ecv_FieldType.Single))
 			{
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble);
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger);
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSingle);
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSmallInteger);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_Blob)
+			else if (type==ecv_FieldType.Blob)
 			{
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDate);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_Date)
+			else if (type==ecv_FieldType.Date)
 			{
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_LayerAttachment)
+			else if (type==ecv_FieldType.OID)
 			{
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeOID);
 			}
@@ -872,27 +877,27 @@ namespace RenmeLix.AnalysisUI
 		{
 			ArrayList datatypes = new ArrayList();
 
-			if ((type==ecv_FieldType.ecv_FieldType_String)||
-				(type==ecv_FieldType.ecv_FieldType_Integer)||
-				(type==ecv_FieldType.ecv_FieldType_Double)||
-				(type==ecv_FieldType.ecv_FieldType_Unknown))
+			if ((type==ecv_FieldType.String)||
+				(type==ecv_FieldType.Integer)||
+				(type==ecv_FieldType.Double)||
+				(type==ecv_FieldType.Single))
 			{
-				datatypes.Add(ecv_FieldType.ecv_FieldType_String);
-				datatypes.Add(ecv_FieldType.ecv_FieldType_Integer);
-				datatypes.Add(ecv_FieldType.ecv_FieldType_Double);
-				datatypes.Add(ecv_FieldType.ecv_FieldType_Unknown);
+				datatypes.Add(ecv_FieldType.String);
+				datatypes.Add(ecv_FieldType.Integer);
+				datatypes.Add(ecv_FieldType.Double);
+				datatypes.Add(ecv_FieldType.Single);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_Blob)
+			else if (type==ecv_FieldType.Blob)
 			{
-				datatypes.Add(ecv_FieldType.ecv_FieldType_Blob);
+				datatypes.Add(ecv_FieldType.Blob);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_Date)
+			else if (type==ecv_FieldType.Date)
 			{
-				datatypes.Add(ecv_FieldType.ecv_FieldType_Date);
+				datatypes.Add(ecv_FieldType.Date);
 			}
-			else if (type==ecv_FieldType.ecv_FieldType_LayerAttachment)
+			else if (type==ecv_FieldType.OID)
 			{
-				datatypes.Add(ecv_FieldType.ecv_FieldType_LayerAttachment);
+				datatypes.Add(ecv_FieldType.OID);
 			}
 			
 			return datatypes;
@@ -909,9 +914,9 @@ namespace RenmeLix.AnalysisUI
 			// When the node has category children, layers are taken from the category tree.
 			// Otherwise they come from the normal tree. A node with neither leaves nodes null.
 			if (node.CatChildNodes.Count > 0)
-				nodes = GetChildren(node, ecv_ComponentType.ecv_ComponentType_Layer, ecv_TemplateGraphTreeType.Category);
+				nodes = GetChildren(node, ecv_ComponentType.Layer, ecv_TemplateGraphTreeType.Category);
 			else if (node.ChildNodes.Count > 0)
-				nodes = GetChildren(node, ecv_ComponentType.ecv_ComponentType_Layer, ecv_TemplateGraphTreeType.Normal);
+				nodes = GetChildren(node, ecv_ComponentType.Layer, ecv_TemplateGraphTreeType.Normal);
 
 			// repeatedly search for layers and first of all look for exact matches
 			for (matchStrength=1.0; matchStrength >= 0; matchStrength-=.1)
@@ -1005,9 +1010,9 @@ namespace RenmeLix.AnalysisUI
 			ICVAnalysisComponent comp=null;
 			TemplateGraphNode node1=null, node2=null, node3=null;
 
-			_BaseNode = new TemplateGraphNode(ecv_ComponentType.ecv_ComponentType_Any);
+			_BaseNode = new TemplateGraphNode(ecv_ComponentType.All);
 			
-			node1 = NewNode(ecv_ComponentType.ecv_ComponentType_Layer, _BaseNode);
+			node1 = NewNode(ecv_ComponentType.Layer, _BaseNode);
 
 			System.Collections.ArrayList layerList = new ArrayList();
 			foreach (ICVLayer layer2 in _Template.Layers)
@@ -1035,7 +1040,7 @@ namespace RenmeLix.AnalysisUI
 					foreach (ICVAnalysisComponent comp2 in category.GetAttributes(layer))
 					{
 						// do not process themefields
-						if (((ICVAttribute) comp2).DataType == ecv_FieldType.ecv_FieldType_LayerThemeField)
+						if (((ICVAttribute) comp2).DataType == ecv_FieldType.Geometry)
 							continue;
 						
 						if (bOnlyUsed && (!IsUsed(comp2)))
@@ -1063,7 +1068,7 @@ namespace RenmeLix.AnalysisUI
 				_BaseNode.ChildNodes.Remove(node1);
 
 			// assumptions
-			node1 = NewNode(ecv_ComponentType.ecv_ComponentType_Assumption, _BaseNode);
+			node1 = NewNode(ecv_ComponentType.Assumption, _BaseNode);
 			foreach (ICVCategory category in _Template.Categories)
 			{
 				node2 = NewNode(category, node1);
@@ -1088,7 +1093,7 @@ namespace RenmeLix.AnalysisUI
 				_BaseNode.ChildNodes.Remove(node1);
 
 			// indicators
-			node1 = NewNode(ecv_ComponentType.ecv_ComponentType_Indicator, _BaseNode);
+			node1 = NewNode(ecv_ComponentType.Indicator, _BaseNode);
 			foreach (ICVCategory category in _Template.Categories)
 			{
 				node2 = NewNode(category, node1);
@@ -1113,7 +1118,7 @@ namespace RenmeLix.AnalysisUI
 				_BaseNode.ChildNodes.Remove(node1);
 
 			// alerts
-			node1 = NewNode(ecv_ComponentType.ecv_ComponentType_Alert, _BaseNode);
+			node1 = NewNode(ecv_ComponentType.Alert, _BaseNode);
 			{
 				layerList.Clear();
 				foreach (ICVAlert alert2 in _Template.Alerts)
@@ -1132,7 +1137,7 @@ namespace RenmeLix.AnalysisUI
 				_BaseNode.ChildNodes.Remove(node1);
 
 			// charts
-			node1 = NewNode(ecv_ComponentType.ecv_ComponentType_Chart, _BaseNode);
+			node1 = NewNode(ecv_ComponentType.Chart, _BaseNode);
 			{
 				layerList.Clear();
 				foreach (ICVChart chart2 in _Template.Charts)
@@ -1158,13 +1163,13 @@ namespace RenmeLix.AnalysisUI
 			// Normally the base node already exists from CreateGraph. This only covers building
 			// the category tree alone.
 			if (_BaseNode == null)
-				_BaseNode = new TemplateGraphNode(ecv_ComponentType.ecv_ComponentType_Any);
+				_BaseNode = new TemplateGraphNode(ecv_ComponentType.All);
 						
 			// for each category, add in the layers and their components
 			foreach (ICVCategory cat in _Template.Categories)
 			{
 				node2 = NewCatNode(cat, _BaseNode);
-				node3 = NewCatNode(ecv_ComponentType.ecv_ComponentType_Layer, node2);
+				node3 = NewCatNode(ecv_ComponentType.Layer, node2);
 
                 foreach (ICVLayer layer in _Template.Layers)
 				{
@@ -1174,7 +1179,7 @@ namespace RenmeLix.AnalysisUI
 					// redirected to their layer in CreateLinks.
 					foreach (ICVAnalysisComponent component in cat.GetAttributes(layer))
 					{
-						if (((ICVAttribute) component).DataType == ecv_FieldType.ecv_FieldType_LayerThemeField)
+						if (((ICVAttribute) component).DataType == ecv_FieldType.Geometry)
 							continue;
 						
 						if (bOnlyUsed && (!IsUsed(component)))
@@ -1193,7 +1198,7 @@ namespace RenmeLix.AnalysisUI
 					node2.CatChildNodes.Remove(node3);
 
 				// assumptions
-				node3 = NewCatNode(ecv_ComponentType.ecv_ComponentType_Assumption, node2);
+				node3 = NewCatNode(ecv_ComponentType.Assumption, node2);
 
 				foreach (ICVAnalysisComponent component in cat.GetAssumptions())
 				{
@@ -1203,7 +1208,7 @@ namespace RenmeLix.AnalysisUI
 					node2.CatChildNodes.Remove(node3);
 				
 				// indicators
-				node3 = NewCatNode(ecv_ComponentType.ecv_ComponentType_Indicator, node2);
+				node3 = NewCatNode(ecv_ComponentType.Indicator, node2);
 
 				foreach (ICVAnalysisComponent component in cat.GetIndicators())
                 {
@@ -1213,7 +1218,7 @@ namespace RenmeLix.AnalysisUI
 					node2.CatChildNodes.Remove(node3);
 
 				// alerts
-				node3 = NewCatNode(ecv_ComponentType.ecv_ComponentType_Alert, node2);
+				node3 = NewCatNode(ecv_ComponentType.Alert, node2);
 				
 				foreach (ICVAnalysisComponent component in cat.GetAlerts())
                 {
@@ -1223,7 +1228,7 @@ namespace RenmeLix.AnalysisUI
 					node2.CatChildNodes.Remove(node3);
 
 				// charts
-				node3 = NewCatNode(ecv_ComponentType.ecv_ComponentType_Chart, node2);
+				node3 = NewCatNode(ecv_ComponentType.Chart, node2);
 				
 				foreach (ICVAnalysisComponent component in cat.GetCharts())
 				{
@@ -1247,14 +1252,14 @@ namespace RenmeLix.AnalysisUI
 			foreach (TemplateGraphNode node1 in _Nodes)
 			{
 				// skip category nodes
-				if (node1.ComponentType == ecv_ComponentType.ecv_ComponentType_Category)
+				if (node1.ComponentType == ecv_ComponentType.Category)
 					continue;
 				// Type header nodes and the base node have no component and get no links.
 				if (node1.Component == null)
 					continue;
 
 				// layers need to come from attributes
-				if (node1.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+				if (node1.ComponentType == ecv_ComponentType.Layer)
 				{
 					// For a layer, only its theme fields carry dependents. Other fields have their
 					// own nodes and link themselves.
@@ -1263,7 +1268,7 @@ namespace RenmeLix.AnalysisUI
 						layerAttribute = attr;
 						
 						// only theme fields need to be checked
-						if (attr.DataType!=ecv_FieldType.ecv_FieldType_LayerThemeField)
+						if (attr.DataType!=ecv_FieldType.Geometry)
 							continue;
 
 						// iterate thru each dependent and make links
@@ -1300,10 +1305,10 @@ namespace RenmeLix.AnalysisUI
 
 					// currently the API does not link thematic fields, so perform work around here
 					// may need to update the API with some code to trigger the needed linking
-					if ((node2==null)&&(prec.ComponentType == ecv_ComponentType.ecv_ComponentType_Attribute))
+					if ((node2==null)&&(prec.ComponentType == ecv_ComponentType.Attribute))
 					{
 						layerAttribute = (ICVAttribute) prec;
-						if (layerAttribute.DataType == ecv_FieldType.ecv_FieldType_LayerThemeField)
+						if (layerAttribute.DataType == ecv_FieldType.Geometry)
 						{
 							// workaround - link the layer of the thematic field instead
 							node2 = GetNode(layerAttribute.Layer);
@@ -1346,8 +1351,8 @@ namespace RenmeLix.AnalysisUI
 		{
 			TemplateGraphNode node=null;
 
-			if ((component.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)||
-				(component.ComponentType == ecv_ComponentType.ecv_ComponentType_Category))
+			if ((component.ComponentType == ecv_ComponentType.Layer)||
+				(component.ComponentType == ecv_ComponentType.Category))
 			{
 				node= new TemplateGraphNode(component);
 			}
@@ -1398,20 +1403,20 @@ namespace RenmeLix.AnalysisUI
 			ICVLayer layer=null;
 			ICVAttribute attr=null;
 
-		    if (component.ComponentType == ecv_ComponentType.ecv_ComponentType_Layer)
+		    if (component.ComponentType == ecv_ComponentType.Layer)
 			{
 				layer = (ICVLayer) component;
 				if ((layer.GetDynamicAttributes().Count > 0)||
-					(layer.GetLinked(ecv_LinkType.ecv_LinkType_OnTheMap).Count > 0) ||
+					(layer.GetLinked(ecv_LinkType.All).Count > 0) ||
 					(layer.GetAlerts(false).Count>0))
 					return true;
 
 				return false;
 			}
-			else if (component.ComponentType == ecv_ComponentType.ecv_ComponentType_Attribute)
+			else if (component.ComponentType == ecv_ComponentType.Attribute)
 			{
 				attr = (ICVAttribute) component;
-				if ((attr.HasFormula)||(attr.GetLinked(ecv_LinkType.ecv_LinkType_OnTheMap, (ICollection) null).Count>0)||
+				if ((attr.HasFormula)||(attr.GetLinked(ecv_LinkType.All, (ICollection) null).Count>0)||
 					(attr.Analysis.Alerts.GetAlerts(attr).Count>0))
 					return true;
 				

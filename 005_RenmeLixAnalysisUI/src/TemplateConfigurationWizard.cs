@@ -15,6 +15,8 @@ using ESRI.ArcGIS.Geometry;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -698,60 +700,60 @@ namespace RenmeLix.AnalysisUI
         private void SetupImageList()
         {
             // Alerts
-            AddImage("Alerts-16.gif", ecv_ComponentType.ecvAlert, ecv_TemplateItemCreateFlag.Create);
-            AddImage("AlertsNotUsed-16.gif", ecv_ComponentType.ecvAlert, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderAlerts-16.gif", ecv_ComponentType.ecvAlert, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderAlertsNotUsed-16.gif", ecv_ComponentType.ecvAlert, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Alerts-16.gif", ecv_ComponentType.Alert, ecv_TemplateItemCreateFlag.Create);
+            AddImage("AlertsNotUsed-16.gif", ecv_ComponentType.Alert, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderAlerts-16.gif", ecv_ComponentType.Alert, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderAlertsNotUsed-16.gif", ecv_ComponentType.Alert, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Assumptions
-            AddImage("Assumptions-16.gif", ecv_ComponentType.ecvAssumption, ecv_TemplateItemCreateFlag.Create);
-            AddImage("AssumptionsNotUsed-16.gif", ecv_ComponentType.ecvAssumption, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderAssumptions-16.gif", ecv_ComponentType.ecvAssumption, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderAssumptionsNotUsed-16.gif", ecv_ComponentType.ecvAssumption, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Assumptions-16.gif", ecv_ComponentType.Assumption, ecv_TemplateItemCreateFlag.Create);
+            AddImage("AssumptionsNotUsed-16.gif", ecv_ComponentType.Assumption, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderAssumptions-16.gif", ecv_ComponentType.Assumption, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderAssumptionsNotUsed-16.gif", ecv_ComponentType.Assumption, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Attributes
-            AddImage("Attributes-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.Create);
-            AddImage("AttributesNotUsed-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderAttributes-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderAttributesNotUsed-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Attributes-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.Create);
+            AddImage("AttributesNotUsed-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderAttributes-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderAttributesNotUsed-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Dynamic Attributes
-            AddImage("DynamicAttributes-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.Create, true);
-            AddImage("DynamicAttributesNotUsed-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.DontCreate, true);
+            AddImage("DynamicAttributes-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.Create, true);
+            AddImage("DynamicAttributesNotUsed-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.DontCreate, true);
             // The same folder bitmap is added again under the dynamic-folder key, so it occupies a
             // second slot in ImageList1 rather than sharing one index.
-            AddImage("FolderAttributes-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.Create, true, true);
-            AddImage("FolderAttributesNotUsed-16.gif", ecv_ComponentType.ecvAttribute, ecv_TemplateItemCreateFlag.DontCreate, true, true);
+            AddImage("FolderAttributes-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.Create, true, true);
+            AddImage("FolderAttributesNotUsed-16.gif", ecv_ComponentType.Attribute, ecv_TemplateItemCreateFlag.DontCreate, true, true);
 
             // Charts
-            AddImage("Charts-16.gif", ecv_ComponentType.ecvChart, ecv_TemplateItemCreateFlag.Create);
-            AddImage("ChartsNotUsed-16.gif", ecv_ComponentType.ecvChart, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderCharts-16.gif", ecv_ComponentType.ecvChart, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderChartsNotUsed-16.gif", ecv_ComponentType.ecvChart, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Charts-16.gif", ecv_ComponentType.Chart, ecv_TemplateItemCreateFlag.Create);
+            AddImage("ChartsNotUsed-16.gif", ecv_ComponentType.Chart, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderCharts-16.gif", ecv_ComponentType.Chart, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderChartsNotUsed-16.gif", ecv_ComponentType.Chart, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Layers
-            AddImage("Data-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.Create);
-            AddImage("DataNotUsed-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderData-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderDataNotUsed-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Data-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.Create);
+            AddImage("DataNotUsed-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderData-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderDataNotUsed-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Dynamic Layers
-            AddImage("DynamicLayer-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.Create, true);
-            AddImage("DynamicLayerNotUsed-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.DontCreate, true);
-            AddImage("FolderData-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.Create, true, true);
-            AddImage("FolderDataNotUsed-16.gif", ecv_ComponentType.ecvLayer, ecv_TemplateItemCreateFlag.DontCreate, true, true);
+            AddImage("DynamicLayer-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.Create, true);
+            AddImage("DynamicLayerNotUsed-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.DontCreate, true);
+            AddImage("FolderData-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.Create, true, true);
+            AddImage("FolderDataNotUsed-16.gif", ecv_ComponentType.Layer, ecv_TemplateItemCreateFlag.DontCreate, true, true);
 
             // Indicators
-            AddImage("Indicators-16.gif", ecv_ComponentType.ecvIndicator, ecv_TemplateItemCreateFlag.Create);
-            AddImage("IndicatorsNotUsed-16.gif", ecv_ComponentType.ecvIndicator, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderIndicators-16.gif", ecv_ComponentType.ecvIndicator, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("FolderIndicatorsNotUsed-16.gif", ecv_ComponentType.ecvIndicator, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("Indicators-16.gif", ecv_ComponentType.Indicator, ecv_TemplateItemCreateFlag.Create);
+            AddImage("IndicatorsNotUsed-16.gif", ecv_ComponentType.Indicator, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderIndicators-16.gif", ecv_ComponentType.Indicator, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("FolderIndicatorsNotUsed-16.gif", ecv_ComponentType.Indicator, ecv_TemplateItemCreateFlag.DontCreate, false, true);
 
             // Categories
-            AddImage("FolderOpen-16.gif", ecv_ComponentType.ecvCategory, ecv_TemplateItemCreateFlag.Create);
-            AddImage("CategoryNotUsed-16.gif", ecv_ComponentType.ecvCategory, ecv_TemplateItemCreateFlag.DontCreate);
-            AddImage("FolderOpen-16.gif", ecv_ComponentType.ecvCategory, ecv_TemplateItemCreateFlag.Create, false, true);
-            AddImage("CategoryNotUsed-16.gif", ecv_ComponentType.ecvCategory, ecv_TemplateItemCreateFlag.DontCreate, false, true);
+            AddImage("FolderOpen-16.gif", ecv_ComponentType.Category, ecv_TemplateItemCreateFlag.Create);
+            AddImage("CategoryNotUsed-16.gif", ecv_ComponentType.Category, ecv_TemplateItemCreateFlag.DontCreate);
+            AddImage("FolderOpen-16.gif", ecv_ComponentType.Category, ecv_TemplateItemCreateFlag.Create, false, true);
+            AddImage("CategoryNotUsed-16.gif", ecv_ComponentType.Category, ecv_TemplateItemCreateFlag.DontCreate, false, true);
         }
 
         private void AddImage(string sImage, ecv_ComponentType type, ecv_TemplateItemCreateFlag flag)
@@ -818,13 +820,13 @@ namespace RenmeLix.AnalysisUI
             ht32 = new System.Collections.Hashtable();
             ht32[ecv_TemplateItemCreateFlag.Create] = RenmeLix.Utility.CVResourceLoader.LoadBitmap("Alerts-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("AlertsNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvAlert] = ht32;
+            _Images32[ecv_ComponentType.Alert] = ht32;
 
             // Assumptions
             ht32 = new Hashtable();
             ht32[ecv_TemplateItemCreateFlag.Create] = CVResourceLoader.LoadBitmap("Assumptions-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("AssumptionsNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvAssumption] = ht32;
+            _Images32[ecv_ComponentType.Assumption] = ht32;
 
             // Attributes
             ht32 = new Hashtable();
@@ -834,25 +836,25 @@ namespace RenmeLix.AnalysisUI
             // when Dynamic is true; only attributes and layers have these entries.
             ht32[(ecv_TemplateItemCreateFlag)(ecv_TemplateItemCreateFlag.Create + 256)] = CVResourceLoader.LoadBitmap("DynamicAttributes-32.gif");
             ht32[(ecv_TemplateItemCreateFlag)(ecv_TemplateItemCreateFlag.DontCreate + 256)] = CVResourceLoader.LoadBitmap("DynamicAttributesNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvAttribute] = ht32;
+            _Images32[ecv_ComponentType.Attribute] = ht32;
        
             // Categories
             ht32 = new Hashtable();
             ht32[ecv_TemplateItemCreateFlag.Create] = CVResourceLoader.LoadBitmap("FolderOpen-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("CategoriesNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvCategory] = ht32;
+            _Images32[ecv_ComponentType.Category] = ht32;
 
             // Charts
             ht32 = new Hashtable();
             ht32[ecv_TemplateItemCreateFlag.Create] = CVResourceLoader.LoadBitmap("Charts-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("ChartsNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvChart] = ht32;
+            _Images32[ecv_ComponentType.Chart] = ht32;
             
             // Indicators
             ht32 = new Hashtable();
             ht32[ecv_TemplateItemCreateFlag.Create] = CVResourceLoader.LoadBitmap("Indicators-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("IndicatorsNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvIndicator] = ht32;
+            _Images32[ecv_ComponentType.Indicator] = ht32;
 
             // Layers
             ht32 = new Hashtable();
@@ -860,7 +862,7 @@ namespace RenmeLix.AnalysisUI
             ht32[ecv_TemplateItemCreateFlag.DontCreate] = CVResourceLoader.LoadBitmap("DataNotUsed-32.gif");
              ht32[ecv_TemplateItemCreateFlag.Create + 256] = CVResourceLoader.LoadBitmap("DynamicLayer-32.gif");
             ht32[ecv_TemplateItemCreateFlag.DontCreate + 256] = CVResourceLoader.LoadBitmap("DynamicLayerNotUsed-32.gif");
-            _Images32[ecv_ComponentType.ecvLayer] = ht32;
+            _Images32[ecv_ComponentType.Layer] = ht32;
         }
         #endregion
 
@@ -955,11 +957,11 @@ namespace RenmeLix.AnalysisUI
             }
             else
             {
-                if (node.ComponentType == ecv_ComponentType.ecvAttribute)
+                if (node.ComponentType == ecv_ComponentType.Attribute)
                 {
                     bDynamic = ((ICVAttribute)node.Component).HasFormula;
                 }
-                else if (node.ComponentType == ecv_ComponentType.ecvLayer)
+                else if (node.ComponentType == ecv_ComponentType.Layer)
                 {
                     bDynamic = ((ICVLayer)node.Component).IsDynamic;
                 }
@@ -1147,7 +1149,7 @@ namespace RenmeLix.AnalysisUI
 			Tree.SuspendLayout();
 
             // LAYERS
-            graphnode = this._Graph.GetNode(ecv_ComponentType.ecvLayer);
+            graphnode = this._Graph.GetNode(ecv_ComponentType.Layer);
             if (graphnode != null)
             {
                 layers_node = new TemplateNode("Layers", GetImageIndex(graphnode));
@@ -1182,7 +1184,7 @@ namespace RenmeLix.AnalysisUI
             }
 
             // ASSUMPTIONS
-            graphnode = this._Graph.GetNode(ecv_ComponentType.ecvAssumption);
+            graphnode = this._Graph.GetNode(ecv_ComponentType.Assumption);
             if (graphnode != null)
             {
                 layers_node = new TemplateNode("Assumptions", GetImageIndex(graphnode));
@@ -1208,7 +1210,7 @@ namespace RenmeLix.AnalysisUI
 
 
             // INDICATORS
-            graphnode = this._Graph.GetNode(ecv_ComponentType.ecvIndicator);
+            graphnode = this._Graph.GetNode(ecv_ComponentType.Indicator);
             if (graphnode != null)
             {
                 layers_node = new TemplateNode("Indicators", GetImageIndex(graphnode));
@@ -1233,7 +1235,7 @@ namespace RenmeLix.AnalysisUI
             }
 
             // ALERTS
-            graphnode = this._Graph.GetNode(ecv_ComponentType.ecvAlert);
+            graphnode = this._Graph.GetNode(ecv_ComponentType.Alert);
             if (graphnode != null)
             {
                 layers_node = new TemplateNode("Alerts", GetImageIndex(graphnode));
@@ -1252,7 +1254,7 @@ namespace RenmeLix.AnalysisUI
             }
 
             // CHARTS
-            graphnode = this._Graph.GetNode(ecv_ComponentType.ecvChart);
+            graphnode = this._Graph.GetNode(ecv_ComponentType.Chart);
             if (graphnode != null)
             {
                 layers_node = new TemplateNode("Charts", GetImageIndex(graphnode));
@@ -1290,7 +1292,7 @@ namespace RenmeLix.AnalysisUI
             // for each category create a category node with 5 component type nodes (as applicable)
             // Excludes ChildCategories - this is because child categories are only mapped as children
             // in the graph (as selected).
-            foreach (TemplateGraphNode catnode in this._Graph.GetNode((ecv_ComponentType)(-1)).CatChildNodes)
+            foreach (TemplateGraphNode catnode in this._Graph.GetNode(ecv_ComponentType.All).CatChildNodes)
             {
                 cat_node = new TemplateNode(catnode.Component.Name, GetImageIndex(catnode));
                 catnode.AddTreeNode(cat_node);
@@ -1298,7 +1300,7 @@ namespace RenmeLix.AnalysisUI
                 cat_node.Expand();
 
                 // add node within Category Node for Layers
-                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.ecvLayer, (ICVCategory)catnode.Component);
+                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.Layer, (ICVCategory)catnode.Component);
                 if (cat_graphnode != null)
                 {
                     subcomponents_node = new TemplateNode("Layers", GetImageIndex(cat_graphnode));
@@ -1320,7 +1322,7 @@ namespace RenmeLix.AnalysisUI
                     }
                 }
                 // add a node within Category Node for Assumptions
-                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.ecvAssumption, (ICVCategory)catnode.Component);
+                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.Assumption, (ICVCategory)catnode.Component);
                 if (cat_graphnode != null)
                 {
                     subcomponents_node = new TemplateNode("Assumptions", GetImageIndex(cat_graphnode));
@@ -1336,7 +1338,7 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 // add a node within Category node for Indicators
-                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.ecvIndicator, (ICVCategory)catnode.Component);
+                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.Indicator, (ICVCategory)catnode.Component);
                 if (cat_graphnode != null)
                 {
                     subcomponents_node = new TemplateNode("Indicators", GetImageIndex(cat_graphnode));
@@ -1352,7 +1354,7 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 // add a node within Category Node for Alerts
-                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.ecvAlert, (ICVCategory)catnode.Component);
+                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.Alert, (ICVCategory)catnode.Component);
                 if (cat_graphnode != null)
                 {
                     subcomponents_node = new TemplateNode("Alerts", GetImageIndex(cat_graphnode));
@@ -1368,7 +1370,7 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 // add a node within Category Node for Charts
-                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.ecvChart, (ICVCategory)catnode.Component);
+                cat_graphnode = this._Graph.GetCatNode(ecv_ComponentType.Chart, (ICVCategory)catnode.Component);
                 if (cat_graphnode != null)
                 {
                     subcomponents_node = new TemplateNode("Charts", GetImageIndex(cat_graphnode));
@@ -1398,18 +1400,18 @@ namespace RenmeLix.AnalysisUI
 
             // if a layer is not linked to anything, it wasn't used
 
-            if (component.ComponentType == ecv_ComponentType.ecvLayer)
+            if (component.ComponentType == ecv_ComponentType.Layer)
             {
                 // a layer is not used if it is not linked to anything
-                if (((ICVLayer)component).GetLinked(ecv_LinkType.ecvUseLinkType).Count <= 0)
+                if (((ICVLayer)component).GetLinked(ecv_LinkType.All).Count <= 0)
                 {
                     bIsUsed = false;
                 }
             }
-            else if (component.ComponentType == ecv_ComponentType.ecvAttribute)
+            else if (component.ComponentType == ecv_ComponentType.Attribute)
             {
                 // an attribute is not used if it is not linked to anything
-                if (((ICVElement)component).GetLinked(ecv_LinkType.ecvUseLinkType, null).Count <= 0)
+                if (((ICVElement)component).GetLinked(ecv_LinkType.All, null).Count <= 0)
                 {
                     bIsUsed = false;
                 }
@@ -1509,7 +1511,7 @@ namespace RenmeLix.AnalysisUI
 				}
 
 				// load a copy of the selected layers, attributes and datasets into the analysis
-				gnode = this._Graph.GetNode(ecv_ComponentType.ecvLayer);
+				gnode = this._Graph.GetNode(ecv_ComponentType.Layer);
 				if (gnode != null)
 				{
 					foreach (TemplateGraphNode layernode in gnode.ChildNodes)
@@ -1595,7 +1597,7 @@ namespace RenmeLix.AnalysisUI
 
 
 				// save all assumptions that the user selected
-				gnode = this._Graph.GetNode(ecv_ComponentType.ecvAssumption);
+				gnode = this._Graph.GetNode(ecv_ComponentType.Assumption);
 				if (gnode != null)
 				{
 					
@@ -1614,7 +1616,7 @@ namespace RenmeLix.AnalysisUI
 
 
 				// save all indicators that the user selected
-				gnode = this._Graph.GetNode(ecv_ComponentType.ecvIndicator);
+				gnode = this._Graph.GetNode(ecv_ComponentType.Indicator);
 				if (gnode != null)
 				{
 					foreach (TemplateGraphNode catnode in gnode.ChildNodes)
@@ -1632,7 +1634,7 @@ namespace RenmeLix.AnalysisUI
 
 
 				// save all charts that the user selected
-				gnode = this._Graph.GetNode(ecv_ComponentType.ecvChart);
+				gnode = this._Graph.GetNode(ecv_ComponentType.Chart);
 				if (gnode != null)
 				{
 					foreach (TemplateGraphNode chartnode in gnode.ChildNodes)
@@ -1648,7 +1650,7 @@ namespace RenmeLix.AnalysisUI
 
 				// save the user-selected alerts whose associated layer or
 				// attribute was loaded
-				gnode = this._Graph.GetNode(ecv_ComponentType.ecvAlert);
+				gnode = this._Graph.GetNode(ecv_ComponentType.Alert);
 				if (gnode != null)
 				{
 					foreach (TemplateGraphNode alertnode in gnode.ChildNodes)
@@ -1726,7 +1728,7 @@ namespace RenmeLix.AnalysisUI
 
 
 			// add user-selected categories to the loader
-			foreach (TemplateGraphNode catnode in this._Graph.GetNode(unchecked((ecv_ComponentType)(-1))).CatChildNodes)
+			foreach (TemplateGraphNode catnode in this._Graph.GetNode(unchecked(ecv_ComponentType.All)).CatChildNodes)
 			{
 				if (catnode.ToBeCreated)
 				{
@@ -1737,7 +1739,7 @@ namespace RenmeLix.AnalysisUI
 
 			// Add user-selected user-selected layers, attributes and datasets
 			// to the loader
-			gnode = this._Graph.GetNode(ecv_ComponentType.ecvLayer);
+			gnode = this._Graph.GetNode(ecv_ComponentType.Layer);
 			if (gnode != null) {
 				// A branch whose root node is not marked for creation is skipped entirely, even if
 				// some children are.
@@ -1771,7 +1773,7 @@ namespace RenmeLix.AnalysisUI
 
 
 			// Add user-selected assumptions to the loader
-			gnode = this._Graph.GetNode(ecv_ComponentType.ecvAssumption);
+			gnode = this._Graph.GetNode(ecv_ComponentType.Assumption);
 			if (gnode != null) {
 				if (gnode.ToBeCreated) {
 					foreach (TemplateGraphNode catnode in gnode.ChildNodes) {
@@ -1786,7 +1788,7 @@ namespace RenmeLix.AnalysisUI
 
 
 			// Add user-selected indicators to the loader
-			gnode = this._Graph.GetNode(ecv_ComponentType.ecvIndicator);
+			gnode = this._Graph.GetNode(ecv_ComponentType.Indicator);
 			if (gnode != null) {
 				if (gnode.ToBeCreated) {
 					foreach (TemplateGraphNode catnode in gnode.ChildNodes) {
@@ -1801,7 +1803,7 @@ namespace RenmeLix.AnalysisUI
 
 
 			// Add user-selected alerts to the loader
-			gnode = this._Graph.GetNode(ecv_ComponentType.ecvAlert);
+			gnode = this._Graph.GetNode(ecv_ComponentType.Alert);
 			if (gnode != null) {
 				if (gnode.ToBeCreated) {
 					foreach (TemplateGraphNode alertnode in gnode.ChildNodes) {
@@ -1813,7 +1815,7 @@ namespace RenmeLix.AnalysisUI
 			}
 
 			// Add user-selected charts to the loader
-			gnode = this._Graph.GetNode(ecv_ComponentType.ecvChart);
+			gnode = this._Graph.GetNode(ecv_ComponentType.Chart);
 			if (gnode != null) {
 				if (gnode.ToBeCreated) {
 					foreach (TemplateGraphNode chartnode in gnode.ChildNodes) {
@@ -1842,8 +1844,8 @@ namespace RenmeLix.AnalysisUI
 					//   - if this doesn't happen, it won't happen until the analysis is reloaded.
 					if (_Analysis.Document.Document is IActiveView)
 						((IActiveView)(_Analysis.Document.Document)).ContentsChanged();
-                    _Analysis.Document.RefreshTOC();
-                    _Analysis.Document.RefreshView();
+                    _Analysis.Document.RefreshTOC(null);
+                    _Analysis.Document.RefreshView(null);
                 }
                 catch (Exception)
                 {
@@ -1910,9 +1912,9 @@ namespace RenmeLix.AnalysisUI
 						// Below code iterates through all layer nodes and their attributes to 
 						// ensure that each layer and attribute marked to be created has been aligned.
 						// If so, the Finish button is enabled.
-						if (_Graph.GetNode(ecv_ComponentType.ecvLayer) != null)
+						if (_Graph.GetNode(ecv_ComponentType.Layer) != null)
 						{
-							foreach (TemplateGraphNode layernode in _Graph.GetNode(ecv_ComponentType.ecvLayer).ChildNodes)
+							foreach (TemplateGraphNode layernode in _Graph.GetNode(ecv_ComponentType.Layer).ChildNodes)
 							{
 								if (layernode.ToBeCreated && layernode.IsAligned == false)
 								{
@@ -2042,12 +2044,12 @@ namespace RenmeLix.AnalysisUI
                 switch (_Mode)
                 {
                     case ecv_TemplateMode.SaveTemplate:
-                        if (oComp.ComponentType == RenmeLix.Analysis.ecv_ComponentType.ecvAttribute || oComp.ComponentType == RenmeLix.Analysis.ecv_ComponentType.ecvIndicator)
+                        if (oComp.ComponentType == RenmeLix.Analysis.ecv_ComponentType.Attribute || oComp.ComponentType == RenmeLix.Analysis.ecv_ComponentType.Indicator)
                         {
                             this.pnlDescription.Visible = true;
                             this.pnlFormula.Visible = true;
                         }
-                        else if (oComp.ComponentType == ecv_ComponentType.ecvCategory)
+                        else if (oComp.ComponentType == ecv_ComponentType.Category)
                         {
                             if (oTree == ecv_TemplateGraphTreeType.Normal)
                             {
@@ -2055,7 +2057,7 @@ namespace RenmeLix.AnalysisUI
                                 this.pnlSubComponents.Visible = true;
                             }
                         }
-                        else if ((int)oComp.ComponentType == (int)ecv_ComponentType.ecvLayer)
+                        else if ((int)oComp.ComponentType == (int)ecv_ComponentType.Layer)
                         {
                             // always add possible grid of attributes
                             this.pnlSubComponents.Visible = true;
@@ -2065,11 +2067,11 @@ namespace RenmeLix.AnalysisUI
                             this.pnlDescription.Visible = true;
                         }
 
-                        if (oComp.ComponentType == ecv_ComponentType.ecvCategory)
+                        if (oComp.ComponentType == ecv_ComponentType.Category)
                         {
                             if (oTree == ecv_TemplateGraphTreeType.Normal)
                             {
-                                if ((int)oNode.Parent.ComponentType == (int)ecv_ComponentType.ecvLayer)
+                                if ((int)oNode.Parent.ComponentType == (int)ecv_ComponentType.Layer)
                                 {
                                     chkCreate.Text = "Save all attributes in layer " + node.Parent.Text + " in category " + oComp.Name + " to the template";
                                 }
@@ -2090,14 +2092,14 @@ namespace RenmeLix.AnalysisUI
 
                         break;
                     case ecv_TemplateMode.LoadTemplate:
-                        if ((int)oComp.ComponentType == (int)ecv_ComponentType.ecvLayer)
+                        if ((int)oComp.ComponentType == (int)ecv_ComponentType.Layer)
                         {
                             this.pnlAlign.Visible = true;
                             this.pnlSubComponents.Visible = true;
                             this.pnlDescription.Visible = true;
                             ListAlign(oNode);
                         }
-                        else if (oComp.ComponentType == ecv_ComponentType.ecvAttribute)
+                        else if (oComp.ComponentType == ecv_ComponentType.Attribute)
                         {
                             this.pnlAlign.Visible = true;
                             this.pnlDescription.Visible = true;
@@ -2108,7 +2110,7 @@ namespace RenmeLix.AnalysisUI
                             }
                             ListAlign(oNode);
                         }
-                        else if (oComp.ComponentType == ecv_ComponentType.ecvCategory)
+                        else if (oComp.ComponentType == ecv_ComponentType.Category)
                         {
                             // Only add a possible grid of attributes if this is not a category tree, for other types always add a grid
                             if (oTree == ecv_TemplateGraphTreeType.Normal)
@@ -2116,7 +2118,7 @@ namespace RenmeLix.AnalysisUI
                                 this.pnlSubComponents.Visible = true;
                             }
                         }
-                        else if (oComp.ComponentType == ecv_ComponentType.ecvIndicator)
+                        else if (oComp.ComponentType == ecv_ComponentType.Indicator)
                         {
                             this.pnlDescription.Visible = true;
                             this.pnlFormula.Visible = true;
@@ -2127,11 +2129,11 @@ namespace RenmeLix.AnalysisUI
                         }
 
                         // checkbox
-                        if (oComp.ComponentType == ecv_ComponentType.ecvCategory)
+                        if (oComp.ComponentType == ecv_ComponentType.Category)
                         {
                             if (oTree == ecv_TemplateGraphTreeType.Normal)
                             {
-                                if ((int)oNode.Parent.ComponentType == (int)ecv_ComponentType.ecvLayer)
+                                if ((int)oNode.Parent.ComponentType == (int)ecv_ComponentType.Layer)
                                 {
                                     chkCreate.Text = "Load all attributes in layer " + node.Parent.Text + " in category " + oComp.Name + " from the template";
                                 }
@@ -2152,13 +2154,13 @@ namespace RenmeLix.AnalysisUI
                         break;
                 }
 
-                if (oComp.ComponentType == ecv_ComponentType.ecvAttribute)
+                if (oComp.ComponentType == ecv_ComponentType.Attribute)
                 {
                     ICVAttribute oAttr = null;
 
                     oAttr = (ICVAttribute)oComp;
 
-                    if (oAttr.DataType == ecv_FieldType.ecvString)
+                    if (oAttr.DataType == ecv_FieldType.String)
                     {
                         this.txtComponentDescription.Text = "Field Type: " + oAttr.DataType.ToString() + Environment.NewLine + "Length: " + oAttr.FieldProps.Length.ToString() + Environment.NewLine + Environment.NewLine + oAttr.Description;
                     }
@@ -2173,11 +2175,11 @@ namespace RenmeLix.AnalysisUI
                 }
 
                 // display information
-                if (oComp.ComponentType == ecv_ComponentType.ecvAttribute)
+                if (oComp.ComponentType == ecv_ComponentType.Attribute)
                 {
                     this.txtFormula.Text = ((ICVAttribute)oComp).FormulaString;
                 }
-                else if (oComp.ComponentType == ecv_ComponentType.ecvIndicator)
+                else if (oComp.ComponentType == ecv_ComponentType.Indicator)
                 {
                     this.txtFormula.Text = ((ICVIndicator)oComp).FormulaString;
                 }
@@ -2356,18 +2358,18 @@ namespace RenmeLix.AnalysisUI
                 lblSubComponents.Text = GUIHelper.GetComponentTypeString(oRefNode.ComponentType) + "s:";
 
                 // provide a list of layers so that we can align category stuff to layers
-                if (oRefNode.ComponentType == ecv_ComponentType.ecvLayer)
+                if (oRefNode.ComponentType == ecv_ComponentType.Layer)
                 {
                     bLayer = true;
                 }
 
             }
-            else if ((int)oRefNode.ComponentType == (int)ecv_ComponentType.ecvLayer)
+            else if ((int)oRefNode.ComponentType == (int)ecv_ComponentType.Layer)
             {
                 // layer: remix in attributes from children nodes
-                oSubComps = this._Graph.GetChildren(oRefNode, ecv_ComponentType.ecvAttribute, tree);
+                oSubComps = this._Graph.GetChildren(oRefNode, ecv_ComponentType.Attribute, tree);
 
-                oCol = this.NewTemplateNodeCollection(ecv_ComponentType.ecvAttribute);
+                oCol = this.NewTemplateNodeCollection(ecv_ComponentType.Attribute);
 
                 // give a listing of things to align with comprised of items which
                 // have the same dataset as this
@@ -2377,20 +2379,20 @@ namespace RenmeLix.AnalysisUI
 
                 lblSubComponents.Text = "Attributes:";
             }
-            else if (oRefNode.ComponentType == ecv_ComponentType.ecvCategory)
+            else if (oRefNode.ComponentType == ecv_ComponentType.Category)
             {
                 // category under a layer: listing should be alignable attributes 
                 // in this layer, as this will determine whether the category can be
                 // aligned
-                if (oParent.ComponentType == ecv_ComponentType.ecvLayer)
+                if (oParent.ComponentType == ecv_ComponentType.Layer)
                 {
                     // A category under a layer lists its attributes against the fields of whatever
                     // the parent layer is aligned with.
                     oComponent = oParent.AlignObject;
 
-                    oSubComps = this._Graph.GetChildren(oRefNode, ecv_ComponentType.ecvAttribute, tree);
+                    oSubComps = this._Graph.GetChildren(oRefNode, ecv_ComponentType.Attribute, tree);
 
-                    oCol = this.NewTemplateNodeCollection(ecv_ComponentType.ecvAttribute);
+                    oCol = this.NewTemplateNodeCollection(ecv_ComponentType.Attribute);
 
                     lblSubComponents.Text = "Attributes:";
                 }
@@ -2463,13 +2465,13 @@ namespace RenmeLix.AnalysisUI
 
             switch (type)
 			{
-                case ecv_ComponentType.ecvAlert:
+                case ecv_ComponentType.Alert:
 					return new TemplateAlertCollection();
 
-                case ecv_ComponentType.ecvAssumption:
+                case ecv_ComponentType.Assumption:
 					return new TemplateAssumptionCollection();
 
-                case ecv_ComponentType.ecvAttribute:
+                case ecv_ComponentType.Attribute:
 					switch (_Mode)
 					{
 						case ecv_TemplateMode.LoadTemplate:
@@ -2481,13 +2483,13 @@ namespace RenmeLix.AnalysisUI
 					}
 					break;			// will never reach here
 
-                case ecv_ComponentType.ecvChart:
+                case ecv_ComponentType.Chart:
 					return new TemplateChartCollection();
 
-                case ecv_ComponentType.ecvIndicator:
+                case ecv_ComponentType.Indicator:
 					return new TemplateIndicatorCollection();
 
-                case ecv_ComponentType.ecvLayer:
+                case ecv_ComponentType.Layer:
 					{
 						switch (_Mode)
 						{
@@ -2554,7 +2556,7 @@ namespace RenmeLix.AnalysisUI
             cboAlign.Enabled = true;
             cboAlign.Items.Clear();
 			
-			if (node.ComponentType == ecv_ComponentType.ecvAttribute)
+			if (node.ComponentType == ecv_ComponentType.Attribute)
 			{
 		        this.chkLoadSymbology.Visible = false;
 
@@ -2588,7 +2590,7 @@ namespace RenmeLix.AnalysisUI
 					cboAlign.Enabled = false;
 				}
 			}
-			else if (node.ComponentType == ecv_ComponentType.ecvLayer)
+			else if (node.ComponentType == ecv_ComponentType.Layer)
 			{
 				ICVLayer oLayer = (ICVLayer)node.Component;
 				
@@ -2597,7 +2599,7 @@ namespace RenmeLix.AnalysisUI
 				this.lblAlign.Text = "Select the dataset to align this layer with:";
 
 				// if the layer is a table without geometry
-				if ((oLayer.GeometryType != ecv_GeometryType.ecvNoGeometry) || (oLayer.SourceType == ecv_DatasetType.ecvRaster))
+				if ((oLayer.GeometryType != ecv_GeometryType.Null) || (oLayer.SourceType == ecv_DatasetType.Raster))
 				{
 					// the user may chose to load symbology since there is geometry
 					this.chkLoadSymbology.Visible = true;
@@ -2648,7 +2650,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			bool result = false;
 
-			if (fieldtype == ecv_FieldType.ecvInteger || fieldtype == ecv_FieldType.ecvLong || fieldtype == ecv_FieldType.ecvShort || fieldtype == ecv_FieldType.ecvDouble)
+			if (fieldtype == ecv_FieldType.Integer || fieldtype == ecv_FieldType.Integer || fieldtype == ecv_FieldType.SmallInteger || fieldtype == ecv_FieldType.Double)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSmallInteger ||
 					aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger ||
@@ -2658,21 +2660,21 @@ namespace RenmeLix.AnalysisUI
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvString)
+			else if (fieldtype == ecv_FieldType.String)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvDate)
+			else if (fieldtype == ecv_FieldType.Date)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDate)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvOID)
+			else if (fieldtype == ecv_FieldType.OID)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeOID ||
 					aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger ||
@@ -2682,14 +2684,14 @@ namespace RenmeLix.AnalysisUI
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvBlob)
+			else if (fieldtype == ecv_FieldType.Blob)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeBlob)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvGeometry)
+			else if (fieldtype == ecv_FieldType.Geometry)
 			{
                 if (aFldType == ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeGeometry)
 				{
@@ -2706,46 +2708,46 @@ namespace RenmeLix.AnalysisUI
 		{
 			bool result = false;
 
-			if (fieldtype == ecv_FieldType.ecvInteger || fieldtype == ecv_FieldType.ecvLong || fieldtype == ecv_FieldType.ecvShort || fieldtype == ecv_FieldType.ecvDouble)
+			if (fieldtype == ecv_FieldType.Integer || fieldtype == ecv_FieldType.Integer || fieldtype == ecv_FieldType.SmallInteger || fieldtype == ecv_FieldType.Double)
 			{
 				// True when aFldType is any of the four numeric types.
-				if (!((aFldType != ecv_FieldType.ecvInteger) && (aFldType != ecv_FieldType.ecvLong) && (aFldType != ecv_FieldType.ecvShort) && (aFldType != ecv_FieldType.ecvDouble)))
+				if (!((aFldType != ecv_FieldType.Integer) && (aFldType != ecv_FieldType.Integer) && (aFldType != ecv_FieldType.SmallInteger) && (aFldType != ecv_FieldType.Double)))
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvString)
+			else if (fieldtype == ecv_FieldType.String)
 			{
-				if (aFldType == ecv_FieldType.ecvString)
+				if (aFldType == ecv_FieldType.String)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvDate)
+			else if (fieldtype == ecv_FieldType.Date)
 			{
-				if (aFldType == ecv_FieldType.ecvDate)
+				if (aFldType == ecv_FieldType.Date)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvOID)
+			else if (fieldtype == ecv_FieldType.OID)
 			{
 				// Object ids match OID, long or short attributes.
-				if (!((aFldType != ecv_FieldType.ecvOID) && (aFldType != ecv_FieldType.ecvLong) && (aFldType != ecv_FieldType.ecvShort)))
+				if (!((aFldType != ecv_FieldType.OID) && (aFldType != ecv_FieldType.Integer) && (aFldType != ecv_FieldType.SmallInteger)))
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvGeometry)
+			else if (fieldtype == ecv_FieldType.Geometry)
 			{
-				if (aFldType == ecv_FieldType.ecvGeometry)
+				if (aFldType == ecv_FieldType.Geometry)
 				{
 					result = true;
 				}
 			}
-			else if (fieldtype == ecv_FieldType.ecvBlob)
+			else if (fieldtype == ecv_FieldType.Blob)
 			{
-				if (aFldType == ecv_FieldType.ecvBlob)
+				if (aFldType == ecv_FieldType.Blob)
 				{
 					result = true;
 				}
@@ -2763,32 +2765,32 @@ namespace RenmeLix.AnalysisUI
 			{
 
 	            case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryMultipoint:
-					if (cvGeomType == ecv_GeometryType.ecvMultiPoint)
+					if (cvGeomType == ecv_GeometryType.MultiPoint)
 					{
 						return true;
 					}
 					break;
                 case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryNull:
-					if (cvGeomType == ecv_GeometryType.ecvNoGeometry)
+					if (cvGeomType == ecv_GeometryType.Null)
 					{
 						return true;
 					}
 					break;
                 case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint:
-					if (cvGeomType == ecv_GeometryType.ecvPoint)
+					if (cvGeomType == ecv_GeometryType.Point)
 					{
 						return true;
 					}
 					break;
                 case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline:
                 case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryLine:
-					if (cvGeomType == ecv_GeometryType.ecvLine)
+					if (cvGeomType == ecv_GeometryType.Polyline)
 					{
 						return true;
 					}
 					break;
                 case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon:
-					if (cvGeomType == ecv_GeometryType.ecvPolygon)
+					if (cvGeomType == ecv_GeometryType.Polygon)
 					{
 						return true;
 					}
@@ -2817,7 +2819,7 @@ namespace RenmeLix.AnalysisUI
                 oChoices.Add(new ObjectListItem("[This Component Must Be Aligned]", ""));
             }
 
-			if (node.ComponentType == ecv_ComponentType.ecvAttribute)
+			if (node.ComponentType == ecv_ComponentType.Attribute)
 			{
 				IField fld = null;
 				ICVAttribute oAttr = null;
@@ -2855,13 +2857,13 @@ namespace RenmeLix.AnalysisUI
 						{
                             if (this.FieldTypesMatch(oLayerAttr.DataType, oAttr.DataType))
 							{
-                                oChoices.Add(new RenmeLix.Analysis.ObjectListItem(oLayerAttr.Name, oLayerAttr.FieldName));
+                                oChoices.Add(new ObjectListItem(oLayerAttr.Name, oLayerAttr.FieldName));
 							}
 						}
 					}
 				}
 			}
-            else if (node.ComponentType == ecv_ComponentType.ecvLayer)
+            else if (node.ComponentType == ecv_ComponentType.Layer)
             {
                 string sName = null;
                 // record a possibility for each spatial dataset
@@ -2878,7 +2880,7 @@ namespace RenmeLix.AnalysisUI
 					{
 						// Raster layers match any raster layer; other layers must have the same
 						// geometry type.
-						if ((((ICVLayer)o).SourceType == ecv_DatasetType.ecvRaster) && (oComponentLayer.SourceType == ecv_DatasetType.ecvRaster))
+						if ((((ICVLayer)o).SourceType == ecv_DatasetType.Raster) && (oComponentLayer.SourceType == ecv_DatasetType.Raster))
 						{
 							sName = ((ICVLayer)o).Name;
                         }
@@ -2902,7 +2904,7 @@ namespace RenmeLix.AnalysisUI
 					{
 						// o is dataset - since at this point, this node is and 
 						// an element in the "Layers" branch, the source type must be raster
-						if (oComponentLayer.SourceType == ecv_DatasetType.ecvRaster)
+						if (oComponentLayer.SourceType == ecv_DatasetType.Raster)
 						{
 							sName = ((ESRI.ArcGIS.Geodatabase.IDataset)o).Name;
 						}
@@ -2916,7 +2918,7 @@ namespace RenmeLix.AnalysisUI
 						// could actually be joined to shapes, if the table contains an OGC
 						// geometry field type.  We can't account for that special case here,
 						// so just match Object classes when a tabular layer is available.
-						if (oComponentLayer.GeometryType == ecv_GeometryType.ecvNoGeometry)
+						if (oComponentLayer.GeometryType == ecv_GeometryType.Null)
 						{
 							sName = ((ESRI.ArcGIS.Geodatabase.IObjectClass)o).AliasName;
 						}
@@ -2940,7 +2942,7 @@ namespace RenmeLix.AnalysisUI
 
 			oChoices = GetAlignChoices(node);
 
-            if (node.ComponentType == ecv_ComponentType.ecvLayer) {
+            if (node.ComponentType == ecv_ComponentType.Layer) {
                 // For layers a Browse entry is put first, so the create-new entry moves to index
                 // 1, which is why the unaligned layer check below uses index 1.
                 oChoices.Insert(0, new ObjectListItem("Browse...", "Browse"));
@@ -2955,12 +2957,12 @@ namespace RenmeLix.AnalysisUI
 				{
 					oChoice.Checked = true;
 				}
-				else if (node.ComponentType == ecv_ComponentType.ecvAttribute && Convert.ToString(node.AlignObject) == "" && oChoice.Index == 0)
+				else if (node.ComponentType == ecv_ComponentType.Attribute && Convert.ToString(node.AlignObject) == "" && oChoice.Index == 0)
 				{
 					// if no align object set, the first is checked
 					oChoice.Checked = true;
 				}
-				else if (node.ComponentType == ecv_ComponentType.ecvLayer && node.AlignObject == null && oChoice.Index == 1)
+				else if (node.ComponentType == ecv_ComponentType.Layer && node.AlignObject == null && oChoice.Index == 1)
 				{
 					oChoice.Checked = true;
 				}
@@ -2981,7 +2983,7 @@ namespace RenmeLix.AnalysisUI
 
 			    // The Browse entry is recognised by its string value; any other choice is set as
 			    // the alignment.
-			    if (oItem.Node.ComponentType == ecv_ComponentType.ecvLayer && oItem.AlignObject is string && (string)oItem.AlignObject == "Browse")
+			    if (oItem.Node.ComponentType == ecv_ComponentType.Layer && oItem.AlignObject is string && (string)oItem.AlignObject == "Browse")
 			    {
 				    this.BrowseAlign(oItem.Node);
 			    }
@@ -3009,23 +3011,23 @@ namespace RenmeLix.AnalysisUI
             oLayer = (RenmeLix.Analysis.ICVLayer)this._GraphNode.Component;
 
 
-            if (oLayer.SourceType == ecv_DatasetType.ecvRaster)
+            if (oLayer.SourceType == ecv_DatasetType.Raster)
             {
                 oFilter = new GxFilterRasterDatasetsClass();
             }
-            else if (oLayer.GeometryType == ecv_GeometryType.ecvPoint || oLayer.GeometryType == ecv_GeometryType.ecvMultiPoint)
+            else if (oLayer.GeometryType == ecv_GeometryType.Point || oLayer.GeometryType == ecv_GeometryType.MultiPoint)
             {
                 oFilter = new GxFilterPointFeatureClassesClass();
             }
-            else if (oLayer.GeometryType == ecv_GeometryType.ecvNoGeometry)
+            else if (oLayer.GeometryType == ecv_GeometryType.Null)
             {
                 oFilter = new GxFilterTablesClass();
             }
-            else if (oLayer.GeometryType == ecv_GeometryType.ecvPolygon)
+            else if (oLayer.GeometryType == ecv_GeometryType.Polygon)
             {
                 oFilter = new GxFilterPolygonFeatureClassesClass();
             }
-            else if (oLayer.GeometryType == ecv_GeometryType.ecvLine)
+            else if (oLayer.GeometryType == ecv_GeometryType.Polyline)
             {
                 oFilter = new GxFilterPolylineFeatureClassesClass();
             }
@@ -3543,7 +3545,7 @@ namespace RenmeLix.AnalysisUI
             if (this._bIgnoreCombo || this._GraphNode == null || this._GraphNode.Component == null)
                 return;
 
-			if (this._GraphNode.ComponentType == ecv_ComponentType.ecvAttribute)
+			if (this._GraphNode.ComponentType == ecv_ComponentType.Attribute)
 			{
 				// Index 0 is the not-aligned entry: attributes store an empty string and layers
 				// store null.
@@ -3556,7 +3558,7 @@ namespace RenmeLix.AnalysisUI
 					this._Graph.SetAlign(this._GraphNode, Convert.ToString(((ObjectListItem)cboAlign.SelectedItem).Object));
 				}
 			}
-			else if (this._GraphNode.ComponentType == ecv_ComponentType.ecvLayer)
+			else if (this._GraphNode.ComponentType == ecv_ComponentType.Layer)
 			{
 				if (cboAlign.SelectedIndex == 0)
 				{
@@ -3573,7 +3575,7 @@ namespace RenmeLix.AnalysisUI
 
 
             
-            if (this._GraphNode.ComponentType == ecv_ComponentType.ecvLayer && this._GraphNode.Component != null)
+            if (this._GraphNode.ComponentType == ecv_ComponentType.Layer && this._GraphNode.Component != null)
             {
                 // A new layer alignment changes which fields its attributes can use, so the grid
                 // is rebuilt.
@@ -3627,7 +3629,7 @@ namespace RenmeLix.AnalysisUI
             rowItem = ((TemplateNodeCollection)grdComponents.DataSource)[nRow];
 
 			// Only want this condition for layers, not categories
-            if (this._GraphNode.ComponentType == ecv_ComponentType.ecvLayer && this._GraphNode.Component == null)
+            if (this._GraphNode.ComponentType == ecv_ComponentType.Layer && this._GraphNode.Component == null)
 			{
 				// child nodes are layers
 				ListAlignableItemsInGrid(GetAlignChoices(rowItem.Node), "TemplateAlignLayerCollection");
@@ -3650,7 +3652,7 @@ namespace RenmeLix.AnalysisUI
                 WaitCursor.Show();
                 try
                 {
-                    if (this._GraphNode.ComponentType == ecv_ComponentType.ecvLayer && this._GraphNode.Component == null)
+                    if (this._GraphNode.ComponentType == ecv_ComponentType.Layer && this._GraphNode.Component == null)
                     {
                         this._Graph.TryAlignLayers(this._GraphNode);
                     }

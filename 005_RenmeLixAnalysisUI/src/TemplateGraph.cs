@@ -146,7 +146,7 @@ namespace RenmeLix.AnalysisUI
         {
             get
             {
-                if (_Component.ComponentType == ecv_ComponentType.ecv_CompType_Layer && ((ICVLayer)_Component).SourceType == ecv_DatasetType.ecv_DSTypeInvalid_SDE_Vector)
+                if (_Component.ComponentType == ecv_ComponentType.Layer && ((ICVLayer)_Component).SourceType == ecv_DatasetType.Unknown)
                     return false;
                 return true;
             }

@@ -49,7 +49,7 @@ namespace RenmeLix.AnalysisUI
         {
             get
             {
-                return ecv_ComponentType.ecv_CompType_Layer;
+                return ecv_ComponentType.Layer;
             }
         }
 
@@ -532,7 +532,7 @@ namespace RenmeLix.AnalysisUI
         }
         public ecv_ComponentType ComponentType
         {
-            get { return (ecv_ComponentType.ecv_CompType_DataSet); }
+            get { return (ecv_ComponentType.Dataset); }
         }
         public RenmeLix.Analysis.ICVAnalysis Analysis
         {
@@ -635,14 +635,14 @@ namespace RenmeLix.AnalysisUI
         {
             get
             {
-                return (ecv_DatasetType.ecv_DSTypeInvalid_None);
+                return (ecv_DatasetType.Unknown);
             }
         }
         public ecv_Valid Valid
         {
             get
             {
-                return (ecv_Valid.ecv_Invalid_Other);
+                return (ecv_Valid.False);
             }
         }
         public ICVWorkspaceProps WorkspaceProperties

@@ -7,6 +7,8 @@ using System.Security.Principal;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -428,34 +430,34 @@ namespace RenmeLix.AnalysisUI
                 txtLicID.Text = _License.LicenseID.ToString();
             }
 
-			if (_License.LicenseType == ecv_LicenseType.SingleUseLicense)
+			if (_License.LicenseType == ecv_LicenseType.SingleSeat)
 			{
 				sLicenseData = "Single-seat fixed license";
             }
-            else if (_License.LicenseType == ecv_LicenseType.NetworkLicense)
+            else if (_License.LicenseType == ecv_LicenseType.NetworkClient)
             {
                 sLicenseData = "Network license";
             }
-			else if (_License.LicenseType == ecv_LicenseType.FloatingLicense)
+			else if (_License.LicenseType == ecv_LicenseType.FloatingClient)
 			{
 				sLicenseData = "Floating license";
 			}
-			else if (_License.LicenseType == ecv_LicenseType.VolumeLicense)
+			else if (_License.LicenseType == ecv_LicenseType.Volume)
 			{
 				sLicenseData = "Volume license";
 			}
-            else if (_License.LicenseType == ecv_LicenseType.UnknownLicense)
+            else if (_License.LicenseType == ecv_LicenseType.Unknown)
             {
                 sLicenseData = "Unknown license";
 			}
-			else if (_License.LicenseType == ecv_LicenseType.TrialLicense)
+			else if (_License.LicenseType == ecv_LicenseType.Trial)
 			{
 				sLicenseData = "Trial license";
 			}
 			lblLicType.Text = sLicenseData;
 
 			// For an unknown license type the details box is left as it is.
-			if (_License.LicenseType != ecv_LicenseType.UnknownLicense)
+			if (_License.LicenseType != ecv_LicenseType.Unknown)
 			{
 				string txt = "";
 				string sLicenseFile = null;
@@ -469,8 +471,8 @@ namespace RenmeLix.AnalysisUI
                 // File-based types show the file, network shows server and port, and trial shows
                 // fixed text. A floating license gets no location line, so its text starts with
                 // the newline added below.
-                if (_License.LicenseType == ecv_LicenseType.SingleUseLicense 
-                    || _License.LicenseType == ecv_LicenseType.VolumeLicense)
+                if (_License.LicenseType == ecv_LicenseType.SingleSeat 
+                    || _License.LicenseType == ecv_LicenseType.Volume)
                 {
         			if (sLicenseFile == "")
         			{
@@ -481,7 +483,7 @@ namespace RenmeLix.AnalysisUI
         				txt = "License file: " + sLicenseFile;
         			}
             	}
-                else if (_License.LicenseType == ecv_LicenseType.NetworkLicense)
+                else if (_License.LicenseType == ecv_LicenseType.NetworkClient)
                 {
         			if (sLicenseServerAddr == "")
         			{
@@ -492,7 +494,7 @@ namespace RenmeLix.AnalysisUI
         				txt = "Server address: " + sLicenseServerAddr + Environment.NewLine + "Server port: " + iLicenseServerPort;
         			}
         		}
-				else if (_License.LicenseType == ecv_LicenseType.TrialLicense)
+				else if (_License.LicenseType == ecv_LicenseType.Trial)
 				{
 					txt = "You are currently using a trial license for Scenario 360.";
 				}
@@ -507,11 +509,11 @@ namespace RenmeLix.AnalysisUI
 					txt = txt + Environment.NewLine + "License activated.";
 					// Trial licenses show the user reason instead of expiration information.
 					// Network licenses never show expiration.
-					if (_License.LicenseType == ecv_LicenseType.TrialLicense && !String.IsNullOrEmpty(_License.LicenseStatus.UserReason))
+					if (_License.LicenseType == ecv_LicenseType.Trial && !String.IsNullOrEmpty(_License.LicenseStatus.UserReason))
 					{
 						txt = txt + "  " + _License.LicenseStatus.UserReason;
 					}
-					else if (_License.LicenseType != ecv_LicenseType.NetworkLicense && !String.IsNullOrEmpty(_License.LicenseStatus.ExpirationInformation))
+					else if (_License.LicenseType != ecv_LicenseType.NetworkClient && !String.IsNullOrEmpty(_License.LicenseStatus.ExpirationInformation))
 					{
 						txt = txt + Environment.NewLine + Environment.NewLine + _License.LicenseStatus.ExpirationInformation;
 					}

@@ -7,6 +7,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.AnalysisUI
 {
@@ -539,10 +541,10 @@ namespace RenmeLix.AnalysisUI
 
             ICVAnalysisComponent comp = null;
             // Only linked components of the indicator type are handled; others are ignored.
-            foreach (ICVAnalysisComponent tempComp in layer.GetLinked(ecv_LinkType.LinkTypeAffectsAssumption))
+            foreach (ICVAnalysisComponent tempComp in layer.GetLinked(ecv_LinkType.Dependents))
             {
                 comp = tempComp as ICVAnalysisComponent;
-                if (comp.ComponentType == ecv_ComponentType.ComponentTypeIndicator)
+                if (comp.ComponentType == ecv_ComponentType.Indicator)
                 {
                     item = GetIndicatorItem(comp as ICVIndicator);
                     if (bUpdate == true)
@@ -622,7 +624,7 @@ namespace RenmeLix.AnalysisUI
                         list = Analysis.Scheduler.ScheduleElements(GetCheckedIndicators(), null as CVScenarioList);
                         // Refresh-all applies only around this scheduler update and is set back to
                         // normal right after.
-                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.FormulaExecutionConditionRefreshAll;
+                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.AlwaysExecute;
                         if (list.Count > 0)
                         {
                             foreach (ICVScenario tempScen in Analysis.Scenarios)
@@ -631,7 +633,7 @@ namespace RenmeLix.AnalysisUI
                                 Analysis.Scheduler.Update(list);
                             }
                         }
-                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.FormulaExecutionConditionNormal;
+                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Automatic;
                     }
                 }
                 else
@@ -647,12 +649,12 @@ namespace RenmeLix.AnalysisUI
                             Analysis.ForceFullUpdate(lyr, scen);
                         }
                         list = Analysis.Scheduler.ScheduleElements(GetCheckedIndicators(), new CVScenarioList(scen));
-                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.FormulaExecutionConditionRefreshAll;
+                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.AlwaysExecute;
                         if (list.Count > 0)
                         {
                             Analysis.Scheduler.Update(list);
                         }
-                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.FormulaExecutionConditionNormal;
+                        Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Automatic;
                     }
                 }
                 // Close runs only on Yes. No leaves the dialog open with its selections.

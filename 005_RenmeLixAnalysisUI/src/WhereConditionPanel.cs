@@ -187,8 +187,8 @@ namespace RenmeLix.AnalysisUI
 					_Attributes = new ArrayList();
 					foreach (ICVAttribute Attr in alAttr)
 					{
-						if ((Attr.FieldProps.DataType != ecv_FieldType.ecv_FIELD_BLOB) &&
-							(Attr.FieldProps.DataType != ecv_FieldType.ecv_FIELD_GEOMETRY) &&
+						if ((Attr.FieldProps.DataType != ecv_FieldType.Blob) &&
+							(Attr.FieldProps.DataType != ecv_FieldType.Geometry) &&
 							(Attr.Name != _sHostAttr))
 						{
 							_Attributes.Add(Attr);
@@ -333,7 +333,7 @@ namespace RenmeLix.AnalysisUI
 				// Process next relevant token
 				Token = (ICVFormulaToken)tokens[iToken];
 				// Check if we need to work on this token
-				if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_VARIABLE)
+				if (Token.Type == ecv_FormulaTokenType.Lookup)
 				{
 					// Variables other than "where" open a function-like sub-expression, so iLevel
 					// counts nesting in which tokens are not read as conditions.
@@ -347,7 +347,7 @@ namespace RenmeLix.AnalysisUI
 						iLevel++;
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_PAREN_LEFT)
+				else if (Token.Type == ecv_FormulaTokenType.OpenParen)
 				{
 					if (iState == -1)
 					{
@@ -367,7 +367,7 @@ namespace RenmeLix.AnalysisUI
 					parenLevel++;
 
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_PAREN_RIGHT)
+				else if (Token.Type == ecv_FormulaTokenType.CloseParen)
 				{
 					iLevel--;
 					// The right paren that closes the where(...) group drives iLevel to -1; it is
@@ -380,7 +380,7 @@ namespace RenmeLix.AnalysisUI
 					parenLevel--;
 
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_DOT)
+				else if (Token.Type == ecv_FormulaTokenType.LookupOp)
 				{
 					// Parse lookup tokens (three tokens are required)
 					if (iLevel == 0)
@@ -392,7 +392,7 @@ namespace RenmeLix.AnalysisUI
 						if (iState == 0)
 						{
 							// Attribute name expected - Parse lookup
-							if (lookup.Type == ecv_LookupType.ecv_LOOKUPTYPE_ATTRIBUTE &&
+							if (lookup.Type == ecv_LookupType.Attribute &&
 									((lookup.LayerSpecified && lookup.LayerName.ToLower() == _sLayer.ToLower())
 									 || lookup.LayerName.ToLower() == _sLayer.ToLower()))
 							{
@@ -414,7 +414,7 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_FUNCTION)
+				else if (Token.Type == ecv_FormulaTokenType.Function)
 				{
 					if (iLevel <= 0)
 					{
@@ -422,7 +422,7 @@ namespace RenmeLix.AnalysisUI
 						return false;
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_ATTRIBUTE)
+				else if (Token.Type == ecv_FormulaTokenType.Select)
 				{
 					if (iLevel == 0)
 					{
@@ -436,7 +436,7 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_OPERATOR)
+				else if (Token.Type == ecv_FormulaTokenType.Operator)
 				{
 					if (iLevel != 0)
 					{
@@ -479,7 +479,7 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_CONSTANT_STRING)
+				else if (Token.Type == ecv_FormulaTokenType.String)
 				{
 					if (iLevel == 0)
 					{
@@ -495,8 +495,8 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_CONSTANT_SCALAR
-					|| Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_DATETIME)
+				else if (Token.Type == ecv_FormulaTokenType.Number
+					|| Token.Type == ecv_FormulaTokenType.String)
 				{
 					if (iLevel == 0)
 					{
@@ -512,8 +512,8 @@ namespace RenmeLix.AnalysisUI
 						}
 					}
 				}
-				else if (Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_COMMA ||
-						 Token.Type == ecv_FormulaTokenType.ecv_FORMULATOKEN_WHITESPACE)
+				else if (Token.Type == ecv_FormulaTokenType.Comma ||
+						 Token.Type == ecv_FormulaTokenType.WhiteSpace)
 				{
 					// Don't care
 				}

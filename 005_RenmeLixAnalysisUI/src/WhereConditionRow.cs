@@ -118,10 +118,10 @@ namespace RenmeLix.AnalysisUI
 
         public bool IsValid {
             get {
-                if (_Attribute.FieldProps.DataType == ecv_FieldType.DOUBLE || 
-                    _Attribute.FieldProps.DataType == ecv_FieldType.FLOAT || 
-                    _Attribute.FieldProps.DataType == ecv_FieldType.INTEGER ||
-                    _Attribute.FieldProps.DataType == ecv_FieldType.LONG) {
+                if (_Attribute.FieldProps.DataType == ecv_FieldType.Double || 
+                    _Attribute.FieldProps.DataType == ecv_FieldType.Single || 
+                    _Attribute.FieldProps.DataType == ecv_FieldType.Integer ||
+                    _Attribute.FieldProps.DataType == ecv_FieldType.Integer) {
                     if (!Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text.Length))
                         return false;
                 }
@@ -243,15 +243,15 @@ namespace RenmeLix.AnalysisUI
             // verbatim without quotes.
             if (cboValue.Text.StartsWith("[") && cboValue.Text.EndsWith("]")) {
                 sCondition = sCondition + cboValue.Text;
-            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.DATE || 
-                _Attribute.FieldProps.DataType == ecv_FieldType.RTF ||
-                _Attribute.FieldProps.DataType == ecv_FieldType.URL) {
+            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.Date || 
+                _Attribute.FieldProps.DataType == ecv_FieldType.String ||
+                _Attribute.FieldProps.DataType == ecv_FieldType.String) {
                 sCondition = sCondition + "\"" + cboValue.Text + "\"";
-            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.DOUBLE || 
-                        _Attribute.FieldProps.DataType == ecv_FieldType.FLOAT || 
-                        _Attribute.FieldProps.DataType == ecv_FieldType.INTEGER ||
-                        _Attribute.FieldProps.DataType == ecv_FieldType.LONG ||
-                        _Attribute.FieldProps.DataType == ecv_FieldType.CURRENCY) {
+            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.Double || 
+                        _Attribute.FieldProps.DataType == ecv_FieldType.Single || 
+                        _Attribute.FieldProps.DataType == ecv_FieldType.Integer ||
+                        _Attribute.FieldProps.DataType == ecv_FieldType.Integer ||
+                        _Attribute.FieldProps.DataType == ecv_FieldType.Double) {
                 // Boolean attributes accept true, false, yes or no in any case, or a number. Any
                 // other text becomes True.
                 if (_Attribute.IsBoolean) {
@@ -277,7 +277,7 @@ namespace RenmeLix.AnalysisUI
                         sCondition +=StringMod.NumberAsFormattedString(cboValue.Text);
                     }
                 }
-            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.TEXT) {
+            } else if (_Attribute.FieldProps.DataType == ecv_FieldType.String) {
                 sCondition+= "\"" + cboValue.Text + "\"";
             }
 
@@ -380,13 +380,13 @@ namespace RenmeLix.AnalysisUI
             cboAttribute.Items.Clear();
 
             foreach (RenmeLix.Analysis.ICVAttribute attr in _Attributes) {
-                if (attr.FieldProps.DataType == ecv_FieldType.RTF || 
-                    attr.FieldProps.DataType == ecv_FieldType.DOUBLE || 
-                    attr.FieldProps.DataType == ecv_FieldType.FLOAT || 
-                    attr.FieldProps.DataType == ecv_FieldType.CURRENCY || 
-                    attr.FieldProps.DataType == ecv_FieldType.INTEGER ||
-                    attr.FieldProps.DataType == ecv_FieldType.LONG ||
-                    attr.FieldProps.DataType == ecv_FieldType.TEXT) {
+                if (attr.FieldProps.DataType == ecv_FieldType.String || 
+                    attr.FieldProps.DataType == ecv_FieldType.Double || 
+                    attr.FieldProps.DataType == ecv_FieldType.Single || 
+                    attr.FieldProps.DataType == ecv_FieldType.Double || 
+                    attr.FieldProps.DataType == ecv_FieldType.Integer ||
+                    attr.FieldProps.DataType == ecv_FieldType.Integer ||
+                    attr.FieldProps.DataType == ecv_FieldType.String) {
                     cboAttribute.Items.Add(attr.Name);
                     Temp.Add(attr);
                     _AttributesHash.Add(attr.Name, attr);
@@ -421,7 +421,7 @@ namespace RenmeLix.AnalysisUI
 
             cboValue.Items.Clear();
             _Values.Clear();
-            if (_Attribute.FieldProps.DataType == ecv_FieldType.DATE || _Attribute.FieldProps.DataType == ecv_FieldType.URL) {
+            if (_Attribute.FieldProps.DataType == ecv_FieldType.Date || _Attribute.FieldProps.DataType == ecv_FieldType.String) {
                 return;
             } else if (_Attribute.IsBoolean) {
                 _Values.Add("Yes");
@@ -567,7 +567,7 @@ namespace RenmeLix.AnalysisUI
    
         private void cboValue_TextChanged(object sender, System.EventArgs e) {
             // Do some validation in here
-            if (_Attribute.FieldProps.DataType  != ecv_FieldType.TEXT) {
+            if (_Attribute.FieldProps.DataType  != ecv_FieldType.String) {
                 if (!Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text)) {
                     if (!cboValue.Text.StartsWith("[") || !cboValue.Text.EndsWith("]")) {
                         Valid = false;

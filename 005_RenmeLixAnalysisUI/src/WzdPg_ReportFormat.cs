@@ -8,6 +8,8 @@ using ActiproSoftware.Wizard;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 
 namespace RenmeLix.AnalysisUI

@@ -59,12 +59,12 @@ namespace RenmeLix.BasicUI
 			MessageBoxIcon icon = MessageBoxIcon.None;
 
 			// Any level not listed leaves the icon as None.
-			if( err.ErrorLevel == ecv_ErrorLevel.DEBUG ||
-				err.ErrorLevel == ecv_ErrorLevel.NORMAL ||
-				err.ErrorLevel == ecv_ErrorLevel.USERERROR )
+			if( err.ErrorLevel == ecv_ErrorLevel.Debug ||
+				err.ErrorLevel == ecv_ErrorLevel.Information ||
+				err.ErrorLevel == ecv_ErrorLevel.Warning )
 				icon = MessageBoxIcon.Information;
-			else if( err.ErrorLevel == ecv_ErrorLevel.ERROR ||
-				err.ErrorLevel == ecv_ErrorLevel.FATALERROR )
+			else if( err.ErrorLevel == ecv_ErrorLevel.Critical ||
+				err.ErrorLevel == ecv_ErrorLevel.Fatal )
 				icon = MessageBoxIcon.Error;
 
 
@@ -84,7 +84,7 @@ namespace RenmeLix.BasicUI
 
 		public static DialogResult ShowError(IWin32Window owner, String sMsg, Exception err)
 		{
-			return ShowError(owner, sMsg, err, ecv_ErrorLevel.ERROR);
+			return ShowError(owner, sMsg, err, ecv_ErrorLevel.Critical);
 		}
 		/// <summary>
 		/// Same icon mapping as the CVException overload; the exception text is passed as the last
@@ -95,12 +95,12 @@ namespace RenmeLix.BasicUI
 			string sCaption=null;
 			MessageBoxIcon icon = MessageBoxIcon.None;
 
-			if( eErrorLevel == ecv_ErrorLevel.DEBUG ||
-				eErrorLevel == ecv_ErrorLevel.NORMAL ||
-				eErrorLevel == ecv_ErrorLevel.USERERROR )
+			if( eErrorLevel == ecv_ErrorLevel.Debug ||
+				eErrorLevel == ecv_ErrorLevel.Information ||
+				eErrorLevel == ecv_ErrorLevel.Warning )
 				icon = MessageBoxIcon.Information;
-			else if( eErrorLevel == ecv_ErrorLevel.ERROR ||
-				eErrorLevel == ecv_ErrorLevel.FATALERROR )
+			else if( eErrorLevel == ecv_ErrorLevel.Critical ||
+				eErrorLevel == ecv_ErrorLevel.Fatal )
 				icon = MessageBoxIcon.Error;
 
 			sCaption = "Scenario 360 Error";

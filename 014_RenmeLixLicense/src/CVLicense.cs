@@ -109,14 +109,14 @@ namespace RenmeLix.License
 
 				// An unknown type is rejected after _regSettings is already replaced, and
 				// resurfaces as the LicenseException below.
-				if (ecv_LicenseType.xui_Unknown == LicenseType)
+				if (ecv_LicenseType.Unknown == LicenseType)
 				{
 					throw new Exception("Unknown license type: ");
 				}
 			}
 			catch (Exception ex)
 			{
-				throw new LicenseException("Error reading license information from registry.", ex, ecv_ErrorLevel.error);
+				throw new LicenseException("Error reading license information from registry.", ex, ecv_ErrorLevel.Critical);
 			}
 
 			return bSettingsChanged;
@@ -173,7 +173,7 @@ namespace RenmeLix.License
 			get 
 			{ 
 				if (null == _regSettings)
-					return ecv_LicenseType.xui_Unknown;
+					return ecv_LicenseType.Unknown;
 				else
 					return (ecv_LicenseType)_regSettings.Type;
 			}
@@ -236,7 +236,7 @@ namespace RenmeLix.License
 
 		public ICVLicenseStatus RestoreLicense(int ProductCode)
 		{
-			if (ecv_LicenseType.xui_Network == LicenseType)
+			if (ecv_LicenseType.NetworkClient == LicenseType)
 			{
 				// The cast holds because CreateClient builds a NetworkLicenseClient for this type;
 				// false is passed through to that client's RequestLicense.
@@ -268,7 +268,7 @@ namespace RenmeLix.License
 			else
 			{
 				// For a trial or any other type, status stays null and the tool is not started.
-				if ((LicenseType == ecv_LicenseType.xui_Network) || (LicenseType == ecv_LicenseType.xui_Fixed) || (LicenseType == ecv_LicenseType.xui_Floating) || (LicenseType == ecv_LicenseType.xui_Volume))
+				if ((LicenseType == ecv_LicenseType.NetworkClient) || (LicenseType == ecv_LicenseType.SingleSeat) || (LicenseType == ecv_LicenseType.FloatingClient) || (LicenseType == ecv_LicenseType.Volume))
 				{
 					ICVLicenseClient license = _Client as ICVLicenseClient;
 
@@ -305,7 +305,7 @@ namespace RenmeLix.License
 		{
 			// Casts by LicenseType, so this must run right after CreateClient assigns the matching
 			// client.
-			if (LicenseType == ecv_LicenseType.xui_Network)
+			if (LicenseType == ecv_LicenseType.NetworkClient)
 			{
 				NetworkLicenseClient nlClient = (NetworkLicenseClient)_Client;
 
@@ -314,7 +314,7 @@ namespace RenmeLix.License
                 nlClient.LicenseStatusReceived += new NetworkLicenseClient.StatusReceivedEventHandler(NetworkClient_LicenseStatusReceived);
 
 			}
-			else if (LicenseType == ecv_LicenseType.xui_Floating)
+			else if (LicenseType == ecv_LicenseType.FloatingClient)
 			{
 				FloatingLicenseClient nlClient = (FloatingLicenseClient)_Client;
 
@@ -358,31 +358,31 @@ namespace RenmeLix.License
 		/// </summary>
 		private void CreateClient()
 		{
-			if (ecv_LicenseType.xui_Network == LicenseType)
+			if (ecv_LicenseType.NetworkClient == LicenseType)
 			{
 				_Client = CreateNetworkClient(_regSettings.ServerName, _regSettings.ServerPort);
 				AddClientEventHandlers();      
 			}
-			else if (ecv_LicenseType.xui_Fixed == LicenseType)
+			else if (ecv_LicenseType.SingleSeat == LicenseType)
 			{
 				_Client = CreateFixedClient(_regSettings.File); 
 			}
-            else if (ecv_LicenseType.xui_Trial == LicenseType)
+            else if (ecv_LicenseType.Trial == LicenseType)
             {
                 _Client = CreateTrialClient();
             }
-			else if (ecv_LicenseType.xui_Floating == LicenseType)
+			else if (ecv_LicenseType.FloatingClient == LicenseType)
 			{
 				_Client = new FloatingLicenseClient(_regSettings.LicenseID, _regSettings.Password);
 				AddClientEventHandlers();
 			}
-			else if (ecv_LicenseType.xui_Volume == LicenseType)
+			else if (ecv_LicenseType.Volume == LicenseType)
 			{
 				_Client = CreateVolumeClient(_regSettings.File); 
 			}
 			else
 			{
-				throw new LicenseException("LicenseType is not valid.", ecv_ErrorLevel.error);
+				throw new LicenseException("LicenseType is not valid.", ecv_ErrorLevel.Critical);
 			}
 		}
 
@@ -464,7 +464,7 @@ namespace RenmeLix.License
 				{
 					return ((FixedLicenseClient)_Client).LicenseID;
 				}
-				if (LicenseType == ecv_LicenseType.xui_Floating)
+				if (LicenseType == ecv_LicenseType.FloatingClient)
 				{
                     return _regSettings.LicenseID;
 				}
@@ -506,8 +506,8 @@ namespace RenmeLix.License
 			bool settings = GetSettings();
 
 			// Check for valid license
-			if (LicenseType != ecv_LicenseType.xui_Network && 
-                LicenseType != ecv_LicenseType.xui_Floating)
+			if (LicenseType != ecv_LicenseType.NetworkClient && 
+                LicenseType != ecv_LicenseType.FloatingClient)
 			{
 				// Always reload trial, fixed or volume license
 				settings = true;

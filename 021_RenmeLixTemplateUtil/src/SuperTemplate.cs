@@ -31,6 +31,11 @@ namespace RenmeLix.TemplateUtil
 		// PUBLIC STATIC FIELDS
 		public static string DisplayName = "Super Template";
 		public static string Extension = "cvtem";
+		/// <summary>
+		/// Layer source types that LoadTemplate can create again (DatasetHelper.GetDataset).
+		/// </summary>
+		public static List<ecv_DatasetType> SupportedDatasetTypes = new List<ecv_DatasetType>
+			{ ecv_DatasetType.FeatureClass, ecv_DatasetType.TableClass, ecv_DatasetType.Raster };
 
 		//
 		// PRIVATE FIELDS
@@ -718,7 +723,7 @@ namespace RenmeLix.TemplateUtil
 						// Dynamic layers are validated against the analysis workspace, and others
 						// against the reference data geodatabase. A name reported as invalid is
 						// replaced with the checker's suggested name.
-						if (referenceFieldChecker.ValidateTableName(className, out validName) != esriFieldNameStatus.esriFNSValid)
+						if (referenceFieldChecker.ValidateTableName(className, out validName) != (int)esriTableNameErrorType.esriTableNameNoError)
 							className = validName;
 						sourceDataset = DatasetHelper.GetDataset(sourceWorkspace, analysis, templateLayer.SourceType, templateLayer.GeometryType, className, true);
 						if (sourceDataset == null)
@@ -729,16 +734,16 @@ namespace RenmeLix.TemplateUtil
 							loadDatasetErrors = loadDatasetErrors + "Unsupported dataset type: " + templateLayer.Name + " - "
 								+ templateLayer.SourceType.ToString() + Environment.NewLine;
 							// if user data gdb doesn't contain dataset, default to points?
-							if (templateLayer.SourceType == ecv_DatasetType.TabularInMemory)
-								sourceDataset = DatasetHelper.GetDataset(sourceWorkspace, analysis, ecv_DatasetType.Tabular, ecv_GeometryType.None, className, true);
+							if (templateLayer.SourceType == ecv_DatasetType.TableClass)
+								sourceDataset = DatasetHelper.GetDataset(sourceWorkspace, analysis, ecv_DatasetType.TableClass, ecv_GeometryType.Null, className, true);
 							else
-								sourceDataset = DatasetHelper.GetDataset(sourceWorkspace, analysis, ecv_DatasetType.Tabular, ecv_GeometryType.Point, className, true);
+								sourceDataset = DatasetHelper.GetDataset(sourceWorkspace, analysis, ecv_DatasetType.TableClass, ecv_GeometryType.Point, className, true);
 						}
 					}
 					else
 					{
 						// check that we have a valid table name (e.g. no spaces, etc) in reference data gdb
-						if (userFieldChecker.ValidateTableName(className, out validName) != esriFieldNameStatus.esriFNSValid)
+						if (userFieldChecker.ValidateTableName(className, out validName) != (int)esriTableNameErrorType.esriTableNameNoError)
 							className = validName;
 						sourceDataset = DatasetHelper.GetDataset(userDataWorkspace, analysis, templateLayer.SourceType, templateLayer.GeometryType, className, false);
 						
@@ -746,7 +751,7 @@ namespace RenmeLix.TemplateUtil
 						{
 							// If a tool class layer is not found in the reference data gdb
 							// then clone it (e.g. "Intersections" layer)
-							if (templateLayer.SourceType == ecv_DatasetType.FeatureClass && props != null && props.Type == ecv_DatasetType.ToolClass)
+							if (templateLayer.SourceType == ecv_DatasetType.FeatureClass && props != null && props.Type == ecv_DatasetType.NetworkAnalysisClass)
 							{
 								try
 								{
@@ -777,7 +782,8 @@ namespace RenmeLix.TemplateUtil
 						layer = analysis.Layers.AddLayer(templateLayer.Name, sourceDataset);
 						// The COM dataset is released right after the layer is made, so the
 						// workspace is not held open across the loop.
-						System.Runtime.InteropServices.Marshal.ReleaseComObject(sourceDataset);
+						if (System.Runtime.InteropServices.Marshal.IsComObject(sourceDataset))
+							System.Runtime.InteropServices.Marshal.ReleaseComObject(sourceDataset);
 						sourceDataset = null;
 					}
 

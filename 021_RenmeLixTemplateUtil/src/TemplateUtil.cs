@@ -35,7 +35,7 @@ namespace RenmeLix.TemplateUtil
             // Returns null when anything below throws, including failures in opening, creating or
             // locking, so callers cannot tell a failure from a missing dataset.
             IDataset dataset = null;
-            bool isFeature = (dsType == ecv_DatasetType.cvecvDatasetTypeFeatureClass);
+            bool isFeature = (dsType == ecv_DatasetType.FeatureClass);
             try
             {
                 // OPEN
@@ -47,8 +47,8 @@ namespace RenmeLix.TemplateUtil
                     // An existing dataset is reused only if it matches the requested kind; feature
                     // classes must also match the geometry type, because geomType is cast straight
                     // to esriGeometryType.
-                    if (((dsType == ecv_DatasetType.cvecvDatasetTypeTable) && (dataset.Type != esriDatasetType.esriDTTable)) ||
-                        ((dsType == ecv_DatasetType.cvecvDatasetTypeRaster) && (dataset.Type != esriDatasetType.esriDTRasterDataset)) ||
+                    if (((dsType == ecv_DatasetType.TableClass) && (dataset.Type != esriDatasetType.esriDTTable)) ||
+                        ((dsType == ecv_DatasetType.Raster) && (dataset.Type != esriDatasetType.esriDTRasterDataset)) ||
                         ((isFeature) && ((!(dataset is IFeatureClass)) || (((IFeatureClass)dataset).ShapeType !=
                             (esriGeometryType)geomType))))
                     {
@@ -60,13 +60,13 @@ namespace RenmeLix.TemplateUtil
                         esriDatasetType nameType;
                         switch (dsType)
                         {
-                            case ecv_DatasetType.cvecvDatasetTypeFeatureClass:
+                            case ecv_DatasetType.FeatureClass:
                                 nameType = esriDatasetType.esriDTFeatureClass;
                                 break;
-                            case ecv_DatasetType.cvecvDatasetTypeTable:
+                            case ecv_DatasetType.TableClass:
                                 nameType = esriDatasetType.esriDTTable;
                                 break;
-                            case ecv_DatasetType.cvecvDatasetTypeRaster:
+                            case ecv_DatasetType.Raster:
                                 nameType = esriDatasetType.esriDTRasterDataset;
                                 break;
                             default:
@@ -80,7 +80,8 @@ namespace RenmeLix.TemplateUtil
 
                         // The mismatched dataset is released and cleared so the create branch
                         // below runs with the new name.
-                        Marshal.ReleaseComObject(dataset);
+                        if (Marshal.IsComObject(dataset))
+                            Marshal.ReleaseComObject(dataset);
                         dataset = null;
                     }
                 }
@@ -131,7 +132,7 @@ namespace RenmeLix.TemplateUtil
                     }
                     else
                     {
-                        if (dsType == ecv_DatasetType.cvecvDatasetTypeTable)
+                        if (dsType == ecv_DatasetType.TableClass)
                         {
                             ITableName tName = new TableNameClass();
                             ((IDatasetName)tName).Name = datasetName;
@@ -140,7 +141,7 @@ namespace RenmeLix.TemplateUtil
                         else
                         {
                             // Any other dataset type creates nothing and returns null.
-                            if (dsType == ecv_DatasetType.cvecvDatasetTypeRaster)
+                            if (dsType == ecv_DatasetType.Raster)
                                 dataset = CreateRasterDataset(wkspCVA.AOWorkspace as IWorkspace, datasetName, sp) as
                                     IDataset;
                         }
@@ -193,8 +194,8 @@ namespace RenmeLix.TemplateUtil
             IWorkspace result = null;
 
             // OPEN FILE GEODATABASE WORKSPACE FACTORY
-            wsFac = Activator.CreateInstance(Type.GetTypeFromProgID(
-                "esriDataSourcesGDB.FileGDBWorkspaceFactory")) as IWorkspaceFactory;
+            // (the class itself: Mono has no ProgID activation for Type.GetTypeFromProgID)
+            wsFac = new ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass();
             // An existing folder named gdbName under path is treated as the geodatabase and opened
             // rather than created.
             if (System.IO.Directory.Exists(Path.Combine(path, gdbName)))

@@ -208,7 +208,7 @@ namespace TomSawyer
         public TSRect getBoundingRect(bool includeAll = false) => new TSRect(x - width / 2, y + height / 2, x + width / 2, y - height / 2);
 
         public void moveTo(double x, double y, bool redraw = false) { this.x = x; this.y = y; }
-        public void move(double dx, double dy) { x += dx; y += dy; }
+        public void move(double dx, double dy, bool redraw = false) { x += dx; y += dy; }
         public void resize(double width, double height, bool redraw = false) { this.width = width; this.height = height; }
     }
 

@@ -118,7 +118,7 @@ namespace ESRI.ArcGIS.DataSourcesFile
     {
         protected override string ProgId { get { return "esriDataSourcesFile.ShapefileWorkspaceFactory"; } }
         protected override string Extension { get { return ""; } }
-        protected override string CategoryName { get { return "Folder"; } }
+        protected override string CategoryName { get { return "Shapefile"; } }
     }
 
     [ProgId("esriDataSourcesFile.ArcInfoWorkspaceFactory")]

@@ -385,7 +385,7 @@ namespace ESRI.ArcGIS.Geodatabase
         {
             if (_kind != Kind.Update) throw new COMException("This cursor cannot update rows.", -2147219883);
             GdbRow r = (GdbRow)row;
-            _table.UpdateValues(r.Oid, r.Values);
+            _table.UpdateValues(r.Oid, r.Values, false);
         }
 
         public void UpdateFeature(IFeature feature) { UpdateRow(feature); }
@@ -393,7 +393,7 @@ namespace ESRI.ArcGIS.Geodatabase
         public void DeleteRow()
         {
             if (_current == null) throw new COMException("There is no current row.", -2147219883);
-            _table.DeleteRow(_current.Oid);
+            _table.DeleteRow(_current.Oid, false);
         }
 
         public void DeleteFeature() { DeleteRow(); }
@@ -412,11 +412,13 @@ namespace ESRI.ArcGIS.Geodatabase
                     if (j >= 0 && i != _table.OidIndex) values[i] = buffer.get_Value(j);
                 }
             }
-            return _table.InsertValues(values);
+            return _table.InsertValues(values, false);
         }
 
         public object InsertFeature(IFeatureBuffer buffer) { return InsertRow(buffer); }
-        public void Flush() { }
+
+        /// <summary>Writes the rows the cursor changed; what is not flushed is written when the program ends.</summary>
+        public void Flush() { if (_table.Dirty) _table.Changed(); }
     }
 
     /// <summary>
@@ -532,10 +534,11 @@ namespace ESRI.ArcGIS.Geodatabase
             Changed();
         }
 
-        internal void Changed()
+        /// <summary>Marks the table changed and, unless a cursor is writing many rows, saves it.</summary>
+        internal void Changed(bool saveNow = true)
         {
             Dirty = true;
-            if (Owner != null) Owner.TableChanged(this);
+            if (saveNow && Owner != null) Owner.TableChanged(this);
         }
 
         internal static object Coerce(IField field, object value)
@@ -620,7 +623,7 @@ namespace ESRI.ArcGIS.Geodatabase
             return new GdbRow(this, copy, oid);
         }
 
-        internal int InsertValues(object[] values)
+        internal int InsertValues(object[] values, bool saveNow = true)
         {
             object[] v = new object[FieldList.Count];
             Array.Copy(values, v, Math.Min(values.Length, v.Length));
@@ -632,22 +635,22 @@ namespace ESRI.ArcGIS.Geodatabase
             }
             int oid = NextOid++;
             Rows[oid] = v;
-            Changed();
+            Changed(saveNow);
             return oid;
         }
 
-        internal void UpdateValues(int oid, object[] values)
+        internal void UpdateValues(int oid, object[] values, bool saveNow = true)
         {
             if (!Rows.ContainsKey(oid)) throw new COMException("The row does not exist.", -2147219118);
             object[] v = (object[])values.Clone();
             for (int i = 0; i < v.Length; i++) if (v[i] is IClone) v[i] = ((IClone)v[i]).Clone();
             Rows[oid] = v;
-            Changed();
+            Changed(saveNow);
         }
 
-        internal void DeleteRow(int oid)
+        internal void DeleteRow(int oid, bool saveNow = true)
         {
-            if (Rows.Remove(oid)) Changed();
+            if (Rows.Remove(oid)) Changed(saveNow);
         }
 
         public IRow CreateRow() { return new GdbRow(this, new object[FieldList.Count], -1); }

@@ -113,6 +113,17 @@ namespace ESRI.ArcGIS.Geodatabase
     {
         private static readonly Dictionary<string, GdbWorkspace> Open_ = new Dictionary<string, GdbWorkspace>(StringComparer.OrdinalIgnoreCase);
 
+        static GdbWorkspace()
+        {
+            // Rows written through cursors and not flushed are saved when the program ends.
+            AppDomain.CurrentDomain.ProcessExit += (s, e) =>
+            {
+                lock (Open_)
+                    foreach (GdbWorkspace ws in Open_.Values)
+                        if (!ws._editing) { try { ws.SaveAll(); } catch (IOException) { } }
+            };
+        }
+
         private readonly Dictionary<string, GdbTable> _tables = new Dictionary<string, GdbTable>(StringComparer.OrdinalIgnoreCase);
         private bool _editing, _inOperation;
         private int _nextClassId = 1;
@@ -161,7 +172,7 @@ namespace ESRI.ArcGIS.Geodatabase
         }
 
         public string PathName { get { return Path; } }
-        public esriWorkspaceType Type { get { return esriWorkspaceType.esriLocalDatabaseWorkspace; } }
+        public esriWorkspaceType Type { get { return Shapefiles ? esriWorkspaceType.esriFileSystemWorkspace : esriWorkspaceType.esriLocalDatabaseWorkspace; } }
         public IWorkspaceFactory WorkspaceFactory { get { return _factory; } }
         public bool Exists() { return Directory.Exists(Path); }
 
@@ -291,8 +302,9 @@ namespace ESRI.ArcGIS.Geodatabase
                 {
                     object[] v = (object[])t.Rows[oid].Clone();
                     foreach (KeyValuePair<int, string> s in sets) v[s.Key] = GdbTable.Coerce(t.FieldList[s.Key], Literal(s.Value));
-                    t.UpdateValues(oid, v);
+                    t.UpdateValues(oid, v, false);
                 }
+                t.Changed();
                 return;
             }
             m = Regex.Match(sqlStmt, @"^\s*DELETE\s+FROM\s+(?<t>[\w.""\[\]]+)(\s+WHERE\s+(?<w>.*))?\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);

@@ -66,7 +66,7 @@ namespace ESRI.ArcGIS.esriSystem
 
     /// <summary>
     /// Resolves a ProgID or "{guid}" to a class of the loaded assemblies, the way the COM registry would:
-    /// a class fits when its [ProgId] (or, without one, its full name) or its [Guid] equals the text.
+    /// a class fits when its [ProgId] (or, without one, its full name) or its CLSID ([Guid]) equals the text.
     /// </summary>
     public static partial class ComClassFinder
     {
@@ -103,10 +103,10 @@ namespace ESRI.ArcGIS.esriSystem
                 foreach (Type t in types)
                 {
                     if (!t.IsClass || t.IsAbstract) continue;
+                    // Type.GUID is the [Guid] of the class, or the one regasm would generate for it.
                     if (isGuid)
                     {
-                        GuidAttribute ga = t.GetCustomAttribute<GuidAttribute>(false);
-                        if (ga != null && Guid.TryParse(ga.Value, out Guid g) && g == guid) return t;
+                        if (t.GUID == guid) return t;
                     }
                     else if (string.Equals(ProgIdOf(t), text, StringComparison.OrdinalIgnoreCase)) return t;
                 }

@@ -1,0 +1,236 @@
+using System;
+using System.Collections.Generic;
+using ESRI.ArcGIS.Carto;
+
+namespace RenmeLix.Analysis
+{
+	/// <summary>
+	/// A scenario: one data frame (map) of the document, named like the scenario, in which the
+	/// dynamic layers show the rows of this scenario. While its events run, a layer or table
+	/// added to its map is handed to the document, which copies it into the other scenarios.
+	/// </summary>
+	public class CVScenario : ICVScenario
+	{
+		private Guid _ID;
+		private string _Name;
+		private string _Description;
+		private int _ArcFrameID;
+		private bool _DisplayData = true;
+		private ICVAnalysis _Analysis;
+		private IBasicMap _Map;
+		private CVDependencyList _DelayedSchedule = new CVDependencyList();
+		private List<int> _DrawingDirty = new List<int>();
+		private IActiveViewEvents_Event _MapEvents;
+
+		public event NameChangedEventHandler NameChanged;
+
+		/// <summary>
+		/// ID stays Guid.Empty and Name null until they are assigned (as the reader does).
+		/// </summary>
+		public CVScenario(ICVAnalysis analysis)
+		{
+			_Analysis = analysis;
+		}
+
+		internal CVScenario(ICVAnalysis analysis, string Name, int ArcFrameID, string Description)
+			: this(analysis)
+		{
+			this.Name = Name;
+			_ArcFrameID = ArcFrameID;
+			_Description = Description;
+			// Each new scenario gets its own ID, so two scenarios never share a key.
+			_ID = Guid.NewGuid();
+		}
+
+		#region ICVAnalysisComponent Members
+
+		public Guid ID
+		{
+			get { return _ID; }
+			set { _ID = value; }
+		}
+
+		/// <summary>
+		/// Names longer than 50 characters are cut to 50. Renames go through the collection
+		/// (RenameScenario), which keeps the name unique and renames the data frame.
+		/// </summary>
+		public string Name
+		{
+			get { return _Name; }
+			set
+			{
+				if (value != null && value.Length > 50)
+					value = value.Substring(0, 50);
+				_Name = value;
+				if (_Analysis != null)
+					_Analysis.Dirty = true;
+			}
+		}
+
+		public string FullName
+		{
+			get { return "Scenario:" + _Name; }
+		}
+
+		public string Description
+		{
+			get { return _Description; }
+			set
+			{
+				_Description = value;
+				if (_Analysis != null)
+					_Analysis.Dirty = true;
+			}
+		}
+
+		public ecv_ComponentType ComponentType
+		{
+			get { return ecv_ComponentType.Scenario; }
+		}
+
+		// scenarios have no dependents or precedents
+		public CVDependencyList Dependents
+		{
+			get { return new CVDependencyList(); }
+		}
+
+		public CVDependencyList Precedents
+		{
+			get { return new CVDependencyList(); }
+		}
+
+		public ICVAnalysis Analysis
+		{
+			get { return _Analysis; }
+			set { _Analysis = value; }
+		}
+
+		#endregion
+
+		#region ICVScenario Members
+
+		public int ArcFrameID
+		{
+			get { return _ArcFrameID; }
+			set { _ArcFrameID = value; }
+		}
+
+		/// <summary>
+		/// The elements still to be updated for this scenario; never null.
+		/// </summary>
+		public CVDependencyList DelayedSchedule
+		{
+			get { return _DelayedSchedule; }
+			set { _DelayedSchedule = value == null ? new CVDependencyList() : value; }
+		}
+
+		/// <summary>
+		/// The data frame named like the scenario; looked up again while it is not found.
+		/// </summary>
+		public IBasicMap Map
+		{
+			get
+			{
+				if (_Map == null && _Analysis != null && _Analysis.Document != null)
+					_Map = _Analysis.Document.FindMap(_Name);
+				return _Map;
+			}
+		}
+
+		/// <summary>
+		/// Whether the scenario's values show in charts and indicator lists.
+		/// </summary>
+		public bool DisplayData
+		{
+			get { return _DisplayData; }
+			set
+			{
+				_DisplayData = value;
+				if (_Analysis != null)
+					_Analysis.Dirty = true;
+			}
+		}
+
+		public void Init()
+		{
+			StopEvents();
+			_Map = null;
+			try
+			{
+				_Map = _Analysis.Document.FindMap(_Name);
+			}
+			catch (Exception)
+			{
+				_Map = null;
+			}
+			StartEvents();
+		}
+
+		public void Dispose()
+		{
+			StopEvents();
+			_Map = null;
+		}
+
+		/// <summary>
+		/// The IDs of the layers added to the map since the last call; the list is emptied.
+		/// </summary>
+		public List<int> GetLayers_DrawingDirty()
+		{
+			List<int> layers = new List<int>(_DrawingDirty);
+			_DrawingDirty.Clear();
+			return layers;
+		}
+
+		public void StartEvents()
+		{
+			if (_MapEvents != null)
+				return;
+			_MapEvents = Map as IActiveViewEvents_Event;
+			if (_MapEvents != null)
+				_MapEvents.ItemAdded += new IActiveViewEvents_ItemAddedEventHandler(Map_ItemAdded);
+		}
+
+		public void StopEvents()
+		{
+			if (_MapEvents == null)
+				return;
+			_MapEvents.ItemAdded -= new IActiveViewEvents_ItemAddedEventHandler(Map_ItemAdded);
+			_MapEvents = null;
+		}
+
+		#endregion
+
+		private void Map_ItemAdded(object Item)
+		{
+			ILayer layer = Item as ILayer;
+			if (layer != null)
+				_DrawingDirty.Add(ArcHelper.GetLayerId(layer));
+			// The copies the document adds to the other scenarios are not handed on again.
+			if (_bForwarding || _Analysis == null || _Analysis.Document == null)
+				return;
+			_bForwarding = true;
+			try
+			{
+				_Analysis.Document.MapLayerAdded(_Name, Item, false);
+			}
+			finally
+			{
+				_bForwarding = false;
+			}
+		}
+		[ThreadStatic]
+		private static bool _bForwarding;
+
+		protected virtual void OnNameChanged(DataFrameRenamedEventArgs e)
+		{
+			if (NameChanged != null)
+				NameChanged(this, e);
+		}
+
+		public override string ToString()
+		{
+			return "(Scenario) " + _Name;
+		}
+	}
+}

@@ -1,0 +1,200 @@
+using System;
+using System.Collections;
+using System.Windows.Forms;
+using RenmeLix.Analysis;
+using RenmeLix.Utility;
+
+namespace RenmeLix.AnalysisUI
+{
+    /// <summary>
+    /// The assumption controls: one CVAssumptionRow (slider, list or check box) for each assumption
+    /// shown, set for the scenario chosen at the top. Changing a control changes the assumption in
+    /// that scenario. Organize picks the assumptions shown; at first every assumption is.
+    /// </summary>
+    public class AssumptionControlWindow : Form
+    {
+        private ICVFormsManager _FormsMgr;
+        private ICVAnalysis _Analysis;
+        private ArrayList _Displayed = null;
+        private ScenarioComboBox cboScenario;
+        private Button btnOrganize;
+        private Panel pnlRows;
+
+        public AssumptionControlWindow(ICVFormsManager formsmgr)
+        {
+            _FormsMgr = formsmgr;
+            _Analysis = formsmgr.Analysis;
+            InitializeComponent();
+            if (_Analysis != null)
+            {
+                _Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+                _Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+            }
+            ShowAssumptions(null);
+        }
+
+        private void InitializeComponent()
+        {
+            this.SuspendLayout();
+            this.Text = CVResourceLoader.LoadString("title_assumptioncontrols");
+            this.Name = "AssumptionControlWindow";
+            this.ClientSize = new System.Drawing.Size(420, 360);
+            this.BackColor = CVResourceLoader.GetColor("formbg");
+            this.Icon = CVResourceLoader.LoadIcon("CV.ico");
+
+            Panel pnlTop = new Panel();
+            pnlTop.Dock = DockStyle.Top;
+            pnlTop.Height = 30;
+            cboScenario = new ScenarioComboBox();
+            cboScenario.DropDownStyle = ComboBoxStyle.DropDownList;
+            cboScenario.SetBounds(4, 4, 220, 21);
+            cboScenario.SelectedIndexChanged += new EventHandler(cboScenario_SelectedIndexChanged);
+            btnOrganize = new Button();
+            btnOrganize.Text = CVResourceLoader.LoadString("btn_organize");
+            btnOrganize.SetBounds(232, 3, 90, 23);
+            btnOrganize.Click += new EventHandler(btnOrganize_Click);
+            pnlTop.Controls.Add(cboScenario);
+            pnlTop.Controls.Add(btnOrganize);
+
+            pnlRows = new Panel();
+            pnlRows.Dock = DockStyle.Fill;
+            pnlRows.AutoScroll = true;
+
+            this.Controls.Add(pnlRows);
+            this.Controls.Add(pnlTop);
+            this.ResumeLayout(false);
+        }
+
+        /// <summary>
+        /// The assumptions shown, in their order.
+        /// </summary>
+        public ICollection DisplayedAssumptions
+        {
+            get
+            {
+                ArrayList list = new ArrayList();
+                foreach (Control ctrl in pnlRows.Controls)
+                {
+                    if (ctrl is CVAssumptionRow) list.Insert(0, ((CVAssumptionRow)ctrl).Assumption);
+                }
+                return list;
+            }
+        }
+
+        /// <summary>
+        /// Shows the given assumptions (null: all of the analysis).
+        /// </summary>
+        public void ShowAssumptions(ICollection assumptions)
+        {
+            _Displayed = assumptions == null ? null : new ArrayList(assumptions);
+            if (_Analysis == null) return;
+            FillScenarios();
+            pnlRows.SuspendLayout();
+            foreach (Control ctrl in new ArrayList(pnlRows.Controls))
+            {
+                pnlRows.Controls.Remove(ctrl);
+                ctrl.Dispose();
+            }
+            ICVScenario scenario = SelectedScenario;
+            foreach (object item in (_Displayed == null ? (ICollection)_Analysis.Assumptions : _Displayed))
+            {
+                ICVAssumption assumption = item as ICVAssumption;
+                if (assumption == null) continue;
+                CVAssumptionRow row = new CVAssumptionRow(_FormsMgr, assumption);
+                row.Dock = DockStyle.Top;
+                row.Height = 32;
+                if (scenario != null) row.Scenario = scenario;
+                row.DelayedAssumptionUpdate += new CVAssumptionRow.DelayedAssumptionUpdateEventHandler(row_DelayedAssumptionUpdate);
+                pnlRows.Controls.Add(row);
+                // Docked to the top, a row added later sits above the earlier ones.
+                row.BringToFront();
+            }
+            pnlRows.ResumeLayout();
+        }
+
+        /// <summary>
+        /// Sets every control to its assumption's value in the scenario.
+        /// </summary>
+        public void ShowScenario(ICVScenario scenario)
+        {
+            cboScenario.Text = scenario.Name;
+            foreach (Control ctrl in pnlRows.Controls)
+            {
+                if (ctrl is CVAssumptionRow) ((CVAssumptionRow)ctrl).Scenario = scenario;
+            }
+        }
+
+        /// <summary>
+        /// Lets the user choose the assumptions shown.
+        /// </summary>
+        public void Organize()
+        {
+            SelectAssumption dlg = new SelectAssumption(_FormsMgr);
+            dlg.MultiSelect = true;
+            if (dlg.ShowDialog(this) == DialogResult.OK)
+            {
+                ArrayList list = new ArrayList();
+                foreach (string sName in dlg.AssumptionNames) list.Add(_Analysis.Assumptions[sName]);
+                ShowAssumptions(list);
+            }
+            dlg.Dispose();
+        }
+
+        private ICVScenario SelectedScenario
+        {
+            get
+            {
+                if (cboScenario.Text.Length > 0) return _Analysis.Scenarios[cboScenario.Text];
+                if (_Analysis.ActiveMapIsScenario) return _Analysis.Scenarios[_Analysis.ActiveMapName];
+                return _Analysis.Scenarios.BaseScenario;
+            }
+        }
+
+        private void FillScenarios()
+        {
+            string sSelected = cboScenario.Text;
+            cboScenario.Items.Clear();
+            foreach (ICVScenario scenario in _Analysis.Scenarios) cboScenario.Items.Add(scenario.Name);
+            cboScenario.Text = sSelected.Length > 0 ? sSelected : SelectedScenario == null ? "" : SelectedScenario.Name;
+        }
+
+        private void cboScenario_SelectedIndexChanged(object sender, EventArgs e)
+        {
+            ICVScenario scenario = SelectedScenario;
+            if (scenario != null) ShowScenario(scenario);
+        }
+
+        private void btnOrganize_Click(object sender, EventArgs e)
+        {
+            Organize();
+        }
+
+        private void row_DelayedAssumptionUpdate(object sender, ICVAssumption assumption, ICVScenario scenario)
+        {
+            _Analysis.AssumptionChanged(assumption, scenario);
+        }
+
+        private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
+        {
+            if (_Displayed == null && e.Component is ICVAssumption) ShowAssumptions(null);
+        }
+
+        private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
+        {
+            if (!(e.Component is ICVAssumption)) return;
+            if (_Displayed != null) _Displayed.Remove(e.Component);
+            ShowAssumptions(_Displayed);
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && _Analysis != null)
+            {
+                _Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+                _Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+                _Analysis = null;
+            }
+            base.Dispose(disposing);
+        }
+    }
+}

@@ -1,0 +1,98 @@
+// Stand-in for the ArcMap host program: the map window. It draws the focus map's layers plainly (MapSupport.Draw)
+// and hands its mouse events to the application's current tool (ITool), in the map's device pixels.
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using ESRI.ArcGIS.SystemUI;
+
+namespace ArcMap
+{
+    internal sealed class MapView : Control
+    {
+        private readonly HostApplication _app;
+
+        public MapView(HostApplication app)
+        {
+            _app = app;
+            SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.UserPaint | ControlStyles.ResizeRedraw, true);
+            BackColor = Color.White;
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            HostDocument doc = _app.HostDoc;
+            if (doc == null || doc.FocusMap == null) return;
+            try { MapSupport.Draw(e.Graphics, doc.FocusMap, ClientRectangle); }
+            catch (Exception ex)
+            {
+                e.Graphics.DrawString("Drawing failed: " + ex.Message, Font, Brushes.DarkRed, 8, 8);
+                Console.Error.WriteLine("ArcMap: drawing failed: " + ex);
+            }
+        }
+
+        internal void UpdateCursor()
+        {
+            ITool tool = _app.CurrentITool;
+            Cursor = Cursors.Default;
+            if (tool == null) return;
+            try
+            {
+                int handle = tool.Cursor;
+                if (handle != 0) Cursor = new Cursor(new IntPtr(handle));
+            }
+            catch (Exception) { Cursor = Cursors.Cross; }
+        }
+
+        private static int ButtonOf(MouseButtons b)
+        {
+            return ((b & MouseButtons.Left) != 0 ? 1 : 0) | ((b & MouseButtons.Right) != 0 ? 2 : 0) | ((b & MouseButtons.Middle) != 0 ? 4 : 0);
+        }
+
+        /// <summary>The mouse position in the focus map's device frame, which the tools convert to map units.</summary>
+        private Point Device(MouseEventArgs e)
+        {
+            HostDocument doc = _app.HostDoc;
+            return doc == null || doc.FocusMap == null ? e.Location : MapSupport.ToDevice(doc.FocusMap, ClientRectangle, e.X, e.Y);
+        }
+
+        private void ToTool(Action<ITool> call)
+        {
+            ITool tool = _app.CurrentITool;
+            if (tool == null) return;
+            try { call(tool); }
+            catch (Exception ex) { _app.ShowError("The tool failed", ex); }
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e)
+        {
+            base.OnMouseDown(e);
+            Focus();
+            Point p = Device(e);
+            if (e.Button == MouseButtons.Right) ToTool(t => t.OnContextMenu(p.X, p.Y));
+            ToTool(t => t.OnMouseDown(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
+        }
+
+        protected override void OnMouseMove(MouseEventArgs e)
+        {
+            base.OnMouseMove(e);
+            Point p = Device(e);
+            ToTool(t => t.OnMouseMove(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
+        }
+
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            base.OnMouseUp(e);
+            Point p = Device(e);
+            ToTool(t => t.OnMouseUp(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
+            Invalidate();
+        }
+
+        protected override void OnDoubleClick(EventArgs e)
+        {
+            base.OnDoubleClick(e);
+            ToTool(t => t.OnDblClick());
+            Invalidate();
+        }
+    }
+}

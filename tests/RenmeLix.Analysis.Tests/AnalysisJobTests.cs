@@ -1,0 +1,172 @@
+using System;
+using System.Collections;
+using System.IO;
+using System.Xml;
+using RenmeLix.Analysis;
+using Xunit;
+
+namespace RenmeLix.Analysis.Tests
+{
+	/// <summary>
+	/// The jobs of the analysis model without a map document: computing indicators per
+	/// scenario, saving and reading CVAnalysisInfo.xml, delimited export, alerts and the scenario
+	/// report.
+	/// </summary>
+	[Collection("Install")]
+	public class AnalysisJobTests : IDisposable
+	{
+		private readonly string _folder;
+		private readonly CVAnalysis _analysis;
+		private readonly ICVScenario _base;
+		private readonly ICVScenario _growth;
+		private readonly ICVAssumption _rate;
+		private readonly ICVIndicator _double;
+
+		public AnalysisJobTests()
+		{
+			_folder = Path.Combine(Path.GetTempPath(), "cvanalysis-" + Guid.NewGuid().ToString("N"));
+			Directory.CreateDirectory(_folder);
+			// a new analysis gets its geodatabase in its folder, as the host creates it
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			_analysis = new CVAnalysis(null, null);
+			_analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+			// Without a host window the scheduler can't show its progress; updates wait and the
+			// tests run each element's own update.
+			_analysis.ComputationsSuspended = true;
+			_analysis.UsesAccessGDB = false;
+			_base = _analysis.Scenarios.NewScenarioWrapper("Base", "Today");
+			_growth = _analysis.Scenarios.NewScenarioWrapper("Growth", "More homes");
+			_rate = _analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+			_rate.SetValue(_base, new CVValue(2.0));
+			_rate.SetValue(_growth, new CVValue(5.0));
+			_double = _analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2 + Sum(1, 2)");
+		}
+
+		public void Dispose()
+		{
+			_analysis.Dispose();
+			try { Directory.Delete(_folder, true); } catch (IOException) { }
+		}
+
+		/// <summary>
+		/// What the scheduler does for each scheduled element and scenario.
+		/// </summary>
+		private void Update(ICVElement element)
+		{
+			_analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced;
+			foreach (ICVScenario scenario in _analysis.Scenarios)
+				element.Update(scenario);
+			_analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.None;
+		}
+
+		private void UpdateIndicators()
+		{
+			Update(_double);
+		}
+
+		[Fact]
+		public void IndicatorFormulaGivesOneValuePerScenario()
+		{
+			UpdateIndicators();
+			Assert.Equal(7.0, _double.GetValue(_base).AsNumber());
+			Assert.Equal(13.0, _double.GetValue(_growth).AsNumber());
+
+			// a lookup can name the scenario it reads
+			ICVIndicator other = _analysis.Indicators.NewIndicator("GrowthRate", "", "", "", "[Assumption:Rate:Growth]");
+			Update(other);
+			Assert.Equal(5.0, other.GetValue(_base).AsNumber());
+		}
+
+		[Fact]
+		public void FormulaErrorsAreReportedNotThrown()
+		{
+			ICVIndicator broken = _analysis.Indicators.NewIndicator("Broken", "", "", "", "Sqrt(\"abc\") + 1");
+			_analysis.FormulaErrorStatus = ecv_FormulaErrorStatus.IgnoreAll;
+			Update(broken);
+			Assert.Equal(0.0, broken.GetValue(_base).AsNumber());
+		}
+
+		[Fact]
+		public void AnalysisIsWrittenAndReadBack()
+		{
+			UpdateIndicators();
+			_analysis.SaveAnalysis("");
+			string file = Path.Combine(_folder, "CVAnalysisInfo.xml");
+			XmlDocument xml = new XmlDocument();
+			xml.Load(file);
+			Assert.Equal("2.2.0.9", xml.DocumentElement.GetAttribute("Version"));
+
+			CVAnalysis read = new CVAnalysis(null, null);
+			try
+			{
+				read.LoadAnalysis(null, _folder);
+				Assert.Equal("Town", read.Name);
+				Assert.Equal(2, read.Scenarios.Count);
+				Assert.Equal("Growth", read.Scenarios["Growth"].Name);
+				Assert.Equal(5.0, read.Assumptions["Rate"].GetValue(read.Scenarios["Growth"]).AsNumber());
+				ICVIndicator indicator = (ICVIndicator)read.Indicators["Doubled"];
+				Assert.Equal(13.0, indicator.GetValue(read.Scenarios["Growth"]).AsNumber());
+				Assert.Equal("[ Assumption:Rate ] * 2 + Sum ( 1, 2 )", indicator.FormulaString);
+			}
+			finally
+			{
+				read.Dispose();
+			}
+		}
+
+		[Fact]
+		public void DelimitedExportHasAColumnPerScenario()
+		{
+			UpdateIndicators();
+			StringWriter writer = new StringWriter();
+			_analysis.ExportDelimited(writer, new ArrayList { _rate, _double }, ";");
+			string[] lines = writer.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+			Assert.Equal(new[] { "\"Name\";\"Base\";\"Growth\"", "\"Rate\";\"2\";\"5\"", "\"Doubled\";\"7\";\"13\"" }, lines);
+		}
+
+		[Fact]
+		public void AlertsAreEvaluatedPerScenario()
+		{
+			UpdateIndicators();
+			ICVAlert alert = _analysis.Alerts.NewAlert("Too high", ecv_RangeType.Continuous, _double);
+			((ICVContinuousRange)alert.Range).SetRange(0, 10, 1, true, true, true, true);
+			alert.AlertInRange = false;		// the alert is on when the value is outside 0..10
+
+			ArrayList active = null;
+			_analysis.AlertsActivated += delegate(ArrayList activeAlerts, ArrayList inactiveAlerts, ICVScenario scenario)
+			{
+				if (scenario == _growth)
+					active = activeAlerts;
+			};
+			_analysis.Alerts.EvaluateAll(_growth, true);
+
+			Assert.False(alert.GetIsActive(_base));
+			Assert.True(alert.GetIsActive(_growth));
+			Assert.NotNull(active);
+			Assert.Contains(alert, active.ToArray());
+		}
+
+		[Fact]
+		public void ScenarioReportIsWrittenAsHtml()
+		{
+			UpdateIndicators();
+			ICVReport report = _analysis.Reports.NewReport("Town report", ecv_ReportType.ScenarioDetail);
+			report.SetField("ReportType", "Detail");
+			report.SetField("Indicators", "1");
+			report.SetField("Indicator0", "Doubled");
+			string reportFolder = Path.Combine(_folder, "Reports");
+			Directory.CreateDirectory(reportFolder);
+
+			string file = report.CreateReport(reportFolder);
+
+			string html = File.ReadAllText(file);
+			Assert.Contains("Town report", html);
+			Assert.Contains("Doubled", html);
+			Assert.Contains("13", html);
+			Assert.DoesNotContain("<!--[", html);
+			Assert.DoesNotContain("Alerts</h2>", html);		// sections not asked for are left out
+			Assert.True(File.Exists(Path.Combine(reportFolder, "ReportStyle.css")));
+			Assert.True(File.Exists(Path.Combine(reportFolder, "PrintReport.htm")));
+		}
+	}
+}

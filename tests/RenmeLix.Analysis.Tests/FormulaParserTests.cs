@@ -1,0 +1,121 @@
+using System;
+using RenmeLix.Analysis;
+using Xunit;
+
+namespace RenmeLix.Analysis.Tests
+{
+	/// <summary>
+	/// The formula parser and the operators it builds, through the analysis' formula engine.
+	/// </summary>
+	[Collection("Install")]
+	public class FormulaParserTests : IDisposable
+	{
+		private readonly CVAnalysis _analysis = new CVAnalysis(null, null, true);
+
+		public void Dispose()
+		{
+			_analysis.Dispose();
+		}
+
+		private object Compute(string formula)
+		{
+			return _analysis.CreateFormula(formula).Execute();
+		}
+
+		[Theory]
+		[InlineData("2 + 3 * 4", 14.0)]
+		[InlineData("(2 + 3) * 4", 20.0)]
+		[InlineData("10 - 3 - 2", 5.0)]          // operators of one priority group from the left
+		[InlineData("12 / 3 / 2", 2.0)]
+		[InlineData("-2 * 3", -6.0)]             // a leading minus is the negation
+		[InlineData("2 * -3 + 1", -5.0)]
+		[InlineData("2 ^ 3 * 2", 16.0)]
+		[InlineData("Sqrt(16) + Abs(0 - 2)", 6.0)]
+		[InlineData("Round(Pi, 2)", 3.14)]
+		public void ArithmeticFollowsPriorities(string formula, double expected)
+		{
+			Assert.Equal(expected, Convert.ToDouble(Compute(formula)), 10);
+		}
+
+		[Theory]
+		[InlineData("1 < 2 And 3 > 4", false)]
+		[InlineData("1 < 2 Or 3 > 4", true)]
+		[InlineData("Not (1 = 2)", true)]
+		[InlineData("If(2 >= 2, True, False)", true)]
+		[InlineData("IfThenElse(1 <> 1, Then(True), Else(False))", false)]
+		public void LogicAndConditions(string formula, bool expected)
+		{
+			Assert.Equal(expected, Convert.ToBoolean(Compute(formula)));
+		}
+
+		[Fact]
+		public void TextFunctionsAndQuotes()
+		{
+			Assert.Equal("ab", Compute("Concat(\"a\", \"b\")"));
+			Assert.Equal("say \"hi\"", Compute("\"say \"\"hi\"\"\""));
+			Assert.Equal("abc", Compute("Left(\"abcdef\", 3)"));
+		}
+
+		[Theory]
+		[InlineData("Sum(1, 2, 3)", 6.0)]
+		[InlineData("Mean(2, 4, 9)", 5.0)]
+		[InlineData("Max(4, 9, 2)", 9.0)]
+		[InlineData("Min(4, 9, 2)", 2.0)]
+		[InlineData("Median(5, 1, 3, 2)", 2.5)]
+		public void StatisticsOverAListOfValues(string formula, double expected)
+		{
+			Assert.Equal(expected, Convert.ToDouble(Compute(formula)), 10);
+		}
+
+		[Fact]
+		public void FormulaTextIsNormalisedAndKeepsComments()
+		{
+			ICVFormulaParser parser = _analysis.CreateFormulaParser();
+			ICVFormula formula = parser.Parse("sum(1,2)*2 ' doubled");
+			Assert.True(parser.Success);
+			Assert.Equal("Sum ( 1, 2 ) * 2' doubled", formula.FormattedString);
+			Assert.Equal("Sum ( 1, 2 ) * 2", formula.FormulaString);
+		}
+
+		[Theory]
+		[InlineData("Foo(1)", typeof(CVFormulaUnknownIdentifierException))]
+		[InlineData("Sqrt(1, 2)", typeof(CVFormulaArgumentCountException))]
+		[InlineData("Left(\"a\")", typeof(CVFormulaArgumentCountException))]
+		[InlineData("(1 + 2", typeof(CVFormulaExpectedException))]
+		[InlineData("1 + 2)", typeof(CVFormulaUnexpectedException))]
+		[InlineData("1 + * 2", typeof(CVFormulaArgumentExpectedException))]
+		[InlineData("1 2", typeof(CVFormulaSyntaxErrorException))]
+		[InlineData("{Choice}", typeof(CVFormulaNotSelectedException))]
+		public void ParseErrorsAreReportedNotThrown(string text, Type errorType)
+		{
+			ICVFormulaParser parser = _analysis.CreateFormulaParser();
+			ICVFormula formula = parser.Parse(text);
+			Assert.False(parser.Success);
+			Assert.True(formula.IsEmpty);
+			Assert.IsType(errorType, parser.Errors[0]);
+			// the engine's one-step parse throws that first error
+			Assert.Throws(errorType, () => _analysis.CreateFormula(text));
+		}
+
+		[Theory]
+		[InlineData("1 + True")]
+		[InlineData("\"a\" And True")]
+		[InlineData("If(\"x\", 1, 2)")]
+		public void TypeMismatchIsFoundByVerify(string text)
+		{
+			ICVFormula formula = _analysis.CreateFormula(text);
+			ICVFormulaErrorCollector errors = _analysis.CreateErrorCollector();
+			formula.Verify(errors);
+			Assert.NotEmpty(errors.Errors);
+		}
+
+		[Fact]
+		public void LookupOfAMissingElementIsAnError()
+		{
+			ICVFormula formula = _analysis.CreateFormula("[Assumption:Nope] * 2");
+			Assert.Throws<CVFormulaElementNotFoundException>(() => formula.Verify());
+			Assert.Throws<CVFormulaElementNotFoundException>(() => formula.Execute());
+			Assert.Throws<CVFormulaInvalidLookupException>(() => _analysis.CreateFormula("[Bogus:Thing]").Verify());
+		}
+	}
+}

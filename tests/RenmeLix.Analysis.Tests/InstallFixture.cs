@@ -13,7 +13,7 @@ namespace RenmeLix.Analysis.Tests
 	public sealed class InstallFixture : IDisposable
 	{
 		private const string DataKey = @"SOFTWARE\RenmeLix";
-		private const string ProductKey = @"SOFTWARE\RenmeLix\Scenario 360";
+		private const string ProductKey = RenmeLix.Utility.CVInfo.S360RegProductKey;
 		private readonly object _oldData, _oldInstall, _oldTemplate;
 		public readonly string Folder;
 

@@ -22,7 +22,7 @@ Friend NotInheritable Class DiagramHost
     Public Form As Form
     Public Editor As CVGraphEditorControl
     Private Const DataKey As String = "SOFTWARE\RenmeLix"
-    Private Const ProductKey As String = "SOFTWARE\RenmeLix\Scenario 360"
+    Private Const ProductKey As String = RenmeLix.Utility.CVInfo.S360RegProductKey
     Private ReadOnly _OldData, _OldInstall, _OldTemplate As Object
     Private ReadOnly _Closer As New System.Windows.Forms.Timer With {.Interval = 50}
 

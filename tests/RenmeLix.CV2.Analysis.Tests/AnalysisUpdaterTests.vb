@@ -11,6 +11,8 @@ Public Class AnalysisUpdaterTests
     Implements IDisposable
 
     Private Const Title As String = "Update Analysis"
+    ' the Converter window's caption ends so (DialogDriver matches the end of a caption)
+    Private Const ConverterTitle As String = "Analysis Updater"
     Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "cv2tests_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _File As String
     Private ReadOnly _Original As Byte()
@@ -51,17 +53,17 @@ Public Class AnalysisUpdaterTests
     <Fact>
     Public Sub NoArgument_ConverterWindow_BrowseAndConvert()
         Dim rc As Integer = Run(New String() {},
-            DialogDriver.Click("Scenario 360 Analysis Updater", "Browse..."),
+            DialogDriver.Click(ConverterTitle, "Browse..."),
             New DialogDriver.Step("Open", Function(f) DialogDriver.Invoke(f, Function()
                                                                               ' the file-name box, not the file-type one
                                                                               f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = _File
                                                                               Return DialogDriver.ClickButton(f, "Open")
                                                                           End Function)),
-            New DialogDriver.Step("Scenario 360 Analysis Updater", Function(f) DialogDriver.Invoke(f, Function()
+            New DialogDriver.Step(ConverterTitle, Function(f) DialogDriver.Invoke(f, Function()
                                                                                                    Return f.Controls("txtPath").Text = _File AndAlso DialogDriver.ClickButton(f, "Update!")
                                                                                                End Function)),
             DialogDriver.Click(Title, "OK"),
-            New DialogDriver.Step("Scenario 360 Analysis Updater", Function(f) DialogDriver.Invoke(f, Function()
+            New DialogDriver.Step(ConverterTitle, Function(f) DialogDriver.Invoke(f, Function()
                                                                                                    f.Close()
                                                                                                    Return True
                                                                                                End Function)))

@@ -64,7 +64,7 @@ Friend Class DialogDriver
             Thread.Sleep(100)
             For Each f As Form In OpenForms()
                 Try
-                    If f.IsHandleCreated AndAlso f.Visible AndAlso f.Text = _Steps(_Done).Caption _
+                    If f.IsHandleCreated AndAlso f.Visible AndAlso f.Text.EndsWith(_Steps(_Done).Caption) _
                         AndAlso _Steps(_Done).Act(f) Then
                         _Done += 1
                         Exit For

@@ -21,7 +21,8 @@ namespace Start360.Tests
 		private const string Release = "10.5";
 		private static readonly string SettingsPath = (IntPtr.Size == 8 ? @"SOFTWARE\Wow6432Node\ESRI\Desktop" : @"SOFTWARE\ESRI\Desktop") + Release + @"\ArcMap\Settings";
 		private const string GettingStartedPath = @"SOFTWARE\ESRI\Desktop" + Release + @"\ArcMap\Settings\GettingStarted";
-		private const string ProductPath = @"SOFTWARE\RenmeLix\Scenario 360";
+		private const string ProductPath = RenmeLix.Utility.CVInfo.S360RegProductKey;
+		private const string StartFailure = ": Unable to start ArcMap";
 		private readonly Dictionary<string, object> _SavedUser = new Dictionary<string, object>();
 		private readonly bool _EsriExisted;
 		private readonly bool _ProductExisted;
@@ -147,7 +148,7 @@ namespace Start360.Tests
 
 			List<string> texts = RunStart360();
 
-			Assert.Equal(new[] { "Start Scenario 360: Unable to start ArcMap" }, texts);
+			Assert.Single(texts, t => t.EndsWith(StartFailure));
 			using (RegistryKey k = Registry.LocalMachine.OpenSubKey(SettingsPath))
 			{
 				Assert.Equal("Map.Start", k.GetValue("StartupProgID"));
@@ -170,12 +171,12 @@ namespace Start360.Tests
 			List<string> first = RunStart360("No");
 			Assert.Equal(2, first.Count);
 			Assert.Contains("You do not have permissions", first[0]);
-			Assert.Equal("Start Scenario 360: Unable to start ArcMap", first[1]);
+			Assert.EndsWith(StartFailure, first[1]);
 			using (RegistryKey k = Registry.CurrentUser.OpenSubKey(ProductPath))
 				Assert.Equal(0, k.GetValue("ShowStartupError"));
 
 			List<string> second = RunStart360();
-			Assert.Equal(new[] { "Start Scenario 360: Unable to start ArcMap" }, second);
+			Assert.Single(second, t => t.EndsWith(StartFailure));
 			// Nothing was written to the missing ArcMap settings.
 			Assert.Null(Registry.LocalMachine.OpenSubKey(SettingsPath));
 		}

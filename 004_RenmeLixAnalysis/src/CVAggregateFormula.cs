@@ -164,7 +164,7 @@ namespace RenmeLix.Analysis
 				_sTargetLayer = lookup.LayerName;
 		}
 
-		protected ICVLookup GetLookup()
+		public ICVLookup GetLookup()
 		{
 			return GetLookup(-1);
 		}

@@ -1307,7 +1307,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void WhatAreAttributes()
 		{
-			OnHelp((int)CVHtmlHelper.CVHelpTopics.AddingAttributes);
+			OnHelp(CVHtmlHelper.Creating_a_new_attribute);
 		}
 
 		///////////////////////////////////////////////////////////////////////////////
@@ -1696,7 +1696,7 @@ namespace RenmeLix.AnalysisUI
 
 		private void btnHelp_Click(object sender, EventArgs e)
 		{
-			OnHelp((int)CVHtmlHelper.CVHelpTopics.DynamicAttributes);
+			OnHelp(CVHtmlHelper.Creating_a_new_dynamic_attribute);
 		}
 
 		private void btnClose_Click(object sender, EventArgs e)

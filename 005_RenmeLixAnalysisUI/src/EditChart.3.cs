@@ -13,7 +13,6 @@ using ESRI.ArcGIS.Display;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
-using RenmeLix.TemplateUtil;
 
 using System.Windows.Forms.DataVisualization.Charting;
 using System.Diagnostics.CodeAnalysis;

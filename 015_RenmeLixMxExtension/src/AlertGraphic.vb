@@ -286,15 +286,15 @@ Public Class AlertGraphic
         For nShape As Integer = 0 To _GeomBag.GeometryCount - 1
 
             Select Case _geomType
-                Case ecv_GeometryType.ecvPoint, ecv_GeometryType.ecvAnyPoint
+                Case ecv_GeometryType.Point, ecv_GeometryType.MultiPoint
                     Dim me1 As New MarkerElementClass
                     me1.Symbol = CType(_Symbol, IMarkerSymbol)
                     eleAlertGrph = CType(me1, IElement)
-                Case ecv_GeometryType.ecvPolygon
+                Case ecv_GeometryType.Polygon
                     Dim pe As New PolygonElementClass
                     CType(pe, IFillShapeElement).Symbol = CType(_Symbol, IFillSymbol)
                     eleAlertGrph = CType(pe, IElement)
-                Case ecv_GeometryType.ecvPolyline
+                Case ecv_GeometryType.Polyline
                     Dim le As New LineElementClass
                     CType(le, ILineElement).Symbol = CType(_Symbol, ILineSymbol)
                     eleAlertGrph = CType(le, IElement)
@@ -303,7 +303,7 @@ Public Class AlertGraphic
             End Select
 
             If Not eleAlertGrph Is Nothing Then
-                eleAlertGrph.Geometry = _GeomBag.Geometry(nShape)
+                eleAlertGrph.Geometry = _GeomBag.get_Geometry(nShape)
                 ' Children carry the same tag as their group.
                 CType(eleAlertGrph, IElementProperties3).CustomProperty = _alertId.ToString
                 eleAlertGrph.Locked = True
@@ -385,11 +385,11 @@ Public Class AlertGraphic
 #Region " Legend Symbology "
     Private Function MakeSymbol(ByVal iClr As Integer) As ESRI.ArcGIS.Display.ISymbol
         Select Case _geomType
-            Case ecv_GeometryType.ecvPoint, ecv_GeometryType.ecvAnyPoint
+            Case ecv_GeometryType.Point, ecv_GeometryType.MultiPoint
                 Return MakeMarkerSymbol(iClr)
-            Case ecv_GeometryType.ecvPolygon
+            Case ecv_GeometryType.Polygon
                 Return MakeFillSymbol(iClr)
-            Case ecv_GeometryType.ecvPolyline
+            Case ecv_GeometryType.Polyline
                 Return MakeLineSymbol(iClr)
             Case Else
                 ' Unsupported geometry types fall back to a marker symbol.

@@ -200,7 +200,7 @@ Public Class AlertsMapManager
     ''' Only alert renames matter. Every scenario name is reapplied to the graphic.
     ''' </summary>
     Private Sub _analysis_ComponentRenamed(ByVal sender As Object, ByVal e As RenmeLix.Analysis.ComponentRenamedEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_Alert Then
+        If e.ComponentType = ecv_ComponentType.Alert Then
             Dim ag As AlertGraphic = _alertGraphics.GetAlertGraphic(e.Alert.ID)
             If ag IsNot Nothing Then
                 For Each scen As ICVScenario In _analysis.Scenarios
@@ -212,7 +212,7 @@ Public Class AlertsMapManager
     End Sub
 
     Private Sub _analysis_ComponentChanged(ByVal sender As Object, ByVal e As RenmeLix.Analysis.ComponentEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_Alert Then
+        If e.ComponentType = ecv_ComponentType.Alert Then
             Dim ag As AlertGraphic = _alertGraphics.GetAlertGraphic(e.Alert.ID)
             If ag IsNot Nothing Then
                 ' The colour is stored as an ARGB integer and redrawn on every scenario map,
@@ -253,13 +253,13 @@ Public Class AlertsMapManager
 
         Dim updateScen As Boolean = False
 
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_Alert Then
+        If e.ComponentType = ecv_ComponentType.Alert Then
             If _analysis.ActiveMapIsScenario = True Then
                 DirectCast(_analysis.Scenarios(_analysis.ActiveMapName).Map, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
             End If
 
             updateScen = _alertGraphics.RemoveAlert(e.Alert.ID)
-        ElseIf e.ComponentType = ecv_ComponentType.ecv_ComponentType_Layer Then
+        ElseIf e.ComponentType = ecv_ComponentType.Layer Then
             If _analysis.ActiveMapIsScenario = True Then
                 DirectCast(_analysis.Scenarios(_analysis.ActiveMapName).Map, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
             End If
@@ -304,7 +304,7 @@ Public Class AlertsMapManager
                     Dim docEvts As ecv_DocumentEvents = _analysis.ActiveDocumentEvents
                     ' Clears only the ScenarioLayerChanged flag while unselecting. The saved flags
                     ' are written back below.
-                    _analysis.ActiveDocumentEvents = docEvts And Not ecv_DocumentEvents.ecv_DocumentEvent_ScenarioLayerChanged
+                    _analysis.ActiveDocumentEvents = docEvts And Not ecv_DocumentEvents.ContentsChanged
 
                     ' Map events are held while elements are unselected and released afterwards.
                     DirectCast(map, IMap).DelayEvents(True)
@@ -348,7 +348,7 @@ Public Class AlertsMapManager
     ''' <summary>
     ''' Works with or without a loaded analysis. The empty collection is simply cleared again.
     ''' </summary>
-    Public Sub Dispose() Implements RenmeLix.Analysis.ICVAlertsDrawingManager.Dispose
+    Public Sub Dispose()
         If _alertGraphics IsNot Nothing Then
             Try
                 _alertGraphics.Clear()
@@ -460,13 +460,13 @@ Public Class AlertsMapManager
         For Each ag As AlertGraphic In _alertGraphics
             If _analysis.Alerts(ag.AlertId).AlertOn Then
                 If Me.IsLayerVisible(ag.LayerId, cvMap) Then
-                    ag.Draw(map)
+                    ag.Draw(CType(map, IBasicMap))
                 End If
             End If
         Next
     End Sub
 
-    Public Event AlertDrawingManagerLoaded As IAlertsDrawingManagerEvents_Loaded
+    Public Event AlertDrawingManagerLoaded As IAlertsDrawingManagerEvents_Loaded Implements ICVAlertsDrawingManager.AlertDrawingManagerLoaded
     Private Sub OnManagerLoaded()
         RaiseEvent AlertDrawingManagerLoaded()
     End Sub

@@ -26,12 +26,12 @@ Public Class ArcHelper
     Public Shared Function GetEditorExt(ByVal app As IApplication) As IEditor
         Try
             Dim ext As IExtension = RenmeLix.Analysis.ArcHelper.FindMxExtension(app, "esriEditor.Editor")
-            If ext Is Nothing Then Throw New ArcException("Can't find ArcMap Editor extension", ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            If ext Is Nothing Then Throw New ArcException("Can't find ArcMap Editor extension", ecv_ErrorLevel.Fatal)
             Return CType(ext, IEditor)
         Catch ex As Exception
             ' This catch also wraps the "can't find" exception above, so callers always get an
             ' ArcException whose inner exception holds the cause.
-            Throw New ArcException("Error getting ArcMap Editor extension", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error getting ArcMap Editor extension", ex, ecv_ErrorLevel.Fatal)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Public Class ArcHelper
                                     ' so "X=Y" becomes "<BrowseName>.X=Y" before any Oracle
                                     ' quoting.
                                     expression = dataSet.BrowseName & "." & expression
-                                    If layer.SourceProps.WorkspaceProperties.Type = ecv_WorkspaceType.ECW_WKSP_ORACLE Then
+                                    If layer.SourceProps.WorkspaceProperties.Type = ecv_WorkspaceType.SDE Then
                                         'RCM_VERSION values in oracle are strings
                                         Dim expArray As String() = expression.Split("="c)
                                         ' Example: "A.B=C" becomes "A.B" = C, with the left side
@@ -137,9 +137,9 @@ Public Class ArcHelper
             Dim msg As String = "The Scenario 360 Geodatabase for dynamic layers is not available to edit." & System.Environment.NewLine
             msg &= "Check that at least one layer is dynamic and " & System.Environment.NewLine
             msg &= "that the datasource for each layer is correct."
-            CVError.ShowError(Nothing, msg, ex, ecv_ErrorLevel.ecv_ErrorLevelError)
+            CVError.ShowError(Nothing, msg, ex, ecv_ErrorLevel.Critical)
         Catch ex As Exception
-            Throw New ArcException("Error Starting CV Edit session...", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error Starting CV Edit session...", ex, ecv_ErrorLevel.Fatal)
         Finally
             If workspace IsNot Nothing Then workspace.Dispose()
             workspace = Nothing
@@ -157,7 +157,7 @@ Public Class ArcHelper
         Catch ex As Exception
             ' Wrapping the failure as WorkspaceNotAvailableException lets StartEditingScenario
             ' show a message instead of raising a fatal ArcException.
-            Throw New WorkspaceNotAvailableException("Can't start editing", ex, ecv_ErrorLevel.ecv_ErrorLevelError)
+            Throw New WorkspaceNotAvailableException("Can't start editing", ex, ecv_ErrorLevel.Critical)
         End Try
         ' The toolbar, tool and window steps run only after editing has started. Their failures
         ' are ignored, so a started edit session is never reported as failed.
@@ -212,7 +212,7 @@ Public Class ArcHelper
             ' Failures throw, so this function never returns False.
             retValue = True
         Catch e As Exception
-            Throw New ArcException("Cannot open mxd", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Cannot open mxd", e, ecv_ErrorLevel.Fatal)
         End Try
         Return retValue
     End Function
@@ -243,7 +243,7 @@ Public Class ArcHelper
             app.SaveAsDocument(fPath, False)
             retValue = True
         Catch e As Exception
-            Throw New ArcException("Can't save mxd: " & System.Environment.NewLine & sPath & sFileNameNoExt & ".mxd", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Can't save mxd: " & System.Environment.NewLine & sPath & sFileNameNoExt & ".mxd", e, ecv_ErrorLevel.Fatal)
         End Try
         Return retValue
     End Function
@@ -273,7 +273,7 @@ Public Class ArcHelper
             Dim commandItem As ICommandItem = app.Document.CommandBars.Find(uidAction, False, False)
             app.CurrentTool = commandItem
         Catch ex As Exception
-            Throw New ArcException("Error Executing ArcMap command: " & sUID, ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error Executing ArcMap command: " & sUID, ex, ecv_ErrorLevel.Fatal)
         End Try
     End Sub
 
@@ -292,7 +292,7 @@ Public Class ArcHelper
             Return CType(app.CurrentTool.ID, IUID).Value.ToString = sUID
 
         Catch ex As Exception
-            Throw New ArcException("Error Checking For ArcMap command: " & sUID, ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error Checking For ArcMap command: " & sUID, ex, ecv_ErrorLevel.Fatal)
         End Try
     End Function
 #End Region
@@ -323,7 +323,7 @@ Public Class ArcHelper
             analysis.Document.RefreshTOC(Map)
             Return True
         Catch ex As Exception
-            Throw New ArcException("Error conforming dataframe", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error conforming dataframe", ex, ecv_ErrorLevel.Fatal)
         End Try
     End Function
 
@@ -340,7 +340,7 @@ Public Class ArcHelper
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw New ArcException("Get DataFrame Error", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Get DataFrame Error", ex, ecv_ErrorLevel.Fatal)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ Public Class ArcHelper
                 End If
             Next
         Catch ex As Exception
-            Throw New ArcException("Get DataFrame Error", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Get DataFrame Error", ex, ecv_ErrorLevel.Fatal)
         End Try
         Return Nothing
     End Function
@@ -401,7 +401,7 @@ Public Class ArcHelper
                 bRetValue = True
             End If
         Catch e As Exception
-            Throw New ArcException("Cannot rename", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Cannot rename", e, ecv_ErrorLevel.Fatal)
         End Try
         Return bRetValue
     End Function
@@ -415,7 +415,7 @@ Public Class ArcHelper
                 bRetValue = True
             End If
         Catch e As Exception
-            Throw New ArcException("Cannot rename", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Cannot rename", e, ecv_ErrorLevel.Fatal)
         End Try
         Return bRetValue
     End Function
@@ -466,7 +466,7 @@ Public Class ArcHelper
             End If
             If attTable.IsVisible = False Then attTable.Show(True)
         Catch ex As Exception
-            Throw New ArcException("Can't open attribute table.", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Can't open attribute table.", ex, ecv_ErrorLevel.Fatal)
         End Try
     End Sub
 #End Region
@@ -495,7 +495,7 @@ Public Class ArcHelper
             NewMxd(app)
             doc = CType(app.Document, IMxDocument)
         Catch e As Exception
-            Throw New ArcException("Cannot create new mxd", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Cannot create new mxd", e, ecv_ErrorLevel.Fatal)
         Finally
         End Try
     End Sub
@@ -509,7 +509,7 @@ Public Class ArcHelper
             app.NewDocument(False, sTemplateName)
             System.Windows.Forms.Application.DoEvents()
         Catch e As Exception
-            Throw New ArcException("Cannot create new mxd", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Cannot create new mxd", e, ecv_ErrorLevel.Fatal)
         End Try
 
     End Sub
@@ -527,12 +527,12 @@ Public Class ArcHelper
             ' A null document is ignored.
             If mxDoc IsNot Nothing Then
                 Dim extension As ICVApplication = GetS360Extension(CType(mxDoc, IDocument).Parent)
-                If extension.FormsManager.IsFormVisible(ecv_Form.ecv_Form_TOC) Then
-                    extension.FormsManager.HideForm(ecv_Form.ecv_Form_TOC)
+                If extension.FormsManager.IsFormVisible(ecv_Form.S360Tabs) Then
+                    extension.FormsManager.HideForm(ecv_Form.S360Tabs)
                 End If
             End If
         Catch e As Exception
-            Throw New ArcException("Error hiding TOC", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error hiding TOC", e, ecv_ErrorLevel.Fatal)
         End Try
     End Sub
 
@@ -556,12 +556,12 @@ Public Class ArcHelper
             If mxDoc IsNot Nothing Then
                 Dim extension As ICVApplication = GetS360Extension(CType(mxDoc, IDocument).Parent)
 
-                If Not extension.FormsManager.IsFormVisible(ecv_Form.ecv_Form_TOC) Then
-                    extension.FormsManager.ShowForm(ecv_Form.ecv_Form_TOC)
+                If Not extension.FormsManager.IsFormVisible(ecv_Form.S360Tabs) Then
+                    extension.FormsManager.ShowForm(ecv_Form.S360Tabs)
                 End If
             End If
         Catch e As Exception
-            Throw New ArcException("Error Showing CV TOCs", e, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Error Showing CV TOCs", e, ecv_ErrorLevel.Fatal)
         End Try
     End Sub
 
@@ -648,7 +648,7 @@ Public Class ArcHelper
 
             Return dataFrameNames
         Catch ex As Exception
-            Throw New ArcException("Get DataFrames Error", ex, ecv_ErrorLevel.ecv_ErrorLevelFatal)
+            Throw New ArcException("Get DataFrames Error", ex, ecv_ErrorLevel.Fatal)
         End Try
     End Function
 #End Region
@@ -675,7 +675,7 @@ Public Class ArcHelper
             ' A non-negative ID matches layers by ID across all maps. A negative ID adds every
             ' standalone table of every map without comparing IDs.
             If layer.ArcLayerID >= 0 Then
-                Dim layers() As ILayer = RenmeLix.Analysis.ArcHelper.GetLayerArray(CType(map, IBasicMap))
+                Dim layers As ArrayList = RenmeLix.Analysis.ArcHelper.GetLayerArray(CType(map, IBasicMap))
                 For Each lay As ILayer In layers
                     ' check if feature layer - if yes, check id
                     If RenmeLix.Analysis.ArcHelper.GetLayerId(lay) = layer.ArcLayerID Then
@@ -690,7 +690,7 @@ Public Class ArcHelper
                 standaloneTableCollection = CType(map, IStandaloneTableCollection)
                 j = 0
                 Do While (j < standaloneTableCollection.StandaloneTableCount)
-                    standaloneTable = standaloneTableCollection.StandaloneTable((j))
+                    standaloneTable = standaloneTableCollection.get_StandaloneTable((j))
                     If Not listOfLayersAndTables.Contains(standaloneTable) Then
                         listOfLayersAndTables.Add(standaloneTable)
                     End If

@@ -95,7 +95,7 @@ Public Class AssumptionListDockWindow
             Catch ex As Exception
                 MessageBox.Show(New Win32Window(app.hWnd), _
                     "Error creating Assumption Control Window: " & ex.Message, _
-                    "Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Error, _
+                    "Startup Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, _
                     MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
             End Try
         End If

@@ -66,7 +66,7 @@ Public Class CV3DCmd
       End If
     Catch
       ' Any failure is reported as one generic error, without the exception's details.
-      CVError.ShowError(AppWindow, New ExtensionException("Launch 3D Error:", ecv_ErrorLevel.ecv_ERROR_LEVEL_ERROR))
+      CVError.ShowError(AppWindow, New ExtensionException("Launch 3D Error:", ecv_ErrorLevel.Critical))
     End Try
 
   End Sub

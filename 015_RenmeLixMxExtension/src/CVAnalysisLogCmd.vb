@@ -44,10 +44,10 @@ Public NotInheritable Class CVAnalysisLogCmd
     Public Overrides Sub OnClick()
         ' Toggle: a click hides the log when it is visible and shows it otherwise. Visibility is
         ' tracked by FormsManager.
-        If (Extension.FormsManager.IsFormVisible(ecv_Form.ecv_FORM_ANALYSISLOG)) Then
-            Extension.FormsManager.HideForm(ecv_Form.ecv_FORM_ANALYSISLOG)
+        If (Extension.FormsManager.IsFormVisible(ecv_Form.AnalysisLog)) Then
+            Extension.FormsManager.HideForm(ecv_Form.AnalysisLog)
         Else
-            Extension.FormsManager.ShowForm(ecv_Form.ecv_FORM_ANALYSISLOG)
+            Extension.FormsManager.ShowForm(ecv_Form.AnalysisLog)
         End If
     End Sub
 

@@ -386,20 +386,20 @@ Partial Public Class CVAnalysisManagementPanel
     ' before it is executed.
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewAssumption
     CVState.Instance().ContextFlags = New Object() {_sCategory}
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewAttribute()
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewAttribute
     ' Flag order is layer, then category.
     CVState.Instance().ContextFlags = New Object() {_sLayer, _sCategory}
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewIndicator()
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewIndicator
     CVState.Instance().ContextFlags = New Object() {_sCategory}
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewAlert()
@@ -407,22 +407,22 @@ Partial Public Class CVAnalysisManagementPanel
     ' Flag order is element type, element name, then layer. The type string goes through
     ' GetElementType.
     CVState.Instance().ContextFlags = New Object() {GetElementType(_sElementType), _sElement, _sLayer}
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewChart()
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewChart
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewScenario()
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewScenario
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewLayer()
     CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewLayer
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub AddLayer()
@@ -450,7 +450,7 @@ Partial Public Class CVAnalysisManagementPanel
       Case "Chart" : CVState.Instance().ContextItem = Analysis.Charts(_sElement)
     End Select
 
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DuplicateCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DuplicateCmd")
   End Sub
 
   Private Sub ShowProperties()
@@ -482,7 +482,7 @@ Partial Public Class CVAnalysisManagementPanel
       Case "Category"
         CVState.Instance().ContextItem = Analysis.Categories(_sElement)
     End Select
-    ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.PropertiesCmd")
+    RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.PropertiesCmd")
   End Sub
 
   Private Sub Delete()
@@ -507,7 +507,7 @@ Partial Public Class CVAnalysisManagementPanel
           CVState.Instance().ContextItem = Analysis.Scenarios(_sElement)
       End Select
 
-      ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DeleteCmd")
+      RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DeleteCmd")
     Catch ex As Exception
       BasicUI.MessageBox.ShowErrRes(Me, "err_deleteselection", "title_delete", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, ex.Message & Environment.NewLine & ex.StackTrace, 400)
     End Try

@@ -26,7 +26,7 @@ Partial Public Class CVAnalysisManagementPanel
             RenmeLix.MxExtension.ArcHelper.OpenAttributeTable(lyr, scn.Name)
         Catch ex As Exception
             ' Any failure is shown to the user instead of being raised to the caller.
-            CVError.ShowError(Me, New GuiException("Error opening attribute table for layer " & _sLayer, ex, ecv_ErrorLevel.ecv_Error))
+            CVError.ShowError(Me, New GuiException("Error opening attribute table for layer " & _sLayer, ex, ecv_ErrorLevel.Critical))
         End Try
     End Sub
 

@@ -70,7 +70,7 @@ Partial Public Class CVAnalysisManagementPanel
             AddChartArray(Analysis.Charts)
         Catch ex As Exception
             BasicUI.MessageBox.Show(Me, CVResourceLoader.LoadErrorString("err_showanalysiscomponents"), CVResourceLoader.LoadErrorString("title_showanalysiscomponents"), _
-                MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, _
+                System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, _
                 ex.Message & Environment.NewLine & ex.StackTrace, 400)
         End Try
     End Sub
@@ -137,7 +137,7 @@ Partial Public Class CVAnalysisManagementPanel
             ' nowhere.
             If sOldCat = "" Then
                 BasicUI.MessageBox.Show(Me, "Couldn't find the element in the category tree.", _
-                                        "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                                        "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             ElseIf sOldCat <> element.Category Then
                 ' Two moves follow. The first is in the category section. The second is under the
                 ' type bases, or under the layer for attributes.
@@ -180,7 +180,7 @@ Partial Public Class CVAnalysisManagementPanel
                 CategoryTree.EndUpdate()
             End If
         Catch ex As Exception
-            BasicUI.MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, _
+            BasicUI.MessageBox.Show(Me, ex.Message, "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, _
                       MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
         Finally
             Tree.EndUpdate()
@@ -290,7 +290,7 @@ Partial Public Class CVAnalysisManagementPanel
 
 
         ' Get all the layers in the current map (list of layer names)
-        layerNames = ArcHelper.GetDataLayerNames(analysis.Scenarios.BaseScenario.Map)
+        layerNames = RenmeLix.Analysis.ArcHelper.GetDataLayerNames(analysis.Scenarios.BaseScenario.Map)
 
         ' Get the layer order from the map
         dataList.AddRange(layerNames.Keys)

@@ -216,62 +216,62 @@ Public Class CVAnalysisViewPanel
     ''' Analysis must not be Nothing, because its Document is dereferenced.
     ''' </summary>
     Private Sub ShowAssumptions(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListAssumptionsCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListAssumptionsCmd")
     End Sub
 
     Private Sub ShowIndicators(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListIndicatorsCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListIndicatorsCmd")
     End Sub
 
     Private Sub ShowCharts(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListChartsCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListChartsCmd")
     End Sub
 
     Private Sub ShowCompare(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.CompareScenariosCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.CompareScenariosCmd")
     End Sub
 
     Private Sub ShowAlerts(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListAlertsCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.ListAlertsCmd")
     End Sub
 
     Private Sub ShowReports(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.OpenReportCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.OpenReportCmd")
     End Sub
 
     Private Sub ShowDiagram(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.OpenDiagramCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.OpenDiagramCmd")
     End Sub
 
 
 
     Private Sub ShowDisplayMode(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DisplayModeCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DisplayModeCmd")
     End Sub
 
     Private Sub ShowSavedViews(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.SavedViewsCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.SavedViewsCmd")
     End Sub
 
 
 #End Region
 #Region "Edit Commands"
     Private Sub ShowDynamicUpdates(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DynamicUpdatesCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.DynamicUpdatesCmd")
     End Sub
 
     Private Sub StartEditing(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.EditingCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.EditingCmd")
     End Sub
 
     Private Sub EditAttributes(ByVal Analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.AttributeCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.AttributeCmd")
     End Sub
 
 #End Region
 #Region "3D commands"
     Private Sub Show3D(ByVal analysis As Analysis.ICVAnalysis)
-        ArcHelper.ExecuteCommandItem(analysis.Document.Document, "RenmeLix.MxExtension.3DCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(analysis.Document.Document, "RenmeLix.MxExtension.3DCmd")
     End Sub
 
 #End Region
@@ -280,7 +280,7 @@ Public Class CVAnalysisViewPanel
 
     Private Sub UpdateAnalysis(ByVal Analysis As Analysis.ICVAnalysis)
 
-        ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.UpdateAnalysisCmd")
+        RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.UpdateAnalysisCmd")
     End Sub
 
 #End Region
@@ -290,7 +290,7 @@ Public Class CVAnalysisViewPanel
 #Region "CVWindow Sync"
     Private Sub PopulateScenarios()
         Dim sDataFrames As String
-        Dim sScenarios() As String
+        Dim sScenarios As ArrayList
 
         Me.cboActiveScenario.Items.Clear()
         ' The list follows data frame order. Only frames that are also scenarios are kept.
@@ -521,7 +521,7 @@ Public Class CVAnalysisViewPanel
     Private Sub _Analysis_ComponentAdded(ByVal sender As Object, ByVal e As Analysis.ComponentEventArgs)
         ' Context components are the scenarios shown in the list. A new one is selected only if it
         ' is already the active map, with the flag set so the map is not re-activated.
-        If e.ComponentType = ecv_ComponentType.ecv_CT_Context Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             Me.cboActiveScenario.Items.Add(e.Component.Name)
             If Analysis.ActiveMapName = e.Component.Name Then
                 Me._bIgnoreMapChange = True
@@ -530,7 +530,7 @@ Public Class CVAnalysisViewPanel
             End If
         End If
 
-        If e.ComponentType = ecv_ComponentType.ecv_CT_Layer Then
+        If e.ComponentType = ecv_ComponentType.Layer Then
 
             Me.CheckDynamicLayers()
         End If
@@ -538,7 +538,7 @@ Public Class CVAnalysisViewPanel
     Private Sub _Analysis_ComponentChanged(ByVal sender As Object, ByVal e As Analysis.ComponentEventArgs)
 
         ' A layer change may alter IsDynamic, so the Start Edit state is re-evaluated.
-        If e.ComponentType = ecv_ComponentType.ecv_CT_Layer Then
+        If e.ComponentType = ecv_ComponentType.Layer Then
             Me.CheckDynamicLayers()
 
         End If
@@ -546,7 +546,7 @@ Public Class CVAnalysisViewPanel
     End Sub
 
     Private Sub _Analysis_ComponentRemoved(ByVal sender As Object, ByVal e As Analysis.ComponentEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_CT_Context Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             Dim nIndex As Integer = 0
             nIndex = Me.cboActiveScenario.Items.IndexOf(e.Component.Name)
             If nIndex >= 0 Then
@@ -569,7 +569,7 @@ Public Class CVAnalysisViewPanel
     End Sub
 
     Private Sub _Analysis_ComponentRenamed(ByVal sender As Object, ByVal e As Analysis.ComponentRenamedEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_CT_Context Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             Dim nIndex As Integer = 0
             nIndex = Me.cboActiveScenario.Items.IndexOf(e.OldName)
             If nIndex >= 0 Then

@@ -133,7 +133,7 @@ Partial Public Class CVArcMapDocument
                 map = _Doc.Maps.Item(i)
                 ' The UID filter with recursive True also enumerates layers nested in group
                 ' layers.
-                layers = map.Layers(uidMapLayer, True)
+                layers = map.get_Layers(uidMapLayer, True)
                 layers.Reset()
                 layer = layers.Next
                 While Not layer Is Nothing
@@ -184,7 +184,7 @@ Partial Public Class CVArcMapDocument
         Try
             Return CVCustomScripts.ExecuteCustomTool(Script, Analysis)
         Catch
-            Throw New ArcException("There was an error executing custom script " & Script.Name & ".  Check that this is a valid script.", ecv_ErrorLevel.ecv_ErrorLevel_WARNING)
+            Throw New ArcException("There was an error executing custom script " & Script.Name & ".  Check that this is a valid script.", ecv_ErrorLevel.Warning)
         End Try
 
     End Function
@@ -219,14 +219,14 @@ Partial Public Class CVArcMapDocument
                     CType(_Doc, ESRI.ArcGIS.Framework.IDocumentDirty).SetDirty()
 
                 Catch ex As Exception
-                    Throw New AnalysisException("SetMxDocmentDirty error...", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+                    Throw New AnalysisException("SetMxDocmentDirty error...", ex, ecv_ErrorLevel.Critical)
                 End Try
 
             Else
                 Try
                     CType(_Doc, ESRI.ArcGIS.Framework.IDocumentDirty2).SetClean()
                 Catch ex As Exception
-                    Throw New AnalysisException("SetMxDocmentClean error...", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+                    Throw New AnalysisException("SetMxDocmentClean error...", ex, ecv_ErrorLevel.Critical)
                 End Try
             End If
 
@@ -267,7 +267,7 @@ Partial Public Class CVArcMapDocument
                 CVState.Instance().IsAnalysis = True
                 IDocument.Parent.SaveDocument(Nothing)
             Catch ex As Exception
-                Throw New ArcException("Cannot save document", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+                Throw New ArcException("Cannot save document", ex, ecv_ErrorLevel.Critical)
             End Try
         Else
             Try
@@ -278,7 +278,7 @@ Partial Public Class CVArcMapDocument
 
                 IDocument.Parent.SaveAsDocument(FileName, False)
             Catch ex As Exception
-                Throw New ArcException("Can't save document: " & NewLine & FileName, ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+                Throw New ArcException("Can't save document: " & NewLine & FileName, ex, ecv_ErrorLevel.Critical)
             End Try
         End If
     End Sub
@@ -373,7 +373,7 @@ Partial Public Class CVArcMapDocument
         analysisDocumentEvents = currentAnalysis.ActiveDocumentEvents
         ' The caller's event mask is saved and all document events suppressed for the deletion.
         ' The Finally restores the mask even when an error is thrown.
-        currentAnalysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvent_None
+        currentAnalysis.ActiveDocumentEvents = ecv_DocumentEvents.None
 
         Try
             If _Doc.Maps.Count > 1 Then
@@ -425,10 +425,10 @@ Partial Public Class CVArcMapDocument
                     _Doc.CurrentContentsView.Refresh(0)
                 End If
             Else
-                RenmeLix.BasicUI.MessageBox.Show(AppWindow, "Can't delete data frame.  ArcMap must have at least one data frame.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                RenmeLix.BasicUI.MessageBox.Show(AppWindow, "Can't delete data frame.  ArcMap must have at least one data frame.", "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             End If
         Catch ex As Exception
-            Throw New ArcException("Error deleting dataframe", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error deleting dataframe", ex, ecv_ErrorLevel.Critical)
         Finally
             currentAnalysis.ActiveDocumentEvents = analysisDocumentEvents
         End Try
@@ -478,7 +478,7 @@ Partial Public Class CVArcMapDocument
             Return createdMap
 
         Catch ex As Exception
-            Throw New ArcException("Error adding dataframe", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error adding dataframe", ex, ecv_ErrorLevel.Critical)
         End Try
     End Function
 
@@ -519,7 +519,7 @@ Partial Public Class CVArcMapDocument
 #End Region
 
 #Region "Public Property AlertsDrawingManager as ICVAlertsDrawingManager"
-    Public ReadOnly Property AlertsDrawingManager() As ICVAlertsDrawingManager
+    Public ReadOnly Property AlertsDrawingManager() As ICVAlertsDrawingManager Implements ICVDocument.AlertsDrawingManager
         Get
             Return _AlertsDrawingMgr
         End Get
@@ -533,7 +533,7 @@ Partial Public Class CVArcMapDocument
         ' stored extent, then the caller's mask is restored.
         Dim analysisDocumentEvents As RenmeLix.Analysis.ecv_DocumentEvents = Me.Analysis.ActiveDocumentEvents
 
-        Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvent_None
+        Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
 
         For Each scenario As ICVScenario In Me.Analysis.Scenarios
             If scenario.Map IsNot templateMap Then
@@ -602,7 +602,7 @@ Partial Public Class CVArcMapDocument
             Try
                 ' The wrapped exception is thrown and caught immediately so it can be shown here
                 ' instead of propagating.
-                Throw New CVApplicationException("Error on layer change", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+                Throw New CVApplicationException("Error on layer change", ex, ecv_ErrorLevel.Critical)
             Catch ex2 As CVException
                 RenmeLix.BasicUI.CVError.ShowError(Me.AppWindow, ex2)
             End Try
@@ -661,7 +661,7 @@ Partial Public Class CVArcMapDocument
         Dim dataFrameSelection As ITableSelection
 
         If Me.Analysis.Scenarios.Contains(dataFrameName) Then
-            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvent_None
+            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
 
             For Each layer As ICVLayer In Me.Analysis.Layers
                 ' Only non-dynamic layers, or dynamic layers that are linked, take part in
@@ -681,7 +681,7 @@ Partial Public Class CVArcMapDocument
             Next
 
             Me.Analysis.RaiseMapContentsChanged()
-            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvents_All
+            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.All
         End If
     End Sub
 
@@ -700,7 +700,7 @@ Partial Public Class CVArcMapDocument
             ArcHelper.GetEditorExt(IDocument.Parent).StopEditing(SaveEdits)
 
         Catch ex As Exception
-            Throw New ArcException("Error Stopping edit session...", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error Stopping edit session...", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -722,7 +722,7 @@ Partial Public Class CVArcMapDocument
         Try
             GetCommandItem(sUID).Execute()
         Catch ex As Exception
-            Throw New ArcException("Error Executing ArcMap command: " & sUID, ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error Executing ArcMap command: " & sUID, ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -751,7 +751,7 @@ Partial Public Class CVArcMapDocument
 
         Catch ex As Exception
             ' Failures are shown to the user rather than thrown to the caller.
-            CVError.ShowError(Me.AppWindow, New ArcException("Select Features error...", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+            CVError.ShowError(Me.AppWindow, New ArcException("Select Features error...", ex, ecv_ErrorLevel.Critical))
         End Try
 
     End Sub
@@ -787,13 +787,13 @@ Partial Public Class CVArcMapDocument
 
             Return False
         Catch ex As Exception
-            Throw New ArcException("Error: ActivateDataFrame", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error: ActivateDataFrame", ex, ecv_ErrorLevel.Critical)
         End Try
     End Function
 #End Region
 
 #Region "Public property for the ActiveMap and ActiveScenario"
-    Public ReadOnly Property ActiveMap() As ESRI.ArcGIS.Carto.IBasicMap
+    Public ReadOnly Property ActiveMap() As ESRI.ArcGIS.Carto.IBasicMap Implements ICVDocument.ActiveMap
         Get
             Return _Doc.FocusMap
         End Get
@@ -801,7 +801,7 @@ Partial Public Class CVArcMapDocument
     ''' <summary>
     ''' Returns an IBasicMap representing the last active scenario, or it returns nothing
     ''' </summary>
-    Public ReadOnly Property ActiveScenarioMap() As ESRI.ArcGIS.Carto.IBasicMap
+    Public ReadOnly Property ActiveScenarioMap() As ESRI.ArcGIS.Carto.IBasicMap Implements ICVDocument.ActiveScenarioMap
         Get
             If _lastActiveScenario <> Guid.Empty AndAlso Me.Analysis.Scenarios.Contains(_lastActiveScenario) Then
                 Return Me.Analysis.Scenarios(_lastActiveScenario).Map
@@ -852,7 +852,7 @@ Partial Public Class CVArcMapDocument
 
             _Doc.CurrentContentsView.Refresh(destMap)
         Catch ex As Exception
-            Throw New ArcException("Error conforming dataframe", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcException("Error conforming dataframe", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -910,17 +910,17 @@ Partial Public Class CVArcMapDocument
 
         If Not docInfo Is Nothing Then
             Select Case [property]
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Author
+                Case ecv_DocumentProperty.Author
                     sRetValue = docInfo.Author
                 ' Category is neither read nor written. It returns an empty string, as does any
                 ' property when the document lacks IDocumentInfo2.
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Category
+                Case ecv_DocumentProperty.Tags
                     'Not Implemented
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Comments
+                Case ecv_DocumentProperty.Description
                     sRetValue = docInfo.Comments
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Keywords
+                Case ecv_DocumentProperty.Tags
                     sRetValue = docInfo.Keywords
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Subject
+                Case ecv_DocumentProperty.Summary
                     sRetValue = docInfo.Subject
             End Select
         End If
@@ -934,15 +934,15 @@ Partial Public Class CVArcMapDocument
 
         If Not docInfo Is Nothing Then
             Select Case [property]
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Author
+                Case ecv_DocumentProperty.Author
                     docInfo.Author = value
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Category
+                Case ecv_DocumentProperty.Tags
                     'Not Implemented
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Comments
+                Case ecv_DocumentProperty.Description
                     docInfo.Comments = value
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Keywords
+                Case ecv_DocumentProperty.Tags
                     docInfo.Keywords = value
-                Case ecv_DocumentProperty.ecv_DocumentProperty_Subject
+                Case ecv_DocumentProperty.Summary
                     docInfo.Subject = value
             End Select
         End If
@@ -1037,7 +1037,7 @@ Partial Public Class CVArcMapDocument
                 End If
 
             Catch ex As Exception
-                CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_ActiveViewChanged.", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+                CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_ActiveViewChanged.", ex, ecv_ErrorLevel.Critical))
             End Try
         Catch
         End Try
@@ -1049,7 +1049,7 @@ Partial Public Class CVArcMapDocument
             Try
 
                 Dim addedMap As ESRI.ArcGIS.Carto.IMap
-                If CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.ecv_DocumentEvents_DataFrameChanges) Then
+                If CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.MapsChanged) Then
 
                     doc = _Doc
                     Try
@@ -1106,12 +1106,12 @@ Partial Public Class CVArcMapDocument
                             End If
                         End If
                     Catch ex As Exception
-                        CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_MapsChanged.", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+                        CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_MapsChanged.", ex, ecv_ErrorLevel.Critical))
                     End Try
                 End If
 
             Catch ex As Exception
-                CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_MapsChanged.", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+                CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MxDoc_MapsChanged.", ex, ecv_ErrorLevel.Critical))
             Finally
                 ' The map-count baseline is resynced only when the DataFrameChanges bit was set,
                 ' because doc is assigned only on that path. When events are suppressed the
@@ -1150,7 +1150,7 @@ Partial Public Class CVArcMapDocument
 
             Dim state As CVState = CVState.Instance
 
-            If Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.ecv_DocumentEvents_FocusMapChanges Then
+            If Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.FocusMapChanged Then
                 Try
                     Dim doc As IMxDocument = _Doc
                     Dim sNewFocus As String = doc.FocusMap.Name  'get new focus map name
@@ -1163,7 +1163,7 @@ Partial Public Class CVArcMapDocument
                         If Me.Analysis.IsEditing AndAlso Me.Analysis.Application.EditorEvents.EditMapName.ToLower() <> sNewFocus.ToLower Then
                             Dim msg1 As String = "Do you want to save the edits for Scenario: " & sNewFocus & "?" & Environment.NewLine & "YES = Save Edits   NO = Discard Edits  CANCEL = Don't Stop Editing"
                             Dim msg2 As String = "The ArcMap Editor Extension can only edit one dataframe at a time.  Changing the active dataframe during an edit session will freeze the ArcMap Editor Extension.  You will not be able to start a new edit session until you re-activate the orginal dataframe and close the edit session."
-                            Dim result As DialogResult = RenmeLix.BasicUI.MessageBox.Show(Me.AppWindow, msg1, "Stop Editing Scenario", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, msg2)
+                            Dim result As DialogResult = RenmeLix.BasicUI.MessageBox.Show(Me.AppWindow, msg1, "Stop Editing Scenario", System.Windows.Forms.MessageBoxButtons.YesNoCancel, System.Windows.Forms.MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, msg2)
                             If result = Windows.Forms.DialogResult.Yes Then
                                 StopEditing(True)
                             ElseIf result = Windows.Forms.DialogResult.No Then
@@ -1171,7 +1171,7 @@ Partial Public Class CVArcMapDocument
                             End If
                         End If
                     Catch ex As Exception
-                        CVError.ShowError(Me.AppWindow, "Error closing edit session...", ex, ecv_ErrorLevel.ecv_ErrorLevel_WARNING)
+                        CVError.ShowError(Me.AppWindow, "Error closing edit session...", ex, ecv_ErrorLevel.Warning)
                     End Try
 
                     'collapse all other maps
@@ -1212,7 +1212,7 @@ Partial Public Class CVArcMapDocument
                     End If
 
                 Catch ex As Exception
-                    CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in FocusMapChanged.", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+                    CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in FocusMapChanged.", ex, ecv_ErrorLevel.Critical))
                 End Try
             End If
 
@@ -1227,7 +1227,7 @@ Partial Public Class CVArcMapDocument
     Private Sub _DisplayTransform_VisibleBoundsUpdated(ByVal sender As ESRI.ArcGIS.Display.IDisplayTransformation, ByVal sizeChanged As Boolean)
         Try
             If Not _bMyExtentChange Then
-                If CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.ecv_DocumentEvents_ExtentChangeEvent) Then
+                If CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.VisibleBoundsUpdated) Then
                     Try
                         ' The flag is raised before assigning Extent. The setter then stores the
                         ' new extent and raises ExtentChanged without writing it back into the map
@@ -1238,7 +1238,7 @@ Partial Public Class CVArcMapDocument
                         Me.Extent = New CVExtent(sender.VisibleBounds.XMin, sender.VisibleBounds.YMin, sender.VisibleBounds.XMax, sender.VisibleBounds.YMax)
                         _bMyExtentChange = False
                     Catch ex As Exception
-                        CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MapExtentChanged.", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+                        CVError.ShowError(Me.AppWindow, New ArcEventsException("ArcEventsManager error in MapExtentChanged.", ex, ecv_ErrorLevel.Critical))
                     End Try
                 End If
             End If
@@ -1265,7 +1265,7 @@ Partial Public Class CVArcMapDocument
         Try
 
             Dim opStack As ESRI.ArcGIS.SystemUI.IOperationStack = _Doc.OperationStack
-            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvent_None
+            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
             ' Events stay suppressed while the undo runs. DoEvents lets the map changes it causes
             ' be handled now, so MapsChanged sees no DataFrameChanges bit and ignores the restored
             ' frame.
@@ -1285,12 +1285,12 @@ Partial Public Class CVArcMapDocument
                 ' the Finally restores the mask for good.
                 Me.Analysis.ActiveDocumentEvents = analysisDocumentEvents
                 _UndoScenario.Init()
-                Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.ecv_DocumentEvent_None
+                Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
             End If
             _UndoScenario = Nothing
 
         Catch ex As Exception
-            CVError.ShowError(Me.AppWindow, New ArcEventsException("Restore Scenario Error:", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR))
+            CVError.ShowError(Me.AppWindow, New ArcEventsException("Restore Scenario Error:", ex, ecv_ErrorLevel.Critical))
         Finally
             Me.Analysis.ActiveDocumentEvents = analysisDocumentEvents
         End Try
@@ -1317,7 +1317,7 @@ Partial Public Class CVArcMapDocument
             RenmeLix.BasicUI.MessageBox.Show(Me.AppWindow, "Scenario360 encountered an error." _
                 & Environment.NewLine & Environment.NewLine _
                 & "To avoid losing your work, you should save your analysis and restart ArcMap and Scenario360 as soon as possible.", _
-                "Scenario360 Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Nothing, 400, True)
+                "Scenario360 Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Nothing, 400, True)
         End Try
     End Sub
 
@@ -1326,7 +1326,7 @@ Partial Public Class CVArcMapDocument
 
         ' A rename is processed only when the map's name has drifted from the scenario name and
         ' MapRenaming events are enabled.
-        If (Not scenario.Map Is Nothing) AndAlso (scenario.Map.Name <> scenario.Name) AndAlso CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.ecv_DocumentEvents_MapRenaming) Then
+        If (Not scenario.Map Is Nothing) AndAlso (scenario.Map.Name <> scenario.Name) AndAlso CBool(Me.Analysis.ActiveDocumentEvents And ecv_DocumentEvents.UpdateMapName) Then
             Dim newName As String = scenario.Map.Name
 
             Dim args As New DataFrameRenamedEventArgs(True, scenario.Name, scenario.Map.Name)
@@ -1372,7 +1372,7 @@ Partial Public Class CVArcMapDocument
             'of the dataframes in the document, then it returns a false that a scenario has been deleted
             Return ""
         Catch ex As Exception
-            Throw New ArcEventsException("Find Deleted Scenario Error...", ex, ecv_ErrorLevel.ecv_ErrorLevel_MAJOR)
+            Throw New ArcEventsException("Find Deleted Scenario Error...", ex, ecv_ErrorLevel.Critical)
         End Try
     End Function
 

@@ -101,7 +101,7 @@ Public Class CVArcSceneCmd
       ' Restores the normal cursor before the error dialog appears.
       System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
-      CVError.ShowError(AppWindow, New ExtensionException("Launch ArcScene Error: " & ex.Message, ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_ERROR))
+      CVError.ShowError(AppWindow, New ExtensionException("Launch ArcScene Error: " & ex.Message, ex, ecv_ErrorLevel.Critical))
     End Try
 
   End Sub
@@ -149,7 +149,7 @@ Public Class CVArcSceneCmd
 
     Try
 
-      extConfig = CType(ArcHelper.FindMxExtension(Application, "esri3DAnalystUI.DddEnvironment"), IExtensionConfig)
+      extConfig = CType(RenmeLix.Analysis.ArcHelper.FindMxExtension(Application, "esri3DAnalystUI.DddEnvironment"), IExtensionConfig)
 
       originalState = extConfig.State
 
@@ -268,7 +268,7 @@ Public Class CVArcSceneCmd
 
     Catch
       System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-      CVError.ShowError(AppWindow, New ExtensionException("Launch ArcScene Error:", ecv_ErrorLevel.ecv_ERROR_LEVEL_ERROR))
+      CVError.ShowError(AppWindow, New ExtensionException("Launch ArcScene Error:", ecv_ErrorLevel.Critical))
     Finally
       WaitCursor.Pop()
     End Try

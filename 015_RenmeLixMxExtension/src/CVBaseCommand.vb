@@ -237,7 +237,7 @@ Public MustInherit Class CVBaseCommand
             sUID = "RenmeLix.MxExtension.MxExtension"
             Return FindMxExtension(aApp, sUID)
         Catch ex As Exception
-            Throw New ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.ecv_ErrorLevel_MEDIUM)
+            Throw New ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.Warning)
         End Try
     End Function
     ''' <summary>
@@ -250,14 +250,14 @@ Public MustInherit Class CVBaseCommand
             pUID.Value = sUID
             Return aApp.FindExtensionByCLSID(pUID)
         Catch ex As Exception
-            Throw New ArcException("Error finding MX Extension: " & sUID, ex, ecv_ErrorLevel.ecv_ErrorLevel_MEDIUM)
+            Throw New ArcException("Error finding MX Extension: " & sUID, ex, ecv_ErrorLevel.Warning)
         End Try
     End Function
     Public Shared Function FindMxExtensionByName(ByVal aApp As IApplication, ByVal sName As String) As IExtension
         Try
             Return aApp.FindExtensionByName(sName)
         Catch ex As Exception
-            Throw New ArcException("Error finding MX Extension: " & sName, ex, ecv_ErrorLevel.ecv_ErrorLevel_MEDIUM)
+            Throw New ArcException("Error finding MX Extension: " & sName, ex, ecv_ErrorLevel.Warning)
         End Try
     End Function
 

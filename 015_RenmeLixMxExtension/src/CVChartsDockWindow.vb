@@ -105,8 +105,8 @@ Imports RenmeLix.BasicUI
                 ' text.
                 BasicUI.MessageBox.Show(New Win32Window(theApplication.hWnd), "Error creating Charts Window: " & ex.Message, _
                                    "Startup Error", _
-                                   MessageBoxButtons.OK, _
-                                   MessageBoxIcon.Error, _
+                                   System.Windows.Forms.MessageBoxButtons.OK, _
+                                   System.Windows.Forms.MessageBoxIcon.Error, _
                                    MessageBoxDefaultButton.Button1, _
                                    ex.StackTrace, _
                                    400)

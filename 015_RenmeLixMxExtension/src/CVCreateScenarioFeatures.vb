@@ -55,10 +55,10 @@ Public Class CVCreateScenarioFeatures
         MyBase.New()
     End Sub
 
-    Public Sub OnDeleteSketch() Implements ESRI.ArcGIS.Editor.ICreateFeatureTask.OnDeleteSketch
+    Public Sub OnDeleteSketch() Implements ESRI.ArcGIS.Editor.ICreateFeatureTask.OnDeleteSketch, IEditTask.OnDeleteSketch
     End Sub
 
-    Public Sub OnFinishSketch() Implements ICreateFeatureTask.OnFinishSketch
+    Public Sub OnFinishSketch() Implements ICreateFeatureTask.OnFinishSketch, IEditTask.OnFinishSketch
         Dim bStartOp As Boolean = False
         Try
             Dim sketchFC As IFeatureClass = DirectCast(_editor, IEditLayers).CurrentLayer.FeatureClass
@@ -80,7 +80,7 @@ Public Class CVCreateScenarioFeatures
                 For Each scenario As ICVScenario In scenarios
                     newFeats = sketchFC.CreateFeature
                     newFeats.Shape = editSketch.Geometry
-                    newFeats.Value(scnFldIndex) = scenario.Name
+                    newFeats.set_Value(scnFldIndex, scenario.Name)
                     newFeats.Store()
                 Next
                 _editor.StopOperation("New Feature (All Scenarios)")
@@ -94,13 +94,13 @@ Public Class CVCreateScenarioFeatures
             If bStartOp Then _editor.AbortOperation()
             CVError.ShowError(Nothing, New ExtensionException( _
              "Error: Activating Create Scenario Features Edit Task", _
-             ex, ecv_ErrorLevel.ecv_errHIGH))
+             ex, ecv_ErrorLevel.Critical))
         Finally
             _Editing = False
         End Try
     End Sub
 
-    Public Sub Deactivate() Implements ICreateFeatureTask.Deactivate
+    Public Sub Deactivate() Implements ICreateFeatureTask.Deactivate, IEditTask.Deactivate
         _editor = Nothing
     End Sub
 
@@ -133,7 +133,7 @@ Public Class CVCreateScenarioFeatures
         Catch ex As Exception
             CVError.ShowError(Nothing, New ExtensionException( _
              "Error: Activating Create Scenario Features Edit Task", _
-             ex, ecv_ErrorLevel.ecv_errHIGH))
+             ex, ecv_ErrorLevel.Critical))
             Editor.CurrentTask = oldTask
         Finally
             ' The temporary workspace wrapper is disposed on every path.

@@ -203,7 +203,7 @@ Public NotInheritable Class CVCreateScenarioFeaturesTool
                             editLayer.SetDefaultValues(featNextScn)
                         End If
                         ' --set the scenario field value to the name of the scenario, then store.
-                        featNextScn.Value(scnFldIndex) = scenario.Name
+                        featNextScn.set_Value(scnFldIndex, scenario.Name)
                         featNextScn.Store()
                         ' Each copy's COM object is released when the Using block ends.
                         releaser.ManageLifetime(featNextScn)
@@ -215,7 +215,7 @@ Public NotInheritable Class CVCreateScenarioFeaturesTool
             ' stored before the failure are left in place.
             CVError.ShowError(Nothing, New ExtensionException( _
              "Error: Create Scenario Features Edit Tool", _
-             ex, ecv_ErrorLevel.ecv_errHIGH))
+             ex, ecv_ErrorLevel.Critical))
         Finally
             _Editing = False
         End Try

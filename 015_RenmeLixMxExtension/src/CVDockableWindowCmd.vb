@@ -65,10 +65,10 @@ Public NotInheritable Class CVDockableWindowCmd
     End Sub
 
     Public Overrides Sub OnClick()
-        If (Extension.FormsManager.IsFormVisible(ecv_Form.ecv_MainDockable)) Then
-            Extension.FormsManager.HideForm(ecv_Form.ecv_MainDockable)
+        If (Extension.FormsManager.IsFormVisible(ecv_Form.S360Tabs)) Then
+            Extension.FormsManager.HideForm(ecv_Form.S360Tabs)
         Else
-            Extension.FormsManager.ShowForm(ecv_Form.ecv_MainDockable)
+            Extension.FormsManager.ShowForm(ecv_Form.S360Tabs)
         End If
     End Sub
 

@@ -21,7 +21,7 @@ Partial Friend Class CVEditorExtEvents
     ''' Start listening for editing events
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub Start() Implements ICVEditorEvents.Start
+    Public Sub Start()
         Call WireEditorEvents()
 
     End Sub
@@ -32,7 +32,7 @@ Partial Friend Class CVEditorExtEvents
     ''' hold all the records residing on the CVAnalysis.mdb.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub [Stop]() Implements ICVEditorEvents.Stop
+    Public Sub [Stop]()
         Call UnWireEditorEvents()
 
     End Sub
@@ -46,7 +46,7 @@ Partial Friend Class CVEditorExtEvents
             ' The whole session setup runs only when the EditsSaved bit is set in _Events, not
             ' on a started bit. This includes the scenario flag, the stored edit database and
             ' the CVA workspace.
-            If CBool(_Events And ecv_EditEvents.ecv_EventEditsSaved) Then
+            If CBool(_Events And ecv_EditEvents.EditingStopped) Then
 
                 ' This is an overkill to set the focus to the database
                 ' however it has been very stable.  If errors occur in the feature injection we
@@ -98,7 +98,7 @@ Partial Friend Class CVEditorExtEvents
             End If
 
         Catch ex As Exception
-            Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt EditingStarted Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+            Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt EditingStarted Event Error:", ex, ecv_ErrorLevel.Critical))
         End Try
 
     End Sub
@@ -107,11 +107,11 @@ Partial Friend Class CVEditorExtEvents
 
         ' Every forwarded event needs both a scenario session and its own bit in _Events.
         ' Clearing a bit mutes only that event.
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventOperationStarted) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationStarted) Then
             Try
                 Call OnOperationStarted(New OperationStartedEventArgs(_Editor.Map.Name))
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationStarted Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationStarted Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -119,7 +119,7 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_FeatureCreated(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventFeatureCreated) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.RecordCreated) Then
             Try
                 Dim CVDSProps As CVDatasetProps
                 Dim ScenarioName As String = Nothing
@@ -129,7 +129,7 @@ Partial Friend Class CVEditorExtEvents
                 ' within one session this check agrees with the outer one.
                 If IsEditingCVWksp Then ' ediitng happens on the adhoc cva workspace.
 
-                    CVDSProps = New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.ecv_Ignore)
+                    CVDSProps = New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.Unknown)
 
                     TagFld = GetScenarioTagFld(obj)
 
@@ -150,7 +150,7 @@ Partial Friend Class CVEditorExtEvents
                             ScenarioName = _Editor.Map.Name
                             ' This writes into the feature during the editor's create event,
                             ' so the stored value and the name passed to RecordCreated match.
-                            obj.Value(TagFld) = CObj(ScenarioName)
+                            obj.set_Value(TagFld, CObj(ScenarioName))
                         End If
                     Else
                         ' Enforce that the scenario field is proper
@@ -162,7 +162,7 @@ Partial Friend Class CVEditorExtEvents
                         ' record.
                         If String.Compare(ScenarioName, _Editor.Map.Name, True) <> 0 Then
                             ScenarioName = _Editor.Map.Name
-                            obj.Value(TagFld) = CObj(ScenarioName)
+                            obj.set_Value(TagFld, CObj(ScenarioName))
                         End If
                     End If
 
@@ -170,20 +170,20 @@ Partial Friend Class CVEditorExtEvents
                 End If
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
     End Sub
 
     Private Sub _Editor_FeatureChanged(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventFeatureModified) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.RecordModified) Then
             LogFile.Log("Modify Feature ( EditorExtEvts::FeatureChanged )")
 
             Try
                 If IsEditingCVWksp Then   ' editing happens on the adhoc cva workspace.
 
-                    Dim CVDSProps As New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.ecv_Ignore)  'valid is not used here
+                    Dim CVDSProps As New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.Unknown)  'valid is not used here
                     Dim ScenarioName As String
 
                     ' Unlike creation, the tag is passed on unchanged. A missing field or a
@@ -195,20 +195,20 @@ Partial Friend Class CVEditorExtEvents
                 End If
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureChanged Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureChanged Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
     End Sub
 
     Private Sub _Editor_FeatureDeleted(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventFeatureDeleted) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.RecordDeleted) Then
             LogFile.Log("Delete Feature ( EditorExtEvts::FeatureDeleted )")
 
             Try
                 If IsEditingCVWksp Then     ' editing happens on the adhoc cva workspace.
 
-                    Dim CVDSProps As New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.ecv_Ignore)  'valid is not used here
+                    Dim CVDSProps As New CVDatasetProps(DirectCast(obj.Class, IDataset), ecv_Valid.Unknown)  'valid is not used here
                     Dim ScenarioName As String
 
                     ScenarioName = GetScenarioTag(obj)
@@ -216,7 +216,7 @@ Partial Friend Class CVEditorExtEvents
                     Call OnRecordDeleted(New RecordEventArgs(CVDSProps, ScenarioName, DirectCast(obj, IRow)))
                 End If
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt  Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt  Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -224,11 +224,11 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_OperationBeforeStopped()
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventBeforeOperationStopped) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationBeforeStop) Then
             Try
                 Call OnOperationBeforeStop(EventArgs.Empty)
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt BeforeOperationStopped Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt BeforeOperationStopped Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -236,7 +236,7 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_OperationStopped()
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventOperationStopped) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationStopped) Then
             Try
                 ' Subscribers hear OperationStopped before the cached spatial analysis data is
                 ' cleared.
@@ -249,7 +249,7 @@ Partial Friend Class CVEditorExtEvents
                 Call CVState.Instance.OnSpatialEditCompleted()
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationStopped Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationStopped Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -257,7 +257,7 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_OperationUndo()
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventUndo) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationUndone) Then
             LogFile.Log("Undo Edit Operation ( EditorExtEvts::OperationUndo )")
             Try
                 ' The CVA workspace is rolled back before OperationUndone is raised, so
@@ -274,7 +274,7 @@ Partial Friend Class CVEditorExtEvents
                 Call CVState.Instance.OnSpatialEditCompleted()
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationUndo Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationUndo Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -282,7 +282,7 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_OperationRedo()
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventRedo) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationRedone) Then
             LogFile.Log("Redo Edit Operation ( EditorExtEvts::OperationRedo )")
             Try
                 ' Same order as undo: the CVA workspace is redone first, then subscribers are
@@ -297,7 +297,7 @@ Partial Friend Class CVEditorExtEvents
                 Call CVState.Instance.OnSpatialEditCompleted()
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationRedo Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationRedo Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -305,18 +305,18 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_OperationAborted()
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventOperationAborted) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.OperationAborted) Then
             Try
                 Call OnOperationAborted(EventArgs.Empty)
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationAborted Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt OperationAborted Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
     End Sub
 
     Private Sub _Editor_EditingStopped(ByVal save As Boolean)
-        If CBool(_Events And ecv_EditEvents.ecv_EventEditsStopped) Then
+        If CBool(_Events And ecv_EditEvents.EditingStopped) Then
 
             ' reset the event filter variable
             _sEditDatabase = ""
@@ -331,7 +331,7 @@ Partial Friend Class CVEditorExtEvents
                     Call StopEditingCVAWksp(save)
                     Call OnEditingStopped(New EditingStoppedEventArgs(save))
                 Catch ex As Exception
-                    Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt StopEditing Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                    Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt StopEditing Event Error:", ex, ecv_ErrorLevel.Critical))
                 End Try
 
             End If
@@ -373,7 +373,7 @@ Partial Friend Class CVEditorExtEvents
                     Dim edittempl As IEditTemplate
                     Dim layer As ICVLayer
                     For editidx As Integer = 0 To editTemplates.Count - 1
-                        edittempl = DirectCast(editTemplates.Element(editidx), IEditTemplate)
+                        edittempl = DirectCast(editTemplates.get_Element(editidx), IEditTemplate)
                         layer = anAnalysis.Layers(edittempl.Layer.Name)
                         ' unassigned layers are valid layers in the CVLayers collection
                         ' fileGDB data stores in the Scenario mosaic
@@ -406,7 +406,7 @@ Partial Friend Class CVEditorExtEvents
         ' again from the current map, not taken from the session flags. Any exception,
         ' including one thrown by a subscriber, is dropped without a message, unlike the other
         ' handlers.
-        If CBool(_Events And ecv_EditEvents.ecv_EventEditsSaved) OrElse CBool(_Events And ecv_EditEvents.ecv_EventEditsStopped) Then
+        If CBool(_Events And ecv_EditEvents.EditingStopped) OrElse CBool(_Events And ecv_EditEvents.EditingStopped) Then
             Try
                 Dim arg As EditingStartedEventArgs = New EditingStartedEventArgs(_Editor.Map.Name)
                 If _CVExt.ActiveAnalysis IsNot Nothing Then
@@ -496,13 +496,13 @@ Partial Friend Class CVEditorExtEvents
         Catch ex As Exception
             ' Construction errors are shown, not thrown, so the object can exist without an
             ' editor.
-            Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("Error Creating an ArcEditorExtEvents Class:", ex, ecv_ErrorLevel.ecv_Error))
+            Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("Error Creating an ArcEditorExtEvents Class:", ex, ecv_ErrorLevel.Critical))
         End Try
 
     End Sub
 
 
-    Public Sub Dispose() Implements ICVEditorEvents.Dispose
+    Public Sub Dispose()
         Try
             ' Unwiring errors are ignored so the references below are always released.
             Call UnWireEditorEvents()
@@ -554,7 +554,7 @@ Partial Friend Class CVEditorExtEvents
                 End If
             End If
         Catch ex As Exception
-            Throw New ArcEventsException("Undo Operation Error on CVAWorkspace", ex, ecv_ErrorLevel.ecv_Error)
+            Throw New ArcEventsException("Undo Operation Error on CVAWorkspace", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -570,7 +570,7 @@ Partial Friend Class CVEditorExtEvents
                 End If
             End If
         Catch ex As Exception
-            Throw New ArcEventsException("Redo Operation error on CVAWorkspace", ex, ecv_ErrorLevel.ecv_Error)
+            Throw New ArcEventsException("Redo Operation error on CVAWorkspace", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -583,7 +583,7 @@ Partial Friend Class CVEditorExtEvents
                 _CVAWksp = Nothing
             End If
         Catch ex As Exception
-            Throw New ArcEventsException("Error saving edits on CVAWorkspace", ex, ecv_ErrorLevel.ecv_Error)
+            Throw New ArcEventsException("Error saving edits on CVAWorkspace", ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -650,7 +650,7 @@ Partial Friend Class CVEditorExtEvents
             Return CType(DirectCast(wksname, IName).Open(), IWorkspace)
 
         Catch ex As Exception
-            Throw New ArcEventsException("Error Opening CVAWorkspace", ex, ecv_ErrorLevel.ecv_Error)
+            Throw New ArcEventsException("Error Opening CVAWorkspace", ex, ecv_ErrorLevel.Critical)
         End Try
     End Function
 
@@ -658,7 +658,7 @@ Partial Friend Class CVEditorExtEvents
 #End Region
 
 #Region " Edit Template Manager "
-    Public Sub InitializeEditTemplates(ByVal analysis As ICVAnalysis, ByVal scenarioName As String)
+    Public Sub InitializeEditTemplates(ByVal analysis As ICVAnalysis, ByVal scenarioName As String) Implements ICVEditorEvents.InitializeEditTemplates
         ' for all the dynamic layers in the editTemplate library, ensure that each of those
         ' has the scenario name appropriate for the active Scenario/Editor to
         ' ensure DBF data and FGDB/SDE/Coverage data end up in the edit session being used.
@@ -673,7 +673,7 @@ Partial Friend Class CVEditorExtEvents
         ' TemplateCount throws.
         Dim ed3 As IEditor3 = TryCast(_Editor, IEditor3)
         For index As Integer = 0 To ed3.TemplateCount - 1
-            templ = ed3.Template(index)
+            templ = ed3.get_Template(index)
             layer = templ.Layer
             ' Layers that do not expose IClass are skipped, since their fields cannot be
             ' searched.
@@ -735,7 +735,7 @@ Partial Friend Class CVEditorExtEvents
 
     End Function
     Private Function GetFieldValue(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject, ByVal fldIndx As Integer) As String
-        Dim obv As Object = obj.Value(fldIndx)
+        Dim obv As Object = obj.get_Value(fldIndx)
         ' Null field values come back as "", so callers cannot tell a null from an empty
         ' string.
         If Not Convert.IsDBNull(obv) Then
@@ -783,14 +783,14 @@ Partial Friend Class CVEditorExtEvents
         End Get
     End Property
 
-    Public ReadOnly Property IsEditingCVWksp() As Boolean
+    Public ReadOnly Property IsEditingCVWksp() As Boolean Implements ICVEditorEvents.IsEditingCVWksp
         Get
             Return _bEditingCVWksp
         End Get
     End Property
 
     Private _EditMapName As String = ""
-    Public ReadOnly Property EditMapName() As String
+    Public ReadOnly Property EditMapName() As String Implements ICVEditorEvents.EditMapName
         Get
             Return _EditMapName
         End Get
@@ -808,7 +808,7 @@ Partial Friend Class CVEditorExtEvents
     ''' <summary>
     ''' Reads from the editor on each call and fails when _Editor is Nothing.
     ''' </summary>
-    Public ReadOnly Property SelectionCount() As Integer
+    Public ReadOnly Property SelectionCount() As Integer Implements ICVEditorEvents.SelectionCount
         Get
             Return _Editor.SelectionCount
         End Get
@@ -912,14 +912,14 @@ Partial Friend Class CVEditorExtEvents
 
         ' Event args are built only when someone has subscribed. The scenario name is always
         ' "" for this before event.
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventMultipleRecordsCreated) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.MultiRecordsCreated) Then
             Try
                 If BeforeMultipleRecordsCreatedEvent IsNot Nothing Then
-                    Dim CVDSProps As New CVDatasetProps(dataset, ecv_Valid.ecv_Ignore)  'valid is not used here
+                    Dim CVDSProps As New CVDatasetProps(dataset, ecv_Valid.Unknown)  'valid is not used here
                     RaiseEvent BeforeMultipleRecordsCreated(Me, New MultipleRecordsEventArgs(CVDSProps, "", Nothing))
                 End If
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -936,14 +936,14 @@ Partial Friend Class CVEditorExtEvents
     '***********************************************************************************************
     Public Sub RaiseAfterMultipleRecordsCreated(dataset As IDataset, scenarioName As String) Implements ICVEditorEvents.RaiseAfterMultipleRecordsCreated
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventMultipleRecordsCreated) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.MultiRecordsCreated) Then
             Try
                 If AfterMultipleRecordsCreatedEvent IsNot Nothing Then
-                    Dim CVDSProps As New CVDatasetProps(dataset, ecv_Valid.ecv_Ignore)  'valid is not used here
+                    Dim CVDSProps As New CVDatasetProps(dataset, ecv_Valid.Unknown)  'valid is not used here
                     RaiseEvent AfterMultipleRecordsCreated(Me, New MultipleRecordsEventArgs(CVDSProps, scenarioName, Nothing))
                 End If
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt FeatureCreated Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 
@@ -957,18 +957,18 @@ Partial Friend Class CVEditorExtEvents
     '***********************************************************************************************
     Public Sub RaiseRecordSetDeleted(fromDataset As IDataset, scenarioName As String) Implements ICVEditorEvents.RaiseRecordSetDeleted
 
-        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.ecv_EventRecordsDeleted) Then
+        If _ScenarioEditing AndAlso CBool(_Events And ecv_EditEvents.RecordSetDeleted) Then
             LogFile.Log("Delete Features ( EditorExtEvts::RaiseRecordSetDeleted )")
 
             Try
                 ' Unlike the multiple-created events, this one also requires IsEditingCVWksp.
                 If IsEditingCVWksp AndAlso RecordSetDeletedEvent IsNot Nothing Then
-                    Dim CVDSProps As New CVDatasetProps(fromDataset, ecv_Valid.ecv_Ignore)  'valid is not used here
+                    Dim CVDSProps As New CVDatasetProps(fromDataset, ecv_Valid.Unknown)  'valid is not used here
                     RaiseEvent RecordSetDeleted(Me, New MultipleRecordsEventArgs(CVDSProps, scenarioName, Nothing))
                 End If
 
             Catch ex As Exception
-                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt  Event Error:", ex, ecv_ErrorLevel.ecv_Error))
+                Call CVError.ShowError(_CVExt.FormsManager.AppWindow, New ArcEventsException("ArcEditorExt  Event Error:", ex, ecv_ErrorLevel.Critical))
             End Try
         End If
 

@@ -8,7 +8,7 @@ Imports ESRI.ArcGIS.Framework
 ''' Saves and restores view state through an IDictionary. It maps each dockable ecv_Form to the
 ''' ProgID of its window.
 ''' </summary>
-Public Class CVFormsManager
+Partial Public Class CVFormsManager
     Inherits RenmeLix.AnalysisUI.CVFormsManagerBase
 
     ''' <summary>
@@ -31,13 +31,13 @@ Public Class CVFormsManager
         MyBase.New(ext)
         _Instance = Me
         _dockableForms = New Dictionary(Of ecv_Form, String)
-        _dockableForms.Add(ecv_Form.ecv_Form_ASSUMPTIONLIST, "RenmeLix.MxExtension.AssumptionListDockWindow")
-        _dockableForms.Add(ecv_Form.ecv_Form_GRAPH, "RenmeLix.MxExtension.ChartsWindow")
+        _dockableForms.Add(ecv_Form.AssumptionControl, "RenmeLix.MxExtension.AssumptionListDockWindow")
+        _dockableForms.Add(ecv_Form.Charts, "RenmeLix.MxExtension.ChartsWindow")
 
-        _dockableForms.Add(ecv_Form.ecv_Form_INDICATORLIST, "RenmeLix.MxExtension.IndicatorListDockWindow")
-        _dockableForms.Add(ecv_Form.ecv_Form_ANALYSISLOG, "RenmeLix.MxExtension.AnalysisLogDockWindow")
-        _dockableForms.Add(ecv_Form.ecv_Form_EDITCOLLECTION, "RenmeLix.MxExtension.CVDockableWindow")
-        _dockableForms.Add(ecv_Form.ecv_Form_NOTESLIST, "RenmeLix.MxExtension.StickyNotesDockWindow")
+        _dockableForms.Add(ecv_Form.Indicators, "RenmeLix.MxExtension.IndicatorListDockWindow")
+        _dockableForms.Add(ecv_Form.AnalysisLog, "RenmeLix.MxExtension.AnalysisLogDockWindow")
+        _dockableForms.Add(ecv_Form.S360Tabs, "RenmeLix.MxExtension.CVDockableWindow")
+        _dockableForms.Add(ecv_Form.StickyNotes, "RenmeLix.MxExtension.StickyNotesDockWindow")
     End Sub
 
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class CVFormsManager
         End Try
         ' Explicit extent coordinates win over ExtentLayer. Saving writes one or the other.
         If Not state("ExtentX1") Is Nothing Then
-            ArcHelper.SetMapExtent(Analysis.Document.ActiveMap, _
+            RenmeLix.Analysis.ArcHelper.SetMapExtent(Analysis.Document.ActiveMap, _
                                    Convert.ToDouble(state("ExtentX1")), _
                                    Convert.ToDouble(state("ExtentX2")), _
                                    Convert.ToDouble(state("ExtentY1")), _
@@ -72,17 +72,17 @@ Public Class CVFormsManager
             Try
                 ' A bad or unknown layer ID is ignored and the extent stays as it is.
                 Dim layer As ICVLayer = Analysis.Layers(New Guid(state("ExtentLayer").ToString()))
-                If Not (layer Is Nothing) Then ArcHelper.ZoomToLayer(Analysis.Document.ActiveMap, layer.GetArcLayer(Analysis.Document.ActiveMap.Name), layer.IsDynamic)
+                If Not (layer Is Nothing) Then RenmeLix.Analysis.ArcHelper.ZoomToLayer(Analysis.Document.ActiveMap, layer.GetArcLayer(Analysis.Document.ActiveMap.Name), layer.IsDynamic)
             Catch
 
             End Try
         End If
 
         For Each layer As ICVLayer In Analysis.Layers
-            If layer.SourceType = ecv_DatasetType.ecv_DatasetType_LAYER OrElse _
-                layer.SourceType = ecv_DatasetType.ecv_DatasetType_FEATURECLASS OrElse _
-                layer.SourceType = ecv_DatasetType.ecv_DatasetType_SHAPEFILE OrElse _
-                layer.SourceType = ecv_DatasetType.ecv_DatasetType_FEATURELAYERGEOMETRYCOMPONENT Then
+            If layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                layer.SourceType = ecv_DatasetType.FeatureClass Then
                 ' Keys use the lowercased layer name, so layer "Roads" uses "Layer_roads_Visible".
                 ' Names that differ only in case share a key.
                 sKey = "Layer_" & layer.Name.ToLower() & "_Visible"
@@ -110,7 +110,7 @@ Public Class CVFormsManager
                 Next
             End If
         Next
-        Analysis.Document.RefreshTOC()
+        Analysis.Document.RefreshTOC(Nothing)
     End Sub
     Protected Overrides Sub MySaveCurrentView(ByVal state As System.Collections.IDictionary, ByVal symbolLayers As System.Collections.ICollection)
 
@@ -127,8 +127,8 @@ Public Class CVFormsManager
             Dim app As ESRI.ArcGIS.Framework.IApplication = Extension.Application
             For Each ecvForm In _dockableForms.Keys
                 Select Case ecvForm
-                    Case ecv_Form.ecv_Form_SELECTEDFEATURELIST
-                    Case ecv_Form.ecv_Form_EDITCOLLECTION
+                    Case ecv_Form.None
+                    Case ecv_Form.S360Tabs
                     Case Else
                         Dim dockWindow As IDockableWindow = GetDockableForm(ecvForm)
                         If Not dockWindow Is Nothing Then
@@ -169,10 +169,10 @@ Public Class CVFormsManager
                 state("ActiveMap") = Analysis.ActiveMapName
             End If
             For Each layer As ICVLayer In Analysis.Layers
-                If layer.SourceType = ecv_DatasetType.ecv_DatasetType_LAYER OrElse _
-                    layer.SourceType = ecv_DatasetType.ecv_DatasetType_FEATURECLASS OrElse _
-                    layer.SourceType = ecv_DatasetType.ecv_DatasetType_SHAPEFILE OrElse _
-                    layer.SourceType = ecv_DatasetType.ecv_DatasetType_GEOMETRYCOMPONENT Then
+                If layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                    layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                    layer.SourceType = ecv_DatasetType.FeatureClass OrElse _
+                    layer.SourceType = ecv_DatasetType.FeatureClass Then
                     ' Layers with an ArcLayerID of zero or less get no entry, so loading leaves
                     ' them alone.
                     If layer.ArcLayerID > 0 Then
@@ -246,8 +246,8 @@ Public Class CVFormsManager
             Dim obj As Object = catFactory.CreateNext()
             Dim winPosition As IWindowPosition
             While Not obj Is Nothing
-                If TypeOf obj Is IToolBarDef Then
-                    Dim tbDef As IToolBarDef = DirectCast(obj, IToolBarDef)
+                If TypeOf obj Is ESRI.ArcGIS.SystemUI.IToolBarDef Then
+                    Dim tbDef As ESRI.ArcGIS.SystemUI.IToolBarDef = DirectCast(obj, ESRI.ArcGIS.SystemUI.IToolBarDef)
                     Dim cb As ICommandBar = TryCast(commandBars.Find(tbDef.Name, False, True), ICommandBar)
                     If Not cb Is Nothing AndAlso cb.IsVisible() Then
                         winPosition = CType(cb, IWindowPosition)
@@ -335,7 +335,7 @@ Public Class CVFormsManager
         ' Hides every registered dockable window except the edit collection window, which keeps
         ' its current visibility.
         For Each ecvForm In _dockableForms.Keys
-            If ecvForm <> ecv_Form.ecv_Form_EDITCOLLECTION Then
+            If ecvForm <> ecv_Form.S360Tabs Then
                 Dim dockWindow As IDockableWindow = RenmeLix.Analysis.ArcHelper.GetDockableWindow(Extension.Application, _dockableForms(ecvForm))
                 If Not dockWindow Is Nothing Then
                     dockWindow.Show(False)
@@ -354,7 +354,7 @@ Public Class CVFormsManager
 
     Protected Overrides Sub CreateForm(ByVal form As RenmeLix.Analysis.ecv_Form)
         Select Case form
-            Case ecv_Form.ecv_Form_EDITCOLLECTION
+            Case ecv_Form.S360Tabs
                 MyBase.CreateForm(form)
             Case Else
                 MyBase.CreateForm(form)

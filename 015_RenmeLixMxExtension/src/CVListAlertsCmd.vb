@@ -63,10 +63,10 @@ Public Class CVListAlertsCmd
   Public Overrides Sub OnClick()
     ' Visibility is asked each click, so closing the form directly still toggles correctly on
     ' the next click.
-    If (CVFormsManager.Instance.IsFormVisible(ecv_Form.ecv_FORM_ALERT_LIST)) Then
-      CVFormsManager.Instance.GetForm(ecv_Form.ecv_FORM_ALERT_LIST).Hide()
+    If (CVFormsManager.Instance.IsFormVisible(ecv_Form.Alerts)) Then
+      CVFormsManager.Instance.GetForm(ecv_Form.Alerts).Hide()
     Else
-      CVFormsManager.Instance.GetForm(ecv_Form.ecv_FORM_ALERT_LIST).Show()
+      CVFormsManager.Instance.GetForm(ecv_Form.Alerts).Show()
     End If
   End Sub
 
@@ -86,7 +86,7 @@ Public Class CVListAlertsCmd
     Get
       ' While the command is disabled the tick is always cleared, whatever the form's state.
       If (_bEnabled) Then
-        _bChecked = CVFormsManager.Instance.IsFormVisible(ecv_Form.ecv_FORM_ALERT_LIST)
+        _bChecked = CVFormsManager.Instance.IsFormVisible(ecv_Form.Alerts)
       Else
         _bChecked = False
       End If

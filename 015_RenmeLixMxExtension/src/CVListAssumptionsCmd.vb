@@ -42,14 +42,14 @@ Public Class CVListAssumptionsCmd
     ''' mode is on; otherwise the flag keeps its current value.
     ''' </summary>
     Public Overrides Sub OnClick()
-        If Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.ecv_AssumptionList) Then
-            Extension.FormsManager.HideForm(Analysis.ecv_Form.ecv_AssumptionList)
+        If Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.AssumptionControl) Then
+            Extension.FormsManager.HideForm(Analysis.ecv_Form.AssumptionControl)
             GUIHelper.AssumptionWindowDisplayMode = False
         Else
             If GUIHelper.DisplayMode() Then
                 GUIHelper.AssumptionWindowDisplayMode = True
             End If
-            Extension.FormsManager.ShowForm(Analysis.ecv_Form.ecv_AssumptionList)
+            Extension.FormsManager.ShowForm(Analysis.ecv_Form.AssumptionControl)
         End If
     End Sub
 

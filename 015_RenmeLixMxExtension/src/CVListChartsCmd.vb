@@ -51,10 +51,10 @@ Public Class CVListChartsCmd
     End Sub
 
     Public Overrides Sub OnClick()
-        If (Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.ecv_Chart)) Then
-            Extension.FormsManager.HideForm(Analysis.ecv_Form.ecv_Chart)
+        If (Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.Charts)) Then
+            Extension.FormsManager.HideForm(Analysis.ecv_Form.Charts)
         Else
-            Extension.FormsManager.ShowForm(Analysis.ecv_Form.ecv_Chart)
+            Extension.FormsManager.ShowForm(Analysis.ecv_Form.Charts)
         End If
     End Sub
 

@@ -47,14 +47,14 @@ Public Class CVListIndicatorCmd
     ''' </summary>
     Public Overrides Sub OnClick()
         Try
-            If Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.ecv_IndicatorList) Then
-                Extension.FormsManager.HideForm(Analysis.ecv_Form.ecv_IndicatorList)
+            If Extension.FormsManager.IsFormVisible(Analysis.ecv_Form.Indicators) Then
+                Extension.FormsManager.HideForm(Analysis.ecv_Form.Indicators)
                 GUIHelper.IndicatorWindowDisplayMode = False
             Else
                 If GUIHelper.DisplayMode() Then
                     GUIHelper.IndicatorWindowDisplayMode = True
                 End If
-                Extension.FormsManager.ShowForm(Analysis.ecv_Form.ecv_IndicatorList)
+                Extension.FormsManager.ShowForm(Analysis.ecv_Form.Indicators)
             End If
 
 

@@ -81,13 +81,13 @@ Public Class CVLoadTemplateCmd
                         Dim ct As New SuperTemplate(fd.FileName)
                         ct.LoadTemplate(Extension.ActiveAnalysis, True)
                     Else
-                        RenmeLix.BasicUI.MessageBox.Show(AppWindow, "Super templates are only available for loading into an empty analysis.", "Cannot Load Super Template", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+                        RenmeLix.BasicUI.MessageBox.Show(AppWindow, "Super templates are only available for loading into an empty analysis.", "Cannot Load Super Template", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
                     End If
                 Else
 
                     Dim w As New TemplateConfigurationWizard(Extension.ActiveAnalysis, Extension)
 
-                    w.Mode = ecv_TemplateMode.ecv_LOAD
+                    w.Mode = ecv_TemplateMode.LoadTemplate
                     ' The wizard is shown only when LoadTemplate returns True. On False nothing
                     ' further happens here.
                     If w.LoadTemplate(fd.FileName) = True Then
@@ -101,8 +101,8 @@ Public Class CVLoadTemplateCmd
             RenmeLix.BasicUI.MessageBox.Show(AppWindow, _
                 ex.Message, _
                "Load Template Error", _
-                 MessageBoxButtons.OK, _
-                 MessageBoxIcon.Exclamation, _
+                 System.Windows.Forms.MessageBoxButtons.OK, _
+                 System.Windows.Forms.MessageBoxIcon.Exclamation, _
                  MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
         End Try
     End Sub

@@ -44,7 +44,7 @@ Public Class CVNewAnalysisCmd
     Public Overrides Sub OnClick()
         Dim seq As New Sequencer
         ' The Sequencer receives the current ActiveAnalysis along with the entry point.
-        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.CreateNewAnalysis)
+        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.NewAnalysisWizard)
     End Sub
 
 End Class

@@ -54,7 +54,7 @@ Public Class CVNewComponentCmd
     Dim vals() As Object
     ' ContextItem must hold an ecv_NewComponentType here; any other type makes DirectCast throw
     ' InvalidCastException.
-    If DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_ALERT Then
+    If DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Alert Then
       If flags Is Nothing Then
         AlertsGrid.NewAlert(Extension.FormsManager)
       Else
@@ -69,7 +69,7 @@ Public Class CVNewComponentCmd
           AlertsGrid.NewAlert(Extension.FormsManager, DirectCast(vals(0), ecv_ComponentType), Convert.ToString(vals(1)), Convert.ToString(vals(2)))
         End If
       End If
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_ASSUMPTION Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Assumption Then
       If flags Is Nothing Then
         AssumptionsGrid.NewAssumption(Extension.FormsManager)
       Else
@@ -77,7 +77,7 @@ Public Class CVNewComponentCmd
         ' Only the first element is read; an empty array throws IndexOutOfRangeException.
         AssumptionsGrid.NewAssumption(Extension.FormsManager, Convert.ToString(vals(0)))
       End If
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_ATTRIBUTE Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Attribute Then
       If flags Is Nothing Then
         AttributesGrid.NewAttribute(Extension.FormsManager)
       Else
@@ -89,21 +89,21 @@ Public Class CVNewComponentCmd
           AttributesGrid.NewAttribute(Extension.FormsManager, Convert.ToString(vals(0)), Convert.ToString(vals(1)))
         End If
       End If
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_CATEGORY Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Category Then
       ' Categories, charts and layers ignore any flags.
       GUIHelper.NewCategory(Extension.FormsManager)
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_CHART Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Chart Then
       ChartsGrid.NewChart(Extension.FormsManager)
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_INDICATOR Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Indicator Then
       If flags Is Nothing Then
         IndicatorsGrid.NewIndicator(Extension.FormsManager)
       Else
         vals = CType(flags, Object())
         IndicatorsGrid.NewIndicator(Extension.FormsManager, Convert.ToString(vals(0)))
       End If
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_LAYER Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Layer Then
       DataLayersGrid.NewLayer(Extension.FormsManager)
-    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.ecv_NEW_SCENARIO Then
+    ElseIf DirectCast(obj, ecv_NewComponentType) = ecv_NewComponentType.Scenario Then
       If flags Is Nothing Then
         ' Scenarios are created from the active analysis rather than the forms manager.
         ScenariosGrid.NewScenario(Extension.ActiveAnalysis)

@@ -55,11 +55,11 @@ Public Class CVOpenAlertsCmd
     Public Overrides Sub OnClick()
 
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_AlertsForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.AlertsGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_AlertsForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.AlertsGrid).Hide()
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_AlertsForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.AlertsGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

@@ -46,7 +46,7 @@ Public Class CVOpenAnalysisCmd
         Dim seq As New Sequencer
         ' Uses StartOrOpenAnalysis, the same entry point as CVStartCmd. The two commands differ
         ' only in caption, icon, messages and help context.
-        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.StartOrOpenAnalysis)
+        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.WelcomeScreen)
     End Sub
 
 End Class

@@ -52,12 +52,12 @@ Public Class CVOpenAssumptionsCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_AssumptionsForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.AssumptionsGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_AssumptionsForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.AssumptionsGrid).Hide()
 
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_AssumptionsForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.AssumptionsGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

@@ -52,12 +52,12 @@ Public Class CVOpenAttributesCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_AttributesForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.AttributesGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_AttributesForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.AttributesGrid).Hide()
 
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_AttributesForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.AttributesGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

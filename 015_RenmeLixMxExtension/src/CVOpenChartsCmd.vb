@@ -52,11 +52,11 @@ Public Class CVOpenChartsCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_ChartsForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ChartsGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_ChartsForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.ChartsGrid).Hide()
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_ChartsForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ChartsGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

@@ -55,11 +55,11 @@ Public Class CVOpenDataCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.EcF_CVDataGridForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.LayersGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.EcF_CVDataGridForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.LayersGrid).Hide()
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.EcF_CVDataGridForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.LayersGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized form is restored to give the

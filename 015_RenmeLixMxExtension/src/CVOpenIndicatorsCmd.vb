@@ -54,11 +54,11 @@ Public Class CVOpenIndicatorsCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_IndicatorsForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.IndicatorsGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_IndicatorsForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.IndicatorsGrid).Hide()
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_IndicatorsForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.IndicatorsGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

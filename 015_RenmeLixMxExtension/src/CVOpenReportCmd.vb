@@ -43,10 +43,10 @@ Public Class CVOpenReportCmd
   Public Overrides Sub OnClick()
     ' A visible form is hidden, otherwise it is shown, so one click both opens and closes the
     ' list.
-    If CVFormsManager.Instance.IsFormVisible(Analysis.ecv_Form.ecv_FORM_REPORTS) = True Then
-      CVFormsManager.Instance.GetForm(Analysis.ecv_Form.ecv_FORM_REPORTS).Hide()
+    If CVFormsManager.Instance.IsFormVisible(Analysis.ecv_Form.Reports) = True Then
+      CVFormsManager.Instance.GetForm(Analysis.ecv_Form.Reports).Hide()
     Else
-      CVFormsManager.Instance.GetForm(Analysis.ecv_Form.ecv_FORM_REPORTS).Show()
+      CVFormsManager.Instance.GetForm(Analysis.ecv_Form.Reports).Show()
     End If
   End Sub
 
@@ -63,7 +63,7 @@ Public Class CVOpenReportCmd
     Get
       ' A disabled command is never shown checked, even if the reports form is still open.
       If _bEnabled = True Then
-        _bChecked = CVFormsManager.Instance.IsFormVisible(Analysis.ecv_Form.ecv_FORM_REPORTS)
+        _bChecked = CVFormsManager.Instance.IsFormVisible(Analysis.ecv_Form.Reports)
       Else
         _bChecked = False
       End If

@@ -52,11 +52,11 @@ Public Class CVOpenReportsCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_ReportsForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.Reports) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_ReportsForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.Reports).Hide()
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_ReportsForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.Reports)
             wnd.Show()
             wnd.BringToFront()
 

@@ -51,12 +51,12 @@ Public Class CVOpenScenariosCmd
 
     Public Overrides Sub OnClick()
 
-        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ecF_ScenariosForm) Then
+        If CVFormsManager.Instance.IsFormVisible(ecv_Form.ScenariosGrid) Then
             ' Hide keeps the form object, while closing a modeless form would dispose it.
-            CVFormsManager.Instance.GetForm(ecv_Form.ecF_ScenariosForm).Hide()
+            CVFormsManager.Instance.GetForm(ecv_Form.ScenariosGrid).Hide()
 
         Else
-            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ecF_ScenariosForm)
+            Dim wnd As System.Windows.Forms.Form = CVFormsManager.Instance.GetForm(ecv_Form.ScenariosGrid)
             wnd.Show()
             wnd.BringToFront()
             ' Show leaves WindowState unchanged, so a minimized grid is restored to give the click

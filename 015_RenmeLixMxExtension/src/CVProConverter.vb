@@ -11,7 +11,7 @@ Public Class CVProConverter
     Public Sub PrepForCVPro(ByVal analysis As ICVAnalysis)
         Dim message As String
         If analysis Is Nothing Then
-            BasicUI.MessageBox.Show(_appWindow, "You must open a Scenario 360 analysis to convert.", "CViz Pro Validation Failed", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            BasicUI.MessageBox.Show(_appWindow, "You must open a Scenario 360 analysis to convert.", "CViz Pro Validation Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             Return
         End If
         Dim linkMessage As String = ""
@@ -71,7 +71,7 @@ Public Class CVProConverter
         message = message & Environment.NewLine & Environment.NewLine
         message = message & "    -" & linkMessage & Environment.NewLine
         message = message & "    -" & connectionMessage & Environment.NewLine
-        MessageBox.Show(_appWindow, message, "CViz Pro Validation Complete", MessageBoxButtons.OK, MessageBoxIcon.Information, 550, True)
+        MessageBox.Show(_appWindow, message, "CViz Pro Validation Complete", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, Nothing, 550, True)
     End Sub
 
     Public Sub New(ByVal appWindow As IWin32Window)

@@ -92,7 +92,7 @@ Public Class CVRepairAnalysisCmd
         CheckDuplicateLayerIDs(an)
         CheckDuplicateLayerNames(an)
 
-        If System.Windows.Forms.MessageBox.Show(AppWindow, "Do you want to repair formula links?  This may take a long time.", "Repair Analysis", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+        If System.Windows.Forms.MessageBox.Show(AppWindow, "Do you want to repair formula links?  This may take a long time.", "Repair Analysis", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
             RepairLinks(an)
         End If
 
@@ -231,8 +231,8 @@ Public Class CVRepairAnalysisCmd
                 Dim mb As New RenmeLix.BasicUI.MessageBox
                 mb.Text = "Duplicate Layer ID"
                 mb.Message = "Two layers with the same name were found in the map.  Which layer would you like to assign a new name to?"
-                mb.AddControl(combo, ecv_ControlPosition.ecv_ContentControl)
-                mb.AddButton("OK", ecv_DialogAction.ecv_OK)
+                mb.AddControl(combo, ecv_ControlPosition.Top)
+                mb.AddButton("OK", RenmeLix.BasicUI.MessageBoxResult.OK)
 
                 mb.Display(AppWindow)
 
@@ -295,10 +295,10 @@ Public Class CVRepairAnalysisCmd
                 Try
                     ' All links were cleared at the start, so prevLinks counts only the links
                     ' already rebuilt while earlier elements in this pass were linked.
-                    prevLinks = an.Links.GetLinkedElements(attr, Nothing, ecv_LinkType.ecv_AllLinks).Count()
+                    prevLinks = an.Links.GetLinkedElements(attr, Nothing, ecv_LinkType.All).Count()
 
                     LinkFormula(attr)
-                    newLinks = an.Links.GetLinkedElements(attr, Nothing, ecv_LinkType.ecv_AllLinks).Count()
+                    newLinks = an.Links.GetLinkedElements(attr, Nothing, ecv_LinkType.All).Count()
                     AddLine(attr.Name & ": " & prevLinks.ToString() & " to " & newLinks.ToString(), 2)
                 Catch ex As Exception
                     ' A failed element is counted through AddError. The progress bar still steps
@@ -319,11 +319,11 @@ Public Class CVRepairAnalysisCmd
 
         For Each ind As ICVIndicator In an.Indicators
             Try
-                prevLinks = an.Links.GetLinkedElements(ind, Nothing, ecv_LinkType.ecv_AllLinks).Count()
+                prevLinks = an.Links.GetLinkedElements(ind, Nothing, ecv_LinkType.All).Count()
 
                 LinkFormula(ind)
 
-                newLinks = an.Links.GetLinkedElements(ind, Nothing, ecv_LinkType.ecv_AllLinks).Count()
+                newLinks = an.Links.GetLinkedElements(ind, Nothing, ecv_LinkType.All).Count()
                 AddLine(ind.Name & ": " & prevLinks.ToString() & " to " & newLinks.ToString(), 1)
             Catch ex As Exception
                 AddError("Error linking formula for " & ind.Name & ": " & ex.Message, 1)
@@ -424,8 +424,8 @@ Public Class CVRepairAnalysisCmd
                     Dim mb As New RenmeLix.BasicUI.MessageBox
                     mb.Text = "Duplicate Layer ID"
                     mb.Message = "Two layers with the same unique ID were found in the map.  Which layer would you like to assign a new unique ID to?"
-                    mb.AddControl(combo, ecv_ControlPosition.ecv_ContentControl)
-                    mb.AddButton("OK", ecv_DialogAction.ecv_OK)
+                    mb.AddControl(combo, ecv_ControlPosition.Top)
+                    mb.AddButton("OK", RenmeLix.BasicUI.MessageBoxResult.OK)
 
                     mb.Display(AppWindow)
 

@@ -45,7 +45,7 @@ Public Class CVSaveTemplateCmd
         ' Built outside the Try, so a failure while constructing the wizard is not reported by the
         ' Save Template Error box.
         Dim w As New TemplateConfigurationWizard(Extension.ActiveAnalysis, Extension)
-        w.Mode = ecv_TemplateMode.ecv_SAVE
+        w.Mode = ecv_TemplateMode.SaveTemplate
 
         Try
             w.Template = Extension.ActiveAnalysis

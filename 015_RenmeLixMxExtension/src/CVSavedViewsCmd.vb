@@ -50,7 +50,7 @@ Public NotInheritable Class CVSavedViewsCmd
         Try
             dlg.ShowDialog(Extension.FormsManager.AppWindow)
         Catch expt As Exception
-            RenmeLix.BasicUI.MessageBox.Show(Me.AppWindow, expt.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, expt.StackTrace, 400)
+            RenmeLix.BasicUI.MessageBox.Show(Me.AppWindow, expt.Message, "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, expt.StackTrace, 400)
         End Try
     End Sub
 

@@ -51,7 +51,7 @@ Public Class CVSelectChartCmd
             If gs.ElementSelectionCount > 0 Then
                 ' Only the first selected element is checked, so a mixed selection is enabled when
                 ' a chart element comes first.
-                If TypeOf (gs.SelectedElement(0)) Is ICVChartElement Then
+                If TypeOf (gs.get_SelectedElement(0)) Is ICVChartElement Then
                     bEnabled = True
                 End If
             End If
@@ -70,11 +70,11 @@ Public Class CVSelectChartCmd
         ' The selection is checked again because the Enabled state may be stale when the click
         ' arrives.
         If gs.ElementSelectionCount > 0 Then
-            If TypeOf (gs.SelectedElement(0)) Is ICVChartElement Then
+            If TypeOf (gs.get_SelectedElement(0)) Is ICVChartElement Then
                 ' this is how we can force the editing dialog to show the ChartElementPropertyPageControl page first when invoked
                 ChartElementPropertyPageControl.SelectChart = True
                 ' This runs ArcMap's element properties command, found by its ProgID string.
-                ArcHelper.ExecuteCommandItem(Me.Application.Document, "esriArcMapUI.ElementPropertiesCommand")
+                RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Me.Application.Document, "esriArcMapUI.ElementPropertiesCommand")
             End If
         End If
     End Sub

@@ -48,7 +48,7 @@ Public NotInheritable Class CVStartCmd
     Public Overrides Sub OnClick()
         Dim seq As New Sequencer
         ' Same entry point as the Open command, so both lead to the same sequence.
-        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.StartOrOpenAnalysis)
+        seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.WelcomeScreen)
     End Sub
 
 End Class
@@ -89,7 +89,7 @@ Public NotInheritable Class CVStartCmd2
             ' If the extension cannot be enabled, nothing is shown and no message appears.
             If EnableCVExtensionForMxd() Then
                 Dim seq As New Sequencer
-                seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.StartOrOpenAnalysis)
+                seq.ShowUser(Extension, Extension.ActiveAnalysis, CVUserEntryPoint.WelcomeScreen)
             End If
         Catch ex As Exception
             ' Also catches the fatal ExtensionException raised by EnableCVExtensionForMxd.
@@ -140,7 +140,7 @@ Public NotInheritable Class CVStartCmd2
             End Select
 
         Catch ex As Exception
-            Throw New Utility.ExtensionException("Enabling CV Extension error...", ex, Utility.ecv_ErrorLevel.ecv_FATAL)
+            Throw New Utility.ExtensionException("Enabling CV Extension error...", ex, Utility.ecv_ErrorLevel.Fatal)
         End Try
 
         Return cvExtensionEnableSuccess

@@ -75,10 +75,10 @@ Public Class CVStickyNotesCmd
 
     Public Overrides Sub OnClick()
         ' A click hides the notes when visible and shows them otherwise, as in CVAnalysisLogCmd.
-        If (Extension.FormsManager.IsFormVisible(ecv_Form.ecv_FORM_STICKYNOTES)) Then
-            Extension.FormsManager.HideForm(ecv_Form.ecv_FORM_STICKYNOTES)
+        If (Extension.FormsManager.IsFormVisible(ecv_Form.StickyNotes)) Then
+            Extension.FormsManager.HideForm(ecv_Form.StickyNotes)
         Else
-            Extension.FormsManager.ShowForm(ecv_Form.ecv_FORM_STICKYNOTES)
+            Extension.FormsManager.ShowForm(ecv_Form.StickyNotes)
         End If
     End Sub
 

@@ -60,7 +60,7 @@ Public Class CVUpdateIsSelectedCmd
 
         ' All matching attributes and indicators are passed in one call. The condition forces each
         ' one to be recalculated.
-        analysis.UpdateElements(elements, ecv_FormulaExecutionCondition.ecv_ForceUpdate, True)
+        analysis.UpdateElements(elements, ecv_FormulaExecutionCondition.Forced, True)
 
     End Sub
 

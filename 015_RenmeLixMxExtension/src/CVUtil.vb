@@ -109,7 +109,7 @@ Public Class WinGDI
   Declare Auto Function CreateCompatibleDC Lib "gdi32.dll" (ByVal hDC As IntPtr) As IntPtr
   Declare Auto Function DeleteDC Lib "gdi32.dll" (ByVal hDC As IntPtr) As Int32
   Declare Auto Function CreateCompatibleBitmap Lib "gdi32.dll" (ByVal hDC As IntPtr, ByVal nWidth As Int32, ByVal nHeight As Int32) As IntPtr
-  Declare Auto Function MoveToEx Lib "gdi32.dll" (ByVal hDC As IntPtr, ByVal x As Int32, ByVal y As Int32, ByRef lpOldPoint As tagPOINT) As Int32
+  Declare Auto Function MoveToEx Lib "gdi32.dll" (ByVal hDC As IntPtr, ByVal x As Int32, ByVal y As Int32, ByRef lpOldPoint As ESRI.ArcGIS.Display.tagPOINT) As Int32
   Declare Auto Function LineTo Lib "gdi32.dll" (ByVal hDC As IntPtr, ByVal x As Int32, ByVal y As Int32) As Int32
   Declare Auto Function FillRect Lib "user32.dll" (ByVal hDC As IntPtr, ByRef lprc As tagRECT, ByVal hBrush As IntPtr) As Int32
   Declare Auto Function DrawText Lib "user32.dll" (ByVal hDC As IntPtr, ByVal lpString As String, ByVal nCount As Int32, ByRef lpRect As tagRECT, ByVal nFormat As GDITextFormat) As Int32

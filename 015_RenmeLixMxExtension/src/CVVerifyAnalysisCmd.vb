@@ -100,7 +100,7 @@ Public Class CVVerifyAnalysisCmd
         AddLine("VERIFYING LAYERS")
 
         Dim dLayer As ESRI.ArcGIS.Carto.IDataLayer = Nothing
-        Dim f As ESRI.ArcGIS.Geodatabase.ITableFields = Nothing
+        Dim f As ESRI.ArcGIS.Carto.ITableFields = Nothing
         Dim comp1 As Analysis.ICVAnalysisComponent
         Dim comp2 As Analysis.ICVAnalysisComponent
 
@@ -120,8 +120,8 @@ Public Class CVVerifyAnalysisCmd
                     AddError("Couldn't get map layer", 2)
                 Else
                     'see if data layer supports table fields
-                    If TypeOf dLayer Is ESRI.ArcGIS.Geodatabase.ITableFields Then
-                        f = CType(dLayer, ESRI.ArcGIS.Geodatabase.ITableFields)
+                    If TypeOf dLayer Is ESRI.ArcGIS.Carto.ITableFields Then
+                        f = CType(dLayer, ESRI.ArcGIS.Carto.ITableFields)
                     End If
                 End If
 

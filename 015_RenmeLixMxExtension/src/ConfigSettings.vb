@@ -63,7 +63,7 @@ Public Class ConfigSettings
             CreateTabPages()
         Catch ex As Exception
             MessageBox.Show(Me, "Error initializing Configuration UI" & Environment.NewLine & ex.Message,
-                                "Error initializing", MessageBoxButtons.OK, MessageBoxIcon.Error,
+                                "Error initializing", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error,
                                 MessageBoxDefaultButton.Button1, ex.StackTrace)
         End Try
 
@@ -88,7 +88,7 @@ Public Class ConfigSettings
 
                 Dim strDescrip As String = GetValueTypeDescription(currentCell)
                 MessageBox.Show(Me, "Incorrect type entered; please enter a " & strDescrip, "Invalid Type",
-                                    MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             End If
         End If
     End Sub
@@ -116,7 +116,7 @@ Public Class ConfigSettings
 
                 Dim strDescrip As String = GetValueTypeDescription(currentCell)
                 MessageBox.Show(Me, "Incorrect type entered; please enter a " & strDescrip, "Invalid Type", _
-                                        MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                        System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             Else
                 Dim parsedNum As Double
 
@@ -134,7 +134,7 @@ Public Class ConfigSettings
 
                         Dim strDescrip As String = GetValueTypeDescription(currentCell)
                         MessageBox.Show(Me, "Incorrect type entered; please enter a " & strDescrip, "Invalid Type", _
-                                                MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                                System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
                     End If
                 End If
             End If

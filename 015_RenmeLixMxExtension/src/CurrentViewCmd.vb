@@ -204,7 +204,7 @@ Public Class SavedViewsCursor
     End Sub
 
     Private Sub _formsMgr_ViewLoaded(sender As Object, e As ComponentEventArgs)
-        If (e.ComponentType <> CVComponentType.cvViewState) Then Exit Sub
+        If (e.ComponentType <> ecv_ComponentType.ViewState) Then Exit Sub
         If Nothing Is e.ViewState Then Exit Sub
         ' The id is kept so the index can be recomputed after inserts, removals or reorders.
         _viewIndex = _analysis.ViewStates.IndexOf(e.ViewState)
@@ -219,7 +219,7 @@ Public Class SavedViewsCursor
     End Sub
 
     Private Sub _analysis_ComponentChanged(sender As Object, e As ComponentEventArgs)
-        If (e.ComponentType <> CVComponentType.cvViewState) Then Exit Sub
+        If (e.ComponentType <> ecv_ComponentType.ViewState) Then Exit Sub
         If _loadedViewId.Equals(System.Guid.Empty) Then Exit Sub
         Dim cvVs As ICVViewState = _analysis.ViewStates.Item(_loadedViewId)
         If (Nothing Is cvVs) Then
@@ -230,7 +230,7 @@ Public Class SavedViewsCursor
     End Sub
 
     Private Sub _analysis_ComponentRemoved(sender As Object, e As ComponentEventArgs)
-        If (e.ComponentType <> CVComponentType.cvViewState) Then Exit Sub
+        If (e.ComponentType <> ecv_ComponentType.ViewState) Then Exit Sub
 
         Dim ident As System.Guid = e.ViewState.ID
         If (ident.Equals(_loadedViewId)) Then
@@ -252,7 +252,7 @@ Public Class SavedViewsCursor
     End Sub
 
     Private Sub _analysis_ComponentAdded(sender As Object, e As ComponentEventArgs)
-        If (e.ComponentType <> CVComponentType.cvViewState) Then Exit Sub
+        If (e.ComponentType <> ecv_ComponentType.ViewState) Then Exit Sub
         ' An insert before the loaded view moves its index.
         Dim cvVs As ICVViewState = _analysis.ViewStates.Item(_loadedViewId)
         If (Nothing Is cvVs) Then
@@ -262,7 +262,7 @@ Public Class SavedViewsCursor
     End Sub
 
     Private Sub _analysis_ComponentRenamed(sender As Object, e As ComponentRenamedEventArgs)
-        If (e.ComponentType <> CVComponentType.cvViewState) Then Exit Sub
+        If (e.ComponentType <> ecv_ComponentType.ViewState) Then Exit Sub
         ' Only a rename of the loaded view changes the label.
         If (_loadedViewId.Equals(e.ViewState.ID)) Then RaiseViewChanged(Nothing)
     End Sub

@@ -94,7 +94,7 @@ Public Class IndicatorListDockWindow
                 _userCntrl.Activate()
             Catch ex As Exception
                 MessageBox.Show(New Win32Window(app.hWnd), "Error creating Indicator List Window: " & ex.Message, _
-                 "Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
+                 "Startup Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
             End Try
         End If
     End Sub

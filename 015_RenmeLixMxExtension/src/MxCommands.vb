@@ -145,7 +145,7 @@ Public Class CVImprovePerformanceCmd
       Dim addIndexForm As New CreateAttributeIndexes(Extension.ActiveAnalysis, False)
       addIndexForm.ShowDialog(Extension.FormsManager.AppWindow)
     Else
-      RenmeLix.BasicUI.MessageBox.Show(Extension.FormsManager.AppWindow, "There are no attribute indexes to be created.", "Improve Analysis Performance", MessageBoxButtons.OK, MessageBoxIcon.Information)
+      RenmeLix.BasicUI.MessageBox.Show(Extension.FormsManager.AppWindow, "There are no attribute indexes to be created.", "Improve Analysis Performance", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
     End If
   End Sub
 
@@ -293,7 +293,7 @@ Public NotInheritable Class CVDynamicUpdatesCmd
     Try
       cizDynamicUpdates.ShowDialog(Extension.FormsManager.AppWindow)
     Catch e As System.Exception
-      RenmeLix.BasicUI.MessageBox.Show(AppWindow, e.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, e.StackTrace, 400)
+      RenmeLix.BasicUI.MessageBox.Show(AppWindow, e.Message, "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, e.StackTrace, 400)
     End Try
 
   End Sub
@@ -349,7 +349,7 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
       _sTooltip_Start = RenmeLix.Utility.CVResourceLoader.LoadString("tip_startediting")
       _sTooltip_Stop = RenmeLix.Utility.CVResourceLoader.LoadString("tip_stopediting")
     Catch e As System.Exception
-      CVError.ShowError(AppWindow, New ExtensionException("Error creating Edit ICommand", e, ecv_ErrorLevel.ecv_Error))
+      CVError.ShowError(AppWindow, New ExtensionException("Error creating Edit ICommand", e, ecv_ErrorLevel.Critical))
     End Try
 
     Try
@@ -363,7 +363,7 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
       ' Enabled would target a different command or none.
       cmdUID.Value = "{769cf49a-909f-4a71-9790-67be2aeab7fa}"
     Catch e As Exception
-      CVError.ShowError(AppWindow, New ExtensionException("Error creating Edit ICommand", e, ecv_ErrorLevel.ecv_Error))
+      CVError.ShowError(AppWindow, New ExtensionException("Error creating Edit ICommand", e, ecv_ErrorLevel.Critical))
 
     End Try
 
@@ -561,7 +561,7 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
       End If
 
     Catch e As System.Exception
-      CVError.ShowError(AppWindow, New ExtensionException("Error: Starting Analysis Edit Session", e, ecv_ErrorLevel.ecv_Error))
+      CVError.ShowError(AppWindow, New ExtensionException("Error: Starting Analysis Edit Session", e, ecv_ErrorLevel.Critical))
     End Try
   End Sub
 
@@ -578,7 +578,7 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
         _sCaption = _sTooltip_Start
       End If
     Catch e As System.Exception
-      CVError.ShowError(AppWindow, New ExtensionException("Error: Stopping Analysis Edit Session", e, ecv_ErrorLevel.ecv_Error))
+      CVError.ShowError(AppWindow, New ExtensionException("Error: Stopping Analysis Edit Session", e, ecv_ErrorLevel.Critical))
     End Try
   End Sub
 
@@ -665,10 +665,10 @@ Public Class CVAttributeCmd : Inherits CVBaseCommand
 
       ' This runs the ArcMap editor's attribute window by its command ID rather than through its
       ' own form.
-      ArcHelper.ExecuteCommandItem(Application.Document, "esriEditor.AttributionCommand")
+      RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Application.Document, "esriEditor.AttributionCommand")
 
     Catch e As System.Exception
-      CVError.ShowError(AppWindow, New ExtensionException("", e, ecv_ErrorLevel.ecv_Error))
+      CVError.ShowError(AppWindow, New ExtensionException("", e, ecv_ErrorLevel.Critical))
     End Try
   End Sub
 
@@ -805,7 +805,7 @@ Public Class CVExternalTablesCmd : Inherits CVBaseCommand
   End Sub
 
   Public Overrides Sub OnClick()
-    Dim dlg As ExternalTables = New ExternalTables(Extension.ActiveAnalysis)
+    Dim dlg As ExternalTableWizard = New ExternalTableWizard(Extension.ActiveAnalysis)
     dlg.ShowDialog(Me.AppWindow)
   End Sub
 

@@ -115,7 +115,7 @@ Public Class ScenarioChooserControl
 
     Private Sub _Analysis_ComponentAdded(sender As Object, e As ComponentEventArgs)
         ' Only map documents are scenarios. Other component types are ignored.
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_MapDocument Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             cmbActiveScenario.Items.Add(e.Component.Name)
             If _Analysis.ActiveMapName = e.Component.Name Then
                 ' Sometimes the new map gets selected internally by ArcMap 
@@ -130,7 +130,7 @@ Public Class ScenarioChooserControl
     End Sub
 
     Private Sub _Analysis_ComponentRemoved(sender As Object, e As ComponentEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_MapDocument Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             Dim nIndex As Integer = 0
             ' Lookup is by name, so each name is expected to appear once.
             nIndex = cmbActiveScenario.Items.IndexOf(e.Component.Name)
@@ -154,7 +154,7 @@ Public Class ScenarioChooserControl
 
 
     Private Sub _Analysis_ComponentRenamed(sender As Object, e As ComponentRenamedEventArgs)
-        If e.ComponentType = ecv_ComponentType.ecv_ComponentType_MapDocument Then
+        If e.ComponentType = ecv_ComponentType.Scenario Then
             Dim nIndex As Integer = 0
             nIndex = cmbActiveScenario.Items.IndexOf(e.OldName)
             If nIndex >= 0 Then

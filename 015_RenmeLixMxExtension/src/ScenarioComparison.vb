@@ -151,7 +151,7 @@ Public Class ScenarioComparison
 
 
     Catch ex As Exception
-      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -170,7 +170,7 @@ Public Class ScenarioComparison
       LoadState() 'LoadState then DoLayout...
 
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("Error: ScenarioView loading...", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("Error: ScenarioView loading...", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -180,7 +180,7 @@ Public Class ScenarioComparison
       ' record the app that had been interacting with a window; this gives it modality
       GUIHelper.SetForegroundWindow(_FormsMgr.AppWindowHandle)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -199,7 +199,7 @@ Public Class ScenarioComparison
 
       System.Runtime.InteropServices.Marshal.GetComInterfaceForObject(New ESRI.ArcGIS.Framework.StyleGallery, GetType(ESRI.ArcGIS.Display.IStyleGallery))
     Catch ex As Exception
-      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -214,7 +214,7 @@ Public Class ScenarioComparison
         End If
       End If
     Catch ex As Exception
-      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
 
     MyBase.OnSizeChanged(e)
@@ -223,7 +223,7 @@ Public Class ScenarioComparison
       ' Keeps the logo flush with the right edge. With the designer sizes, 536 - 22 = 514.
       pctLogo.Left = Me.ClientSize.Width - pctLogo.Width
     Catch ex As Exception
-      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -350,7 +350,7 @@ Public Class ScenarioComparison
             End Select
           Next
         Catch ex As Exception
-          CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+          CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
         End Try
         ' Button state and view syncing are set together from the loaded flag, after the views
         ' have been given their scenarios.
@@ -358,7 +358,7 @@ Public Class ScenarioComparison
         Link2DExtents(bLinked)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
 
   End Sub
@@ -448,10 +448,10 @@ Public Class ScenarioComparison
           SaveWindowState(Me.Name, Analysis, state)
         End If
       Catch ex As Exception
-        CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+        CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
       End Try
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
     ' This is reached even when the per-view loop failed, since that error is only shown. Every
     ' save, including the one on close, marks the analysis as changed.
@@ -464,7 +464,7 @@ Public Class ScenarioComparison
         LoadState(state.Item(Me.Name))
       End If
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
   Private Sub _FormsMgr_SaveState(ByVal state As System.Collections.IDictionary)
@@ -476,7 +476,7 @@ Public Class ScenarioComparison
 
       SaveState(state.Item(Me.Name))
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -530,7 +530,7 @@ Public Class ScenarioComparison
 
       btnLink2DExtents.Pushed = True 'LinkExtents so Charts with 2DViews share them
     Catch ex As Exception
-      Throw New GuiException("Can't set default view configuration", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("Can't set default view configuration", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
 
@@ -564,7 +564,7 @@ Public Class ScenarioComparison
       End Select
       ScenarioViewCtl1.Focus()
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
 
@@ -657,7 +657,7 @@ Public Class ScenarioComparison
       End Select
       SetupScenarioViewerControls()
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub SelectLayout()
@@ -705,7 +705,7 @@ Public Class ScenarioComparison
         ActivateScenarioControls(iChartsToLoad)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   ''' <summary>
@@ -715,7 +715,7 @@ Public Class ScenarioComparison
     Try
       _BaseArea = Nothing
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout11V()
@@ -723,7 +723,7 @@ Public Class ScenarioComparison
       _BaseArea = New CVSplitterArea(pnlView, ecv_SplitterType.Vertical)
       If _iSize1 > 0 Then _BaseArea.SetSplitPosition(_iSize1)
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout11H()
@@ -731,7 +731,7 @@ Public Class ScenarioComparison
       _BaseArea = New CVSplitterArea(pnlView, ecv_SplitterType.Horizontal)
       If _iSize1 > 0 Then _BaseArea.SetSplitPosition(_iSize1)
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout13V()
@@ -749,7 +749,7 @@ Public Class ScenarioComparison
         _BaseArea.SetSplitPosition(pnlView.Width - _BaseArea.GetArea(2).GetPanel(1).Height - 6)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout13H()
@@ -766,7 +766,7 @@ Public Class ScenarioComparison
         _BaseArea.SetSplitPosition(pnlView.Height - _BaseArea.GetArea(2).GetPanel(1).Width - 6)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout22()
@@ -781,7 +781,7 @@ Public Class ScenarioComparison
         _BaseArea.GetArea(1).SetSplitPosition(_iSize2)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
 
@@ -794,7 +794,7 @@ Public Class ScenarioComparison
         _BaseArea.GetArea(2).SetSplitPosition(_iSize2)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
   Private Sub Layout12H()
@@ -806,7 +806,7 @@ Public Class ScenarioComparison
         _BaseArea.GetArea(2).SetSplitPosition(_iSize2)
       End If
     Catch ex As Exception
-      Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL)
+      Throw New GuiException("", ex, ecv_ErrorLevel.Fatal)
     End Try
   End Sub
 
@@ -814,7 +814,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.V11)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -822,7 +822,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.H11)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -830,7 +830,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.V12)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -838,7 +838,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.H12)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -846,7 +846,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.V13)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -854,7 +854,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.H13)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -862,7 +862,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.Cross)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -870,7 +870,7 @@ Public Class ScenarioComparison
     Try
       DoLayout(ecv_ScenarioViewLayout.Single)
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -900,7 +900,7 @@ Public Class ScenarioComparison
         OnToolClick(e.Button)
       End If
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
   Private Sub ToolBar_ButtonDropDown(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
@@ -909,7 +909,7 @@ Public Class ScenarioComparison
         SelectLayout()
       End If
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -934,7 +934,7 @@ Public Class ScenarioComparison
       ' Presses the active tool again. _CurrentMapTool must not be Nothing here.
       _CurrentMapTool.Pushed = True
     Catch ex As Exception
-      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 
@@ -974,7 +974,7 @@ Public Class ScenarioComparison
       Close()
       _FormsMgr = Nothing
     Catch ex As Exception
-      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.ecv_ErrorLevel_FATAL))
+      CVError.ShowError(Nothing, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
   End Sub
 #End Region

@@ -166,14 +166,14 @@ Public Class ScenarioViewControl
                 e.Effect = DragDropEffects.None
             End If
         Catch ex As System.Exception
-            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ScenarioViewControl_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs)
         Try
             MyDragDrop(e.Data)
         Catch ex As System.Exception
-            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mpcScenario_OnOleDrop(ByVal sender As Object, ByVal e As ESRI.ArcGIS.Controls.IMapControlEvents2_OnOleDropEvent)
@@ -194,7 +194,7 @@ Public Class ScenarioViewControl
                     MyDragDrop(oData)
             End Select
         Catch ex As System.Exception
-            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Function MyDragEnter(ByVal data As System.Windows.Forms.IDataObject) As Boolean
@@ -209,7 +209,7 @@ Public Class ScenarioViewControl
             End If
             Return False
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Function
     Private Sub MyDragDrop(ByVal data As System.Windows.Forms.IDataObject)
@@ -230,7 +230,7 @@ Public Class ScenarioViewControl
                 _bIgnoreDimChange = False
             End If
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub Initialize()
@@ -300,7 +300,7 @@ Public Class ScenarioViewControl
             Me.ContextMenu1.MenuItems.Add(Me.mnuZoomFull)
 
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
 #End Region
@@ -319,7 +319,7 @@ Public Class ScenarioViewControl
             btnTools.Left = Me.ClientSize.Width - btnTools.Width - 1
             ScenarioComboBox1.Width = btnTools.Left - 1
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ScenarioChanged(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -342,7 +342,7 @@ Public Class ScenarioViewControl
                 mpcScenario.ClearLayers()
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub _Analysis_ComponentAdded(ByVal sender As Object, ByVal e As RenmeLix.Analysis.ComponentEventArgs)
@@ -352,14 +352,14 @@ Public Class ScenarioViewControl
                     CopyAndOverwriteDataframe(ScenarioComboBox1.Text)
                 End If
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
         Else
             If e.ComponentType = ecv_ComponentType.ecv_SCENARIO_COMPONENT Then
                 Try
                     ScenarioComboBox1.Items.Add(e.Component.Name)
                 Catch x As System.Exception
-                    CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                    CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
                 End Try
             End If
         End If
@@ -371,7 +371,7 @@ Public Class ScenarioViewControl
                     CopyAndOverwriteDataframe(ScenarioComboBox1.Text)
                 End If
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
         ElseIf e.ComponentType = ecv_ComponentType.ecv_SCENARIO_COMPONENT Then
             Try
@@ -385,7 +385,7 @@ Public Class ScenarioViewControl
                     ScenarioComboBox1.Items.RemoveAt(x)
                 End If
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
         End If
     End Sub
@@ -404,7 +404,7 @@ Public Class ScenarioViewControl
                         End If
                     End If
                 Catch x As System.Exception
-                    CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                    CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
                 End Try
         End Select
     End Sub
@@ -412,7 +412,7 @@ Public Class ScenarioViewControl
         Try
             ScenarioComboBox1.ActiveScenario = sCurrentMapName
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ActiveExtentChanged(ByVal aCVExtent As RenmeLix.Analysis.ICVExtent)
@@ -423,7 +423,7 @@ Public Class ScenarioViewControl
                 SetExtent(aCVExtent)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ArcEditingEnabledChanged(ByVal bEnabled As Boolean)
@@ -434,7 +434,7 @@ Public Class ScenarioViewControl
                 mpcScenario.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub SpatialEditCompleted()
@@ -444,7 +444,7 @@ Public Class ScenarioViewControl
                 mpcScenario.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
 
@@ -455,7 +455,7 @@ Public Class ScenarioViewControl
                 CopyAndOverwriteDataframe(Analysis.Document.ActiveScenarioMap.Name)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ShowContextMenu(ByVal pt As System.Drawing.Point)
@@ -482,7 +482,7 @@ Public Class ScenarioViewControl
             UpdateChartMenus()
             Me.ContextMenu1.Show(Me, pt)
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub UpdateImageMenus()
@@ -523,7 +523,7 @@ Public Class ScenarioViewControl
                 End Select
             Next
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub UpdateChartMenus()
@@ -564,7 +564,7 @@ Public Class ScenarioViewControl
                 End Select
             Next
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub mnu2D_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -572,28 +572,28 @@ Public Class ScenarioViewControl
             UpdateViewMode(ecv_ScenarioViewMode.D2)
             ShowMap()
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuZoomIn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             DoZoom(0.5, 0.5, True)
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuZoomOut_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             DoZoom(2, 2, True)
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuZoomFull_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             DoZoomFull()
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuEdit_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -608,7 +608,7 @@ Public Class ScenarioViewControl
                 Dim editEvents As RenmeLix.Analysis.ICVEditorEvents = _FormsMgr.Extension.EditorEvents
                 If editEvents.IsEditing Then
                     If editEvents.EditMapName.ToLower = sScenarioName.ToLower Then
-                        RenmeLix.BasicUI.MessageBox.Show(Me, sScenarioName & " is already being edited.", "Edit Scenario", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        RenmeLix.BasicUI.MessageBox.Show(Me, sScenarioName & " is already being edited.", "Edit Scenario", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                         ' Switching the owner-drawn combo box to Normal and back makes it redraw
                         ' after the message box.
                         ScenarioComboBox1.DrawMode = DrawMode.Normal
@@ -625,7 +625,7 @@ Public Class ScenarioViewControl
                 End If
                 ArcHelper.StartEditingScenario(Analysis.Scenarios.Item(sScenarioName))
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("Start Editing Error:", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("Start Editing Error:", x, ecv_ErrorLevel.Critical))
             End Try
         End If
     End Sub
@@ -648,7 +648,7 @@ Public Class ScenarioViewControl
                 ShowImage(sImage)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuSelectChart_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -658,7 +658,7 @@ Public Class ScenarioViewControl
                 ShowChart(dlg.ChartName)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuRecentImages_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -671,7 +671,7 @@ Public Class ScenarioViewControl
                 ShowImage(sImage)
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mnuRecentCharts_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -681,7 +681,7 @@ Public Class ScenarioViewControl
             ' name.
             ShowChart(mnu.Text)
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub mpcScenario_OnMouseDown(ByVal sender As Object, ByVal e As ESRI.ArcGIS.Controls.IMapControlEvents2_OnMouseDownEvent)
@@ -707,7 +707,7 @@ Public Class ScenarioViewControl
                 End Select
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub ChartPbx_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -716,7 +716,7 @@ Public Class ScenarioViewControl
                 ShowContextMenu(New System.Drawing.Point(e.X, e.Y))
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Private Sub DoPan()
@@ -728,7 +728,7 @@ Public Class ScenarioViewControl
             mpcScenario.MousePointer = esriControlsMousePointer.esriPointerPan
             SendExtentChange()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub DoZoomIn(ByVal dX As Double, ByVal dY As Double)
@@ -747,7 +747,7 @@ Public Class ScenarioViewControl
             mpcScenario.Extent = oEnv
             SendExtentChange()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub DoZoomOut(ByVal dX As Double, ByVal dY As Double)
@@ -768,7 +768,7 @@ Public Class ScenarioViewControl
             mpcScenario.Extent = oEnv
             SendExtentChange()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub DoIdentify(ByVal iX As Integer, ByVal iY As Integer)
@@ -787,7 +787,7 @@ Public Class ScenarioViewControl
             End While
             oIdent.Show()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub DoZoom(ByVal dX As Double, ByVal dY As Double, ByVal bRatio As Boolean)
@@ -799,7 +799,7 @@ Public Class ScenarioViewControl
             mpcScenario.Extent = pEnv
             SendExtentChange()
         Catch x As System.Exception
-            Throw New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", x, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub DoZoomFull()
@@ -808,7 +808,7 @@ Public Class ScenarioViewControl
             mpcScenario.Extent = mpcScenario.FullExtent
             SendExtentChange()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub SendExtentChange()
@@ -830,7 +830,7 @@ Public Class ScenarioViewControl
                 _bMyExtentChange = False
             End If
         Catch x As System.Exception
-            Throw New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", x, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -843,7 +843,7 @@ Public Class ScenarioViewControl
                 ' Turning syncing on moves this map to the document extent straight away.
                 If _bSyncExtents Then SetExtent(Analysis.Document.Extent)
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
         End Set
     End Property
@@ -875,7 +875,7 @@ Public Class ScenarioViewControl
                         Return Nothing
                 End Select
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
             Return Nothing
         End Get
@@ -903,7 +903,7 @@ Public Class ScenarioViewControl
                         mpcScenario.MousePointer = esriControlsMousePointer.esriPointerCustom
                 End Select
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
         End Set
     End Property
@@ -912,7 +912,7 @@ Public Class ScenarioViewControl
             Try
                 Return ScenarioComboBox1.Text
             Catch x As System.Exception
-                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+                CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
             End Try
             Return Nothing
         End Get
@@ -955,7 +955,7 @@ Public Class ScenarioViewControl
                 ScenarioComboBox1.SelectedItem = sScenarioName
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Public Sub ViewScenario(ByVal sScenarioName As String, ByVal aExtent As IEnvelope)
@@ -970,7 +970,7 @@ Public Class ScenarioViewControl
             ' overwrite this one.
             SetExtent(aExtent)
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Public Sub ViewScenario(ByVal sScenarioName As String, ByVal eViewMode As ecv_ScenarioViewMode, ByVal sName As String)
@@ -989,7 +989,7 @@ Public Class ScenarioViewControl
                 ScenarioComboBox1.SelectedItem = sScenarioName
             End If
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Public Sub Deactivate()
@@ -1005,7 +1005,7 @@ Public Class ScenarioViewControl
             _LastMode = _Mode
             UpdateViewMode(ecv_ScenarioViewMode.Inactive)
         Catch x As System.Exception
-            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))
         End Try
     End Sub
     Public Sub ZoomMap()
@@ -1028,7 +1028,7 @@ Public Class ScenarioViewControl
             aEnvelope.YMin = aCVExtent.YMin
             SetExtent(aEnvelope)
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub SetExtent(ByVal aEnvelope As ESRI.ArcGIS.Geometry.IEnvelope)
@@ -1037,7 +1037,7 @@ Public Class ScenarioViewControl
             ' Refresh redraws the map at the new extent straight away.
             mpcScenario.Refresh()
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub ShowMap()
@@ -1047,7 +1047,7 @@ Public Class ScenarioViewControl
             mpcScenario.Visible = True
             mpcScenario.Width = pnlControl.Width
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub ShowChart(ByVal sName As String)
@@ -1080,7 +1080,7 @@ Public Class ScenarioViewControl
             End If
             _CurrentChartName = sName
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub ShowImage(ByVal sImageFile As String)
@@ -1119,7 +1119,7 @@ Public Class ScenarioViewControl
                 _Chart = Nothing
             End If
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     ''' <summary>
@@ -1149,7 +1149,7 @@ Public Class ScenarioViewControl
                     mnuChart.ModeEnabled = False
             End Select
         Catch ex As System.Exception
-            Throw New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH)
+            Throw New GuiException("", ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1182,10 +1182,10 @@ Public Class ScenarioViewControl
             mpcScenario.Map.Name = sToCopyDataFrame
             For idx As Integer = 0 To fromMap.LayerCount - 1
                 layer = fromMap.Layer(idx)
-                layerCopy = ArcHelper.CopyLayer(layer, dfToCopy)
+                layerCopy = RenmeLix.Analysis.ArcHelper.CopyLayer(layer, dfToCopy)
                 If dfToCopy <> "" Then
                     compositeLayer = TryCast(layerCopy, ICompositeLayer)
-                    If compositeLayer IsNot Nothing Then ArcHelper.ConformGroupSubLayers(_Analysis, DirectCast(layer, ICompositeLayer), compositeLayer, dfToCopy)
+                    If compositeLayer IsNot Nothing Then RenmeLix.Analysis.ArcHelper.ConformGroupSubLayers(_Analysis, DirectCast(layer, ICompositeLayer), compositeLayer, dfToCopy)
                 End If
                 ' A layer that could not be copied is skipped and the rest are still added.
                 If layerCopy IsNot Nothing Then
@@ -1222,7 +1222,7 @@ Public Class ScenarioViewControl
             pt.Y = btnTools.Location.Y + btnTools.Size.Height
             ShowContextMenu(pt)
         Catch ex As System.Exception
-            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.ecv_ERROR_LEVEL_HIGH))
+            CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Critical))
         End Try
     End Sub
 #End Region

@@ -96,7 +96,7 @@ Public Class StickyNotesDockWindow
                 _userCntrl.LoadAnalysisStickyNotes()
             Catch ex As Exception
                 MessageBox.Show(New Win32Window(app.hWnd), "Error creating Sticky Note Window: " & ex.Message, _
-                "Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
+                "Startup Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, ex.StackTrace, 400)
             End Try
         End If
     End Sub

@@ -207,7 +207,7 @@ Public Class ViewAttributes
         Dim dsp As ICVDatasetProps = Nothing
         Dim srcLayer As ICVLayer = Nothing
 
-        dsp = New CVDatasetProps(srcRow.Table, ecv_Valid.ecv_Valid_Valid) 'instantiate a cvdatasetprops object that describes the source table
+        dsp = New CVDatasetProps(srcRow.Table, ecv_Valid.True) 'instantiate a cvdatasetprops object that describes the source table
         'see if there's a layer on source map that corresponds to this table
         Try
             srcLayer = Analysis.Layers.GetSourceLayer(dsp)
@@ -215,12 +215,12 @@ Public Class ViewAttributes
             Exit Sub
         End Try
         For iField = 0 To srcRow.Fields.FieldCount - 1
-            Attrib = srcLayer.Attributes.Item(srcRow.Fields.Field(iField).AliasName)
-            Select Case srcRow.Fields.Field(iField).Type
+            Attrib = srcLayer.Attributes.Item(srcRow.Fields.get_Field(iField).AliasName)
+            Select Case srcRow.Fields.get_Field(iField).Type
                 Case ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSmallInteger, ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDate, _
                     ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble, ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger, _
                     ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString, ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSingle
-                    CType(_AttributeItems.Item(Attrib), ListTreeChild).SubItems(1).Text = srcRow.Value(iField).ToString
+                    CType(_AttributeItems.Item(Attrib), ListTreeChild).SubItems(1).Text = srcRow.get_Value(iField).ToString
             End Select
         Next
     End Sub
@@ -235,12 +235,12 @@ Public Class ViewAttributes
         ' An empty list counts as equal. A null first value counts as unequal, so a field that is
         ' null on every record shows blank.
         If rowList.Count = 0 Then Return True
-        vValue1 = CType(rowList.Item(0), IRow).Value(iField)
+        vValue1 = CType(rowList.Item(0), IRow).get_Value(iField)
         If Convert.IsDBNull(vValue1) Then Return False
         SyncLock rowList.SyncRoot
             For Each orecord As IRow In rowList
                 Try
-                    vValue2 = orecord.Value(iField)
+                    vValue2 = orecord.get_Value(iField)
                     ' A record that cannot be read counts as a mismatch.
                     If Convert.IsDBNull(vValue2) OrElse Not vValue2.Equals(vValue1) Then Return False
                 Catch
@@ -290,7 +290,7 @@ Public Class ViewAttributes
         While _Records.Count > 0 AndAlso Not bValidRecord
             orecord = CType(_Records.Item(0), IRow)
             Try
-                Dim oValue As Object = orecord.Value(0)
+                Dim oValue As Object = orecord.get_Value(0)
                 bValidRecord = True
             Catch
                 _Records.RemoveAt(0)
@@ -321,7 +321,7 @@ Public Class ViewAttributes
             End If
 
             If bClearList Then
-                dsp = New CVDatasetProps(orecord.Table, ecv_Valid.ecv_Valid_Valid) 'instantiate a cvdatasetprops object that describes the source table
+                dsp = New CVDatasetProps(orecord.Table, ecv_Valid.True) 'instantiate a cvdatasetprops object that describes the source table
                 'see if there's a layer on source map that corresponds to this table
                 Try
                     ' If the table has no layer in the analysis, stop and leave the lists cleared.
@@ -333,7 +333,7 @@ Public Class ViewAttributes
 
 
                 For iField = 0 To orecord.Fields.FieldCount - 1
-                    sFieldName = orecord.Fields.Field(iField).Name
+                    sFieldName = orecord.Fields.get_Field(iField).Name
                     oExtAttrib = _Layer.Attributes.GetByFieldName(sFieldName)
                     _Attributes.Add(oExtAttrib)
                 Next
@@ -345,24 +345,24 @@ Public Class ViewAttributes
                 For Each oExtAttrib In _Attributes
                     oItem = CType(_AttributeItems(oExtAttrib), ListTreeChild)
                     iField = CType(_AttributeFields(oExtAttrib), Integer)
-                    If orecord.Fields.Field(iField).Type = esriFieldType.esriFieldTypeGeometry Then
+                    If orecord.Fields.get_Field(iField).Type = esriFieldType.esriFieldTypeGeometry Then
                         'we can use for a shape field the geometry type (circle,ellipse, line, rectangle, etc) or the "shape field" - geometry, text
-                        oItem.SubItems(1).Text = AnalysisUI.GUIHelper.GetGeometryTypeString(CType(orecord.Value(iField), ESRI.ArcGIS.Geometry.IGeometry))
+                        oItem.SubItems(1).Text = AnalysisUI.GUIHelper.GetGeometryTypeString(CType(orecord.get_Value(iField), ESRI.ArcGIS.Geometry.IGeometry))
                     Else
 
                         ' A value is shown only when one record is selected or all records agree.
                         ' Otherwise the cell is left blank.
                         If _Records.Count = 1 OrElse RecordsEqual(Records, iField) Then
                             If oExtAttrib.HasFormula AndAlso oExtAttrib.IsBoolean Then
-                                If Convert.IsDBNull(orecord.Value(iField)) Then
+                                If Convert.IsDBNull(orecord.get_Value(iField)) Then
                                     oItem.SubItems(1).Text = ""
-                                ElseIf Convert.ToBoolean(orecord.Value(iField)) Then
+                                ElseIf Convert.ToBoolean(orecord.get_Value(iField)) Then
                                     oItem.SubItems(1).Text = CVResourceLoader.LoadString("str_yes")
                                 Else
                                     oItem.SubItems(1).Text = CVResourceLoader.LoadString("str_no")
                                 End If
                             Else
-                                oItem.SubItems(1).Text = orecord.Value(iField).ToString
+                                oItem.SubItems(1).Text = orecord.get_Value(iField).ToString
                             End If
                         Else
                             oItem.SubItems(1).Text = ""
@@ -387,15 +387,15 @@ Public Class ViewAttributes
                         litem = lstUser.Items.Item(_UserAttributes.IndexOf(oExtAttrib))
                         If _Records.Count = 1 OrElse RecordsEqual(Records, iField) Then
                             If oExtAttrib.IsBoolean Then
-                                If Convert.IsDBNull(orecord.Value(iField)) Then
+                                If Convert.IsDBNull(orecord.get_Value(iField)) Then
                                     litem.SubItems(1).Text = ""
-                                ElseIf Convert.ToBoolean(orecord.Value(iField)) Then
+                                ElseIf Convert.ToBoolean(orecord.get_Value(iField)) Then
                                     litem.SubItems(1).Text = CVResourceLoader.LoadString("str_yes")
                                 Else
                                     litem.SubItems(1).Text = CVResourceLoader.LoadString("str_no")
                                 End If
                             Else
-                                litem.SubItems(1).Text = orecord.Value(iField).ToString
+                                litem.SubItems(1).Text = orecord.get_Value(iField).ToString
                             End If
                         Else
                             litem.SubItems(1).Text = "0"
@@ -505,7 +505,7 @@ Public Class ViewAttributes
                         ' Char, blob and geometry fields, non-editable fields and the scenario
                         ' field get the lock icon, which also keeps ShowValueEdit from opening the
                         ' editor on them.
-                        If attr.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Char OrElse attr.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Blob OrElse attr.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Geometry OrElse Not attr.FieldProps.Editable OrElse attr.FieldName.ToLower = AnalysisWorkspace.ScenarioFieldName.ToLower Then
+                        If attr.FieldProps.DataType = ecv_FieldType.String OrElse attr.FieldProps.DataType = ecv_FieldType.Blob OrElse attr.FieldProps.DataType = ecv_FieldType.Geometry OrElse Not attr.FieldProps.Editable OrElse attr.FieldName.ToLower = AnalysisWorkspace.ScenarioFieldName.ToLower Then
                             oitem.ImageIndex = 2
                         End If
                         oparent.Children.Add(oitem)
@@ -546,7 +546,7 @@ Public Class ViewAttributes
                         ' A record that rejects the text is skipped so the others are still
                         ' stored.
                         Try
-                            orecord.Value(iField) = txtValue.Text
+                            orecord.set_Value(iField, txtValue.Text)
                             orecord.Store()
                         Catch
                         End Try
@@ -556,7 +556,7 @@ Public Class ViewAttributes
 
 
             Catch ex As Exception
-                BasicUI.MessageBox.Show(Me, "Error applying changes.  Operation aborted.", "Error Applying Changes", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.Message & Environment.NewLine & ex.StackTrace, 400)
+                BasicUI.MessageBox.Show(Me, "Error applying changes.  Operation aborted.", "Error Applying Changes", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.Message & Environment.NewLine & ex.StackTrace, 400)
                 _Editor.AbortOperation()
             End Try
 
@@ -615,7 +615,7 @@ Public Class ViewAttributes
         orecord = CType(_Records.Item(0), IRow)
         ' The scenario comes from the first record's scenario field, and the edit is applied to
         ' all selected records in that scenario.
-        value = Convert.ToString(orecord.Value(orecord.Fields.FindField(AnalysisWorkspace.ScenarioFieldName)))
+        value = Convert.ToString(orecord.get_Value(orecord.Fields.FindField(AnalysisWorkspace.ScenarioFieldName)))
         scenario = Analysis.Scenarios.Item(value)
 
         Try
@@ -627,7 +627,7 @@ Public Class ViewAttributes
             Try
                 ' Thrown and caught at once so the error, with the original as inner exception, is
                 ' shown here instead of leaving the handler.
-                Throw New CVApplicationException("Cannot complete attribute edit: " & oExtAttrib.ToString, ex, ecv_ErrorLevel.ecv_Error_Error)
+                Throw New CVApplicationException("Cannot complete attribute edit: " & oExtAttrib.ToString, ex, ecv_ErrorLevel.Critical)
             Catch oerr As CVException
                 CVError.ShowError(Me, oerr)
             End Try
@@ -644,7 +644,7 @@ Public Class ViewAttributes
             Not oExtAttrib.FieldProps.Editable OrElse oExtAttrib.FieldName = "SCENARIO" Then
             e.CancelEdit = True
         End If
-        If oExtAttrib.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Geometry OrElse oExtAttrib.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Blob OrElse oExtAttrib.FieldProps.DataType = ecv_FieldType.ecv_FieldType_Char Then
+        If oExtAttrib.FieldProps.DataType = ecv_FieldType.Geometry OrElse oExtAttrib.FieldProps.DataType = ecv_FieldType.Blob OrElse oExtAttrib.FieldProps.DataType = ecv_FieldType.String Then
             e.CancelEdit = True
         End If
     End Sub

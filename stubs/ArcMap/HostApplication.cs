@@ -27,7 +27,7 @@ namespace ArcMap
         public SxApplicationWindow() : base(true) { }
     }
 
-    internal abstract partial class HostApplication : Form, IApplication, IDockableWindowManager, IWindowPosition
+    internal abstract partial class HostApplication : Form, IApplication, IDockableWindowManager, IWindowPosition, IApplicationRefreshBitmap
     {
         public readonly bool IsScene;
         private readonly List<IExtension> _extensions = new List<IExtension>();
@@ -372,6 +372,8 @@ namespace ArcMap
             }
         }
 
+        /// <summary>IApplicationRefreshBitmap: the command bars draw their items again.</summary>
+        public void RefreshBitmap(UID commandID) { Bars.RefreshToolbars(); }
         public IExtension FindExtensionByCLSID(UID extensionCLSID)
         {
             if (extensionCLSID == null || extensionCLSID.Value == null) return null;

@@ -19,6 +19,7 @@ namespace ArcMap
         internal readonly MapCollection MapsView;
         internal readonly OperationStack Operations = new OperationStack();
         internal readonly ContentsView Contents;
+        private readonly ESRI.ArcGIS.Framework.AcceleratorTableClass _accelerators = new ESRI.ArcGIS.Framework.AcceleratorTableClass();
         private IMap _focusMap;
         private bool _dirty;
 
@@ -54,6 +55,7 @@ namespace ArcMap
 
         public ICommandBars CommandBars { get { return App.Bars; } }
         public IApplication Parent { get { return App; } }
+        public IAcceleratorTable Accelerators { get { return _accelerators; } }
         public string Title
         {
             get { return string.IsNullOrEmpty(Path) ? "Untitled" : System.IO.Path.GetFileName(Path); }
@@ -69,6 +71,7 @@ namespace ArcMap
                 if (!MapList.Contains(value)) MapList.Add(value);
                 _focusMap = value;
                 if (ActiveViewChanged != null) ActiveViewChanged();
+                OnFocusMapChanged();
                 App.RefreshView();
             }
         }
@@ -90,6 +93,8 @@ namespace ArcMap
             if (MapsChanged != null) MapsChanged();
         }
 
+        /// <summary>ArcMap's page layout reports the new focus map (IActiveViewEvents.FocusMapChanged).</summary>
+        protected virtual void OnFocusMapChanged() { }
         // ---- IDocumentDirty2 ----
         public bool IsDirty() { return _dirty; }
         public void SetDirty() { _dirty = true; }
@@ -117,9 +122,18 @@ namespace ArcMap
         }
     }
 
-    internal sealed class MxHostDocument : HostDocument, IMxDocument
+    internal sealed class MxHostDocument : HostDocument, IMxDocument, IDocumentInfo2
     {
-        public MxHostDocument(HostApplication app) : base(app) { }
+        private readonly PageLayout _layout = new PageLayout();
+        public MxHostDocument(HostApplication app) : base(app) { _layout.DocumentMaps = MapsView; }
+        protected override void OnFocusMapChanged() { _layout.FireFocusMapChanged(); }
+        // ---- IDocumentInfo2: kept with the document while it is open ----
+        public string Author { get; set; }
+        public string Category { get; set; }
+        public string Comments { get; set; }
+        public string Keywords { get; set; }
+        public string Subject { get; set; }
+        string IDocumentInfo2.Title { get; set; }
 
         public IMaps Maps { get { return MapsView; } }
         public IActiveView ActiveView
@@ -128,7 +142,8 @@ namespace ArcMap
             set { if (value is IMap) FocusMap = (IMap)value; }
         }
         public IActiveView ActivatedView { get { return FocusMap as IActiveView; } }
-        public IPageLayout PageLayout { get { return null; } }
+        /// <summary>The layout: its map frames are the document's maps (adding a frame adds a map).</summary>
+        public IPageLayout PageLayout { get { return _layout; } }
         public IContentsView CurrentContentsView { get { return Contents; } set { } }
         public int ContentsViewCount { get { return 1; } }
         public IContentsView[] ContentsView { get { return new IContentsView[] { Contents }; } }

@@ -16,7 +16,7 @@ namespace ArcMap
     [ComVisible(false)]
     [ProgId("esriEditor.Editor")]
     [Guid("0c4b6ad1-4f0e-47c4-9bd3-2b6f0f7c8e51")]
-    internal sealed class HostEditor : IExtension, IEditor3, IEditLayers, IEditEvents_Event, IEditEvents2_Event
+    internal sealed class HostEditor : IExtension, IEditor3, IEditLayers, IEditEvents_Event, IEditEvents2_Event, IEditSketch
     {
         private readonly HostApplication _app;
         private IWorkspace _workspace;
@@ -91,6 +91,8 @@ namespace ArcMap
 
         // ---- IEditor3 (the stand-in keeps no feature templates) ----
         public IEditTemplate CurrentTemplate { get; set; }
+        /// <summary>IEditSketch: the geometry a sketch tool has drawn (none until one draws).</summary>
+        public ESRI.ArcGIS.Geometry.IGeometry Geometry { get; set; }
         public int TemplateCount { get { return 0; } }
         public IEditTemplate get_Template(int index) { throw new ArgumentOutOfRangeException("index"); }
 

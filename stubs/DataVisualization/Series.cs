@@ -113,6 +113,7 @@ namespace System.Windows.Forms.DataVisualization.Charting
             Enabled = true;
             ChartArea = "";
             SmartLabelStyle = new SmartLabelStyle();
+            Font = new Font(FontFamily.GenericSansSerif, 8f);
             Points = new DataPointCollection(this);
         }
 

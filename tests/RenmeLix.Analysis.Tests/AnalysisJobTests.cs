@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Drawing;
 using System.IO;
 using System.Xml;
 using RenmeLix.Analysis;
@@ -167,6 +168,54 @@ namespace RenmeLix.Analysis.Tests
 			Assert.DoesNotContain("Alerts</h2>", html);		// sections not asked for are left out
 			Assert.True(File.Exists(Path.Combine(reportFolder, "ReportStyle.css")));
 			Assert.True(File.Exists(Path.Combine(reportFolder, "PrintReport.htm")));
+		}
+
+		[Fact]
+		public void ReportChartsShowEachScenarioValue()
+		{
+			UpdateIndicators();
+			ICVChart chart = _analysis.Charts.NewChart("Homes", ecv_ChartType.Bar);
+			chart.NewItem(_double, Color.Red, "Doubled");
+			chart.AutoYSize = false;
+			chart.YMin = 0;
+			chart.YMax = 20;
+			ICVReport report = _analysis.Reports.NewReport("Chart report", ecv_ReportType.ScenarioDetail);
+			report.SetField("ReportType", "Detail");
+			report.SetField("Charts", "1");
+			report.SetField("Chart0", "Homes");
+			string reportFolder = Path.Combine(_folder, "Reports");
+			Directory.CreateDirectory(reportFolder);
+
+			string html = File.ReadAllText(report.CreateReport(reportFolder));
+
+			Assert.Contains("Images/Homes_Base.png", html);
+			// the bar of each scenario's image stands as high as the indicator's value there (7 and 13)
+			double baseBar = BarHeight(Path.Combine(reportFolder, "Images", "Homes_Base.png"));
+			double growthBar = BarHeight(Path.Combine(reportFolder, "Images", "Homes_Growth.png"));
+			Assert.True(baseBar > 20);
+			Assert.InRange(growthBar / baseBar, 13.0 / 7 - 0.05, 13.0 / 7 + 0.05);
+		}
+
+		/// <summary>
+		/// The longest run of red pixels down one column of the image: the red bar's height.
+		/// </summary>
+		private static int BarHeight(string file)
+		{
+			int longest = 0;
+			using (Bitmap image = new Bitmap(file))
+			{
+				for (int x = 0; x < image.Width; x++)
+				{
+					int run = 0;
+					for (int y = 0; y < image.Height; y++)
+					{
+						Color c = image.GetPixel(x, y);
+						run = (c.R > 200 && c.G < 80 && c.B < 80) ? run + 1 : 0;
+						longest = Math.Max(longest, run);
+					}
+				}
+			}
+			return longest;
 		}
 	}
 }

@@ -62,6 +62,8 @@ namespace RenmeLix.Analysis.Tests
 		[InlineData("Max(4, 9, 2)", 9.0)]
 		[InlineData("Min(4, 9, 2)", 2.0)]
 		[InlineData("Median(5, 1, 3, 2)", 2.5)]
+		[InlineData("Var(2, 4, 4, 4, 5, 5, 7, 9)", 4.0)]     // of the whole population
+		[InlineData("StdDev(2, 4, 4, 4, 5, 5, 7, 9)", 2.0)]
 		public void StatisticsOverAListOfValues(string formula, double expected)
 		{
 			Assert.Equal(expected, Convert.ToDouble(Compute(formula)), 10);
@@ -107,6 +109,24 @@ namespace RenmeLix.Analysis.Tests
 			ICVFormulaErrorCollector errors = _analysis.CreateErrorCollector();
 			formula.Verify(errors);
 			Assert.NotEmpty(errors.Errors);
+		}
+
+		// A user input function asks once per update, so it may only be the whole formula or a
+		// branch of the If that is; its default must be of the type it asks for.
+		[Theory]
+		[InlineData("UserInput(\"Homes?\", 3)", 0)]
+		[InlineData("If(1 > 0, UserInput(\"Homes?\", 3), 2)", 0)]
+		[InlineData("IfThenElse(1 > 0, Then(UserInput(\"Homes?\", 3)), Else(2))", 0)]
+		[InlineData("1 + UserInput(\"Homes?\", 3)", 1)]
+		[InlineData("1 + If(1 > 0, UserInput(\"Homes?\", 3), 2)", 1)]
+		[InlineData("Concat(\"a\", UserInputS(\"Name?\", \"b\"))", 1)]
+		[InlineData("UserInput(\"Homes?\", \"many\")", 1)]
+		public void UserInputPlacementAndDefaultAreVerified(string text, int errorCount)
+		{
+			ICVFormula formula = _analysis.CreateFormula(text);
+			ICVFormulaErrorCollector errors = _analysis.CreateErrorCollector();
+			formula.Verify(errors);
+			Assert.Equal(errorCount, errors.Errors.Count);
 		}
 
 		[Fact]

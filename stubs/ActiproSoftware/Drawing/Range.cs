@@ -19,5 +19,12 @@ namespace ActiproSoftware.Drawing
 
         /// <summary>The smallest range holding both ranges.</summary>
         public static Range Union(Range a, Range b) => new Range(Math.Min(a.Min, b.Min), Math.Max(a.Max, b.Max));
+
+        /// <summary>Widens this range to hold the other range too.</summary>
+        public void Union(Range other)
+        {
+            Min = Math.Min(Min, other.Min);
+            Max = Math.Max(Max, other.Max);
+        }
     }
 }

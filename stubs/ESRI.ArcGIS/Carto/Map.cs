@@ -260,7 +260,8 @@ namespace ESRI.ArcGIS.Carto
     {
         private readonly MapClass _map;
         public ScreenDisplayClass(MapClass map) { _map = map; }
-        public IDisplayTransformation DisplayTransformation { get { return new DisplayTransformationClass(_map.Extent, _map.ExportFrame); } }
+        public IDisplayTransformation DisplayTransformation { get { return new DisplayTransformation(_map.Extent, _map.ExportFrame); } }
+        public void UpdateWindow() { _map.Refresh(); }
     }
 }
 

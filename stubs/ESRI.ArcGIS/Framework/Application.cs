@@ -27,7 +27,8 @@ namespace ESRI.ArcGIS.Framework
         esriWSNormal = 0,
         esriWSMinimize = 1,
         esriWSMaximize = 2,
-        esriWSFloating = 3
+        esriWSFloating = 3,
+        esriWSHidden = 4
     }
 
     /// <summary>The host application (ArcMap or ArcScene): its document, extensions, current tool, window and status bar.</summary>
@@ -45,7 +46,7 @@ namespace ESRI.ArcGIS.Framework
         IExtension FindExtensionByName(string extensionName);
         void NewDocument(bool selectTemplate, string templatePath);
         void OpenDocument(string path);
-        void SaveDocument(string saveAsPath);
+        void SaveDocument(string saveAsPath = null);
         void SaveAsDocument(string saveAsPath, bool saveAsCopy);
         void Shutdown();
     }

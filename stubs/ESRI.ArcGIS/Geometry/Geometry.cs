@@ -257,7 +257,7 @@ namespace ESRI.ArcGIS.Geometry
 
         public void QueryEnvelope(IEnvelope outEnvelope)
         {
-            Envelope env = ToNts().EnvelopeInternal;
+            NetTopologySuite.Geometries.Envelope env = ToNts().EnvelopeInternal;
             if (env.IsNull) outEnvelope.SetEmpty();
             else outEnvelope.PutCoords(env.MinX, env.MinY, env.MaxX, env.MaxY);
             outEnvelope.SpatialReference = SpatialReference;
@@ -436,12 +436,12 @@ namespace ESRI.ArcGIS.Geometry
         public override NtsGeometry ToNts()
         {
             if (_empty) return NtsConvert.Factory.CreatePolygon();
-            return NtsConvert.Factory.ToGeometry(new Envelope(_xmin, _xmax, _ymin, _ymax));
+            return NtsConvert.Factory.ToGeometry(new NetTopologySuite.Geometries.Envelope(_xmin, _xmax, _ymin, _ymax));
         }
 
         protected override void SetFromNts(NtsGeometry g)
         {
-            Envelope e = g.EnvelopeInternal;
+            NetTopologySuite.Geometries.Envelope e = g.EnvelopeInternal;
             if (e.IsNull) SetEmpty(); else PutCoords(e.MinX, e.MinY, e.MaxX, e.MaxY);
         }
     }

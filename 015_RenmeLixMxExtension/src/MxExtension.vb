@@ -1,0 +1,492 @@
+Imports System.IO
+Imports System.Runtime.InteropServices
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports RenmeLix.Analysis
+Imports RenmeLix.Utility
+
+''' <summary>
+''' The ArcMap extension. It owns the analysis session: the active analysis with its
+''' CVArcMapDocument, the forms manager, the editor events, the alerts drawing manager, the saved
+''' views browser and the licence provider. Commands find it by its ProgID and work through
+''' ICVApplication; enabling it (IExtensionConfig.State) asks for the product licence.
+''' </summary>
+<ComVisible(True), Guid(MxExtension.ClassId), ProgId(MxExtension.ProgId)> _
+Public Class MxExtension
+    Implements IExtension, IExtensionConfig, ICVApplication, ICVAlertsDrawingManager
+
+    Public Const ClassId As String = "5E3C2B71-8D0A-4F5E-9C4B-2A7D1E6F3B90"
+    Public Const ProgId As String = "RenmeLix.MxExtension.MxExtension"
+    ''' <summary>Product code asked of the licence provider when the extension is enabled.</summary>
+    Private Const ProductCode As Integer = 0
+
+#Region "COM Registration Function(s)"
+    <ComRegisterFunction(), ComVisible(False)> _
+    Public Shared Sub OnRegister(ByVal regKey As String)
+        ESRI.ArcGIS.ADF.CATIDs.MxExtension.Register(regKey)
+    End Sub
+
+    <ComUnregisterFunction(), ComVisible(False)> _
+    Public Shared Sub OnUnRegister(ByVal regKey As String)
+        ESRI.ArcGIS.ADF.CATIDs.MxExtension.Unregister(regKey)
+    End Sub
+#End Region
+
+#Region "Variables"
+    Private _App As IApplication
+    Private _State As esriExtensionState = esriExtensionState.esriESDisabled
+    Private _FormsMgr As ICVFormsManager
+    Private _EditorEvents As CVEditorExtEvents
+    Private _AlertsMgr As AlertsMapManager
+    Private _ViewBrowser As SavedViewsCursor
+    Private _License As ICVLicenseProvider
+    Private _Config As CVConfigSettingsCollection
+    Private WithEvents _ActiveAnalysis As ICVAnalysis
+    Private _CatchSave As Boolean
+    Private _bOpening As Boolean
+#End Region
+
+#Region "IExtension"
+    Public ReadOnly Property Name() As String Implements IExtension.Name
+        Get
+            Return "RenmeLix.MxExtension"
+        End Get
+    End Property
+
+    Public Sub Startup(ByRef initializationData As Object) Implements IExtension.Startup
+        _App = CType(initializationData, IApplication)
+        _License = New RenmeLix.License.CVLicense()
+        _Config = New CVConfigSettingsCollection(Me)
+        _FormsMgr = New CVFormsManager(Me)
+        _EditorEvents = New CVEditorExtEvents(Me)
+        _EditorEvents.Start()
+        _AlertsMgr = New AlertsMapManager(Me)
+        _ViewBrowser = New SavedViewsCursor(Me)
+        WireAppDocumentEvents()
+    End Sub
+
+    Public Sub Shutdown() Implements IExtension.Shutdown
+        UnwireAppDocumentEvents()
+        CloseActiveAnalysis()
+        If _ViewBrowser IsNot Nothing Then _ViewBrowser.Dispose()
+        If _EditorEvents IsNot Nothing Then _EditorEvents.Dispose()
+        _ViewBrowser = Nothing
+        _EditorEvents = Nothing
+        _AlertsMgr = Nothing
+        _FormsMgr = Nothing
+        _App = Nothing
+    End Sub
+#End Region
+
+#Region "IExtensionConfig"
+    Public ReadOnly Property ProductName() As String Implements IExtensionConfig.ProductName
+        Get
+            Return CVResourceLoader.LoadString("str_ExtensionProductName")
+        End Get
+    End Property
+
+    Public ReadOnly Property Description() As String Implements IExtensionConfig.Description
+        Get
+            Return CVResourceLoader.LoadString("str_ExtensionDescription")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Enabling asks the licence provider for the product licence; a refusal raises
+    ''' ExtensionStateException and the state stays as it was. Disabling closes the analysis and
+    ''' releases the licence.
+    ''' </summary>
+    Public Property State() As esriExtensionState Implements IExtensionConfig.State
+        Get
+            Return _State
+        End Get
+        Set(ByVal value As esriExtensionState)
+            If value = _State Then Exit Property
+            If value = esriExtensionState.esriESEnabled Then
+                Dim status As ICVLicenseStatus = Nothing
+                If _License IsNot Nothing Then status = _License.RequestLicense(ProductCode)
+                If status Is Nothing OrElse Not status.IsValid Then
+                    Dim sMsg As String = CVResourceLoader.LoadString("str_ExtensionNoLicense")
+                    If status IsNot Nothing AndAlso Not String.IsNullOrEmpty(status.UserMessage) Then sMsg &= Environment.NewLine & status.UserMessage
+                    Throw New ExtensionStateException(sMsg, ecv_ErrorLevel.Warning)
+                End If
+                _State = esriExtensionState.esriESEnabled
+            Else
+                CloseActiveAnalysis()
+                If _State = esriExtensionState.esriESEnabled AndAlso _License IsNot Nothing Then _License.ReleaseLicense(ProductCode)
+                _State = value
+            End If
+        End Set
+    End Property
+#End Region
+
+#Region "ICVApplication properties"
+    Public ReadOnly Property Application() As Object Implements ICVApplication.Application
+        Get
+            Return _App
+        End Get
+    End Property
+
+    Public ReadOnly Property FormsManager() As ICVFormsManager Implements ICVApplication.FormsManager
+        Get
+            Return _FormsMgr
+        End Get
+    End Property
+
+    Public ReadOnly Property LicenseProvider() As ICVLicenseProvider Implements ICVApplication.LicenseProvider
+        Get
+            Return _License
+        End Get
+    End Property
+
+    Public ReadOnly Property EditorEvents() As ICVEditorEvents Implements ICVApplication.EditorEvents
+        Get
+            Return _EditorEvents
+        End Get
+    End Property
+
+    Public ReadOnly Property ViewBrowser() As ICVViewBrowser Implements ICVApplication.ViewBrowser
+        Get
+            Return _ViewBrowser
+        End Get
+    End Property
+
+    Public ReadOnly Property ConfigurationSettingsCollection() As ICVConfigCollection Implements ICVApplication.ConfigurationSettingsCollection
+        Get
+            Return _Config
+        End Get
+    End Property
+
+    ''' <summary>Nothing: ArcMap holds one analysis at a time, the ActiveAnalysis.</summary>
+    Public ReadOnly Property AnalysisCollection() As ICVAnalysisCollection Implements ICVApplication.AnalysisCollection
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public Property ActiveAnalysis() As ICVAnalysis Implements ICVApplication.ActiveAnalysis
+        Get
+            Return _ActiveAnalysis
+        End Get
+        Set(ByVal value As ICVAnalysis)
+            _ActiveAnalysis = value
+        End Set
+    End Property
+
+    Public Property CatchSave() As Boolean Implements ICVApplication.CatchSave
+        Get
+            Return _CatchSave
+        End Get
+        Set(ByVal value As Boolean)
+            _CatchSave = value
+        End Set
+    End Property
+
+    Public ReadOnly Property AlertsDrawingManager() As ICVAlertsDrawingManager
+        Get
+            Return _AlertsMgr
+        End Get
+    End Property
+#End Region
+
+#Region "ICVApplication methods"
+    ''' <summary>
+    ''' Writes the analysis folder (CVAnalysis.mxd, the geodatabase, CVAnalysisInfo.xml) and
+    ''' opens it as the active analysis. The map document comes from the method: the current
+    ''' maps, a blank map, another analysis's document or a map document.
+    ''' </summary>
+    Public Function NewAnalysis(ByVal Method As ecv_NewAnalysisMethod, ByVal AnalysisPath As String, ByVal Name As String, ByVal Description As String, ByVal BaseScenarioName As String, ByVal BaseDescript As String, ByVal FileGDB As Boolean, ByVal CoordinateSystem As ESRI.ArcGIS.Geometry.ISpatialReference, ByVal FromPath As String, ByVal CurrentAnalysisAction As ecv_SaveAnalysis) As ICVAnalysis Implements ICVApplication.NewAnalysis
+        Dim sFolder As String = AnalysisPath.TrimEnd("\"c, "/"c)
+        Directory.CreateDirectory(sFolder)
+        CVFolder.MakeAnalysisFolder(sFolder & Path.DirectorySeparatorChar)
+
+        ' The analysis being replaced is closed first, unless its maps become the new analysis.
+        If Method <> ecv_NewAnalysisMethod.UseCurrentMap Then CloseActiveAnalysis()
+
+        Select Case Method
+            Case ecv_NewAnalysisMethod.NewBlank
+                _App.NewDocument(False, Nothing)
+            Case ecv_NewAnalysisMethod.CopyFromAnalysis
+                _App.OpenDocument(Path.Combine(FromPath.TrimEnd("\"c, "/"c), CVInfo.CVMxdName))
+            Case ecv_NewAnalysisMethod.CopyFromMapDoc
+                _App.OpenDocument(FromPath)
+        End Select
+        If Method = ecv_NewAnalysisMethod.UseCurrentMap Then
+            ' The current analysis's maps stay; its session ends without closing the document.
+            If _ActiveAnalysis IsNot Nothing Then DetachActiveAnalysis()
+        End If
+
+        Dim mxDoc As IMxDocument = CType(_App.Document, IMxDocument)
+        Dim baseMap As IMap = mxDoc.FocusMap
+        If Method = ecv_NewAnalysisMethod.NewBlank AndAlso CoordinateSystem IsNot Nothing Then baseMap.SpatialReference = CoordinateSystem
+
+        If FileGDB Then
+            AnalysisWorkspace.CreateFileGeodatabase(sFolder, CVInfo.CVBaseName)
+        Else
+            AnalysisWorkspace.CreateAccessGeodatabase(sFolder, CVInfo.CVBaseName)
+        End If
+        If Method = ecv_NewAnalysisMethod.CopyFromAnalysis Then CopyAnalysisData(FromPath.TrimEnd("\"c, "/"c), sFolder)
+
+        Dim doc As New CVArcMapDocument(mxDoc)
+        Dim analysis As New CVAnalysis(Me, doc)
+        If Method = ecv_NewAnalysisMethod.CopyFromAnalysis Then
+            analysis.Load(doc, FromPath.TrimEnd("\"c, "/"c), Name, Environment.UserName, Description)
+            analysis.Path = sFolder
+            analysis.Name = Name
+            analysis.Description = Description
+            analysis.ID = Guid.NewGuid()
+        Else
+            analysis.Load(doc, sFolder, Name, Environment.UserName, Description)
+            ' The focus map becomes the base scenario.
+            baseMap.Name = BaseScenarioName
+            analysis.Scenarios.NewScenarioWrapper(BaseScenarioName, BaseDescript)
+        End If
+
+        doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
+        analysis.Save(False)
+        StartAnalysis(analysis, doc)
+        Return analysis
+    End Function
+
+    Public Function OpenAnalysis(ByVal Path As String) As ICVAnalysis Implements ICVApplication.OpenAnalysis
+        Return OpenAnalysis(Path, True)
+    End Function
+
+    ''' <summary>
+    ''' In the application: the analysis's map document is opened in ArcMap and the analysis
+    ''' becomes the active one. Otherwise the analysis is read on its own, with no document.
+    ''' </summary>
+    Public Function OpenAnalysis(ByVal Path As String, ByVal InApplication As Boolean) As ICVAnalysis Implements ICVApplication.OpenAnalysis
+        Dim sFolder As String = Path.TrimEnd("\"c, "/"c)
+        If File.Exists(sFolder) Then sFolder = IO.Path.GetDirectoryName(sFolder)
+        If Not InApplication Then
+            Dim other As New CVAnalysis(Me, Nothing)
+            other.Load(Nothing, sFolder)
+            Return other
+        End If
+
+        CloseActiveAnalysis()
+        _bOpening = True
+        Try
+            _App.OpenDocument(IO.Path.Combine(sFolder, CVInfo.CVMxdName))
+        Finally
+            _bOpening = False
+        End Try
+        Dim doc As New CVArcMapDocument(CType(_App.Document, IMxDocument))
+        Dim analysis As New CVAnalysis(Me, doc)
+        analysis.Load(doc, sFolder)
+        analysis.Path = sFolder
+        StartAnalysis(analysis, doc)
+        Return analysis
+    End Function
+
+    Public Function ReadAnalysisHistory() As ArrayList Implements ICVApplication.ReadAnalysisHistory
+        Return CVAnalysisHistories.ReadHistory()
+    End Function
+
+    Public Function CreateEmptyAnalysis() As ICVAnalysis Implements ICVApplication.CreateEmptyAnalysis
+        Return New CVAnalysis(Me, Nothing, True)
+    End Function
+
+    Public Function CreateAnalysisComponentLoader() As ICVAnalysisComponentLoader Implements ICVApplication.CreateAnalysisComponentLoader
+        Return New AnalysisComponentLoader()
+    End Function
+
+    Public Function CreateAppForm(ByVal FormName As String) As System.Windows.Forms.Form Implements ICVApplication.CreateAppForm
+        Return _FormsMgr.GetForm(FormName)
+    End Function
+
+    ''' <summary>
+    ''' Asks whether to save the active analysis's changes: Saved, DontSave or Cancel.
+    ''' </summary>
+    Public Function ResolveChanges() As ecv_SaveAnalysis Implements ICVApplication.ResolveChanges
+        If _ActiveAnalysis Is Nothing OrElse Not (_ActiveAnalysis.Dirty OrElse _ActiveAnalysis.Document.Dirty) Then Return ecv_SaveAnalysis.NoAction
+        Dim result As DialogResult = RenmeLix.BasicUI.MessageBox.Show(_FormsMgr.AppWindow, _
+            String.Format(CVResourceLoader.LoadString("str_SaveChangesTo"), _ActiveAnalysis.Name), _
+            CVResourceLoader.LoadString("str_ExtensionProductName"), MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+        Select Case result
+            Case DialogResult.Yes
+                _ActiveAnalysis.Save(True)
+                Return ecv_SaveAnalysis.Saved
+            Case DialogResult.No
+                Return ecv_SaveAnalysis.DontSave
+            Case Else
+                Return ecv_SaveAnalysis.Cancel
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Stops an edit session on the analysis, asking whether to keep the edits.
+    ''' </summary>
+    Public Function ResolveEdits() As ecv_SaveAnalysis Implements ICVApplication.ResolveEdits
+        If _ActiveAnalysis Is Nothing OrElse _EditorEvents Is Nothing OrElse Not _EditorEvents.IsEditing Then Return ecv_SaveAnalysis.NoAction
+        Dim result As DialogResult = RenmeLix.BasicUI.MessageBox.Show(_FormsMgr.AppWindow, _
+            CVResourceLoader.LoadString("str_SaveEdits"), CVResourceLoader.LoadString("str_ExtensionProductName"), _
+            MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+        Select Case result
+            Case DialogResult.Yes
+                _ActiveAnalysis.Document.StopEditing(True)
+                Return ecv_SaveAnalysis.Saved
+            Case DialogResult.No
+                _ActiveAnalysis.Document.StopEditing(False)
+                Return ecv_SaveAnalysis.DontSave
+            Case Else
+                Return ecv_SaveAnalysis.Cancel
+        End Select
+    End Function
+#End Region
+
+#Region "Events"
+    Public Event AnalysisLoaded As AnalysisLoadedEventHandler Implements ICVApplication.AnalysisLoaded
+    Public Event SavingDocument As SavingDocumentEventHandler Implements ICVApplication.SavingDocument
+
+    Protected Overridable Sub OnAnalysisLoaded(ByVal e As AnalysisEventArgs)
+        RaiseEvent AnalysisLoaded(Me, e)
+    End Sub
+
+    Private Sub _ActiveAnalysis_AnalysisClosed(ByVal sender As Object) Handles _ActiveAnalysis.AnalysisClosed
+        If sender Is _ActiveAnalysis Then
+            _ActiveAnalysis = Nothing
+        End If
+    End Sub
+#End Region
+
+#Region "ICVAlertsDrawingManager (kept by the AlertsMapManager)"
+    Public Sub ActivateAlert(ByVal gAlertID As Guid, ByVal iLayerID As Integer, ByVal sWhere As String, ByVal iColor As Integer, ByVal sMapName As String) Implements ICVAlertsDrawingManager.ActivateAlert
+        _AlertsMgr.ActivateAlert(gAlertID, iLayerID, sWhere, iColor, sMapName)
+    End Sub
+
+    Public Sub UpdateAlert(ByVal gAlertID As Guid, ByVal sMapName As String) Implements ICVAlertsDrawingManager.UpdateAlert
+        _AlertsMgr.UpdateAlert(gAlertID, sMapName)
+    End Sub
+
+    Public Sub ClearAlert(ByVal gAlertId As Guid, ByVal iLayerID As Integer, ByVal sMapName As String) Implements ICVAlertsDrawingManager.ClearAlert
+        _AlertsMgr.ClearAlert(gAlertId, iLayerID, sMapName)
+    End Sub
+
+    Public Sub ClearAllAlerts(ByVal sMapName As String) Implements ICVAlertsDrawingManager.ClearAllAlerts
+        _AlertsMgr.ClearAllAlerts(sMapName)
+    End Sub
+
+    Public Sub DrawAlerts(ByVal map As IMap) Implements ICVAlertsDrawingManager.DrawAlerts
+        _AlertsMgr.DrawAlerts(map)
+    End Sub
+
+    Public Custom Event AlertDrawingManagerLoaded As IAlertsDrawingManagerEvents_Loaded Implements ICVAlertsDrawingManager.AlertDrawingManagerLoaded
+        AddHandler(ByVal value As IAlertsDrawingManagerEvents_Loaded)
+            AddHandler _AlertsMgr.AlertDrawingManagerLoaded, value
+        End AddHandler
+        RemoveHandler(ByVal value As IAlertsDrawingManagerEvents_Loaded)
+            RemoveHandler _AlertsMgr.AlertDrawingManagerLoaded, value
+        End RemoveHandler
+        RaiseEvent()
+        End RaiseEvent
+    End Event
+#End Region
+
+#Region "Analysis session"
+    ''' <summary>
+    ''' The last step of New and Open: the document starts following ArcMap, the analysis
+    ''' finishes loading, becomes the active analysis, enters the history and is announced.
+    ''' </summary>
+    Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal doc As CVArcMapDocument)
+        ActiveAnalysis = analysis
+        doc.Start()
+        analysis.Start()
+        CVAnalysisHistories.WriteHistory(analysis)
+        OnAnalysisLoaded(New AnalysisEventArgs(analysis))
+    End Sub
+
+    ''' <summary>Ends the active analysis's session; its document stays open in ArcMap.</summary>
+    Private Sub DetachActiveAnalysis()
+        Dim analysis As ICVAnalysis = _ActiveAnalysis
+        _ActiveAnalysis = Nothing
+        Dim doc As ICVDocument = analysis.Document
+        If doc IsNot Nothing Then CType(doc, CVArcMapDocument).Detach()
+        analysis.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Closes the active analysis, if any. Its document is detached first, so the maps stay as
+    ''' ArcMap holds them.
+    ''' </summary>
+    Private Sub CloseActiveAnalysis()
+        If _ActiveAnalysis Is Nothing Then Exit Sub
+        Dim analysis As ICVAnalysis = _ActiveAnalysis
+        If _FormsMgr IsNot Nothing Then _FormsMgr.OnCloseAnalysis()
+        analysis.RaiseAnalysisClosing()
+        _ActiveAnalysis = Nothing
+        Dim doc As ICVDocument = analysis.Document
+        analysis.RaiseAnalysisClosed()
+        If doc IsNot Nothing Then CType(doc, CVArcMapDocument).Detach()
+        analysis.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Copies another analysis's geodatabase and info file into the new folder before the
+    ''' analysis is read from there.
+    ''' </summary>
+    Private Shared Sub CopyAnalysisData(ByVal sFrom As String, ByVal sTo As String)
+        For Each sName As String In New String() {CVInfo.CVFGDBName, CVInfo.CVMdbName}
+            Dim src As String = Path.Combine(sFrom, sName)
+            If Directory.Exists(src) Then
+                Dim dest As String = Path.Combine(sTo, sName)
+                Directory.CreateDirectory(dest)
+                For Each f As String In Directory.GetFiles(src)
+                    File.Copy(f, Path.Combine(dest, Path.GetFileName(f)), True)
+                Next
+            ElseIf File.Exists(src) Then
+                File.Copy(src, Path.Combine(sTo, sName), True)
+            End If
+        Next
+    End Sub
+
+    Private Sub WireAppDocumentEvents()
+        Dim events As IDocumentEvents_Event = TryCast(_App.Document, IDocumentEvents_Event)
+        If events Is Nothing Then Exit Sub
+        AddHandler events.OpenDocument, AddressOf App_OpenDocument
+        AddHandler events.CloseDocument, AddressOf App_CloseDocument
+    End Sub
+
+    Private Sub UnwireAppDocumentEvents()
+        If _App Is Nothing Then Exit Sub
+        Dim events As IDocumentEvents_Event = TryCast(_App.Document, IDocumentEvents_Event)
+        If events Is Nothing Then Exit Sub
+        RemoveHandler events.OpenDocument, AddressOf App_OpenDocument
+        RemoveHandler events.CloseDocument, AddressOf App_CloseDocument
+    End Sub
+
+    ''' <summary>
+    ''' A CVAnalysis.mxd opened from ArcMap (File > Open) opens its analysis, when the extension
+    ''' is enabled.
+    ''' </summary>
+    Private Sub App_OpenDocument()
+        If _bOpening OrElse _State <> esriExtensionState.esriESEnabled Then Exit Sub
+        Try
+            Dim sFile As String = CType(_App.Templates, ITemplates).Item(CType(_App.Templates, ITemplates).Count - 1)
+            If String.Compare(IO.Path.GetFileName(sFile), CVInfo.CVMxdName, True) <> 0 Then Exit Sub
+            Dim sFolder As String = IO.Path.GetDirectoryName(sFile)
+            If Not File.Exists(IO.Path.Combine(sFolder, CVInfo.CVXmlName)) Then Exit Sub
+            Dim doc As New CVArcMapDocument(CType(_App.Document, IMxDocument))
+            Dim analysis As New CVAnalysis(Me, doc)
+            analysis.Load(doc, sFolder)
+            analysis.Path = sFolder
+            StartAnalysis(analysis, doc)
+        Catch ex As Exception
+            RenmeLix.BasicUI.CVError.ShowError(_FormsMgr.AppWindow, "Error opening the analysis", ex)
+        End Try
+    End Sub
+
+    Private Sub App_CloseDocument()
+        If _bOpening Then Exit Sub
+        Try
+            CloseActiveAnalysis()
+        Catch ex As Exception
+            LogFile.Log(ex.ToString())
+        End Try
+    End Sub
+#End Region
+
+End Class

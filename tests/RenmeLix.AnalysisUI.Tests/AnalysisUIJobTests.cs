@@ -1,0 +1,132 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using RenmeLix.Analysis;
+using Xunit;
+using Wizard = ActiproSoftware.Wizard.Wizard;
+
+namespace RenmeLix.AnalysisUI.Tests
+{
+	/// <summary>
+	/// The jobs of 005's windows that run without the host: the new-analysis wizard and the
+	/// chart control. The grids' New/Edit/Delete, the formula editor and the creation of the
+	/// analysis folder (ICVApplication.NewAnalysis) go through the host's forms manager and
+	/// extension (015).
+	/// </summary>
+	[Collection("Install")]
+	public class AnalysisUIJobTests : IDisposable
+	{
+		private readonly string _folder;
+
+		public AnalysisUIJobTests()
+		{
+			_folder = Path.Combine(Path.GetTempPath(), "cvui-" + Guid.NewGuid().ToString("N"));
+			Directory.CreateDirectory(_folder);
+		}
+
+		public void Dispose()
+		{
+			try { Directory.Delete(_folder, true); } catch (IOException) { }
+		}
+
+		private static T Find<T>(Control parent) where T : Control
+		{
+			foreach (Control c in parent.Controls)
+			{
+				if (c is T) return (T)c;
+				T inner = Find<T>(c);
+				if (inner != null) return inner;
+			}
+			return null;
+		}
+
+		private static Control FindByName(Control parent, string name)
+		{
+			return parent.Controls.Find(name, true).FirstOrDefault();
+		}
+
+		[Fact]
+		public void NewAnalysisWizardHandsBackAUniqueNameAndTheBaseScenario()
+		{
+			// an analysis of that name is already in the folder
+			Directory.CreateDirectory(Path.Combine(_folder, "Town"));
+			NewAnalysisWizard wizard = new NewAnalysisWizard();
+			wizard.Method = ecv_NewAnalysisMethod.NewBlank;
+			wizard.Folder = _folder;
+			wizard.AnalysisName = "Town";
+			wizard.BaseName = "Base";
+			string[] pages = new string[4];
+			wizard.Shown += delegate
+			{
+				Wizard steps = Find<Wizard>(wizard);
+				pages[0] = steps.SelectedPage.Name;
+				steps.PerformNextButtonClick();			// method -> properties
+				pages[1] = steps.SelectedPage.Name;
+				FindByName(wizard, "txtW3AnalysisDescript").Text = "A test analysis";
+				steps.PerformNextButtonClick();			// properties -> base scenario
+				pages[2] = steps.SelectedPage.Name;
+				FindByName(wizard, "txtW4BaseDescript").Text = "Today";
+				steps.PerformNextButtonClick();			// -> finish
+				pages[3] = steps.SelectedPage.Name;
+				steps.PerformFinishButtonClick();
+			};
+			try
+			{
+				wizard.ShowDialog();
+				Assert.Equal(DialogResult.OK, wizard.DialogResult);
+				Assert.NotEqual("Town", wizard.AnalysisName);
+				Assert.StartsWith("Town", wizard.AnalysisName);
+				Assert.Equal(_folder, wizard.Folder);
+				Assert.Equal(ecv_NewAnalysisMethod.NewBlank, wizard.Method);
+				Assert.Equal("Base", wizard.BaseName);
+				Assert.Equal("Today", wizard.BaseDescript);
+				Assert.Equal("A test analysis", wizard.Description);
+				// a new blank analysis goes through the base scenario page
+				Assert.Equal(new[] { "wzdMethod", "wzdProps", "wzdBaseScenario", "wzdFinish" }, pages);
+			}
+			finally
+			{
+				wizard.Dispose();
+			}
+		}
+
+		[Fact]
+		public void ChartControlDrawsTheValuesOfTheShownScenario()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				ICVScenario today = analysis.Scenarios.NewScenarioWrapper("Base", "Today");
+				ICVScenario growth = analysis.Scenarios.NewScenarioWrapper("Growth", "More homes");
+				ICVAssumption rate = analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				rate.SetValue(today, new CVValue(5.0));
+				rate.SetValue(growth, new CVValue(15.0));
+				ICVChart chart = analysis.Charts.NewChart("Homes", ecv_ChartType.Column);
+				chart.NewItem(rate, Color.Red, "Rate");
+
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					control.ChartMode = ecv_ChartMode.Scenario;
+					control.Scenario = today;
+					Assert.Equal(5.0, control.ChartControl.Series.SelectMany(s => s.Points).Single().YValues[0]);
+					control.Scenario = growth;
+					Assert.Equal(15.0, control.ChartControl.Series.SelectMany(s => s.Points).Single().YValues[0]);
+					// all scenarios side by side: a series for each
+					control.ChartMode = ecv_ChartMode.AllByScenario;
+					Assert.Equal(new[] { "Base:5", "Growth:15" }, control.ChartControl.Series.SelectMany(s => s.Points.Select(p => s.Name + ":" + p.YValues[0])));
+					using (Bitmap image = control.CreateBitmap())
+						Assert.True(image.Width > 0);
+				}
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
+	}
+}

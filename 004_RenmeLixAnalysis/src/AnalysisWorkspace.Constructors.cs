@@ -27,5 +27,17 @@ namespace RenmeLix.Analysis
 			}
 			_ReleaseWksp = true;
 		}
+
+		/// <summary>
+		/// Works on another geodatabase of the analysis (as a template's reference data); the
+		/// workspace stays the caller's and is not released by Dispose.
+		/// </summary>
+		public AnalysisWorkspace(ICVAnalysis analysis, IWorkspace workspace)
+		{
+			_Analysis = analysis;
+			_AnalysisFolder = analysis.Path;
+			_Wksp = workspace;
+			_ReleaseWksp = false;
+		}
 	}
 }

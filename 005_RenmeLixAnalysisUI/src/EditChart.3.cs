@@ -13,6 +13,7 @@ using ESRI.ArcGIS.Display;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
+using RenmeLix.TemplateUtil;
 
 using System.Windows.Forms.DataVisualization.Charting;
 using System.Diagnostics.CodeAnalysis;

@@ -7,6 +7,7 @@ using RenmeLix.AnalysisUI;
 using RenmeLix.Analysis;
 using RenmeLix.ExcelUtil;
 using RenmeLix.License;
+using RenmeLix.TemplateUtil;
 using RenmeLix.Utility;
 using ESRI.ArcGIS.Geodatabase;
 using Microsoft.VisualBasic;

@@ -66,13 +66,16 @@ namespace RenmeLix.AnalysisUI
 		{
 			// GWL_HWNDPARENT sets the owner, not the parent, so the form stays above the owner
 			// without becoming a child window. ToInt32 truncates handles in a 64-bit process.
-			SetWindowLong(form.Handle, GWL_HWNDPARENT, owner.ToInt32());
+			// user32 is a Windows DLL; where it is missing (mono) the form goes on without an owner.
+			try { SetWindowLong(form.Handle, GWL_HWNDPARENT, owner.ToInt32()); }
+			catch (TypeLoadException) { }
 		}
 
 		public static void ClearOwner(Form form)
 		{
 			// An owner of 0 makes the form top-level again.
-			SetWindowLong(form.Handle, GWL_HWNDPARENT, 0);
+			try { SetWindowLong(form.Handle, GWL_HWNDPARENT, 0); }
+			catch (TypeLoadException) { }
 		}
 
 		public static bool ModifyArcMapWindow(IntPtr hWnd, ref WindowPlacement placement)

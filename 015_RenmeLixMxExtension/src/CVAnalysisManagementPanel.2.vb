@@ -384,26 +384,26 @@ Partial Public Class CVAnalysisManagementPanel
   Private Sub NewAssumption()
     ' The command takes its input from the shared CVState, so ContextItem and ContextFlags are set
     ' before it is executed.
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewAssumption
+    CVState.Instance().ContextItem = ecv_NewComponentType.Assumption
     CVState.Instance().ContextFlags = New Object() {_sCategory}
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewAttribute()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewAttribute
+    CVState.Instance().ContextItem = ecv_NewComponentType.Attribute
     ' Flag order is layer, then category.
     CVState.Instance().ContextFlags = New Object() {_sLayer, _sCategory}
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewIndicator()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewIndicator
+    CVState.Instance().ContextItem = ecv_NewComponentType.Indicator
     CVState.Instance().ContextFlags = New Object() {_sCategory}
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewAlert()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewAlert
+    CVState.Instance().ContextItem = ecv_NewComponentType.Alert
     ' Flag order is element type, element name, then layer. The type string goes through
     ' GetElementType.
     CVState.Instance().ContextFlags = New Object() {GetElementType(_sElementType), _sElement, _sLayer}
@@ -411,17 +411,17 @@ Partial Public Class CVAnalysisManagementPanel
   End Sub
 
   Private Sub NewChart()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewChart
+    CVState.Instance().ContextItem = ecv_NewComponentType.Chart
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewScenario()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewScenario
+    CVState.Instance().ContextItem = ecv_NewComponentType.Scenario
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
   Private Sub NewLayer()
-    CVState.Instance().ContextItem = ecv_NewComponentType.cv_cmpNewLayer
+    CVState.Instance().ContextItem = ecv_NewComponentType.Layer
     RenmeLix.Analysis.ArcHelper.ExecuteCommandItem(Analysis.Document.Document, "RenmeLix.MxExtension.NewComponentCmd")
   End Sub
 
@@ -432,10 +432,10 @@ Partial Public Class CVAnalysisManagementPanel
   Private Function GetElementType(ByVal sType As String) As ecv_ComponentType
     ' Matching ignores case. Any other string maps to cv_None.
     Select Case sType.ToLowerInvariant
-      Case "assumption" : Return ecv_ComponentType.cv_Assumption
-      Case "attribute" : Return ecv_ComponentType.cv_Attribute
-      Case "indicator" : Return ecv_ComponentType.cv_Indicator
-      Case Else : Return ecv_ComponentType.cv_None
+      Case "assumption" : Return ecv_ComponentType.Assumption
+      Case "attribute" : Return ecv_ComponentType.Attribute
+      Case "indicator" : Return ecv_ComponentType.Indicator
+      Case Else : Return CType(0, ecv_ComponentType)
     End Select
   End Function
 

@@ -202,13 +202,13 @@ Partial Public Class CVAnalysisManagementPanel
     End Sub
 
     Private Function GetAlertNode(ByVal type As ecv_ComponentType) As TreeNode
-        If type = ecv_ComponentType.ecv_CompAssumption Then
+        If type = ecv_ComponentType.Assumption Then
             ' This relies on _AlertsNode having three children in the order assumption, attribute,
             ' indicator.
             Return _AlertsNode.Nodes(0)
-        ElseIf type = ecv_ComponentType.ecv_CompAttribute Then
+        ElseIf type = ecv_ComponentType.Attribute Then
             Return _AlertsNode.Nodes(1)
-        ElseIf type = ecv_ComponentType.ecv_CompIndicator Then
+        ElseIf type = ecv_ComponentType.Indicator Then
             Return _AlertsNode.Nodes(2)
         Else
             ' Alerts linked to any other component type get no parent. AddAlert skips them.
@@ -264,11 +264,11 @@ Partial Public Class CVAnalysisManagementPanel
         newNode = New TreeNode(element.Name)
         newNode.Tag = "Element"
 
-        If element.ComponentType = ecv_ComponentType.ecv_CompAttribute Then
+        If element.ComponentType = ecv_ComponentType.Attribute Then
             newNode.ImageIndex = _iAttrImgIndex
-        ElseIf element.ComponentType = ecv_ComponentType.ecv_CompAssumption Then
+        ElseIf element.ComponentType = ecv_ComponentType.Assumption Then
             newNode.ImageIndex = _iAsmpImgIndex
-        ElseIf element.ComponentType = ecv_ComponentType.ecv_CompIndicator Then
+        ElseIf element.ComponentType = ecv_ComponentType.Indicator Then
             newNode.ImageIndex = _iIndImgIndex
         End If
 
@@ -312,11 +312,11 @@ Partial Public Class CVAnalysisManagementPanel
     End Sub
 
     Private Sub AddElementToTree(ByVal element As ICVElement)
-        If element.ComponentType = ecv_ComponentType.ecv_CompAssumption Then
+        If element.ComponentType = ecv_ComponentType.Assumption Then
             AddAssumption(element)
-        ElseIf element.ComponentType = ecv_ComponentType.ecv_CompAttribute Then
+        ElseIf element.ComponentType = ecv_ComponentType.Attribute Then
             AddAttribute(element)
-        ElseIf element.ComponentType = ecv_ComponentType.ecv_CompIndicator Then
+        ElseIf element.ComponentType = ecv_ComponentType.Indicator Then
             AddIndicator(element)
         End If
     End Sub
@@ -385,12 +385,12 @@ Partial Public Class CVAnalysisManagementPanel
         Dim reqLayer As ICVLayer
 
         ' We ignore all attribute but those of type Short, Long, Float, Double, Text and Date
-        If attribute.DataType <> ecv_FieldType.ecv_dt_Double AndAlso _
-            attribute.DataType <> ecv_FieldType.ecv_dt_Float AndAlso _
-            attribute.DataType <> ecv_FieldType.ecv_dt_Text AndAlso _
-            attribute.DataType <> ecv_FieldType.ecv_dt_Short AndAlso _
-            attribute.DataType <> ecv_FieldType.ecv_dt_Long AndAlso _
-            attribute.DataType <> ecv_FieldType.ecv_dt_Date Then
+        If attribute.DataType <> ecv_FieldType.Double AndAlso _
+            attribute.DataType <> ecv_FieldType.Single AndAlso _
+            attribute.DataType <> ecv_FieldType.String AndAlso _
+            attribute.DataType <> ecv_FieldType.SmallInteger AndAlso _
+            attribute.DataType <> ecv_FieldType.Integer AndAlso _
+            attribute.DataType <> ecv_FieldType.Date Then
             Exit Sub
         End If
 
@@ -561,7 +561,7 @@ Partial Public Class CVAnalysisManagementPanel
 
         'add each category nodes, along with equivalent attrib nodes to bottom of tree.
         For Each tNode In _CategoryBaseNode.Nodes
-            catAttrNode = tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.ecv_CompAttribute))
+            catAttrNode = tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.Attribute))
             ' A layer already listed under a category keeps its existing node and attributes.
             If Not NodeExists(layerNode.Text, catAttrNode) Then
                 ' layerNode has no children yet, so each clone starts empty and receives only the
@@ -610,7 +610,7 @@ Partial Public Class CVAnalysisManagementPanel
         Next
 
         For Each tNode In _CategoryBaseNode.Nodes
-            parentNode = tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.ecv_CompAttribute))
+            parentNode = tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.Attribute))
             For iLayerNodes = parentNode.Nodes.Count - 1 To 0 Step -1
                 layerNode = parentNode.Nodes(iLayerNodes)
                 If layerNode.Text = sName Then
@@ -649,7 +649,7 @@ Partial Public Class CVAnalysisManagementPanel
             End If
         Next
         For Each tNode In _CategoryBaseNode.Nodes
-            For Each Node In tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.ecv_CompAttribute)).Nodes
+            For Each Node In tNode.Nodes(GetTypeNodeIndex(ecv_ComponentType.Attribute)).Nodes
                 If Node.Text = sLayerName Then
                     Node.ImageIndex = iImageIndex
                     Node.SelectedImageIndex = Node.ImageIndex
@@ -674,7 +674,7 @@ Partial Public Class CVAnalysisManagementPanel
         Next
 
         For Each base In _CategoryBaseNode.Nodes
-            For Each node In base.Nodes(GetTypeNodeIndex(ecv_ComponentType.ecv_CompAttribute)).Nodes
+            For Each node In base.Nodes(GetTypeNodeIndex(ecv_ComponentType.Attribute)).Nodes
                 If node.Text = sOldName Then
                     node.Text = sNewName
                 End If
@@ -688,12 +688,12 @@ Partial Public Class CVAnalysisManagementPanel
         For Each attribute In layer.Attributes
             ' These are the same accepted field types as in AddAttribute. Any other type, or a
             ' different category, is left out of this node.
-            If attribute.DataType = ecv_FieldType.ecv_dt_Double OrElse _
-               attribute.DataType = ecv_FieldType.ecv_dt_Float OrElse _
-               attribute.DataType = ecv_FieldType.ecv_dt_Text OrElse _
-               attribute.DataType = ecv_FieldType.ecv_dt_Short OrElse _
-               attribute.DataType = ecv_FieldType.ecv_dt_Long OrElse _
-               attribute.DataType = ecv_FieldType.ecv_dt_Date Then
+            If attribute.DataType = ecv_FieldType.Double OrElse _
+               attribute.DataType = ecv_FieldType.Single OrElse _
+               attribute.DataType = ecv_FieldType.String OrElse _
+               attribute.DataType = ecv_FieldType.SmallInteger OrElse _
+               attribute.DataType = ecv_FieldType.Integer OrElse _
+               attribute.DataType = ecv_FieldType.Date Then
                 If attribute.Category = sCategory Then
                     bAdd = True
                 Else

@@ -90,14 +90,14 @@ Partial Public Class CVAnalysisManagementPanel
         Try
             ' Attribute nodes sit one level deeper than other elements, under a layer node inside
             ' the attribute type node, so they need their own search.
-            If (element.ComponentType = ecv_ComponentType.ecvAttribute) Then
+            If (element.ComponentType = ecv_ComponentType.Attribute) Then
                 '-- Make sure attribute is visible in tree (e.g., doesn't already exist in bad category)
-                If ((CType(element, ICVAttribute).DataType = ecv_FieldType.ecvBoolean) OrElse
-                    (CType(element, ICVAttribute).DataType = ecv_FieldType.ecvBlob) OrElse
-                    (CType(element, ICVAttribute).DataType = ecv_FieldType.ecvDouble) OrElse
-                    (CType(element, ICVAttribute).DataType = ecv_FieldType.ecvInteger) OrElse
-                    (CType(element, ICVAttribute).DataType = ecv_FieldType.ecvString) OrElse
-                    (CType(element, ICVAttribute).DataType = ecv_FieldType.ecvText)) Then
+                If ((CType(element, ICVAttribute).DataType = ecv_FieldType.SmallInteger) OrElse
+                    (CType(element, ICVAttribute).DataType = ecv_FieldType.Blob) OrElse
+                    (CType(element, ICVAttribute).DataType = ecv_FieldType.Double) OrElse
+                    (CType(element, ICVAttribute).DataType = ecv_FieldType.Integer) OrElse
+                    (CType(element, ICVAttribute).DataType = ecv_FieldType.String) OrElse
+                    (CType(element, ICVAttribute).DataType = ecv_FieldType.String)) Then
                     sLayer = CType(element, ICVAttribute).Layer.Name
                     ' The search does not stop at the first hit. If the name appears under several
                     ' categories, the last one found wins.
@@ -145,7 +145,7 @@ Partial Public Class CVAnalysisManagementPanel
                 CategoryTree.BeginUpdate()
 
                 '-- See if the node already exists under the new category
-                If (element.ComponentType = ecv_ComponentType.ecvAttribute) Then
+                If (element.ComponentType = ecv_ComponentType.Attribute) Then
                     catsNode = GetCatLayerNode(sLayer, element.Category)
                 Else
                     catsNode = Me.GetCategoryNode(element.Category).Nodes(Me.GetTypeNodeIndex(element.ComponentType))
@@ -159,7 +159,7 @@ Partial Public Class CVAnalysisManagementPanel
                 destParentNode = Nothing
                 catsNode = Nothing
 
-                If (element.ComponentType = ecv_ComponentType.ecvAttribute) Then
+                If (element.ComponentType = ecv_ComponentType.Attribute) Then
                     ' For attributes, the old and new parents are found by layer and category, and
                     ' the element node is looked up again by name under the old one.
                     destParentNode = GetLayerCatNode(sLayer, sOldCat)
@@ -194,22 +194,22 @@ Partial Public Class CVAnalysisManagementPanel
     Private Function GetTypeNodeIndex(ByVal type As ecv_ComponentType) As Integer
         ' These indexes follow the order AddElementNodes adds type children: assumptions 0,
         ' attributes 1, indicators 2. Any other type maps to 0.
-        If (type = ecv_ComponentType.ecvAssumption) Then
+        If (type = ecv_ComponentType.Assumption) Then
             Return 0
-        ElseIf (type = ecv_ComponentType.ecvAttribute) Then
+        ElseIf (type = ecv_ComponentType.Attribute) Then
             Return 1
-        ElseIf (type = ecv_ComponentType.ecvIndicator) Then
+        ElseIf (type = ecv_ComponentType.Indicator) Then
             Return 2
         Else
             Return 0
         End If
     End Function
     Private Function GetTypeBaseNode(ByVal type As ecv_ComponentType) As TreeNode
-        If (type = ecv_ComponentType.ecvAssumption) Then
+        If (type = ecv_ComponentType.Assumption) Then
             Return _AssumptionsNode
-        ElseIf (type = ecv_ComponentType.ecvAttribute) Then
+        ElseIf (type = ecv_ComponentType.Attribute) Then
             Return _AttributesNode
-        ElseIf (type = ecv_ComponentType.ecvIndicator) Then
+        ElseIf (type = ecv_ComponentType.Indicator) Then
             Return _IndicatorsNode
         Else
             ' Only the three category-bearing types have a base node. Any other type gives
@@ -247,7 +247,7 @@ Partial Public Class CVAnalysisManagementPanel
     Private Function GetCatLayerNode(ByVal sLayer As String, ByVal sCategory As String) As TreeNode
         For Each node As TreeNode In _CategoryBaseNode.Nodes
             If (node.Text = sCategory) Then
-                For Each childNode As TreeNode In node.Nodes(GetTypeNodeIndex(ecv_ComponentType.ecvAttribute)).Nodes
+                For Each childNode As TreeNode In node.Nodes(GetTypeNodeIndex(ecv_ComponentType.Attribute)).Nodes
                     If childNode.Text = sLayer Then Return childNode
                 Next
 
@@ -336,7 +336,7 @@ Partial Public Class CVAnalysisManagementPanel
         NodeType = Me.GetTypeBaseNode(type)
         ' Attribute nodes sit under layer nodes, not under category nodes, so attributes always
         ' give Nothing here. GetLayerCatNode covers them.
-        If type <> ecv_ComponentType.ecvAttribute Then '-- Attributes are not at this level
+        If type <> ecv_ComponentType.Attribute Then '-- Attributes are not at this level
 
             For Each node As TreeNode In NodeType.Nodes
                 If node.Text = sName Then Return node
@@ -381,7 +381,7 @@ Partial Public Class CVAnalysisManagementPanel
         AddElementNodes(catNode) 'Yes, this adds assumptions, attributes, and indicators to the category node.
         ' The layer list goes under the attribute type node, at the index GetTypeNodeIndex gives
         ' for attributes.
-        AddLayerNodes(catNode.Nodes(Me.GetTypeNodeIndex(ecv_ComponentType.ecvAttribute)))
+        AddLayerNodes(catNode.Nodes(Me.GetTypeNodeIndex(ecv_ComponentType.Attribute)))
 
         '-- Types (assumptions, attributes, and indicators) merely need the category branch added to each of their roots
         catNode = New TreeNode(sCategory)

@@ -23,20 +23,20 @@ Partial Public Class CVAnalysisManagementPanel
     ''' Analysis Events
     ''' </summary>
     Private Sub _Analysis_ComponentRenamed(sender As Object, e As ComponentRenamedEventArgs)
-        If e.ComponentType = ecv_ComponentType.cvcAlert Then
+        If e.ComponentType = ecv_ComponentType.Alert Then
             RenameAlertInTree(e.OldName, e.Alert)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcElement OrElse e.ComponentType = ecv_ComponentType.cvcLocation Then
+        ElseIf e.ComponentType = ecv_ComponentType.Assumption OrElse e.ComponentType = ecv_ComponentType.Indicator Then
             ' Locations are renamed with the same routine as elements.
             SetElementNameInTree(e.OldName, e.Element)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcAttribute Then
+        ElseIf e.ComponentType = ecv_ComponentType.Attribute Then
             SetAttributeNameInTree(e.OldName, e.Attribute)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcCategory Then
+        ElseIf e.ComponentType = ecv_ComponentType.Category Then
             SetCategoryNameInTree(e.OldName, e.Component.Name)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcChart Then
+        ElseIf e.ComponentType = ecv_ComponentType.Chart Then
             SetChartNameInTree(e.OldName, e.Component.Name)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcLayer Then
+        ElseIf e.ComponentType = ecv_ComponentType.Layer Then
             SetLayerNameInTree(e.OldName, e.Component.Name)
-        ElseIf e.ComponentType = ecv_ComponentType.cvcScenario Then
+        ElseIf e.ComponentType = ecv_ComponentType.Scenario Then
             SetScenarioNameInTree(e.OldName, e.Component.Name)
         End If
     End Sub
@@ -107,10 +107,10 @@ Partial Public Class CVAnalysisManagementPanel
             ' dragging.
             If Convert.ToString(tn.Tag) = "Scenario" And Not tn Is _ScenariosNode Then
                 dde = DragDropEffects.Copy
-                _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.cvdScenario, tn.Text)
+                _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.Scenario, tn.Text)
             ElseIf Convert.ToString(tn.Tag) = "Chart" And Not tn Is _ChartsNode Then
                 dde = DragDropEffects.Copy
-                _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.cvdChart, tn.Text)
+                _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.Chart, tn.Text)
             ElseIf Convert.ToString(tn.Tag) = "Element" Then
                 ' Attribute, assumption and indicator nodes all carry the "Element" tag, so the
                 ' grandparent's tag decides the kind. This needs the node to be at least two
@@ -125,14 +125,14 @@ Partial Public Class CVAnalysisManagementPanel
                     ' Elements may also be moved, to give them another category. Scenarios and
                     ' charts may only be copied.
                     dde = DragDropEffects.Copy Or DragDropEffects.Move
-                    _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.cvdAttribute, oAttribute.Name, oAttribute.Layer.Name)
+                    _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.Attribute, oAttribute.Name, oAttribute.Layer.Name)
                 Else
                     If parentParentTag = "Assumption" Then
                         dde = DragDropEffects.Copy Or DragDropEffects.Move
-                        _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.cvdAssumption, tn.Text)
+                        _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.Assumption, tn.Text)
                     ElseIf parentParentTag = "Indicator" Then
                         dde = DragDropEffects.Copy Or DragDropEffects.Move
-                        _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.cvdIndicator, tn.Text)
+                        _DragObject = New CVDragObject(Analysis, ecv_DragObjectType.Indicator, tn.Text)
                     End If
                 End If
             End If
@@ -158,9 +158,9 @@ Partial Public Class CVAnalysisManagementPanel
         e.Effect = DragDropEffects.None
         If (e.Data.GetDataPresent(GetType(CVDragObject))) Then
             Dim dragObject As CVDragObject = CType(e.Data.GetData(GetType(CVDragObject)), CVDragObject)
-            If dragObject.ObjectType = ecv_DragObjectType.cvdAssumption _
-                    OrElse dragObject.ObjectType = ecv_DragObjectType.cvdAttribute _
-                    OrElse dragObject.ObjectType = ecv_DragObjectType.cvdIndicator Then
+            If dragObject.ObjectType = ecv_DragObjectType.Assumption _
+                    OrElse dragObject.ObjectType = ecv_DragObjectType.Attribute _
+                    OrElse dragObject.ObjectType = ecv_DragObjectType.Indicator Then
                 ' We just want to change Category
                 e.Effect = DragDropEffects.None
             End If
@@ -185,9 +185,9 @@ Partial Public Class CVAnalysisManagementPanel
             pt = Tree.PointToClient(pt)
             tn = Tree.GetNodeAt(pt)
             If (Not tn Is Nothing AndAlso Convert.ToString(tn.Tag) = "Category") Then
-                If dragObject.ObjectType = ecv_DragObjectType.cvdAssumption OrElse _
-                    dragObject.ObjectType = ecv_DragObjectType.cvdAttribute OrElse _
-                    dragObject.ObjectType = ecv_DragObjectType.cvdIndicator Then
+                If dragObject.ObjectType = ecv_DragObjectType.Assumption OrElse _
+                    dragObject.ObjectType = ecv_DragObjectType.Attribute OrElse _
+                    dragObject.ObjectType = ecv_DragObjectType.Indicator Then
 
                     Dim elem As ICVElement = CType(dragObject.GetObject, ICVElement)
                     ' Dropping on the category the element already has gives no effect, so it is
@@ -213,9 +213,9 @@ Partial Public Class CVAnalysisManagementPanel
             pt = Tree.PointToClient(pt)
             tn = Tree.GetNodeAt(pt)
             If Not tn Is Nothing AndAlso Convert.ToString(tn.Tag) = "Category" Then
-                If dragObject.ObjectType = ecv_DragObjectType.cvdAssumption OrElse _
-                   dragObject.ObjectType = ecv_DragObjectType.cvdAttribute OrElse _
-                   dragObject.ObjectType = ecv_DragObjectType.cvdIndicator Then
+                If dragObject.ObjectType = ecv_DragObjectType.Assumption OrElse _
+                   dragObject.ObjectType = ecv_DragObjectType.Attribute OrElse _
+                   dragObject.ObjectType = ecv_DragObjectType.Indicator Then
 
                     ' We want to change the Category, and update the tree
                     Dim Elem As ICVElement = CType(dragObject.GetObject, ICVElement)

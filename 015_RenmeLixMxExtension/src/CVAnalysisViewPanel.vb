@@ -294,7 +294,7 @@ Public Class CVAnalysisViewPanel
 
         Me.cboActiveScenario.Items.Clear()
         ' The list follows data frame order. Only frames that are also scenarios are kept.
-        sScenarios = ArcHelper.GetDataFrames(Analysis)
+        sScenarios = RenmeLix.Analysis.ArcHelper.GetDataFrames(Analysis)
         For Each sDataFrames In sScenarios
             If Analysis.Scenarios.Contains(sDataFrames) Then Me.cboActiveScenario.Items.Add(sDataFrames)
         Next

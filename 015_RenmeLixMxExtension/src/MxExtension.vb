@@ -239,14 +239,14 @@ Public Class MxExtension
             analysis.ID = Guid.NewGuid()
         Else
             analysis.Load(doc, sFolder, Name, Environment.UserName, Description)
+            analysis.UsesAccessGDB = Not FileGDB
             ' The focus map becomes the base scenario.
             baseMap.Name = BaseScenarioName
             analysis.Scenarios.NewScenarioWrapper(BaseScenarioName, BaseDescript)
         End If
 
         doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
-        analysis.Save(False)
-        StartAnalysis(analysis, doc)
+        StartAnalysis(analysis, True)
         Return analysis
     End Function
 
@@ -278,7 +278,7 @@ Public Class MxExtension
         Dim analysis As New CVAnalysis(Me, doc)
         analysis.Load(doc, sFolder)
         analysis.Path = sFolder
-        StartAnalysis(analysis, doc)
+        StartAnalysis(analysis, False)
         Return analysis
     End Function
 
@@ -388,13 +388,14 @@ Public Class MxExtension
 
 #Region "Analysis session"
     ''' <summary>
-    ''' The last step of New and Open: the document starts following ArcMap, the analysis
-    ''' finishes loading, becomes the active analysis, enters the history and is announced.
+    ''' The last step of New and Open: the analysis becomes the active analysis and finishes
+    ''' loading (its document starts following ArcMap), a new one writes its info file, and it
+    ''' enters the history and is announced.
     ''' </summary>
-    Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal doc As CVArcMapDocument)
+    Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal bSave As Boolean)
         ActiveAnalysis = analysis
-        doc.Start()
         analysis.Start()
+        If bSave Then analysis.Save(False)
         CVAnalysisHistories.WriteHistory(analysis)
         OnAnalysisLoaded(New AnalysisEventArgs(analysis))
     End Sub
@@ -473,7 +474,7 @@ Public Class MxExtension
             Dim analysis As New CVAnalysis(Me, doc)
             analysis.Load(doc, sFolder)
             analysis.Path = sFolder
-            StartAnalysis(analysis, doc)
+            StartAnalysis(analysis, False)
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(_FormsMgr.AppWindow, "Error opening the analysis", ex)
         End Try

@@ -36,7 +36,7 @@ Public Class ScenarioChooserControl
         cmbActiveScenario.Items.Clear()
 
         ' Items keep data frame order. Frames that are not scenarios are skipped.
-        For Each dfname As String In ArcHelper.GetDataFrames(_Analysis)
+        For Each dfname As String In RenmeLix.Analysis.ArcHelper.GetDataFrames(_Analysis)
             If _Analysis.Scenarios.Contains(dfname) Then
                 cmbActiveScenario.Items.Add(dfname)
             End If

@@ -12,7 +12,8 @@ using ESRI.ArcGIS.SystemUI;
 
 namespace ArcMap
 {
-    internal abstract class HostDocument : IDocument, IDocumentDirty2, IDocumentEvents_Event
+    #pragma warning disable 618
+    internal abstract class HostDocument : IDocument, IDocumentDirty2, IDocumentEvents_Event, System.Runtime.InteropServices.UCOMIPersistFile
     {
         protected readonly HostApplication App;
         internal readonly List<IMap> MapList = new List<IMap>();
@@ -100,6 +101,16 @@ namespace ArcMap
         public void SetDirty() { _dirty = true; }
         public void SetClean() { _dirty = false; }
 
+        // ---- UCOMIPersistFile: the document's file, as ArcMap's document is an IPersistFile ----
+        public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }
+        int System.Runtime.InteropServices.UCOMIPersistFile.IsDirty() { return _dirty ? 0 : 1; }
+        public void Load(string pszFileName, int dwMode) { App.OpenDocument(pszFileName); }
+        public void Save(string pszFileName, bool fRemember)
+        {
+            if (string.IsNullOrEmpty(pszFileName)) App.SaveDocument(null); else App.SaveAsDocument(pszFileName, !fRemember);
+        }
+        public void SaveCompleted(string pszFileName) { }
+        public void GetCurFile(out string ppszFileName) { ppszFileName = Path; }
         // ---- document events ----
         public event IDocumentEvents_NewDocumentEventHandler NewDocument;
         public event IDocumentEvents_OpenDocumentEventHandler OpenDocument;

@@ -10,6 +10,7 @@ Imports TomSawyer
 ''' window drives it (TSLayoutView: LayoutAnalysis, the Inputs/Dependents menu, Organize, the
 ''' saved diagram layouts, Save Image).
 ''' </summary>
+<Collection("Diagram windows")>
 Public Class DiagramJobTests
 
     Private Shared Sub Layout(ByVal editor As CVGraphEditorControl)
@@ -159,6 +160,68 @@ Public Class DiagramJobTests
                 Assert.True(img.Width > 50 AndAlso img.Height > 50)
             End Using
             Assert.False(System.IO.File.Exists(Path.Combine(host.Folder, "~TMPDiagram.png.bmp")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FindHighlightsTheChosenComponentOrSaysItIsNotInTheDiagram()
+        Using host As New DiagramHost()
+            Dim editor As CVGraphEditorControl = host.ShowEditor()
+            editor.FeatureObject(host.Total, -1, ecv_LinkType.Precedents)
+            Layout(editor)
+            Dim node As TSNode = editor.FindNode(host.Doubled)
+            Dim ownView As Object = node.view
+
+            Dim dlg As New TSFindObject(host.Analysis)
+            dlg.GraphEditor = editor
+            dlg.Show()
+            Application.DoEvents()
+            Dim name As TextBox = DiagramHost.Find(Of TextBox)(dlg, "txtName")
+            Dim list As ListView = DiagramHost.Find(Of ListView)(dlg, "lstObjects")
+            Dim find As Button = DiagramHost.Find(Of Button)(dlg, "btnFind")
+
+            ' the name filter narrows the list as the user types
+            name.Text = "tr"
+            Assert.Equal(New String() {"Tripled"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+            list.Items(0).Selected = True
+            Dim message As String = Nothing
+            DiagramHost.WhenShown(Of RenmeLix.BasicUI.MessageBox)(Sub(f)
+                                                                     message = f.Text
+                                                                     f.DialogResult = DialogResult.OK
+                                                                 End Sub)
+            find.PerformClick()
+            Assert.Equal("Find Component", message)
+
+            name.Text = "doub"
+            list.Items(0).Selected = True
+            find.PerformClick()
+            Assert.Same(host.Doubled, dlg.Component)
+            ' the node flashes in the highlight view, once a smooth zoom has brought it into view
+            Dim giveUp As DateTime = DateTime.Now.AddSeconds(3)
+            Do While node.view Is ownView AndAlso DateTime.Now < giveUp
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Assert.NotSame(ownView, node.view)
+            Assert.True(dlg.Visible)
+            dlg.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShowValuesListsTheComponentsValueInEachScenario()
+        Using host As New DiagramHost()
+            Dim growth As ICVScenario = host.Analysis.Scenarios.NewScenarioWrapper("Growth", "Later")
+            host.Rate.SetValue(growth, New CVValue(3.5))
+            Assert.Throws(Of GuiException)(Function() New ShowValues(CType(host.Chart, ICVAnalysisComponent)))
+
+            Using dlg As New ShowValues(host.Rate)
+                dlg.Show()
+                Application.DoEvents()
+                Dim rows As String() = DiagramHost.Find(Of ListView)(dlg, "lstValues").Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "=" & i.SubItems(1).Text).ToArray()
+                Assert.Equal(New String() {"Base=2.00", "Growth=3.50"}, rows)
+                Assert.Equal("Rate", dlg.Text)
+            End Using
         End Using
     End Sub
 

@@ -32,4 +32,44 @@ Public Class AnalysisLifecycleTests
             Assert.Equal("Today", reopened.Document.GetMap(0).Name)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Save_as_and_copy_from_analysis_write_new_folders_with_the_scenarios()
+        Using host As New HostSession()
+            Dim sFirst As String = Path.Combine(host.Folder, "First")
+            host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sFirst, "First", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+
+            ' Save Analysis As: the current maps become the new analysis.
+            Dim sSaved As String = Path.Combine(host.Folder, "Saved")
+            Dim saved As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, sSaved, "Saved", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.Saved)
+            Assert.True(File.Exists(Path.Combine(sSaved, CVInfo.CVXmlName)))
+            Assert.Equal(sSaved, saved.Path)
+
+            ' Copy from another analysis: its scenarios come along under the new name.
+            Dim sCopy As String = Path.Combine(host.Folder, "Copy")
+            Dim copy As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.CopyFromAnalysis, sCopy, "Copy", "", "", "", True, Nothing, sFirst, ecv_SaveAnalysis.Saved)
+            Assert.Equal("Copy", copy.Name)
+            Assert.True(copy.Scenarios.Contains("Base"))
+            Assert.True(File.Exists(Path.Combine(sCopy, CVInfo.CVMxdName)))
+            Assert.Equal("Copy", host.Extension.OpenAnalysis(sCopy).Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub New_analysis_from_the_current_map_keeps_its_layers_in_the_base_scenario()
+        Using host As New HostSession()
+            MapInput.AddLayers(host.Folder, host.App.HostDoc.FocusMap)
+            Dim sPath As String = Path.Combine(host.Folder, "Town")
+            host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, sPath, "Town", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+
+            Dim reopened As ICVAnalysis = host.Extension.OpenAnalysis(sPath)
+            Dim map As ESRI.ArcGIS.Carto.IMap = CType(reopened.Scenarios("Base").Map, ESRI.ArcGIS.Carto.IMap)
+            Assert.Equal(2, map.LayerCount)
+            ' ArcMap lists the layers top first: wells was added last, above parcels.
+            Dim parcels As ESRI.ArcGIS.Carto.IFeatureLayer = CType(map.get_Layer(1), ESRI.ArcGIS.Carto.IFeatureLayer)
+            Assert.Equal("parcels", parcels.Name)
+            Assert.Equal(2, parcels.FeatureClass.FeatureCount(Nothing))
+        End Using
+    End Sub
 End Class
+

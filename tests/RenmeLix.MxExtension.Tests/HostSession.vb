@@ -1,11 +1,16 @@
 Imports System.Windows.Forms
+Imports Microsoft.Win32
 Imports ESRI.ArcGIS.esriSystem
 Imports RenmeLix.MxExtension
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' ArcMap started in-process the way ArcMap.exe's Main starts it (settings, the part's COM
 ''' registration, the window and its start), with 015's extension as the host loads it, and a
-''' fresh temp folder for the test's input and output.
+''' fresh temp folder for the test's input and output. The product's install, data and template
+''' folders (what the setup program writes in the registry, read once a process) are one temp
+''' folder of the test process, removed when it ends.
 ''' </summary>
 Friend NotInheritable Class HostSession
     Implements IDisposable
@@ -14,8 +19,46 @@ Friend NotInheritable Class HostSession
     Public ReadOnly App As ArcMap.HostApplication
     Public ReadOnly Extension As MxExtension
 
+    Private Shared ReadOnly InstallFolder As String = MakeInstallFolder()
+
+    Private Shared Function MakeInstallFolder() As String
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "mxext-install-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(sFolder, "DecisionTools"))
+        Dim oldData, oldInstall, oldTemplate As Object
+        Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.CVRegProductKey)
+            oldData = data.GetValue("dataDir")
+            data.SetValue("dataDir", sFolder)
+        End Using
+        Using product As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.S360RegProductKey)
+            oldInstall = product.GetValue("installDir")
+            oldTemplate = product.GetValue("TemplateDir")
+            product.SetValue("installDir", sFolder)
+            product.SetValue("TemplateDir", sFolder)
+        End Using
+        AddHandler AppDomain.CurrentDomain.ProcessExit,
+            Sub()
+                Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.CVRegProductKey)
+                    Restore(data, "dataDir", oldData)
+                End Using
+                Using product As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.S360RegProductKey)
+                    Restore(product, "installDir", oldInstall)
+                    Restore(product, "TemplateDir", oldTemplate)
+                End Using
+                Try
+                    Directory.Delete(sFolder, True)
+                Catch
+                End Try
+            End Sub
+        Return sFolder
+    End Function
+
+    Private Shared Sub Restore(ByVal key As RegistryKey, ByVal name As String, ByVal value As Object)
+        If value Is Nothing Then key.DeleteValue(name, False) Else key.SetValue(name, value)
+    End Sub
+
     Public Sub New()
         Directory.CreateDirectory(Folder)
+        Directory.CreateDirectory(InstallFolder)
         ArcMap.HostSettings.Install()
         ArcMap.PartRegistration.Register(GetType(MxExtension).Assembly)
         App = ArcMap.HostApplication.Create(False)

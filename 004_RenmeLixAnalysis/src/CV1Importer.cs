@@ -316,7 +316,7 @@ namespace RenmeLix.Analysis
 		}
 		private string WriteImportReport(string Report)
 		{
-			string repath = this.Analysis.Path + "Reports\\CV1 Import Report.txt";
+			string repath = System.IO.Path.Combine(this.Analysis.Path, "Reports", "CV1 Import Report.txt");
 			StreamWriter Output = new StreamWriter(repath);
 			Output.Write(Report);
 			Output.Close();

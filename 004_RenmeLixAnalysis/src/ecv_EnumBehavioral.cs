@@ -129,7 +129,11 @@ namespace RenmeLix.Analysis
         /// <summary>
         /// Tells Common Impacts v3.0 to open the <i>Sticky Notes</i> form 
         /// </summary>
-        StickyNotes
+        StickyNotes,
+        /// <summary>
+        /// Tells Common Impacts v3.0 to open the <i>Analysis Diagram</i> form 
+        /// </summary>
+        AnalysisDiagram
     }
 
 

@@ -42,11 +42,11 @@ Public Class CVOpenDiagramCmd
 
     Public Overrides Sub OnClick()
         ' Acts as a toggle: a visible diagram is hidden, otherwise it is shown.
-        If CVFormsManager.Instance.IsFormVisible(RenmeLix.Analysis.ecv_Form.kAnalysisDiagram) Then
-            CVFormsManager.Instance.GetForm(RenmeLix.Analysis.ecv_Form.kAnalysisDiagram).Hide()
+        If CVFormsManager.Instance.IsFormVisible(RenmeLix.Analysis.ecv_Form.AnalysisDiagram) Then
+            CVFormsManager.Instance.GetForm(RenmeLix.Analysis.ecv_Form.AnalysisDiagram).Hide()
             Return
         End If
-        CVFormsManager.Instance.GetForm(RenmeLix.Analysis.ecv_Form.kAnalysisDiagram).Show()
+        CVFormsManager.Instance.GetForm(RenmeLix.Analysis.ecv_Form.AnalysisDiagram).Show()
     End Sub
 
     Private _bEnabled As Boolean
@@ -64,7 +64,7 @@ Public Class CVOpenDiagramCmd
             ' Uses the enabled state cached by the last Enabled read, not a fresh one. Until
             ' Enabled has been read once, this is False and the button shows unchecked.
             If _bEnabled Then
-                _bChecked = CVFormsManager.Instance.IsFormVisible(RenmeLix.Analysis.ecv_Form.kAnalysisDiagram)
+                _bChecked = CVFormsManager.Instance.IsFormVisible(RenmeLix.Analysis.ecv_Form.AnalysisDiagram)
             Else
                 _bChecked = False
             End If

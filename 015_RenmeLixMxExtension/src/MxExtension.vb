@@ -260,12 +260,13 @@ Public Class MxExtension
     ''' </summary>
     Public Function OpenAnalysis(ByVal Path As String, ByVal InApplication As Boolean) As ICVAnalysis Implements ICVApplication.OpenAnalysis
         Dim sFolder As String = Path.TrimEnd("\"c, "/"c)
-        If File.Exists(sFolder) Then sFolder = IO.Path.GetDirectoryName(sFolder)
         If Not InApplication Then
+            ' Load takes the analysis file itself (a template's analysis) as well as its folder.
             Dim other As New CVAnalysis(Me, Nothing)
             other.Load(Nothing, sFolder)
             Return other
         End If
+        If File.Exists(sFolder) Then sFolder = IO.Path.GetDirectoryName(sFolder)
 
         CloseActiveAnalysis()
         _bOpening = True

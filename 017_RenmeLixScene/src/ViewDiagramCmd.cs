@@ -36,14 +36,14 @@ namespace RenmeLix.Scene {
             fm = SceneExtension.FormsManager;
 
             // Toggle: a visible diagram window is hidden, otherwise it is shown.
-            if (fm.IsFormVisible(ecv_Form.ecvForm_DiagramView)) fm.HideForm(ecv_Form.ecvForm_DiagramView);
+            if (fm.IsFormVisible(ecv_Form.AnalysisDiagram)) fm.HideForm(ecv_Form.AnalysisDiagram);
             else
             {
-                fm.ShowForm(ecv_Form.ecvForm_DiagramView);
+                fm.ShowForm(ecv_Form.AnalysisDiagram);
                 // AllowSetup is set after ShowForm, so the form already exists for GetForm to
                 // return; a failed cast or call is swallowed, leaving the window open with setup
                 // still allowed.
-                try { ((TSLayoutView)fm.GetForm(ecv_Form.ecvForm_DiagramView)).AllowSetup = false; }
+                try { ((TSLayoutView)fm.GetForm(ecv_Form.AnalysisDiagram)).AllowSetup = false; }
                 catch (Exception) { }
             }
         }
@@ -51,7 +51,7 @@ namespace RenmeLix.Scene {
         public override bool Checked {
             // Pressed state is read live from the forms manager, so it stays correct even when the
             // window is closed by other means.
-            get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecvForm_DiagramView); }
+            get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.AnalysisDiagram); }
         }
         #endregion
 

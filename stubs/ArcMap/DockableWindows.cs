@@ -168,6 +168,9 @@ namespace ArcMap
             Control child = Child;
             if (child == null) return;
             child.Dock = DockStyle.Fill;
+            // A form given as the window's content is set in the tab as ArcMap sets its hWnd in the pane.
+            Form form = child as Form;
+            if (form != null) { form.TopLevel = false; form.FormBorderStyle = FormBorderStyle.None; }
             if ((_position & esriDockFlags.esriDockFloat) != 0)
             {
                 if (_floating == null)

@@ -1,0 +1,293 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using RenmeLix.Analysis;
+using RenmeLix.Utility;
+using Xunit;
+using Wizard = ActiproSoftware.Wizard.Wizard;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+
+namespace RenmeLix.AnalysisUI.Tests
+{
+	/// <summary>
+	/// The jobs of 005's windows that go through the host: the new analysis written by the
+	/// Sequencer, the grids' New/Edit/Duplicate/Delete with the Edit* dialogs, the formula
+	/// editor's check; then the rules they rest on.
+	/// </summary>
+	[Collection("Install")]
+	public class HostedJobTests
+	{
+		private static void SetText(Form dialog, string sField, string sText)
+		{
+			HostedSession.Field<Control>(dialog, sField).Text = sText;
+		}
+
+		[Fact]
+		public void SequencerNewAnalysisWizardWritesTheAnalysisOnDisk()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				host.When<NewAnalysisWizard>(wizard =>
+				{
+					// method (a new blank analysis) -> properties -> base scenario -> finish
+					Wizard steps = HostedSession.Field<Wizard>(wizard, "wzdNewAnalysis");
+					steps.PerformNextButtonClick();
+					wizard.Controls.Find("txtW3AnalysisDescript", true).Single().Text = "A test plan";
+					steps.PerformNextButtonClick();
+					steps.PerformNextButtonClick();
+					steps.PerformFinishButtonClick();
+				});
+				DialogResult result = new Sequencer().ShowUser(host.Extension, null, CVUserEntryPoint.NewAnalysisWizard, "Plan", host.Folder);
+
+				Assert.Equal(DialogResult.OK, result);
+				Assert.Empty(host.Unexpected);
+				string sPath = Path.Combine(host.Folder, "Plan");
+				Assert.True(File.Exists(Path.Combine(sPath, CVInfo.CVXmlName)));
+				Assert.True(File.Exists(Path.Combine(sPath, CVInfo.CVMxdName)));
+				ICVAnalysis analysis = host.Extension.ActiveAnalysis;
+				Assert.Equal("Plan", analysis.Name);
+				Assert.Equal("A test plan", analysis.Description);
+				Assert.True(analysis.Scenarios.Contains(CVResourceLoader.LoadString("str_DefaultBaseName")));
+			}
+		}
+
+		[Fact]
+		public void AssumptionIsCreatedEditedDuplicatedAndDeletedThroughTheGrid()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				host.When<EditAssumption>(d =>
+				{
+					SetText(d, "txtName", "Rate");
+					SetText(d, "txtMaximum", "50");
+					SetText(d, "txtDefault", "10");
+					HostedSession.Click(d, "btnOK");
+				});
+				AssumptionsGrid.NewAssumption(host.FormsManager);
+				ICVAssumption rate = analysis.Assumptions["Rate"];
+				Assert.Equal(50.0, ((ICVContinuousRange)rate.Range).Maximum);
+				Assert.Equal(10.0, rate.GetValue(analysis.Scenarios["Today"]).AsNumber());
+
+				host.When<EditAssumption>(d =>
+				{
+					SetText(d, "txtName", "Growth");
+					SetText(d, "txtUnits", "%");
+					HostedSession.Click(d, "btnOK");
+				});
+				Assert.True(AssumptionsGrid.EditAssumption(host.FormsManager, "Rate"));
+				Assert.False(analysis.Assumptions.Contains("Rate"));
+				Assert.Equal("%", analysis.Assumptions["Growth"].Units);
+
+				string sCopy = null;
+				host.When<EditAssumption>(d =>
+				{
+					sCopy = HostedSession.Field<Control>(d, "txtName").Text;
+					HostedSession.Click(d, "btnOK");
+				});
+				Assert.True(AssumptionsGrid.DuplicateAssumption(host.FormsManager, "Growth"));
+				Assert.NotEqual("Growth", sCopy);
+				Assert.Equal(50.0, ((ICVContinuousRange)analysis.Assumptions[sCopy].Range).Maximum);
+				Assert.Equal("%", analysis.Assumptions[sCopy].Units);
+
+				host.When<MessageBox>(m => HostedSession.Answer(m, DialogResult.Yes));
+				AssumptionsGrid.DeleteAssumption(analysis, sCopy);
+				Assert.False(analysis.Assumptions.Contains(sCopy));
+				Assert.True(analysis.Assumptions.Contains("Growth"));
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		[Fact]
+		public void IndicatorIsCreatedEditedDuplicatedAndDeletedThroughTheGrid()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				host.When<EditIndicator>(d =>
+				{
+					SetText(d, "txtName", "Doubled");
+					SetText(d, "txtFormula", "[Assumption:Rate] * 2");
+					HostedSession.Click(d, "btnOK");
+				});
+				IndicatorsGrid.NewIndicator(host.FormsManager);
+				ICVIndicator doubled = analysis.Indicators["Doubled"];
+				Assert.Contains(analysis.Assumptions["Rate"], doubled.GetLinked(ecv_LinkType.Precedents, null).GetComponentList().Cast<object>());
+
+				host.When<EditIndicator>(d =>
+				{
+					SetText(d, "txtFormula", "[Assumption:Rate] * 3");
+					SetText(d, "txtDescription", "Three times");
+					HostedSession.Click(d, "btnOK");
+				});
+				IndicatorsGrid.EditIndicator(host.FormsManager, "Doubled");
+				Assert.Equal("Three times", doubled.Description);
+				Assert.Contains("3", doubled.FormulaString);
+
+				string sCopy = null;
+				host.When<EditIndicator>(d =>
+				{
+					sCopy = HostedSession.Field<Control>(d, "txtName").Text;
+					HostedSession.Click(d, "btnOK");
+				});
+				IndicatorsGrid.DuplicateIndicator(host.FormsManager, "Doubled");
+				Assert.NotEqual("Doubled", sCopy);
+				Assert.Equal(doubled.FormulaString, analysis.Indicators[sCopy].FormulaString);
+
+				host.When<MessageBox>(m => HostedSession.Answer(m, DialogResult.Yes));
+				IndicatorsGrid.DeleteIndicator(analysis, sCopy);
+				Assert.False(analysis.Indicators.Contains(sCopy));
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		// Waits for 015/004: a layer that ArcHelper.NewLayer adds to a scenario map is not handed
+		// back to the analysis (nothing calls Layers.NewLayerWrapper on the map's ItemAdded), so
+		// Layers.NewLayer gives no layer and the attribute dialog has none to offer.
+		[Fact(Skip = "a new layer isn't registered in the analysis (015/004 gap)")]
+		public void AttributeIsCreatedEditedDuplicatedAndDeletedThroughTheGrid()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVLayer parcels = analysis.Layers["parcels"];
+				host.When<EditCalculatedAttribute>(d =>
+				{
+					SetText(d, "txtName", "HOMES");
+					SetText(d, "txtFormula", "2 + 3");
+					HostedSession.Click(d, "btnOK");
+				});
+				AttributesGrid.NewAttribute(host.FormsManager, "parcels");
+				ICVAttribute homes = parcels.Attributes["HOMES"];
+				Assert.NotNull(homes);
+				Assert.Equal(ecv_FieldType.Double, homes.DataType);
+
+				host.When<EditCalculatedAttribute>(d =>
+				{
+					SetText(d, "txtUnits", "homes");
+					HostedSession.Click(d, "btnOK");
+				});
+				AttributesGrid.EditAttribute(host.FormsManager, "HOMES", "parcels");
+				Assert.Equal("homes", parcels.Attributes["HOMES"].Units);
+
+				string sCopy = null;
+				host.When<EditCalculatedAttribute>(d =>
+				{
+					sCopy = HostedSession.Field<Control>(d, "txtName").Text;
+					HostedSession.Click(d, "btnOK");
+				});
+				AttributesGrid.DuplicateAttribute(host.FormsManager, "HOMES", "parcels");
+				Assert.NotEqual("HOMES", sCopy);
+				Assert.Equal(homes.FormulaString, parcels.Attributes[sCopy].FormulaString);
+
+				host.When<MessageBox>(m => HostedSession.Answer(m, DialogResult.Yes));
+				AttributesGrid.DeleteAttribute(analysis, sCopy, "parcels");
+				Assert.Null(parcels.Attributes[sCopy]);
+				Assert.NotNull(parcels.Attributes["HOMES"]);
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		[Fact]
+		public void FormulaEditorChecksAValidAndAnInvalidFormula()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				string sFormula = analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2").FormulaString;
+				List<string> valid = null, invalid = null;
+				string sReport = null;
+				host.When<FormulaEditor>(fe =>
+				{
+					ListView errors = HostedSession.Field<ListView>(fe, "lstErrors");
+					HostedSession.Field<ActiproSoftware.SyntaxEditor.SyntaxEditor>(fe, "Editor").Document.Text = "[Assumption:Rate] + 1";
+					HostedSession.Click(fe, "btnCheck");
+					valid = errors.Items.Cast<ListViewItem>().Select(i => i.Text).ToList();
+					HostedSession.Field<ActiproSoftware.SyntaxEditor.SyntaxEditor>(fe, "Editor").Document.Text = "[Assumption:Nowhere] + ";
+					host.When<MessageBox>(m => { sReport = m.Message; HostedSession.Answer(m, DialogResult.OK); });
+					HostedSession.Click(fe, "btnCheck");
+					invalid = errors.Items.Cast<ListViewItem>().Select(i => i.Text).ToList();
+					HostedSession.Click(fe, "btnCancel");
+					host.When<EditIndicator>(d => HostedSession.Click(d, "btnCancel"));
+				});
+				// The indicator's editor opens the formula editor at once.
+				IndicatorsGrid.EditIndicator(host.FormsManager, "Doubled", true);
+
+				Assert.Equal(new[] { CVResourceLoader.LoadString("msg_noerrorsfound") }, valid);
+				Assert.NotEmpty(invalid);
+				Assert.DoesNotContain(CVResourceLoader.LoadString("msg_noerrorsfound"), invalid);
+				Assert.Equal(CVResourceLoader.CreateString("msg_errorsfound", invalid.Count.ToString()), sReport);
+				// cancelled: the indicator keeps its formula
+				Assert.Equal(sFormula, analysis.Indicators["Doubled"].FormulaString);
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
+		/// The assumption dialog refuses an existing name, an empty name and a default outside the
+		/// range, telling the user and staying open; nothing is created.
+		/// </summary>
+		[Fact]
+		public void AssumptionDialogRefusesADuplicateNameAnEmptyNameAndABadRange()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				List<string> refusals = new List<string>();
+				bool bStillOpen = true;
+				host.When<EditAssumption>(d =>
+				{
+					foreach (string[] entry in new[] { new[] { "Rate", "5" }, new[] { " ", "5" }, new[] { "Other", "500" } })
+					{
+						SetText(d, "txtName", entry[0]);
+						SetText(d, "txtDefault", entry[1]);
+						host.When<MessageBox>(m => { refusals.Add(m.Message); HostedSession.Answer(m, DialogResult.OK); });
+						HostedSession.Click(d, "btnOK");
+						bStillOpen &= d.Visible && d.DialogResult == DialogResult.None;
+					}
+					HostedSession.Click(d, "btnCancel");
+				});
+				AssumptionsGrid.NewAssumption(host.FormsManager);
+
+				Assert.Equal(new[] {
+					CVResourceLoader.CreateString("msg_nameexists", "Rate"),
+					CVResourceLoader.LoadString("msg_entername"),
+					CVResourceLoader.LoadString("msg_badrange") }, refusals);
+				Assert.True(bStillOpen);
+				Assert.Equal(1, analysis.Assumptions.Count);
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
+		/// Deleting asks first: No keeps the component; an assumption others read lists them in the
+		/// question, and Yes removes it.
+		/// </summary>
+		[Fact]
+		public void DeleteAsksAndListsTheDependentsFirst()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+
+				host.When<MessageBox>(m => HostedSession.Answer(m, DialogResult.No));
+				IndicatorsGrid.DeleteIndicator(analysis, "Doubled");
+				Assert.True(analysis.Indicators.Contains("Doubled"));
+
+				string sDetails = null;
+				host.When<MessageBox>(m => { sDetails = m.Details; HostedSession.Answer(m, DialogResult.Yes); });
+				AssumptionsGrid.DeleteAssumption(analysis, "Rate");
+				Assert.Contains("Doubled", sDetails);
+				Assert.False(analysis.Assumptions.Contains("Rate"));
+				Assert.Empty(host.Unexpected);
+			}
+		}
+	}
+}

@@ -1,7 +1,7 @@
 Imports RenmeLix.Utility
 
 ''' <summary>
-''' About Scenario 360: the product name and the version of the installed extension.
+''' About box: the product name and the version of the installed extension.
 ''' </summary>
 Public Class AboutCV
     Inherits RenmeLix.BasicUI.CVBasicForm

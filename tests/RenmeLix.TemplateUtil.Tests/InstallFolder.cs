@@ -12,7 +12,7 @@ namespace RenmeLix.TemplateUtil.Tests
 	internal sealed class InstallFolder : IDisposable
 	{
 		private const string DataKey = @"SOFTWARE\RenmeLix";
-		private const string ProductKey = @"SOFTWARE\RenmeLix\Scenario 360";
+		private const string ProductKey = RenmeLix.Utility.CVInfo.S360RegProductKey;
 		private readonly object _oldData, _oldInstall, _oldTemplate;
 		public readonly string Path = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "TemplateUtilTests_" + Guid.NewGuid().ToString("N"));
 

@@ -204,6 +204,8 @@ namespace RenmeLix.Analysis
 		private void Map_ItemAdded(object Item)
 		{
 			ILayer layer = Item as ILayer;
+			if (Item is IDataLayer && _Analysis != null && (_Analysis.ActiveDocumentEvents & ecv_DocumentEvents.ItemAdded) != 0)
+				AddAnalysisLayer(Item);
 			if (layer != null)
 				_DrawingDirty.Add(ArcHelper.GetLayerId(layer));
 			// The copies the document adds to the other scenarios are not handed on again.
@@ -221,6 +223,30 @@ namespace RenmeLix.Analysis
 		}
 		[ThreadStatic]
 		private static bool _bForwarding;
+
+		/// <summary>
+		/// A layer or table new to the analysis gets a layer ID (LAYERID of its properties
+		/// extension; tables stay -1) and its analysis layer.
+		/// </summary>
+		private void AddAnalysisLayer(object Item)
+		{
+			ILayer layer = Item as ILayer;
+			int id = layer != null ? ArcHelper.GetLayerId(layer) : -1;
+			if ((layer == null || id >= 0) && _Analysis.Layers[Item] != null)
+				return;
+			if (layer != null && id < 0)
+			{
+				ILayerPropertiesExtension ext = ArcHelper.GetCVLayerExtension(layer);
+				if (ext == null)
+				{
+					ext = new LayerPropertiesExtension();
+					((ILayerExtensions)layer).AddExtension(ext);
+				}
+				ext.LayerID = id = _Analysis.Layers.GetAvailableLayerID();
+			}
+			ICVDatasetProps props = layer != null ? new CVDatasetProps(layer) : new CVDatasetProps((IStandaloneTable)Item);
+			_Analysis.Layers.NewLayerWrapper(ArcHelper.GetObjName(Item), id, props, ArcHelper.IsDataLayerDynamic(_Analysis, (IDataLayer)Item));
+		}
 
 		protected virtual void OnNameChanged(DataFrameRenamedEventArgs e)
 		{

@@ -1332,8 +1332,8 @@ namespace RenmeLix.AnalysisUI
 			{
 				if(aTmpLayer.SourceProps!=null)
 				{
-					if(aTmpLayer.SourceType==ecv_DatasetType.Unknown ||
-						aTmpLayer.SourceType==ecv_DatasetType.Unknown)
+					if(aTmpLayer.SourceType==ecv_DatasetType.FeatureClass ||
+						aTmpLayer.SourceType==ecv_DatasetType.TableClass)
 					{
 						if(aTmpLayer.SourceProps.WorkspaceProperties.Type!=ecv_WorkspaceType.SDE)
 						{
@@ -1593,8 +1593,8 @@ namespace RenmeLix.AnalysisUI
 				}
 			}
 			catch{}
-			if (attribute.Layer.SourceType==ecv_DatasetType.Unknown ||
-				attribute.Layer.SourceType==ecv_DatasetType.Unknown)
+			if (attribute.Layer.SourceType==ecv_DatasetType.FeatureClass ||
+				attribute.Layer.SourceType==ecv_DatasetType.TableClass)
 			{
 				return true;
 			}

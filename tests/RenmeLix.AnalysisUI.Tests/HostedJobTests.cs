@@ -144,10 +144,7 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
-		// Waits for 015/004: a layer that ArcHelper.NewLayer adds to a scenario map is not handed
-		// back to the analysis (nothing calls Layers.NewLayerWrapper on the map's ItemAdded), so
-		// Layers.NewLayer gives no layer and the attribute dialog has none to offer.
-		[Fact(Skip = "a new layer isn't registered in the analysis (015/004 gap)")]
+		[Fact]
 		public void AttributeIsCreatedEditedDuplicatedAndDeletedThroughTheGrid()
 		{
 			using (HostedSession host = new HostedSession())

@@ -95,6 +95,7 @@ namespace ESRI.ArcGIS.Carto
         private readonly List<IStandaloneTable> _tables = new List<IStandaloneTable>();
         private IEnvelope _extent;
         private int _delayEvents;
+        private DisplayTransformation _transform;
 
         public MapClass()
         {
@@ -176,6 +177,8 @@ namespace ESRI.ArcGIS.Carto
 
         private void Raise(object item)
         {
+            // With no extent set the view shows the full extent, which the new item may widen.
+            if (_extent == null && _transform != null) _transform.SetVisibleBounds(FullExtent, true);
             if (_delayEvents == 0 && ItemAdded != null) ItemAdded(item);
         }
 
@@ -233,7 +236,18 @@ namespace ESRI.ArcGIS.Carto
         public IEnvelope Extent
         {
             get { return _extent ?? FullExtent; }
-            set { _extent = value; }
+            set { _extent = value; if (_transform != null) _transform.SetVisibleBounds(Extent, true); }
+        }
+
+        /// <summary>The map's one display transformation; with no extent set it follows the full extent, unannounced.</summary>
+        internal DisplayTransformation Transformation
+        {
+            get
+            {
+                if (_transform == null) _transform = new DisplayTransformation(Extent, ExportFrame);
+                else if (_extent == null) _transform.SetVisibleBounds(FullExtent, false);
+                return _transform;
+            }
         }
 
         public tagRECT ExportFrame { get { return new tagRECT { left = 0, top = 0, right = 800, bottom = 600 }; } }
@@ -260,7 +274,7 @@ namespace ESRI.ArcGIS.Carto
     {
         private readonly MapClass _map;
         public ScreenDisplayClass(MapClass map) { _map = map; }
-        public IDisplayTransformation DisplayTransformation { get { return new DisplayTransformation(_map.Extent, _map.ExportFrame); } }
+        public IDisplayTransformation DisplayTransformation { get { return _map.Transformation; } }
         public void UpdateWindow() { _map.Refresh(); }
     }
 }
@@ -281,10 +295,19 @@ namespace ESRI.ArcGIS.Display
     }
 
     /// <summary>Linear transformation between a map extent and a pixel frame (y grows downwards).</summary>
-    public partial class DisplayTransformationClass : IDisplayTransformation
+    public partial class DisplayTransformationClass : IDisplayTransformation, ITransformEvents_Event
     {
-        private readonly IEnvelope _extent;
+        private IEnvelope _extent;
         private readonly tagRECT _frame;
+
+        public event ITransformEvents_VisibleBoundsUpdatedEventHandler VisibleBoundsUpdated;
+
+        /// <summary>The map's extent changed: the bounds follow it, VisibleBoundsUpdated is raised when announce is set.</summary>
+        internal void SetVisibleBounds(IEnvelope extent, bool announce)
+        {
+            _extent = extent;
+            if (announce && VisibleBoundsUpdated != null) VisibleBoundsUpdated(this, false);
+        }
 
         public DisplayTransformationClass(IEnvelope extent, tagRECT frame)
         {

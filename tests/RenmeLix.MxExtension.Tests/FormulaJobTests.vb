@@ -11,8 +11,9 @@ Imports RenmeLix.Analysis
 ''' by the extension, with polygon (zones, flood) and point (wells) layers and two scenarios: Base
 ''' and Growth (Rate 2 and 5).
 ''' The layers are added to the scenario map through the analysis (Layers.AddLayer, as Add Data
-''' does) but do not become analysis layers yet (nothing gives a new map layer its LAYERID and
-''' wrapper), so the spatial, aggregate and whole-layer jobs have no test here yet.
+''' does) and become analysis layers. The spatial operators, Sum and Area over a layer release
+''' their cursors with Marshal.ReleaseComObject, which refuses the stand-in's cursors, and the
+''' layers get no attribute wrappers for their fields, so those jobs have no test here yet.
 ''' </summary>
 Public Class FormulaJobTests
     Implements IDisposable
@@ -91,6 +92,18 @@ Public Class FormulaJobTests
         Assert.Equal("[ Assumption:Homes ] * 2", residents.FormulaString)
         Assert.Contains("Import Complete", seen(0))
         Assert.True(File.Exists(Path.Combine(_analysis.Path, "Reports", "CV1 Import Report.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub A_count_over_a_map_layer_counts_its_features_in_each_scenario()
+        ' the wells added through Layers.AddLayer are an analysis layer reached through each scenario's map
+        Dim ind As ICVIndicator = Nothing
+        Dim seen As List(Of String) = Answering(Sub() ind = _analysis.Indicators.NewIndicator("Wells", "", "", "", "Count([Layer:wells])"))
+        seen.AddRange(Answering(Sub() ind.Update(_base)))
+        seen.AddRange(Answering(Sub() ind.Update(_growth)))
+        Assert.True(seen.Count = 0, String.Join(Environment.NewLine, seen))
+        Assert.Equal(4.0, ind.GetValue(_base).AsNumber())
+        Assert.Equal(4.0, ind.GetValue(_growth).AsNumber())
     End Sub
 
     Private Shared Function AllControls(ByVal c As Control) As IEnumerable(Of Control)

@@ -3,7 +3,7 @@
 //   <FeatureLayer name visible definitionQuery> <DataSource factory workspace dataset/> <Renderer/> <Extension/>
 //   <GroupLayer name visible> layers </GroupLayer>, <Layer type name visible/> for other kinds (kept by name only).
 // Workspace paths inside the document's folder are stored relative to it, so an analysis folder can move.
-// Renderers and layer extensions are kept as data (ObjectData: their fields, written and read back as they are).
+// Renderers and layer extensions are kept as data (through the stand-in's XML serializer: their fields, written and read back as they are).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -19,6 +19,17 @@ namespace ArcMap
     internal static class MxdFile
     {
         private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+
+        // Renderers and layer extensions are kept as data through the stand-in's XML serializer.
+        private static XElement Serialized(object obj)
+        {
+            return XElement.Parse(new ESRI.ArcGIS.esriSystem.XMLSerializerClass().SaveToString(obj, null, null));
+        }
+
+        private static object Deserialized(XElement x)
+        {
+            return new ESRI.ArcGIS.esriSystem.XMLSerializerClass().LoadFromString(x.ToString(), null, null);
+        }
 
         public static void Save(HostDocument doc, string path)
         {
@@ -63,7 +74,7 @@ namespace ArcMap
                         new XAttribute("workspace", wsPath), new XAttribute("dataset", ds.Name)));
                 }
                 IGeoFeatureLayer geo = layer as IGeoFeatureLayer;
-                if (geo != null && geo.Renderer != null) x.Add(new XElement("Renderer", ObjectData.Write(geo.Renderer)));
+                if (geo != null && geo.Renderer != null) x.Add(new XElement("Renderer", Serialized(geo.Renderer)));
             }
             else x = new XElement("Layer", new XAttribute("type", layer.GetType().FullName));
             List<XAttribute> attrs = new List<XAttribute> { new XAttribute("name", layer.Name ?? ""), new XAttribute("visible", layer.Visible) };
@@ -71,7 +82,7 @@ namespace ArcMap
             x.ReplaceAttributes(attrs);
             ILayerExtensions exts = layer as ILayerExtensions;
             if (exts != null)
-                for (int i = 0; i < exts.ExtensionCount; i++) x.Add(new XElement("Extension", ObjectData.Write(exts.get_Extension(i))));
+                for (int i = 0; i < exts.ExtensionCount; i++) x.Add(new XElement("Extension", Serialized(exts.get_Extension(i))));
             return x;
         }
 
@@ -128,7 +139,7 @@ namespace ArcMap
                     }
                     fl.DefinitionExpression = (string)x.Attribute("definitionQuery") ?? "";
                     XElement r = x.Element("Renderer");
-                    if (r != null && r.HasElements) fl.Renderer = ObjectData.Read(r.Elements().First()) as IFeatureRenderer;
+                    if (r != null && r.HasElements) fl.Renderer = Deserialized(r.Elements().First()) as IFeatureRenderer;
                     layer = fl;
                     break;
                 case "Layer":
@@ -145,7 +156,7 @@ namespace ArcMap
             if (exts != null)
                 foreach (XElement e in x.Elements("Extension").Where(e => e.HasElements))
                 {
-                    object ext = ObjectData.Read(e.Elements().First());
+                    object ext = Deserialized(e.Elements().First());
                     if (ext != null) exts.AddExtension(ext);
                 }
             return layer;

@@ -17,11 +17,19 @@ Public Class AnimationPlayerForm
     Private _startDate As Integer
     Private _timeScopeAnalysis As RenmeLix.TimeScope.TimeScopeSettings
 
-    Friend Sub New()
+    Friend Sub New(ByVal analysis As RenmeLix.Analysis.ICVAnalysis)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
+        _analysis = analysis
+        _timeScopeAnalysis = CType(analysis.Tools(TimeScopeDecisionTool.ToolName), TimeScopeDecisionTool).Settings
+        _activeScenario = analysis.Scenarios(analysis.ActiveMapName)
+        _player = New AGAnimationUtilsClass
+        _playerEvents = CType(_player, IAnimationEvents_Event)
+        AddHandler _playerEvents.AfterFrame, AddressOf _playerEvents_AfterFrame
+        AddHandler _playerEvents.StateChanged, AddressOf _playerEvents_StateChanged
+        AddHandler _analysis.ComponentChanged, AddressOf _analysis_ComponentChanged
     End Sub
 
 #Region "Private Methods"
@@ -116,7 +124,7 @@ Public Class AnimationPlayerForm
         ' Every track is disabled first so that only this scenario's TimeScope tracks play. This
         ' loop must run before the loop below, which re-enables tracks by name.
         While index < agAnimationTracks.AGTracks.Count
-            track = agAnimationTracks.AGTracks.Element(index)
+            track = agAnimationTracks.AGTracks.get_Element(index)
             track.IsEnabled = False
             index = index + 1
         End While
@@ -227,6 +235,7 @@ Public Class AnimationPlayerForm
 
     Private Sub AnimationPlayerForm_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         StopAnimation()
+        RemoveHandler _analysis.ComponentChanged, AddressOf _analysis_ComponentChanged
     End Sub
 
     Private Sub AnimationPlayerForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

@@ -87,6 +87,33 @@ Partial Public Class SettingsWindow
     End Sub
 
     ''' <summary>
+    ''' Lists the analysis's layers: a TimeScope layer (image 2) with its dates, rate and ordering, and
+    ''' each other layer (image 1 dynamic, 0 static) unless reference layers are hidden. The item
+    ''' holding obj is selected.
+    ''' </summary>
+    Private Sub ListLayers(ByVal obj As Object)
+        Dim item As ListViewItem
+        lstLayers.Items.Clear()
+        For Each layer As ICVLayer In _TSA.Analysis.Layers
+            Dim tsLayer As TimeScopeLayer = Nothing
+            For Each oLayer As TimeScopeLayer In _TSA.Layers
+                If oLayer.ArcLayerID = layer.ArcLayerID Then tsLayer = oLayer
+            Next
+            If Not tsLayer Is Nothing Then
+                item = New ListViewItem(New String() {tsLayer.LayerName, tsLayer.StartDate.ToString, tsLayer.EndDate.ToString, tsLayer.RateDescription, tsLayer.OrderDescription}, 2)
+                item.Tag = tsLayer
+            ElseIf chkHideRefLayers.Checked Then
+                Continue For
+            Else
+                item = New ListViewItem(CType(layer, ICVAnalysisComponent).Name, If(layer.IsDynamic, 1, 0))
+                item.Tag = layer
+            End If
+            lstLayers.Items.Add(item)
+            item.Selected = item.Tag Is obj
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Matches by reference. Tags hold either a TimeScopeLayer or an ICVLayer, and the search
     ''' returns Nothing when no item holds that object.
     ''' </summary>

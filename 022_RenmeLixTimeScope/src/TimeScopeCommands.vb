@@ -338,7 +338,7 @@ Public Class TimeScopeDecisionTool
             _TSA.Dispose()
             _TSA = Nothing
         End If
-        _Status = ecv_DecisionToolStatus.ecv_dt_NotStarted
+        _Status = ecv_DecisionToolStatus.Disabled
     End Sub
 
     ''' <summary>
@@ -347,7 +347,7 @@ Public Class TimeScopeDecisionTool
     Public Function Start(ByVal analysis As RenmeLix.Analysis.ICVAnalysis, ByVal SecretNumber As Long) As Boolean Implements RenmeLix.Analysis.ICVDecisionTool.Start
         _Analysis = analysis
         _TSA = New TimeScopeSettings(_Analysis)
-        _Status = ecv_DecisionToolStatus.ecv_dt_StartedUsable
+        _Status = ecv_DecisionToolStatus.Enabled
         Return True
     End Function
 
@@ -356,36 +356,36 @@ Public Class TimeScopeDecisionTool
         Return Start(analysis, 0)
     End Function
 
-    Public ReadOnly Property CommandID() As String Implements RenmeLix.Analysis.ICVDecisionToolCommands.CommandID
+    Public ReadOnly Property CommandID() As String Implements RenmeLix.Analysis.ICVDecisionTool.CommandID
         Get
             ' Must equal TimeScopeSettingsCmd.ProgId.
             Return "RenmeLix.TimeScope.WizardCmd"
         End Get
     End Property
 
-    Public ReadOnly Property CommandCategory() As String Implements RenmeLix.Analysis.ICVDecisionToolCommands.CommandCategory
+    Public ReadOnly Property CommandCategory() As String Implements RenmeLix.Analysis.ICVDecisionTool.CommandCategory
         Get
             Return "CVPrediction"
         End Get
     End Property
 
-    Public ReadOnly Property RequiresLicense() As Boolean Implements RenmeLix.Analysis.ICVDecisionToolCommands.RequiresLicense
+    Public ReadOnly Property RequiresLicense() As Boolean Implements RenmeLix.Analysis.ICVDecisionTool.RequiresLicense
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property LicenseModule() As Integer Implements RenmeLix.Analysis.ICVDecisionToolCommands.LicenseModule
+    Public ReadOnly Property LicenseModule() As Integer Implements RenmeLix.Analysis.ICVDecisionTool.LicenseModule
         Get
             Return 0
         End Get
     End Property
 
-    Public Function VerifySecretNumber(ByVal iSecret As Long) As Boolean Implements RenmeLix.Analysis.ICVDecisionToolCommands.VerifySecretNumber
+    Public Function VerifySecretNumber(ByVal iSecret As Long) As Boolean Implements RenmeLix.Analysis.ICVDecisionTool.VerifySecretNumber
         Return True
     End Function
 
-    Public Function LoadFromTemplate(ByVal templateAnalysis As RenmeLix.Analysis.ICVAnalysis) As Boolean Implements RenmeLix.Analysis.ICVDecisionToolCommands.LoadFromTemplate
+    Public Function LoadFromTemplate(ByVal templateAnalysis As RenmeLix.Analysis.ICVAnalysis) As Boolean Implements RenmeLix.Analysis.ICVDecisionTool.LoadFromTemplate
         Return False
     End Function
 

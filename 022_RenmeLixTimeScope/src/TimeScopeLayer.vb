@@ -764,7 +764,7 @@ Public Class TimeScopeLayer
         If Not (settings.Item("EndYear") Is Nothing) Then EndDate = Convert.ToDouble(settings.Item("EndYear"))
         If Not (settings.Item("RateType") Is Nothing) Then RateType = DirectCast(settings.Item("RateType"), ecv_TSRateType)
         If Not (settings.Item("OrderType") Is Nothing) Then OrderType = DirectCast(settings.Item("OrderType"), ecv_TSOrderType)
-        If Not (settings.Item("Rate") Is Nothing) Then Rate = Convert.ToDouble(settings.Item("Rate"))
+        If Not (settings.Item("Rate") Is Nothing) Then Me.Rate = Convert.ToDouble(settings.Item("Rate"))
         If Not (settings.Item("OrderLayerID") Is Nothing) Then OrderLayerID = Convert.ToInt32(settings.Item("OrderLayerID"))
         If Not (settings.Item("OrderFieldName") Is Nothing) Then OrderFieldName = Convert.ToString(settings.Item("OrderFieldName"))
         If Not (settings.Item("InitialFeatures") Is Nothing) Then InitialFeatures = Convert.ToInt32(settings.Item("InitialFeatures"))

@@ -120,7 +120,7 @@ Public Class TimeScopeSettings
 
         If Assumption Is Nothing Then
             'Create an assumption and mark it as having no impact on the scenario
-            oAsmp = _Analysis.Assumptions.NewAssumption(TS_ASSUMPTION_NAME, ecv_RangeType.ecvRangeContinuous, _
+            oAsmp = _Analysis.Assumptions.NewAssumption(TS_ASSUMPTION_NAME, ecv_RangeType.Continuous, _
                                                             False, TS_CATEGORY, "Current Year for TimeScope Analysis", _Units)
 
             oAsmp.Decimals = 0
@@ -173,7 +173,7 @@ Public Class TimeScopeSettings
                 ' simple renderer can take the TS field.
                 oBuiltAttribute = layer.Attributes.GetByFieldName(TS_BUILT_NAME)
                 For iField = 0 To uvRend.FieldCount - 1
-                    If uvRend.Field(iField) = oBuiltAttribute.FieldName Then
+                    If uvRend.get_Field(iField) = oBuiltAttribute.FieldName Then
                         bCouldBeUs = True
                     End If
                 Next
@@ -274,16 +274,16 @@ Public Class TimeScopeSettings
             If oUvRend.FieldCount = 1 Then
                 ' A renderer on the TS field alone goes back to a simple renderer that uses the
                 ' built ("1") symbol and label.
-                If oUvRend.Field(0) = TS_BUILT_NAME Then
+                If oUvRend.get_Field(0) = TS_BUILT_NAME Then
                     oSimpRend = New SimpleRenderer
-                    oSimpRend.Symbol = oUvRend.Symbol("1")
-                    oSimpRend.Label = oUvRend.Label("1")
+                    oSimpRend.Symbol = oUvRend.get_Symbol("1")
+                    oSimpRend.Label = oUvRend.get_Label("1")
                     oGeoLayer.Renderer = oSimpRend
                 End If
             Else
                 iTS = -1
                 For iField = 0 To oUvRend.FieldCount - 1
-                    If oUvRend.Field(iField) = TS_BUILT_NAME Then
+                    If oUvRend.get_Field(iField) = TS_BUILT_NAME Then
                         iTS = iField
                     End If
                 Next
@@ -298,7 +298,7 @@ Public Class TimeScopeSettings
                     'Loop thru values and remove them if they have a 0 for build_date
                     'if they have a 1 fix them
                     For iValue = 0 To oUvRend.ValueCount - 1
-                        sValue = oUvRend.Value(iValue)
+                        sValue = oUvRend.get_Value(iValue)
                         ' Each unique value holds one comma-separated part per renderer field, in
                         ' field order.
                         aVals = Regex.Split(sValue, "[\s]*,[\s]*")
@@ -323,7 +323,7 @@ Public Class TimeScopeSettings
                                     End If
                                 End If
                             Next
-                            oUvRend.Value(iValue) = sValue
+                            oUvRend.set_Value(iValue, sValue)
                         End If
                     Next
 
@@ -338,7 +338,7 @@ Public Class TimeScopeSettings
                     iField = 0
                     Do While iField < oUvRend.FieldCount
                         If iField > iTS Then
-                            oUvRend.Field(iField - 1) = oUvRend.Field(iField)
+                            oUvRend.set_Field(iField - 1, oUvRend.get_Field(iField))
                         End If
                         iField += 1
                     Loop
@@ -404,7 +404,7 @@ Public Class TimeScopeSettings
 
             iField = 0
             Do While iField < oNewRend.FieldCount
-                If oNewRend.Field(iField) = FieldName Then
+                If oNewRend.get_Field(iField) = FieldName Then
                     bAlreadyHasTS = True
                 End If
                 iField += 1
@@ -417,22 +417,22 @@ Public Class TimeScopeSettings
 
                 iField = oNewRend.FieldCount
                 oNewRend.FieldCount += 1
-                oNewRend.Field(iField) = FieldName
+                oNewRend.set_Field(iField, FieldName)
 
                 ' The count is taken before the loop, so values added inside the loop are not
                 ' processed again.
                 iPrevVals = oNewRend.ValueCount
                 iPrevVal = 0
                 Do While iPrevVal < iPrevVals
-                    sPrevVal = oNewRend.Value(iPrevVal)
+                    sPrevVal = oNewRend.get_Value(iPrevVal)
                     ' Every existing class V is split into "V, 1" (built, user's symbol) and "V,
                     ' 0" (not yet built, invisible symbol). Example: "Residential" becomes
                     ' "Residential, 1" and "Residential, 0".
-                    oNewRend.Value(iPrevVal) = sPrevVal & ", 1"
+                    oNewRend.set_Value(iPrevVal, sPrevVal & ", 1")
                     ' AddValue's second argument is the heading. The label is copied from the
                     ' built value, so both classes show the user's label in the legend.
                     oNewRend.AddValue(sPrevVal & ", 0", "Not Yet Built", oNotYetBuiltSymbol)
-                    oNewRend.Label(sPrevVal & ", 0") = oNewRend.Label(sPrevVal & ", 1")
+                    oNewRend.set_Label(sPrevVal & ", 0", oNewRend.get_Label(sPrevVal & ", 1"))
                     iPrevVal += 1
                 Loop
 
@@ -506,11 +506,11 @@ Public Class TimeScopeSettings
         Dim ret As New UniqueValueRendererClass
         ret.UseDefaultSymbol = False
         ret.FieldCount = 1
-        ret.Field(0) = fieldName
+        ret.set_Field(0, fieldName)
         ret.AddValue("1", "", symbol)
-        ret.Label("1") = label
+        ret.set_Label("1", label)
         ret.AddValue("0", "", blankSymbol)
-        ret.Label("0") = "Not Yet Built"
+        ret.set_Label("0", "Not Yet Built")
         Return ret
     End Function
 
@@ -625,7 +625,7 @@ Public Class TimeScopeSettings
                 ' The execution condition is forced to ecvAlways while the formula is assigned,
                 ' then restored, so the attribute keeps its own setting.
                 oExecCond = DirectCast(oBuiltDate, ICVFormulaElement).FormulaConditions
-                DirectCast(oBuiltDate, ICVFormulaElement).FormulaConditions = ecv_FormulaExecutionCondition.ecvAlways
+                DirectCast(oBuiltDate, ICVFormulaElement).FormulaConditions = ecv_FormulaExecutionCondition.AlwaysExecute
                 oBuiltDate.FormulaString = sFormula
                 DirectCast(oBuiltDate, ICVFormulaElement).FormulaConditions = oExecCond
             End If
@@ -736,7 +736,7 @@ Public Class TimeScopeSettings
 
                     Case ecv_TSOrderType.PhasingAttr, ecv_TSOrderType.Ask, ecv_TSOrderType.Custom
                         arOrder.Add(ifb.OID)
-                        arValue.Add(ifb.Value(iIndex))
+                        arValue.Add(ifb.get_Value(iIndex))
 
                     Case ecv_TSOrderType.PhasingLayer
                         arOrder.Add(ifb.OID)
@@ -903,7 +903,7 @@ Public Class TimeScopeSettings
                         ' this scenario keep their old dates.
                         dDate = Convert.ToDouble(oBuiltDates(arOrder.IndexOf(ifb.OID)))
                         'Set the build date
-                        ifb.Value(iBuiltAttrInd) = Convert.ToSingle(dDate)
+                        ifb.set_Value(iBuiltAttrInd, Convert.ToSingle(dDate))
 
                         ifc.UpdateFeature(ifb)
                         ifb = ifc.NextFeature
@@ -942,9 +942,16 @@ Public Class TimeScopeSettings
         oTSScen.RemoveComponent(oBuiltDate, Nothing)   'Remove the source attribute from it
         ' Execution is narrowed to formulas referenced by others only for this schedule update,
         ' then put back to ecvAlways.
-        _Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecvOnlyWhenReferencedByOtherFormula
+        _Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Automatic
         _Analysis.Scheduler.Update(oTSScen)  'Run the schedule for the TS Built Attribute
-        _Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecvAlways
+        _Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.AlwaysExecute
+
+        ' The animation tracks the layer asks for are made, or taken away, with its build dates.
+        If layerSettings.GenerateAnimationRequested Then
+            layerSettings.GenerateAnimation()
+        ElseIf layerSettings.RemoveAnimationRequested Then
+            layerSettings.RemoveAnimationTracks()
+        End If
 
         Return True
     End Function
@@ -962,7 +969,7 @@ Public Class TimeScopeSettings
         Dim oField As IField
 
         Try
-            oField = layer.FeatureClass.Fields.Field(iField)
+            oField = layer.FeatureClass.Fields.get_Field(iField)
 
             iprop = DirectCast(shape, IProximityOperator)
 
@@ -981,7 +988,7 @@ Public Class TimeScopeSettings
             ' kept. A later one replaces it only if it is strictly closer. Null phase values are
             ' skipped.
             Do Until feat Is Nothing
-                oValue = feat.Value(iField)
+                oValue = feat.get_Value(iField)
                 If Not Convert.IsDBNull(oValue) Then
                     dprox = iprop.ReturnDistance(feat.Shape)
                     If oMin Is Nothing Then
@@ -1067,7 +1074,7 @@ Public Class TimeScopeSettings
         'First cheezy implementation, really slow though
         iprop = DirectCast(shape, IProximityOperator)
         For ict = 0 To coll.GeometryCount - 1
-            dprox = iprop.ReturnDistance(coll.Geometry(ict))
+            dprox = iprop.ReturnDistance(coll.get_Geometry(ict))
             If dprox < dmin Then
                 dmin = dprox
             End If
@@ -1092,7 +1099,7 @@ Public Class TimeScopeSettings
             'Step 2a: Check if the TS_BUILD_DATE field exists
             oBuiltAttr = oLayer.Attributes.GetByFieldName(TS_BUILD_NAME)
             If oBuiltAttr Is Nothing Then
-                oBuiltAttr = oLayer.Attributes.NewAttribute(TS_BUILD_NAME, ecv_FieldType.ecvFieldDouble, 4, 0, True)
+                oBuiltAttr = oLayer.Attributes.NewAttribute(TS_BUILD_NAME, ecv_FieldType.Double, 4, 0, True)
                 oBuiltAttr.Category = TS_CATEGORY
                 Analysis.RaiseComponentChanged(New ComponentEventArgs(oBuiltAttr))
             End If
@@ -1100,7 +1107,7 @@ Public Class TimeScopeSettings
             'Step 2b: Check if the TS_BUILT field exists
             otsAttr = oLayer.Attributes.GetByFieldName(TS_BUILT_NAME)
             If otsAttr Is Nothing Then
-                otsAttr = oLayer.Attributes.NewAttribute(TS_BUILT_NAME, ecv_FieldType.ecvFieldBoolean, 4, 1, True)
+                otsAttr = oLayer.Attributes.NewAttribute(TS_BUILT_NAME, ecv_FieldType.SmallInteger, 4, 1, True)
                 otsAttr.Category = TS_CATEGORY
                 Analysis.RaiseComponentChanged(New ComponentEventArgs(otsAttr))
             End If
@@ -1108,7 +1115,7 @@ Public Class TimeScopeSettings
             'Step 2c: Check if catorder field exists
             oCatAttr = oLayer.Attributes.GetByFieldName(TS_ORDER_NAME)
             If oCatAttr Is Nothing Then
-                oCatAttr = oLayer.Attributes.NewAttribute(TS_ORDER_NAME, ecv_FieldType.ecvFieldBoolean, 4, 0, True)
+                oCatAttr = oLayer.Attributes.NewAttribute(TS_ORDER_NAME, ecv_FieldType.SmallInteger, 4, 0, True)
                 oCatAttr.Category = TS_CATEGORY
                 Analysis.RaiseComponentChanged(New ComponentEventArgs(oCatAttr))
             End If
@@ -1271,7 +1278,7 @@ Public Class TimeScopeSettings
             Dim iCtr As Integer
 
             If tslayer.ReportChart Is Nothing Then
-                oChart = _Analysis.Charts.NewChart(tslayer.ReportIndicator, ecv_ChartType.ecvLineChart)
+                oChart = _Analysis.Charts.NewChart(tslayer.ReportIndicator, ecv_ChartType.Line)
                 tslayer.ReportChart = oChart
             Else
                 oChart = tslayer.ReportChart
@@ -1342,8 +1349,8 @@ Public Class TimeScopeSettings
                 ' Loop through Assumption values
                 For dDate = tslayer.StartDate To tslayer.EndDate Step tslayer.ReportInterval
                     oBuff = oTable.CreateRowBuffer
-                    oBuff.Value(isce) = oScen.Name              'add new row in table
-                    oBuff.Value(idbf) = dDate
+                    oBuff.set_Value(isce, oScen.Name)              'add new row in table
+                    oBuff.set_Value(idbf, dDate)
                     oCursor.InsertRow(oBuff)
                 Next
             Next
@@ -1386,7 +1393,7 @@ Public Class TimeScopeSettings
         If TypeOf aRen Is ISimpleRenderer Then
             oSymb = DirectCast(aRen, ISimpleRenderer).Symbol
         ElseIf TypeOf aRen Is IClassBreaksRenderer Then
-            oSymb = DirectCast(aRen, IClassBreaksRenderer).Symbol(0)
+            oSymb = DirectCast(aRen, IClassBreaksRenderer).get_Symbol(0)
         ElseIf TypeOf aRen Is IProportionalSymbolRenderer Then
             oSymb = DirectCast(aRen, IProportionalSymbolRenderer).MinSymbol
         Else
@@ -1400,14 +1407,14 @@ Public Class TimeScopeSettings
 
             ' Fallback symbol by geometry type. Other geometry types return Nothing.
             Select Case layer.GeometryType
-                Case ecv_GeometryType.ecvGeometryMultipoint, _
-                     ecv_GeometryType.ecvGeometryPoint
+                Case ecv_GeometryType.MultiPoint, _
+                     ecv_GeometryType.Point
                     oSymb = New SimpleMarkerSymbol()
                     DirectCast(oSymb, ISimpleMarkerSymbol).Color = clrgray
                     DirectCast(oSymb, ISimpleMarkerSymbol).Style = esriSimpleMarkerStyle.esriSMSCircle
                     DirectCast(oSymb, ISimpleMarkerSymbol).Size = 10
 
-                Case ecv_GeometryType.ecvGeometryPolygon
+                Case ecv_GeometryType.Polygon
                     Dim oOutline As ILineSymbol
                     oOutline = New SimpleLineSymbolClass
                     DirectCast(oOutline, ISimpleLineSymbol).Color = clrblack
@@ -1419,7 +1426,7 @@ Public Class TimeScopeSettings
                     DirectCast(oSymb, ISimpleFillSymbol).Style = esriSimpleFillStyle.esriSFSSolid
                     DirectCast(oSymb, ISimpleFillSymbol).Outline = oOutline
 
-                Case ecv_GeometryType.ecvGeometryPolyline
+                Case ecv_GeometryType.Polyline
                     oSymb = New SimpleLineSymbolClass()
                     DirectCast(oSymb, ISimpleLineSymbol).Color = clrgray
                     DirectCast(oSymb, ISimpleLineSymbol).Style = esriSimpleLineStyle.esriSLSSolid

@@ -142,6 +142,9 @@ namespace ArcMap
         {
             _extensions.Add(Editor);
             object self = this;
+            IExtension animation = new ESRI.ArcGIS.Animation.AnimationExtensionClass();
+            animation.Startup(ref self);
+            _extensions.Add(animation);
             foreach (Guid clsid in ComponentCategory.ClassesIn(IsScene ? SxExtension.CATID : MxExtension.CATID))
             {
                 Type t = ComClassFinder.FindType("{" + clsid + "}");

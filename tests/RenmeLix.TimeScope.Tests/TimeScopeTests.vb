@@ -1,0 +1,162 @@
+Imports System.Linq
+Imports System.Runtime.CompilerServices
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
+Imports RenmeLix.Analysis
+Imports RenmeLix.MxExtension.Tests
+Imports RenmeLix.TimeScope
+Imports RenmeLix.Utility
+
+''' <summary>
+''' TimeScope as ArcMap joins it: the tool installed in the DecisionTools folder, its commands on the
+''' Tools menu, the settings window and the layer wizard driven by their buttons, on the parcels (A, B)
+''' made dynamic in the scenarios Base and Plan.
+''' </summary>
+Public Class TimeScopeTests
+
+    Private Shared Function StartHost() As HostSession
+        RuntimeHelpers.RunClassConstructor(GetType(HostSession).TypeHandle)
+        File.Copy(GetType(TimeScopeDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.TimeScope.dll"), True)
+        Return New HostSession()
+    End Function
+
+    ''' <summary>The build date each parcel got in the scenario, by its label.</summary>
+    Private Shared Function BuildDates(ByVal analysis As ICVAnalysis, ByVal sScenario As String) As Dictionary(Of String, Double)
+        Dim fc As IFeatureClass = CType(analysis.Layers("parcels").GetArcLayer(sScenario), IFeatureLayer).FeatureClass
+        Dim dates As New Dictionary(Of String, Double)
+        Dim cursor As IFeatureCursor = fc.Search(New QueryFilterClass With {.WhereClause = AnalysisWorkspace.GetScenarioDefinition(sScenario)}, False)
+        Dim f As IFeature = cursor.NextFeature
+        Do Until f Is Nothing
+            dates(CStr(f.get_Value(fc.FindField("LABEL")))) = Convert.ToDouble(f.get_Value(fc.FindField("TS_BUILD_DATE")))
+            f = cursor.NextFeature
+        Loop
+        Return dates
+    End Function
+
+    ''' <summary>Fills the layer wizard as a user would: years, a linear rate of one feature a year, the LABEL order, run now.</summary>
+    Private Shared Sub FillWizard(ByVal w As TSLayerWizard, ByVal bAnimation As Boolean)
+        w.txtStart.Text = "2020"
+        w.txtEnd.Text = "2022"
+        w.cboRateType.SelectedIndex = 1
+        w.txtRate.Text = "1"
+        w.cboOrderType.SelectedIndex = 1
+        w.cboOrderField.SelectedItem = w.cboOrderField.Items.Cast(Of ObjectComboItem).First(Function(i) i.ToString = "LABEL")
+        w.chkAnimation.Checked = bAnimation
+        w.chkRunNow.Checked = True
+        w.btnOK.PerformClick()
+    End Sub
+
+    ''' <summary>Opens the settings window from its command, edits the parcels in the layer wizard, and closes it.</summary>
+    Private Shared Function EditParcels(ByVal host As HostSession, ByVal fill As Action(Of TSLayerWizard)) As ModalAnswers
+        Return ModalAnswers.Run(AddressOf host.Command(Of TimeScopeSettingsCmd)().OnClick,
+            Function(f As Form)
+                If TypeOf f Is SettingsWindow Then
+                    Dim sw As SettingsWindow = CType(f, SettingsWindow)
+                    sw.lstLayers.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "parcels").Selected = True
+                    ' Clicked once the answer returns, so that the wizard it opens is answered in turn.
+                    sw.BeginInvoke(New MethodInvoker(Sub()
+                                                         sw.btnEditLayer.PerformClick()
+                                                         sw.btnClose.PerformClick()
+                                                     End Sub))
+                    Return True
+                ElseIf TypeOf f Is TSLayerWizard Then
+                    fill(CType(f, TSLayerWizard))
+                    Return True
+                End If
+                Return False
+            End Function)
+    End Function
+
+    <Fact>
+    Public Sub A_layer_set_up_in_the_wizard_gets_build_dates_in_every_scenario_kept_with_the_analysis()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim answers As ModalAnswers = EditParcels(host, Sub(w) FillWizard(w, False))
+            Assert.True(answers.Has("SettingsWindow") AndAlso answers.Has("TSLayerWizard"), String.Join(Environment.NewLine, answers.Seen))
+
+            ' One feature a year from 2020 in LABEL order: A is built in 2021, B in 2022.
+            For Each sScenario As String In {"Base", "Plan"}
+                Dim dates As Dictionary(Of String, Double) = BuildDates(analysis, sScenario)
+                Assert.Equal(2021.0, dates("A"))
+                Assert.Equal(2022.0, dates("B"))
+            Next
+            Dim tool As TimeScopeDecisionTool = CType(analysis.Tools(TimeScopeDecisionTool.ToolName), TimeScopeDecisionTool)
+            Assert.NotNull(tool.Settings.Assumption)
+            Assert.Contains("TS_BUILD_DATE", analysis.Layers("parcels").Attributes.GetByFieldName("TS_BUILT").FormulaString)
+
+            ' Saved with the analysis and loaded into the tool of the next session.
+            Dim settings As New Hashtable
+            tool.Save(settings)
+            Dim loaded As New TimeScopeDecisionTool
+            loaded.Start(analysis, True)
+            loaded.Load(settings)
+            Dim layer As TimeScopeLayer = loaded.Settings.Layers.Cast(Of TimeScopeLayer).Single()
+            Assert.Equal("parcels", layer.LayerName)
+            Assert.Equal(ecv_TSRateType.Linear, layer.RateType)
+            Assert.Equal(ecv_TSOrderType.PhasingAttr, layer.OrderType)
+            Assert.Equal("LABEL", layer.OrderFieldName)
+            Assert.Equal(2022.0, layer.EndDate)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Each_scenario_builds_at_its_own_rate_and_a_rate_past_the_end_leaves_features_unbuilt()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim tool As TimeScopeDecisionTool = CType(analysis.Tools(TimeScopeDecisionTool.ToolName), TimeScopeDecisionTool)
+            Dim layer As New TimeScopeLayer(tool.Settings) With {.ArcLayerID = analysis.Layers("parcels").ArcLayerID, .StartDate = 2020, .EndDate = 2022,
+                .RateType = ecv_TSRateType.Exponential, .OrderType = ecv_TSOrderType.PhasingAttr, .OrderFieldName = "LABEL", .RatePerScenario = True}
+            tool.Settings.Layers.Add(layer)
+            ' Base: ten existing buildings growing 10% a year give one more in 2021 and one in 2022.
+            layer.SetRate(analysis.Scenarios("Base"), New TimeScopeRate With {.ExpRate = 10, .ExistingFeatures = 10})
+            ' Plan: 5% a year on ten is half a building a year: none built by 2022, both dated after the end.
+            layer.SetRate(analysis.Scenarios("Plan"), New TimeScopeRate With {.ExpRate = 5, .ExistingFeatures = 10})
+            Assert.True(tool.Settings.RunLayer(layer), tool.Settings.ErrorMessage)
+
+            Dim base As Dictionary(Of String, Double) = BuildDates(analysis, "Base")
+            Assert.Equal(2021.0, base("A"))
+            Assert.Equal(2022.0, base("B"))
+            Dim plan As Dictionary(Of String, Double) = BuildDates(analysis, "Plan")
+            Assert.Equal({2023.0, 2023.0}, plan.Values.ToArray())
+
+            ' A phasing field that isn't there stops the run with its message.
+            layer.OrderFieldName = "PHASE"
+            Assert.False(tool.Settings.RunLayer(layer))
+            Assert.Contains("PHASE", tool.Settings.ErrorMessage)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub The_animation_player_plays_the_tracks_of_a_layer_run_with_animation()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim player As TimeScopeAnimationPlayerCmd = host.Command(Of TimeScopeAnimationPlayerCmd)()
+            Assert.False(player.Enabled)
+            EditParcels(host, Sub(w) FillWizard(w, True))
+            Assert.True(player.Enabled, player.Message)
+
+            Dim queries As New List(Of String)
+            Dim planLayer As IFeatureLayerDefinition2 = CType(analysis.Layers("parcels").GetArcLayer(analysis.ActiveMapName), IFeatureLayerDefinition2)
+            Dim sOwnQuery As String = planLayer.DefinitionExpression
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf player.OnClick,
+                Function(f As Form)
+                    Dim form As AnimationPlayerForm = TryCast(f, AnimationPlayerForm)
+                    If form Is Nothing Then Return False
+                    form.btnPlay.PerformClick()
+                    Dim until As DateTime = DateTime.Now.AddSeconds(10)
+                    Do While form.lblCurrentDate.Text <> "2022" AndAlso DateTime.Now < until
+                        Application.DoEvents()
+                        If Not queries.Contains(planLayer.DefinitionExpression) Then queries.Add(planLayer.DefinitionExpression)
+                    Loop
+                    form.btnStop.PerformClick()
+                    form.Close()
+                    Return True
+                End Function)
+            Assert.True(answers.Has("AnimationPlayerForm"), String.Join(Environment.NewLine, answers.Seen))
+            ' Each frame shows the features built by its year; stopping puts the layer's own query back.
+            Assert.Contains(queries, Function(q) q.Contains("TS_BUILD_DATE <= 2021"))
+            Assert.Equal(sOwnQuery, planLayer.DefinitionExpression)
+        End Using
+    End Sub
+End Class

@@ -131,6 +131,13 @@ Public Class TimeScopeTests
     Public Sub The_animation_player_plays_the_tracks_of_a_layer_run_with_animation()
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            ' Both commands of the tool are placed on the Tools menu.
+            Dim strip As New ToolStrip
+            host.App.Bars.AddItems(CType(host.App.Bars.Find(RenmeLix.MxExtension.CVToolsMenu.ProgId, False, False), ArcMap.BarItem).Definition, strip.Items, False, 0)
+            Dim captions As List(Of String) = strip.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToList()
+            Assert.Contains(New TimeScopeSettingsCmd().Caption, captions)
+            Assert.Contains(New TimeScopeAnimationPlayerCmd().Caption, captions)
+
             Dim player As TimeScopeAnimationPlayerCmd = host.Command(Of TimeScopeAnimationPlayerCmd)()
             Assert.False(player.Enabled)
             EditParcels(host, Sub(w) FillWizard(w, True))
@@ -145,7 +152,7 @@ Public Class TimeScopeTests
                     If form Is Nothing Then Return False
                     form.btnPlay.PerformClick()
                     Dim until As DateTime = DateTime.Now.AddSeconds(10)
-                    Do While form.lblCurrentDate.Text <> "2022" AndAlso DateTime.Now < until
+                    Do While form.lblCurrentDate.Text <> form.lblEndDate.Text AndAlso DateTime.Now < until
                         Application.DoEvents()
                         If Not queries.Contains(planLayer.DefinitionExpression) Then queries.Add(planLayer.DefinitionExpression)
                     Loop

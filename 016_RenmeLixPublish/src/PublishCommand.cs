@@ -21,6 +21,10 @@ using RenmeLix.Utility;
 
 using ICSharpCode.SharpZipLib;
 using ICSharpCode.SharpZipLib.Zip;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
 
 namespace RenmeLix.Publish
 {
@@ -134,7 +138,7 @@ namespace RenmeLix.Publish
 			RenmeLix.Analysis.ecv_DocumentEvents events = analysis.ActiveDocumentEvents;
 			// Switch analysis events off so changing layer schemas doesn't trigger the analysis's
 			// own handlers. The previous setting is restored at the end.
-			analysis.ActiveDocumentEvents = RenmeLix.Analysis.ecv_DocumentEvents.ecvNoEvents;
+			analysis.ActiveDocumentEvents = RenmeLix.Analysis.ecv_DocumentEvents.None;
 
 			//
 			// Process all the dynamic layers in the analysis
@@ -186,7 +190,7 @@ namespace RenmeLix.Publish
 		private void AddClassExtension(ICVAnalysis analysis)
 		{
 			RenmeLix.Analysis.ecv_DocumentEvents events = analysis.ActiveDocumentEvents;
-			analysis.ActiveDocumentEvents = RenmeLix.Analysis.ecv_DocumentEvents.ecvNoEvents;
+			analysis.ActiveDocumentEvents = RenmeLix.Analysis.ecv_DocumentEvents.None;
 
 			// Set the UID once, so that we don't have to create it for
             // every objectclass/feature class
@@ -244,7 +248,7 @@ namespace RenmeLix.Publish
 			PublishTool publishTool = PublishTool.GetPublishTool(analysis);
 
 			// Early out if it's the wrong status.
-			if (publishTool == null || publishTool.Status != ecv_DecisionToolStatus.ecvCV_ToolAvailable)
+			if (publishTool == null || publishTool.Status != ecv_DecisionToolStatus.Enabled)
 			{
 				MessageBox.Show(AppWindow, "The Analysis Publisher tool is not available.", "Publish Analysis");
 				return;
@@ -615,11 +619,11 @@ namespace RenmeLix.Publish
                 {
                     // The tool is looked up by its fixed GUID in the active analysis.
                     ICVDecisionTool publishTool = app.ActiveAnalysis.Tools[new Guid("CF4CDDFD-7A0B-4C04-91B5-1070289B02C2")];
-                    if (publishTool == null || publishTool.Status == ecv_DecisionToolStatus.ecvCV_ToolUnavailable)
+                    if (publishTool == null || publishTool.Status == ecv_DecisionToolStatus.Disabled)
                     {
                         _sMessage = "Analysis Publisher is unavailable.";
                     }
-                    else if (publishTool.Status == ecv_DecisionToolStatus.ecvCV_ToolNotLicensed)
+                    else if (publishTool.Status == ecv_DecisionToolStatus.InvalidLicense)
                     {
                         _sMessage = "Analysis Publisher is unavailable - invalid license.";
                     }

@@ -16,6 +16,8 @@ using ESRI.ArcGIS.Display;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Publish
 {
@@ -77,7 +79,7 @@ namespace RenmeLix.Publish
 					// Unlicensed or unavailable tools disable it.
 					PublishTool publishTool = PublishTool.GetPublishTool(app.ActiveAnalysis);
 
-					if (publishTool != null && publishTool.Status == RenmeLix.Analysis.ecv_DecisionToolStatus.ecvCV_ToolAvailable)
+					if (publishTool != null && publishTool.Status == RenmeLix.Analysis.ecv_DecisionToolStatus.Enabled)
 					{
 						return true;
 					}

@@ -61,7 +61,7 @@ namespace RenmeLix.Publish
 			_exportedWebshots = new List< string >();
 			_exportAllReports = true;
 			_exportReports = true;
-			_status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_IDLE;
+			_status = ecv_DecisionToolStatus.Disabled;
 		}
 
 		#region Public Properties
@@ -101,7 +101,7 @@ namespace RenmeLix.Publish
 		public bool Start(RenmeLix.Analysis.ICVAnalysis analysis, long SecretNumber)
 		{
 			_analysis = analysis;
-			_status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_RUNNING;
+			_status = ecv_DecisionToolStatus.Enabled;
 			return true;	
 		}
 		/// <summary>
@@ -116,7 +116,7 @@ namespace RenmeLix.Publish
 			}
 			else
 			{
-				_status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_EXPIREDLIC;
+				_status = ecv_DecisionToolStatus.InvalidLicense;
 				return false;
 			}
 		}
@@ -159,7 +159,7 @@ namespace RenmeLix.Publish
 		}
 		public void Shutdown()
 		{
-			_status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_IDLE;
+			_status = ecv_DecisionToolStatus.Disabled;
 		}
 
 		#endregion

@@ -142,6 +142,10 @@ namespace ArcMap
         {
             _extensions.Add(Editor);
             object self = this;
+            // ArcGIS's own Publisher extension (not in the MxExtension category the parts register in).
+            IExtension publisher = new ESRI.ArcGIS.PublisherUI.PublisherClass();
+            publisher.Startup(ref self);
+            _extensions.Add(publisher);
             foreach (Guid clsid in ComponentCategory.ClassesIn(IsScene ? SxExtension.CATID : MxExtension.CATID))
             {
                 Type t = ComClassFinder.FindType("{" + clsid + "}");

@@ -475,6 +475,7 @@ namespace RenmeLix.Publish
                     analysisWriter.LoadXML(Path.Combine(destParentFolder, "pmf\\CVAnalysisInfo.xml"));
                     // Passing null clears the reports node before the chosen reports are copied.
                     analysisWriter.UpdateXMLReportsNode(null);
+                    analysisWriter.WriteXML(Path.Combine(destParentFolder, "pmf\\CVAnalysisInfo.xml"));
 
                     foreach (string report in tool.ExportedReports)
                     {

@@ -20,6 +20,7 @@ namespace RenmeLix.Publish
 				_publisher.ExportReports = false;
 				return;
 			}
+			_publisher.ExportReports = true;
 			if (rdoAllReports.Checked)
 			{
 				_publisher.ExportAllReports = true;

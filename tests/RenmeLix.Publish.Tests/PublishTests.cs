@@ -79,10 +79,8 @@ namespace RenmeLix.Publish.Tests
 		/// <summary>Clicks Publish Analysis and answers its file dialog with the .psc; the windows seen come back.</summary>
 		private List<string> Publish(string psc)
 		{
-			// ArcMap asks a command whether it is enabled before it is clicked.
-			PublishCommand publish = _host.Command<PublishCommand>();
-			Assert.True(publish.Enabled);
-			return ModalAnswers.Run(publish.OnClick, f =>
+			// ArcMap's click asks the command whether it is enabled first.
+			return ModalAnswers.Run(() => Assert.True(_host.App.Bars.FindCommand(PublishCommand.ProgId, true).Click()), f =>
 			{
 				if (f.GetType().Name != "DialogForm") return false;
 				ComboBox name = f.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.Text.EndsWith(".psc"));
@@ -95,7 +93,7 @@ namespace RenmeLix.Publish.Tests
 		/// <summary>Publish Settings: the dialog is answered by the given choice and OK.</summary>
 		private void Settings(string choice, params string[] ticked)
 		{
-			ModalAnswers.Run(_host.Command<PublishSettingsCommand>().OnClick, f =>
+			ModalAnswers.Run(() => Assert.True(_host.App.Bars.FindCommand(PublishSettingsCommand.ProgId, true).Click()), f =>
 			{
 				if (!(f is PublishSettingsDialog)) return false;
 				((RadioButton)f.Controls.Find(choice, true).Single()).Checked = true;
@@ -104,6 +102,13 @@ namespace RenmeLix.Publish.Tests
 				((Button)f.Controls.Find("btnOK", true).Single()).PerformClick();
 				return true;
 			});
+		}
+
+		private List<string> Captions(string bar)
+		{
+			ToolStrip strip = new ToolStrip();
+			_host.App.Bars.AddItems(((ArcMap.BarItem)_host.App.Bars.Find(bar, false, false)).Definition, strip.Items, false, 0);
+			return strip.Items.Cast<ToolStripItem>().Select(i => i.Text).ToList();
 		}
 
 		private static List<string> Entries(string psc)
@@ -115,6 +120,9 @@ namespace RenmeLix.Publish.Tests
 		[Fact]
 		public void Published_analysis_opens_in_the_viewer_with_its_scenarios_layers_and_reports()
 		{
+			// The tool's category puts both commands on the Present menu and toolbar.
+			foreach (string bar in new[] { RenmeLix.MxExtension.CVPresentMenu.ProgId, RenmeLix.MxExtension.CVPresentToolbar.ProgId })
+				Assert.Empty(new[] { "Publish Analysis", "Publish Settings..." }.Except(Captions(bar)));
 			PublishCommand publish = _host.Command<PublishCommand>();
 			// Refused without a licence.
 			Assert.Equal(ecv_DecisionToolStatus.InvalidLicense, _tool.Status);

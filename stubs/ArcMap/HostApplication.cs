@@ -142,9 +142,12 @@ namespace ArcMap
         {
             _extensions.Add(Editor);
             object self = this;
-            IExtension animation = new ESRI.ArcGIS.Animation.AnimationExtensionClass();
-            animation.Startup(ref self);
-            _extensions.Add(animation);
+            // ArcGIS's own extensions (not in the MxExtension category the parts register in).
+            foreach (IExtension own in new IExtension[] { new ESRI.ArcGIS.Animation.AnimationExtensionClass(), new ESRI.ArcGIS.PublisherUI.PublisherClass() })
+            {
+                own.Startup(ref self);
+                _extensions.Add(own);
+            }
             foreach (Guid clsid in ComponentCategory.ClassesIn(IsScene ? SxExtension.CATID : MxExtension.CATID))
             {
                 Type t = ComClassFinder.FindType("{" + clsid + "}");

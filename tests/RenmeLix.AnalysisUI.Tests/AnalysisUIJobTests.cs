@@ -60,17 +60,20 @@ namespace RenmeLix.AnalysisUI.Tests
 			string[] pages = new string[4];
 			wizard.Shown += delegate
 			{
+				// driven by the wizard's own buttons, and by Return on the last page
 				Wizard steps = Find<Wizard>(wizard);
+				Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
 				pages[0] = steps.SelectedPage.Name;
-				steps.PerformNextButtonClick();			// method -> properties
+				next.PerformClick();			// method -> properties
 				pages[1] = steps.SelectedPage.Name;
 				FindByName(wizard, "txtW3AnalysisDescript").Text = "A test analysis";
-				steps.PerformNextButtonClick();			// properties -> base scenario
+				next.PerformClick();			// properties -> base scenario
 				pages[2] = steps.SelectedPage.Name;
 				FindByName(wizard, "txtW4BaseDescript").Text = "Today";
-				steps.PerformNextButtonClick();			// -> finish
+				next.PerformClick();			// -> finish
 				pages[3] = steps.SelectedPage.Name;
-				steps.PerformFinishButtonClick();
+				wizard.AcceptButton.PerformClick();	// Return (Finish is hidden here)
+				if (wizard.DialogResult != DialogResult.OK) wizard.Close();
 			};
 			try
 			{

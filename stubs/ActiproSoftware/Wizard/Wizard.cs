@@ -126,12 +126,12 @@ namespace ActiproSoftware.Wizard
         public bool NextButtonTabStop { get => _next.TabStop; set => _next.TabStop = value; }
         public bool HelpButtonAlignLeft { get => _helpAlignLeft; set { _helpAlignLeft = value; PerformLayout(); } }
 
-        /// <summary>Enabled state of the Next button now showing (the page's setting applies again on the next page change).</summary>
+        /// <summary>Enabled state of the Next button; it holds on later pages until a page's own setting is set after it.</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public bool NextButtonEnabled { get => _next.Enabled; set => _next.Enabled = value; }
+        public bool NextButtonEnabled { get => _next.Enabled; set => _next.Enabled = Set(WizardButtonType.Next, value); }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public bool FinishButtonEnabled { get => _finish.Enabled; set => _finish.Enabled = value; }
+        public bool FinishButtonEnabled { get => _finish.Enabled; set => _finish.Enabled = Set(WizardButtonType.Finish, value); }
 
         public WizardAcceptButtonDefault FormAcceptButton { get => _formAccept; set { _formAccept = value; ApplyFormButtons(); } }
         public WizardCancelButtonDefault FormCancelButton { get => _formCancel; set { _formCancel = value; ApplyFormButtons(); } }
@@ -146,6 +146,7 @@ namespace ActiproSoftware.Wizard
             if (e.Cancel || page != _selected) return;
             int i = Pages.IndexOf(page);
             if (i + 1 < Pages.Count) SelectedPage = Pages[i + 1];
+            else if (page != null && !page.FinishButtonVisible) PerformFinishButtonClick();
         }
 
         /// <summary>Back: the page's and the wizard's BackButtonClick, then the page before unless cancelled.</summary>
@@ -210,16 +211,18 @@ namespace ActiproSoftware.Wizard
             _next.Visible = p == null || p.NextButtonVisible;
             _finish.Visible = p == null || p.FinishButtonVisible;
             _help.Visible = p != null && p.HelpButtonVisible;
-            _back.Enabled = Resolve(p?.BackButtonEnabled, i > 0);
-            _next.Enabled = Resolve(p?.NextButtonEnabled, i >= 0 && !last);
-            _finish.Enabled = Resolve(p?.FinishButtonEnabled, last);
-            _cancel.Enabled = Resolve(p?.CancelButtonEnabled, true);
-            _help.Enabled = Resolve(p?.HelpButtonEnabled, true);
+            _back.Enabled = Resolve(p, WizardButtonType.Back, p?.BackButtonEnabled, i > 0);
+            _next.Enabled = Resolve(p, WizardButtonType.Next, p?.NextButtonEnabled, i >= 0 && !last);
+            _finish.Enabled = Resolve(p, WizardButtonType.Finish, p?.FinishButtonEnabled, last);
+            _cancel.Enabled = Resolve(p, WizardButtonType.Cancel, p?.CancelButtonEnabled, true);
+            _help.Enabled = Resolve(p, WizardButtonType.Help, p?.HelpButtonEnabled, true);
             PerformLayout();
         }
 
-        private static bool Resolve(WizardButtonEnabledDefault? setting, bool byStructure)
+        private bool Resolve(WizardPage p, WizardButtonType button, WizardButtonEnabledDefault? setting, bool byStructure)
         {
+            int b = (int)button;
+            if (_setAt[b] > (p?.SetAt[b] ?? 0)) return _set[b];
             if (setting == WizardButtonEnabledDefault.True) return true;
             if (setting == WizardButtonEnabledDefault.False) return false;
             return byStructure;
@@ -288,6 +291,19 @@ namespace ActiproSoftware.Wizard
             var descRect = new RectangleF(_descriptionOffset, 28, Math.Max(0, textRight - _descriptionOffset), HeaderHeight - 30);
             using (var description = new SolidBrush(_descriptionColor))
                 g.DrawString(_selected.PageDescription, Font, description, descRect);
+        }
+
+        // What the code set last decides a button: the wizard's own setting, or the page's set after it.
+        private readonly bool[] _set = new bool[5];
+        private readonly int[] _setAt = new int[5];
+        private static int _settings;
+
+        internal static int Stamp() => ++_settings;
+
+        private bool Set(WizardButtonType button, bool value)
+        {
+            _setAt[(int)button] = Stamp();
+            return _set[(int)button] = value;
         }
     }
 

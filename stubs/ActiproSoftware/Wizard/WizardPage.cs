@@ -28,11 +28,11 @@ namespace ActiproSoftware.Wizard
         /// <summary>Text shown in the form's title bar while this page is selected.</summary>
         public string PageTitleBarText { get => _titleBarText; set { _titleBarText = value ?? ""; Changed(); } }
 
-        public WizardButtonEnabledDefault BackButtonEnabled { get => _back; set { _back = value; Changed(); } }
-        public WizardButtonEnabledDefault NextButtonEnabled { get => _next; set { _next = value; Changed(); } }
-        public WizardButtonEnabledDefault FinishButtonEnabled { get => _finish; set { _finish = value; Changed(); } }
-        public WizardButtonEnabledDefault CancelButtonEnabled { get => _cancel; set { _cancel = value; Changed(); } }
-        public WizardButtonEnabledDefault HelpButtonEnabled { get => _help; set { _help = value; Changed(); } }
+        public WizardButtonEnabledDefault BackButtonEnabled { get => _back; set { _back = value; Changed(WizardButtonType.Back); } }
+        public WizardButtonEnabledDefault NextButtonEnabled { get => _next; set { _next = value; Changed(WizardButtonType.Next); } }
+        public WizardButtonEnabledDefault FinishButtonEnabled { get => _finish; set { _finish = value; Changed(WizardButtonType.Finish); } }
+        public WizardButtonEnabledDefault CancelButtonEnabled { get => _cancel; set { _cancel = value; Changed(WizardButtonType.Cancel); } }
+        public WizardButtonEnabledDefault HelpButtonEnabled { get => _help; set { _help = value; Changed(WizardButtonType.Help); } }
 
         public bool BackButtonVisible { get => _backVisible; set { _backVisible = value; Changed(); } }
         public bool NextButtonVisible { get => _nextVisible; set { _nextVisible = value; Changed(); } }
@@ -48,5 +48,14 @@ namespace ActiproSoftware.Wizard
         internal void RaiseNextButtonClick(WizardPageCancelEventArgs e) => NextButtonClick?.Invoke(this, e);
         internal void RaiseBackButtonClick(WizardPageCancelEventArgs e) => BackButtonClick?.Invoke(this, e);
         internal void RaiseFinishButtonClick(EventArgs e) => FinishButtonClick?.Invoke(this, e);
+
+        /// <summary>When each button's enabled setting was last set, in the order of the wizard's own settings.</summary>
+        internal readonly int[] SetAt = new int[5];
+
+        private void Changed(WizardButtonType button)
+        {
+            SetAt[(int)button] = Wizard.Stamp();
+            Changed();
+        }
     }
 }

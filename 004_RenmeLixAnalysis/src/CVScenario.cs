@@ -227,12 +227,14 @@ namespace RenmeLix.Analysis
 		private void Map_ItemAdded(object Item)
 		{
 			ILayer layer = Item as ILayer;
-			if (Item is IDataLayer && _Analysis != null && (_Analysis.ActiveDocumentEvents & ecv_DocumentEvents.ItemAdded) != 0)
+			// While the program switches the document events off (its own copies between the maps), nothing is taken in or handed on.
+			bool bEvents = _Analysis != null && (_Analysis.ActiveDocumentEvents & ecv_DocumentEvents.ItemAdded) != 0;
+			if (Item is IDataLayer && bEvents)
 				AddAnalysisLayer(Item);
 			if (layer != null)
 				_DrawingDirty.Add(ArcHelper.GetLayerId(layer));
 			// The copies the document adds to the other scenarios are not handed on again.
-			if (_bForwarding || _Analysis == null || _Analysis.Document == null)
+			if (_bForwarding || !bEvents || _Analysis.Document == null)
 				return;
 			_bForwarding = true;
 			try

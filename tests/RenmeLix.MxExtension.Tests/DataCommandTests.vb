@@ -111,10 +111,8 @@ Public Class DataCommandTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub External_tables_links_a_csv_file_as_a_new_table_and_imports_it()
-        Using host As New HostSession()
-            Dim analysis As ICVAnalysis = OpenDynamicParcels(host)
+    ''' <summary>External Tables as the user runs it: zones.csv linked as the new table "zones", its data imported now.</summary>
+    Private Shared Sub LinkZones(ByVal host As HostSession)
             Dim sFile As String = Path.Combine(host.Folder, "zones.csv")
             File.WriteAllText(sFile, "ZONE,HOMES" & vbCrLf & "North,12" & vbCrLf & "South,30" & vbCrLf)
 
@@ -124,20 +122,43 @@ Public Class DataCommandTests
                         DataViewPresentTests.FindControl(f, "txtFile").Text = sFile
                         DataViewPresentTests.FindControl(f, "txtNewTable").Text = "zones"
                         Dim wzd As ActiproSoftware.Wizard.Wizard = CType(DataViewPresentTests.FindControl(f, "wzdTable"), ActiproSoftware.Wizard.Wizard)
-                        wzd.PerformNextButtonClick()
+                        Dim btnNext As Button = CType(DataViewPresentTests.FindControl(wzd, "Next >"), Button)
+                        btnNext.PerformClick()
                         CType(DataViewPresentTests.FindControl(f, "chkFirstRowFieldNames"), CheckBox).Checked = True
                         While wzd.SelectedPage.Name <> "wpgFinish"
-                            wzd.PerformNextButtonClick()
+                            btnNext.PerformClick()
                         End While
                         CType(DataViewPresentTests.FindControl(f, "chkAutoUpdate"), CheckBox).Checked = True
                         CType(DataViewPresentTests.FindControl(f, "chkImportNow"), CheckBox).Checked = True
                     End Sub)
                 host.Command(Of CVExternalTablesCmd)().OnClick()
             End Using
+    End Sub
+
+    <Fact>
+    Public Sub External_tables_links_a_csv_file_as_a_new_table_and_imports_it()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = OpenDynamicParcels(host)
+            LinkZones(host)
 
             Assert.Equal(1, analysis.ExternalTables.Count)
             Dim table As ITable = CType(analysis.Layers("zones").GetArcLayer(""), IStandaloneTable).Table
             Assert.Equal(2, table.RowCount(Nothing))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Switching_the_active_scenario_keeps_one_linked_table_in_each_map()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = OpenDynamicParcels(host)
+            LinkZones(host)
+
+            ' The user makes Base the active scenario, then Plan again (the scenario chooser).
+            Assert.True(analysis.Document.ActivateMap("Base"))
+            Assert.True(analysis.Document.ActivateMap("Plan"))
+            For Each scenario As ICVScenario In analysis.Scenarios
+                Assert.Equal(1, CType(scenario.Map, IStandaloneTableCollection).StandaloneTableCount)
+            Next
         End Using
     End Sub
 

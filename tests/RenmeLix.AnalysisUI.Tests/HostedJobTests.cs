@@ -49,6 +49,32 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		[Fact]
+		public void NewAnalysisFromTheCurrentMapIsFinishedByTheUserAndNamedByDefault()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				host.When<NewAnalysisWizard>(wizard =>
+				{
+					// "from the current map", then Next, Next (no base scenario page) and Return
+					HostedSession.Field<RadioButton>(wizard, "rdoCreateFromTemplate").Checked = true;
+					HostedSession.Field<RadioButton>(wizard, "rdoW2UseCurrent").Checked = true;
+					Wizard steps = HostedSession.Field<Wizard>(wizard, "wzdNewAnalysis");
+					Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
+					next.PerformClick();
+					next.PerformClick();
+					wizard.AcceptButton.PerformClick();
+				});
+				DialogResult result = new Sequencer().ShowUser(host.Extension, null, CVUserEntryPoint.NewAnalysisWizard, null, host.Folder);
+
+				Assert.Equal(DialogResult.OK, result);
+				Assert.Empty(host.Unexpected);
+				ICVAnalysis analysis = host.Extension.ActiveAnalysis;
+				Assert.Equal("Analysis 1", analysis.Name);
+				Assert.Equal("Base Scenario", analysis.Scenarios.BaseScenario.Name);
+			}
+		}
+
+		[Fact]
 		public void AssumptionIsCreatedEditedDuplicatedAndDeletedThroughTheGrid()
 		{
 			using (HostedSession host = new HostedSession())

@@ -40,6 +40,7 @@ namespace ArcMap
 
             AppROTClass.Launcher = isScene =>
             {
+                if (isScene) return SceneProcess.Start();
                 HostApplication other = HostApplication.Create(isScene);
                 other.Show();
                 other.StartUp(null, new List<string>(), false);

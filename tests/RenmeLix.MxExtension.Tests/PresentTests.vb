@@ -18,14 +18,16 @@ Public Class PresentTests
             ' The host has no 3D Analyst extension, so ArcMap shows the command off.
             Assert.False(cmd.Enabled)
 
-            ' Creating the ArcScene document starts the host as ArcScene (ArcMap.exe --scene).
+            ' Creating the ArcScene document starts the host as ArcScene (ArcMap.exe --scene), a program of its own.
             Dim started As New List(Of Boolean)
+            Dim scene As ArcMap.SceneProcess = Nothing
             Dim launcher As Func(Of Boolean, IApplication) = AppROTClass.Launcher
             AppROTClass.Launcher = Function(isScene As Boolean)
                                        SyncLock started
                                            started.Add(isScene)
                                        End SyncLock
-                                       Return host.App
+                                       scene = CType(ArcMap.SceneProcess.Start(), ArcMap.SceneProcess)
+                                       Return scene
                                    End Function
             Try
                 cmd.OnClick()
@@ -39,6 +41,10 @@ Public Class PresentTests
                 AppROTClass.Launcher = launcher
             End Try
             Assert.Equal(New Boolean() {True}, started.ToArray())
+            ' It runs on after the hand-off's thread has ended, in a process of its own.
+            Threading.Thread.Sleep(2000)
+            Assert.False(scene.Process.HasExited)
+            scene.Process.Kill()
 
             ' ArcScene's open-analysis command reads the analysis to open from the user's settings.
             Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(RenmeLix.Utility.CVInfo.S360RegProductKey, True)

@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.ArcScene): the ArcScene document, implemented by the host stand-in
-// (stubs/ArcMap started with --scene). Creating an SxDocument starts an ArcScene window in this process.
+// (stubs/ArcMap started with --scene). Creating an SxDocument starts ArcScene through the host's launcher (a process of its own).
 using ESRI.ArcGIS.Analyst3D;
 using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Framework;
@@ -12,7 +12,7 @@ namespace ESRI.ArcGIS.ArcScene
         IContentsView CurrentContentsView { get; set; }
     }
 
-    /// <summary>A new ArcScene document: starts an ArcScene window of this process and stands for its document.</summary>
+    /// <summary>A new ArcScene document: starts ArcScene through the host's launcher and stands for its document.</summary>
     public partial class SxDocumentClass : IDocument
     {
         private readonly IDocument _doc;

@@ -32,14 +32,15 @@ namespace RenmeLix.AnalysisUI.Tests
 				{
 					Wizard steps = HostedSession.Field<Wizard>(w, "wzdReport");
 					HostedSession.Field<WzdPg_ReportFormat>(w, "pgFormat").ReportName = "Town report";
-					// format -> descriptions -> alerts
+					// format -> descriptions -> alerts, by the wizard's buttons
+					Button[] buttons = steps.Controls.OfType<Button>().ToArray();
 					pages.Add(steps.SelectedPage.Name);
-					steps.PerformNextButtonClick();
+					buttons.Single(b => b.Text == steps.NextButtonText).PerformClick();
 					HostedSession.Field<WzdPg_ReportAnalysisDesc>(w, "pgDescriptions").AnalysisDescription = "Homes for all";
 					pages.Add(steps.SelectedPage.Name);
-					steps.PerformNextButtonClick();
+					buttons.Single(b => b.Text == steps.NextButtonText).PerformClick();
 					pages.Add(steps.SelectedPage.Name);
-					steps.PerformFinishButtonClick();
+					buttons.Single(b => b.Text == steps.FinishButtonText).PerformClick();
 				});
 				HostedSession.Click(grid, "btnNew");
 

@@ -160,6 +160,9 @@ namespace RenmeLix.Analysis
 			}
 			// This replaces the whole settings dictionary for the id; nothing is merged.
 			_Settings[ID]=(System.Collections.IDictionary)Value;
+			// A holder saves what it was loaded with, so it takes the new settings too.
+			if (this.GetTool(ID) is ToolSettingsHolder)
+				this.GetTool(ID).Load(Value);
 		}
 		
 		/// <summary>

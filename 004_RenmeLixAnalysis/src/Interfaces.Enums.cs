@@ -95,6 +95,7 @@ namespace RenmeLix.Analysis
         /// 9 is not used in this list.
         /// </summary>
         ImageService = 10,
+        RelationshipTable = 11,
     }
 
     [ComVisible(true)]

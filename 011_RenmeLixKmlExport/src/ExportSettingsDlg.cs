@@ -14,6 +14,8 @@ using ESRI.ArcGIS.DataSourcesRaster;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.KmlExport
 {
@@ -1469,7 +1471,7 @@ namespace RenmeLix.KmlExport
 			{
 				try
 				{
-                    if (layer.SourceType != ecv_DatasetType.ecv_DatasetRelationshipTable)
+                    if (layer.SourceType != ecv_DatasetType.RelationshipTable)
                     {
                         node = new KmlExportNode(layer);
 
@@ -1539,15 +1541,15 @@ namespace RenmeLix.KmlExport
 				return;
 			}
 
-			if (node.Layer.GeometryType == ecv_GeometryType.ecv_GeometryPoint)
+			if (node.Layer.GeometryType == ecv_GeometryType.Point)
 			{
                 HideAllGroups();
 			}
-			else if (node.Layer.GeometryType == ecv_GeometryType.ecv_GeometryPolygon)
+			else if (node.Layer.GeometryType == ecv_GeometryType.Polygon)
 			{
 				ShowPolygonSettings(node);
 			}
-			else if (node.Layer.GeometryType == ecv_GeometryType.ecv_GeometryLine)
+			else if (node.Layer.GeometryType == ecv_GeometryType.Polyline)
 			{
 				ShowLineSettings(node);
 			}
@@ -1613,16 +1615,16 @@ namespace RenmeLix.KmlExport
 			this.cboExtrudeField.Items.Clear();
 			foreach (ICVAttribute att in node.Layer.Attributes)
 			{
-				if (att.DataType == ecv_FieldType.ecv_FieldSingle
-					|| att.DataType == ecv_FieldType.ecv_FieldDouble
-					|| att.DataType == ecv_FieldType.ecv_FieldLong
-					|| att.DataType == ecv_FieldType.ecv_FieldShort)
+				if (att.DataType == ecv_FieldType.Single
+					|| att.DataType == ecv_FieldType.Double
+					|| att.DataType == ecv_FieldType.Integer
+					|| att.DataType == ecv_FieldType.SmallInteger)
 				{
-					this.cboExtrudeField.Items.Add(new ComboItem(att.Name, att));
+					this.cboExtrudeField.Items.Add(new ComboItem(att, att.Name));
 				}
 			}
 
-			ComboItem.SelectValue(this.cboExtrudeField, node.ExtrudeField);
+			ComboItem.SelectItem(this.cboExtrudeField, node.ExtrudeField);
 
 			// If the stored field is not among the numeric fields, fall back to the first one. The
 			// unguarded SelectedIndexChanged handler writes that fallback into node.ExtrudeField.
@@ -1671,7 +1673,7 @@ namespace RenmeLix.KmlExport
 			this.udHeight.Value = (decimal)node.ImageSize.Height;
 			this.udWidth.Value = (decimal)node.ImageSize.Width;
 
-			if (node.Layer.SourceType == ecv_DatasetType.ecv_DatasetRasterDataset)
+			if (node.Layer.SourceType == ecv_DatasetType.Raster)
 			{
 				// Assigning the same Checked value raises no CheckedChanged event. The handler is
 				// called directly so the enable state and the raster-derived size are still
@@ -1726,23 +1728,23 @@ namespace RenmeLix.KmlExport
             {
 				switch (att.DataType)
                 {
-					case ecv_FieldType.ecv_FieldSingle:
-					case ecv_FieldType.ecv_FieldDouble:
-					case ecv_FieldType.ecv_FieldLong:
-					case ecv_FieldType.ecv_FieldShort:
-						this.cboOrientField.Items.Add(new ComboItem(att.Name, att));
+					case ecv_FieldType.Single:
+					case ecv_FieldType.Double:
+					case ecv_FieldType.Integer:
+					case ecv_FieldType.SmallInteger:
+						this.cboOrientField.Items.Add(new ComboItem(att, att.Name));
 						break;
-					case ecv_FieldType.ecv_FieldText:
-						this.cboModelField.Items.Add(new ComboItem(att.Name, att));
+					case ecv_FieldType.String:
+						this.cboModelField.Items.Add(new ComboItem(att, att.Name));
 						break;
                 }
 			}
 
-			ComboItem.SelectValue(this.cboModelField, node.ModelField);
+			ComboItem.SelectItem(this.cboModelField, node.ModelField);
 			if (this.cboModelField.SelectedIndex == -1 && this.cboModelField.Items.Count > 0)
 				this.cboModelField.SelectedIndex = 0;
 
-			ComboItem.SelectValue(this.cboOrientField, node.OrientField);
+			ComboItem.SelectItem(this.cboOrientField, node.OrientField);
 			if (this.cboOrientField.SelectedIndex == -1 && this.cboOrientField.Items.Count > 0)
 				this.cboOrientField.SelectedIndex = 0;
 
@@ -1806,17 +1808,17 @@ namespace RenmeLix.KmlExport
 			// The export types offered depend on the layer. Geometry is offered only for feature
 			// classes and tables, Extrude only for polygons, and Models only for points. Image is
 			// always offered.
-			if (node.Layer.SourceType == ecv_DatasetType.ecv_DatasetFeatureClass || node.Layer.SourceType == ecv_DatasetType.ecv_DatasetTable)
+			if (node.Layer.SourceType == ecv_DatasetType.FeatureClass || node.Layer.SourceType == ecv_DatasetType.TableClass)
 			{
 				cboExportType.Items.Add(EXPORT_GEOMETRY);
 			}
 
-			if (node.Layer.GeometryType == ecv_GeometryType.ecv_GeometryPolygon)
+			if (node.Layer.GeometryType == ecv_GeometryType.Polygon)
 			{
 				cboExportType.Items.Add(EXPORT_EXTRUDE);
 			}
 
-			if (node.Layer.GeometryType == ecv_GeometryType.ecv_GeometryPoint)
+			if (node.Layer.GeometryType == ecv_GeometryType.Point)
 			{
 				cboExportType.Items.Add(EXPORT_MODELS);
 			}

@@ -54,8 +54,8 @@ namespace RenmeLix.KmlExport
             _Layer = layer;
             _Nodes = new KmlExportNodeCollection();
 
-            if (layer.SourceType == ecv_DatasetType.ecvShapefile
-                || layer.SourceType == ecv_DatasetType.ecvFeatureClass)
+            if (layer.SourceType == ecv_DatasetType.FeatureClass
+                || layer.SourceType == ecv_DatasetType.FeatureClass)
             {
                 _Mode = ExportMode.Geometry;
             }
@@ -424,7 +424,7 @@ namespace RenmeLix.KmlExport
         /// </summary>
         public bool UseRasterResoltion
         {
-            get { return _UseRasterRes && _Layer.SourceType == ecv_DatasetType.ecvRasterDataset; }
+            get { return _UseRasterRes && _Layer.SourceType == ecv_DatasetType.Raster; }
             set { _UseRasterRes = value; }
         }
 

@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     default: shapeType = esriGeometryType.esriGeometryPolygon; break;
                 }
                 if (reader.ShapeType.ToString().StartsWith("MultiPoint")) shapeType = esriGeometryType.esriGeometryMultipoint;
-                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType } });
+                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType, SpatialReference = GeometryProjection.ReadPrj(shpPath) } });
                 foreach (var f in reader.Fields)
                 {
                     esriFieldType type;
@@ -46,7 +46,7 @@ namespace ESRI.ArcGIS.Geodatabase
             foreach (Feature feat in Shapefile.ReadAllFeatures(shpPath))
             {
                 object[] v = new object[t.FieldList.Count];
-                v[shapeIndex] = feat.Geometry == null ? null : NtsConvert.FromNts(feat.Geometry, null);
+                v[shapeIndex] = feat.Geometry == null ? null : NtsConvert.FromNts(feat.Geometry, t.SpatialReference);
                 foreach (string name in feat.Attributes.GetNames())
                 {
                     int k = t.FindField(name);

@@ -263,7 +263,12 @@ namespace ESRI.ArcGIS.Geometry
             outEnvelope.SpatialReference = SpatialReference;
         }
 
-        public void Project(ISpatialReference newReferenceSystem) { SpatialReference = newReferenceSystem; }
+        public void Project(ISpatialReference newReferenceSystem)
+        {
+            NtsGeometry projected = IsEmpty ? null : GeometryProjection.Project(ToNts(), SpatialReference, newReferenceSystem);
+            if (projected != null) SetFromNts(projected);
+            SpatialReference = newReferenceSystem;
+        }
 
         public void ProjectEx(ISpatialReference newReferenceSystem, esriTransformDirection direction, IGeoTransformation transformation, bool bAngularDensify, double maxSegmentLength, double maxDeviation)
         {

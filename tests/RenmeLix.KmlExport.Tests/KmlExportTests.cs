@@ -40,12 +40,12 @@ namespace RenmeLix.KmlExport.Tests
 				Feature(Square(gf, 500000, 0), "HEIGHT", 12.5),
 				Feature(Square(gf, 502000, 0), "HEIGHT", 30.0));
 			WriteShapefile("trees", Feature(gf.CreatePoint(new Coordinate(500500, 500)), "KIND", "oak"));
+			Analysis = Host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, Path.Combine(Host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+			// added to the open analysis's map, as Add Data adds them: they join the analysis
 			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(Host.Folder, 0);
 			IMap map = Host.App.HostDoc.FocusMap;
 			map.AddLayer(new FeatureLayerClass { FeatureClass = ws.OpenFeatureClass("blocks"), Name = "blocks" });
 			map.AddLayer(new FeatureLayerClass { FeatureClass = ws.OpenFeatureClass("trees"), Name = "trees" });
-
-			Analysis = Host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, Path.Combine(Host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			Analysis.Scenarios.NewScenario("Growth", false, Analysis.Scenarios["Base"]);
 			SetColor("Base", 255, 0, 0);
 			SetColor("Growth", 0, 0, 255);
@@ -192,7 +192,7 @@ namespace RenmeLix.KmlExport.Tests
 				Assert.All(KmlPlan.Folders(kml, "Growth")["blocks"].Descendants(KmlPlan.Kml + "PolyStyle"), s => Assert.Equal("ffff0000", (string)s.Element(KmlPlan.Kml + "color")));
 
 				// Kept with the analysis: saved, opened again and shown again by the dialog.
-				plan.Analysis.Save();
+				plan.Analysis.Save(true);
 				plan.Host.Extension.OpenAnalysis(plan.Analysis.Path);
 				bool openGE = true, treesChecked = true;
 				string fileName = null;
@@ -246,8 +246,9 @@ namespace RenmeLix.KmlExport.Tests
 				Assert.Equal("ffff0000", (string)layers["blocks"].Descendants(KmlPlan.Kml + "PolyStyle").First().Element(KmlPlan.Kml + "color"));
 
 				XElement model = layers["trees"].Descendants(KmlPlan.Kml + "Model").Single();
-				Assert.Equal(15.0045, (double)model.Descendants(KmlPlan.Kml + "longitude").Single(), 3);
-				Assert.Equal(0.0045, (double)model.Descendants(KmlPlan.Kml + "latitude").Single(), 3);
+				// 500 m east and north of (15°E, 0°)
+				Assert.InRange((double)model.Descendants(KmlPlan.Kml + "longitude").Single(), 15.0044, 15.0046);
+				Assert.InRange((double)model.Descendants(KmlPlan.Kml + "latitude").Single(), 0.0044, 0.0046);
 				Assert.Equal(45.0, (double)model.Descendants(KmlPlan.Kml + "heading").Single());
 				string href = (string)model.Descendants(KmlPlan.Kml + "href").Single();
 				using (ZipArchive zip = ZipFile.OpenRead(plan.KmzPath))
@@ -284,25 +285,31 @@ namespace RenmeLix.KmlExport.Tests
 			{
 				File.WriteAllText(plan.KmzPath, "older export");
 				List<string> messages = new List<string>();
+				bool stayedOpen = false;
+				// the message boxes of a click: the first question declined, the next accepted
+				Func<Form, bool> answerBox = f =>
+				{
+					if (f is ExportSettingsDlg) return true;
+					messages.Add(Dialog.MessageOf(f));
+					Button answer = f.Controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == (messages.Count == 1 ? "No" : "Yes"));
+					if (answer == null) return false;
+					answer.PerformClick();
+					return true;
+				};
 				ModalAnswers.Run(plan.Command<KmlSetupCmd>().OnClick, f =>
 				{
-					if (f is ExportSettingsDlg)
-					{
-						// declined overwrite, then no scenario: the dialog stays open each time
-						Dialog.Find<Button>(f, "btnOK").PerformClick();
-						foreach (ListViewItem i in Dialog.Find<ListView>(f, "lstScenarios").Items) i.Checked = false;
-						Dialog.Find<Button>(f, "btnOK").PerformClick();
-						Assert.True(f.Visible);
-						return false;
-					}
-					messages.Add(Dialog.MessageOf(f));
-					if (f.AcceptButton == null)
-						((Button)f.Controls.Cast<Control>().First(c => c is Button && c.Text.Contains("No"))).PerformClick();
-					return f.AcceptButton == null;
+					if (!(f is ExportSettingsDlg)) return false;
+					Button ok = Dialog.Find<Button>(f, "btnOK");
+					ModalAnswers.Run(ok.PerformClick, answerBox);
+					foreach (ListViewItem i in Dialog.Find<ListView>(f, "lstScenarios").Items) i.Checked = false;
+					ModalAnswers.Run(ok.PerformClick, answerBox);
+					stayedOpen = f.Visible;
+					return false;
 				});
-				Assert.Equal(2, messages.Count);
+				Assert.True(stayedOpen);
+				Assert.Equal(3, messages.Count);
 				Assert.Contains("already exists", messages[0]);
-				Assert.Equal("Please select at least one scenario.", messages[1]);
+				Assert.Equal("Please select at least one scenario.", messages[2]);
 				Assert.Null(plan.Analysis.Tools.GetToolSettings(new Guid(KmlExportCmd.ClassId)));
 				Assert.Equal("older export", File.ReadAllText(plan.KmzPath));
 			}

@@ -444,9 +444,9 @@ namespace RenmeLix.KmlExport
 				}
 			}
 
-			IEnvelope box = (IEnvelope)((ESRI.ArcGIS.esriSystem.IClone)extent).Clone();
-			if (box.SpatialReference == null)
-				box.SpatialReference = dataset.SpatialReference;
+			IEnvelope box = new EnvelopeClass();
+			box.PutCoords(extent.XMin, extent.YMin, extent.XMax, extent.YMax);
+			box.SpatialReference = extent.SpatialReference == null ? dataset.SpatialReference : extent.SpatialReference;
 			box.Project(_Geographic);
 			_Xml.WriteStartElement("GroundOverlay");
 			_Xml.WriteElementString("name", node.Name);

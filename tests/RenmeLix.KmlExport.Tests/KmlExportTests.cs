@@ -258,6 +258,49 @@ namespace RenmeLix.KmlExport.Tests
 		}
 
 		[Fact]
+		public void Image_mode_lays_the_drawn_layer_over_its_geographic_extent_and_charts_go_in_as_images()
+		{
+			using (KmlPlan plan = new KmlPlan())
+			{
+				KmlExportSettings settings = new KmlExportSettings(plan.Analysis);
+				settings.FileName = plan.KmzPath;
+				settings.OpenGEAfterExport = false;
+				settings.Scenarios.Add(plan.Analysis.Scenarios["Base"]);
+				settings.Charts.Add(plan.Analysis.Charts.NewChart("Homes", ecv_ChartType.Bar));
+				// the blocks' extent is 3000 m by 1000 m: 10 m a pixel
+				KmlExportNode image = settings.Nodes.Add(plan.Analysis.Layers["blocks"]);
+				image.Mode = ExportMode.Image;
+				image.ImageSize = new System.Drawing.Size(300, 100);
+				plan.KeepSettings(settings);
+
+				ModalAnswers answers = ModalAnswers.Run(plan.Command<KmlExportCmd>().OnClick);
+				Assert.True(answers.Seen.Count == 0, String.Join(Environment.NewLine, answers.Seen));
+
+				XDocument kml = plan.ReadKml();
+				XElement overlay = KmlPlan.Folders(kml, "Base")["blocks"].Element(KmlPlan.Kml + "GroundOverlay");
+				XElement box = overlay.Element(KmlPlan.Kml + "LatLonBox");
+				Assert.Equal(15.0, (double)box.Element(KmlPlan.Kml + "west"), 6);
+				Assert.Equal(0.0, (double)box.Element(KmlPlan.Kml + "south"), 6);
+				Assert.InRange((double)box.Element(KmlPlan.Kml + "east"), 15.026, 15.028);
+				Assert.InRange((double)box.Element(KmlPlan.Kml + "north"), 0.0089, 0.0091);
+				XElement chart = kml.Descendants(KmlPlan.Kml + "ScreenOverlay").Single();
+				Assert.Equal("Homes", (string)chart.Element(KmlPlan.Kml + "name"));
+				using (ZipArchive zip = ZipFile.OpenRead(plan.KmzPath))
+				{
+					using (System.Drawing.Bitmap bmp = new System.Drawing.Bitmap(zip.GetEntry((string)overlay.Descendants(KmlPlan.Kml + "href").Single()).Open()))
+					{
+						Assert.Equal(new System.Drawing.Size(300, 100), bmp.Size);
+						// Base draws the blocks red; between them the ground shows through
+						Assert.Equal(System.Drawing.Color.Red.ToArgb(), bmp.GetPixel(50, 50).ToArgb());
+						Assert.Equal(0, bmp.GetPixel(150, 50).A);
+					}
+					using (System.Drawing.Bitmap bmp = new System.Drawing.Bitmap(zip.GetEntry((string)chart.Descendants(KmlPlan.Kml + "href").Single()).Open()))
+						Assert.Equal(new System.Drawing.Size(400, 300), bmp.Size);
+				}
+			}
+		}
+
+		[Fact]
 		public void Export_is_refused_with_the_dialogs_message_until_a_file_and_a_scenario_are_set()
 		{
 			using (KmlPlan plan = new KmlPlan())

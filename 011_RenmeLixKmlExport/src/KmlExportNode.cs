@@ -91,9 +91,9 @@ namespace RenmeLix.KmlExport
                         }
                         else
                         {
-                            // RGB holds only colour bits, so the alpha byte is forced to opaque;
-                            // e.g. 0x0000FF becomes 0xFF0000FF.
-                            _Color = System.Drawing.Color.FromArgb(unchecked((int) 0xFF000000) | clr.RGB);
+                            // RGB holds only colour bits (0x00BBGGRR), read as an opaque colour;
+                            // e.g. red 0x0000FF becomes 0xFFFF0000.
+                            _Color = System.Drawing.ColorTranslator.FromWin32(clr.RGB);
                         }
 
                     }

@@ -161,10 +161,13 @@ namespace RenmeLix.KmlExport.Tests
 				KmlSetupCmd setup = plan.Command<KmlSetupCmd>();
 				Assert.True(setup.Enabled);
 				string[] tabs = null;
+				System.Drawing.Color shownColor = System.Drawing.Color.Empty;
 				ModalAnswers answers = ModalAnswers.Run(setup.OnClick, f =>
 				{
 					if (!(f is ExportSettingsDlg)) return false;
 					tabs = Dialog.Find<TabControl>(f, "Tabs").TabPages.Cast<TabPage>().Select(p => p.Text).ToArray();
+					// the colour offered for the blocks: the active map's (Growth draws them blue)
+					shownColor = ((KmlExportNode)Dialog.Find<ListView>(f, "lstLayers").Items.Cast<ListViewItem>().Single(i => i.Text == "blocks").Tag).Color;
 					Dialog.Find<CheckBox>(f, "chkOpenGE").Checked = false;
 					Dialog.Find<ListView>(f, "lstLayers").Items.Cast<ListViewItem>().Single(i => i.Text == "trees").Checked = false;
 					Dialog.Find<Button>(f, "btnExportNow").PerformClick();
@@ -172,6 +175,7 @@ namespace RenmeLix.KmlExport.Tests
 				});
 				Assert.True(answers.Seen.Count == 1, String.Join(Environment.NewLine, answers.Seen));
 				Assert.Equal(new[] { "General", "Scenarios", "Layers", "TimeScope", "Charts" }, tabs);
+				Assert.Equal(System.Drawing.Color.Blue.ToArgb(), shownColor.ToArgb());
 
 				XDocument kml = plan.ReadKml();
 				foreach (string scenario in new[] { "Base", "Growth" })

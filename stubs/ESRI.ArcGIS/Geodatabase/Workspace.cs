@@ -405,6 +405,8 @@ namespace ESRI.ArcGIS.Geodatabase
                     if (f.GeometryDef.SpatialReference != null)
                         fe.Add(new XAttribute("SpatialReference", f.GeometryDef.SpatialReference.Name ?? ""), new XAttribute("FactoryCode", f.GeometryDef.SpatialReference.FactoryCode),
                             new XAttribute("Projected", f.GeometryDef.SpatialReference is IProjectedCoordinateSystem));
+                    if (f.GeometryDef.SpatialReference is SpatialReferenceBase && ((SpatialReferenceBase)f.GeometryDef.SpatialReference).Wkt != null)
+                        fe.Add(new XAttribute("Wkt", ((SpatialReferenceBase)f.GeometryDef.SpatialReference).Wkt));
                 }
                 fields.Add(fe);
             }
@@ -468,6 +470,7 @@ namespace ESRI.ArcGIS.Geodatabase
                         SpatialReferenceBase sr = (bool?)fe.Attribute("Projected") == true ? (SpatialReferenceBase)new ProjectedCoordinateSystemClass() : new GeographicCoordinateSystemClass();
                         sr.Name = (string)fe.Attribute("SpatialReference");
                         sr.FactoryCode = (int)fe.Attribute("FactoryCode");
+                        sr.Wkt = (string)fe.Attribute("Wkt");
                         gd.SpatialReference = sr;
                     }
                     f.GeometryDef = gd;

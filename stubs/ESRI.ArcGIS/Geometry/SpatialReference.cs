@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Geometry spatial references): coordinate systems kept as data
-// (name, factory code, unit, domain); no projection engine.
+// (name, factory code, unit, domain); geometries are projected between them in GeometryProjection.cs.
 using System;
 using ESRI.ArcGIS.esriSystem;
 

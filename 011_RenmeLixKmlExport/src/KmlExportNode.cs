@@ -54,8 +54,8 @@ namespace RenmeLix.KmlExport
             _Layer = layer;
             _Nodes = new KmlExportNodeCollection();
 
-            if (layer.SourceType == ecv_DatasetType.ecvShapefile
-                || layer.SourceType == ecv_DatasetType.ecvFeatureClass)
+            if (layer.SourceType == ecv_DatasetType.FeatureClass
+                || layer.SourceType == ecv_DatasetType.FeatureClass)
             {
                 _Mode = ExportMode.Geometry;
             }
@@ -91,9 +91,9 @@ namespace RenmeLix.KmlExport
                         }
                         else
                         {
-                            // RGB holds only colour bits, so the alpha byte is forced to opaque;
-                            // e.g. 0x0000FF becomes 0xFF0000FF.
-                            _Color = System.Drawing.Color.FromArgb(unchecked((int) 0xFF000000) | clr.RGB);
+                            // RGB holds only colour bits (0x00BBGGRR), read as an opaque colour;
+                            // e.g. red 0x0000FF becomes 0xFFFF0000.
+                            _Color = System.Drawing.ColorTranslator.FromWin32(clr.RGB);
                         }
 
                     }
@@ -424,7 +424,7 @@ namespace RenmeLix.KmlExport
         /// </summary>
         public bool UseRasterResoltion
         {
-            get { return _UseRasterRes && _Layer.SourceType == ecv_DatasetType.ecvRasterDataset; }
+            get { return _UseRasterRes && _Layer.SourceType == ecv_DatasetType.Raster; }
             set { _UseRasterRes = value; }
         }
 

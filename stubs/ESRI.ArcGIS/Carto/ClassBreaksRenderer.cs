@@ -1,7 +1,9 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto class breaks renderer): a symbol per class of a numeric field,
 // each class ending at its break, kept as data.
+using System;
 using System.Collections.Generic;
 using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.Geodatabase;
 
 namespace ESRI.ArcGIS.Carto
 {
@@ -39,6 +41,14 @@ namespace ESRI.ArcGIS.Carto
         public void set_Break(int index, double value) { _breaks[index] = value; }
         public ISymbol get_Symbol(int index) { return _symbols[index]; }
         public void set_Symbol(int index, ISymbol symbol) { _symbols[index] = symbol; }
+
+        /// <summary>The symbol of the first class whose break is at or above the feature's value.</summary>
+        public ISymbol SymbolByFeature(IFeature feature)
+        {
+            double value = Convert.ToDouble(feature.get_Value(feature.Fields.FindField(Field)));
+            int i = _breaks.FindIndex(b => value <= b);
+            return i < 0 ? null : _symbols[i];
+        }
     }
 
     public partial class ClassBreaksRenderer : ClassBreaksRendererClass { }

@@ -1,6 +1,7 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto proportional symbol renderer): a marker sized by a numeric
 // field between its smallest and largest value, kept as data.
 using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.Geodatabase;
 
 namespace ESRI.ArcGIS.Carto
 {
@@ -18,6 +19,7 @@ namespace ESRI.ArcGIS.Carto
         public ISymbol MinSymbol { get; set; }
         public double MinDataValue { get; set; }
         public double MaxDataValue { get; set; }
+        public ISymbol SymbolByFeature(IFeature feature) { return MinSymbol; }
     }
 
     public partial class ProportionalSymbolRenderer : ProportionalSymbolRendererClass { }

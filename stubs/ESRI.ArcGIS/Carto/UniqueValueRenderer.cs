@@ -1,6 +1,9 @@
-// Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto unique value renderer): a symbol per value of a field, kept as data.
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto unique value renderer): a symbol and label per value of up to
+// three fields (the values joined with ", " in field order), kept as data.
+using System;
 using System.Collections.Generic;
 using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.Geodatabase;
 
 namespace ESRI.ArcGIS.Carto
 {
@@ -11,17 +14,22 @@ namespace ESRI.ArcGIS.Carto
         void set_Field(int index, string field);
         int ValueCount { get; }
         string get_Value(int index);
+        void set_Value(int index, string value);
         ISymbol get_Symbol(string value);
+        void set_Symbol(string value, ISymbol symbol);
+        string get_Label(string value);
+        void set_Label(string value, string label);
         void AddValue(string value, string heading, ISymbol symbol);
+        void RemoveValue(string value);
         ISymbol DefaultSymbol { get; set; }
         bool UseDefaultSymbol { get; set; }
     }
 
     public partial class UniqueValueRendererClass : IFeatureRenderer, IUniqueValueRenderer
     {
+        private class Entry { public string Value, Heading, Label; public ISymbol Symbol; }
         private readonly List<string> _fields = new List<string> { "" };
-        private readonly List<string> _values = new List<string>();
-        private readonly Dictionary<string, ISymbol> _symbols = new Dictionary<string, ISymbol>();
+        private readonly List<Entry> _values = new List<Entry>();
 
         public int FieldCount
         {
@@ -32,22 +40,34 @@ namespace ESRI.ArcGIS.Carto
         public string get_Field(int index) { return _fields[index]; }
         public void set_Field(int index, string field) { _fields[index] = field; }
         public int ValueCount { get { return _values.Count; } }
-        public string get_Value(int index) { return _values[index]; }
-
-        public ISymbol get_Symbol(string value)
-        {
-            ISymbol s;
-            return _symbols.TryGetValue(value, out s) ? s : null;
-        }
+        public string get_Value(int index) { return _values[index].Value; }
+        public void set_Value(int index, string value) { _values[index].Value = value; }
+        public ISymbol get_Symbol(string value) { return Find(value)?.Symbol; }
+        public void set_Symbol(string value, ISymbol symbol) { Find(value).Symbol = symbol; }
+        public string get_Label(string value) { return Find(value)?.Label; }
+        public void set_Label(string value, string label) { Find(value).Label = label; }
 
         public void AddValue(string value, string heading, ISymbol symbol)
         {
-            if (!_symbols.ContainsKey(value)) _values.Add(value);
-            _symbols[value] = symbol;
+            Entry e = Find(value);
+            if (e == null) _values.Add(new Entry { Value = value, Heading = heading, Label = value, Symbol = symbol });
+            else e.Symbol = symbol;
         }
 
+        public void RemoveValue(string value) { _values.RemoveAll(e => e.Value == value); }
         public ISymbol DefaultSymbol { get; set; }
         public bool UseDefaultSymbol { get; set; }
+
+        public ISymbol SymbolByFeature(IFeature feature)
+        {
+            List<string> parts = new List<string>();
+            foreach (string field in _fields)
+                parts.Add(Convert.ToString(feature.get_Value(feature.Fields.FindField(field)), System.Globalization.CultureInfo.InvariantCulture));
+            Entry e = Find(string.Join(", ", parts));
+            return e != null ? e.Symbol : UseDefaultSymbol ? DefaultSymbol : null;
+        }
+
+        private Entry Find(string value) { return _values.Find(e => e.Value == value); }
     }
 
     public partial class UniqueValueRenderer : UniqueValueRendererClass { }

@@ -192,7 +192,7 @@ namespace RenmeLix.LandFragWizard
         public bool Start(ICVAnalysis analysis, long SecretNumber)
         {
             _Analysis = analysis;
-            _Status = ecv_DecisionToolStatus.ecv_DTS_Running;
+            _Status = ecv_DecisionToolStatus.Enabled;
             return true;
         }
 
@@ -213,7 +213,7 @@ namespace RenmeLix.LandFragWizard
             }
 
             // A disabled license leaves the tool in the error state, and no analysis is attached.
-            _Status = ecv_DecisionToolStatus.ecv_DTS_Error;
+            _Status = ecv_DecisionToolStatus.InvalidLicense;
             return false;
         }
 

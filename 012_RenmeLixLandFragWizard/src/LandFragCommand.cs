@@ -58,11 +58,11 @@ namespace RenmeLix.LandFragWizard
 					ICVDecisionTool tool;
 					// The same tool GUID is used in OnClick; the two must stay equal.
 					tool = app.ActiveAnalysis.Tools[new Guid("CD1E4C0B-97A6-4E5A-8276-91AF745B3719")];
-					if ( (tool == null) || (tool.Status == ecv_DecisionToolStatus.ecvDecisionToolStatusNotAvailable) )
+					if ( (tool == null) || (tool.Status == ecv_DecisionToolStatus.Disabled) )
 					{
 						this._sMessage = "LandFrag Wizard is unavailable.";
 					}
-					else if (tool.Status == ecv_DecisionToolStatus.ecvDecisionToolStatusLicenseRequired)
+					else if (tool.Status == ecv_DecisionToolStatus.InvalidLicense)
 					{
 						this._sMessage = "LandFrag Wizard is unavailable - license required.";
 					}

@@ -229,7 +229,7 @@ namespace RenmeLix.LandFragWizard
         {
             foreach (ICVLayer l in _Analysis.Layers)
             {
-                if (l.SourceType == ecv_DatasetType.ecvRasterDataset)
+                if (l.SourceType == ecv_DatasetType.Raster)
                 {
                     cbo.Items.Add(new ComboItem(l.Name, l));
                 }

@@ -388,7 +388,7 @@ namespace ESRI.ArcGIS.Carto
         public int FindField(string name) { return _table == null ? -1 : _table.FindField(name); }
     }
 
-    /// <summary>A raster layer keeps its source path; there is no raster engine, so it has no raster data.</summary>
+    /// <summary>A raster layer keeps its source path; a layer made from a file path has the ASCII grid raster of that file.</summary>
     public partial class RasterLayerClass : LayerBase, IRasterLayer, IDataLayer2
     {
         private string _path;
@@ -400,11 +400,11 @@ namespace ESRI.ArcGIS.Carto
             if (string.IsNullOrEmpty(Name) && ds != null) Name = ds.Name;
         }
 
-        public void CreateFromFilePath(string path) { _path = path; if (string.IsNullOrEmpty(Name)) Name = System.IO.Path.GetFileName(path); }
+        public void CreateFromFilePath(string path) { _path = path; if (string.IsNullOrEmpty(Name)) Name = System.IO.Path.GetFileName(path); DataSourceName = DataSourcesRaster.AsciiGridRaster.NameOf(path); }
         public string FilePath { get { return _path; } }
-        public IRaster Raster { get { return null; } }
+        public IRaster Raster { get { return DataSourcesRaster.AsciiGridRaster.Open(_path); } }
         public IRasterRenderer Renderer { get; set; }
-        public override bool Valid { get { return false; } }
+        public override bool Valid { get { return System.IO.File.Exists(_path ?? ""); } }
         public IName DataSourceName { get; set; }
         public bool InWorkspace(IWorkspace workspace) { return false; }
     }

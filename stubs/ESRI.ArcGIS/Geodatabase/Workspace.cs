@@ -586,6 +586,7 @@ namespace ESRI.ArcGIS.Geodatabase
                 if (p.Contains("Sde")) return "Spatial Database Connection";
                 if (p.Contains("IMS")) return "IMS Feature Service Workspace";
                 if (p.Contains("Shapefile")) return "Shapefiles";
+                if (p.Contains("Raster")) return "Raster Data";
                 return "Folder";
             }
         }

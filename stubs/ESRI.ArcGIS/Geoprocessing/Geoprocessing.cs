@@ -51,7 +51,7 @@ namespace ESRI.ArcGIS.Geoprocessing
         void ReleaseInternals();
     }
 
-    public partial class GPUtilitiesClass : IGPUtilities
+    public partial class GPUtilities : IGPUtilities
     {
         /// <summary>A tool output is the path of a feature class; this opens it.</summary>
         public void DecodeFeatureLayer(object value, out IFeatureClass featureClass, out IQueryFilter queryFilter)
@@ -63,7 +63,8 @@ namespace ESRI.ArcGIS.Geoprocessing
         public void ReleaseInternals() { }
     }
 
-    public partial class GPUtilities : GPUtilitiesClass { }
+    /// <summary>The parts assign a GPUtilitiesClass where a GPUtilities is asked, so the Class derives from it.</summary>
+    public partial class GPUtilitiesClass : GPUtilities { }
 }
 
 namespace ESRI.ArcGIS.esriSystem
@@ -114,6 +115,7 @@ namespace ESRI.ArcGIS.Geoprocessor
         public object Execute(object tool, ITrackCancel trackCancel)
         {
             GeoProcessorResult result = new GeoProcessorResult();
+            if (tool is SpatialAnalystTools.Reclassify) return ((SpatialAnalystTools.Reclassify)tool).Run(this, result, _messages);
             AnalysisTools.Intersect intersect = tool as AnalysisTools.Intersect;
             if (intersect == null) throw new COMException("The tool is not available: " + tool.GetType().Name, -2147467259);
             string[] inputs = Convert.ToString(intersect.in_features).Split(';').Select(s => s.Trim().Trim('\'', '"')).ToArray();

@@ -1,7 +1,8 @@
 using System;
-using System.Collections;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Carto;
@@ -54,11 +55,16 @@ namespace RenmeLix.LandFragWizard.Tests
 
 		private static void When<T>(Action<T> act) where T : Form
 		{
+			When(f => f is T, f => act((T)f));
+		}
+
+		private static void When(Func<Form, bool> which, Action<Form> act)
+		{
 			Timer timer = new Timer { Interval = 50 };
 			DateTime end = DateTime.Now.AddSeconds(20);
 			timer.Tick += (s, e) =>
 			{
-				T form = Application.OpenForms.OfType<T>().FirstOrDefault(f => f.Visible);
+				Form form = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && which(f));
 				if (form == null && DateTime.Now < end) return;
 				timer.Dispose();
 				if (form != null) act(form);
@@ -66,13 +72,13 @@ namespace RenmeLix.LandFragWizard.Tests
 			timer.Start();
 		}
 
-		/// <summary>Answers the next message box with its button of that text and keeps its message.</summary>
-		private static void Answer(string button, Action<string> message)
+		/// <summary>Answers the next message box with its button of that text and keeps its message (mono's message box holds it in msgbox_text).</summary>
+		private static void Answer(string button, List<string> messages)
 		{
-			When<Form>(box =>
+			When(f => f.GetType().Name == "MessageBoxForm", box =>
 			{
-				message(string.Join(" ", box.Controls.OfType<Label>().Select(l => l.Text)));
-				box.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == button).PerformClick();
+				messages.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
+				box.Controls.OfType<Button>().First(b => b.Text == button).PerformClick();
 			});
 		}
 
@@ -140,6 +146,49 @@ namespace RenmeLix.LandFragWizard.Tests
 				Assert.Equal(3, reopened.LastAnalysis.WindowSize);
 				Assert.Equal(0.02, reopened.LastAnalysis.ClassEdgeBias, 6);
 				Assert.Equal(new[] { LandClass.NoData, LandClass.NotCovered, LandClass.Covered }, reopened.LastAnalysis.Reclass.Select(i => i.LandClass).ToArray());
+			}
+		}
+	
+
+		[Fact]
+		public void The_first_page_offers_the_raster_layers_and_asks_for_distinct_output_rasters_and_leave_to_overwrite()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				LandFragDecisionTool tool = LandFragDecisionTool.GetTool(analysis);
+				tool.Start(analysis, true);
+				string output = Path.Combine(host.Folder, "frag.asc"), existing = Path.Combine(host.Folder, "landcover.asc");
+				List<string> messages = new List<string>(), pages = new List<string>();
+				string[] inputs = null;
+				RunWizard(host, w =>
+				{
+					ActiproSoftware.Wizard.Wizard wizard = Pages(w);
+					inputs = Find<ComboBox>(w, "cboInputLayer").Items.Cast<object>().Select(i => i.ToString()).ToArray();
+					Action next = () => { wizard.PerformNextButtonClick(); pages.Add(wizard.SelectedPage.Name); };
+					Answer("OK", messages);
+					next();
+					// Names differing only in case are the same raster.
+					Find<TextBox>(w, "txtDestRaster").Text = output;
+					Find<TextBox>(w, "txtCovRaster").Text = output.ToUpperInvariant();
+					Answer("OK", messages);
+					next();
+					Find<TextBox>(w, "txtDestRaster").Text = existing;
+					Find<TextBox>(w, "txtCovRaster").Text = "";
+					Answer("No", messages);
+					next();
+					Answer("Yes", messages);
+					next();
+					wizard.PerformCancelButtonClick();
+				});
+
+				Assert.Equal(new[] { "landcover.asc" }, inputs);
+				Assert.Equal(new[] { "You must specify an output raster.", "All output rasters must have different names.",
+					"The output raster '" + existing + "' already exists.  Do you want to overwrite it?",
+					"The output raster '" + existing + "' already exists.  Do you want to overwrite it?" }, messages);
+				Assert.Equal(new[] { "wzdLayers", "wzdLayers", "wzdLayers", "wzdReclass" }, pages);
+				// Cancelled: nothing ran and no settings are kept.
+				Assert.Null(tool.LastAnalysis);
 			}
 		}
 	}

@@ -140,6 +140,20 @@ namespace RenmeLix.LandFragWizard.Tests
 				Assert.Superset(new[] { "frag.asc", "cover.asc", "conn.asc" }.ToHashSet(), layers.ToHashSet());
 				Assert.Equal(frag, tool.LastAnalysis.OutputClassRaster);
 
+				// The wizard opens again with the last run's settings; cancelled, it keeps them.
+				LandFragAnalysis last = tool.LastAnalysis;
+				object[] shown = null;
+				RunWizard(host, w =>
+				{
+					shown = new object[] { Find<TextBox>(w, "txtDestRaster").Text, Find<NumericUpDown>(w, "udWindowSize").Value, Find<NumericUpDown>(w, "udEdgeBias").Value };
+					Answer("Yes", new List<string>());
+					Pages(w).PerformNextButtonClick();
+					shown = shown.Concat(Find<DataGridView>(w, "dgReclass").Rows.Cast<DataGridViewRow>().Select(r => r.Cells[3].Value)).ToArray();
+					Pages(w).PerformCancelButtonClick();
+				});
+				Assert.Equal(new object[] { frag, 3m, 0.02m, true, false, false }, shown);
+				Assert.Same(last, tool.LastAnalysis);
+
 				// The settings are saved with the analysis and come back when it opens again.
 				analysis.Save(true);
 				LandFragDecisionTool reopened = LandFragDecisionTool.GetTool(host.Extension.OpenAnalysis(analysis.Path));

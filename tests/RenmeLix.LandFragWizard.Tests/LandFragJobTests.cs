@@ -127,6 +127,8 @@ namespace RenmeLix.LandFragWizard.Tests
 				});
 
 				Assert.Equal(new object[] { "11", "21", "41" }, values);
+				// The reclassified grid was a temporary file of the run, gone once it ends.
+				Assert.DoesNotContain(Directory.GetDirectories(Path.GetTempPath()), d => File.Exists(Path.Combine(d, "reclass")));
 				// By hand, 3x3 windows: (0,0) all forest: interior; (2,4) 1 of 6 forest: patch; (2,2) 4 of 9:
 				// transitional; (1,2) Pf 6/9, Pff 7/10 and (2,0) Pf = Pff = 4/6 lie below the bias 0.02: edge.
 				AsciiGrid classes = AsciiGrid.Read(frag);

@@ -56,6 +56,30 @@ namespace ESRI.ArcGIS.CatalogUI
             else f = new ShapefileWorkspaceFactoryClass();
             return f.OpenFromFile(folder, 0);
         }
+
+        public string ButtonCaption { get; set; }
+        public string Name { get; set; }
+        public IGxObject FinalLocation { get; private set; }
+
+        /// <summary>Save mode, as a plain save-file dialog: the chosen folder is FinalLocation, the file Name.</summary>
+        public bool DoModalSave(int parentWindow)
+        {
+            using (SaveFileDialog d = new SaveFileDialog { Title = Title, OverwritePrompt = false, FileName = Name ?? "" })
+            {
+                if (d.ShowDialog() != DialogResult.OK) return false;
+                FinalLocation = new GxFolderObject(Path.GetDirectoryName(d.FileName));
+                Name = Path.GetFileName(d.FileName);
+                return true;
+            }
+        }
+
+        private class GxFolderObject : IGxObject
+        {
+            public GxFolderObject(string folder) { FullName = folder; Name = Path.GetFileName(folder); }
+            public string Name { get; private set; }
+            public string FullName { get; private set; }
+            public ESRI.ArcGIS.esriSystem.IName InternalObjectName { get { return null; } }
+        }
     }
 
     public partial class GxDialog : GxDialogClass { }

@@ -237,6 +237,7 @@ namespace ESRI.ArcGIS.Geodatabase
     {
         int Width { get; }
         int Height { get; }
+        object NoDataValue { get; }
     }
 
     public partial interface IRaster2
@@ -294,6 +295,8 @@ namespace ESRI.ArcGIS.DataSourcesRaster
     {
         IRasterColormap Colormap { get; }
         IRasterStatistics Statistics { get; }
+        string Bandname { get; }
+        ITable AttributeTable { get; }
     }
 }
 

@@ -49,6 +49,7 @@ namespace ESRI.ArcGIS.Geoprocessing
     {
         void DecodeFeatureLayer(object value, out IFeatureClass featureClass, out IQueryFilter queryFilter);
         void ReleaseInternals();
+        Catalog.IGxObject GetGxObjectFromLocation(string catalogPath);
     }
 
     public partial class GPUtilities : IGPUtilities
@@ -61,6 +62,14 @@ namespace ESRI.ArcGIS.Geoprocessing
         }
 
         public void ReleaseInternals() { }
+
+        /// <summary>The catalog object of an existing raster file; a path that isn't there fails.</summary>
+        public Catalog.IGxObject GetGxObjectFromLocation(string catalogPath)
+        {
+            if (string.IsNullOrEmpty(catalogPath) || !File.Exists(catalogPath))
+                throw new COMException("The location does not exist: " + catalogPath, -2147467259);
+            return new Catalog.GxDatasetObject(DataSourcesRaster.AsciiGridRaster.NameOf(catalogPath), catalogPath);
+        }
     }
 
     /// <summary>The parts assign a GPUtilitiesClass where a GPUtilities is asked, so the Class derives from it.</summary>

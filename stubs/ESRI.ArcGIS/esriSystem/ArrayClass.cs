@@ -1,0 +1,14 @@
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.esriSystem), written for part 012, not the real library: an array
+// of objects (the parameters of a geoprocessing function).
+using System.Collections.Generic;
+
+namespace ESRI.ArcGIS.esriSystem
+{
+    public partial class ArrayClass : IArray
+    {
+        private readonly List<object> _items = new List<object>();
+        public int Count { get { return _items.Count; } }
+        public object get_Element(int index) { return _items[index]; }
+        public void Add(object unk) { _items.Add(unk); }
+    }
+}

@@ -1,6 +1,6 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Geoprocessing, Geoprocessor, AnalysisTools): the geoprocessor
-// runs the one tool the parts call, Intersect, on the stand-in's feature classes (NetTopologySuite overlay);
-// results and messages are plain data.
+// runs Intersect on the stand-in's feature classes (NetTopologySuite overlay) and Reclassify on ASCII grid rasters
+// (SpatialAnalystTools/Reclassify.cs); results and messages are plain data.
 using System;
 using System.Collections.Generic;
 using System.IO;

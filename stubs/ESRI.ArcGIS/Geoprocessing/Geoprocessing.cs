@@ -1,6 +1,6 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Geoprocessing, Geoprocessor, AnalysisTools): the geoprocessor
-// runs the one tool the parts call, Intersect, on the stand-in's feature classes (NetTopologySuite overlay);
-// results and messages are plain data.
+// runs Intersect on the stand-in's feature classes (NetTopologySuite overlay) and Reclassify on ASCII grid rasters
+// (SpatialAnalystTools/Reclassify.cs); results and messages are plain data.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -49,9 +49,10 @@ namespace ESRI.ArcGIS.Geoprocessing
     {
         void DecodeFeatureLayer(object value, out IFeatureClass featureClass, out IQueryFilter queryFilter);
         void ReleaseInternals();
+        Catalog.IGxObject GetGxObjectFromLocation(string catalogPath);
     }
 
-    public partial class GPUtilitiesClass : IGPUtilities
+    public partial class GPUtilities : IGPUtilities
     {
         /// <summary>A tool output is the path of a feature class; this opens it.</summary>
         public void DecodeFeatureLayer(object value, out IFeatureClass featureClass, out IQueryFilter queryFilter)
@@ -61,9 +62,18 @@ namespace ESRI.ArcGIS.Geoprocessing
         }
 
         public void ReleaseInternals() { }
+
+        /// <summary>The catalog object of an existing raster file; a path that isn't there fails.</summary>
+        public Catalog.IGxObject GetGxObjectFromLocation(string catalogPath)
+        {
+            if (string.IsNullOrEmpty(catalogPath) || !File.Exists(catalogPath))
+                throw new COMException("The location does not exist: " + catalogPath, -2147467259);
+            return new Catalog.GxDatasetObject(DataSourcesRaster.AsciiGridRaster.NameOf(catalogPath), catalogPath);
+        }
     }
 
-    public partial class GPUtilities : GPUtilitiesClass { }
+    /// <summary>The parts assign a GPUtilitiesClass where a GPUtilities is asked, so the Class derives from it.</summary>
+    public partial class GPUtilitiesClass : GPUtilities { }
 }
 
 namespace ESRI.ArcGIS.esriSystem
@@ -114,6 +124,7 @@ namespace ESRI.ArcGIS.Geoprocessor
         public object Execute(object tool, ITrackCancel trackCancel)
         {
             GeoProcessorResult result = new GeoProcessorResult();
+            if (tool is SpatialAnalystTools.Reclassify) return ((SpatialAnalystTools.Reclassify)tool).Run(this, result, _messages);
             AnalysisTools.Intersect intersect = tool as AnalysisTools.Intersect;
             if (intersect == null) throw new COMException("The tool is not available: " + tool.GetType().Name, -2147467259);
             string[] inputs = Convert.ToString(intersect.in_features).Split(';').Select(s => s.Trim().Trim('\'', '"')).ToArray();

@@ -160,7 +160,7 @@ public class AdvancedSettings : System.Windows.Forms.Form
         foreach (ICVAttribute fld in fields)
 
         {
-            if ((fld.DataType == ecv_FieldType.ecv_FieldTypeDouble) || (fld.DataType == ecv_FieldType.ecv_FieldTypeSingle) || (fld.DataType == ecv_FieldType.ecv_FieldTypeSmallInteger) || (fld.DataType == ecv_FieldType.ecv_FieldTypeInteger))
+            if ((fld.DataType == ecv_FieldType.Double) || (fld.DataType == ecv_FieldType.Single) || (fld.DataType == ecv_FieldType.SmallInteger) || (fld.DataType == ecv_FieldType.Integer))
             {
                 retcol.Add(fld);
             }              

@@ -12,6 +12,8 @@ using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
 using ESRI.ArcGIS.Geodatabase;
 using MessageBox = System.Windows.Forms.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace Fenberia.Optimizer
 {
@@ -206,8 +208,8 @@ namespace Fenberia.Optimizer
             this.wzdOptimize.Dock = System.Windows.Forms.DockStyle.Fill;
             this.wzdOptimize.FinishButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdOptimize.FinishButtonWidth = 100;
-            this.wzdOptimize.FormAcceptButton = ActiproSoftware.Wizard.WizardAcceptButtonDefault.NextButton;
-            this.wzdOptimize.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.CancelButton;
+            this.wzdOptimize.FormAcceptButton = ActiproSoftware.Wizard.WizardAcceptButtonDefault.Next;
+            this.wzdOptimize.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.Cancel;
             this.wzdOptimize.HeaderImage = ((System.Drawing.Image)(resources.GetObject("wzdOptimize.HeaderImage")));
             this.wzdOptimize.HelpButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdOptimize.HelpButtonWidth = 100;
@@ -950,8 +952,8 @@ namespace Fenberia.Optimizer
 
             wzdOptimize.PageCaptionOffset = 45;
             wzdOptimize.PageDescriptionOffset = 51;
-            wzdOptimize.HeaderImage = Resources.LoadBitmap("45x45.gif");
-            pctReport.Image = Resources.LoadBitmap("Optimizer.gif");
+            wzdOptimize.HeaderImage = OPResourceLoader.LoadBitmap("45x45.gif");
+            pctReport.Image = OPResourceLoader.LoadBitmap("Optimizer.gif");
             pctReport.Visible = true;
             pctReport.BringToFront();
 
@@ -977,7 +979,7 @@ namespace Fenberia.Optimizer
             var a = new ArrayList();
 
             foreach (ICVAttribute fld in fields)
-                if (fld.DataType == ecv_FieldType.CVDouble | fld.DataType == ecv_FieldType.CVInteger | fld.DataType == ecv_FieldType.CVSingle | fld.DataType == ecv_FieldType.CVSmallInteger)
+                if (fld.DataType == ecv_FieldType.Double | fld.DataType == ecv_FieldType.Integer | fld.DataType == ecv_FieldType.Single | fld.DataType == ecv_FieldType.SmallInteger)
                     a.Add(fld);
 
             return a;
@@ -1071,12 +1073,12 @@ namespace Fenberia.Optimizer
                 savecon = ind.FormulaConditions;
                 // The indicator's own conditions are widened only for this forced data run and are
                 // restored afterwards, so rerunning leaves its saved settings unchanged.
-                ind.FormulaConditions = ecv_FormulaExecutionCondition.browse | ecv_FormulaExecutionCondition.analysis | ecv_FormulaExecutionCondition.data;
+                ind.FormulaConditions = ecv_FormulaExecutionCondition.Automatic | ecv_FormulaExecutionCondition.FormulaChanged | ecv_FormulaExecutionCondition.Forced;
                 dep = Analysis.Scheduler.ScheduleElement(ind, Analysis.Scenarios);
 
                 // The analysis runs under the data condition only for this one update and is then
                 // reset to zero.
-                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.data;
+                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced;
                 Analysis.Scheduler.Update(dep);
                 Analysis.CurrentExecutionConditions = 0;
                 ind.FormulaConditions = savecon;
@@ -1132,9 +1134,9 @@ namespace Fenberia.Optimizer
             var ca = new EditCalculatedAttribute(_FormsMgr)
             {
                 LayerName = cboLayer.Text,
-                Mode = EditElementMode.New,
+                Mode = EditElementMode.NewElement,
                 AllowLayerChange = false,
-                InitialDataType = ecv_NewAttributeDataType.Double,
+                InitialDataType = ecv_NewAttributeDataType.Number,
                 AllowDataTypeChange = false
             };
 
@@ -1548,7 +1550,7 @@ namespace Fenberia.Optimizer
                 }
 
                 //Load other settings
-                if ((ind.FormulaConditions & (ecv_FormulaExecutionCondition.browse | ecv_FormulaExecutionCondition.analysis | ecv_FormulaExecutionCondition.data)) == (ecv_FormulaExecutionCondition.browse | ecv_FormulaExecutionCondition.analysis | ecv_FormulaExecutionCondition.data))
+                if ((ind.FormulaConditions & (ecv_FormulaExecutionCondition.Automatic | ecv_FormulaExecutionCondition.FormulaChanged | ecv_FormulaExecutionCondition.Forced)) == (ecv_FormulaExecutionCondition.Automatic | ecv_FormulaExecutionCondition.FormulaChanged | ecv_FormulaExecutionCondition.Forced))
                 {
                     chkAutoRun.Checked = true;
                 }
@@ -1650,9 +1652,9 @@ namespace Fenberia.Optimizer
             // first setting decides whether setting the formula runs the optimization now, and the
             // second leaves the auto-run choice in place.
             if (!chkRunNow.Checked)
-                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.none;
+                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.None;
             else
-                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.analysis;
+                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.FormulaChanged;
 
             // Clear the formula before setting it to ensure that Invalid Names are replaced with
             // the current names and ids.
@@ -1663,9 +1665,9 @@ namespace Fenberia.Optimizer
             _Indicator.Description = GetDescription();
 
             if (chkAutoRun.Checked)
-                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.browse | ecv_FormulaExecutionCondition.analysis | ecv_FormulaExecutionCondition.data;
+                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.Automatic | ecv_FormulaExecutionCondition.FormulaChanged | ecv_FormulaExecutionCondition.Forced;
             else
-                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.analysis;
+                _Indicator.FormulaConditions = ecv_FormulaExecutionCondition.FormulaChanged;
 
             // The ID is kept in a static field so the next time the wizard opens in this session
             // it preselects this indicator for editing.
@@ -1770,7 +1772,7 @@ namespace Fenberia.Optimizer
 
         private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
         {
-            if (e.ComponentType == ecv_ComponentType.CVAttribute)
+            if (e.ComponentType == ecv_ComponentType.Attribute)
             {
                 ICVAttribute a = e.Attribute;
 

@@ -275,9 +275,14 @@ namespace ESRI.ArcGIS.Carto
     {
         private readonly MapClass _map;
         public ScreenDisplayClass(MapClass map) { _map = map; }
-        public IDisplayTransformation DisplayTransformation { get { return _map.Transformation; } }
+        public IDisplayTransformation DisplayTransformation { get { return _map.Transformation; } set { } } // the map keeps its own
         public void UpdateWindow() { _map.Refresh(); }
         public int hDC { get { return 0; } }
+        // The host draws the map view itself; drawing on the screen display directly draws nothing.
+        public void StartDrawing(int hDC, short cacheID) { }
+        public void FinishDrawing() { }
+        public void SetSymbol(ISymbol symbol) { }
+        public void DrawRectangle(IEnvelope rectangle) { }
     }
 }
 

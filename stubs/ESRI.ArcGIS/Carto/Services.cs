@@ -68,12 +68,12 @@ namespace ESRI.ArcGIS.Display
 
     public partial interface IDisplayTransformation
     {
-        IEnvelope VisibleBounds { get; }
+        IEnvelope VisibleBounds { get; set; }
     }
 
     public partial class DisplayTransformationClass
     {
-        public IEnvelope VisibleBounds { get { return _extent; } }
+        public IEnvelope VisibleBounds { get { return _extent; } set { _extent = value; } }
     }
 }
 

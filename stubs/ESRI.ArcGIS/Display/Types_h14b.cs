@@ -5,7 +5,7 @@ namespace ESRI.ArcGIS.Display
 {
     public partial interface IDisplay
     {
-        IDisplayTransformation DisplayTransformation { get; }
+        IDisplayTransformation DisplayTransformation { get; set; }
     }
 
     public partial interface IScreenDisplay : IDisplay

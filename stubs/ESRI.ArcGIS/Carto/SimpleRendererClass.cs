@@ -1,0 +1,88 @@
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto): the simple renderer (one symbol for every feature), kept as
+// data: its symbol, label and description; it lists itself as one legend class and saves itself to a stream
+// (IPersistStream), so a renderer can be copied and stored. Written for part 020 (Symbol Saver), not the real library.
+using System;
+using System.Globalization;
+using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.esriSystem;
+
+namespace ESRI.ArcGIS.Carto
+{
+    public partial interface ISimpleRenderer
+    {
+        ISymbol Symbol { get; set; }
+        string Label { get; set; }
+        string Description { get; set; }
+    }
+
+    [System.Runtime.InteropServices.Guid("F3435800-2D20-11D0-834E-080009B996CC")]
+    public partial class SimpleRendererClass : ISimpleRenderer, IFeatureRenderer, ILegendInfo, IPersistStream
+    {
+        public SimpleRendererClass() { Label = ""; Description = ""; }
+
+        public ISymbol Symbol { get; set; }
+        public string Label { get; set; }
+        public string Description { get; set; }
+
+        // ILegendInfo: one group with one class, the symbol and its label.
+        public int LegendGroupCount { get { return 1; } }
+        public ILegendGroup get_LegendGroup(int index) { return new LegendGroupClass(new LegendClassClass { Label = Label, Description = Description, Symbol = Symbol }); }
+
+        public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }
+        public void IsDirty() { }
+        public void GetSizeMax(out _ULARGE_INTEGER pcbSize) { pcbSize = new _ULARGE_INTEGER(); }
+
+        /// <summary>Label, description, then the symbol: its class, colour, and size or width.</summary>
+        public void Save(IStream pstm, int fClearDirty)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            s.WriteString(Label);
+            s.WriteString(Description);
+            s.WriteString(Symbol == null ? "" : Symbol.GetType().AssemblyQualifiedName);
+            if (Symbol == null) return;
+            IFillSymbol fill = Symbol as IFillSymbol;
+            s.WriteString(ColorOf(Symbol));
+            s.WriteString(Convert.ToString(Symbol is IMarkerSymbol ? ((IMarkerSymbol)Symbol).Size : Symbol is ILineSymbol ? ((ILineSymbol)Symbol).Width : 0, CultureInfo.InvariantCulture));
+            s.WriteString(fill == null || fill.Outline == null ? "" : fill.Outline.Color.RGB + " " + Convert.ToString(fill.Outline.Width, CultureInfo.InvariantCulture));
+        }
+
+        public void Load(IStream pstm)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            Label = s.ReadString();
+            Description = s.ReadString();
+            string type = s.ReadString();
+            Symbol = null;
+            if (string.IsNullOrEmpty(type)) return;
+            ISymbol symbol = (ISymbol)Activator.CreateInstance(Type.GetType(type, true));
+            IColor color = ReadColor(s.ReadString());
+            double size = double.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            string outline = s.ReadString();
+            if (symbol is IFillSymbol)
+            {
+                ((IFillSymbol)symbol).Color = color;
+                if (outline.Length > 0)
+                {
+                    string[] o = outline.Split(' ');
+                    ((IFillSymbol)symbol).Outline = new SimpleLineSymbolClass { Color = new RgbColorClass { RGB = int.Parse(o[0], CultureInfo.InvariantCulture) }, Width = double.Parse(o[1], CultureInfo.InvariantCulture) };
+                }
+            }
+            else if (symbol is IMarkerSymbol) { ((IMarkerSymbol)symbol).Color = color; ((IMarkerSymbol)symbol).Size = size; }
+            else if (symbol is ILineSymbol) { ((ILineSymbol)symbol).Color = color; ((ILineSymbol)symbol).Width = size; }
+            Symbol = symbol;
+        }
+
+        private static string ColorOf(ISymbol symbol)
+        {
+            IColor c = symbol is IFillSymbol ? ((IFillSymbol)symbol).Color : symbol is IMarkerSymbol ? ((IMarkerSymbol)symbol).Color : symbol is ILineSymbol ? ((ILineSymbol)symbol).Color : null;
+            return c == null ? "" : c.RGB.ToString(CultureInfo.InvariantCulture);
+        }
+
+        private static IColor ReadColor(string text)
+        {
+            return text.Length == 0 ? null : new RgbColorClass { RGB = int.Parse(text, CultureInfo.InvariantCulture) };
+        }
+    }
+
+    public partial class SimpleRenderer : SimpleRendererClass { }
+}

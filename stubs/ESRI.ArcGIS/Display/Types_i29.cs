@@ -1,0 +1,149 @@
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): text symbols, a display drawn on a device context, the
+// display transformation's bounds and resolution, the null colour and the fill symbol's default outline, with the
+// members part 020 (Symbol Saver) uses to draw a legend into a bitmap. Written from the callers, not the real library.
+// A device context here is the handle Graphics.GetHdc hands out (as an int, as the callers pass it); the stand-in
+// keeps which Graphics gave each handle out, so a display started on it draws on that Graphics.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using ESRI.ArcGIS.Geometry;
+using ESRI.ArcGIS.esriSystem;
+using HarmonyLib;
+
+namespace ESRI.ArcGIS.Display
+{
+    public enum esriScreenCache { esriNoScreenCache = -1, esriAllScreenCaches = -2 }
+
+    public partial interface ITextSymbol : ISymbol
+    {
+        stdole.IFontDisp Font { get; set; }
+        IColor Color { get; set; }
+    }
+
+    public partial class TextSymbolClass : ITextSymbol
+    {
+        public TextSymbolClass() { Font = new stdole.StdFontClass(); Color = new RgbColorClass(); }
+        public stdole.IFontDisp Font { get; set; }
+        public IColor Color { get; set; }
+    }
+
+    public partial class TextSymbol : TextSymbolClass { }
+
+    public partial class RgbColorClass
+    {
+        /// <summary>No colour at all (transparent).</summary>
+        public bool NullColor { get; set; }
+    }
+
+    public partial class SimpleFillSymbolClass
+    {
+        /// <summary>A new fill symbol is grey with a thin black outline, as ArcMap's default.</summary>
+        public SimpleFillSymbolClass()
+        {
+            Color = new RgbColorClass { Red = 190, Green = 190, Blue = 190 };
+            Outline = new SimpleLineSymbolClass { Color = new RgbColorClass(), Width = 0.4 };
+        }
+    }
+
+    public partial interface IDisplay
+    {
+        void StartDrawing(int hDC, short cacheID);
+        void FinishDrawing();
+        void SetSymbol(ISymbol symbol);
+        void DrawRectangle(IEnvelope rectangle);
+    }
+
+    public partial interface IDisplayTransformation
+    {
+        IEnvelope Bounds { get; set; }
+        double Resolution { get; set; }
+    }
+
+    public partial class DisplayTransformationClass
+    {
+        public DisplayTransformationClass() : this(new EnvelopeClass(), new tagRECT()) { }
+
+        /// <summary>The full extent; the stand-in shows the whole of it (it is also the visible bounds).</summary>
+        public IEnvelope Bounds { get { return _extent; } set { _extent = value; } }
+
+        /// <summary>Dots per inch of the device.</summary>
+        public double Resolution { get; set; }
+    }
+
+    /// <summary>A display that draws on the Graphics whose device context it was started on.</summary>
+    public partial class SimpleDisplayClass : IDisplay
+    {
+        private ISymbol _symbol;
+
+        public IDisplayTransformation DisplayTransformation { get; set; }
+        public int hDC { get; private set; }
+
+        /// <summary>The Graphics drawn on between StartDrawing and FinishDrawing (null when the handle is unknown).</summary>
+        internal Graphics Graphics { get; private set; }
+
+        public void StartDrawing(int hDC, short cacheID)
+        {
+            this.hDC = hDC;
+            Graphics = DeviceContexts.Find(hDC);
+        }
+
+        public void FinishDrawing() { Graphics = null; hDC = 0; }
+
+        public void SetSymbol(ISymbol symbol) { _symbol = symbol; }
+
+        public void DrawRectangle(IEnvelope rectangle)
+        {
+            if (Graphics == null || DisplayTransformation == null) return;
+            Rectangle r = ToDevice(rectangle);
+            IFillSymbol fill = _symbol as IFillSymbol;
+            if (fill != null && !IsNull(fill.Color))
+                using (Brush b = new SolidBrush(ToColor(fill.Color))) Graphics.FillRectangle(b, r);
+            ILineSymbol line = fill != null ? fill.Outline : _symbol as ILineSymbol;
+            if (line != null && line.Width > 0 && !IsNull(line.Color))
+                using (Pen p = new Pen(ToColor(line.Color), (float)line.Width)) Graphics.DrawRectangle(p, r);
+        }
+
+        /// <summary>A map rectangle in device pixels.</summary>
+        internal Rectangle ToDevice(IEnvelope rectangle)
+        {
+            tagRECT d = new tagRECT();
+            DisplayTransformation.TransformRect(rectangle, ref d, (int)esriDisplayTransformationEnum.esriTransformToDevice);
+            return Rectangle.FromLTRB(d.left, d.top, d.right, d.bottom);
+        }
+
+        internal static bool IsNull(IColor color) { return color == null || (color is RgbColorClass && ((RgbColorClass)color).NullColor); }
+
+        internal static Color ToColor(IColor color)
+        {
+            int rgb = color == null ? 0 : color.RGB;
+            return Color.FromArgb(rgb & 0xFF, (rgb >> 8) & 0xFF, (rgb >> 16) & 0xFF);
+        }
+    }
+
+    public partial class SimpleDisplay : SimpleDisplayClass { }
+
+    /// <summary>Which Graphics handed out each device context handle (Graphics.GetHdc), by the handle's low 32 bits.</summary>
+    internal static class DeviceContexts
+    {
+        private static readonly Dictionary<int, WeakReference> _handles = new Dictionary<int, WeakReference>();
+
+        [System.Runtime.CompilerServices.ModuleInitializer]
+        internal static void Install()
+        {
+            Harmony harmony = new Harmony("ESRI.ArcGIS.DeviceContexts");
+            harmony.Patch(typeof(Graphics).GetMethod(nameof(Graphics.GetHdc), Type.EmptyTypes),
+                postfix: new HarmonyMethod(typeof(DeviceContexts).GetMethod(nameof(Remember), System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic)));
+        }
+
+        private static void Remember(Graphics __instance, IntPtr __result)
+        {
+            lock (_handles) _handles[unchecked((int)__result.ToInt64())] = new WeakReference(__instance);
+        }
+
+        internal static Graphics Find(int hDC)
+        {
+            WeakReference r;
+            lock (_handles) return _handles.TryGetValue(hDC, out r) ? r.Target as Graphics : null;
+        }
+    }
+}

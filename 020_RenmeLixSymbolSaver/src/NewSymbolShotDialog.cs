@@ -184,20 +184,20 @@ namespace RenmeLix.SymbolSaver
             string name = txtName.Text.Trim();
             if (name.Length == 0)
             {
-                MessageBox.Show(this, "Please enter a name for the symbol shot.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                RenmeLix.BasicUI.MessageBox.Show(this, "Please enter a name for the symbol shot.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 return;
             }
             foreach (string existing in _ExistingNames)
             {
                 if (string.Equals(existing, name, StringComparison.OrdinalIgnoreCase))
                 {
-                    MessageBox.Show(this, "A symbol shot named '" + name + "' already exists.  Please choose a different name.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                    RenmeLix.BasicUI.MessageBox.Show(this, "A symbol shot named '" + name + "' already exists.  Please choose a different name.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     return;
                 }
             }
             if (lstLayers.CheckedItems.Count == 0)
             {
-                MessageBox.Show(this, "Please check at least one layer.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                RenmeLix.BasicUI.MessageBox.Show(this, "Please check at least one layer.", Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 return;
             }
 

@@ -163,7 +163,13 @@ namespace ESRI.ArcGIS.Carto
         /// <summary>Lays the item out from the top-left point (pixels); draws it when g is given. Returns its size.</summary>
         internal SizeF Layout(Graphics g, PointF at)
         {
-            Graphics measure = g ?? Graphics.FromImage(new Bitmap(1, 1));
+            using (Bitmap one = new Bitmap(1, 1))
+            using (Graphics own = Graphics.FromImage(one))
+                return Layout(g, g ?? own, at);
+        }
+
+        private SizeF Layout(Graphics g, Graphics measure, PointF at)
+        {
             float y = at.Y, width = 0;
             y += Text(measure, g, Layer == null ? "" : Layer.Name, LayerNameSymbol, at.X, y, ref width) + (float)_format.LayerNameGap;
             foreach (KeyValuePair<string, ISymbol> line in _lines)
@@ -180,13 +186,12 @@ namespace ESRI.ArcGIS.Carto
                 width = Math.Max(width, pw + (float)_format.HorizontalPatchGap + labelWidth);
                 y += Math.Max(ph, h) + (float)_format.VerticalPatchGap;
             }
-            if (g == null) measure.Dispose();
             return new SizeF(width, y - at.Y);
         }
 
         private static float Text(Graphics measure, Graphics g, string text, ITextSymbol symbol, float x, float y, ref float width)
         {
-            using (Font font = ((stdole.StdFontClass)symbol.Font).ToFont())
+            using (Font font = FontDisp.ToFont(symbol.Font))
             {
                 SizeF size = measure.MeasureString(text, font);
                 if (g != null)

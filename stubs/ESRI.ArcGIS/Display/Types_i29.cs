@@ -1,8 +1,8 @@
-// Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): text symbols, a display drawn on a device context, the
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): text symbols and their fonts (stdole.IFontDisp), a display drawn on a device context, the
 // display transformation's bounds and resolution, the null colour and the fill symbol's default outline, with the
 // members part 020 (Symbol Saver) uses to draw a legend into a bitmap. Written from the callers, not the real library.
-// A device context here is the handle Graphics.GetHdc hands out (as an int, as the callers pass it); the stand-in
-// keeps which Graphics gave each handle out, so a display started on it draws on that Graphics.
+// A device context here is the handle Graphics.GetHdc hands out, passed as an int as the callers do; the stand-in
+// keeps the whole handle of each one handed out, so a display started on it draws on it (Graphics.FromHdc).
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -22,12 +22,32 @@ namespace ESRI.ArcGIS.Display
 
     public partial class TextSymbolClass : ITextSymbol
     {
-        public TextSymbolClass() { Font = new stdole.StdFontClass(); Color = new RgbColorClass(); }
+        public TextSymbolClass() { Font = new FontDisp(); Color = new RgbColorClass(); }
         public stdole.IFontDisp Font { get; set; }
         public IColor Color { get; set; }
     }
 
     public partial class TextSymbol : TextSymbolClass { }
+
+    /// <summary>A font as data (the OLE font object a text symbol carries): Arial 8 pt unless set.</summary>
+    internal class FontDisp : stdole.IFontDisp
+    {
+        public string Name { get; set; } = "Arial";
+        public decimal Size { get; set; } = 8m;
+        public bool Bold { get; set; }
+        public bool Italic { get; set; }
+        public bool Underline { get; set; }
+        public bool Strikethrough { get; set; }
+        public short Weight { get; set; } = 400;
+        public short Charset { get; set; }
+
+        /// <summary>The GDI+ font of a font object's face, size and style.</summary>
+        internal static Font ToFont(stdole.IFontDisp font)
+        {
+            FontStyle style = (font.Bold ? FontStyle.Bold : 0) | (font.Italic ? FontStyle.Italic : 0) | (font.Underline ? FontStyle.Underline : 0) | (font.Strikethrough ? FontStyle.Strikeout : 0);
+            return new Font(font.Name, (float)font.Size, style, GraphicsUnit.Point);
+        }
+    }
 
     public partial class RgbColorClass
     {
@@ -84,10 +104,16 @@ namespace ESRI.ArcGIS.Display
         public void StartDrawing(int hDC, short cacheID)
         {
             this.hDC = hDC;
-            Graphics = DeviceContexts.Find(hDC);
+            IntPtr handle = DeviceContexts.Find(hDC);
+            Graphics = handle == IntPtr.Zero ? null : Graphics.FromHdc(handle);
         }
 
-        public void FinishDrawing() { Graphics = null; hDC = 0; }
+        public void FinishDrawing()
+        {
+            if (Graphics != null) Graphics.Dispose();
+            Graphics = null;
+            hDC = 0;
+        }
 
         public void SetSymbol(ISymbol symbol) { _symbol = symbol; }
 
@@ -122,10 +148,10 @@ namespace ESRI.ArcGIS.Display
 
     public partial class SimpleDisplay : SimpleDisplayClass { }
 
-    /// <summary>Which Graphics handed out each device context handle (Graphics.GetHdc), by the handle's low 32 bits.</summary>
+    /// <summary>The device context handles Graphics.GetHdc handed out, found by their low 32 bits.</summary>
     internal static class DeviceContexts
     {
-        private static readonly Dictionary<int, WeakReference> _handles = new Dictionary<int, WeakReference>();
+        private static readonly Dictionary<int, IntPtr> _handles = new Dictionary<int, IntPtr>();
 
         [System.Runtime.CompilerServices.ModuleInitializer]
         internal static void Install()
@@ -135,15 +161,15 @@ namespace ESRI.ArcGIS.Display
                 postfix: new HarmonyMethod(typeof(DeviceContexts).GetMethod(nameof(Remember), System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic)));
         }
 
-        private static void Remember(Graphics __instance, IntPtr __result)
+        private static void Remember(IntPtr __result)
         {
-            lock (_handles) _handles[unchecked((int)__result.ToInt64())] = new WeakReference(__instance);
+            lock (_handles) _handles[unchecked((int)__result.ToInt64())] = __result;
         }
 
-        internal static Graphics Find(int hDC)
+        internal static IntPtr Find(int hDC)
         {
-            WeakReference r;
-            lock (_handles) return _handles.TryGetValue(hDC, out r) ? r.Target as Graphics : null;
+            IntPtr handle;
+            lock (_handles) return _handles.TryGetValue(hDC, out handle) ? handle : IntPtr.Zero;
         }
     }
 }

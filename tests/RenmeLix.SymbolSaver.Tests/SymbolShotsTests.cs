@@ -1,0 +1,149 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using ESRI.ArcGIS.Carto;
+using ESRI.ArcGIS.Display;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using RenmeLix.Utility;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace RenmeLix.SymbolSaver.Tests
+{
+	/// <summary>
+	/// The Symbol Shots dialog on an analysis in ArcMap, with the Symbol Saver tool installed in the
+	/// DecisionTools folder (so the analysis loads it with its other tools), driven by its buttons;
+	/// then the new-shot dialog's checks.
+	/// </summary>
+	public class SymbolShotsTests
+	{
+		private static void Paint(ICVAnalysis analysis, ICVLayer layer, int red, int blue)
+		{
+			foreach (ICVScenario scenario in analysis.Scenarios)
+				((IGeoFeatureLayer)layer.GetArcLayer(scenario.Name)).Renderer = new SimpleRendererClass
+				{
+					Label = "Parcels",
+					Symbol = new SimpleFillSymbolClass { Color = new RgbColorClass { Red = red, Blue = blue } }
+				};
+		}
+
+		private static int ColorOf(object renderer)
+		{
+			return ((IFillSymbol)((ISimpleRenderer)renderer).Symbol).Color.RGB;
+		}
+
+		private static T Find<T>(Control parent, string name) where T : Control
+		{
+			return (T)parent.Controls.Find(name, true).Single();
+		}
+
+		private static void ClickButton(SymbolShotsDialog dialog, string name)
+		{
+			Find<ToolStrip>(dialog, "Toolbar").Items[name].PerformClick();
+		}
+
+		/// <summary>Selects the shot (the dialog draws its legend preview); no message may come up.</summary>
+		private static void Select(SymbolShotsDialog dialog, string name)
+		{
+			ListView shots = Find<ListView>(dialog, "lstShots");
+			ModalAnswers answers = ModalAnswers.Run(() => shots.Items.Cast<ListViewItem>().Single(i => i.Text == name).Selected = true);
+			Assert.Empty(answers.Seen);
+		}
+
+		private static string[] Listed(SymbolShotsDialog dialog)
+		{
+			return Find<ListView>(dialog, "lstShots").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray();
+		}
+
+		[Fact]
+		public void A_shot_is_made_applied_to_every_scenario_kept_with_the_analysis_and_deleted()
+		{
+			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
+			string sTool = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.SymbolSaver.dll");
+			File.Copy(typeof(SymbolSaverDecisionTool).Assembly.Location, sTool, true);
+			try
+			{
+				using (HostSession host = new HostSession())
+				{
+					string sPath = Path.Combine(host.Folder, "Plan");
+					ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sPath, "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+					ICVLayer parcels = analysis.Layers.AddLayer("parcels", (ESRI.ArcGIS.Geodatabase.IDataset)DynamicLayerTests.ParcelsShapefile(host.Folder));
+					ModalAnswers added = ModalAnswers.Run(() => analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Base"]));
+					Assert.Empty(added.Seen);
+					Paint(analysis, parcels, 255, 0);
+
+					// New: the parcels' current renderer becomes the shot "Red parcels".
+					SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
+					ModalAnswers.Run(() => ClickButton(dialog, "btnNew"), f =>
+					{
+						if (!(f is NewSymbolShotDialog)) return false;
+						Find<TextBox>(f, "txtName").Text = "Red parcels";
+						f.BeginInvoke(new MethodInvoker(Find<Button>(f, "btnOK").PerformClick));
+						return true;
+					});
+					Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
+
+					// Apply puts it back on every scenario's map after the parcels were painted blue.
+					Paint(analysis, parcels, 0, 255);
+					Select(dialog, "Red parcels");
+					Assert.NotNull(Find<PictureBox>(dialog, "pctPreview").Image);
+					ClickButton(dialog, "btnApply");
+					foreach (ICVScenario scenario in analysis.Scenarios)
+						Assert.Equal(255, ColorOf(((IGeoFeatureLayer)parcels.GetArcLayer(scenario.Name)).Renderer));
+					dialog.Close();
+
+					// The shot is saved with the analysis and there again when it is opened.
+					analysis.Save(true);
+					ICVAnalysis reopened = host.Extension.OpenAnalysis(sPath);
+					SymbolSaverDecisionTool tool = (SymbolSaverDecisionTool)reopened.Tools[new Guid(SymbolSaverDecisionTool.ClassId)];
+					Assert.Equal(new[] { "Red parcels" }, tool.GetShotNames());
+					Assert.Equal(255, ColorOf(tool.Shots[0].GetRenderer(reopened.Layers["parcels"])));
+
+					// Delete.
+					dialog = SymbolShotsDialog.Show(reopened);
+					Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
+					Select(dialog, "Red parcels");
+					ClickButton(dialog, "btnDelete");
+					Assert.Empty(Listed(dialog));
+					Assert.Empty(tool.Shots);
+					dialog.Close();
+				}
+			}
+			finally
+			{
+				File.Delete(sTool);
+			}
+		}
+
+		[Fact]
+		public void A_new_shot_needs_a_name_not_yet_taken_and_a_layer()
+		{
+			NewSymbolShotDialog dialog = new NewSymbolShotDialog { ExistingNames = new List<string> { "Red parcels" } };
+			DialogResult result = DialogResult.None;
+			ModalAnswers answers = ModalAnswers.Run(() => result = dialog.ShowDialog(), f =>
+			{
+				if (!(f is NewSymbolShotDialog)) return false;
+				f.BeginInvoke(new MethodInvoker(() =>
+				{
+					foreach (string name in new[] { "", "red PARCELS", "Blue parcels" })
+					{
+						Find<TextBox>(f, "txtName").Text = name;
+						Find<Button>(f, "btnOK").PerformClick();
+					}
+				}));
+				return true;
+			});
+			// No layer is offered here, so even a good name is refused; the messages are closed and the dialog stays.
+			Assert.Equal(3, answers.Seen.Count(s => !s.StartsWith("NewSymbolShotDialog")));
+			Assert.True(answers.Seen.Any(s => s.Contains("enter a name")), string.Join(Environment.NewLine, answers.Seen));
+			Assert.True(answers.Seen.Any(s => s.Contains("'red PARCELS' already exists")), string.Join(Environment.NewLine, answers.Seen));
+			Assert.True(answers.Seen.Any(s => s.Contains("at least one layer")), string.Join(Environment.NewLine, answers.Seen));
+			Assert.NotEqual(DialogResult.OK, result);
+		}
+	}
+}

@@ -258,10 +258,12 @@ namespace ActiproSoftware.Wizard
                 if (!b.Visible) continue;
                 x -= b.Width;
                 b.Location = new Point(x, y);
+                b.BringToFront(); // above a page that reaches into the button area
                 x -= b == _next ? 0 : 8;
             }
             if (_help.Visible)
                 _help.Location = _helpAlignLeft ? new Point(8, y) : new Point(x - 8 - _help.Width, y);
+            _help.BringToFront();
         }
 
         protected override void OnPaint(PaintEventArgs e)

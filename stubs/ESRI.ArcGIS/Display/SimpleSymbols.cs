@@ -20,7 +20,6 @@ namespace ESRI.ArcGIS.Display
     public partial class RgbColorClass
     {
         public byte Transparency { get; set; } = 255;
-        public bool NullColor { get; set; }
     }
 
     public partial class SimpleLineSymbolClass : ISimpleLineSymbol { }

@@ -231,8 +231,9 @@ namespace RenmeLix.Analysis
 				AddAnalysisLayer(Item);
 			if (layer != null)
 				_DrawingDirty.Add(ArcHelper.GetLayerId(layer));
-			// The copies the document adds to the other scenarios are not handed on again.
-			if (_bForwarding || _Analysis == null || _Analysis.Document == null)
+			// The copies the document adds to the other scenarios are not handed on again, nor the
+			// program's own map edits made with the item events off.
+			if (_bForwarding || _Analysis == null || _Analysis.Document == null || (_Analysis.ActiveDocumentEvents & ecv_DocumentEvents.ItemAdded) == 0)
 				return;
 			_bForwarding = true;
 			try

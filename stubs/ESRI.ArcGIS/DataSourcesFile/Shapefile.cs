@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     default: shapeType = esriGeometryType.esriGeometryPolygon; break;
                 }
                 if (reader.ShapeType.ToString().StartsWith("MultiPoint")) shapeType = esriGeometryType.esriGeometryMultipoint;
-                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType } });
+                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType, SpatialReference = ReadPrj(shpPath) } });
                 foreach (var f in reader.Fields)
                 {
                     esriFieldType type;
@@ -57,6 +57,18 @@ namespace ESRI.ArcGIS.Geodatabase
             }
             t.Dirty = false;
             return t;
+        }
+
+        /// <summary>The coordinate system of the shapefile's .prj (its kind and name, kept as data), else the unknown one.</summary>
+        private static ISpatialReference ReadPrj(string shpPath)
+        {
+            string prj = System.IO.Path.ChangeExtension(shpPath, ".prj");
+            string wkt = File.Exists(prj) ? File.ReadAllText(prj).Trim() : "";
+            int q = wkt.IndexOf('"'), q2 = q < 0 ? -1 : wkt.IndexOf('"', q + 1);
+            string name = q2 > q ? wkt.Substring(q + 1, q2 - q - 1) : "";
+            if (wkt.StartsWith("PROJCS")) return new ProjectedCoordinateSystemClass { Name = name };
+            if (wkt.StartsWith("GEOGCS")) return new GeographicCoordinateSystemClass { Name = name };
+            return new UnknownCoordinateSystemClass();
         }
 
         private void SaveShapefile(GdbTable t)

@@ -71,7 +71,7 @@ namespace RenmeLix.Analysis
 			ScenarioReport.AddMarkup("<title>" + _Name.ToHTML() + "</title>", "doctitle");
 			PrintScenarioReport.AddMarkup("<title>" + _Name.ToHTML() + "</title>", "doctitle");
 
-			ScenarioReport.AddMarkup(StringMod.JavaScriptPath(Path.Combine(ScenarioReport.ReportPath, _sPRINTNAME)), "PrintURL");
+			ScenarioReport.AddMarkup(StringMod.JavaScriptPath(_sPRINTNAME), "PrintURL");
 
 			if (GetField("Summary").Trim() != "" && GetField("DateTime").Trim() != "")
 			{

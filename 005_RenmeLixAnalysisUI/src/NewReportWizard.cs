@@ -108,6 +108,15 @@ namespace RenmeLix.AnalysisUI
             return b ? "true" : "";
         }
 
+        // A list field as the report reads it: "<Name>s" holds the count, "<Name>0".. the names.
+        private static void SetList(ICVReport report, string sName, System.Collections.IEnumerable components)
+        {
+            int i = 0;
+            foreach (ICVAnalysisComponent c in components)
+                report.SetField(sName + i++, c.Name);
+            report.SetField(sName + "s", i.ToString());
+        }
+
         private void wzdReport_FinishButtonClick(object sender, EventArgs e)
         {
             string sName = pgFormat.ReportName.Trim();
@@ -133,6 +142,21 @@ namespace RenmeLix.AnalysisUI
                 report.SetField("Alerts", Flag(pgAlerts.IncludeAlerts));
                 report.SetField("TriggeredAlerts", Flag(pgAlerts.IncludeAlerts && pgAlerts.IncludeTriggeredAlerts));
                 report.SetField("AllAlerts", Flag(pgAlerts.IncludeAlerts && pgAlerts.IncludeAllAlerts));
+                // The wizard has no page to pick components: the report shows all of them, per scenario.
+                report.SetField("ReportType", "Detail");
+                report.SetField("IncludeScenarios", Flag(true));
+                report.SetField("IncludeMaps", Flag(true));
+                SetList(report, "Assumption", Analysis.Assumptions);
+                SetList(report, "Indicator", Analysis.Indicators);
+                SetList(report, "Chart", Analysis.Charts);
+                int iAttributes = 0;
+                foreach (ICVLayer layer in Analysis.Layers)
+                    foreach (ICVAttribute attribute in layer.Attributes)
+                    {
+                        report.SetField("Layer" + iAttributes, layer.Name);
+                        report.SetField("Attribute" + iAttributes++, attribute.Name);
+                    }
+                report.SetField("Attributes", iAttributes.ToString());
 
                 string sFolder = Path.Combine(Path.Combine(Analysis.Path, "Reports"), sName);
                 Directory.CreateDirectory(sFolder);

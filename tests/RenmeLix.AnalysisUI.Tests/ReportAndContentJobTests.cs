@@ -25,6 +25,14 @@ namespace RenmeLix.AnalysisUI.Tests
 			using (HostedSession host = new HostedSession())
 			{
 				ICVAnalysis analysis = host.NewAnalysis(false);
+				ICVScenario today = analysis.Scenarios["Today"];
+				ICVScenario growth = analysis.Scenarios.NewScenario("Growth", false, today);
+				ICVAssumption rate = analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				rate.SetValue(today, new CVValue(5.0));
+				rate.SetValue(growth, new CVValue(8.0));
+				analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+				analysis.ComputationsSuspended = false;
+				analysis.ForceFullUpdate();
 				host.FormsManager.ShowForm(ecv_Form.Reports);
 				ReportsGrid grid = (ReportsGrid)host.FormsManager.GetForm(ecv_Form.Reports);
 				List<string> pages = new List<string>();
@@ -48,7 +56,15 @@ namespace RenmeLix.AnalysisUI.Tests
 				ICVReport report = analysis.Reports["Town report"];
 				Assert.Equal("Homes for all", report.GetField("AnalysisDescription"));
 				string sFolder = Path.Combine(analysis.Path, "Reports", "Town report");
-				Assert.Contains("Homes for all", File.ReadAllText(Path.Combine(sFolder, "Report.htm")));
+				string html = File.ReadAllText(Path.Combine(sFolder, "Report.htm"));
+				Assert.Contains("Homes for all", html);
+				// the components with their values in each scenario (Rate 5 and 8, Doubled 10 and 16)
+				foreach (string value in new[] { "Rate", "Doubled", "Growth", "5", "8", "10", "16" })
+					Assert.Contains(">" + value + "<", html.Replace(".00<", "<"));
+				// each contents link has its section, and Print opens the report's own print page
+				foreach (System.Text.RegularExpressions.Match m in System.Text.RegularExpressions.Regex.Matches(html, "href=\"#(\\w+)\""))
+					Assert.Contains("name=\"" + m.Groups[1].Value + "\"", html);
+				Assert.Contains("printReport(\"PrintReport.htm\")", html);
 				Assert.Contains("Town report", HostedSession.Field<Panel>(grid, "pnlRecent").Controls.OfType<LinkLabel>().Select(l => l.Text));
 				grid.Close();
 			}

@@ -67,7 +67,8 @@ namespace ESRI.ArcGIS.Output
     {
         public JpegExporterClass() { Resolution = 96; Quality = 80; }
         public short Resolution { get; set; }
-        public short Width { get { return (short)W; } set { W = value; } }
-        public short Height { get { return (short)H; } set { H = value; } }
+        // Until set, the size of the pixel bounds, as the exporter's own size follows them.
+        public short Width { get { return (short)(W > 0 || PixelBounds == null ? W : PixelBounds.Width); } set { W = value; } }
+        public short Height { get { return (short)(H > 0 || PixelBounds == null ? H : PixelBounds.Height); } set { H = value; } }
     }
 }

@@ -358,7 +358,7 @@ namespace RenmeLix.AnalysisUI
                 {
                     // The wildcard matches report.htm and longer extensions. Only the first match
                     // supplies the path and creation date.
-                    efolders = folder.GetFiles("report.htm*");
+                    efolders = folder.GetFiles("Report.htm*");
 
                     // We are reporting a sub-folder because it has a report.
                     if( efolders.Length > 0)
@@ -396,7 +396,7 @@ namespace RenmeLix.AnalysisUI
                         {
                             System.IO.DirectoryInfo repfolder =
                                 new DirectoryInfo(sName);
-                            efolders = repfolder.GetFiles("report.htm");
+                            efolders = repfolder.GetFiles("Report.htm");
                             if(efolders.Length > 0)
                             {
                                 fi = efolders[0];
@@ -411,7 +411,7 @@ namespace RenmeLix.AnalysisUI
                     // The path always points at report.htm inside the report folder, whether or
                     // not that file exists.
                     _Reports.Add(new CVReportInfo(Analysis, rpt.Name,
-                        System.IO.Path.Combine(sName, "report.htm"), dt));
+                        System.IO.Path.Combine(sName, "Report.htm"), dt));
                 }
             }
         }

@@ -202,7 +202,7 @@ Friend Class ReportsGrid
           Try
             ' The pattern matches report.htm and longer names such as report.html, and only the
             ' first match is used.
-            Dim aFiles() As FileInfo = di.GetFiles("report.htm*")
+            Dim aFiles() As FileInfo = di.GetFiles("Report.htm*")
             If aFiles.Length > 0 Then
               Dim fi As FileInfo = aFiles(0)
               _Reports.Add(New CVReportInfo(Analysis, di.Name, fi.FullName, fi.CreationTime))
@@ -222,7 +222,7 @@ Friend Class ReportsGrid
             Try
               If Directory.Exists(sPath) Then
                 diParent = New DirectoryInfo(sPath)
-                Dim aFiles() As FileInfo = diParent.GetFiles("report.htm")
+                Dim aFiles() As FileInfo = diParent.GetFiles("Report.htm")
                 If aFiles.Length > 0 Then
                   Dim fi As FileInfo = aFiles(0)
                   dDate = fi.CreationTime
@@ -230,7 +230,7 @@ Friend Class ReportsGrid
               End If
             Catch ex As Exception
             End Try
-            _Reports.Add(New CVReportInfo(Analysis, oCVReport.Name, Path.Combine(sPath, "report.htm"), dDate))
+            _Reports.Add(New CVReportInfo(Analysis, oCVReport.Name, Path.Combine(sPath, "Report.htm"), dDate))
           End If
         Next
       End If

@@ -29,7 +29,7 @@ Public Class TestAnalysis
             "</PublishedMap>")
         File.WriteAllText(Path.Combine(pmfDir, "CVAnalysisInfo.xml"), AnalysisXml.Replace("Version=""2.2.0.9""", "Version=""" & version & """"))
         Directory.CreateDirectory(Path.Combine(content, "Reports", "Summary"))
-        File.WriteAllText(Path.Combine(content, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>")
+        File.WriteAllText(Path.Combine(content, "Reports", "Summary", "Report.htm"), "<html><body>Summary</body></html>")
         PscFile = Path.Combine(Folder, "Demo.psc")
         Dim zip As New FastZip
         zip.CreateZip(PscFile, content, True, "")

@@ -287,7 +287,9 @@ Public Class ViewerTests
                 viewer.btnReports.PerformClick()
                 Dim frm As ReportsGrid = Application.OpenForms.OfType(Of ReportsGrid)().Single()
                 Application.DoEvents()
-                Assert.Contains("Summary", frm.pnlRecent.Controls.OfType(Of LinkLabel)().Select(Function(l) l.Text))
+                ' the report as the program writes it (Report.htm) is found and its link opens that file
+                Dim link As LinkLabel = frm.pnlRecent.Controls.OfType(Of LinkLabel)().Single(Function(l) l.Text = "Summary")
+                Assert.True(File.Exists(CType(link.Tag, CVReportInfo).Path))
                 viewer.Close()
             End Using
         End Using

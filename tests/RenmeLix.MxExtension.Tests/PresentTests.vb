@@ -107,6 +107,29 @@ Public Class PresentTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Select_chart_on_a_selected_chart_element_opens_its_properties_at_the_chart_page()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = ViewCommandTests.OpenTwoScenarios(host)
+            analysis.Charts.NewChart("Homes", ecv_ChartType.Column)
+            Dim placed As ChartElement = PlaceChart(host, analysis)
+            CType(analysis.Document.ActiveMap, ESRI.ArcGIS.Carto.IGraphicsContainerSelect).SelectElement(placed)
+
+            ' as ArcMap.exe --run RenmeLix.MxExtension.SelectChartCmd clicks it
+            Dim shown As New List(Of String)
+            Dim answers As ModalAnswers = ModalAnswers.Run(
+                Sub() Assert.True(host.App.Bars.FindCommand(CVSelectChartCmd.ProgId, True).Click()),
+                Function(f)
+                    Dim tabs As TabControl = f.Controls.OfType(Of TabControl)().Single()
+                    Dim page As ChartElementPropertyPageControl = tabs.SelectedTab.Controls.OfType(Of ChartElementPropertyPageControl)().Single()
+                    shown.Add(page.cboChart.Text)
+                    Return False
+                End Function)
+            Assert.Equal({"Homes"}, shown.ToArray())
+            Assert.Equal(1, answers.Seen.Count)
+        End Using
+    End Sub
+
     ''' <summary>The properties sheet the page sits on in ArcMap.</summary>
     Private NotInheritable Class Site
         Implements ESRI.ArcGIS.Framework.IComPropertyPageSite
@@ -117,7 +140,7 @@ Public Class PresentTests
     End Class
 
     ''' <summary>The user drags a rectangle on the map with the chart element tool.</summary>
-    Private Shared Function PlaceChart(ByVal host As HostSession, ByVal analysis As ICVAnalysis) As ChartElement
+    Friend Shared Function PlaceChart(ByVal host As HostSession, ByVal analysis As ICVAnalysis) As ChartElement
         Dim tool As CVChartElementTool = host.Command(Of CVChartElementTool)()
         tool.OnMouseDown(1, 0, 100, 100)
         tool.OnMouseMove(1, 0, 300, 250)
@@ -125,7 +148,7 @@ Public Class PresentTests
         Return Elements(analysis.Document.ActiveMap).OfType(Of ChartElement)().Single()
     End Function
 
-    Private Shared Function Elements(ByVal map As ESRI.ArcGIS.Carto.IMap) As List(Of ESRI.ArcGIS.Carto.IElement)
+    Friend Shared Function Elements(ByVal map As ESRI.ArcGIS.Carto.IMap) As List(Of ESRI.ArcGIS.Carto.IElement)
         Dim list As New List(Of ESRI.ArcGIS.Carto.IElement)
         Dim gc As ESRI.ArcGIS.Carto.IGraphicsContainer = CType(map, ESRI.ArcGIS.Carto.IGraphicsContainer)
         gc.Reset()

@@ -36,6 +36,7 @@ namespace ArcMap
             Application.SetCompatibleTextRenderingDefault(false);
 
             HostSettings.Install();
+            ProductSetup.Install();
             PartRegistration.LoadAndRegister(partFolders);
 
             AppROTClass.Launcher = isScene =>

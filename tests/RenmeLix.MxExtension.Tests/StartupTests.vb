@@ -113,6 +113,50 @@ Public Class ConvertToFGDBTests
     End Sub
 End Class
 
+''' <summary>
+''' ArcMap.exe started as the README starts it, on a machine where the product's setup has not run
+''' (a machine registry and a home of its own): the product finds its folders and every command bar
+''' builds, so the start gets as far as the --run command, with no registry error on the way.
+''' </summary>
+Public Class CleanStartTests
+
+    <Fact>
+    Public Sub ArcMap_starts_on_a_machine_where_setup_has_not_run()
+        Dim machine As String = Path.Combine(Path.GetTempPath(), "clean-machine-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(machine, "home"))
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(ArcMap.HostSettings).Assembly.Location), "ArcMap.exe")
+        Dim info As New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, """" & exe & """ --run " & CVSelectChartCmd.ProgId) With {
+            .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(machine, "registry")
+        info.EnvironmentVariables("HOME") = Path.Combine(machine, "home")
+        Dim lines As New List(Of String)
+        Using arcmap As Process = Process.Start(info)
+            AddHandler arcmap.ErrorDataReceived, Sub(s, e)
+                                                     SyncLock lines
+                                                         lines.Add(e.Data)
+                                                     End SyncLock
+                                                 End Sub
+            arcmap.BeginErrorReadLine()
+            Dim started As Boolean = False
+            For i As Integer = 1 To 120
+                Threading.Thread.Sleep(500)
+                SyncLock lines
+                    started = lines.Any(Function(l) l IsNot Nothing AndAlso l.Contains("--run"))
+                End SyncLock
+                If started Then Exit For
+            Next
+            arcmap.Kill()
+            arcmap.WaitForExit()
+            SyncLock lines
+                ' the command needs a selected chart element, so the host reports it not enabled
+                Assert.True(started, "the start did not get to --run: " & String.Join(Environment.NewLine, lines))
+                Assert.DoesNotContain(lines, Function(l) l IsNot Nothing AndAlso (l.Contains("cannot create") OrElse l.Contains("failed")))
+            End SyncLock
+        End Using
+        Directory.Delete(machine, True)
+    End Sub
+End Class
+
 ''' <summary>Help contents: the help viewer is a Windows DLL (hhctrl.ocx); without it the command fails.</summary>
 Public Class HelpTests
 

@@ -112,6 +112,26 @@ namespace ArcMap
         {
             if (strip.Parent == null) _panel.Join(strip, _panel.Rows.Length);
             strip.Visible = true;
+            LayOutRows();
+        }
+
+        /// <summary>
+        /// Each shown toolbar on a row of its own, the panel as high as its rows, and a hosted tool control where its item
+        /// is (Mono's panel keeps its first height and leaves a hosted control at the strip's left edge).
+        /// </summary>
+        internal void LayOutRows()
+        {
+            int y = 0;
+            foreach (ToolStrip strip in _panel.Controls.OfType<ToolStrip>().Where(c => c.Visible))
+            {
+                strip.Location = new Point(0, y);
+                y += strip.Height;
+                foreach (ToolStripControlHost host in strip.Items.OfType<ToolStripControlHost>()) host.Size = host.Control.Size;
+                strip.PerformLayout();
+                foreach (ToolStripControlHost host in strip.Items.OfType<ToolStripControlHost>()) host.Control.Location = host.Bounds.Location;
+            }
+            _panel.MinimumSize = new Size(0, y);
+            _panel.Height = y;
         }
 
         /// <summary>Adds the items of a menu or toolbar definition (sub-menus by their own definitions).</summary>
@@ -329,7 +349,11 @@ namespace ArcMap
                 _bars.ShowToolbar(_strip);
                 _bars.RefreshToolbars();
             }
-            else if (_strip != null) _strip.Visible = false;
+            else if (_strip != null)
+            {
+                _strip.Visible = false;
+                _bars.LayOutRows();
+            }
         }
 
         public bool IsVisible() { return _strip != null && _strip.Visible; }

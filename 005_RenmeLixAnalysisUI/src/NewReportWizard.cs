@@ -45,7 +45,7 @@ namespace RenmeLix.AnalysisUI
             this.wzdReport.FinishButtonClick += new EventHandler(wzdReport_FinishButtonClick);
             this.wzdReport.CancelButtonClick += new EventHandler(wzdReport_CancelButtonClick);
 
-            this.ClientSize = new System.Drawing.Size(520, 420);
+            this.ClientSize = new System.Drawing.Size(660, 460);
             this.Controls.Add(this.wzdReport);
             this.FormBorderStyle = FormBorderStyle.FixedDialog;
             this.MaximizeBox = false;

@@ -192,6 +192,8 @@ namespace ActiproSoftware.Wizard
             if (page != null)
             {
                 page.Visible = true;
+                // Placed in the wizard's interior, below the header and above the buttons, whatever its designer location.
+                page.Bounds = new Rectangle(0, HeaderHeight + 1, ClientSize.Width, Math.Max(0, ClientSize.Height - HeaderHeight - 1 - ButtonAreaHeight));
                 page.BringToFront();
                 var form = FindForm();
                 if (form != null && page.PageTitleBarText.Length > 0) form.Text = page.PageTitleBarText;

@@ -145,7 +145,7 @@ Public Class CleanStartTests
                 End SyncLock
                 If started Then Exit For
             Next
-            arcmap.Kill()
+            If Not arcmap.HasExited Then arcmap.Kill()
             arcmap.WaitForExit()
             SyncLock lines
                 ' the command needs a selected chart element, so the host reports it not enabled

@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     default: shapeType = esriGeometryType.esriGeometryPolygon; break;
                 }
                 if (reader.ShapeType.ToString().StartsWith("MultiPoint")) shapeType = esriGeometryType.esriGeometryMultipoint;
-                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType, SpatialReference = GeometryProjection.ReadPrj(shpPath) } });
+                fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = new GeometryDefClass { GeometryType = shapeType, SpatialReference = GeometryProjection.ReadPrj(shpPath) ?? new UnknownCoordinateSystemClass() } });
                 foreach (var f in reader.Fields)
                 {
                     esriFieldType type;

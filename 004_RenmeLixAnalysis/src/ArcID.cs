@@ -31,6 +31,11 @@ namespace RenmeLix.Analysis
 			return uid;
 		}
 
+		/// <summary>The editor extension of ArcMap.</summary>
+		public static UID EditorExtension
+		{
+			get { return MakeUID("esriEditor.Editor"); }
+		}
 
 	}
 }

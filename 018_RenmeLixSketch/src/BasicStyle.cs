@@ -23,7 +23,7 @@ namespace RenmeLix.Sketch {
   	    ComVisible(true), 
         ProgId("RenmeLix.Sketch.Style"),
     ]
-    public class Style : IPersistXml {
+    public partial class Style : IPersistXml {
 
 
         /// <summary>

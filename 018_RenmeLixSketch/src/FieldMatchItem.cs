@@ -214,30 +214,30 @@ namespace RenmeLix.Sketch
             {
               switch (a.DataType)
               {
-                case ecv_FieldType.CVFieldTypeDouble:
+                case ecv_FieldType.Double:
                   if (fieldType==FieldType.Double || fieldType==FieldType.Float ||
                     fieldType==FieldType.Integer || fieldType == FieldType.Short)
                     addIt = true;
                   break;
-                case ecv_FieldType.CVFieldTypeFloat:
+                case ecv_FieldType.Single:
                   if (fieldType==FieldType.Double || fieldType==FieldType.Float ||
                     fieldType==FieldType.Integer || fieldType == FieldType.Short)
                     addIt = true;
                   break;
-                case ecv_FieldType.CVFieldTypeInt32:
+                case ecv_FieldType.Integer:
                   if (fieldType==FieldType.Double || fieldType==FieldType.Float ||
                     fieldType==FieldType.Integer || fieldType == FieldType.Short)
                     addIt = true;
                   break;
                 // A 16-bit layer field does not accept Integer style values, which could overflow
                 // it; Double and Float are still offered.
-                case ecv_FieldType.CVFieldTypeInt16:
+                case ecv_FieldType.SmallInteger:
                   if (fieldType==FieldType.Double || fieldType==FieldType.Float ||
                     fieldType == FieldType.Short)
                     addIt = true;
                   break;
                 // Text layer fields accept any style field type.
-                case ecv_FieldType.CVFieldTypeText:
+                case ecv_FieldType.String:
                   addIt = true;
                   break;
                   default:

@@ -13,6 +13,7 @@ namespace RenmeLix.Sketch
         Integer,
         Short,
         Geometry,
-        Unknown
+        Unknown,
+        Null
     }
 }

@@ -269,7 +269,7 @@ namespace RenmeLix.Sketch
 		public const string ClassId = "F486DEC7-DC14-443B-9630-36A2B6EF68BD";
 		public const string ProgId = "RenmeLix.Sketch.StyleManagerCmd";
 
-        public ShowStyleManagerCmd() : base("ShowStyleManagerCmd", "Style Manager", Resources.StyleManager_16)
+        public ShowStyleManagerCmd() : base("ShowStyleManagerCmd", "Style Manager", Properties.Resources.StyleManager_16)
 		{
 			_sCategory = "Scenario360";
 			_sToolTip = "Style Manager";
@@ -455,9 +455,9 @@ namespace RenmeLix.Sketch
 
             // Execution conditions are widened only for this one recalculation, then reset to
             // none.
-            analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecv_ExecuteIfActive;
+            analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Automatic;
             analysis.UpdateAnalysis(false);
-            analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecv_ExecuteNone;
+            analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.None;
         }
 
 

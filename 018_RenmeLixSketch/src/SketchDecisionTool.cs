@@ -136,7 +136,7 @@ namespace RenmeLix.Sketch
         {
             get
             {
-                return ecv_DecisionToolStatus.ecvDecisionToolStatus_Active;
+                return ecv_DecisionToolStatus.Enabled;
             }
         }
 

@@ -28,7 +28,7 @@ namespace RenmeLix.Sketch
 		/// <param name="filename"></param>
 		public void Load(string filename)
 		{
-			ecv_GeometryType shapeType=ecv_GeometryType.ecvNoGeometry;
+			ecv_GeometryType shapeType=ecv_GeometryType.Null;
 			XmlDocument xmlDoc=new XmlDocument();
 			xmlDoc.Load(filename);
 

@@ -15,6 +15,9 @@ using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Sketch
 {
@@ -78,7 +81,7 @@ namespace RenmeLix.Sketch
             }
             catch(Exception e)
             {
-                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.ecv_ErrorLevel_High);
+                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.Critical);
             }
             dialog.Dispose();
             return result;
@@ -99,7 +102,7 @@ namespace RenmeLix.Sketch
             }
             catch (Exception e)
             {
-                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.ecv_ErrorLevel_High);
+                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.Critical);
             }
 
             openFile.Dispose();
@@ -122,7 +125,7 @@ namespace RenmeLix.Sketch
             }
             catch (Exception e)
             {
-                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.ecv_ErrorLevel_High);
+                CVError.ShowError(owner, "Error: " + e.Message, e, ecv_ErrorLevel.Critical);
             }
 
             dialog.Dispose();
@@ -1234,7 +1237,7 @@ namespace RenmeLix.Sketch
                         StyleFile styles = new StyleFile(_FileName);
                         // A shape mismatch only warns the user, and the import goes on. A file
                         // with a null shape type is accepted for any layer.
-                        if (styles.ShapeType != ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryNull && styles.ShapeType != _DestLayer.GeometryType)
+                        if (styles.ShapeType != ecv_GeometryType.Null && styles.ShapeType != _DestLayer.GeometryType)
                         {
                             MessageBox.Show(this, Resources.FormatString("msg_ImportWrongShape", _DestLayer.Name), Resources.GetString("title_ImportStyles"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
                         }

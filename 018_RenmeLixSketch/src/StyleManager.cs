@@ -11,6 +11,7 @@ using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.esriSystem;
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Sketch
 {
@@ -312,7 +313,7 @@ namespace RenmeLix.Sketch
 
 		private void _analysis_ComponentRemoved(object sender, RenmeLix.Analysis.ComponentEventArgs e)
 		{
-			if(e.ComponentType==ecv_ComponentType.ecvLayer)
+			if(e.ComponentType==ecv_ComponentType.Layer)
 			{
 				//a layer was removed
 				if(this._allStyles.ContainsKey(e.Component.ID.ToString()))
@@ -327,7 +328,7 @@ namespace RenmeLix.Sketch
 					}
 				}
 			}
-			else if (e.ComponentType==ecv_ComponentType.ecvAttribute)
+			else if (e.ComponentType==ecv_ComponentType.Attribute)
 			{
 				//an attribute has been removed
 				ICVAttribute attribute=e.Component as ICVAttribute;
@@ -357,7 +358,7 @@ namespace RenmeLix.Sketch
 
 		private void _analysis_ComponentRenamed(object sender, ComponentRenamedEventArgs e)
 		{
-			if(e.ComponentType==ecv_ComponentType.ecvAttribute)
+			if(e.ComponentType==ecv_ComponentType.Attribute)
 			{
 				if(this._allStyles.ContainsKey(e.Attribute.Layer.ID.ToString()))
 				{
@@ -832,7 +833,7 @@ namespace RenmeLix.Sketch
 			if(addNewFields)
 			{
 				int length;
-				ecv_FieldType type=ecv_FieldType.ecvString;
+				ecv_FieldType type=ecv_FieldType.String;
 				Dictionary<string,FieldType> types=styles.GetFieldTypes();
 				foreach(string name in styles.GetAllFields())
 				{
@@ -847,7 +848,7 @@ namespace RenmeLix.Sketch
 						{
 							case FieldType.String:
 							case FieldType.Unknown:
-								type=ecv_FieldType.ecvString;
+								type=ecv_FieldType.String;
 								// A string field is made as long as the longest value in the
 								// styles.
 								length=styles.GetMaxFieldLength(name);
@@ -856,7 +857,7 @@ namespace RenmeLix.Sketch
 							case FieldType.Float:
 							case FieldType.Integer:
 							case FieldType.Short:
-								type=ecv_FieldType.ecvNumber;
+								type=ecv_FieldType.Double;
 								length=0;
 								break;
 						}
@@ -1217,7 +1218,7 @@ namespace RenmeLix.Sketch
 
 			// The last style whose shape type is known sets the file's ShapeType. Styles with no
 			// shape or another type do not change it.
-			ecv_GeometryType shapeType=ecv_GeometryType.ecvNoGeometry;
+			ecv_GeometryType shapeType=ecv_GeometryType.Null;
 			foreach(Style s in styles)
 			{
 				if(s.Shape==null)
@@ -1226,16 +1227,16 @@ namespace RenmeLix.Sketch
 				switch(s.Shape.GeometryType)
 				{
 					case esriGeometryType.esriGeometryMultipoint:
-						shapeType=ecv_GeometryType.ecvMultipoint;
+						shapeType=ecv_GeometryType.MultiPoint;
 						break;
 					case esriGeometryType.esriGeometryPolygon:
-						shapeType=ecv_GeometryType.ecvPolygon;
+						shapeType=ecv_GeometryType.Polygon;
 						break;
 					case esriGeometryType.esriGeometryPolyline:
-						shapeType=ecv_GeometryType.ecvPolyline;
+						shapeType=ecv_GeometryType.Polyline;
 						break;
 					case esriGeometryType.esriGeometryPoint:
-						shapeType=ecv_GeometryType.ecvPoint;
+						shapeType=ecv_GeometryType.Point;
 						break;
 					default:
 						// This continue moves on to the next style and leaves the shape type from
@@ -1247,7 +1248,7 @@ namespace RenmeLix.Sketch
 			XmlSerializeContext context=new XmlSerializeContext(rootNode);
 			// If no style has a known shape, ShapeType is left out of the file. StyleFile.Load
 			// then reads 0.
-			if(shapeType!=ecv_GeometryType.ecvNoGeometry)
+			if(shapeType!=ecv_GeometryType.Null)
 				context.AddValue("ShapeType", (int)shapeType);
 
 			XmlSerializeContext styleContext;

@@ -78,7 +78,7 @@ namespace RenmeLix.Sketch
 		public static ILayer FindLayer(IMap map, ITable cls)
 		{
 			// Enumerates data layers recursively, so layers inside group layers are found as well.
-			IEnumLayer e = map.get_Layers(ArcID.IDataLayer, true);
+			IEnumLayer e = map.get_Layers(ArcID.MakeUID(ArcID.IDataLayer), true);
 			ILayer l = e.Next();
 			while(l!=null) {
 				// Both tests compare references, so a match needs the very same COM object and not
@@ -151,8 +151,8 @@ namespace RenmeLix.Sketch
 
 		public static ISymbol MakeSimpleSymbol(ecv_GeometryType shapeType)
 		{
-			RgbColor fill = new RgbColorClass();
-			RgbColor line = new RgbColorClass();
+			RgbColor fill = new RgbColor();
+			RgbColor line = new RgbColor();
 			// The top byte is set on every colour, so the outline value is 0xff000000.
 			line.RGB = unchecked((int)0xff000000);
 			// One shared Random, created lazily, so that layers made in quick succession do not
@@ -162,7 +162,7 @@ namespace RenmeLix.Sketch
 			// 0xfffffe.
 			fill.RGB = _Rand.Next(0, 0xffffff);
 			fill.RGB = fill.RGB | unchecked((int)0xff000000);
-			if (shapeType == ecv_GeometryType.ecv_GeoTypePoint || shapeType == ecv_GeometryType.ecv_GeoTypeMultipoint) {
+			if (shapeType == ecv_GeometryType.Point || shapeType == ecv_GeometryType.MultiPoint) {
 				SimpleMarkerSymbolClass mar = new SimpleMarkerSymbolClass();
 				mar.Color = fill;
 				mar.Size = 5.0;
@@ -171,7 +171,7 @@ namespace RenmeLix.Sketch
 				mar.OutlineColor = line;
 				return mar;
 			}
-			else if(shapeType == ecv_GeometryType.ecv_GeoTypePolygon) {
+			else if(shapeType == ecv_GeometryType.Polygon) {
 				SimpleFillSymbolClass fill2 = new SimpleFillSymbolClass();
 				SimpleLineSymbolClass ls = new SimpleLineSymbolClass();
 				fill2.Color = fill;
@@ -180,7 +180,7 @@ namespace RenmeLix.Sketch
 				fill2.Outline = ls;
 				return fill2;
 			}
-			else if(shapeType == ecv_GeometryType.ecv_GeoTypePolyline) {
+			else if(shapeType == ecv_GeometryType.Polyline) {
 				SimpleLineSymbolClass ls = new SimpleLineSymbolClass();
 				// Lines get the random colour with no outline and a width of 3 so they stand out;
 				// polygons keep a 1-wide black outline.
@@ -209,7 +209,7 @@ namespace RenmeLix.Sketch
 			switch (geometry.GeometryType) 
 			{
 				case esriGeometryType.esriGeometryPolygon:
-					SimpleFillSymbol s = new SimpleFillSymbolClass();
+					SimpleFillSymbol s = new SimpleFillSymbol();
 					s.Color = color;
 					s.Style = esriSimpleFillStyle.esriSFSSolid;
 					// Setting Transparency on the Color getter may act on a copy, so the fill that
@@ -225,7 +225,7 @@ namespace RenmeLix.Sketch
 					break;
 					
 				case esriGeometryType.esriGeometryPolyline:
-					SimpleLineSymbol line = new SimpleLineSymbolClass();
+					SimpleLineSymbol line = new SimpleLineSymbol();
 					line.Width = 4; 
 					line.Color = color;
 					symbol = line as ISymbol;
@@ -236,7 +236,7 @@ namespace RenmeLix.Sketch
 					break;
 				
 				case esriGeometryType.esriGeometryPoint:
-					SimpleMarkerSymbol point = new SimpleMarkerSymbolClass();
+					SimpleMarkerSymbol point = new SimpleMarkerSymbol();
 					point.Style = esriSimpleMarkerStyle.esriSMSCircle; 					// for a point type circle
 					point.Size = 12;
 					point.Color = color;
@@ -248,7 +248,7 @@ namespace RenmeLix.Sketch
 					break;
 
 				case esriGeometryType.esriGeometryMultipoint:
-					SimpleMarkerSymbol multipoint = new SimpleMarkerSymbolClass();
+					SimpleMarkerSymbol multipoint = new SimpleMarkerSymbol();
 					multipoint.Style = esriSimpleMarkerStyle.esriSMSCircle; 					// for a point type circle
 					multipoint.Size = 12;
 					multipoint.Color = color;
@@ -265,13 +265,13 @@ namespace RenmeLix.Sketch
 		public static esriGeometryType GetGeometryType(ecv_GeometryType type)
 		{
 			switch(type) {
-				case ecv_GeometryType.ecv_GeoTypeMultipoint:
+				case ecv_GeometryType.MultiPoint:
 					return esriGeometryType.esriGeometryMultipoint;
-				case ecv_GeometryType.ecv_GeoTypePoint:
+				case ecv_GeometryType.Point:
 					return esriGeometryType.esriGeometryPoint;
-				case ecv_GeometryType.ecv_GeoTypePolygon:
+				case ecv_GeometryType.Polygon:
 					return esriGeometryType.esriGeometryPolygon;
-				case ecv_GeometryType.ecv_GeoTypePolyline:
+				case ecv_GeometryType.Polyline:
 					return esriGeometryType.esriGeometryPolyline;
 				default:
 					return esriGeometryType.esriGeometryAny;

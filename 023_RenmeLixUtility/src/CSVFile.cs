@@ -178,5 +178,33 @@ namespace RenmeLix.Utility
 			}
 		}
 
+		/// <summary>
+		/// Writes a DataTable as a CSV file: a first row of column names, then one row a record.
+		/// Values holding a comma, quote or line break are quoted, with quotes doubled.
+		/// </summary>
+		public static void WriteCSVFile(DataTable table, string filename)
+		{
+			using (StreamWriter writer = new StreamWriter(filename))
+			{
+				string[] values = new string[table.Columns.Count];
+				for (int i = 0; i < values.Length; i++)
+					values[i] = Quote(table.Columns[i].ColumnName);
+				writer.WriteLine(string.Join(",", values));
+				foreach (DataRow row in table.Rows)
+				{
+					for (int i = 0; i < values.Length; i++)
+						values[i] = Quote(Convert.ToString(row[i], System.Globalization.CultureInfo.InvariantCulture));
+					writer.WriteLine(string.Join(",", values));
+				}
+			}
+		}
+
+		private static string Quote(string value)
+		{
+			if (value.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) < 0)
+				return value;
+			return "\"" + value.Replace("\"", "\"\"") + "\"";
+		}
+
 	}
 }

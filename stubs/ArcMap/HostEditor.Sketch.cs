@@ -58,7 +58,7 @@ namespace ArcMap
             private readonly Dictionary<string, object> _defaults = new Dictionary<string, object>();
 
             public HostEditTemplate(ILayer layer) { Layer = layer; }
-            public ILayer Layer { get; private set; }
+            public ILayer Layer { get; set; }
             public void SetDefaultValue(string fieldName, object value, bool stored) { _defaults[fieldName] = value; }
 
             public void SetDefaultValues(object feature)
@@ -69,6 +69,14 @@ namespace ArcMap
                     int i = row.Fields.FindField(kv.Key);
                     if (i >= 0) row.set_Value(i, kv.Value);
                 }
+            }
+
+            public string Name { get; set; }
+            public System.Guid Tool { get; set; }
+            public object get_DefaultValue(string fieldName)
+            {
+                object value;
+                return _defaults.TryGetValue(fieldName, out value) ? value : null;
             }
         }
     }

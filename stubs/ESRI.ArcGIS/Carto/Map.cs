@@ -271,7 +271,7 @@ namespace ESRI.ArcGIS.Carto
     }
 
     /// <summary>The map's display: its transformation maps the extent onto the export frame.</summary>
-    internal class ScreenDisplayClass : IScreenDisplay
+    internal partial class ScreenDisplayClass : IScreenDisplay
     {
         private readonly MapClass _map;
         public ScreenDisplayClass(MapClass map) { _map = map; }

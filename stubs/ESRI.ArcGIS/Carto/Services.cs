@@ -145,10 +145,10 @@ namespace ESRI.ArcGIS.SpatialAnalyst
     }
 }
 
-namespace ESRI.ArcGIS.Editor
+namespace ESRI.ArcGIS.Carto
 {
     public partial interface IEditTemplate
     {
-        ESRI.ArcGIS.Carto.ILayer Layer { get; }
+        ESRI.ArcGIS.Carto.ILayer Layer { get; set; }
     }
 }

@@ -49,7 +49,7 @@ namespace ESRI.ArcGIS.Display
     }
     public partial class RgbColor : RgbColorClass { }
 
-    public enum esriSimpleFillStyle { esriSFSSolid = 0, esriSFSNull = 1, esriSFSHollow = 1 }
+    public enum esriSimpleFillStyle { esriSFSSolid = 0, esriSFSNull = 1, esriSFSHollow = 1, esriSFSForwardDiagonal = 4 }
     public enum esriSimpleLineStyle { esriSLSSolid = 0, esriSLSDash = 1, esriSLSDot = 2, esriSLSNull = 5 }
     public enum esriSimpleMarkerStyle { esriSMSCircle = 0, esriSMSSquare = 1, esriSMSCross = 2, esriSMSX = 3, esriSMSDiamond = 4 }
 
@@ -69,7 +69,7 @@ namespace ESRI.ArcGIS.Display
     public partial class SimpleFillSymbolClass : IFillSymbol
     {
         public IColor Color { get; set; }
-        public ILineSymbol Outline { get; set; }
+        public ILineSymbol Outline { get; set; } = new SimpleLineSymbolClass();
         public esriSimpleFillStyle Style { get; set; }
     }
     public partial class SimpleFillSymbol : SimpleFillSymbolClass { }

@@ -9,7 +9,10 @@ namespace ESRI.ArcGIS.Editor
     {
         esriStateEditing,
     }
+}
 
+namespace ESRI.ArcGIS.Carto
+{
     public partial interface IEditTemplate
     {
     }

@@ -1,6 +1,6 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Editor): the members part 015 (the ArcMap extension) uses beyond the
 // others; a plain working replacement written from the callers, not the real library.
-namespace ESRI.ArcGIS.Editor
+namespace ESRI.ArcGIS.Carto
 {
     public partial interface IEditTemplate
     {
@@ -9,7 +9,10 @@ namespace ESRI.ArcGIS.Editor
         /// <summary>Gives the feature (a row buffer) the template's default values.</summary>
         void SetDefaultValues(object feature);
     }
+}
 
+namespace ESRI.ArcGIS.Editor
+{
     /// <summary>The editor's sketch: the geometry being drawn, which a task turns into a feature.</summary>
     public partial interface IEditSketch
     {

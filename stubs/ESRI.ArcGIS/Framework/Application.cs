@@ -85,7 +85,7 @@ namespace ESRI.ArcGIS.Framework
     public partial interface ICommandBars
     {
         /// <summary>The command, menu or toolbar an UID (ProgID or {guid}) names; created when noCreate is false.</summary>
-        ICommandItem Find(object identifier, bool noRecurse, bool noCreate);
+        ICommandItem Find(object identifier, bool noRecurse = false, bool noCreate = false);
     }
 
     /// <summary>A command, menu or toolbar as placed by the host.</summary>

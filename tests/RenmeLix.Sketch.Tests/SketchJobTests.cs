@@ -242,5 +242,65 @@ namespace RenmeLix.Sketch.Tests
 				Assert.Equal("Park", Convert.ToString(fromCsv["Park"].GetFieldValue("LABEL")));
 			}
 		}
+
+		[Fact]
+		public void The_tools_command_shows_and_hides_the_sketch_toolbar_with_its_tools()
+		{
+			using (SketchSession s = new SketchSession())
+			{
+				SketchToolbarCmd cmd = s.Host.Command<SketchToolbarCmd>();
+				Assert.Equal(cmd.GetType(), ESRI.ArcGIS.esriSystem.ComClassFinder.FindType(SketchDecisionTool.GetSketchTool(s.Analysis).CommandID));
+				Assert.False(cmd.Checked);
+				cmd.OnClick();
+				Assert.True(cmd.Checked);
+
+				// The clone tool is listed but stands nowhere: ArcMap leaves it out.
+				ArcMap.BarItem bar = (ArcMap.BarItem)s.Host.App.Bars.Find(SketchToolbar.ProgId, false, true);
+				ToolStrip strip = new ToolStrip();
+				s.Host.App.Bars.AddItems(bar.Definition, strip.Items, true, 0);
+				string[] captions = strip.Items.Cast<ToolStripItem>().Where(i => !(i is ToolStripSeparator)).Select(i => i.ToolTipText ?? i.Text).ToArray();
+				Assert.Equal(6, captions.Length);
+
+				cmd.OnClick();
+				Assert.False(cmd.Checked);
+			}
+		}
+
+		[Fact]
+		public void The_sketch_monitor_lists_the_indicators_and_suspended_updates_run_on_resume()
+		{
+			using (SketchSession s = new SketchSession())
+			{
+				ICVScenario plan = s.Analysis.Scenarios["Plan"];
+				ICVAssumption rate = s.Analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				rate.SetValue(plan, new CVValue(2.0));
+				ICVIndicator doubled = s.Analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+				s.Analysis.UpdateAnalysis(false);
+
+				ShowSketchMonitorCmd show = s.Host.Command<ShowSketchMonitorCmd>();
+				Assert.True(show.Enabled);
+				show.OnClick();
+				Assert.True(show.Checked);
+				ListView list = (ListView)DataViewPresentTests.FindControl(SketchMonitorWindow.Instance, "lvwIndicators");
+				Assert.Equal(doubled.GetValue(plan).AsFormattedString(), list.Items[0].SubItems[1].Text);
+				Assert.Equal(4.0, doubled.GetValue(plan).AsNumber());
+
+				SuspendDynamicUpdatesCmd suspend = s.Host.Command<SuspendDynamicUpdatesCmd>();
+				int updates = 0;
+				s.Analysis.UpdatesComplete += components => updates++;
+				suspend.OnClick();
+				Assert.True(s.Analysis.ComputationsSuspended);
+				list.Items.Clear();
+
+				// On resume the analysis updates, and the monitor lists the indicators again.
+				suspend.OnClick();
+				Assert.False(s.Analysis.ComputationsSuspended);
+				Assert.Equal(1, updates);
+				Assert.Equal("Doubled", list.Items[0].Text);
+
+				show.OnClick();
+				Assert.False(show.Checked);
+			}
+		}
 	}
 }

@@ -470,7 +470,7 @@ Public Class TimeScopeSettings
             ' and GetSymbol supplies a symbol instead.
             feat = FeatCur.NextFeature
             Try
-                oBaseSymbol = oRend.SymbolByFeature(feat)
+                oBaseSymbol = oRend.get_SymbolByFeature(feat)
             Catch
             End Try
 

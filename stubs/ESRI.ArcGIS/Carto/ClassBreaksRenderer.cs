@@ -43,7 +43,7 @@ namespace ESRI.ArcGIS.Carto
         public void set_Symbol(int index, ISymbol symbol) { _symbols[index] = symbol; }
 
         /// <summary>The symbol of the first class whose break is at or above the feature's value.</summary>
-        public ISymbol SymbolByFeature(IFeature feature)
+        public ISymbol get_SymbolByFeature(IFeature feature)
         {
             double value = Convert.ToDouble(feature.get_Value(feature.Fields.FindField(Field)));
             int i = _breaks.FindIndex(b => value <= b);

@@ -19,7 +19,7 @@ namespace ESRI.ArcGIS.Carto
         public ISymbol MinSymbol { get; set; }
         public double MinDataValue { get; set; }
         public double MaxDataValue { get; set; }
-        public ISymbol SymbolByFeature(IFeature feature) { return MinSymbol; }
+        public ISymbol get_SymbolByFeature(IFeature feature) { return MinSymbol; }
     }
 
     public partial class ProportionalSymbolRenderer : ProportionalSymbolRendererClass { }

@@ -10,7 +10,7 @@ namespace ESRI.ArcGIS.Carto
 {
     public partial interface IFeatureRenderer
     {
-        ISymbol SymbolByFeature(ESRI.ArcGIS.Geodatabase.IFeature feature);
+        ISymbol get_SymbolByFeature(ESRI.ArcGIS.Geodatabase.IFeature feature);
     }
 
     public partial interface ISimpleRenderer
@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.Carto
         public ISymbol Symbol { get; set; }
         public string Label { get; set; }
         public string Description { get; set; }
-        public ISymbol SymbolByFeature(ESRI.ArcGIS.Geodatabase.IFeature feature) { return Symbol; }
+        public ISymbol get_SymbolByFeature(ESRI.ArcGIS.Geodatabase.IFeature feature) { return Symbol; }
 
         // ILegendInfo: one group with one class, the symbol and its label.
         public int LegendGroupCount { get { return 1; } }

@@ -58,7 +58,7 @@ namespace ESRI.ArcGIS.Carto
         public ISymbol DefaultSymbol { get; set; }
         public bool UseDefaultSymbol { get; set; }
 
-        public ISymbol SymbolByFeature(IFeature feature)
+        public ISymbol get_SymbolByFeature(IFeature feature)
         {
             List<string> parts = new List<string>();
             foreach (string field in _fields)

@@ -117,6 +117,12 @@ namespace ESRI.ArcGIS.Display
 
         public void SetSymbol(ISymbol symbol) { _symbol = symbol; }
 
+        // Geometries drawn on a display leave no mark (see Types_h18.cs); the legend draws its rectangles.
+        public void DrawPolygon(IGeometry geometry) { }
+        public void DrawPolyline(IGeometry geometry) { }
+        public void DrawPoint(IGeometry geometry) { }
+        public void DrawMultipoint(IGeometry geometry) { }
+
         public void DrawRectangle(IEnvelope rectangle)
         {
             if (Graphics == null || DisplayTransformation == null) return;

@@ -1,5 +1,5 @@
-// Stand-in for the ArcObjects API (ESRI.ArcGIS.esriSystem), written for part 012, not the real library: an array
-// of objects (the parameters of a geoprocessing function).
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.esriSystem): the array coclass, a list of objects (such as the
+// parameters of a geoprocessing function); a plain working replacement written from the callers, not the real library.
 using System.Collections.Generic;
 
 namespace ESRI.ArcGIS.esriSystem

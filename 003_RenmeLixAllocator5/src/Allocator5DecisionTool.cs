@@ -81,7 +81,7 @@ namespace RenmeLix.Allocator5
     /// </summary>
     public bool Start(ICVAnalysis analysis, long SecretNumber)
     {
-      _Status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_Activated;
+      _Status = ecv_DecisionToolStatus.Enabled;
       _Analysis = analysis;
       _Analysis.FormulaEngine.AddFunction(new CVOpAllocate5(analysis));
       _Analysis.FormulaEngine.AddFunction(new CVOpAllocate5LandUseParameter(analysis));
@@ -106,7 +106,7 @@ namespace RenmeLix.Allocator5
       }
       else
       {
-        _Status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_Unauthorized;
+        _Status = ecv_DecisionToolStatus.InvalidLicense;
         return false;
       }
     }

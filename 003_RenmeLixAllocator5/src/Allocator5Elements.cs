@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using RenmeLix.Analysis;
 
 namespace RenmeLix.Allocator5
 {
@@ -30,7 +31,7 @@ namespace RenmeLix.Allocator5
         {
             List<string> names = new List<string>();
 
-            if (componentType == ecv_ComponentType.ecv_ComponentType_Attribute)
+            if (componentType == ecv_ComponentType.Attribute)
             {
                 names.Add(AllocatedGrowthAttribute);
                 names.Add(AllocatedGrowth_Previous);

@@ -13,6 +13,8 @@ using System.Threading;
 using ESRI.ArcGIS.Geodatabase;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
 using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {
@@ -81,7 +83,7 @@ namespace RenmeLix.Allocator5
       {
 
         WaitCursor.Clear();
-        CVError.ShowError(AppWindow, new ExtensionException("Allocator 5 Rollback Error", caught, ecv_ErrorLevel.ecv_ErrorLevel_Stop));
+        CVError.ShowError(AppWindow, new ExtensionException("Allocator 5 Rollback Error", caught, ecv_ErrorLevel.Fatal));
       }
       finally
       {
@@ -131,9 +133,9 @@ namespace RenmeLix.Allocator5
           {
             ICVDecisionTool allocator5 = null;
             allocator5 = analysis.Tools[new Guid(Allocator5DecisionTool.ClassId)];
-            if (allocator5 == null || allocator5.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_NotAvailable)
+            if (allocator5 == null || allocator5.Status == ecv_DecisionToolStatus.Disabled)
               _sMessage = "Allocator 5 Tool is unavailable.";
-            else if (allocator5.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_Unauthorized)
+            else if (allocator5.Status == ecv_DecisionToolStatus.InvalidLicense)
               _sMessage = "Allocator 5 Tool is unavailable - license required.";
             else
             {

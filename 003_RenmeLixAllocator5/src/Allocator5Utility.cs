@@ -9,6 +9,8 @@ using RenmeLix.Utility;
 
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Carto;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {
@@ -21,7 +23,7 @@ namespace RenmeLix.Allocator5
         {
             // The GUID is passed to ArcHelper.GetLayerArray to select which layers are returned.
             string REGOITHFEATURECLASS = "{40A9E885-5533-11d0-98BE-00805F7CED21}";
-            ILayer[] layers = ArcHelper.GetLayerArray(scenario.Map, REGOITHFEATURECLASS);
+            ILayer[] layers = (ILayer[])ArcHelper.GetLayerArray(scenario.Map, REGOITHFEATURECLASS).ToArray(typeof(ILayer));
 
             foreach (ILayer layer in layers)
             {
@@ -80,14 +82,14 @@ namespace RenmeLix.Allocator5
                 attribute.SetFormulaString(attributeString);
                 // Only the total attribute is recalculated, and only after its formula has been
                 // replaced.
-                analysis.UpdateElements(attList, ecv_FormulaExecutionCondition.ecv_FormulaExecutionCondition_AnalysisUpdates, true);
+                analysis.UpdateElements(attList, ecv_FormulaExecutionCondition.Automatic, true);
             }
             catch (Exception e)
             {
                 string message = "Error writing total allocated growth to allocation layer";
                 // Any failure is wrapped so the wizard can show one message; the original
                 // exception is kept as the inner exception.
-                throw new Allocator5Exception(message, e, ecv_ErrorLevel.ecv_ErrorLevel_ERROR) { DisplayMessage = message };
+                throw new Allocator5Exception(message, e, ecv_ErrorLevel.Critical) { DisplayMessage = message };
             }
         }
         
@@ -294,7 +296,7 @@ namespace RenmeLix.Allocator5
                 }
             }
 
-            reportObj = (Allocator5Report)analysis.Reports.NewReport(reportName, ecv_ReportType.ecv_ReportType_ResultsReport);
+            reportObj = (Allocator5Report)analysis.Reports.NewReport(reportName, ecv_ReportType.AllocatorResults);
             // The actual report name is used, because NewReport may adjust the requested name.
             path = Path.Combine(path,reportObj.Name);
             reportObj.CreateReport(analysis, settings, path);

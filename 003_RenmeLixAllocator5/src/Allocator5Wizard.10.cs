@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Data;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using ESRI.ArcGIS.Carto;
@@ -10,6 +10,8 @@ using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Framework;
 using ESRI.ArcGIS.ArcMapUI;
 using ActiproSoftware.Wizard;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {

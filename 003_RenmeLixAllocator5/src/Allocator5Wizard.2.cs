@@ -16,6 +16,8 @@ using RenmeLix.BasicUI;
 using RenmeLix.AnalysisUI;
 using RenmeLix.Utility;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {
@@ -254,7 +256,7 @@ namespace RenmeLix.Allocator5
 				{
 					if(layer.IsValid)
 					{
-						if(layer.SourceType == ecv_DatasetType.ecvFileTable || layer.SourceType == ecv_DatasetType.ecvInMemoryTable)
+						if(layer.SourceType == ecv_DatasetType.TableClass || layer.SourceType == ecv_DatasetType.TableClass)
 							// We're interested in all standalone tables, not just the ones that contain
 							// land use attributes, because those with post-SP1.2 land uses didn't store that information
 							// in the ArcGIS metadata... ecvDatabaseTable is deprecated
@@ -595,7 +597,7 @@ namespace RenmeLix.Allocator5
 					string autoUpdateCheckWarning = "Are you sure you want to enable automatic updates?  If any field included in the wizard inputs changes, the allocation will automatically re-execute.  Depending on the options that you have selected, this could take some time.";
 					DialogResult res;
 					bool suppressMsg;
-					MessageBox.ShowWithSuppressOption(this, autoUpdateCheckWarning, titleStr, this.SuppressMsg, MessageBoxButtons.YesNo, MessageBoxIcon.Question, out res, out suppressMsg);
+					MessageBox.ShowWithSuppressOption(this, autoUpdateCheckWarning, titleStr, SuppressMsg, MessageBoxButtons.YesNo, MessageBoxIcon.Question, out res, out suppressMsg);
 					if(res == DialogResult.No)
 					{
 						// Unchecking re-enters this handler, but with Checked false it does

@@ -9,7 +9,7 @@ using ESRI.ArcGIS.ADF.CATIDs;
 using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.Utility;
 using ActiproSoftware.Wizard;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
@@ -19,6 +19,8 @@ using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Carto;
 using System.Diagnostics;
 using System.Runtime.InteropServices;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {

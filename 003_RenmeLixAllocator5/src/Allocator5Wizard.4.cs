@@ -453,7 +453,7 @@ namespace RenmeLix.Allocator5
 						chkAutoUpdate.Checked = _allocator5Settings.AutomaticUpdate;
 						// Auto-update is also switched on when the layer's total-amount indicator
 						// already runs automatically, even if the saved setting says otherwise.
-						if (this.Analysis.Indicators.Contains("Total Amount Allocated_" + cmbAllocationLayers.Text) && ((ICVFormulaElement) this.Analysis.Indicators["Total Amount Allocated_" + cmbAllocationLayers.Text]).FormulaConditions == ecv_FormulaExecutionCondition.ecvAuto)
+						if (this.Analysis.Indicators.Contains("Total Amount Allocated_" + cmbAllocationLayers.Text) && ((ICVFormulaElement) this.Analysis.Indicators["Total Amount Allocated_" + cmbAllocationLayers.Text]).FormulaConditions == ecv_FormulaExecutionCondition.Automatic)
 						{
 							chkAutoUpdate.Checked = true;
 						}

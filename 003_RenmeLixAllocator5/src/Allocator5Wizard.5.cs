@@ -17,7 +17,7 @@ using ESRI.ArcGIS.SystemUI;
 //RenmeLix specific additions
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using ActiproSoftware.Wizard;
 
 namespace RenmeLix.Allocator5
@@ -836,7 +836,7 @@ namespace RenmeLix.Allocator5
         private List<string> GetReservedAttributeNames()
         {
             List<string> reservedNames = new List<string>();
-            List<string> drNames = Allocator5Elements.GetReservedNames(ecv_ComponentType.ecvFIELD);
+            List<string> drNames = Allocator5Elements.GetReservedNames(ecv_ComponentType.Attribute);
 
             if (allocationExists)
             {
@@ -969,25 +969,25 @@ namespace RenmeLix.Allocator5
                     Allocator5Settings.UpdateSettingsFromFormula(curSelectedLayerName, _analysis, ref _allocator5Settings);
                 }
 
-                _existingCompNames[ecv_ComponentType.ecvFIELD] = new List<string>();
-                _existingCompNames[ecv_ComponentType.ecvFIELD].AddRange(Allocator5Elements.GetAllocatorAttributeNames(_allocator5Settings));
+                _existingCompNames[ecv_ComponentType.Attribute] = new List<string>();
+                _existingCompNames[ecv_ComponentType.Attribute].AddRange(Allocator5Elements.GetAllocatorAttributeNames(_allocator5Settings));
 
-                _existingCompNames[ecv_ComponentType.ecvINDICATOR] = new List<string>();
+                _existingCompNames[ecv_ComponentType.Indicator] = new List<string>();
 
                 Dictionary<string, string> inputSummaryIndicatorNames = GetSummaryIndicatorSettings(_allocator5Settings.LandUseSpecific);
                 // Each summary indicator name is added here and again in the loop below, so every
                 // name appears twice in the list.
-                _existingCompNames[ecv_ComponentType.ecvINDICATOR].AddRange(inputSummaryIndicatorNames.Keys.AsEnumerable<string>());
+                _existingCompNames[ecv_ComponentType.Indicator].AddRange(inputSummaryIndicatorNames.Keys.AsEnumerable<string>());
                 foreach (string str in inputSummaryIndicatorNames.Keys)
                 {
-                    _existingCompNames[ecv_ComponentType.ecvINDICATOR].Add(str);
+                    _existingCompNames[ecv_ComponentType.Indicator].Add(str);
                 }
 
-                _existingCompNames[ecv_ComponentType.ecvASSUMPTION] = new List<string>();
+                _existingCompNames[ecv_ComponentType.Assumption] = new List<string>();
 
                 if (_allocator5Settings.AllocationLayerName != null)
                 {
-                    _existingCompNames[ecv_ComponentType.ecvASSUMPTION].Add(Allocator5Elements.GetAssumptionName(_allocator5Settings.AllocationLayerName));
+                    _existingCompNames[ecv_ComponentType.Assumption].Add(Allocator5Elements.GetAssumptionName(_allocator5Settings.AllocationLayerName));
                 }
 
 
@@ -1111,10 +1111,10 @@ namespace RenmeLix.Allocator5
         /// </summary>
         private bool IsNumericAttribute(ICVAttribute cvAttribute)
         {
-            return cvAttribute.DataType == ecv_FieldType.ecvDOUBLE ||
-                    cvAttribute.DataType == ecv_FieldType.ecvBOOLEAN ||
-                    cvAttribute.DataType == ecv_FieldType.ecvINTEGER ||
-                    cvAttribute.DataType == ecv_FieldType.ecvSHORT;
+            return cvAttribute.DataType == ecv_FieldType.Double ||
+                    cvAttribute.DataType == ecv_FieldType.Single ||
+                    cvAttribute.DataType == ecv_FieldType.Integer ||
+                    cvAttribute.DataType == ecv_FieldType.SmallInteger;
         }
 
         #endregion

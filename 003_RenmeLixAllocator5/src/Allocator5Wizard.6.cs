@@ -9,6 +9,8 @@ using RenmeLix.Allocator5;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using ESRI.ArcGIS.Geodatabase;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5 {
     public partial class Allocator5Wizard : System.Windows.Forms.Form {
@@ -37,7 +39,7 @@ namespace RenmeLix.Allocator5 {
 
                         foreach (ICVAttribute att in conTable.Attributes)
                         {
-                            if (IsNumericAttribute(att) || att.DataType == ecv_FieldType.ecvString)
+                            if (IsNumericAttribute(att) || att.DataType == ecv_FieldType.String)
                             {
                                 attributeNames.Add(att.Name);
                             }
@@ -78,7 +80,7 @@ namespace RenmeLix.Allocator5 {
                     {
                         foreach (ICVAttribute att in conTable.Attributes)
                         {
-                            if (IsNumericAttribute(att) || att.DataType == ecv_FieldType.ecvString)
+                            if (IsNumericAttribute(att) || att.DataType == ecv_FieldType.String)
                             {
                                 attributeNames.Add(att.Name);
                                 subregionNames.Add(att.Name);
@@ -160,7 +162,7 @@ namespace RenmeLix.Allocator5 {
                                     attributeNames.Add(att.Name);
                                 }
                             }
-                            else if (att.DataType == ecv_FieldType.ecvString)
+                            else if (att.DataType == ecv_FieldType.String)
                             {
                                 // Capacity and desirability must be numeric, so text fields are
                                 // offered only for the other purposes.
@@ -325,7 +327,7 @@ namespace RenmeLix.Allocator5 {
             {
                 if (l.IsValid == true)
                 {
-                    if (l.SourceType == ecv_DatasetType.ecvGeodatabaseTable || (!enabled && l.SourceType == ecv_DatasetType.ecvShapeFile))
+                    if (l.SourceType == ecv_DatasetType.TableClass || (!enabled && l.SourceType == ecv_DatasetType.FeatureClass))
                     {
                         vtNames.Add(l.Name);
                         if (l.Name.Length > longestName)
@@ -424,7 +426,7 @@ namespace RenmeLix.Allocator5 {
                 {
 					bool supressMessage;
 
-                    RenmeLix.BasicUI.MessageBox.ShowWithSuppressOption(this, titleMsg, boxTitle, this.SuppressMsg,
+                    RenmeLix.BasicUI.MessageBox.ShowWithSuppressOption(this, titleMsg, boxTitle, SuppressMsg,
                         MessageBoxButtons.OK, MessageBoxIcon.Information, out result, out supressMessage);
                     if (result == DialogResult.OK && supressMessage)
                     {
@@ -941,7 +943,7 @@ namespace RenmeLix.Allocator5 {
                 }
             }
 
-            if (comp.ValueType == ecv_ValueType.ecvDouble)
+            if (comp.ValueType == ecv_ValueType.Number)
             {
                 // If the text already parses as an integer, the value is left unchanged.
                 if (!int.TryParse(comp.AsString(), out number))

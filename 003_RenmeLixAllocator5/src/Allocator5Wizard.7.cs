@@ -402,7 +402,7 @@ namespace RenmeLix.Allocator5
                 ICVAttribute cat = _analysis.Layers[allocationLayerName].Attributes[_allocator5Settings.ClassificationAttribute];
                 // String classification values must be quoted inside the formula, while numeric
                 // values must not be. The data type is looked up once, before the loop.
-                if (cat != null && cat.DataType == ecv_FieldType.cvfld_String)
+                if (cat != null && cat.DataType == ecv_FieldType.String)
                 {
                     addQuotes = "\"";
                 }                
@@ -554,7 +554,7 @@ namespace RenmeLix.Allocator5
                 List<int> strIndexes = new List<int>();
                 foreach (ICVAttribute att in attributesCreated)
                 {                    
-                    if (att.DataType == ecv_FieldType.cvfld_String)
+                    if (att.DataType == ecv_FieldType.String)
                     {
                         strIndexes.Add(sourceFC.FindField(att.FieldName));
                     }
@@ -780,12 +780,12 @@ namespace RenmeLix.Allocator5
                         // determine if this is an integer or a string field
                         if (attStr == "Assigned_Land_Use")
                         {
-                            dataType = ecv_FieldType.cvfld_String;
+                            dataType = ecv_FieldType.String;
                             defaultValue = "";
                         }
                         else
                         {
-                            dataType = ecv_FieldType.cvfld_Integer;
+                            dataType = ecv_FieldType.Integer;
                             defaultValue = 0;
                         }
 
@@ -806,7 +806,7 @@ namespace RenmeLix.Allocator5
                 // att holds the attribute being processed when the failure happened, or null if
                 // the failure came before the first lookup.
                 string excMessage = CreateAttributeException.CreateAttributeMessage(att);                
-                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.ecv_ERRORLEVEL_MAJOR) { DisplayMessage = excMessage };
+                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.Critical) { DisplayMessage = excMessage };
             }                        
         }
 
@@ -833,7 +833,7 @@ namespace RenmeLix.Allocator5
             catch (Exception e)
             {
                 string excMessage = CreateIndicatorException.CreateIndicatorMessage(ind);
-                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.ecv_ERRORLEVEL_MAJOR) { DisplayMessage = excMessage };
+                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.Critical) { DisplayMessage = excMessage };
             }
             //  Create the formula            
             string formulaString = CreateIndicatorFormulaString();                    
@@ -844,11 +844,11 @@ namespace RenmeLix.Allocator5
             {
                 if (chkAutoUpdate.Checked)
                 {
-                    ind.FormulaConditions = ecv_FormulaExecutionCondition.ecv_CONDITION_ALWAYS;
+                    ind.FormulaConditions = ecv_FormulaExecutionCondition.AlwaysExecute;
                 }
                 else
                 {
-                    ind.FormulaConditions = ecv_FormulaExecutionCondition.ecv_CONDITION_MANUAL;
+                    ind.FormulaConditions = ecv_FormulaExecutionCondition.FormulaChanged;
                 }
             }            
             ind.Category = Allocator5Elements.GetCategoryName(cmbAllocationLayers.Text);
@@ -877,7 +877,7 @@ namespace RenmeLix.Allocator5
             catch (Exception e)
             {
                 string excMessage = CreateIndicatorException.CreateIndicatorMessage(ind);
-                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.ecv_ERRORLEVEL_MAJOR) { DisplayMessage = excMessage };
+                throw new Allocator5Exception(excMessage, e, ecv_ErrorLevel.Critical) { DisplayMessage = excMessage };
             }
             string oldFormulaString = ind.FormulaString;
             // if the formula has a where clause... remove it to do the test

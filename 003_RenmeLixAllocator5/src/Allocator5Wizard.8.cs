@@ -639,9 +639,9 @@ namespace RenmeLix.Allocator5
                         currentIndicator = _analysis.Indicators.NewIndicator(indicatorName, Allocator5Elements.GetCategoryName(cmbAllocationLayers.Text));
                         // New summary indicators recalculate only when the active layer, map or
                         // aggregation level in their formula changes.
-                        currentIndicator.FormulaConditions = ecv_FormulaExecutionCondition.ecv_IfActiveLayerInFormula |
-                                                  ecv_FormulaExecutionCondition.ecv_IfActiveMapInFormula |
-                                                  ecv_FormulaExecutionCondition.ecv_IfAggregationLevelInFormula;
+                        currentIndicator.FormulaConditions = ecv_FormulaExecutionCondition.Automatic |
+                                                  ecv_FormulaExecutionCondition.Forced |
+                                                  ecv_FormulaExecutionCondition.FormulaChanged;
                         currentIndicator.Decimals = 0;
                     }
 
@@ -653,7 +653,7 @@ namespace RenmeLix.Allocator5
                     if (currentIndicator.FormulaString != formulaString)
                     {
                         currentIndicator.SetFormulaString(formulaString, false);
-                        string s = currentIndicator.Formula;
+                        var s = currentIndicator.Formula;
                     }
                     indicators.Add(currentIndicator);
                 }
@@ -663,7 +663,7 @@ namespace RenmeLix.Allocator5
                 // currentIndicator may be null if the first lookup failed, or may still hold the
                 // previous indicator. The message then names that one.
                 string exceptionMessage = CreateIndicatorException.CreateIndicatorMessage(currentIndicator);
-                throw new Allocator5Exception(exceptionMessage, except, ecv_ErrorLevel.ecv_TraceError)
+                throw new Allocator5Exception(exceptionMessage, except, ecv_ErrorLevel.Debug)
                 {
                     DisplayMessage = exceptionMessage
                 };
@@ -708,7 +708,7 @@ namespace RenmeLix.Allocator5
                     string formulaString = "Sum ( [ Attribute:" + cmbAllocationLayers.Text + ":AlctdGrowth_Total ]" + arg + " )";
 
                     newIndicator.SetFormulaString(formulaString, false);
-                    string s = newIndicator.Formula;
+                    var s = newIndicator.Formula;
                     indicators.Add(newIndicator);
                 }
                 return indicators;
@@ -716,7 +716,7 @@ namespace RenmeLix.Allocator5
             catch (Exception e)
             {
                 string exceptionMessage = CreateIndicatorException.CreateIndicatorMessage(newIndicator);
-                throw new Allocator5Exception(exceptionMessage, e, ecv_ErrorLevel.ecv_TraceError)
+                throw new Allocator5Exception(exceptionMessage, e, ecv_ErrorLevel.Debug)
                 {
                     DisplayMessage = exceptionMessage
                 };
@@ -794,7 +794,7 @@ namespace RenmeLix.Allocator5
             }
             else
             {
-                assumption = this.Analysis.Assumptions.NewAssumption(assumptionName, ecv_RangeType.ecv_Continuous, false, Allocator5Elements.GetCategoryName(cmbAllocationLayers.Text));
+                assumption = this.Analysis.Assumptions.NewAssumption(assumptionName, ecv_RangeType.Continuous, false, Allocator5Elements.GetCategoryName(cmbAllocationLayers.Text));
                 assumption.Description = "This assumption was created by the Allocator 5 Wizard.  It cannot be modified outside of the wizard.";
                 ICVContinuousRange newRange = assumption.Range as ICVContinuousRange;
                 newRange.Minimum = 0;
@@ -903,9 +903,9 @@ namespace RenmeLix.Allocator5
                 // When the category is not found under the expected name, it is recovered from the
                 // first existing attribute whose category starts with "Allocator 5_", compared
                 // case-insensitively.
-                if (allocatorCategory == null && _existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentAttribute) && _existingCompNames[ecv_ComponentType.ecv_ComponentAttribute].Count > 0)
+                if (allocatorCategory == null && _existingCompNames.ContainsKey(ecv_ComponentType.Attribute) && _existingCompNames[ecv_ComponentType.Attribute].Count > 0)
                 {
-                    foreach (string attributeName in _existingCompNames[ecv_ComponentType.ecv_ComponentAttribute])
+                    foreach (string attributeName in _existingCompNames[ecv_ComponentType.Attribute])
                     {
                         allocationAttrib = layer.Attributes[attributeName];
                         if (allocationAttrib != null && allocationAttrib.Category.ToLower().StartsWith("Allocator 5_".ToLower()))
@@ -928,9 +928,9 @@ namespace RenmeLix.Allocator5
                 }
                 else
                 {
-                    if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentAttribute) && _existingCompNames[ecv_ComponentType.ecv_ComponentAttribute].Count > 0)
+                    if (_existingCompNames.ContainsKey(ecv_ComponentType.Attribute) && _existingCompNames[ecv_ComponentType.Attribute].Count > 0)
                     {
-                        foreach (string attributeName in _existingCompNames[ecv_ComponentType.ecv_ComponentAttribute])
+                        foreach (string attributeName in _existingCompNames[ecv_ComponentType.Attribute])
                         {
                             allocationAttrib = layer.Attributes[attributeName];
                             if (allocationAttrib != null)
@@ -940,9 +940,9 @@ namespace RenmeLix.Allocator5
                         }
                     }
 
-                    if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentIndicator) && _existingCompNames[ecv_ComponentType.ecv_ComponentIndicator].Count > 0)
+                    if (_existingCompNames.ContainsKey(ecv_ComponentType.Indicator) && _existingCompNames[ecv_ComponentType.Indicator].Count > 0)
                     {
-                        foreach (string indicatorName in _existingCompNames[ecv_ComponentType.ecv_ComponentIndicator])
+                        foreach (string indicatorName in _existingCompNames[ecv_ComponentType.Indicator])
                         {
                             ICVIndicator indicator = _analysis.Indicators[indicatorName];
                             if (indicator != null)
@@ -951,9 +951,9 @@ namespace RenmeLix.Allocator5
                             }
                         }
                     }
-                    if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentAssumption) && _existingCompNames[ecv_ComponentType.ecv_ComponentAssumption].Count > 0)
+                    if (_existingCompNames.ContainsKey(ecv_ComponentType.Assumption) && _existingCompNames[ecv_ComponentType.Assumption].Count > 0)
                     {
-                        foreach (string assumptionName in _existingCompNames[ecv_ComponentType.ecv_ComponentAssumption])
+                        foreach (string assumptionName in _existingCompNames[ecv_ComponentType.Assumption])
                         {
                             ICVAssumption assumption = _analysis.Assumptions[assumptionName];
                             if (assumption != null)
@@ -966,9 +966,9 @@ namespace RenmeLix.Allocator5
             }
             else
             {
-                if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentAttribute))
+                if (_existingCompNames.ContainsKey(ecv_ComponentType.Attribute))
                 {
-                    List<string> attributes = _existingCompNames[ecv_ComponentType.ecv_ComponentAttribute];
+                    List<string> attributes = _existingCompNames[ecv_ComponentType.Attribute];
                     if (attributes.Count > 0)
                     {
                         // A partial delete keeps whatever the current settings still use and
@@ -988,9 +988,9 @@ namespace RenmeLix.Allocator5
                     }
                 }
 
-                if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentIndicator))
+                if (_existingCompNames.ContainsKey(ecv_ComponentType.Indicator))
                 {
-                    List<string> indicators = _existingCompNames[ecv_ComponentType.ecv_ComponentIndicator];
+                    List<string> indicators = _existingCompNames[ecv_ComponentType.Indicator];
                     if (indicators.Count > 0)
                     {
                         // Indicators are kept when their names appear in the summary settings for
@@ -1011,9 +1011,9 @@ namespace RenmeLix.Allocator5
                     }
                 }
 
-                if (_existingCompNames.ContainsKey(ecv_ComponentType.ecv_ComponentAssumption))
+                if (_existingCompNames.ContainsKey(ecv_ComponentType.Assumption))
                 {
-                    List<string> assumptions = _existingCompNames[ecv_ComponentType.ecv_ComponentAssumption];
+                    List<string> assumptions = _existingCompNames[ecv_ComponentType.Assumption];
                     if (assumptions.Count > 0)
                     {
                         string toKeep = Allocator5Elements.GetAssumptionName(cmbAllocationLayers.Text);
@@ -1049,19 +1049,19 @@ namespace RenmeLix.Allocator5
                     ProgressBar.ShowProgressBar("Allocator 5", "Deleting allocation components...", 0, arrComponents.Count, false, false, (int)this.Handle);
                     foreach (ICVAnalysisComponent compo in arrComponents)
                     {
-                        if (compo.ComponentType == ecv_ComponentType.ecv_ComponentAttribute)
+                        if (compo.ComponentType == ecv_ComponentType.Attribute)
                         {
                             layer.Attributes.DeleteAttribute(compo);
                         }
-                        else if (compo.ComponentType == ecv_ComponentType.ecv_ComponentIndicator)
+                        else if (compo.ComponentType == ecv_ComponentType.Indicator)
                         {
                             _analysis.Indicators.Remove(compo);
                         }
-                        else if (compo.ComponentType == ecv_ComponentType.ecv_ComponentAssumption)
+                        else if (compo.ComponentType == ecv_ComponentType.Assumption)
                         {
                             _analysis.Assumptions.Remove(compo);
                         }
-                        else if (compo.ComponentType == ecv_ComponentType.ecv_ComponentCategory)
+                        else if (compo.ComponentType == ecv_ComponentType.Category)
                         {
                             _analysis.Categories.Remove(compo);
                         }

@@ -18,6 +18,8 @@ using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.esriSystem;
 
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.Allocator5
 {

@@ -311,7 +311,7 @@ namespace RenmeLix.Allocator5
             this.wzdAllocator5.Controls.Add(this.wzdSetUpOnlyFinish);
             this.wzdAllocator5.Controls.Add(this.wzdFinishPage);
             this.wzdAllocator5.FinishButtonBackColor = System.Drawing.SystemColors.Control;
-            this.wzdAllocator5.FormAcceptButton = WizardAcceptButtonDefault.FinishButton;
+            this.wzdAllocator5.FormAcceptButton = WizardAcceptButtonDefault.Finish;
             this.wzdAllocator5.HeaderBackColor = System.Drawing.SystemColors.Control;
             this.wzdAllocator5.HeaderImage = ((System.Drawing.Image)(resources.GetObject("wzdAllocator5.HeaderImage")));
             this.wzdAllocator5.HelpButtonBackColor = System.Drawing.SystemColors.Control;

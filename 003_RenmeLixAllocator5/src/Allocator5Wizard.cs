@@ -10,9 +10,8 @@ using System.Windows.Forms;
 using System.Runtime.InteropServices;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
-using RenmeLix.Analysis.AnalysisUtilities;
 using ESRI.ArcGIS.Geodatabase;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using RenmeLix.AnalysisUI;
 using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Framework;
@@ -562,7 +561,7 @@ namespace RenmeLix.Allocator5
 
                                 // un-tick indicator and static formulas; save settings to xml
                                 existingCondition = indicator.FormulaConditions;
-                                indicator.FormulaConditions = ecv_FormulaExecutionCondition.ecvUpdateInvalid;
+                                indicator.FormulaConditions = ecv_FormulaExecutionCondition.None;
                                 SaveData();
 
                                 // run altered elements
@@ -571,11 +570,11 @@ namespace RenmeLix.Allocator5
 
                                 if (_allocator5Settings.ActiveScenarioOnly)
                                 {
-                                    this.Analysis.UpdateElements(modifiedElements, ecv_FormulaExecutionCondition.ecvAlwaysUpdate, new CVScenarioList(_analysis.Scenarios[_allocator5Settings.ScenarioName]), false);
+                                    this.Analysis.UpdateElements(modifiedElements, ecv_FormulaExecutionCondition.AlwaysExecute, new CVScenarioList(_analysis.Scenarios[_allocator5Settings.ScenarioName]), false);
                                 }
                                 else
                                 {
-                                    this.Analysis.UpdateElements(modifiedElements, ecv_FormulaExecutionCondition.ecvAlwaysUpdate, false);
+                                    this.Analysis.UpdateElements(modifiedElements, ecv_FormulaExecutionCondition.AlwaysExecute, false);
                                 }
                                 // put indicator tick back
                                 indicator.FormulaConditions = existingCondition;

@@ -83,7 +83,7 @@ namespace RenmeLix.Allocator5
         // Clear any wait cursor before the error dialog opens, so the dialog isn't shown under a
         // busy cursor.
         WaitCursor.Clear();
-        CVError.ShowError(this.AppWindow, new ExtensionException("Allocator 5 Wizard Launch Error", caught, ecv_ErrorLevel.ecv_ErrorLevel_Stop));
+        CVError.ShowError(this.AppWindow, new ExtensionException("Allocator 5 Wizard Launch Error", caught, ecv_ErrorLevel.Fatal));
       }
       finally
       {
@@ -116,9 +116,9 @@ namespace RenmeLix.Allocator5
             allocator5 = analysis.Tools[new Guid(Allocator5DecisionTool.ClassId)];
             // Checks run in this order, so a missing tool reports "unavailable" before any license
             // message.
-            if (allocator5 == null || allocator5.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_NotAvailable)
+            if (allocator5 == null || allocator5.Status == ecv_DecisionToolStatus.Disabled)
               _sMessage = "Allocator 5 Tool is unavailable.";
-            else if (allocator5.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_Unauthorized)
+            else if (allocator5.Status == ecv_DecisionToolStatus.InvalidLicense)
               _sMessage = "Allocator 5 Tool is unavailable - license required.";
             else
             {
@@ -170,7 +170,7 @@ namespace RenmeLix.Allocator5
       {
         // A failure while building or showing the wizard is reported to the caller as Cancel.
         drResult = System.Windows.Forms.DialogResult.Cancel;
-        CVError.ShowError(this.AppWindow, new ExtensionException("Allocator Wizard Launch Error", caught, ecv_ErrorLevel.ecv_ErrorLevel_Stop));
+        CVError.ShowError(this.AppWindow, new ExtensionException("Allocator Wizard Launch Error", caught, ecv_ErrorLevel.Fatal));
       }
       return drResult;
     }

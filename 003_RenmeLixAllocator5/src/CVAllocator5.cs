@@ -3,9 +3,7 @@ using System.Windows.Forms;
 
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
-using RenmeLix.Analysis.PostPro;
 using RenmeLix.Utility;
-using RenmeLix.Analysis.FieldSelector;
 
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;

@@ -219,7 +219,7 @@ namespace RenmeLix.Allocator5
             {
                 // Any lookup failure is rethrown as an ArcException at Stop level, with the
                 // original as inner exception.
-                throw new ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.ecv_ErrorLevel_Stop);
+                throw new ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.Fatal);
             }
         }
 
@@ -241,7 +241,7 @@ namespace RenmeLix.Allocator5
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.ecv_ErrorLevel_Stop);
+                throw new ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.Fatal);
             }
         }
 
@@ -259,7 +259,7 @@ namespace RenmeLix.Allocator5
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.ecv_ErrorLevel_Stop);
+                throw new ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.Fatal);
             }
         }
 	#endregion

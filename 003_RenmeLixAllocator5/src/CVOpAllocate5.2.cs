@@ -4,10 +4,8 @@ using System.Collections;
 using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.Analysis;
 using System.Windows.Forms;
-using RenmeLix.Analysis.PostPro;
 using RenmeLix.Utility;
-using RenmeLix.Analysis.FieldSelector;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using ESRI.ArcGIS.Carto;
 using RenmeLix.BasicUI;
 
@@ -30,7 +28,7 @@ namespace RenmeLix.Allocator5
         protected List<int> _notAttributeTargets;
 
         public CVOpAllocate5ParameterList(ICVAnalysis analysis, string name) :
-            base(analysis, name, ecv_OperatorType.LIST, -1, 1, ecv_FormulaReturnType.LIST)
+            base(analysis, name, ecv_OperatorType.Function, -1, 1, ecv_FormulaReturnType.List)
         {
             _bTargetMustBeNumeric = true;
             _nonNumericTargets = new List<int>();
@@ -74,7 +72,7 @@ namespace RenmeLix.Allocator5
 
         public override ecv_FormulaReturnType ReturnType
         {
-            get { return ecv_FormulaReturnType.LIST; }
+            get { return ecv_FormulaReturnType.List; }
         }
         public override void Verify()
         {
@@ -124,7 +122,7 @@ namespace RenmeLix.Allocator5
                     {
                         // Non-attribute lookups report at the list's own Position, while the layer
                         // and type errors below report at the operand's position.
-                        if (lookup.Type != ecv_LookupType.ATTRIBUTE)
+                        if (lookup.Type != ecv_LookupType.Attribute)
                             MyThrow(new CVFormulaLookupTargetException(Position, "attribute"), ErrList);
                         else if (!string.IsNullOrEmpty(allocationLayerName) && lookup.LayerName.ToLower() != allocationLayerName)
                             MyThrow(new CVFormulaVerifyException(GetOperand(i).Position, OperatorName, "Attributes must be in the same layer as the allocation layer"), ErrList);
@@ -136,7 +134,7 @@ namespace RenmeLix.Allocator5
                                 ecv_FieldType type = attr.FieldProps.DataType;
                                 // Only text, text-formula and date fields are rejected. Every
                                 // other field type counts as numeric.
-                                if (type == ecv_FieldType.TEXT || type == ecv_FieldType.TEXTFORMULA || type == ecv_FieldType.DATE)
+                                if (type == ecv_FieldType.String || type == ecv_FieldType.String || type == ecv_FieldType.Date)
                                     MyThrow(new CVFormulaAttributeNotNumericException(GetOperand(i).Position, OperatorName, attr.Name), ErrList);
 
                             }
@@ -233,7 +231,7 @@ namespace RenmeLix.Allocator5
                 ICVLookup lookup = GetLookup(0);
                 // In the attribute form the first operand gives the layer, and the last operand is
                 // not treated as an attribute.
-                if (lookup.Type == ecv_LookupType.ATTRIBUTE)           //attribute
+                if (lookup.Type == ecv_LookupType.Attribute)           //attribute
                 {
                     if (_Operands.Count > 0)
                     {
@@ -291,7 +289,7 @@ namespace RenmeLix.Allocator5
                         for (int i = _Operands.Count - 2; i < _Operands.Count; i++)
                         {
                             operand = GetOperand(i);
-                            if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.ARITHMETIC))
+                            if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.Number))
                                 MyThrow(new CVFormulaVerifyException(operand.Position, operand.OperatorName, "Growth amounts must be numeric"), ErrList);
                         }
                     }
@@ -303,7 +301,7 @@ namespace RenmeLix.Allocator5
         {
             foreach (CVFormula operand in _Operands)
             {
-                if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.ARITHMETIC))
+                if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.Number))
                     MyThrow(new CVFormulaVerifyException(operand.Position, operand.OperatorName, "Growth amounts must be numeric"), ErrList);
             }
         }
@@ -356,7 +354,7 @@ namespace RenmeLix.Allocator5
                 if (operand is CVOpLookup)
                 {
                     ICVLookup lookup = GetLookup(0);
-                    if (lookup.Type == ecv_LookupType.ATTRIBUTE)           //attribute
+                    if (lookup.Type == ecv_LookupType.Attribute)           //attribute
                     {
                         // An attribute in operand 0 always requires name/code pairs to follow.
                         bVerifyUday = true;
@@ -391,7 +389,7 @@ namespace RenmeLix.Allocator5
                     for (int i = 1; i < _Operands.Count; i++)
                     {
                         operand = GetOperand(i);
-                        if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.STRING))
+                        if (!operand.ReturnType.HasFlag(ecv_FormulaReturnType.String))
                             MyThrow(new CVFormulaVerifyException(operand.Position, operand.OperatorName, "Land uses and short codes must be text"), ErrList);
                     }
                 }

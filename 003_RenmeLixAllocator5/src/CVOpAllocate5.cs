@@ -232,7 +232,7 @@ namespace RenmeLix.Allocator5
 			
 			// verify randomness
 			param = GetOperand(6);
-			if (0 == (param.ReturnType & ecv_ReturnType.Numeric))
+			if (0 == (param.ReturnType & ecv_FormulaReturnType.Number))
 			{
 				MyThrow(
 					new CVFormulaVerifyException(
@@ -247,7 +247,7 @@ namespace RenmeLix.Allocator5
 			VerifyIntegerRange(UpdateMethodField, "Update method", 0, 2, ErrList);
 			
 			param = GetOperand(9);
-			if (0 == (param.ReturnType & ecv_ReturnType.Boolean))
+			if (0 == (param.ReturnType & ecv_FormulaReturnType.Boolean))
 			{
 				MyThrow(
 					new CVFormulaVerifyException(
@@ -327,7 +327,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating indices";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -416,7 +416,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error populating existing Allocator 5 settings";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				localSettings.ExceptionThrown = true;
 				throw re;
@@ -877,7 +877,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating indices";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -919,7 +919,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating land use info dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -971,7 +971,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating land use info dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1014,7 +1014,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating capacity dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1061,7 +1061,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating desirability dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1272,7 +1272,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating growth dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1335,7 +1335,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating virtual parcels dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1398,7 +1398,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error creating virtual parcels dictionary";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1596,7 +1596,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error setting capacity and desirability field names";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1778,7 +1778,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error assigning allocation item properties";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1924,7 +1924,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error assigning allocation item properties";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -1973,7 +1973,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error adjusting desirability";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -2388,7 +2388,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error assigning allocation item properties";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -2439,7 +2439,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error assigning remaining capacity to allocation items";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -2498,7 +2498,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error assigning classification value";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -2630,7 +2630,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error allocating growth";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -2754,7 +2754,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error allocating growth";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3087,7 +3087,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error allocating growth to virtual parcels";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3480,7 +3480,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error allocating growth to virtual parcels";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3602,7 +3602,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error writing total allocated growth to allocation layer";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3817,7 +3817,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error writing total allocated growth to allocation layer";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3883,7 +3883,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error writing previous growth to allocation layer";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;
@@ -3926,7 +3926,7 @@ namespace RenmeLix.Allocator5
 			catch (Exception e)
 			{
 				string displayStr = "Error writing remaining capacity to allocation layer";
-				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.ecv_ERROR);
+				Allocator5Exception re = new Allocator5Exception(displayStr, e, ecv_ErrorLevel.Critical);
 				re.DisplayMessage = displayStr;
 				settings.ExceptionThrown = true;
 				throw re;

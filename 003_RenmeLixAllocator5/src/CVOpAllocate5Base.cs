@@ -13,6 +13,9 @@ using RenmeLix.Utility;
 using RenmeLix.ProgressMonitor;
 using ESRI.ArcGIS.esriSystem;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
 
 
 namespace RenmeLix.Allocator5
@@ -118,7 +121,7 @@ namespace RenmeLix.Allocator5
         public abstract void AssignSettingsFromFormula(ref Allocator5Settings settings);
 		
         public CVOpAllocate5Base(ICVAnalysis analysis, string sName, int argCount)
-            : base(analysis, sName, ecv_OperatorType.ecv_OperatorType_AGGREGATE, argCount, 1, ecv_FormulaReturnType.ecv_FormulaReturnType_NUMERIC)
+            : base(analysis, sName, ecv_OperatorType.Function, argCount, 1, ecv_FormulaReturnType.Number)
         {
             SetInfo("Allocate resources to the features in a layer based on score.", "");
             AddKeywords(new string[] { "allocate", "score", "resource" });
@@ -546,7 +549,7 @@ namespace RenmeLix.Allocator5
                     if (desAttr != null)
                     {
 
-                        desAttrPrecedents = desAttr.GetLinked(ecv_LinkType.ecv_LinkType_OPERAND, new CVScenarioList(scenario));
+                        desAttrPrecedents = desAttr.GetLinked(ecv_LinkType.Precedents, new CVScenarioList(scenario));
 
 
                         foreach (CVDependency dep in elementPrecedents)
@@ -561,7 +564,7 @@ namespace RenmeLix.Allocator5
                                 {
                                     switch (dep.Component.ComponentType)
                                     {
-                                        case ecv_ComponentType.ecv_COMPONENT_TYPE_INDICATOR:
+                                        case ecv_ComponentType.Indicator:
                                             ICVIndicator ind = (ICVIndicator)dep.Component;
 
                                             // An indicator that depends on the desirability
@@ -573,7 +576,7 @@ namespace RenmeLix.Allocator5
                                                 elementDependencies.AddComponent(dep.Component, new CVScenarioList(scenario));
                                             }
                                             break;
-                                        case ecv_ComponentType.ecv_COMPONENT_TYPE_ASSUMPTION:
+                                        case ecv_ComponentType.Assumption:
                                             ICVAssumption ass = (ICVAssumption)dep.Component;
 
                                             if (ass.Name.Contains(allocSettings.AllocationLayerName))
@@ -583,7 +586,7 @@ namespace RenmeLix.Allocator5
                                             }
 
                                             break;
-                                        case ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE:
+                                        case ecv_ComponentType.Attribute:
                                             ICVAttribute att = (ICVAttribute)dep.Component;
                                             if (allocatorAttributeNames.Contains(att.Name))
                                             {
@@ -633,7 +636,7 @@ namespace RenmeLix.Allocator5
                 lookup.LayerName = HostLayerName;
             }
 
-            if (lookup.Type == ecv_LookupType.ecv_LOOKUP_FIELD)
+            if (lookup.Type == ecv_LookupType.Attribute)
             {
                 ICVElement el = lookup.GetElement();
                 dependencyList.AddComponent(el, null);
@@ -689,7 +692,7 @@ namespace RenmeLix.Allocator5
 
                 if (desAttr != null)
                 {
-                    desAttrPrecedents = desAttr.GetLinked(ecv_LinkType.ecv_LinkType_OPERAND, null);
+                    desAttrPrecedents = desAttr.GetLinked(ecv_LinkType.Precedents, null);
 
                     foreach (CVDependency dependent in dependentList)
                     {
@@ -761,7 +764,7 @@ namespace RenmeLix.Allocator5
                             growthIndex = GetFieldIndexFromDict(row, "Assigned_Land_Use");
                             if (growthIndex != -1)
                             {
-                                landUse = Allocator5Utility.DBNullValueCheck(row.Value[growthIndex], "").ToString();
+                                landUse = Allocator5Utility.DBNullValueCheck(row.get_Value(growthIndex), "").ToString();
                             }
 
                             allocItem.AssignedLandUse = landUse;
@@ -803,7 +806,7 @@ namespace RenmeLix.Allocator5
 					{
 						if (_landUses.Count > 0)
 						{
-							landUse = row.Value[_iLandUseField] as string;
+							landUse = row.get_Value(_iLandUseField) as string;
 							if (_landUses.Contains(landUse))
 							{
 								AllocationItem newAllocItem = new AllocationItem(row.OID);
@@ -843,7 +846,7 @@ namespace RenmeLix.Allocator5
 						int allocGrowthIndex = this.GetFieldIndexFromDict(row, "AlctdGrowth_Total");
 						if (allocGrowthIndex != -1)
 						{
-							prevGrowth = Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.Value[allocGrowthIndex], 0));
+							prevGrowth = Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.get_Value(allocGrowthIndex), 0));
 						}
 						row.set_Value(prevGrowthIndex, prevGrowth);
 						if (_useUpdateCursor)
@@ -908,7 +911,7 @@ namespace RenmeLix.Allocator5
 
 					// _iResultField comes from a cached lookup and could be -1 if the field is
 					// missing.
-					resultValue = row.Value[_iResultField];
+					resultValue = row.get_Value(_iResultField);
 
 					// A null result is always written. Otherwise the value is written only when it
 					// changed, which avoids needless row stores.
@@ -984,7 +987,7 @@ namespace RenmeLix.Allocator5
 
                         if (allocItem.DesirabilityFieldName == desField)
                         {
-                            allocItem.DesirabilityScore = Convert.ToDouble(row.Value[desFieldIndex]);
+                            allocItem.DesirabilityScore = Convert.ToDouble(row.get_Value(desFieldIndex));
                             allocItem.AdjustedDesirabilityScore = allocItem.DesirabilityScore;                            
                         }
                     }
@@ -1083,7 +1086,7 @@ namespace RenmeLix.Allocator5
                         allocGrowthIndex = this.GetFieldIndexFromDict(row, ccLandUse.AllocatedGrowthByLUFieldName);
                         if (allocGrowthIndex != -1)
                         {
-                            prevGrowth = Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.Value[allocGrowthIndex], 0));
+                            prevGrowth = Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.get_Value(allocGrowthIndex), 0));
                         }
                         allocItem.PreviousGrowth = prevGrowth;
                         if (allocItem.Capacity > 0)
@@ -1151,7 +1154,7 @@ namespace RenmeLix.Allocator5
                         vpFieldIndex = GetFieldIndexFromDict(row, _settings.AllocationLayerSubregionAttribute);
                         if (vpFieldIndex != -1)
                         {
-                            vpKey = Allocator5Utility.DBNullValueCheck(row.Value[vpFieldIndex], "").ToString();
+                            vpKey = Allocator5Utility.DBNullValueCheck(row.get_Value(vpFieldIndex), "").ToString();
                         }
                     }
                     vpKey += ccLandUse.TargetType;
@@ -1217,7 +1220,7 @@ namespace RenmeLix.Allocator5
                 resultFieldIndex = GetFieldIndexFromDict(row, _sResultField);
                 if (resultFieldIndex != -1)
                 {
-                    resultValue = row.Value[resultFieldIndex];
+                    resultValue = row.get_Value(resultFieldIndex);
                     if ((Convert.IsDBNull(resultValue)) || ((Convert.ToDouble(resultValue) != growthFieldValue) && (performCompleteUpdate)))
                     {
                         row.set_Value(resultFieldIndex, (object)growthFieldValue);
@@ -1263,7 +1266,7 @@ namespace RenmeLix.Allocator5
                         landUseFieldIndex = GetFieldIndexFromDict(row, _settings.AllocationLayerSubregionAttribute);
                         if (landUseFieldIndex != -1)
                         {
-                            vpKey = Allocator5Utility.DBNullValueCheck(row.Value[landUseFieldIndex], "").ToString();
+                            vpKey = Allocator5Utility.DBNullValueCheck(row.get_Value(landUseFieldIndex), "").ToString();
                         }
                     }
                     vpKey += ccLandUse.TargetType;
@@ -1335,7 +1338,7 @@ namespace RenmeLix.Allocator5
                         int prevGrowthIndex = GetFieldIndexFromDict(row, Allocator5Elements.GetPreviousGrowthByLUAttribute(ccLandUse.ShortCode));
                         if (prevGrowthIndex != -1)
                         {
-                            growthTotal += Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.Value[prevGrowthIndex], 0));
+                            growthTotal += Convert.ToInt32(Allocator5Utility.DBNullValueCheck(row.get_Value(prevGrowthIndex), 0));
                         }
                     }
 

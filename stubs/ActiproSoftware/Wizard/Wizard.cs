@@ -272,7 +272,7 @@ namespace ActiproSoftware.Wizard
             base.OnPaint(e);
             var g = e.Graphics;
             int w = ClientSize.Width;
-            g.FillRectangle(Brushes.White, 0, 0, w, HeaderHeight);
+            using (var header = new SolidBrush(_headerBackColor)) g.FillRectangle(header, 0, 0, w, HeaderHeight);
             g.DrawLine(SystemPens.ControlDark, 0, HeaderHeight, w, HeaderHeight);
             using (var area = new SolidBrush(_buttonAreaBackColor))
                 g.FillRectangle(area, 0, ClientSize.Height - ButtonAreaHeight, w, ButtonAreaHeight);
@@ -305,6 +305,10 @@ namespace ActiproSoftware.Wizard
             _setAt[(int)button] = Stamp();
             return _set[(int)button] = value;
         }
+
+        /// <summary>Colour of the header band behind the page caption.</summary>
+        public Color HeaderBackColor { get => _headerBackColor; set { _headerBackColor = value; Invalidate(); } }
+        private Color _headerBackColor = Color.White;
     }
 
     /// <summary>The wizard's pages in order; a page added here also becomes a child control of the wizard.</summary>

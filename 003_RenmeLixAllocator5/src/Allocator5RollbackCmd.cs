@@ -88,10 +88,10 @@ namespace RenmeLix.Allocator5
       finally
       {
         _s360Ext = null;
-        _analysis = null;
         scenario = null;
         if (_analysis != null)
           _analysis.DecisionToolFinish(Allocator5DecisionTool.ToolName, false);
+        _analysis = null;
         if (ProgressBar.IsOpen)
           ProgressBar.HideProgressBar();
         Thread.CurrentThread.CurrentCulture = ciCurr;

@@ -88,10 +88,10 @@ namespace RenmeLix.Allocator5
       finally
       {
         s360Ext = null;
-        analysis = null;
         scenario = null;
         if(analysis!=null)
           analysis.DecisionToolFinish(Allocator5DecisionTool.ToolName, false);
+        analysis = null;
         // Restore the caller's culture on every exit path, including after a launch error.
         Thread.CurrentThread.CurrentCulture = ciCurr;
       }

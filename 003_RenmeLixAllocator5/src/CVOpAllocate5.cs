@@ -2892,8 +2892,8 @@ namespace RenmeLix.Allocator5
 							foreach (AllocationItem vPCItem in virtualParcels)
 							{
 								vPCItem.AllocatedGrowthByCycle[cycle] = vPCItem.RemainingCapacity;
-								vPCItem.RemainingCapacity = 0;
 								currentItem.RemainingGrowth = currentItem.RemainingGrowth - vPCItem.RemainingCapacity;
+								vPCItem.RemainingCapacity = 0;
 								#region StatusBar
 								StepProgressBar(statusBarMaxValue, ref statusBarValue);
 								#endregion

@@ -561,7 +561,7 @@ namespace RenmeLix.Allocator5
 
                                 // un-tick indicator and static formulas; save settings to xml
                                 existingCondition = indicator.FormulaConditions;
-                                indicator.FormulaConditions = ecv_FormulaExecutionCondition.None;
+                                indicator.FormulaConditions = ecv_FormulaExecutionCondition.FormulaChanged;
                                 SaveData();
 
                                 // run altered elements

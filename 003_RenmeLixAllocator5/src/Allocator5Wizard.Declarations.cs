@@ -80,10 +80,15 @@ namespace RenmeLix.Allocator5
             LoadPage();
         }
 
-        /// <summary>Next goes to the page GetNextPage chooses; its placeholder page keeps the user where he is.</summary>
+        /// <summary>
+        /// Next weighs an existing allocation's changes on the page left (as Save does), then goes to the page
+        /// GetNextPage chooses; its placeholder page keeps the user where he is.
+        /// </summary>
         private void wzdAllocator5_NextButtonClick(object sender, WizardPageCancelEventArgs e)
         {
             e.Cancel = true;
+            if (allocationExists)
+                EvaluateChanges(wzdAllocator5.SelectedPage);
             WizardPage next = GetNextPage();
             if (next.Name != "show message")
                 wzdAllocator5.SelectedPage = next;

@@ -653,7 +653,8 @@ namespace ESRI.ArcGIS.Geodatabase
             if (Rows.Remove(oid)) Changed(saveNow);
         }
 
-        public IRow CreateRow() { return new GdbRow(this, new object[FieldList.Count], -1); }
+        /// <summary>As in ArcObjects, the new row is inserted at once and has its OID before Store.</summary>
+        public IRow CreateRow() { return GetGdbRow(InsertValues(new object[FieldList.Count])); }
         public IRowBuffer CreateRowBuffer() { return new GdbRow(this, new object[FieldList.Count], -1); }
         public IFeature CreateFeature() { return new GdbRow(this, new object[FieldList.Count], -1); }
         public IFeatureBuffer CreateFeatureBuffer() { return new GdbRow(this, new object[FieldList.Count], -1); }

@@ -58,8 +58,8 @@ namespace RenmeLix.Publish
 					System.IO.DirectoryInfo reportsDirectory = new System.IO.DirectoryInfo(reportsFolder);
 					foreach (System.IO.DirectoryInfo folder in reportsDirectory.GetDirectories())
 					{
-                        // A folder is listed only if it holds report.htm.
-                        if (folder.GetFiles("report.htm").Length > 0)
+                        // A folder is listed only if it holds Report.htm, the name reports are written under.
+                        if (folder.GetFiles("Report.htm").Length > 0)
 						{
 							string name = folder.Name;
 							item = lstReports.Items.Add(name);

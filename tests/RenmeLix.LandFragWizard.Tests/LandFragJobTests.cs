@@ -103,7 +103,7 @@ namespace RenmeLix.LandFragWizard.Tests
 				// No licence here: the command stays off until the tool starts behind the check.
 				LandFragCommand cmd = host.Command<LandFragCommand>();
 				Assert.False(cmd.Enabled);
-				Assert.Contains("license required", cmd.Message);
+				Assert.Contains("LandFrag Wizard is unavailable", cmd.Message);
 				Assert.True(tool.Start(analysis, true));
 
 				object[] values = null;

@@ -55,7 +55,7 @@ namespace RenmeLix.Publish.Tests
 			_analysis.Layers.AddLayer("parcels", (IDataset)DynamicLayerTests.ParcelsShapefile(_host.Folder));
 			ModalAnswers.Run(() => _analysis.MakeLayerDynamic(_analysis.Layers["parcels"], true));
 			ModalAnswers.Run(() => _analysis.Scenarios.NewScenario("Growth", false, _analysis.Scenarios["Base"]));
-			foreach (string report in new[] { @"Reports\Summary\report.htm", @"Reports\Costs\report.htm", @"WebShots\Tour\index.htm" })
+			foreach (string report in new[] { @"Reports\Summary\Report.htm", @"Reports\Costs\Report.htm", @"WebShots\Tour\index.htm" })
 			{
 				string file = Path.Combine(new[] { _analysis.Path }.Concat(report.Split('\\')).ToArray());
 				Directory.CreateDirectory(Path.GetDirectoryName(file));
@@ -184,8 +184,8 @@ namespace RenmeLix.Publish.Tests
 			psc = Path.Combine(_host.Folder, "Selected.psc");
 			Publish(psc);
 			entries = Entries(psc);
-			Assert.Contains("Reports/Costs/report.htm", entries);
-			Assert.DoesNotContain("Reports/Summary/report.htm", entries);
+			Assert.Contains("Reports/Costs/Report.htm", entries);
+			Assert.DoesNotContain("Reports/Summary/Report.htm", entries);
 			Assert.DoesNotContain(entries, e => e.StartsWith("WebShots/"));
 			// The published analysis file lists no report: the viewer lists the report folders it holds.
 			using (ZipFile zip = new ZipFile(psc))
@@ -199,8 +199,8 @@ namespace RenmeLix.Publish.Tests
 			psc = Path.Combine(_host.Folder, "All.psc");
 			Publish(psc);
 			entries = Entries(psc);
-			Assert.Contains("Reports/Summary/report.htm", entries);
-			Assert.Contains("Reports/Costs/report.htm", entries);
+			Assert.Contains("Reports/Summary/Report.htm", entries);
+			Assert.Contains("Reports/Costs/Report.htm", entries);
 			Assert.Contains("WebShots/Tour/index.htm", entries);
 
 			// The choice is kept with the analysis, in the tool's settings.

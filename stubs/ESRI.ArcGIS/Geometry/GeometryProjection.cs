@@ -17,13 +17,22 @@ namespace ESRI.ArcGIS.Geometry
 
     internal static class GeometryProjection
     {
-        /// <summary>The coordinate system of a shapefile's .prj beside it; null without one.</summary>
+        /// <summary>The coordinate system of a shapefile's .prj beside it; null without one (or with one of no known kind).</summary>
         public static ISpatialReference ReadPrj(string shpPath)
         {
             string prj = Path.ChangeExtension(shpPath, ".prj");
             if (!File.Exists(prj)) return null;
             string wkt = File.ReadAllText(prj).Trim();
-            CoordinateSystem cs = new CoordinateSystemFactory().CreateFromWkt(wkt);
+            CoordinateSystem cs;
+            try { cs = new CoordinateSystemFactory().CreateFromWkt(wkt); }
+            catch (ArgumentException)
+            {
+                // Text ProjNET can't read: its kind and name, kept as data.
+                int q = wkt.IndexOf('"'), q2 = q < 0 ? -1 : wkt.IndexOf('"', q + 1);
+                string name = q2 > q ? wkt.Substring(q + 1, q2 - q - 1) : "";
+                if (wkt.StartsWith("PROJCS")) return new ProjectedCoordinateSystemClass { Name = name };
+                return wkt.StartsWith("GEOGCS") ? new GeographicCoordinateSystemClass { Name = name } : null;
+            }
             SpatialReferenceBase sr = cs is ProjectedCoordinateSystem ? (SpatialReferenceBase)new ProjectedCoordinateSystemClass() : new GeographicCoordinateSystemClass();
             sr.Name = cs.Name;
             sr.FactoryCode = (int)Math.Max(0, cs.AuthorityCode);

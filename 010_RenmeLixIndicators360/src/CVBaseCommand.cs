@@ -245,7 +245,7 @@ namespace RenmeLix.Indicators360
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.ecv_ERROR);
+                throw new ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.Critical);
             }
         }
 
@@ -262,7 +262,7 @@ namespace RenmeLix.Indicators360
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.ecv_ERROR);
+                throw new ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.Critical);
             }
         }
 
@@ -274,7 +274,7 @@ namespace RenmeLix.Indicators360
             }
             catch (Exception ex)
             {
-                throw new ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.ecv_ERROR);
+                throw new ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.Critical);
             }
         }
 

@@ -13,7 +13,7 @@ using ESRI.ArcGIS.esriSystem;
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using System.Runtime.InteropServices;
 
 namespace RenmeLix.Indicators360
@@ -114,7 +114,7 @@ namespace RenmeLix.Indicators360
         /// </summary>
         public bool Start(ICVAnalysis analysis, long SecretNumber)
         {
-            _Status = ecv_DecisionToolStatus.ecv_DTS_Loaded;
+            _Status = ecv_DecisionToolStatus.Enabled;
             _Analysis = analysis;
             return true;
         }
@@ -128,7 +128,7 @@ namespace RenmeLix.Indicators360
             if (moduleEnabled)
                 return Start(analysis, 0);
             else
-                _Status = ecv_DecisionToolStatus.ecv_DTS_LoadedLockedOut;
+                _Status = ecv_DecisionToolStatus.InvalidLicense;
             return false;
         }
 

@@ -1,6 +1,5 @@
 using RenmeLix.Analysis;
 using RenmeLix.Utility;
-using RenmeLix.Utility.Progress;
 using ESRI.ArcGIS.ADF.CATIDs;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Framework;
@@ -56,13 +55,13 @@ namespace RenmeLix.Indicators360
                     // have since been removed.
                     if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Land Use Mix")))
                     {
-                        chartLandUse = _analysis.Charts.NewChart("Land Use Mix", ecv_ChartType.ecv_ChartTypeStackedBar);
+                        chartLandUse = _analysis.Charts.NewChart("Land Use Mix", ecv_ChartType.Stacked);
                         chart = chartLandUse;
                     }
                     else
                     {
                         ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Land Use Mix"));
-                        chartLandUse = _analysis.Charts.NewChart("Land Use Mix", ecv_ChartType.ecv_ChartTypeStackedBar);
+                        chartLandUse = _analysis.Charts.NewChart("Land Use Mix", ecv_ChartType.Stacked);
                         chart = chartLandUse;
                     }
                     // Each land use always takes the same palette slot, whichever other land uses
@@ -201,13 +200,13 @@ namespace RenmeLix.Indicators360
                         ICVChart chartPeople = null;
                         if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Housing Adjacency")))
                         {
-                            chartPeople = _analysis.Charts.NewChart("Housing Adjacency", ecv_ChartType.ecv_ChartTypeBar);
+                            chartPeople = _analysis.Charts.NewChart("Housing Adjacency", ecv_ChartType.Bar);
                             chart = chartPeople;
                         }
                         else
                         {
                             ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Housing Adjacency"));
-                            chartPeople = _analysis.Charts.NewChart("Housing Adjacency", ecv_ChartType.ecv_ChartTypeBar);
+                            chartPeople = _analysis.Charts.NewChart("Housing Adjacency", ecv_ChartType.Bar);
                             chart = chartPeople;
                         }
                         foreach (ICVIndicator _indicator in jobs_and_households_total)
@@ -238,13 +237,13 @@ namespace RenmeLix.Indicators360
                         count = 0;
                         if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Jobs Adjacency")))
                         {
-                            chartEmployment = _analysis.Charts.NewChart("Jobs Adjacency", ecv_ChartType.ecv_ChartTypeBar);
+                            chartEmployment = _analysis.Charts.NewChart("Jobs Adjacency", ecv_ChartType.Bar);
                             chart = chartEmployment;
                         }
                         else
                         {
                             ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Jobs Adjacency"));
-                            chartEmployment = _analysis.Charts.NewChart("Jobs Adjacency", ecv_ChartType.ecv_ChartTypeBar);
+                            chartEmployment = _analysis.Charts.NewChart("Jobs Adjacency", ecv_ChartType.Bar);
                             chart = chartEmployment;
                         }
                         foreach (ICVIndicator _indicator in jobs_near)
@@ -272,13 +271,13 @@ namespace RenmeLix.Indicators360
                         count = 0;
                         if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Land Area per 1000")))
                         {
-                            chartAdjacency = _analysis.Charts.NewChart("Land Area per 1000", ecv_ChartType.ecv_ChartTypeBar);
+                            chartAdjacency = _analysis.Charts.NewChart("Land Area per 1000", ecv_ChartType.Bar);
                             chart = chartAdjacency;
                         }
                         else
                         {
                             ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Land Area per 1000"));
-                            chartAdjacency = _analysis.Charts.NewChart("Land Area per 1000", ecv_ChartType.ecv_ChartTypeBar);
+                            chartAdjacency = _analysis.Charts.NewChart("Land Area per 1000", ecv_ChartType.Bar);
                             chart = chartAdjacency;
                         }
                         foreach (ICVIndicator _indicator in land_area_per_1000)
@@ -309,13 +308,13 @@ namespace RenmeLix.Indicators360
                         // dwelling units.
                         if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Housing Units Mix")))
                         {
-                            chartHousingUnitsMix = _analysis.Charts.NewChart("Housing Units Mix", ecv_ChartType.ecv_ChartTypePie);
+                            chartHousingUnitsMix = _analysis.Charts.NewChart("Housing Units Mix", ecv_ChartType.Pie);
                             chart = chartHousingUnitsMix;
                         }
                         else
                         {
                             ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Housing Units Mix"));
-                            chartHousingUnitsMix = _analysis.Charts.NewChart("Housing Units Mix", ecv_ChartType.ecv_ChartTypePie);
+                            chartHousingUnitsMix = _analysis.Charts.NewChart("Housing Units Mix", ecv_ChartType.Pie);
                             chart = chartHousingUnitsMix;
                         }
                         // Single family always takes palette slot 0 and multifamily slot 1,
@@ -348,13 +347,13 @@ namespace RenmeLix.Indicators360
                         ICVChart chartLandAreas = null;
                         if (!((ICVCollection)this._analysis.Charts).Contains(_analysis.Charts.GetChartByTitle("Land Areas")))
                         {
-                            chartLandAreas = _analysis.Charts.NewChart("Land Areas", ecv_ChartType.ecv_ChartTypeBar);
+                            chartLandAreas = _analysis.Charts.NewChart("Land Areas", ecv_ChartType.Bar);
                             chart = chartLandAreas;
                         }
                         else
                         {
                             ((ICVCollection)this._analysis.Charts).Remove(_analysis.Charts.GetChartByTitle("Land Areas"));
-                            chartLandAreas = _analysis.Charts.NewChart("Land Areas", ecv_ChartType.ecv_ChartTypeBar);
+                            chartLandAreas = _analysis.Charts.NewChart("Land Areas", ecv_ChartType.Bar);
                             chart = chartLandAreas;
                         }
                         // The axis label comes from the first indicator present, in this order:
@@ -406,7 +405,7 @@ namespace RenmeLix.Indicators360
                 // from the last chart created and the original exception kept as the inner
                 // exception. Charts completed before the failure stay in the analysis.
                 string message = CreateChartException.CreateChartMessage(chart);
-                CreateChartException ex = new CreateChartException(message, exc, ecv_ErrorLevel.ecv_ErrorLevelFatal);
+                CreateChartException ex = new CreateChartException(message, exc, ecv_ErrorLevel.Fatal);
                 ex.DisplayMessage = message;
                 throw ex;
             }// catch
@@ -421,7 +420,7 @@ namespace RenmeLix.Indicators360
          /// </summary>
          private string GetUnit(String layerName, String unitType, String requiredLayer)
         {
-            ICoordinateUnit coordinateUnit = null;
+            ILinearUnit coordinateUnit = null;
             ISpatialReference spatialReference = null;
             IGeoDataset geoDataset = null;
             IFeatureLayer featureLayer = null;
@@ -539,7 +538,7 @@ namespace RenmeLix.Indicators360
             {
                 // Any ArcObjects failure is rethrown as a fatal Indicators360Exception naming the
                 // layer, with the original exception kept as the inner exception.
-                Indicators360Exception ex = new Indicators360Exception("Error getting units for: " + layerName, exc, ecv_ErrorLevel.ecv_ErrorLevelFatal);
+                Indicators360Exception ex = new Indicators360Exception("Error getting units for: " + layerName, exc, ecv_ErrorLevel.Fatal);
                 ex.DisplayMessage = "Error getting units for: " + layerName;
                 throw ex;
             }// catch

@@ -190,7 +190,7 @@ namespace RenmeLix.Indicators360
                 // Any failure, including a KeyNotFoundException or a NullReferenceException from
                 // Substring on a null value, is rethrown as a fatal Indicators360Exception. The
                 // original exception is kept as the inner exception.
-                throw new Indicators360Exception("Error setting required data variables...", e, ecv_ErrorLevel.ecv_ErrorLevel_Fatal) { DisplayMessage = "Error setting required data variables..." };
+                throw new Indicators360Exception("Error setting required data variables...", e, ecv_ErrorLevel.Fatal) { DisplayMessage = "Error setting required data variables..." };
             }
         }
         #endregion

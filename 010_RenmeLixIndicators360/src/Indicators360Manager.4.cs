@@ -1,6 +1,4 @@
 using RenmeLix.Analysis;
-using RenmeLix.Indicators360.Constants;
-using RenmeLix.Indicators360.GridFormulas;
 using RenmeLix.Utility;
 using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Carto;
@@ -878,7 +876,7 @@ namespace RenmeLix.Indicators360
             {
                 // The original exception is kept as the inner exception. The stop error level and
                 // the fixed message are what the user sees.
-                throw new Indicators360Exception("Error modifying formulas...", ex, ecv_ErrorLevel.ecv_ErrorLevelStop)
+                throw new Indicators360Exception("Error modifying formulas...", ex, ecv_ErrorLevel.Fatal)
                 {
                     DisplayMessage = "Error modifying formulas..."
                 };

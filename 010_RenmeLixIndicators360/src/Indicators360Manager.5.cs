@@ -26,7 +26,7 @@ namespace RenmeLix.Indicators360 {
 					}
 				}
 			} catch (System.Exception ex) {
-				throw new Indicators360Exception("Error getting indicator: " + indName, ex, ecv_ErrorLevel.Error) { DisplayMessage = "Error getting indicator: " + indName };
+				throw new Indicators360Exception("Error getting indicator: " + indName, ex, ecv_ErrorLevel.Critical) { DisplayMessage = "Error getting indicator: " + indName };
 			}
 			return null;
 		}
@@ -57,7 +57,7 @@ namespace RenmeLix.Indicators360 {
 					_landUsesModifiedFormula += "Else ( \"\" )" + resulttring;
 				}
 			} catch (System.Exception ex) {
-				throw new Indicators360Exception("Error setting land use formula...", ex, ecv_ErrorLevel.Error) { DisplayMessage = "Error setting land use formula..." };
+				throw new Indicators360Exception("Error setting land use formula...", ex, ecv_ErrorLevel.Critical) { DisplayMessage = "Error setting land use formula..." };
 			}
 		}
 	}

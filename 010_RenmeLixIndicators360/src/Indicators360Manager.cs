@@ -328,12 +328,12 @@ namespace RenmeLix.Indicators360
 			// recompute anything.
 			_analysis.ComputationsSuspended = false;
 			// this next line is necessary to 'refresh' the expressions
-			_analysis.CurrentExecutionConditions = RenmeLix.Analysis.ecv_FormulaExecutionCondition.ecv_formulaExecutionCondition_ForceUpdate;
+			_analysis.CurrentExecutionConditions = RenmeLix.Analysis.ecv_FormulaExecutionCondition.Forced;
 			// The ForceUpdate condition must be set before this call and reset to Normal after it.
 			// Leaving ForceUpdate in place would make every later update recompute everything.
 			_analysis.UpdateAnalysis(false);
 			// this next line removes the 'forceupdate' condition
-			_analysis.CurrentExecutionConditions = RenmeLix.Analysis.ecv_FormulaExecutionCondition.ecv_formulaExecutionCondition_Normal;
+			_analysis.CurrentExecutionConditions = RenmeLix.Analysis.ecv_FormulaExecutionCondition.Automatic;
 		}
 
 		/// <summary>
@@ -376,7 +376,7 @@ namespace RenmeLix.Indicators360
 			catch (System.Exception e)
 			{
 				string message = "Error saving 360 Indicators: " + ind360.Name;
-				Indicators360Exception ex = new Indicators360Exception(message, e, RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_High);
+				Indicators360Exception ex = new Indicators360Exception(message, e, RenmeLix.Utility.ecv_ErrorLevel.Critical);
 				ex.DisplayMessage = message;
 				throw ex;
 			}
@@ -522,7 +522,7 @@ namespace RenmeLix.Indicators360
 				// Any failure, including one from the progress form, is rethrown as
 				// CreateIndicatorException with a message built from the indicator data.
 				string exMessage = CreateIndicatorException.CreateIndicatorMessage(indData);
-				CreateIndicatorException exIndicator = new CreateIndicatorException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_High);
+				CreateIndicatorException exIndicator = new CreateIndicatorException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.Critical);
 				exIndicator.DisplayMessage = exMessage;
 				throw exIndicator;
 			}
@@ -562,7 +562,7 @@ namespace RenmeLix.Indicators360
 					assumption = _analysis.Assumptions.NewAssumption(assumptionName, ass.Range);
 
 					// assign the range
-					if (assumption.Range.Type == RenmeLix.Analysis.ecv_RangeType.ecv_RangeType_ContinuousRange)
+					if (assumption.Range.Type == RenmeLix.Analysis.ecv_RangeType.Continuous)
 					{
 						RenmeLix.Analysis.ICVContinuousRange range = null;
 						range = (RenmeLix.Analysis.ICVContinuousRange)assumption.Range;
@@ -640,7 +640,7 @@ namespace RenmeLix.Indicators360
 				// If the failure happened before NewAssumption returned, assumption is still null
 				// when the message is built.
 				string exMessage = CreateAssumptionException.CreateAssumptionMessage(assumption);
-				CreateAssumptionException exAssumption = new CreateAssumptionException(exMessage, e,RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_High);
+				CreateAssumptionException exAssumption = new CreateAssumptionException(exMessage, e,RenmeLix.Utility.ecv_ErrorLevel.Critical);
 				exAssumption.DisplayMessage = exMessage;
 				throw exAssumption;
 			}
@@ -741,7 +741,7 @@ namespace RenmeLix.Indicators360
 			{
 				// att is null here if the failure happened before it was assigned.
 				string exMessage = CreateAttributeException.CreateAttributeMessage(att);
-				CreateAttributeException exAttribute = new CreateAttributeException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_High);
+				CreateAttributeException exAttribute = new CreateAttributeException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.Critical);
 				exAttribute.DisplayMessage = exMessage;
 				throw exAttribute;
 			}
@@ -784,7 +784,7 @@ namespace RenmeLix.Indicators360
 				if (!_analysis.Charts.Contains(_analysis.Charts.GetChartByTitle(ind.Name)))
 				{
 					chart = _analysis.Charts.NewChart(ind.Name, 
-						RenmeLix.Analysis.ecv_ChartType.ecv_ChartType_BarBasic);
+						RenmeLix.Analysis.ecv_ChartType.Bar);
 				}
 				else // need to re-create the chart
 				{
@@ -792,7 +792,7 @@ namespace RenmeLix.Indicators360
 					// indicator's current units.
 					_analysis.Charts.Remove(_analysis.Charts.GetChartByTitle(ind.Name));
 					chart = _analysis.Charts.NewChart(ind.Name,
-						RenmeLix.Analysis.ecv_ChartType.ecv_ChartType_BarBasic);
+						RenmeLix.Analysis.ecv_ChartType.Bar);
 				}
 
 				chart.Name = ind.Name;
@@ -801,7 +801,7 @@ namespace RenmeLix.Indicators360
 				chart.ShowValues = true;
 				chart.AutoYSize = true;
 				chart.VerticalLabels = false;
-				chart.Type = RenmeLix.Analysis.ecv_ChartType.ecv_ChartType_BarBasic;
+				chart.Type = RenmeLix.Analysis.ecv_ChartType.Bar;
 				chart.ShowLegend = false;
 				chart.Decimals = decimals;
 				// NaN limits together with AutoYSize let the chart scale its Y axis to the data.
@@ -820,7 +820,7 @@ namespace RenmeLix.Indicators360
 			catch (System.Exception e)
 			{
 				string exMessage = CreateChartException.CreateChartMessage(chart);
-				CreateChartException exChart = new CreateChartException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.ecv_ErrorLevel_High);
+				CreateChartException exChart = new CreateChartException(exMessage, e, RenmeLix.Utility.ecv_ErrorLevel.Critical);
 				exChart.DisplayMessage = exMessage;
 				throw exChart;
 			}

@@ -142,19 +142,19 @@ namespace RenmeLix.Indicators360
                             switch (nodeName)
                             {
                                 case "Continuous":
-                                    assumption.Range = ecv_RangeType.ecv_RT_Continuous;
+                                    assumption.Range = ecv_RangeType.Continuous;
                                     break;
                                 case "Boolean":
-                                    assumption.Range = ecv_RangeType.ecv_RT_Boolean;
+                                    assumption.Range = ecv_RangeType.ChoiceBoolean;
                                     break;
                                 case "Number":
-                                    assumption.Range = ecv_RangeType.ecv_RT_Number;
+                                    assumption.Range = ecv_RangeType.ChoiceNumber;
                                     break;
                                 case "String":
-                                    assumption.Range = ecv_RangeType.ecv_RT_String;
+                                    assumption.Range = ecv_RangeType.ChoiceString;
                                     break;
                                 default:
-                                    assumption.Range = ecv_RangeType.ecv_RT_Continuous;
+                                    assumption.Range = ecv_RangeType.Continuous;
                                     break;
                             }
 

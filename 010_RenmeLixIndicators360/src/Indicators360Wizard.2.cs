@@ -72,11 +72,7 @@ namespace RenmeLix.Indicators360
                     name = cmbModifyIndicator.Text;
                 }
                
-                Indicators360Manager i360 = new Indicators360Manager(this._analysis, name,
-                    this._checkedIndicatorList, this._userDataSources, this._userAttributeValues,
-                    this._allIndicators, this._landUseMap, this._outputUnits, this.chAddCharts.Checked,
-                    this.chResetAssumptions.Checked, this._useNetworkDistance, this.txtNetworkSearchDistance.Text,
-                    this.txtNetworkSearchTolerance.Text, this._allAssumptions);
+                Indicators360Manager i360 = NewManager(name);
 
                 // The set is looked up by the same name that was passed to the manager.
                 i360.Save(this._analysis.Indicators360[name]);
@@ -88,6 +84,16 @@ namespace RenmeLix.Indicators360
             {
                 CVError.ShowError(this, "Error while saving 360 Indicators run: " + ex.Message, ex.StackTrace);
             }
+        }
+
+        /// <summary>The manager of the set named name, with the wizard's choices.</summary>
+        private Indicators360Manager NewManager(string name)
+        {
+            return new Indicators360Manager(this._analysis, name,
+                    this._checkedIndicatorList, this._userDataSources, this._userAttributeValues,
+                    this._allIndicators, this._landUseMap, this._outputUnits, this.chAddCharts.Checked,
+                    this.chResetAssumptions.Checked, this._useNetworkDistance, this.txtNetworkSearchDistance.Text,
+                    this.txtNetworkSearchTolerance.Text, this._allAssumptions);
         }
 
         protected override void OnLoad(System.EventArgs e)

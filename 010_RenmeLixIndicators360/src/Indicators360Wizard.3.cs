@@ -19,7 +19,7 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using ActiproSoftware.Wizard;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 using System.Reflection;
 
 namespace RenmeLix.Indicators360
@@ -808,7 +808,7 @@ namespace RenmeLix.Indicators360
                                                     IFeatureLayer fl = var as ILayer as IFeatureLayer;
                                                     if (fl.Name == selectedDataSource)
                                                     {
-                                                        ICVAttributesEx layerList = this.Analysis.Layers[fl.Name].Attributes;
+                                                        ICVDatasetAttributeCollection layerList = this.Analysis.Layers[fl.Name].Attributes;
                                                         ArrayList attributeValue = new ArrayList(layerList);
                                                         // we want to go throught the list of attributes, and only look at the given field we need
                                                         foreach (ICVAttribute icvAttribute in attributeValue)
@@ -829,16 +829,16 @@ namespace RenmeLix.Indicators360
                                                                 else if (sAtt == "Dwelling Unit Type")
                                                                 {
                                                                     //for some reason for doubles the attribute grabs the .GetType() value of double not the esriFieldType (integer, string, double ...)
-                                                                    if (icvAttribute.DataType == ecv_FieldType.ecvDouble)
+                                                                    if (icvAttribute.DataType == ecv_FieldType.Double)
                                                                     {
                                                                         values.Add(fl.Name + ":" + name);
                                                                     }
                                                                 }
                                                                 else
                                                                 {
-                                                                    if (icvAttribute.DataType == ecv_FieldType.ecvInt16 ||
-                                                                        icvAttribute.DataType == ecv_FieldType.ecvInt32 ||
-                                                                        icvAttribute.DataType == ecv_FieldType.ecvString)
+                                                                    if (icvAttribute.DataType == ecv_FieldType.SmallInteger ||
+                                                                        icvAttribute.DataType == ecv_FieldType.Integer ||
+                                                                        icvAttribute.DataType == ecv_FieldType.String)
                                                                     {
                                                                         values.Add(fl.Name + ":" + name);
                                                                     }

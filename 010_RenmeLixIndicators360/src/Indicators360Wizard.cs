@@ -5,11 +5,8 @@ using ESRI.ArcGIS.Framework;
 using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.Analysis;
-using RenmeLix.Workspace;
 using RenmeLix.BasicUI;
-using RenmeLix.Scenario;
 using RenmeLix.Utility;
-using RenmeLix.Indicators360.Properties;
 
 namespace RenmeLix.Indicators360
 {
@@ -19,6 +16,197 @@ namespace RenmeLix.Indicators360
     /// </summary>
     public partial class Indicators360Wizard : Form
     {
+        #region Fields
+
+        private ICVAnalysis _analysis;
+        private ESRI.ArcGIS.Carto.IMap _map;
+        private ESRI.ArcGIS.ArcMapUI.IMxDocument _mxDoc;
+        private string _scenarioName;
+
+        // the catalogue (Resources/Indicators360.xml)
+        private List<Indicators360Data> _allIndicators;
+        private List<string> _all360LandUseCategories;
+        private Dictionary<string, string> _allRequiredLayerDescriptions;
+        private List<string> _allFilterCategories;
+        private Dictionary<string, Assumption> _allAssumptions;
+        private Dictionary<string, string> _allHelpMessages;
+        private Dictionary<string, List<string>> _allRequiredLayers;
+
+        // the user's choices
+        private ICVIndicator360 _newInd;
+        private List<string> _indicatorsList;
+        private List<string> _checkedIndicatorList;
+        private List<string> _dgRequiredLayersRowList;
+        private Dictionary<string, string> _userDataSources;
+        private Dictionary<string, string> _userAttributeValues;
+        private Dictionary<string, string> _landUseMap;
+        private Dictionary<string, string> _luDesignerFields;
+        private List<string> _geographicCoordLayers;
+        private string _outputUnits = string.Empty;
+        private string _assignedUnits;
+        private string _landUseLayer;
+        private string _landUseFieldName;
+        private string _currentLandUseFieldName;
+        private int _currentSelectedDataSourceNeeded;
+        private int _selectedDataSourceRow;
+        private bool _isLoaded;
+        private bool _runModified;
+        private bool _naEnabled;
+        private bool _useNetworkDistance;
+        private bool _displayNetworkDatasetRequiredLayer;
+
+        // what a delete takes away
+        private List<ICVIndicator360> _indicators360ToDelete = new List<ICVIndicator360>();
+        private List<ICVIndicator> _indicatorsToDelete = new List<ICVIndicator>();
+        private List<ICVChart> _chartsToDelete = new List<ICVChart>();
+        private List<ICVAssumption> _assumptionsToDelete = new List<ICVAssumption>();
+        private List<ICVAttribute> _attributesToDelete = new List<ICVAttribute>();
+
+        #endregion
+
+        /// <summary>The wizard on the active analysis: the catalogue read, a new set proposed.</summary>
+        public Indicators360Wizard(ICVAnalysis analysis)
+        {
+            InitializeComponent();
+            this.wzdFinishPage.NextButtonEnabled = ActiproSoftware.Wizard.WizardButtonEnabledDefault.False;
+            this.wzdDeleteFinishPage.NextButtonEnabled = ActiproSoftware.Wizard.WizardButtonEnabledDefault.False;
+            _analysis = analysis;
+            LoadXml();
+            Initialize();
+        }
+
+        #region Wizard pages
+
+        private void wzdIndicators360_AfterPageSelect(object sender, EventArgs e)
+        {
+            LoadPage();
+        }
+
+        private void rdWelcomeChoice_CheckedChanged(object sender, EventArgs e)
+        {
+            this.txtNew360Indicator.Enabled = rdCreateNewIndicator.Checked;
+            this.cmbModifyIndicator.Enabled = rdModifyIndicator.Checked;
+            this.cmbDeleteIndicator.Enabled = rdDeleteIndicator.Checked;
+            this.wzdIndicators360.NextButtonEnabled = true;
+            LoadPage();
+        }
+
+        private void cmbModifyIndicator_SelectedValueChanged(object sender, EventArgs e)
+        {
+            if (this.rdModifyIndicator.Checked)
+                this.wzdIndicators360.NextButtonEnabled = this.cmbModifyIndicator.SelectedIndex > -1;
+        }
+
+        private void cmbDeleteIndicator_SelectedValueChanged(object sender, EventArgs e)
+        {
+            if (this.rdDeleteIndicator.Checked)
+                this.wzdIndicators360.NextButtonEnabled = this.cmbDeleteIndicator.SelectedIndex > -1;
+        }
+
+        /// <summary>A delete goes from the welcome page straight to its own finish page.</summary>
+        private void wzdWelcomePage_NextButtonClick(object sender, ActiproSoftware.Wizard.WizardPageCancelEventArgs e)
+        {
+            if (this.rdDeleteIndicator.Checked)
+            {
+                e.Cancel = true;
+                this.wzdIndicators360.SelectedPage = this.wzdDeleteFinishPage;
+            }
+        }
+
+        private void wzdDeleteFinishPage_BackButtonClick(object sender, ActiproSoftware.Wizard.WizardPageCancelEventArgs e)
+        {
+            e.Cancel = true;
+            this.wzdIndicators360.SelectedPage = this.wzdWelcomePage;
+        }
+
+        private void rdUnits_CheckedChanged(object sender, EventArgs e)
+        {
+            _outputUnits = rdEnglish.Checked ? "english" : rdMetric.Checked ? "metric" : string.Empty;
+            _assignedUnits = _outputUnits;
+        }
+
+        private void cmbFilters_SelectedIndexChanged(object sender, EventArgs e)
+        {
+            if (!_isLoaded)
+                return;
+            this.dgIndicators.Rows.Clear();
+            PopulateIndicatorsDataGrid();
+        }
+
+        /// <summary>Finish: every checked indicator needs its data; then the set is built and saved.</summary>
+        private void wzdFinishPage_FinishButtonClick(object sender, EventArgs e)
+        {
+            List<string> missing = CreateIndicatorList();
+            if (missing.Count > 0)
+            {
+                RenmeLix.BasicUI.MessageBox.Show(this, "These indicators still need layers or attributes:\n" + string.Join("\n", missing.ToArray()), "360 Indicators");
+                return;
+            }
+            string name = this.rdModifyIndicator.Checked ? this.cmbModifyIndicator.Text : this.txtNew360Indicator.Text;
+            try
+            {
+                Indicators360Manager i360 = NewManager(name);
+                i360.RunIndicators360();
+                i360.Save(this._analysis.Indicators360[name]);
+                this.DialogResult = DialogResult.OK;
+            }
+            catch (Exception ex)
+            {
+                CVError.ShowError(this, "Error while running 360 Indicators: " + ex.Message, ex.StackTrace);
+            }
+        }
+
+        /// <summary>Finish of a delete: all sets with what they share, or the chosen set.</summary>
+        private void wzdDeleteFinishPage_FinishButtonClick(object sender, EventArgs e)
+        {
+            if (this.rdDeleteAllYes.Checked)
+            {
+                this._indicators360ToDelete = new List<ICVIndicator360>();
+                this._indicatorsToDelete = new List<ICVIndicator>();
+                this._chartsToDelete = new List<ICVChart>();
+                foreach (ICVIndicator360 ind360 in this._analysis.Indicators360)
+                    this._indicators360ToDelete.Add(ind360);
+                foreach (ICVIndicator ind in this._analysis.Indicators)
+                {
+                    if (ind.Category == "360 Indicators Base" || this._indicators360ToDelete.Exists(s => s.Name == ind.Category))
+                    {
+                        this._indicatorsToDelete.Add(ind);
+                        if (this._analysis.Charts.Contains(this._analysis.Charts.GetChartByTitle(ind.Name)))
+                            this._chartsToDelete.Add(this._analysis.Charts[this._analysis.Charts.GetChartByTitle(ind.Name)]);
+                    }
+                }
+                this.DeleteSummaryCharts();
+                this._assumptionsToDelete = new List<ICVAssumption>();
+                foreach (ICVAssumption assumption in this._analysis.Assumptions)
+                    if (this._allAssumptions.ContainsKey(((ICVAnalysisComponent)assumption).Name))
+                        this._assumptionsToDelete.Add(assumption);
+                this._attributesToDelete = new List<ICVAttribute>();
+                foreach (ICVAttribute att in this._analysis.Attributes)
+                    if (att.Category == "360 Indicators Base")
+                        this._attributesToDelete.Add(att);
+            }
+            this.Delete360Components();
+            this.DialogResult = DialogResult.OK;
+        }
+
+        private void wzdIndicators360_CancelButtonClick(object sender, EventArgs e)
+        {
+            this.DialogResult = DialogResult.Cancel;
+        }
+
+        /// <summary>The proposed new set leaves the analysis unless it was built.</summary>
+        protected override void OnFormClosed(FormClosedEventArgs e)
+        {
+            if (_newInd != null && _analysis.Indicators360.Contains(_newInd) &&
+                (_newInd.SelectedIndicators == null || _newInd.SelectedIndicators.Count == 0))
+            {
+                _analysis.Indicators360.Remove(_newInd);
+            }
+            base.OnFormClosed(e);
+        }
+
+        #endregion
+
         #region Private methods (general)
 
         #region ui events

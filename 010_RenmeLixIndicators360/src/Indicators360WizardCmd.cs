@@ -129,12 +129,12 @@ namespace RenmeLix.Indicators360
                         tool = pAnalysis.Tools[new Guid(Indicators360DecisionTool.ClassId)];
                         // A tool that is missing or still loading is treated as unavailable, and
                         // the check returns early before the license check runs.
-                        if (tool == null || tool.Status == ecv_DecisionToolStatus.ecv_DTS_Loading)
+                        if (tool == null || tool.Status == ecv_DecisionToolStatus.Disabled)
                         {
                             _sMessage = "360 Indicators tool is unavailable."; //Decision Tool not loaded
                             return false;
                         }
-                        if (tool.Status == ecv_DecisionToolStatus.ecv_DTS_LoadedLockedOut)
+                        if (tool.Status == ecv_DecisionToolStatus.InvalidLicense)
                         {
                             _sMessage = "360 Indicators tool is unavailable - license required."; //Decision Tool not licensed
                             return false;
@@ -193,7 +193,7 @@ namespace RenmeLix.Indicators360
                 // A failed launch is reported and treated as Cancel, so DecisionToolFinish below
                 // still runs.
                 result = DialogResult.Cancel;
-                CVError.ShowError(AppWindow, new ExtensionException("360 Indicators Wizard Launch Error", ex, ecv_ErrorLevel.ecv_ERROR));
+                CVError.ShowError(AppWindow, new ExtensionException("360 Indicators Wizard Launch Error", ex, ecv_ErrorLevel.Critical));
             }
 
             // Runs after both success and failure, because it sits outside the try block.

@@ -924,7 +924,7 @@ namespace RenmeLix.Indicators360
                                 //Remove the no required attributes line if we have any attributes to the more than 1 row
                                 if (this.dgAttributes.RowCount > 1)
                                 {
-                                    foreach (DataGridViewRow r in this.dgAttributes.Rows)
+                                    foreach (DataGridViewRow r in new ArrayList(this.dgAttributes.Rows))
                                     {
                                         if (r.Cells["AttributeDataNeededColumn"].Value == "No required attributes")
                                         {

@@ -193,13 +193,13 @@ namespace RenmeLix.Indicators360
             this.ConfirmationColumn = new DataGridViewImageColumn { Name = "ConfirmationColumn", HeaderText = "", Width = 24 };
             this.ConfirmationColumn.DefaultCellStyle.NullValue = null;
             this.DataNeededColumn = new DataGridViewTextBoxColumn { Name = "DataNeededColumn", HeaderText = "Data needed", ReadOnly = true };
-            this.DataSourceColumn = new DataGridViewComboBoxColumn { Name = "DataSourceColumn", HeaderText = "Layer" };
+            this.DataSourceColumn = new DataGridViewComboBoxColumn { Name = "DataSourceColumn", HeaderText = "Layer", CellTemplate = new ListComboBoxCell() };
             this.InfoColumn = new DataGridViewImageColumn { Name = "InfoColumn", HeaderText = "", Width = 24 };
             this.InfoColumn.DefaultCellStyle.NullValue = null;
             this.ReadyToExecute = new DataGridViewTextBoxColumn { Name = "ReadyToExecute", Visible = false };
             this.dgDataSources = NewGrid(new Point(12, 80), new Size(360, 280), this.ConfirmationColumn, this.DataNeededColumn, this.DataSourceColumn, this.InfoColumn, this.ReadyToExecute);
             this.AttributeDataNeededColumn = new DataGridViewTextBoxColumn { Name = "AttributeDataNeededColumn", HeaderText = "Attribute needed", ReadOnly = true };
-            this.AttributeDataSourceColumn = new DataGridViewComboBoxColumn { Name = "AttributeDataSourceColumn", HeaderText = "Field" };
+            this.AttributeDataSourceColumn = new DataGridViewComboBoxColumn { Name = "AttributeDataSourceColumn", HeaderText = "Field", CellTemplate = new ListComboBoxCell() };
             this.dgAttributes = NewGrid(new Point(384, 80), new Size(280, 200), this.AttributeDataNeededColumn, this.AttributeDataSourceColumn);
             this.txtHelpMessage = new TextBox { Location = new Point(384, 290), Size = new Size(280, 70), Multiline = true, ReadOnly = true, Visible = false };
             this.lnkAboutAttributes = new LinkLabel { Text = "About attributes", Location = new Point(12, 370), AutoSize = true };
@@ -239,7 +239,7 @@ namespace RenmeLix.Indicators360
             this.wzdFinishPage.PageDescription = "Match each land use of the parcels to a 360 Indicators land use, then click Finish.";
             this.lblLandUsesTitle = new Label { Text = "Land uses of the parcels:", Location = new Point(12, 80), AutoSize = true };
             this.LandUseColumn = new DataGridViewTextBoxColumn { Name = "LandUseColumn", HeaderText = "Land use", ReadOnly = true };
-            this.Indicator360LandUseColumn = new DataGridViewComboBoxColumn { Name = "Indicator360LandUseColumn", HeaderText = "360 Indicators land use" };
+            this.Indicator360LandUseColumn = new DataGridViewComboBoxColumn { Name = "Indicator360LandUseColumn", HeaderText = "360 Indicators land use", CellTemplate = new ListComboBoxCell() };
             this.dgLandUses = NewGrid(new Point(12, 100), new Size(500, 250), this.LandUseColumn, this.Indicator360LandUseColumn);
             this.lnk360LandUses = new LinkLabel { Text = "About 360 Indicators land uses", Location = new Point(12, 356), AutoSize = true };
             this.chAddCharts = new CheckBox { Text = "Add a chart for each indicator", Location = new Point(12, 380), AutoSize = true, Checked = true };
@@ -248,6 +248,8 @@ namespace RenmeLix.Indicators360
             this.lnk360LandUses.LinkClicked += new LinkLabelLinkClickedEventHandler(this.lnk360LandUses_LinkClicked);
             this.wzdFinishPage.Controls.AddRange(new Control[] { this.lblLandUsesTitle, this.dgLandUses, this.lnk360LandUses, this.chAddCharts, this.chResetAssumptions });
             this.wzdFinishPage.FinishButtonClick += new System.EventHandler(this.wzdFinishPage_FinishButtonClick);
+            this.wzdFinishPage.NextButtonEnabled = WizardButtonEnabledDefault.False;
+            this.wzdFinishPage.FinishButtonEnabled = WizardButtonEnabledDefault.True;
 
             //
             // wzdDeleteFinishPage
@@ -261,6 +263,8 @@ namespace RenmeLix.Indicators360
             this.wzdDeleteFinishPage.Controls.AddRange(new Control[] { this.rdDeleteAllNo, this.rdDeleteAllYes, this.lnkDeleteIndicators });
             this.wzdDeleteFinishPage.BackButtonClick += new WizardPageCancelEventHandler(this.wzdDeleteFinishPage_BackButtonClick);
             this.wzdDeleteFinishPage.FinishButtonClick += new System.EventHandler(this.wzdDeleteFinishPage_FinishButtonClick);
+            this.wzdDeleteFinishPage.NextButtonEnabled = WizardButtonEnabledDefault.False;
+            this.wzdDeleteFinishPage.FinishButtonEnabled = WizardButtonEnabledDefault.True;
 
             //
             // wzdIndicators360

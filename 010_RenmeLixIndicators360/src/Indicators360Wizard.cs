@@ -68,8 +68,6 @@ namespace RenmeLix.Indicators360
         public Indicators360Wizard(ICVAnalysis analysis)
         {
             InitializeComponent();
-            this.wzdFinishPage.NextButtonEnabled = ActiproSoftware.Wizard.WizardButtonEnabledDefault.False;
-            this.wzdDeleteFinishPage.NextButtonEnabled = ActiproSoftware.Wizard.WizardButtonEnabledDefault.False;
             _analysis = analysis;
             LoadXml();
             Initialize();

@@ -255,5 +255,55 @@ namespace RenmeLix.Indicators360.Tests
                 Assert.Equal(9.5 * 15, Value(analysis, "Vehicle Trips per Day"), 6);
             }
         }
+
+        [Fact]
+        public void The_set_is_saved_with_the_analysis_and_loaded_again()
+        {
+            using (HostSession host = new HostSession())
+            {
+                ICVAnalysis analysis = NewPlan(host);
+                analysis.Tools[new Guid(Indicators360DecisionTool.ClassId)].Start(analysis, true);
+                List<string> seen = CreateSet(host, false);
+                Assert.True(seen.Count == 0, string.Join(Environment.NewLine, seen));
+                analysis.Save();
+
+                ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+                ICVIndicator360 set = reopened.Indicators360["360 Indicators"];
+                Assert.NotNull(set);
+                Assert.Equal(14, set.SelectedIndicators.Count);
+                Assert.Equal("english", set.OutputUnits);
+                Assert.Equal("StraightLine", set.DistanceMeasurementType);
+                Assert.Equal("stops", set.RequiredLayers["Transit Stops"]);
+                Assert.Equal("parcels:LU", set.RequiredAttributes["parcels:Land Use"]);
+                // English: acres and miles.
+                Assert.Equal(30000 / 4046.856422, Value(reopened, "Parcels Area Total"), 6);
+                Assert.Equal(1000 / 1609.347, Value(reopened, "Street Length Total"), 6);
+            }
+        }
+
+        [Fact]
+        public void Deleting_every_set_takes_its_categories_indicators_charts_assumptions_and_attributes()
+        {
+            using (HostSession host = new HostSession())
+            {
+                ICVAnalysis analysis = NewPlan(host);
+                analysis.Tools[new Guid(Indicators360DecisionTool.ClassId)].Start(analysis, true);
+                List<string> seen = CreateSet(host, true);
+                seen.AddRange(Drive(host,
+                    f => Field<RadioButton>(f, "rdDeleteIndicator").Checked = true,
+                    f => Press(f, "Next >"),
+                    f => Field<RadioButton>(f, "rdDeleteAllYes").Checked = true,
+                    f => Press(f, "Finish")));
+                Assert.True(seen.Count == 0, string.Join(Environment.NewLine, seen));
+
+                Assert.Equal(0, analysis.Indicators360.Count);
+                Assert.Equal(0, analysis.Indicators.Count);
+                Assert.False(analysis.Charts.Contains(analysis.Charts.GetChartByTitle("Land Use Mix")));
+                Assert.False(analysis.Assumptions.Contains("Walkable Distance"));
+                Assert.False(analysis.Layers["parcels"].Attributes.Contains("Area_360I"));
+                Assert.DoesNotContain("360 Indicators", analysis.Categories.CategoryNames.Cast<string>());
+                Assert.DoesNotContain("360 Indicators Base", analysis.Categories.CategoryNames.Cast<string>());
+            }
+        }
     }
 }

@@ -12,7 +12,7 @@ using Xunit;
 namespace RenmeLix.Indicators360.Tests
 {
     /// <summary>
-    /// The tool in the product's DecisionTools folder: ArcMap places its wizard command, and each
+    /// The tool in the product's DecisionTools folder: its command is the wizard's, and each
     /// analysis starts it through the licence check (module 1), which refuses without a licence.
     /// </summary>
     public class LicenceTests
@@ -35,16 +35,15 @@ namespace RenmeLix.Indicators360.Tests
                 });
                 using (HostSession host = new HostSession())
                 {
-                    ArcMap.BarItem bar = (ArcMap.BarItem)host.App.Bars.Find(CVToolsMenu.ProgId, false, false);
-                    ToolStrip strip = new ToolStrip();
-                    host.App.Bars.AddItems(bar.Definition, strip.Items, false, 0);
-                    Assert.Contains("360 Indicators Wizard", strip.Items.Cast<ToolStripItem>().Select(i => i.Text));
-
                     ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+                    Assert.NotNull(analysis);
                     ICVDecisionTool tool = analysis.Tools[new Guid(Indicators360DecisionTool.ClassId)];
+                    Assert.NotNull(tool);
                     Assert.Equal(ecv_DecisionToolStatus.InvalidLicense, tool.Status);
                     Indicators360WizardCmd cmd = host.Command<Indicators360WizardCmd>();
                     Assert.False(cmd.Enabled);
+                    Assert.Contains("Disabled", cmd.Message);
+                    Assert.Equal(Indicators360WizardCmd.ProgId, tool.CommandID);
 
                     Assert.True(tool.Start(analysis, true));
                     Assert.Equal(ecv_DecisionToolStatus.Enabled, tool.Status);

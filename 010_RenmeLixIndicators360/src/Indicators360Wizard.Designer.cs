@@ -97,7 +97,6 @@ namespace RenmeLix.Indicators360
 
         private PictureBox pctBreadCrumbs;
         private Button btnSave;
-        private Button btnHelp;
 
         #region Windows Form Designer generated code
 
@@ -112,7 +111,6 @@ namespace RenmeLix.Indicators360
             this.wzdDeleteFinishPage = new WizardPage();
             this.pctBreadCrumbs = new PictureBox();
             this.btnSave = new Button();
-            this.btnHelp = new Button();
             this.SuspendLayout();
 
             //
@@ -274,7 +272,7 @@ namespace RenmeLix.Indicators360
             this.wzdIndicators360.AfterPageSelect += new System.EventHandler(this.wzdIndicators360_AfterPageSelect);
             this.wzdIndicators360.CancelButtonClick += new System.EventHandler(this.wzdIndicators360_CancelButtonClick);
             //
-            // pctBreadCrumbs, btnSave, btnHelp
+            // pctBreadCrumbs, btnSave
             //
             this.pctBreadCrumbs.Location = new Point(12, 4);
             this.pctBreadCrumbs.Size = new Size(300, 20);
@@ -282,20 +280,14 @@ namespace RenmeLix.Indicators360
             this.btnSave.Location = new Point(12, 486);
             this.btnSave.Size = new Size(75, 23);
             this.btnSave.Click += new System.EventHandler(this.btnSave_Click);
-            this.btnHelp.Text = "Help";
-            this.btnHelp.Location = new Point(93, 486);
-            this.btnHelp.Size = new Size(75, 23);
-            this.btnHelp.Click += new System.EventHandler(this.btnHelp_Click);
             //
             // Indicators360Wizard
             //
             this.ClientSize = new Size(690, 520);
             this.Controls.Add(this.btnSave);
-            this.Controls.Add(this.btnHelp);
             this.Controls.Add(this.pctBreadCrumbs);
             this.Controls.Add(this.wzdIndicators360);
             this.btnSave.BringToFront();
-            this.btnHelp.BringToFront();
             this.FormBorderStyle = FormBorderStyle.FixedDialog;
             this.MaximizeBox = false;
             this.MinimizeBox = false;

@@ -9,10 +9,13 @@ using RenmeLix.MxExtension.Tests;
 using RenmeLix.Utility;
 using Xunit;
 
+// One ArcMap at a time: the tests share the process's install folder, registry and window system.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace RenmeLix.Indicators360.Tests
 {
     /// <summary>
-    /// The tool in the product's DecisionTools folder: its command is the wizard's, and each
+    /// The tool in the product's DecisionTools folder: ArcMap places its wizard command on the Tools menu, and each
     /// analysis starts it through the licence check (module 1), which refuses without a licence.
     /// </summary>
     public class LicenceTests
@@ -24,6 +27,8 @@ namespace RenmeLix.Indicators360.Tests
             RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
             string sTool = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Indicators360.dll");
             File.Copy(typeof(Indicators360DecisionTool).Assembly.Location, sTool, true);
+            // setup registers the installed tool's COM classes (regasm), as the host does for the parts it finds
+            ArcMap.PartRegistration.Register(typeof(Indicators360DecisionTool).Assembly);
             License.LicenseRegistrySettings saved = License.LicenseRegistry.ReadLicenseSetting();
             LicenseServer.RefusingLicenseServer server = new LicenseServer.RefusingLicenseServer();
             server.StartLisen(0);
@@ -35,6 +40,11 @@ namespace RenmeLix.Indicators360.Tests
                 });
                 using (HostSession host = new HostSession())
                 {
+                    ArcMap.BarItem bar = (ArcMap.BarItem)host.App.Bars.Find(CVToolsMenu.ProgId, false, false);
+                    ToolStrip strip = new ToolStrip();
+                    host.App.Bars.AddItems(bar.Definition, strip.Items, false, 0);
+                    Assert.Contains(new Indicators360WizardCmd().Caption, strip.Items.Cast<ToolStripItem>().Select(i => i.Text));
+
                     ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
                     Assert.NotNull(analysis);
                     ICVDecisionTool tool = analysis.Tools[new Guid(Indicators360DecisionTool.ClassId)];

@@ -282,6 +282,31 @@ namespace RenmeLix.Indicators360.Tests
         }
 
         [Fact]
+        public void Modifying_the_set_in_english_units_gives_acres_and_miles()
+        {
+            using (HostSession host = new HostSession())
+            {
+                ICVAnalysis analysis = NewPlan(host);
+                analysis.Tools[new Guid(Indicators360DecisionTool.ClassId)].Start(analysis, true);
+                List<string> seen = CreateSet(host, true);
+                seen.AddRange(Drive(host,
+                    f => Field<RadioButton>(f, "rdModifyIndicator").Checked = true,
+                    f => Press(f, "Next >"),
+                    f => Field<RadioButton>(f, "rdEnglish").Checked = true,
+                    f => Press(f, "Next >"),
+                    f => Press(f, "Next >"),
+                    f => Press(f, "Finish")));
+                Assert.True(seen.Count == 0, string.Join(Environment.NewLine, seen));
+
+                Assert.Equal(1, analysis.Indicators360.Count);
+                Assert.Equal("english", analysis.Indicators360["360 Indicators"].OutputUnits);
+                Assert.Equal(30000 / 4046.856422, Value(analysis, "Parcels Area Total"), 6);
+                Assert.Equal(100.0 / 3, Value(analysis, "Commercial Percent"), 6);
+                Assert.Equal("acres", analysis.Indicators["Parcels Area Total"].Units);
+            }
+        }
+
+        [Fact]
         public void Deleting_every_set_takes_its_categories_indicators_charts_assumptions_and_attributes()
         {
             using (HostSession host = new HostSession())

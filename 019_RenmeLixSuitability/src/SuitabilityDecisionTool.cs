@@ -154,7 +154,7 @@ namespace RenmeLix.Suitability
 
 		public ecv_DecisionToolStatus Status
 		{
-			get{return ecv_DecisionToolStatus.ecv_DecisionToolStatusEnabled;}
+			get{return ecv_DecisionToolStatus.Enabled;}
 
 		}
 
@@ -481,26 +481,22 @@ namespace RenmeLix.Suitability
 
             if (summaryTag.MaxDistance != null)
             {
-                double MaxDistance = (double)summaryTag.MaxDistance;
-                factorSummary.MaxDistance = MaxDistance;
+                factorSummary.MaxDistance = summaryTag.MaxDistance;
             }
 
             if (summaryTag.RequiredOperator != null)
             {
-                FactorBoundType eRequiredMathOperator = (FactorBoundType)summaryTag.RequiredOperator;
-                factorSummary.RequiredOperator = eRequiredMathOperator;
+                factorSummary.RequiredOperator = summaryTag.RequiredOperator;
             }
 
             if (summaryTag.RequiredInput != null)
             {
-                double dblRequiredInput = (double)summaryTag.RequiredInput;
-                factorSummary.RequiredInput = dblRequiredInput;
+                factorSummary.RequiredInput = summaryTag.RequiredInput;
             }
 
             if (summaryTag.ProximityType != null)
             {
-                FactorProximityType eProximityType = (FactorProximityType)summaryTag.ProximityType;
-                factorSummary.ProximityType =  eProximityType;
+                factorSummary.ProximityType = summaryTag.ProximityType;
             }
 
             factorSummary.IsWeighted = summaryTag.IsWeighted;

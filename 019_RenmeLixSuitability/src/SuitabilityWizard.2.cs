@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using ActiproSoftware.Wizard;
-using RenmeLix.AnalysisUI.RuleWizard;
+using RenmeLix.AnalysisUI; // the rule wizard's dialogs are in RenmeLix.AnalysisUI in this build
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
 using RenmeLix.Analysis;
@@ -437,8 +437,8 @@ namespace RenmeLix.Suitability
             this.wzdSuitability.Dock = System.Windows.Forms.DockStyle.Fill;
             this.wzdSuitability.FinishButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdSuitability.FinishButtonTabIndex = 0;
-            this.wzdSuitability.FormAcceptButton = ActiproSoftware.Wizard.WizardAcceptButtonDefault.FinishButton;
-            this.wzdSuitability.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.CancelButton;
+            this.wzdSuitability.FormAcceptButton = ActiproSoftware.Wizard.WizardAcceptButtonDefault.Finish;
+            this.wzdSuitability.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.Cancel;
             this.wzdSuitability.HeaderImage = ((System.Drawing.Image)(resources.GetObject("wzdSuitability.HeaderImage")));
             this.wzdSuitability.HelpButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdSuitability.HelpButtonTabIndex = 100;

@@ -141,14 +141,6 @@ namespace RenmeLix.Suitability
 
 		#region Properties
 
-		private ICVAnalysis Analysis
-		{
-			get
-			{
-				return _Analysis;
-			}
-		}
-
 		private string SuitabilityLayer
 		{
 			get
@@ -226,7 +218,7 @@ namespace RenmeLix.Suitability
 				{
 					if (pLayer.IsValid)
 					{
-						if (pLayer.SourceType == ecv_DatasetType.ecv_DatasetType_Feature)
+						if (pLayer.SourceType == ecv_DatasetType.FeatureClass)
 						{
 							alPolygonLayers.Add(pLayer);
 							if (pLayer.IsDynamic)
@@ -234,7 +226,7 @@ namespace RenmeLix.Suitability
 								alIndicatorLayers.Add(pLayer);
 							}
 						}
-						else if (pLayer.SourceType == ecv_DatasetType.ecv_DatasetType_Grid)
+						else if (pLayer.SourceType == ecv_DatasetType.Raster)
 						{
 							alGridLayers.Add(pLayer);
 						}
@@ -771,7 +763,7 @@ namespace RenmeLix.Suitability
 				// This runs after every branch, including the one where no mode is checked. It
 				// needs SuitabilityLayer to name a layer in the analysis, or the lookup fails and
 				// the catch reports the error.
-				if (this.Analysis.Layers[SuitabilityLayer].GeometryType == ecv_GeometryType.ecv_GeometryType_Polygon)
+				if (this.Analysis.Layers[SuitabilityLayer].GeometryType == ecv_GeometryType.Polygon)
 				{
 					this._bIsPolygonLayer = true;
 				}

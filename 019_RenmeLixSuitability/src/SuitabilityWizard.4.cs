@@ -7,6 +7,8 @@ namespace RenmeLix.Suitability
 
 	using RenmeLix.Analysis;
 	using RenmeLix.BasicUI;
+	using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+	using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
     using ESRI.ArcGIS.Framework;
 
@@ -458,6 +460,25 @@ namespace RenmeLix.Suitability
 			}
 			return true;
 		}
+		/// <summary>
+		/// The factor's layers must hold shapes (points, lines or polygons) to be worked against the
+		/// measure's layer; a table or a layer that is not there is refused with a message.
+		/// </summary>
+		private bool ValidateGeometry(ICVLayer suitabilityLayer, ArrayList layers)
+		{
+			foreach (ICVLayer layer in layers)
+			{
+				if (layer == null || suitabilityLayer == null)
+					continue;
+				if (!layer.IsValid || layer.GeometryType == ecv_GeometryType.Null)
+				{
+					RenmeLix.BasicUI.MessageBox.Show(this, SResourceLoader.CreateString("msg_msg_InvalidGeometry", new string[] { layer.Name, Environment.NewLine }), SResourceLoader.LoadString("msg_title_InvalidGeometry"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+					return false;
+				}
+			}
+			return true;
+		}
+
 		private bool ValidatePageTwo()
 		{
 			bool bValid=false;
@@ -586,11 +607,11 @@ namespace RenmeLix.Suitability
                             oLookup = CVFormulaHelper.ParseLookup(this.Analysis, f.GetOperand(j).GetOperand(0).FormulaString, this.SuitabilityLayer);
                             switch (oLookup.Type)
                             {
-                                case ecv_LookupType.ecv_LookupLayerAttribute:
+                                case ecv_LookupType.Attribute:
                                     oAttr = (ICVAttribute)oLookup.GetElement();
                                     break;
-                                case ecv_LookupType.ecv_LookupIndicator:
-                                case ecv_LookupType.ecv_LookupAssumption:
+                                case ecv_LookupType.Indicator:
+                                case ecv_LookupType.Assumption:
                                     oWeight = oLookup.GetElement();
                                     break;
                             }
@@ -618,7 +639,7 @@ namespace RenmeLix.Suitability
                             oLookup = CVFormulaHelper.ParseLookup(this.Analysis, f.GetOperand(j).GetOperand(0).FormulaString, this.SuitabilityLayer);
                             switch (oLookup.Type)
                             {
-                                case ecv_LookupType.ecv_LookupLayerAttribute:
+                                case ecv_LookupType.Attribute:
                                     oAttr = (ICVAttribute)oLookup.GetElement();
                                     break;
                             }
@@ -762,14 +783,14 @@ namespace RenmeLix.Suitability
                     switch (oLookup.Type)
                     {
                         //Indicator Lookup
-                        case ecv_LookupType.ecv_LookupIndicator:
-                            if ((this.chkbxRunAfterInputChange.Checked == true) && (((ICVFormulaElement)(ICVIndicator)oLookup.GetElement()).FormulaConditions == ecv_FormulaExecutionCondition.ecv_OnChange_OnScenarioChange))
+                        case ecv_LookupType.Indicator:
+                            if ((this.chkbxRunAfterInputChange.Checked == true) && (((ICVFormulaElement)(ICVIndicator)oLookup.GetElement()).FormulaConditions == ecv_FormulaExecutionCondition.AlwaysExecute))
                             {
                                 this.chkbxRunAfterInputChange.Checked = false;
                             }
                             break;
                         //Layer Attribute Lookup
-                        case ecv_LookupType.ecv_LookupLayerAttribute:
+                        case ecv_LookupType.Attribute:
                             oAttr = (ICVAttribute)oLookup.GetElement();
                             // Under a subtraction, the looked-up attribute's own formula is
                             // parsed; if no rule is found there, the factor is treated as
@@ -804,7 +825,7 @@ namespace RenmeLix.Suitability
                             }
                             break;
                         //Layer Lookup
-                        case ecv_LookupType.ecv_LookupLayer:
+                        case ecv_LookupType.Layer:
                             oLayer = oLookup.GetLayer();
                             ComboItem oLastLayer2 = new ComboItem(oLayer, oLayer.Name);
                             oFactorSummaryTag.TargetLayer = oLayer;
@@ -921,7 +942,7 @@ namespace RenmeLix.Suitability
                 {
                     this.GetFactorType(attr_Current, f.GetOperand(0), oFactorSummaryTag);
                 }
-                else if ((f is CVOpConstant) && (f.ReturnType == ecv_FormulaReturnType.ecv_ReturnInteger))
+                else if ((f is CVOpConstant) && (f.ReturnType == ecv_FormulaReturnType.Number))
                 {
                     // An integer constant under an overlap subtraction settles the rule on the
                     // second overlap rule.
@@ -932,7 +953,7 @@ namespace RenmeLix.Suitability
                     }
                 }
                 //
-                if ((this.chkbxRunAfterInputChange.Checked == true) && (((ICVFormulaElement)attr_Current).FormulaConditions == ecv_FormulaExecutionCondition.ecv_OnChange_OnScenarioChange))
+                if ((this.chkbxRunAfterInputChange.Checked == true) && (((ICVFormulaElement)attr_Current).FormulaConditions == ecv_FormulaExecutionCondition.AlwaysExecute))
                 {
                     this.chkbxRunAfterInputChange.Checked = false;
                 }

@@ -14,6 +14,8 @@ using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Framework;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using WizardControl = ActiproSoftware.Wizard.Wizard;
 
 namespace RenmeLix.Suitability
@@ -309,7 +311,7 @@ namespace RenmeLix.Suitability
 			{
 				foreach( ICVLayer layer in Analysis.Layers )
 				{
-					if( layer.IsValid && layer.GeometryType == ecv_GeometryType.eGTPolygon && layer.Name != SuitabilityLayer )
+					if( layer.IsValid && layer.GeometryType == ecv_GeometryType.Polygon && layer.Name != SuitabilityLayer )
 					{
 						overlays.Add( layer );
 					}
@@ -760,7 +762,7 @@ namespace RenmeLix.Suitability
 				phaseAttributeCategory = SResourceLoader.LoadString( "str_TSCategory" );		
 				phaseAttributeFormulaComment = SResourceLoader.CreateString( "str_FormulaComment", SuitabilityName );
 				phaseAttributeFormulaComment = Environment.NewLine +  Environment.NewLine +  phaseAttributeFormulaComment;
-				valueType = ecv_FieldType.eFTLong;
+				valueType = ecv_FieldType.Integer;
 				GetAttributeReference(phaseAttributeName, valueType, out phaseAttribute, out alreadyExists);
 				
 				phaseAttribute.Description = phaseAttributeDescription;
@@ -769,7 +771,7 @@ namespace RenmeLix.Suitability
 				formula = "100 - [ Attribute:" + anAttribute.Layer.Name + ":" + anAttribute.Name + " ]";
 				formula += phaseAttributeFormulaComment;
 
-				VerifyFormula( formula, phaseAttributeName, ecv_ComponentType.eCTAttribute, Analysis.Layers[ SuitabilityLayer ] );
+				VerifyFormula( formula, phaseAttributeName, ecv_ComponentType.Attribute, Analysis.Layers[ SuitabilityLayer ] );
 				// An existing attribute counts as already existing only if its formula is
 				// unchanged; otherwise the caller treats it as newly created. The formula is
 				// rewritten in both cases.
@@ -815,7 +817,7 @@ namespace RenmeLix.Suitability
 				}
 
 				assumptionDescription = SResourceLoader.CreateString("str_AssumptionDesc", sFactorName);
-				rangeType = ecv_RangeType.eRTContinous;
+				rangeType = ecv_RangeType.Continuous;
 				GetAssumptionReference( assumptionName, rangeType, false, assumptionCategory, assumptionDescription, out weightAssumption, out alreadyExists);
 				
 				// Range and labels are set only on a newly created assumption, so an existing

@@ -17,6 +17,7 @@ using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.ADF.CATIDs;
 
 using ESRI.ArcGIS.Carto;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
 
 
 namespace RenmeLix.Suitability
@@ -37,7 +38,7 @@ namespace RenmeLix.Suitability
             alreadyExists = false;
             try
             {
-                ecv_RangeType RangeType = ecv_RangeType.ecvRangeDiscrete;
+                ecv_RangeType RangeType = ecv_RangeType.ChoiceNumber;
                 string sCategory = null;
                 string sDescription = null;
                 string sNameAssumBase = null;
@@ -50,7 +51,7 @@ namespace RenmeLix.Suitability
                 if (_WizardMode == "New")
                     sDescription = this.Analysis.Assumptions.GetValidName(sDescription);
                 sCategory = SResourceLoader.CreateString("str_YesNoAssumptionDesc", sFactorName);
-                RangeType = ecv_RangeType.ecvRangeBoolean;
+                RangeType = ecv_RangeType.ChoiceBoolean;
                 GetAssumptionReference(sDescription, RangeType, false, sNameAssumBase, sCategory, out assumptionYesNo, out alreadyExists);
 
                 // Choices, default and decimals are set only on a newly created assumption, so an
@@ -101,7 +102,7 @@ namespace RenmeLix.Suitability
                 else
                 {
                     chart = Analysis.Charts.NewChart(
-                        this.SuitabilityName, _chartSubTitle,ecv_ChartType.ecvBarChartClustered);
+                        this.SuitabilityName, _chartSubTitle,ecv_ChartType.Bar);
 
                     chart.ShowLegend = true;
                     chart.ShowValues = true;
@@ -151,7 +152,7 @@ namespace RenmeLix.Suitability
                     // Only attribute lookups are collected here; other operand kinds are searched
                     // recursively for nested lookups.
                     ICVElement MeElem = referencedLookup.GetLookup().GetElement();
-                    if (MeElem.ComponentType == ecv_ComponentType.ecvAttribute && !alDelete.Contains(MeElem))
+                    if (MeElem.ComponentType == ecv_ComponentType.Attribute && !alDelete.Contains(MeElem))
                         alDelete.Add(MeElem);
                 }
                 else // operand is probably a complex function, not a lookup
@@ -222,7 +223,7 @@ namespace RenmeLix.Suitability
                     ICVElement element = lookup.GetElement();
                     switch (lookup.Type)
                     {
-                        case ecv_LookupType.ecvAttribute:
+                        case ecv_LookupType.Attribute:
                             // Attributes the tool asks to preserve are never queued for deletion,
                             // nor are their sub-formulas walked.
                             if (!alDelete.Contains(element) && !_SuitabilityTool.PreserveAttributes.Contains(element))
@@ -235,13 +236,13 @@ namespace RenmeLix.Suitability
                                 }
                             }
                             break;
-                        case ecv_LookupType.ecvElement:
+                        case ecv_LookupType.Indicator:
                             if (!alDelete.Contains(element))
                             {
                                 alDelete.Add(element);
                             }
                             break;
-                        case ecv_LookupType.ecvAssumption:
+                        case ecv_LookupType.Assumption:
                             if (!alDelete.Contains(element))
                                 alDelete.Add(element);
                             break;
@@ -269,7 +270,7 @@ namespace RenmeLix.Suitability
             alreadyExists = false;
             try
             {
-                ecv_FieldType FieldType = ecv_FieldType.ecvFieldNone;
+                ecv_FieldType FieldType = default(ecv_FieldType);
                 int i = 0;
                 string sCategory = null;
                 string sSumFmla = null;
@@ -288,7 +289,7 @@ namespace RenmeLix.Suitability
                 if (_WizardMode == "New")
                     sSumFmla = GetValidName(sSumFmla, this.SuitabilityLayer);
                 sDescription = SResourceLoader.CreateString("str_MeasureDescription",this.SuitabilityName);
-                FieldType = ecv_FieldType.ecvFieldDouble;
+                FieldType = ecv_FieldType.Double;
                 GetAttributeReference(sSumFmla, FieldType, out rawSuitability, out alreadyExists);
                 rawSuitability.Description = sDescription;
 
@@ -350,7 +351,7 @@ namespace RenmeLix.Suitability
                 // The comment is appended after the whole expression, including any
                 // required-factor wrapper, so it always sits at the end of the formula text.
                 sFmla = sFmla + sFormulaComment;
-                VerifyFormula(sFmla, sSumFmla, ecv_ComponentType.ecvAttribute,
+                VerifyFormula(sFmla, sSumFmla, ecv_ComponentType.Attribute,
                     this.Analysis.Layers[this.SuitabilityLayer]);
 
                 // alreadyExists stays true only when the attribute existed and its stored formula
@@ -478,7 +479,7 @@ namespace RenmeLix.Suitability
             string sCalcCategory, string sElemDescription, string sFormulaComment,
             ICVUnit LayerUnits, ecv_FormulaExecutionCondition fmlaCondition)
         {
-            ecv_FieldType FieldType = ecv_FieldType.ecvFieldNone;
+            ecv_FieldType FieldType = default(ecv_FieldType);
             ICVAttribute rootFactorElement = null;
             ICVAttribute rawFactorElement = null;
             string sFormula = null;
@@ -494,7 +495,7 @@ namespace RenmeLix.Suitability
             // rebuilding a factor reuses its attributes.
             if (oFactorSummaryTag.Attribute == null)
                 sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
-            FieldType = ecv_FieldType.ecvFieldDouble;
+            FieldType = ecv_FieldType.Double;
             GetAttributeReference(sFactorRaw, FieldType, out rawFactorElement, out factorAlreadyExists);
             rawFactorElement.Description = sElemDescription;
             rawFactorElement.Category = sCalcCategory;
@@ -502,7 +503,7 @@ namespace RenmeLix.Suitability
 
             // Polygon suitability layers score containment as 0 or 100; other geometry scores the
             // share of its own area that overlaps the target layer, scaled to 0..100.
-            if (this.Analysis.Layers[this.SuitabilityLayer].GeometryType == ecv_GeometryType.ecvPolygon)
+            if (this.Analysis.Layers[this.SuitabilityLayer].GeometryType == ecv_GeometryType.Polygon)
             {
                 sFormula = "IsContainedIn( [Layer:" + oFactorSummaryTag.TargetLayer.Name + "]";
 
@@ -550,7 +551,7 @@ namespace RenmeLix.Suitability
             sFormula = sFormula + sFormulaComment;
 
             VerifyFormula(sFormula, sFactorRaw,
-                ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
 
             if (!factorAlreadyExists ||
                 !FormulasMatch(rawFactorElement.Formula, sFormula))
@@ -572,7 +573,7 @@ namespace RenmeLix.Suitability
                 sFactorRaw = sFactorName;
                 if (oFactorSummaryTag.Attribute == null)
                     sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
-                FieldType = ecv_FieldType.ecvFieldDouble;
+                FieldType = ecv_FieldType.Double;
                 GetAttributeReference(sFactorRaw, FieldType, out rootFactorElement, out alreadyExists);
                 sElemDescription = SResourceLoader.CreateString("str_MeasureDescription", sFactorRaw);
                 rootFactorElement.Description = sElemDescription;
@@ -595,7 +596,7 @@ namespace RenmeLix.Suitability
                 sFormula = sFormula + sFormulaComment;
 
                 VerifyFormula(sFormula, sFactorRaw,
-                    ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                    ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
                 rootFactorElement.Category = sCalcCategory;
 
                 if (!alreadyExists ||
@@ -626,7 +627,7 @@ namespace RenmeLix.Suitability
             string sCalcCategory, string sElemDescription, string sFormulaComment,
             ICVUnit LayerUnits, ecv_FormulaExecutionCondition fmlaCondition)
         {
-            ecv_FieldType FieldType = ecv_FieldType.ecvFieldNone;
+            ecv_FieldType FieldType = default(ecv_FieldType);
             ICVAttribute rootFactorElement = null;
             ICVAttribute rawFactorElement = null;
             string sFormula = null;
@@ -641,7 +642,7 @@ namespace RenmeLix.Suitability
             sFactorRaw = SResourceLoader.CreateString("str_FactorRawValue", sFactorName);
             if (oFactorSummaryTag.Attribute == null)
                 sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
-            FieldType = ecv_FieldType.ecvFieldDouble;
+            FieldType = ecv_FieldType.Double;
             GetAttributeReference(sFactorRaw, FieldType, out rawFactorElement, out factorAlreadyExists);
             rawFactorElement.Description = sElemDescription;
             rawFactorElement.Category = sCalcCategory;
@@ -668,7 +669,7 @@ namespace RenmeLix.Suitability
             sFormula = sFormula + sFormulaComment;
 
             VerifyFormula(sFormula, sFactorRaw,
-                ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
 
             if (!factorAlreadyExists ||
                 !FormulasMatch(rawFactorElement.Formula, sFormula))
@@ -688,7 +689,7 @@ namespace RenmeLix.Suitability
                 sFactorRaw = sFactorName;
                 if (oFactorSummaryTag.Attribute == null)
                     sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
-                FieldType = ecv_FieldType.ecvFieldDouble;
+                FieldType = ecv_FieldType.Double;
                 GetAttributeReference(sFactorRaw, FieldType, out rootFactorElement, out alreadyExists);
                 sElemDescription = SResourceLoader.CreateString("str_MeasureDescription", sFactorRaw);
                 rootFactorElement.Description = sElemDescription;
@@ -705,7 +706,7 @@ namespace RenmeLix.Suitability
                 sFormula = sFormula + sFormulaComment;
 
                 VerifyFormula(sFormula, sFactorRaw,
-                    ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                    ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
 
                 rootFactorElement.Category = sCalcCategory;
 
@@ -735,7 +736,7 @@ namespace RenmeLix.Suitability
             string sCalcCategory, string sElemDescription, string sFormulaComment,
             ICVUnit LayerUnits, ecv_FormulaExecutionCondition fmlaCondition)
         {
-            ecv_FieldType FieldType = ecv_FieldType.ecvFieldNone;
+            ecv_FieldType FieldType = default(ecv_FieldType);
             ICVAttribute rootFactorElement = null;
             ICVAttribute rawFactorElement = null;
             string sFormula = null;
@@ -772,7 +773,7 @@ namespace RenmeLix.Suitability
                 sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
 
             ICVAttribute targetAttribute = oFactorSummaryTag.TargetField;
-            FieldType = ecv_FieldType.ecvFieldDouble;
+            FieldType = ecv_FieldType.Double;
             GetAttributeReference(sFactorRaw, FieldType, out rawFactorElement, out factorAlreadyExists);
             rawFactorElement.Description = sElemDescription;
             rawFactorElement.Category = sCalcCategory;
@@ -807,7 +808,7 @@ namespace RenmeLix.Suitability
             sFormula = sFormula + sFormulaComment;
 
             VerifyFormula(sFormula, sFactorRaw,
-                ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
 
             if (!factorAlreadyExists ||
                 !FormulasMatch(rawFactorElement.Formula, sFormula))
@@ -825,7 +826,7 @@ namespace RenmeLix.Suitability
                 sFactorRaw = sFactorName;
                 if (oFactorSummaryTag.Attribute == null)
                     sFactorRaw = GetValidName(sFactorRaw, SuitabilityLayer);
-                FieldType = ecv_FieldType.ecvFieldDouble;
+                FieldType = ecv_FieldType.Double;
                 GetAttributeReference(sFactorRaw, FieldType, out rootFactorElement, out alreadyExists);
                 sElemDescription = SResourceLoader.CreateString("str_MeasureDescription", sFactorRaw);
                 rootFactorElement.Description = sElemDescription;
@@ -842,7 +843,7 @@ namespace RenmeLix.Suitability
                 sFormula = sFormula + sFormulaComment;
 
                 VerifyFormula(sFormula, sFactorRaw,
-                    ecv_ComponentType.ecvAttribute, this.Analysis.Layers[SuitabilityLayer]);
+                    ecv_ComponentType.Attribute, this.Analysis.Layers[SuitabilityLayer]);
 
                 rootFactorElement.Category = sCalcCategory;
 

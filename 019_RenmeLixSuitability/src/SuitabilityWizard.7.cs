@@ -8,6 +8,7 @@ using System.Data;
 using RenmeLix.BasicUI;
 using RenmeLix.Analysis;
 using RenmeLix.Suitability;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
 
 
 namespace RenmeLix.Suitability
@@ -46,7 +47,7 @@ namespace RenmeLix.Suitability
                 sAttrName = GetValidName(sAttrName, SuitabilityLayer);
             }
 
-            eFieldType = ecv_FieldType.ecv_FieldFloat;
+            eFieldType = ecv_FieldType.Single;
             GetAttributeReference(sAttrName, eFieldType, out theCVRootRawAttribute, out attributeAlreadyExists);
 
             theCVRootRawAttribute.Description = sElemDescription;
@@ -70,7 +71,7 @@ namespace RenmeLix.Suitability
 
             // The formula is checked against the suitability layer before anything is written to
             // the attribute.
-            VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.ecv_ATTRIBUTE, Analysis.Layers[SuitabilityLayer]);
+            VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.Attribute, Analysis.Layers[SuitabilityLayer]);
 
             theCVRootRawAttribute.Category = sCalcCategory;
 
@@ -103,7 +104,7 @@ namespace RenmeLix.Suitability
                     sAttrName = GetValidName(sAttrName, SuitabilityLayer);
                 }
 
-                eFieldType = ecv_FieldType.ecv_FieldFloat;
+                eFieldType = ecv_FieldType.Single;
                 GetAttributeReference(sAttrName, eFieldType, out theCVScoreAttribute, out scoreAlreadyExists);
 
                 sElemDescription = SResourceLoader.CreateString("str_MeasureDescription", sAttrName);
@@ -127,7 +128,7 @@ namespace RenmeLix.Suitability
 
                 sCVFormula += sFormulaComment;
 
-                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.ecv_ATTRIBUTE, Analysis.Layers[SuitabilityLayer]);
+                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.Attribute, Analysis.Layers[SuitabilityLayer]);
 
                 theCVScoreAttribute.Category = sCalcCategory;
 
@@ -179,7 +180,7 @@ namespace RenmeLix.Suitability
             bool attributeAlreadyExists = false;
             bool scoreAlreadyExists = false;
 
-            eFieldType = ecv_FieldType.ecv_FieldFloat;
+            eFieldType = ecv_FieldType.Single;
 
             ICVAttribute rootrawfactor = null;
             if (oFactorSummaryTag.IsRequired == true)
@@ -192,7 +193,7 @@ namespace RenmeLix.Suitability
                     sAttrName = GetValidName(sAttrName, SuitabilityLayer);
                 }
 
-                eFieldType = ecv_FieldType.ecv_FieldFloat;
+                eFieldType = ecv_FieldType.Single;
                 GetAttributeReference(sAttrName, eFieldType, out theCVScoreAttribute, out scoreAlreadyExists);
 
                 sElemDescription = SResourceLoader.CreateString("str_MeasureDescription", sAttrName);
@@ -211,7 +212,7 @@ namespace RenmeLix.Suitability
 
                 sCVFormula += sFormulaComment;
 
-                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.ecv_ATTRIBUTE, Analysis.Layers[SuitabilityLayer]);
+                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.Attribute, Analysis.Layers[SuitabilityLayer]);
 
                 theCVScoreAttribute.Category = sCalcCategory;
 
@@ -287,7 +288,7 @@ namespace RenmeLix.Suitability
 
                 sCVFormula += sFormulaComment;
 
-                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.ecv_ATTRIBUTE, Analysis.Layers[SuitabilityLayer]);
+                VerifyFormula(sCVFormula, sAttrName, ecv_ComponentType.Attribute, Analysis.Layers[SuitabilityLayer]);
 
                 // if the attribute already exists, compare formula
                 if (linkedToScore)
@@ -376,7 +377,7 @@ namespace RenmeLix.Suitability
                     iCntr++;
                 }
 
-                VerifyFormula(sMCVFormula, sWeightTotalName, ecv_ComponentType.ecv_INDICATOR);
+                VerifyFormula(sMCVFormula, sWeightTotalName, ecv_ComponentType.Indicator);
                 if (alreadyExists)
                 {
                     if (FormulasMatch(weightsIndicator.Formula, sMCVFormula) == false)
@@ -390,11 +391,11 @@ namespace RenmeLix.Suitability
                 // stored values.
                 if (chkbxRunAfterInputChange.Checked == false)
                 {
-                    weightsIndicator.FormulaConditions = ecv_FormulaExecutionCondition.ecv_EXECUTE_NEVER_NO_PURGE;
+                    weightsIndicator.FormulaConditions = ecv_FormulaExecutionCondition.None;
                 } 
                 else
                 {
-                    weightsIndicator.FormulaConditions = ecv_FormulaExecutionCondition.ecv_EXECUTE_ASAP_NO_PURGE;
+                    weightsIndicator.FormulaConditions = ecv_FormulaExecutionCondition.AlwaysExecute;
                 }
 
                 Analysis.RaiseComponentChanged(new ComponentEventArgs(weightsIndicator));
@@ -620,24 +621,24 @@ namespace RenmeLix.Suitability
                     theCVElement = (ICVElement)alLigitDependants[iCntr];
                     switch (theCVElement.ComponentType)
                     {
-                        case ecv_ComponentType.ecv_ASSUMPTION:
+                        case ecv_ComponentType.Assumption:
                             // An alert is stored before each removal so the user is told what was
                             // deleted.
-                            StoreAlert(((ICVAssumption)theCVElement).Name, ecv_ComponentType.ecv_ASSUMPTION);
+                            StoreAlert(((ICVAssumption)theCVElement).Name, ecv_ComponentType.Assumption);
                             // Save Min and Max 
                             StoreAssumptionValues((ICVAssumption)theCVElement);
 
                             Analysis.Assumptions.Remove(((ICVAssumption)theCVElement).Name);
                             break;
 
-                        case ecv_ComponentType.ecv_ATTRIBUTE:
-                            StoreAlert(((ICVAttribute)theCVElement).Name, ecv_ComponentType.ecv_ATTRIBUTE, SuitabilityLayer);
+                        case ecv_ComponentType.Attribute:
+                            StoreAlert(((ICVAttribute)theCVElement).Name, ecv_ComponentType.Attribute, SuitabilityLayer);
                             Analysis.Layers[SuitabilityLayer].Attributes.DeleteAttribute(((ICVAttribute)theCVElement).Name);
 
                             break;
 
-                        case ecv_ComponentType.ecv_INDICATOR:
-                            StoreAlert(((ICVIndicator)theCVElement).Name, ecv_ComponentType.ecv_INDICATOR);
+                        case ecv_ComponentType.Indicator:
+                            StoreAlert(((ICVIndicator)theCVElement).Name, ecv_ComponentType.Indicator);
                             Analysis.Indicators.Remove(((ICVIndicator)theCVElement).Name);
                             break;
 
@@ -697,7 +698,7 @@ namespace RenmeLix.Suitability
                 string sAttrFullName = "Attribute:" + SuitabilityLayer + ":" + anAttribute.Name;
 
                 // Normalized attributes are always of type ecv_FieldFloat as defined above.
-                eFieldType = ecv_FieldType.ecv_FieldFloat;
+                eFieldType = ecv_FieldType.Single;
                 GetAttributeReference(sAttrName, eFieldType, out theRangeAttribute, out alreadyExists);
                 theRangeAttribute.Description = sDescription;
 
@@ -727,7 +728,7 @@ namespace RenmeLix.Suitability
                 sMCVFormula += sFormulaComment;
 
                 // The prior-formula argument is always null here.
-                VerifyFormula(sMCVFormula, sPriorFormula, ecv_ComponentType.ecv_ATTRIBUTE, Analysis.Layers[SuitabilityLayer]);
+                VerifyFormula(sMCVFormula, sPriorFormula, ecv_ComponentType.Attribute, Analysis.Layers[SuitabilityLayer]);
                 if (alreadyExists)
                 {
                     if (FormulasMatch(theRangeAttribute.Formula, sMCVFormula) == false)
@@ -844,7 +845,7 @@ namespace RenmeLix.Suitability
 
                         switch (theCVElem.ComponentType)
                         {
-                            case ecv_ComponentType.ecv_ASSUMPTION:
+                            case ecv_ComponentType.Assumption:
                                 sName = ((ICVAssumption)theCVElem).Name;
                                 sCategory = ((ICVAssumption)theCVElem).Category;
                                 sType = "Assumption";
@@ -852,7 +853,7 @@ namespace RenmeLix.Suitability
                                 isValidType = true;
                                 break;
 
-                            case ecv_ComponentType.ecv_ATTRIBUTE:
+                            case ecv_ComponentType.Attribute:
                                 sName = ((ICVAttribute)theCVElem).Name;
                                 sCategory = ((ICVAttribute)theCVElem).Category;
                                 sType = "Attribute";
@@ -860,7 +861,7 @@ namespace RenmeLix.Suitability
                                 isValidType = true;
                                 break;
 
-                            case ecv_ComponentType.ecv_INDICATOR:
+                            case ecv_ComponentType.Indicator:
                                 sName = ((ICVIndicator)theCVElem).Name;
                                 sCategory = ((ICVIndicator)theCVElem).Category;
                                 sType = "Indicator";

@@ -11,6 +11,10 @@ using RenmeLix.Utility;
 
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Framework;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
+using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
 
 namespace RenmeLix.Suitability
 {
@@ -178,11 +182,11 @@ namespace RenmeLix.Suitability
                 // when inputs change, or always.
                 if (chkbxRunAfterInputChange.Checked)
                 {
-                    updateCondition = ecv_FormulaExecutionCondition.ecv_UpdateWhenInputsChange;
+                    updateCondition = ecv_FormulaExecutionCondition.AlwaysExecute;
                 }
                 else
                 {
-                    updateCondition = ecv_FormulaExecutionCondition.ecv_AlwaysCalculate;
+                    updateCondition = ecv_FormulaExecutionCondition.Forced;
                 }
 
                 foreach (ListViewItem item in this.lstvwFactorSummary.Items)
@@ -405,7 +409,7 @@ namespace RenmeLix.Suitability
                         // Only the collected elements are recalculated, across all scenarios. An
                         // empty list skips the call entirely, so a run where nothing changed does
                         // no recalculation.
-                        this.Analysis.UpdateElements(uniqueElements, ecv_FormulaExecutionCondition.ecv_UpdateWhenInputsChange, this.Analysis.Scenarios, true);
+                        this.Analysis.UpdateElements(uniqueElements, ecv_FormulaExecutionCondition.AlwaysExecute, this.Analysis.Scenarios, true);
                     }
                 }
 
@@ -728,7 +732,7 @@ namespace RenmeLix.Suitability
                     assumption = this.Analysis.Assumptions.NewAssumption(sElemName, ElemRangeType, bElemFixedAssumption, sElemCategory, sElemDescription);
                     assumption.IsTied = false;
 
-                    RestoreAlert(assumption.Name, ecv_ComponentType.ecv_ComponentTypeAssumption, assumption);
+                    RestoreAlert(assumption.Name, ecv_ComponentType.Assumption, assumption);
                 }
             
             }
@@ -772,7 +776,7 @@ namespace RenmeLix.Suitability
                 else
                 {
                     attribute = this.Analysis.Layers[SuitabilityLayer].Attributes.NewAttribute(sElemName, ElemFieldType);
-                    RestoreAlert(alertName, ecv_ComponentType.ecv_ComponentTypeAttribute, attribute, SuitabilityLayer);
+                    RestoreAlert(alertName, ecv_ComponentType.Attribute, attribute, SuitabilityLayer);
                 }
             }
             catch (Exception error)
@@ -854,7 +858,7 @@ namespace RenmeLix.Suitability
                 else
                 {
                     indicator = this.Analysis.Indicators.NewIndicator(sElemName, sElemCategory, sElemDescription);
-                    RestoreAlert(alertName, ecv_ComponentType.ecv_ComponentTypeIndicator, indicator);
+                    RestoreAlert(alertName, ecv_ComponentType.Indicator, indicator);
                 }
             }
             catch (Exception error)
@@ -869,10 +873,10 @@ namespace RenmeLix.Suitability
                 ArrayList numFields = new ArrayList();
                 foreach (ICVAttribute attribute in fields)
                 {
-                    if (attribute.DataType == ecv_FieldType.ecv_FieldShort ||
-                        attribute.DataType == ecv_FieldType.ecv_FieldLong ||
-                        attribute.DataType == ecv_FieldType.ecv_FieldFloat ||
-                        attribute.DataType == ecv_FieldType.ecv_FieldDouble)
+                    if (attribute.DataType == ecv_FieldType.SmallInteger ||
+                        attribute.DataType == ecv_FieldType.Integer ||
+                        attribute.DataType == ecv_FieldType.Single ||
+                        attribute.DataType == ecv_FieldType.Double)
                     {
                         numFields.Add(attribute);
                     }
@@ -1118,7 +1122,7 @@ namespace RenmeLix.Suitability
             cbo.Items.Clear();
             foreach (ICVAnalysisComponent item in items)
             {
-                if (item.ComponentType == ecv_ComponentType.ecv_ComponentTypeLayer)
+                if (item.ComponentType == ecv_ComponentType.Layer)
                 {
                     // Invalid layers are left out; other component types are always listed.
                     if (((ICVLayer)item).IsValid)

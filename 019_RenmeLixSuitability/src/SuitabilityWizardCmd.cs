@@ -68,11 +68,11 @@ namespace RenmeLix.Suitability
 				
 				// Checks run in priority order and the first failing one sets the status message,
 				// so licensing is reported before editing or layer problems.
-				if (dt == null || dt.Status == ecv_DecisionToolStatus.ecvToolUnavailable)
+				if (dt == null || dt.Status == ecv_DecisionToolStatus.Disabled)
 				{
 					_sMessage = "Suitability Tool is unavailable.";
 				}
-				else if (dt.Status == ecv_DecisionToolStatus.ecvToolDisabled)
+				else if (dt.Status == ecv_DecisionToolStatus.InvalidLicense)
 				{
 					_sMessage = "Suitability tool is unavailable - license required.";
 				}

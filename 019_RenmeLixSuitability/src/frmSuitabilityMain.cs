@@ -92,7 +92,7 @@ namespace RenmeLix.Suitability
             // Attribute alerts are keyed as "Layer:Name" because the same attribute name can exist
             // on several layers. For example, layer "Parcels" and attribute "Slope" give
             // "Parcels:Slope".
-            if (ElemType == ecv_ComponentType.eccvct_FormulaComponentAttribute && sLayerName != "")
+            if (ElemType == ecv_ComponentType.Attribute && sLayerName != "")
             {
                 sElemName = sLayerName + ":" + sElemName;
             }
@@ -220,7 +220,7 @@ namespace RenmeLix.Suitability
                     {
                         // The layer prefix is added only after the match, because the alert's
                         // linked element carries the bare name.
-                        if (ElemType == ecv_ComponentType.eccvct_FormulaComponentAttribute && sLayerName != "")
+                        if (ElemType == ecv_ComponentType.Attribute && sLayerName != "")
                         {
                             sElemName = sLayerName + ":" + sElemName;
                         }
@@ -322,7 +322,7 @@ namespace RenmeLix.Suitability
                 ICVFormulaParser parser = _Analysis.FormulaEngine.CreateFormulaParser();
                 errColl = _Analysis.FormulaEngine.CreateErrorCollector();
                 f = parser.Parse(sFormulaString);
-                if (Type == ecv_ComponentType.eccvct_FormulaComponentAttribute)
+                if (Type == ecv_ComponentType.Attribute)
                 {
                     // Attribute formulas are verified against their host layer through the
                     // "__layer" local variable. This must be set before Verify.
@@ -372,11 +372,11 @@ namespace RenmeLix.Suitability
                 {
                     // Only indicator and attribute types get a caption. Any other type passes a
                     // null component type into the message.
-                    if (Type == ecv_ComponentType.eccvct_FormulaComponentIndicator)
+                    if (Type == ecv_ComponentType.Indicator)
                     {
                         sComponentType = "indicator";
                     }
-                    else if (Type == ecv_ComponentType.eccvct_FormulaComponentAttribute)
+                    else if (Type == ecv_ComponentType.Attribute)
                     {
                         sComponentType = HostLayer.Name + " layer attribute";
                     }

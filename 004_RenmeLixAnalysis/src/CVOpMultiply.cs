@@ -106,10 +106,10 @@ namespace RenmeLix.Analysis
                 op2 = (CVFormula)_Operands[1];
 
                 if ((op1.ReturnType & (ecv_FormulaReturnType.String |
-                    ecv_FormulaReturnType.Number)) == 0 ||
+                    ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0 ||
                     (op2.ReturnType & (ecv_FormulaReturnType.String |
-                    ecv_FormulaReturnType.Number)) == 0)
-                {   // operands must be string or number
+                    ecv_FormulaReturnType.Number | ecv_FormulaReturnType.Boolean)) == 0)
+                {   // operands must be string or number (a yes/no counts as 1 or 0, as Execute converts it)
                     MyThrow(new CVFormulaVerifyException(Position,
                         OperatorName, CVResourceLoader.LoadErrorString(
                         "err_formula_onlynumbers")), ErrList);

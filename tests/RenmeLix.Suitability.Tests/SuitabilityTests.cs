@@ -1,0 +1,277 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using ActiproSoftware.Wizard;
+using ESRI.ArcGIS.DataSourcesFile;
+using ESRI.ArcGIS.Geodatabase;
+using ESRI.ArcGIS.Geometry;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using RenmeLix.Utility;
+using Xunit;
+using Xunit.Abstractions;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace RenmeLix.Suitability.Tests
+{
+	/// <summary>
+	/// The Suitability Wizard as ArcMap runs it: the tool installed in the DecisionTools folder, an
+	/// analysis "Town" whose parcels are a dynamic layer of its own, with wells (points) and zones
+	/// (polygons) beside them; the wizard is driven by its buttons from the Tools menu's command.
+	/// </summary>
+	public class SuitabilityTests : IDisposable
+	{
+		private readonly ITestOutputHelper _out;
+		private readonly string _toolDll;
+		private readonly HostSession _host;
+		private readonly CVAnalysis _analysis;
+
+		public SuitabilityTests(ITestOutputHelper output)
+		{
+			_out = output;
+			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
+			_toolDll = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Suitability.dll");
+			File.Copy(typeof(SuitabilityDecisionTool).Assembly.Location, _toolDll, true);
+			_host = new HostSession();
+			_analysis = (CVAnalysis)_host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(_host.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+			_analysis.Document.Extent = new CVExtent(0, 0, 60, 60);
+			IFeatureWorkspace ws = (IFeatureWorkspace)new ShapefileWorkspaceFactoryClass().OpenFromFile(_host.Folder, 0);
+			// Parcels 10 x 10 at x = 0, 20, 40 with 4, 6 and 2 homes.
+			IFeatureClass parcels = Shapefile(ws, "parcels", esriGeometryType.esriGeometryPolygon,
+				new object[] { Square(0, 0, 10), 4.0 }, new object[] { Square(20, 0, 10), 6.0 }, new object[] { Square(40, 0, 10), 2.0 });
+			// A well at (5, 25): 20 from the first parcel.
+			IFeatureClass wells = Shapefile(ws, "wells", esriGeometryType.esriGeometryPoint, new object[] { Point(5, 25), 0.0 });
+			// A zone over the first parcel and half of the second.
+			IFeatureClass zones = Shapefile(ws, "zones", esriGeometryType.esriGeometryPolygon, new object[] { Rectangle(-5, -5, 25, 15), 0.0 });
+			_analysis.Layers.AddLayer("parcels", (IDataset)parcels);
+			_analysis.Layers.AddLayer("wells", (IDataset)wells);
+			_analysis.Layers.AddLayer("zones", (IDataset)zones);
+			ModalAnswers.Run(() => _analysis.MakeLayerDynamic(_analysis.Layers["parcels"], true));
+			_analysis.Save(false);
+		}
+
+		public void Dispose()
+		{
+			_host.Dispose();
+			File.Delete(_toolDll);
+		}
+
+		private static IPoint Point(double x, double y)
+		{
+			IPoint p = new PointClass();
+			p.PutCoords(x, y);
+			return p;
+		}
+
+		private static IGeometry Square(double x, double y, double size) { return Rectangle(x, y, x + size, y + size); }
+
+		private static IGeometry Rectangle(double x0, double y0, double x1, double y1)
+		{
+			PolygonClass poly = new PolygonClass();
+			foreach (double[] xy in new[] { new[] { x0, y0 }, new[] { x0, y1 }, new[] { x1, y1 }, new[] { x1, y0 }, new[] { x0, y0 } })
+				{ object missing = Type.Missing; ((IPointCollection)poly).AddPoint(Point(xy[0], xy[1]), ref missing, ref missing); }
+			return poly;
+		}
+
+		/// <summary>A shapefile with a numeric field HOMES; each row is a shape and its HOMES.</summary>
+		private static IFeatureClass Shapefile(IFeatureWorkspace ws, string name, esriGeometryType type, params object[][] rows)
+		{
+			IFieldsEdit fields = new FieldsClass();
+			IGeometryDefEdit geomDef = new GeometryDefClass();
+			geomDef.GeometryType = type;
+			geomDef.SpatialReference = new SpatialReferenceEnvironmentClass().CreateProjectedCoordinateSystem(26918);
+			fields.AddField(new FieldClass { Name_2 = "FID", Type_2 = esriFieldType.esriFieldTypeOID });
+			fields.AddField(new FieldClass { Name_2 = "Shape", Type_2 = esriFieldType.esriFieldTypeGeometry, GeometryDef_2 = geomDef });
+			fields.AddField(new FieldClass { Name_2 = "HOMES", Type_2 = esriFieldType.esriFieldTypeDouble });
+			IFeatureClass fc = ws.CreateFeatureClass(name, fields, null, null, esriFeatureType.esriFTSimple, "Shape", "");
+			foreach (object[] row in rows)
+			{
+				IFeature f = fc.CreateFeature();
+				f.Shape = (IGeometry)row[0];
+				f.set_Value(fc.FindField("HOMES"), row[1]);
+				f.Store();
+			}
+			return fc;
+		}
+
+		private static T Find<T>(Control form, string name) where T : Control
+		{
+			return (T)form.Controls.Find(name, true).Single();
+		}
+
+		/// <summary>
+		/// Clicks the Tools menu's Suitability Wizard; the wizard is driven by <paramref name="steps"/>
+		/// (run through BeginInvoke, so the windows they open are answered too), other windows by
+		/// <paramref name="answer"/> or closed. The windows seen come back.
+		/// </summary>
+		private List<string> Wizard(Action<Form, Wizard> steps, Func<Form, bool> answer = null)
+		{
+			Exception failed = null;
+			List<string> seen = ModalAnswers.Run(() => Assert.True(_host.App.Bars.FindCommand(SuitabilityWizardCmd.ProgId, true).Click()), f =>
+			{
+				if (!(f is SuitabilityWizard))
+					return answer != null && answer(f);
+				f.BeginInvoke((Action)(() =>
+				{
+					try { steps(f, Find<Wizard>(f, "wzdSuitability")); }
+					catch (Exception ex) { failed = ex; }
+					finally { if (f.Visible) f.Close(); }
+				}));
+				return true;
+			}).Seen;
+			if (failed != null) throw new Exception("The wizard's steps failed", failed);
+			return seen;
+		}
+
+		/// <summary>The start page in Edit or Del(ete) mode with the parcels' Homesite picked, then Next.</summary>
+		private static void Pick(Form f, string mode, string page)
+		{
+			Find<RadioButton>(f, "rdo" + mode + "Suitability").Checked = true;
+			Select(Find<ComboBox>(f, "cbo" + mode + "SuitabilityLayer"), "parcels");
+			Select(Find<ComboBox>(f, "cbo" + mode + "SuitabilityField"), "Homesite");
+			Next(f, page);
+		}
+
+		/// <summary>New factor on the summary page: its name, its kind and settings, Next, Next.</summary>
+		private static void AddFactor(Form f, string name, string kind, Action settings)
+		{
+			Find<Button>(f, "btnNewFactor").PerformClick();
+			Find<TextBox>(f, "txtbxFactorName").Text = name;
+			Find<RadioButton>(f, kind).Checked = true;
+			settings();
+			Next(f, "wzdFactors_VariableWeighting");
+			Next(f, "wzdFactorSummary");
+		}
+
+		private static void Next(Form f, string page)
+		{
+			Wizard w = Find<Wizard>(f, "wzdSuitability");
+			w.PerformNextButtonClick();
+			Assert.Equal(page, w.SelectedPage.Name);
+		}
+
+		private static void Select(ComboBox combo, string text)
+		{
+			combo.SelectedIndex = combo.FindStringExact(text);
+		}
+
+		/// <summary>
+		/// The measure "Homesite" on the parcels: more homes, nearer the well, inside the zone
+		/// are better.
+		/// </summary>
+		private List<string> NewHomesite()
+		{
+			return Wizard((f, w) =>
+			{
+				Find<RadioButton>(f, "rdoNewSuitability").Checked = true;
+				Select(Find<ComboBox>(f, "cboNewSuitabilityLayer"), "parcels");
+				Find<TextBox>(f, "txtbxNewSuitabilityField").Text = "Homesite";
+				Next(f, "wzdFactorSummary");
+				AddFactor(f, "Housing", "rdoFactor_FromAttribute", () => Select(Find<ComboBox>(f, "cboFactor_FromAttributeField"), "HOMES"));
+				AddFactor(f, "Water", "rdoFactor_Proximity", () =>
+				{
+					Select(Find<ComboBox>(f, "cboFactor_ProxLayer"), "wells");
+					Find<ComboBox>(f, "cboFactor_ProxType").SelectedIndex = 0;
+					Find<ComboBox>(f, "cboFactor_ProxMaxDist").Text = "100";
+					Select(Find<ComboBox>(f, "cboFactor_ProximityRule"), "Higher");
+				});
+				AddFactor(f, "Zoned", "rdoFactor_Overlap", () => Select(Find<ComboBox>(f, "cboFactor_OverlapLayer"), "zones"));
+				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
+				w.PerformFinishButtonClick();
+			});
+		}
+
+		/// <summary>The values of the parcels' attribute, by FID.</summary>
+		private double[] Values(string attribute)
+		{
+			ICVAttribute a = _analysis.Layers["parcels"].Attributes[attribute];
+			IFeatureClass fc = ((ESRI.ArcGIS.Carto.IFeatureLayer)_analysis.Layers["parcels"].GetArcLayer("Base")).FeatureClass;
+			List<double> values = new List<double>();
+			IFeatureCursor cursor = fc.Search(new QueryFilterClass { WhereClause = "", SubFields = "*" }, false);
+			for (IFeature row = cursor.NextFeature(); row != null; row = cursor.NextFeature())
+				values.Add(Math.Round(Convert.ToDouble(row.get_Value(fc.FindField(a.FieldName))), 2));
+			return values.ToArray();
+		}
+
+		private static string Table(List<string> seen) { return string.Join(Environment.NewLine, seen); }
+
+		[Fact]
+		public void Wizard_creates_edits_and_deletes_a_measure_worked_from_its_factors()
+		{
+			List<string> seen = NewHomesite();
+			ICVLayer parcels = _analysis.Layers["parcels"];
+			Assert.True(parcels.Attributes.Contains("Homesite"), Table(seen));
+			Assert.Single(seen);
+			// The factors' formulas, the weight assumptions and the weights chart.
+			Assert.Contains("[ Attribute:HOMES ]", parcels.Attributes["Housing Value"].FormulaString);
+			Assert.Contains("MinDistance ( [ Layer:wells ] )", parcels.Attributes["Water Value"].FormulaString);
+			Assert.Contains("IsContainedIn ( [ Layer:zones ] )", parcels.Attributes["Zoned Value"].FormulaString);
+			foreach (string factor in new[] { "Housing", "Water", "Zoned" })
+			{
+				Assert.True(_analysis.Assumptions.Contains(factor + " Weight"));
+				Assert.Contains("[ Attribute:" + factor + " ] * [ Assumption:" + factor + " Weight ]", parcels.Attributes["Homesite Raw Score"].FormulaString);
+			}
+			Assert.Contains(_analysis.Charts.Cast<ICVChart>(), c => c.Name.StartsWith("Homesite"));
+			SuitabilityDecisionTool tool = (SuitabilityDecisionTool)_analysis.Tools[new Guid(SuitabilityDecisionTool.ClassId)];
+			Assert.Same(parcels.Attributes["Homesite"], tool.LastMeasure);
+
+			// Parcels at x = 0, 20, 40 with 4, 6, 2 homes; the well at (5, 25) is 15, 21.21 and
+			// 38.08 away; the zone holds only the first parcel. Each factor is scaled 0..100 over
+			// the parcels (the well's distance reversed: nearer is better) and weighted 5:
+			// Housing 50, 100, 0; Water 100, 73.08, 0; Zoned 100, 0, 0.
+			Assert.Equal(new[] { 50.0, 100, 0 }, Values("Housing"));
+			Assert.Equal(new[] { 100.0, 73.08, 0 }, Values("Water"));
+			Assert.Equal(new[] { 100.0, 0, 0 }, Values("Zoned"));
+			Assert.Equal(new[] { 1250.0, 865.39, 0 }, Values("Homesite Raw Score"));
+			Assert.Equal(new[] { 100.0, 69.23, 0 }, Values("Homesite"));
+
+			// Edit: the Zoned factor is deleted from the measure; the others stay.
+			seen = Wizard((f, w) =>
+			{
+				Pick(f, "Edit", "wzdFactorSummary");
+				ListView factors = Find<ListView>(f, "lstvwFactorSummary");
+				Assert.Equal(new[] { "Housing", "Water", "Zoned" }, factors.Items.Cast<ListViewItem>().Select(i => i.Text).OrderBy(s => s).ToArray());
+				factors.Items.Cast<ListViewItem>().Single(i => i.Text == "Zoned").Selected = true;
+				Find<Button>(f, "btnDeleteFactor").PerformClick();
+				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
+				w.PerformFinishButtonClick();
+			});
+			Assert.Single(seen);
+			Assert.DoesNotContain("Zoned", parcels.Attributes["Homesite Raw Score"].FormulaString);
+			Assert.False(parcels.Attributes.Contains("Zoned"));
+			// Raw 750, 865.39, 0 gives 86.67, 100, 0.
+			Assert.Equal(new[] { 86.67, 100, 0 }, Values("Homesite"));
+
+			// Delete: the measure goes with its factors once the question is answered Yes.
+			seen = Wizard((f, w) =>
+			{
+				Pick(f, "Del", "wzdDeleteSuitability");
+				Assert.Contains("Housing Value", Find<ListView>(f, "lstvwDeleteElements").Items.Cast<ListViewItem>().Select(i => i.Text));
+				w.PerformFinishButtonClick();
+			}, f =>
+			{
+				Button yes = All(f).OfType<Button>().FirstOrDefault(b => b.Visible && b.Text.Replace("&", "") == "Yes");
+				if (yes == null) return false;
+				yes.PerformClick();
+				return true;
+			});
+			Assert.Contains(seen, s => s.Contains("Delete the suitability measure Homesite"));
+			foreach (string gone in new[] { "Homesite", "Homesite Raw Score", "Housing", "Housing Value", "Water", "Water Value" })
+				Assert.False(parcels.Attributes.Contains(gone), gone + Environment.NewLine + Table(seen));
+			Assert.Empty(tool.Attributes);
+		}
+
+		private static IEnumerable<Control> All(Control c)
+		{
+			foreach (Control child in c.Controls)
+			{
+				yield return child;
+				foreach (Control below in All(child)) yield return below;
+			}
+		}
+	}
+}

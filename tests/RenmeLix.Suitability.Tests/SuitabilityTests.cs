@@ -123,7 +123,7 @@ namespace RenmeLix.Suitability.Tests
 				}));
 				return true;
 			}).Seen;
-			if (failed != null) throw new Exception("The wizard's steps failed", failed);
+			if (failed != null) throw new Exception("The wizard's steps failed; windows seen:" + Environment.NewLine + Table(seen), failed);
 			return seen;
 		}
 
@@ -163,7 +163,7 @@ namespace RenmeLix.Suitability.Tests
 		/// The measure "Homesite" on the parcels: more homes, nearer the well, inside the zone
 		/// are better.
 		/// </summary>
-		private List<string> NewHomesite()
+		private List<string> NewHomesite(bool index = true)
 		{
 			return Wizard((f, w) =>
 			{
@@ -181,6 +181,7 @@ namespace RenmeLix.Suitability.Tests
 				});
 				AddFactor(f, "Zoned", "rdoFactor_Overlap", () => Select(Find<ComboBox>(f, "cboFactor_OverlapLayer"), "zones"));
 				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
+				Find<CheckBox>(f, "chkCreateAttributeIndex").Checked = index;
 				w.PerformFinishButtonClick();
 			});
 		}
@@ -263,6 +264,38 @@ namespace RenmeLix.Suitability.Tests
 			foreach (string gone in new[] { "Homesite", "Homesite Raw Score", "Housing", "Housing Value", "Water", "Water Value" })
 				Assert.False(parcels.Attributes.Contains(gone), gone + Environment.NewLine + Table(seen));
 			Assert.Empty(tool.Attributes);
+		}
+
+		[Fact]
+		public void Decision_tool_keeps_measures_and_factors_with_the_saved_analysis()
+		{
+			NewHomesite(false);
+			_analysis.Save(true);
+			ICVAnalysis reopened = null;
+			List<string> seen = ModalAnswers.Run(() => reopened = _host.Extension.OpenAnalysis(_analysis.Path)).Seen;
+			Assert.True(reopened != null, Table(seen));
+			SuitabilityDecisionTool tool = (SuitabilityDecisionTool)reopened.Tools[new Guid(SuitabilityDecisionTool.ClassId)];
+			ICVAttribute homesite = reopened.Layers["parcels"].Attributes["Homesite"];
+			Assert.Equal(new[] { homesite }, tool.Attributes.Cast<ICVAttribute>());
+			Assert.Same(homesite, tool.LastMeasure);
+			Assert.False(tool.AutomaticallyIndexAttributes);
+
+			// The stored factors come back in the wizard: each with its kind, layer and weighting.
+			seen = Wizard((f, w) =>
+			{
+				Assert.False(Find<CheckBox>(f, "chkCreateAttributeIndex").Checked);
+				Pick(f, "Edit", "wzdFactorSummary");
+				Assert.Equal(new[] { "Housing,Attribute,parcels,Yes,No", "Water,Proximity,wells,Yes,No", "Zoned,Overlap,zones,Yes,No" },
+					Find<ListView>(f, "lstvwFactorSummary").Items.Cast<ListViewItem>()
+						.Select(i => string.Join(",", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text))).OrderBy(s => s).ToArray());
+				// The proximity factor opens with its layer and rule.
+				Find<ListView>(f, "lstvwFactorSummary").Items.Cast<ListViewItem>().Single(i => i.Text == "Water").Selected = true;
+				Find<Button>(f, "btnEditFactor").PerformClick();
+				Assert.True(Find<RadioButton>(f, "rdoFactor_Proximity").Checked);
+				Assert.Equal("wells", Find<ComboBox>(f, "cboFactor_ProxLayer").Text);
+				Assert.Equal("Higher", Find<ComboBox>(f, "cboFactor_ProximityRule").Text);
+			});
+			Assert.True(seen.Count == 1, Table(seen));
 		}
 
 		private static IEnumerable<Control> All(Control c)

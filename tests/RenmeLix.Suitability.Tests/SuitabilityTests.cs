@@ -203,6 +203,13 @@ namespace RenmeLix.Suitability.Tests
 		[Fact]
 		public void Wizard_creates_edits_and_deletes_a_measure_worked_from_its_factors()
 		{
+			// The tool's command is on the Tools menu and the Decision Tools toolbar.
+			foreach (string bar in new[] { RenmeLix.MxExtension.CVToolsMenu.ProgId, RenmeLix.MxExtension.CVDecisionToolsToolbar.ProgId })
+			{
+				ToolStrip strip = new ToolStrip();
+				_host.App.Bars.AddItems(((ArcMap.BarItem)_host.App.Bars.Find(bar, false, false)).Definition, strip.Items, false, 0);
+				Assert.Contains("Suitability Wizard", strip.Items.Cast<ToolStripItem>().Select(i => i.Text));
+			}
 			List<string> seen = NewHomesite();
 			ICVLayer parcels = _analysis.Layers["parcels"];
 			Assert.True(parcels.Attributes.Contains("Homesite"), Table(seen));
@@ -296,6 +303,40 @@ namespace RenmeLix.Suitability.Tests
 				Assert.Equal("Higher", Find<ComboBox>(f, "cboFactor_ProximityRule").Text);
 			});
 			Assert.True(seen.Count == 1, Table(seen));
+		}
+
+		[Fact]
+		public void Required_factor_leaves_out_features_and_a_restraint_reverses_the_overlap()
+		{
+			List<string> seen = Wizard((f, w) =>
+			{
+				Find<TextBox>(f, "txtbxNewSuitabilityField").Text = "Quiet";
+				Next(f, "wzdFactorSummary");
+				AddFactor(f, "Housing", "rdoFactor_FromAttribute", () =>
+				{
+					Select(Find<ComboBox>(f, "cboFactor_FromAttributeField"), "HOMES");
+					Find<RadioButton>(f, "rdoFactor_Requirement").Checked = true;
+					Select(Find<ComboBox>(f, "cboFactor_RequiredOpt"), "<");
+					Find<ComboBox>(f, "cboFactor_RequiredInput").Text = "4";
+				});
+				AddFactor(f, "Open", "rdoFactor_Overlap", () =>
+				{
+					Select(Find<ComboBox>(f, "cboFactor_OverlapLayer"), "zones");
+					Select(Find<ComboBox>(f, "cboFactor_OverlapRule"), "Lower");
+				});
+				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
+				w.PerformFinishButtonClick();
+			});
+			Assert.True(seen.Count == 1, Table(seen));
+			ICVLayer parcels = _analysis.Layers["parcels"];
+			Assert.StartsWith("If ( ( ( [ Attribute:Housing ] = -1 ) ), Then ( -1 )", parcels.Attributes["Quiet Raw Score"].FormulaString);
+			// Fewer than 4 homes leaves the third parcel (2 homes) out: -1 all the way through.
+			Assert.Equal(new[] { 0.0, 0, -1 }, Values("Housing"));
+			// Outside the zone is better: the first parcel lies in it, the others are not inside it.
+			Assert.Equal(new[] { 0.0, 100, 100 }, Values("Open"));
+			Assert.Equal(new[] { 0.0, 500, -1 }, Values("Quiet Raw Score"));
+			// Scaled over the parcels left in.
+			Assert.Equal(new[] { 0.0, 100, -1 }, Values("Quiet"));
 		}
 
 		private static IEnumerable<Control> All(Control c)

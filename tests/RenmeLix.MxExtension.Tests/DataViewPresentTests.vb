@@ -68,10 +68,12 @@ Public Class DataViewPresentTests
             Assert.Equal("Plan", host.Extension.EditorEvents.EditMapName)
 
             ' Starting again stops the open session first (saving its edits); cancelling the
-            ' choice leaves no session open.
-            Using saveEdits = Answer("Yes"), cancelChoice = Answer("Cancel")
+            ' choice that follows leaves no session open.
+            Dim cancelChoice As System.Windows.Forms.Timer = Nothing
+            Using saveEdits = Answer("Yes", Sub(f) cancelChoice = Answer("Cancel"))
                 cmd.OnClick()
             End Using
+            cancelChoice.Dispose()
             Assert.False(host.Extension.EditorEvents.IsEditing)
         End Using
     End Sub

@@ -34,7 +34,7 @@ namespace RenmeLix.Scene
     {
       try
       {
-        AboutCV about = new AboutCV();
+        RenmeLix.MxExtension.AboutCV about = new RenmeLix.MxExtension.AboutCV();
         about.ShowDialog();
       }
       catch (Exception e)

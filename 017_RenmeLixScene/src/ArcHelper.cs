@@ -467,9 +467,9 @@ namespace RenmeLix.Scene
                         // if it has, set and save it.
                         // if it has not changed, don't save it - that way, we don't
                         // end up causing dirty flags on just opening the doc if nothing changed,
-                        ICVDatasetProps baseSurf = new CVDatasetProps((IDataset)@base, ecv_Valid.ecv_ValidPresent);
+                        ICVDatasetProps baseSurf = new CVDatasetProps((IDataset)@base, ecv_Valid.True);
                         if (!((ICVDatasetProps)new CVDatasetProps((IDataset)lp.BaseSurface,
-                            ecv_Valid.ecv_ValidPresent)).Equals(baseSurf))
+                            ecv_Valid.True)).Equals(baseSurf))
 
                         {
                             lp.BaseOption = esriBaseOption.esriBaseOptionSurface;

@@ -210,13 +210,13 @@ namespace RenmeLix.Scene
 			ICVFormsManager pFormsManager = null;
 			pFormsManager = SceneExtension.FormsManager;
 
-			if (pFormsManager.IsFormVisible(ecv_Form.ecv_FormAlerts))
+			if (pFormsManager.IsFormVisible(ecv_Form.Alerts))
 			{
-				pFormsManager.HideForm(ecv_Form.ecv_FormAlerts);
+				pFormsManager.HideForm(ecv_Form.Alerts);
 			}
 			else
 			{
-				pFormsManager.ShowForm(ecv_Form.ecv_FormAlerts);
+				pFormsManager.ShowForm(ecv_Form.Alerts);
 			}
 		}		
 
@@ -226,7 +226,7 @@ namespace RenmeLix.Scene
 		/// </summary>
 		public override bool Checked
 		{
-			get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecv_FormAlerts); }
+			get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.Alerts); }
 		}
 	}
 }

@@ -43,7 +43,7 @@ namespace RenmeLix.Scene
     public override void OnClick()
     {
       // The dialog is constructed outside the try, so a constructor failure is not caught here.
-      AnalysisUI.DynamicUpdates dlg = new RenmeLix.AnalysisUI.DynamicUpdates(this.SceneExtension.ActiveAnalysis);
+      RenmeLix.MxExtension.DynamicUpdates dlg = new RenmeLix.MxExtension.DynamicUpdates(this.SceneExtension.ActiveAnalysis);
       try
       {
         dlg.ShowDialog();

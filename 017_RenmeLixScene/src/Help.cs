@@ -3,7 +3,7 @@ using System.Windows.Forms;
 using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.ArcScene;
 
-using RenmeLix.Constants;
+// RenmeLix.Constants stands nowhere, and nothing of it is used here.
 using RenmeLix.BasicUI;
 
 namespace RenmeLix.Scene

@@ -42,9 +42,9 @@ namespace RenmeLix.Scene
                 // Hides the option to create a new analysis.
                 dlg.ShowNewAnalysis = false;
                 if (dlg.ShowDialog() == System.Windows.Forms.DialogResult.OK) {
-                    if (dlg.Choice == ecv_WelcomeChoice.cv_UseAnalysisToBrowse) {
+                    if (dlg.Choice == ecv_WelcomeChoice.BrowseToOpen) {
                         // c:\cvfiles is only where the browser starts.
-                        sAn = RenmeLix.BasicUI.FolderBrowser.Browse(AppWindow, @"c:\cvfiles", ecv_FolderBrowserMode.cv_FBMBrowseFiles);
+                        sAn = RenmeLix.BasicUI.FolderBrowser.Browse(AppWindow, @"c:\cvfiles", ecv_FolderBrowserMode.Analyses);
                         if (sAn == null) // cancel in dlg means back to welcome-to-cv dlg
                         {
                             // Cancelling reopens the welcome dialog by recursion. The return stops
@@ -54,7 +54,7 @@ namespace RenmeLix.Scene
                             return;
                         }
                     } 
-                    else if (dlg.Choice == ecv_WelcomeChoice.cv_HighlightedAnalysis) {
+                    else if (dlg.Choice == ecv_WelcomeChoice.UseHistoryLink) {
                         sAn = dlg.Link;
                     }
                     // For any other choice, sAn is still null when it is passed on.

@@ -20,6 +20,8 @@ using ESRI.ArcGIS.ADF;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using ESRI.ArcGIS.ArcScene;
 
 using MessageBox = RenmeLix.BasicUI.MessageBox;

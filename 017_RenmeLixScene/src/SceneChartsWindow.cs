@@ -8,6 +8,8 @@ using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 using ESRI.ArcGIS;
 using ESRI.ArcGIS.ADF.CATIDs;

@@ -256,7 +256,7 @@ namespace RenmeLix.Scene
 						// Linked layers keep their definition expression; they are still
 						// invalidated so they redraw.
 						if (!(cvLayer.IsLinked))
-							ArcHelper.SetDefinitionExpression((ITableDefinition) layer, sName);
+							RenmeLix.Analysis.ArcHelper.SetDefinitionExpression((ITableDefinition) layer, sName);
 						_Doc.Scene.SceneGraph.Invalidate(layer, true, false);
 					}
 				}
@@ -332,10 +332,10 @@ namespace RenmeLix.Scene
 			{
 				switch (property)
 				{
-					case ecv_DocumentProperty.ecvdp_author : result = info.Author; break;
-					case ecv_DocumentProperty.ecvdp_comment : result = info.Comments; break;
-					case ecv_DocumentProperty.ecvdp_keywords : result = info.Keywords; break;
-					case ecv_DocumentProperty.ecvdp_subject : result = info.Subject; break;
+					case ecv_DocumentProperty.Author : result = info.Author; break;
+					case ecv_DocumentProperty.Description : result = info.Comments; break;
+					case ecv_DocumentProperty.Tags : result = info.Keywords; break;
+					case ecv_DocumentProperty.Summary : result = info.Subject; break;
 					default: break;
 				}
 			}
@@ -349,10 +349,10 @@ namespace RenmeLix.Scene
 			{
 				switch (property)
 				{
-					case ecv_DocumentProperty.ecvdp_author: info.Author = value; break;
-					case ecv_DocumentProperty.ecvdp_comment: info.Comments = value; break;
-					case ecv_DocumentProperty.ecvdp_keywords: info.Keywords = value; break;
-					case ecv_DocumentProperty.ecvdp_subject: info.Subject = value; break;
+					case ecv_DocumentProperty.Author: info.Author = value; break;
+					case ecv_DocumentProperty.Description: info.Comments = value; break;
+					case ecv_DocumentProperty.Tags: info.Keywords = value; break;
+					case ecv_DocumentProperty.Summary: info.Subject = value; break;
 					default: break;
 				}
 			}

@@ -7,6 +7,8 @@ using ESRI.ArcGIS.Display;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Framework;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using System.Windows.Forms;
 using System.ComponentModel;
 

@@ -272,7 +272,7 @@ namespace RenmeLix.Scene
 
 						_BuildingsLayer = aLayer;
 
-						aCursor = ArcHelper.QueryDataset((aLayer.GetArcLayer() as IFeatureLayer).FeatureClass, true);
+						aCursor = RenmeLix.Analysis.ArcHelper.QueryDataset((aLayer.GetArcLayer() as IFeatureLayer).FeatureClass, true);
 						row = aCursor.NextRow();
 
 						ixField = aCursor.FindField("DDD_MODEL");
@@ -362,7 +362,7 @@ namespace RenmeLix.Scene
 			// before that scan. So it is non-null here.
 			if(grpSymbology.Visible && chk3DSymbology.Checked)
 			{
-				aLayer = _BuildingsLayer.GetArcLayer();
+				aLayer = (ILayer)_BuildingsLayer.GetArcLayer();
 
                 SetupAdvancedSymbol.CreateSymbology(this.Analysis, aLayer as ESRI.ArcGIS.Carto.IFeatureLayer, "DDD_MODEL", 12);
 			}
@@ -392,7 +392,7 @@ namespace RenmeLix.Scene
                 }
             }
             Analysis.SetExtendedProperties("3DScene", ht);
-            Analysis.PartialSave(ecv_SaveObject.ecv_SO_DOC_CUSTOM_PROPS);
+            Analysis.PartialSave(ecv_SaveObject.ExtendedProperties);
 
             return true;
 		}
@@ -428,7 +428,7 @@ namespace RenmeLix.Scene
             
 			foreach(RenmeLix.Analysis.ICVLayer aLayer in Analysis.Layers) 
 			{
-				if(aLayer.SourceType == ecv_DatasetType.ecv_DS_TINFILE)
+				if(aLayer.SourceType == ecv_DatasetType.TIN)
 				{
 					cboBaseHeightLayer.Items.Add(new ObjectComboItem(aLayer.Name, aLayer));
 					// check for the saved TIN layer

@@ -12,6 +12,8 @@ using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Geodatabase;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
@@ -623,7 +625,7 @@ namespace RenmeLix.Scene
             }
 
             // List unique values as ArrayList
-            foreach (object value in ArcHelper.GetUniqueValues((ITable)layer.FeatureClass, modelfield, -1))
+            foreach (object value in RenmeLix.Analysis.ArcHelper.GetUniqueValues((ITable)layer.FeatureClass, modelfield, -1))
             {
                 try
                 {

@@ -30,10 +30,10 @@ namespace RenmeLix.Scene
       ICVFormsManager formsManager = null;
       formsManager = SceneExtension.FormsManager;
       // If open, close, otherwise open
-      if (formsManager.IsFormVisible(ecv_Form.ecvfMarginals))
-        formsManager.HideForm(ecv_Form.ecvfMarginals);
+      if (formsManager.IsFormVisible(ecv_Form.AssumptionControl))
+        formsManager.HideForm(ecv_Form.AssumptionControl);
       else
-        formsManager.ShowForm(ecv_Form.ecvfMarginals);
+        formsManager.ShowForm(ecv_Form.AssumptionControl);
     }
 	
     ~ViewAssumptionsCmd()
@@ -46,7 +46,7 @@ namespace RenmeLix.Scene
     /// </summary>
     public override bool Checked
     {
-      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecvfMarginals); }
+      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.AssumptionControl); }
     }
   }
 	

@@ -30,10 +30,10 @@ namespace RenmeLix.Scene
       ICVFormsManager formsManager = null;
       formsManager = SceneExtension.FormsManager;
       // If open, close, otherwise open
-      if (formsManager.IsFormVisible(ecv_Form.ecvfCharts))
-        formsManager.HideForm(ecv_Form.ecvfCharts);
+      if (formsManager.IsFormVisible(ecv_Form.Charts))
+        formsManager.HideForm(ecv_Form.Charts);
       else
-        formsManager.ShowForm(ecv_Form.ecvfCharts);
+        formsManager.ShowForm(ecv_Form.Charts);
     }
 
     ~ViewChartsCmd()
@@ -46,7 +46,7 @@ namespace RenmeLix.Scene
     /// </summary>
     public override bool Checked
     {
-      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecvfCharts); }
+      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.Charts); }
     }
   }
 

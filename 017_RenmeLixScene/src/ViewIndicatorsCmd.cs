@@ -30,10 +30,10 @@ namespace RenmeLix.Scene
       ICVFormsManager formsManager = null;
       formsManager = SceneExtension.FormsManager;
       // If open, close, otherwise open
-      if (formsManager.IsFormVisible(ecv_Form.ecvfIndicators))
-        formsManager.HideForm(ecv_Form.ecvfIndicators);
+      if (formsManager.IsFormVisible(ecv_Form.Indicators))
+        formsManager.HideForm(ecv_Form.Indicators);
       else
-        formsManager.ShowForm(ecv_Form.ecvfIndicators);
+        formsManager.ShowForm(ecv_Form.Indicators);
     }
 
     ~ViewIndicatorsCmd()
@@ -47,7 +47,7 @@ namespace RenmeLix.Scene
     /// </summary>
     public override bool Checked
     {
-      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecvfIndicators); }
+      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.Indicators); }
     }
   }
 }

@@ -29,10 +29,10 @@ namespace RenmeLix.Scene
     {
       ICVFormsManager formsManager = SceneExtension.FormsManager;
       // If open, close, otherwise open
-      if (formsManager.IsFormVisible(ecv_Form.ecvfReports))
-        formsManager.HideForm(ecv_Form.ecvfReports);
+      if (formsManager.IsFormVisible(ecv_Form.Reports))
+        formsManager.HideForm(ecv_Form.Reports);
       else
-        formsManager.ShowForm(ecv_Form.ecvfReports);
+        formsManager.ShowForm(ecv_Form.Reports);
     }
 
     ~ViewReportsCmd()
@@ -45,7 +45,7 @@ namespace RenmeLix.Scene
     /// </summary>
     public override bool Checked
     {
-      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.ecvfReports); }
+      get { return SceneExtension.FormsManager.IsFormVisible(ecv_Form.Reports); }
     }
   }
 }

@@ -108,6 +108,7 @@ namespace ESRI.ArcGIS.esriSystem
         esriNauticalMiles,
         esriUnknownUnits,
         esriYards,
+        esriPoints,
     }
 
     public partial interface IName

@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
+using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.ArcScene;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.esriSystem;
@@ -71,10 +72,14 @@ namespace RenmeLix.Scene
 			_License = new RenmeLix.License.CVLicense();
 			_Config = new CVConfigSettingsCollection(this);
 			_FormsMgr = new SceneFormsManager(this);
+			IDocumentEvents_Event events = _App.Document as IDocumentEvents_Event;
+			if (events != null) events.NewDocument += App_NewDocument;
 		}
 
 		public void Shutdown()
 		{
+			IDocumentEvents_Event events = _App == null ? null : _App.Document as IDocumentEvents_Event;
+			if (events != null) events.NewDocument -= App_NewDocument;
 			CloseActiveAnalysis();
 			if (_Instance == this) _Instance = null;
 			_FormsMgr = null;
@@ -229,6 +234,17 @@ namespace RenmeLix.Scene
 			return ecv_SaveAnalysis.NoAction;
 		}
 		#endregion
+
+		/// <summary>
+		/// ArcScene started from ArcMap (View in ArcScene) opens the analysis ArcMap named in the
+		/// user's settings, as its open-analysis command reads it.
+		/// </summary>
+		private void App_NewDocument()
+		{
+			CVOpenRegistryAnalysisCmd cmd = new CVOpenRegistryAnalysisCmd();
+			cmd.OnCreate(_App);
+			cmd.OnClick();
+		}
 
 		/// <summary>Closes the active analysis, if any; the scene keeps its layers.</summary>
 		private void CloseActiveAnalysis()

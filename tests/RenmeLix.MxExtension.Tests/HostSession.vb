@@ -56,12 +56,13 @@ Friend NotInheritable Class HostSession
         If value Is Nothing Then key.DeleteValue(name, False) Else key.SetValue(name, value)
     End Sub
 
-    Public Sub New()
+    ''' <param name="scene">Start the host as ArcScene (ArcMap.exe --scene); it then has no MxExtension.</param>
+    Public Sub New(Optional ByVal scene As Boolean = False)
         Directory.CreateDirectory(Folder)
         Directory.CreateDirectory(InstallFolder)
         ArcMap.HostSettings.Install()
         ArcMap.PartRegistration.Register(GetType(MxExtension).Assembly)
-        App = ArcMap.HostApplication.Create(False)
+        App = ArcMap.HostApplication.Create(scene)
         App.Show()
         App.StartUp(Nothing, New List(Of String), False)
         Dim uid As New UIDClass

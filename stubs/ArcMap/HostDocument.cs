@@ -166,8 +166,27 @@ namespace ArcMap
     {
         public SxHostDocument(HostApplication app) : base(app) { }
 
-        public IScene Scene { get { return FocusMap as IScene; } }
+        public IScene Scene { get { Watch(FocusMap); return FocusMap as IScene; } }
         public IContentsView CurrentContentsView { get { return Contents; } set { } }
+
+        private IMap _watched;
+
+        /// <summary>ArcScene gives every layer of its scene 3D properties (a layer extension), also those added later.</summary>
+        private void Watch(IMap map)
+        {
+            if (map == _watched) return;
+            _watched = map;
+            for (int i = 0; i < map.LayerCount; i++) Add3DProperties(map.get_Layer(i));
+            ((IActiveViewEvents_Event)map).ItemAdded += item => Add3DProperties(item as ILayer);
+        }
+
+        private static void Add3DProperties(ILayer layer)
+        {
+            ILayerExtensions exts = layer as ILayerExtensions;
+            if (exts == null) return;
+            for (int i = 0; i < exts.ExtensionCount; i++) if (exts.get_Extension(i) is I3DProperties) return;
+            exts.AddExtension(new Layer3DPropertiesClass());
+        }
     }
 
     /// <summary>IMaps over the document's map list; Reset/Next walk it.</summary>

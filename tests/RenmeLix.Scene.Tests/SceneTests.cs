@@ -1,8 +1,16 @@
 using System;
 using System.IO;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using Microsoft.Win32;
+using ESRI.ArcGIS.Analyst3D;
 using ESRI.ArcGIS.Carto;
+using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.Framework;
+using ESRI.ArcGIS.Geometry;
+using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.esriSystem;
 using RenmeLix.Analysis;
@@ -42,6 +50,15 @@ namespace RenmeLix.Scene.Tests
 			return Extension.OpenAnalysis(Analysis.Path, true);
 		}
 
+		/// <summary>The captions of a menu or toolbar of ArcScene, as the host shows its items.</summary>
+		public string[] Items(string progId)
+		{
+			ArcMap.BarItem bar = (ArcMap.BarItem)Scene.App.Bars.Find(progId, false, false);
+			ToolStrip strip = new ToolStrip();
+			Scene.App.Bars.AddItems(bar.Definition, strip.Items, false, 0);
+			return strip.Items.Cast<ToolStripItem>().Where(i => !(i is ToolStripSeparator)).Select(i => i.Text).ToArray();
+		}
+
 		public void Dispose()
 		{
 			Scene.Dispose();
@@ -67,6 +84,251 @@ namespace RenmeLix.Scene.Tests
 				Assert.Equal(new[] { "Alert Graphics", "parcels" }, Enumerable.Range(0, scene.LayerCount).Select(i => scene.get_Layer(i).Name).OrderBy(n => n).ToArray());
 				using (RegistryKey key = Registry.CurrentUser.OpenSubKey(@"Software\RenmeLix\Scenario 360"))
 					Assert.Equal("", key.GetValue("OpenArcSceneAnalysis"));
+			}
+		}
+	
+		[Fact]
+		public void Scene_toolbar_and_menus_hold_the_commands_and_enabling_is_refused_without_a_licence()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				Assert.Equal(new[] { "Scenario 360", "Open Analysis", "Assumptions", "Alerts", "Charts", "Indicators", "Reports", "Saved Views", "Active Scenario" }, plan.Items(S360Toolbar.ProgId));
+				Assert.Equal(new[] { "Open Analysis", "Refresh Analysis", "Data", "View", "Alerts", "Tools", "Help", "About" }, plan.Items(S360Menu.ProgId));
+				Assert.Equal(new[] { "Dynamic Updates...", "Update Analysis" }, plan.Items(DataMenu.ProgId));
+				Assert.Equal(new[] { "Assumptions", "Indicators", "Charts", "Saved Views", "Reports", "View in ArcMap" }, plan.Items(ViewMenu.ProgId));
+				Assert.Equal(new[] { "Scene Setup", "3D Symbology Wizard" }, plan.Items(ToolsMenu.ProgId));
+				Assert.Equal(new[] { "Suspend Alerts", "Run All", "Clear All", "Alerts" }, plan.Items("RenmeLix.Scene.AlertsMenu"));
+
+				// enabling asks the product licence, which the licence server refuses
+				Assert.Throws<RenmeLix.MxExtension.ExtensionStateException>(() => plan.Extension.State = esriExtensionState.esriESEnabled);
+				Assert.Equal(esriExtensionState.esriESDisabled, plan.Extension.State);
+				plan.Open();
+				Assert.False(plan.Scene.Command<ViewAssumptionsCmd>().Enabled);
+			}
+		}
+
+		[Fact]
+		public void Open_Analysis_opens_the_analysis_picked_in_the_welcome_dialog()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				OpenAnalysisCmd cmd = plan.Scene.Command<OpenAnalysisCmd>();
+				ModalAnswers answers = ModalAnswers.Run(cmd.OnClick, f =>
+				{
+					LinkLabel link = (LinkLabel)DataViewPresentTests.FindControl(f, "lnkHistory1");
+					Assert.Equal("Town", link.Text);
+					typeof(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(link, new object[] { new LinkLabelLinkClickedEventArgs(link.Links[0]) });
+					return true;
+				});
+				Assert.True(answers.Has("WelcomeToCV"), string.Join(Environment.NewLine, answers.Seen));
+				Assert.Equal(plan.Analysis.Path, plan.Extension.ActiveAnalysis.Path);
+			}
+		}
+
+		[Fact]
+		public void Refresh_Analysis_copies_the_analysis_again_from_ArcMap()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				ICVAnalysis scene = plan.Open();
+				plan.Analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				Assert.Null(scene.Assumptions["Rate"]);
+				plan.Scene.Command<RefreshAnalysisCmd>().OnClick();
+				Assert.NotNull(scene.Assumptions["Rate"]);
+			}
+		}
+
+		[Fact]
+		public void ArcMap_starts_ArcMap_with_the_analysis_when_no_ArcMap_has_it_open()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				plan.Open();
+				// ArcMap starts a new document, closing the analysis there without saving it
+				ModalAnswers.Run(() => plan.Map.App.NewDocument(false, null), f =>
+				{
+					Control no = DataViewPresentTests.FindControl(f, "No");
+					if (no == null) return false;
+					f.BeginInvoke((Action)((Button)no).PerformClick);
+					return true;
+				});
+				Assert.Null(plan.Map.Extension.ActiveAnalysis);
+
+				List<ArcMap.HostApplication> started = new List<ArcMap.HostApplication>();
+				Func<bool, IApplication> launcher = AppROTClass.Launcher;
+				AppROTClass.Launcher = isScene =>
+				{
+					ArcMap.HostApplication app = ArcMap.HostApplication.Create(isScene);
+					app.Show();
+					app.StartUp(null, new List<string>(), false);
+					started.Add(app);
+					return app;
+				};
+				try
+				{
+					// bringing ArcMap to the front needs user32, which is not here: its error is shown and closed
+					ModalAnswers.Run(plan.Scene.Command<ArcMapCmd>().OnClick);
+				}
+				finally
+				{
+					AppROTClass.Launcher = launcher;
+				}
+				try
+				{
+					Assert.Single(started);
+					Assert.Equal("ArcMap", started[0].Name);
+					ICVApplication ext = (ICVApplication)started[0].FindExtensionByCLSID(new UIDClass { Value = "RenmeLix.MxExtension.MxExtension" });
+					Assert.Equal(plan.Analysis.Path, ext.ActiveAnalysis.Path);
+				}
+				finally
+				{
+					foreach (ArcMap.HostApplication app in started) app.Dispose();
+				}
+			}
+		}
+
+		[Fact]
+		public void View_commands_show_and_hide_their_windows()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				plan.Open();
+				ICVFormsManager fm = plan.Extension.FormsManager;
+				foreach (Tuple<ICommand, ecv_Form> view in new[] {
+					Tuple.Create((ICommand)plan.Scene.Command<ViewAssumptionsCmd>(), ecv_Form.AssumptionControl),
+					Tuple.Create((ICommand)plan.Scene.Command<ViewIndicatorsCmd>(), ecv_Form.Indicators),
+					Tuple.Create((ICommand)plan.Scene.Command<ViewChartsCmd>(), ecv_Form.Charts),
+					Tuple.Create((ICommand)plan.Scene.Command<ViewReportsCmd>(), ecv_Form.Reports),
+					Tuple.Create((ICommand)plan.Scene.Command<ViewDiagramCmd>(), ecv_Form.AnalysisDiagram) })
+				{
+					// the diagram window shows the graph component's licence message first
+					ModalAnswers.Run(view.Item1.OnClick);
+					Assert.True(fm.IsFormVisible(view.Item2), view.Item2.ToString());
+					ModalAnswers.Run(view.Item1.OnClick);
+					Assert.False(fm.IsFormVisible(view.Item2), view.Item2.ToString());
+				}
+			}
+		}
+
+		[Fact]
+		public void Dynamic_Updates_Update_Analysis_and_Saved_Views_open_their_dialogs()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				plan.Open();
+				Assert.True(ModalAnswers.Run(plan.Scene.Command<DynamicUpdatesCmd>().OnClick).Has("DynamicUpdates"));
+				Assert.True(ModalAnswers.Run(plan.Scene.Command<UpdateAnalysisCmd>().OnClick).Has("UpdateAnalysis"));
+				Assert.True(ModalAnswers.Run(plan.Scene.Command<SavedViewsCmd>().OnClick).Has("SavedViews"));
+			}
+		}
+
+		[Fact]
+		public void Scene_Setup_saves_its_settings_with_the_analysis()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				ICVAnalysis scene = plan.Open();
+				ModalAnswers answers = ModalAnswers.Run(plan.Scene.Command<SetupSceneCmd>().OnClick, f =>
+				{
+					if (f.Name != "SceneSetup") return false;
+					Button ok = (Button)DataViewPresentTests.FindControl(f, "btnOK");
+					f.BeginInvoke((Action)ok.PerformClick);
+					return true;
+				});
+				Assert.True(answers.Has("SceneSetup"), string.Join(Environment.NewLine, answers.Seen));
+				Assert.NotNull(scene.GetExtendedProperties("3DScene"));
+			}
+		}
+
+		[Fact]
+		public void Symbology_gives_each_model_file_a_3D_model_symbol_turned_by_the_rotation_field()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				string house = Path.Combine(plan.Map.Folder, "house.dae");
+				string barn = Path.Combine(plan.Map.Folder, "barn.dae");
+				File.WriteAllText(house, "<COLLADA/>");
+				File.WriteAllText(barn, "<COLLADA/>");
+				IFeatureClass fc = Buildings(plan.Map.Folder, house, barn);
+				IFeatureLayer layer = new FeatureLayerClass { FeatureClass = fc, Name = "buildings" };
+				ICVAnalysis scene = plan.Open();
+				SetupAdvancedSymbol.CreateSymbology(scene, layer, "MODEL", 12, "ANGLE", esriSymbolRotationType.esriRotateSymbolArithmetic);
+
+				IUniqueValueRenderer renderer = (IUniqueValueRenderer)((IGeoFeatureLayer)layer).Renderer;
+				Assert.Equal(2, renderer.ValueCount);
+				foreach (string model in new[] { house, barn })
+				{
+					IMarker3DSymbol symbol = (IMarker3DSymbol)renderer.get_Symbol(model);
+					Assert.Equal(model, ((MultiPatchClass)symbol.Shape).SourceFile);
+					Assert.Equal(12.0, ((IMarker3DPlacement)symbol).Size);
+				}
+				Assert.Equal("ANGLE", ((IRotationRenderer)renderer).RotationField);
+				Assert.Equal(esriSymbolRotationType.esriRotateSymbolArithmetic, ((IRotationRenderer)renderer).RotationType);
+			}
+		}
+
+		/// <summary>Two buildings (points) whose MODEL names a 3D model file and ANGLE turns it.</summary>
+		private static IFeatureClass Buildings(string folder, params string[] models)
+		{
+			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(folder, 0);
+			IFieldsEdit fields = new FieldsClass();
+			IGeometryDefEdit geomDef = new GeometryDefClass();
+			geomDef.GeometryType = esriGeometryType.esriGeometryPoint;
+			fields.AddField(new FieldClass { Name = "FID", Type = esriFieldType.esriFieldTypeOID });
+			fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = geomDef });
+			fields.AddField(new FieldClass { Name = "MODEL", Type = esriFieldType.esriFieldTypeString });
+			fields.AddField(new FieldClass { Name = "ANGLE", Type = esriFieldType.esriFieldTypeDouble });
+			IFeatureClass fc = ws.CreateFeatureClass("buildings", fields, null, null, esriFeatureType.esriFTSimple, "Shape", "");
+			for (int i = 0; i < models.Length; i++)
+			{
+				IFeature f = fc.CreateFeature();
+				PointClass pt = new PointClass();
+				pt.PutCoords(5 + 20 * i, 5);
+				f.Shape = pt;
+				f.set_Value(fc.FindField("MODEL"), models[i]);
+				f.set_Value(fc.FindField("ANGLE"), 45.0 * i);
+				f.Store();
+			}
+			return fc;
+		}
+
+		[Fact]
+		public void Listed_alerts_are_drawn_in_the_scene_cleared_and_suspended()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				// the parcels drawn with a fill in ArcMap, whose layer the scene copies
+				((IGeoFeatureLayer)plan.Analysis.Layers["parcels"].GetArcLayer("Base")).Renderer = new SimpleRendererClass { Symbol = (ISymbol)new SimpleFillSymbolClass() };
+				ICVAnalysis scene = plan.Open();
+				ICVLayer parcels = scene.Layers["parcels"];
+				IFeatureClass fc = ((IFeatureLayer)parcels.GetArcLayer("Base")).FeatureClass;
+				ICVAttribute label = parcels.Dataset.Attributes.NewAttributeWrapper("Label", new CVFieldProps(fc.Fields.get_Field(fc.FindField("LABEL"))));
+				ICVAlert alert = scene.Alerts.NewAlert("Parcel P4", ecv_RangeType.ChoiceString, label);
+				((ICVDiscreteRange)alert.Range).Default = new CVValue("P4");
+				alert.AlertInRange = true;
+				alert.Color = System.Drawing.Color.Red;
+
+				IMap map = plan.Scene.App.HostDoc.FocusMap;
+				IGraphicsContainer3D alerts = (IGraphicsContainer3D)Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i)).Single(l => l.Name == "Alert Graphics");
+				// the alerts window draws the alerts it lists
+				plan.Scene.Command<ViewAlertsCmd>().OnClick();
+				Assert.True(plan.Extension.FormsManager.IsFormVisible(ecv_Form.Alerts));
+				plan.Scene.Command<RunAllAlertsCmd>().OnClick();
+				Assert.Equal(1, alerts.ElementCount);
+				plan.Scene.Command<ClearAllAlertsCmd>().OnClick();
+				Assert.Equal(0, alerts.ElementCount);
+
+				plan.Scene.Command<SuspendAlertsCmd>().OnClick();
+				Assert.True(scene.AlertsSuspended);
+			}
+		}
+
+		[Fact]
+		public void About_shows_the_product_dialog()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				Assert.True(ModalAnswers.Run(plan.Scene.Command<AboutCmd>().OnClick).Has("AboutCV"));
 			}
 		}
 	}

@@ -31,12 +31,18 @@ namespace RenmeLix.Scene.Tests
 		public readonly HostSession Scene;
 		public readonly SceneExtension Extension;
 
-		public ScenePlan()
+		/// <param name="handOff">ArcMap hands the analysis on (View in ArcScene) before ArcScene starts.</param>
+		public ScenePlan(bool handOff = false)
 		{
 			Analysis = Map.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Map.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			Analysis.Layers.AddLayer("parcels", (IDataset)DynamicLayerTests.ParcelsShapefile(Map.Folder));
 			Analysis.Scenarios.NewScenario("Plan", false, Analysis.Scenarios["Base"]);
 			Analysis.Save(true);
+			if (handOff)
+			{
+				using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\RenmeLix\Scenario 360"))
+					key.SetValue("OpenArcSceneAnalysis", Analysis.Path);
+			}
 			ArcMap.PartRegistration.Register(typeof(SceneExtension).Assembly);
 			Scene = new HostSession(true);
 			UIDClass uid = new UIDClass();
@@ -71,12 +77,8 @@ namespace RenmeLix.Scene.Tests
 		[Fact]
 		public void Scene_opens_the_analysis_ArcMap_handed_on_through_the_registry()
 		{
-			using (ScenePlan plan = new ScenePlan())
+			using (ScenePlan plan = new ScenePlan(true))
 			{
-				using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\RenmeLix\Scenario 360"))
-					key.SetValue("OpenArcSceneAnalysis", plan.Analysis.Path);
-				plan.Scene.Command<CVOpenRegistryAnalysisCmd>().OnClick();
-
 				Assert.NotNull(plan.Extension.ActiveAnalysis);
 				Assert.Equal(plan.Analysis.ID, plan.Extension.ActiveAnalysis.ID);
 				// the analysis's layers are copied into the scene from ArcMap
@@ -104,6 +106,21 @@ namespace RenmeLix.Scene.Tests
 				Assert.Equal(esriExtensionState.esriESDisabled, plan.Extension.State);
 				plan.Open();
 				Assert.False(plan.Scene.Command<ViewAssumptionsCmd>().Enabled);
+			}
+		}
+
+		[Fact]
+		public void Active_scenario_combo_shows_the_chosen_scenario_in_the_scene()
+		{
+			using (ScenePlan plan = new ScenePlan())
+			{
+				ICVAnalysis scene = plan.Open();
+				ActiveScenarioCmd cmd = plan.Scene.Command<ActiveScenarioCmd>();
+				ComboBox combo = Control.FromHandle(new IntPtr(cmd.hWnd)).Controls.OfType<ComboBox>().Single();
+				Assert.Equal(new[] { "Base", "Plan" }, combo.Items.Cast<string>().ToArray());
+				combo.SelectedItem = "Plan";
+				Assert.Equal("Plan", scene.ActiveMapName);
+				Assert.Equal("Plan", plan.Scene.App.HostDoc.FocusMap.Name);
 			}
 		}
 

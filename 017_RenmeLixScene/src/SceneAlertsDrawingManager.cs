@@ -265,7 +265,7 @@ namespace RenmeLix.Scene
 		
 			// The alert copies the feature's own symbol type: markers get a '!' marker, lines get
 			// an extruded wall, and fills get an extruded outline. Any other symbol returns null.
-			aSym = ((IGeoFeatureLayer)aLayer).Renderer.SymbolByFeature(aFeat);
+			aSym = ((IGeoFeatureLayer)aLayer).Renderer.get_SymbolByFeature(aFeat);
 			if (aSym is IMarkerSymbol)
 			{
 				width = ((IMarkerSymbol)aSym).Size;

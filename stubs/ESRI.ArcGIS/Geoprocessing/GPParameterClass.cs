@@ -8,5 +8,6 @@ namespace ESRI.ArcGIS.Geoprocessing
         public string Name { get; set; }
         public IGPDataType DataType { get; set; }
         public IGPValue Value { get; set; }
+        public esriGPParameterDirection Direction { get; set; }
     }
 }

@@ -10,12 +10,8 @@ namespace ESRI.ArcGIS.Geoprocessing
 {
     public enum esriGPParameterDirection { esriGPParameterDirectionInput = 0, esriGPParameterDirectionOutput = 1 }
 
-    public partial interface IGPDataType { string Name { get; } }
-
     public partial interface IGPParameter
     {
-        string Name { get; }
-        IGPDataType DataType { get; }
         esriGPParameterDirection Direction { get; }
     }
 

@@ -67,7 +67,7 @@ namespace RenmeLix.WebShots
 
 			// Every range that is not boolean is cast to ICVDiscreteRange, so this method assumes
 			// any other range type has discrete choices.
-			if (aRange.Type != ecv_RangeType.ecvRngBoolean)
+			if (aRange.Type != ecv_RangeType.ChoiceBoolean)
 			{
 				ICVDiscreteRange cvDiscreteRange = (ICVDiscreteRange)aRange;
 				foreach (object choice in cvDiscreteRange.Choices)

@@ -125,7 +125,7 @@ namespace RenmeLix.WebShots
 					ScenarioValueItem = (ScenarioValueItem)source.List[rowNum];
 
 					// Fall back to the default label when the value is out of range.
-					if (ScenarioValueItem.Assumption.Range.Type != ecv_RangeType.ecvRngBoolean &&
+					if (ScenarioValueItem.Assumption.Range.Type != ecv_RangeType.ChoiceBoolean &&
 						!ScenarioValueItem.Assumption.Range.InRange(sValue))
 					{
 						sValue = ScenarioValueItem.Assumption.DefaultLabel;
@@ -155,7 +155,7 @@ namespace RenmeLix.WebShots
 
 				// Assumptions with no range are edited in the free-text box. Every other range
 				// type gets the drop-down list.
-				if (scenarioValueItem.Assumption.Range.Type == ecv_RangeType.ecvRngNone)
+				if (scenarioValueItem.Assumption.Range.Type == ecv_RangeType.Continuous)
 				{
 					if (cellIsVisible)
 					{
@@ -242,7 +242,7 @@ namespace RenmeLix.WebShots
 				// other's entry.
 				_htScenarioValues[ScenarioValueItem.ScenarioName] = sDescription;
 
-				if (ScenarioValueItem.Assumption.Range.Type == ecv_RangeType.ecvRngContinuous)
+				if (ScenarioValueItem.Assumption.Range.Type == ecv_RangeType.Continuous)
 				{
 					// if the text is going to overflow, adjust it
 					SizeF sizeText = g.MeasureString(sDescription, this.DataGridTableStyle.DataGrid.Font);

@@ -91,11 +91,11 @@ namespace RenmeLix.WebShots
                     {
                         switch (_Assumption.GetValue(_Scenario).ValueType)
                         {
-                            case ecv_ValueType.ecvBoolean:
+                            case ecv_ValueType.Boolean:
                                 value = "False";
                                 break;
-                            case ecv_ValueType.ecvNumber:
-                            case ecv_ValueType.ecvInteger:
+                            case ecv_ValueType.Number:
+                            case ecv_ValueType.Value:
                                 value = "0";
                                 break;
                         }

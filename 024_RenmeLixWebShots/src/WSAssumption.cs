@@ -36,7 +36,7 @@ namespace RenmeLix.WebShots {
 /// <param name="alScenarios"></param>
 /// <param name="alUseValues"></param>
 /// <param name="alNewValues"></param>
-		public WSAssumption(WebShotsWizard Opener, ICVAssumption anAssumption, ArrayList alScenarios, ArrayList alUseValues, ArrayList alNewValues) : base (anAssumption.Name, ecv_ComponentType.ecv_ComponentTypeAssumption) {
+		public WSAssumption(WebShotsWizard Opener, ICVAssumption anAssumption, ArrayList alScenarios, ArrayList alUseValues, ArrayList alNewValues) : base (anAssumption.Name, ecv_ComponentType.Assumption) {
 			_Parent       = Opener;
 			_Analysis     = _Parent.Analysis;
 			_Assumption   = anAssumption;
@@ -54,7 +54,7 @@ namespace RenmeLix.WebShots {
 			if (alUseValues != null && alUseValues.Count > 0) {
 				// A true/false assumption keeps its supplied use values only when they are exactly
 				// "True" and "False"; anything else falls back to both.
-				if (Assumption.Range.Type == ecv_RangeType.ecv_RangeTypeTrueFalse) {
+				if (Assumption.Range.Type == ecv_RangeType.ChoiceBoolean) {
 					if (alUseValues.Count != 2 || !alUseValues.Contains("True") || !alUseValues.Contains("False")) {
 						SetUseValue("True");
 						SetUseValue("False");
@@ -71,7 +71,7 @@ namespace RenmeLix.WebShots {
 					} // foreach
 				}
 			} 
-			else if (Assumption.Range.Type == ecv_RangeType.ecv_RangeTypeTrueFalse) {
+			else if (Assumption.Range.Type == ecv_RangeType.ChoiceBoolean) {
 				SetUseValue("True");
 				SetUseValue("False");
 			} // if..else..else
@@ -191,10 +191,10 @@ namespace RenmeLix.WebShots {
 				ICVRange range = null;
 				range = Assumption.Range;
 				if (!UseValuesList.Contains(sValue)) {
-					if (range.Type != ecv_RangeType.ecv_RangeTypeTrueFalse) {
+					if (range.Type != ecv_RangeType.ChoiceBoolean) {
 						if (range.InRange(sValue)) {
 							UseValuesList.Add(sValue);
-							if (range.Type == ecv_RangeType.ecv_RangeTypeFloatingPoint || range.Type == ecv_RangeType.ecv_RangeTypeDiscrete) {
+							if (range.Type == ecv_RangeType.Continuous || range.Type == ecv_RangeType.ChoiceNumber) {
 								UseValuesList.Sort(new NumericComparer());
 							} // if
 						} // if

@@ -27,19 +27,19 @@ namespace RenmeLix.WebShots {
         /// </summary>
         public ICVAnalysisComponent GetComponent(ICVAnalysis analysis) {
             switch(_componentType) {
-                case ecv_ComponentType.ecv_ComponentTypeAssumption:
+                case ecv_ComponentType.Assumption:
                     return analysis.Assumptions[_componentName];
 
-                case ecv_ComponentType.ecv_ComponentTypeIndicator:
+                case ecv_ComponentType.Indicator:
                     return analysis.Indicators[_componentName];
 
-                case ecv_ComponentType.ecv_ComponentTypeChart:
+                case ecv_ComponentType.Chart:
                     return analysis.Charts[_componentName];
 
-                case ecv_ComponentType.ecv_ComponentTypeScenario:
+                case ecv_ComponentType.Scenario:
                     return analysis.Scenarios[_componentName];
 
-                case ecv_ComponentType.ecv_ComponentTypeAnalysis:
+                case ecv_ComponentType.Analysis:
                     return analysis;
             }
 

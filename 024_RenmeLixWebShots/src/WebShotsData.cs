@@ -92,7 +92,7 @@ namespace RenmeLix.WebShots
 			_alReportCharts = new WSDescriptionComponents();
 			_alReportIndicators = new WSDescriptionComponents();
 			_alReportScenarios = new WSDescriptionComponents();
-			_analysisInfo = new WSDescriptionComponent(_Analysis.Name, ecv_ComponentType.ECVAnalysis);
+			_analysisInfo = new WSDescriptionComponent(_Analysis.Name, ecv_ComponentType.Analysis);
 
 			_colWSAssumptions = new WSAssumptionsCollection(this.Parent);
 			_colWebShotValues = new WebShotsCollection();
@@ -732,15 +732,13 @@ namespace RenmeLix.WebShots
 								// list or range gives a number, anything else a string.
 								switch (assump.Range.Type)
 								{
-									case ecv_RangeType.ecv_Range_DateRange:
-										V = new CVValue(ecv_ValueType.ecv_ValueTypeDate, Convert.ToString(H[_sSETTING]));
-										break;
-									case ecv_RangeType.ecv_Range_List:
-									case ecv_RangeType.ecv_Range_Range:
-										V = new CVValue(ecv_ValueType.ecv_ValueTypeNumber, Convert.ToString(H[_sSETTING]));
+									// 004's ranges hold no dates, so no date range case.
+									case ecv_RangeType.ChoiceNumber:
+									case ecv_RangeType.Continuous:
+										V = new CVValue(ecv_ValueType.Number, Convert.ToString(H[_sSETTING]));
 										break;
 									default:
-										V = new CVValue(ecv_ValueType.ecv_ValueTypeString, Convert.ToString(H[_sSETTING]));
+										V = new CVValue(ecv_ValueType.String, Convert.ToString(H[_sSETTING]));
 										break;
 								}
 								// Check for validity

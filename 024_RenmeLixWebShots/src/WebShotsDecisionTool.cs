@@ -239,7 +239,7 @@ namespace RenmeLix.WebShots
                         // Assumptions in the older layout map each name to a bool telling whether
                         // it was exported, so only checked ones are loaded.
                         wsComponents = HashToWSComponentCollection((Hashtable)settings[sKey],
-                                                   ecv_ComponentType.ecv_COMPONENT_VARIABLE, 
+                                                   ecv_ComponentType.Assumption, 
                                                    bIsInitialized, 
                                                    true);
                         if (wsComponents != null)
@@ -282,7 +282,7 @@ namespace RenmeLix.WebShots
                         // Report lists in the older layout hold component names as values, so
                         // valuesAreBool is false.
                         wsComponents = HashToWSComponentCollection((Hashtable)settings[sKey], 
-                                                   ecv_ComponentType.ecv_COMPONENT_VARIABLE, 
+                                                   ecv_ComponentType.Assumption, 
                                                    bIsInitialized, 
                                                    false);
                         if (wsComponents != null)
@@ -290,7 +290,7 @@ namespace RenmeLix.WebShots
                         break;
                     case _sREPORTCHARTS:
                         wsComponents= HashToWSComponentCollection((Hashtable)settings[sKey], 
-                                                   ecv_ComponentType.ecv_COMPONENT_GRAPH, 
+                                                   ecv_ComponentType.Chart, 
                                                    bIsInitialized, 
                                                    false);
                         if (wsComponents != null)
@@ -298,7 +298,7 @@ namespace RenmeLix.WebShots
                         break;
                     case _sREPORTINDICATORS:
                         wsComponents= HashToWSComponentCollection((Hashtable)settings[sKey], 
-                                                  ecv_ComponentType.ecv_COMPONENT_CHART, 
+                                                  ecv_ComponentType.Indicator, 
                                                   bIsInitialized, 
                                                   false);
                         if (wsComponents != null)
@@ -313,7 +313,7 @@ namespace RenmeLix.WebShots
                     // Scenarios in the older layout are flagged with bools like assumptions.
                     case _sSCENARIOS:
                         wsComponents= HashToWSComponentCollection((Hashtable)settings[sKey], 
-                                                   ecv_ComponentType.ecv_COMPONENT_TABLE, 
+                                                   ecv_ComponentType.Scenario, 
                                                    bIsInitialized, 
                                                    true);
                         if (wsComponents != null)
@@ -544,7 +544,7 @@ namespace RenmeLix.WebShots
         {
             get
             {
-                return ecv_DecisionToolStatus.ecv_DT_STATUS_RUN;
+                return ecv_DecisionToolStatus.Enabled;
             }
         }
 

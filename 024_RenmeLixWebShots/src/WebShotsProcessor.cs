@@ -601,7 +601,7 @@ namespace RenmeLix.WebShots
 
 				switch (anAssumption.Range.Type)
 				{
-					case ecv_RangeType.ecv_RangeFlag:
+					case ecv_RangeType.ChoiceBoolean:
 						bool bFlagValue = false;
 						try
 						{
@@ -616,8 +616,8 @@ namespace RenmeLix.WebShots
                     	}
 						aValue = new CVValue(bFlagValue);
 						break;
-					case ecv_RangeType.ecv_RangeInteger:
-					case ecv_RangeType.ecv_RangeDecimal:
+					case ecv_RangeType.ChoiceNumber:
+					case ecv_RangeType.Continuous:
 						double iValue = 0;
 						try
 						{
@@ -631,7 +631,7 @@ namespace RenmeLix.WebShots
 						}
 						aValue = new CVValue(iValue);
 						break;
-					case ecv_RangeType.ecv_RangeChoice:
+					case ecv_RangeType.ChoiceString:
 						aValue = new CVValue(sValue);
 						break;
 				}
@@ -730,7 +730,7 @@ namespace RenmeLix.WebShots
 					{
 						ICVValue cvValue = anAssumption.GetValue(aScenario);
 						String value;
-						if (cvValue.ValueType == ecv_ValueType.ecv_ValueNumber)
+						if (cvValue.ValueType == ecv_ValueType.Number)
 						{
 							value = RoundCVValue(cvValue, anAssumption.Decimals).ToString();
 						}
@@ -793,7 +793,7 @@ namespace RenmeLix.WebShots
 						AnalysisUI.CVChartControl chartControl = new AnalysisUI.CVChartControl(chart, pFormsM);
 						chartControl.Size = new Size(375, 375);
 						chartControl.Scenario = aScenario;
-						chartControl.ChartMode = ecv_ChartMode.ecv_ChartForceUIMode; // this ensures a non data-frame relative decomposition...
+						chartControl.ChartMode = ecv_ChartMode.Scenario; // this ensures a non data-frame relative decomposition...
 
 						// Append the assumption name and value to the file name
 						sName = chart.Name + "_" + aScenario.Name;
@@ -842,7 +842,7 @@ namespace RenmeLix.WebShots
 					{
 						ICVValue cvValue = anIndicator.GetValue(aScenario);
 						String value;
-						if (cvValue.ValueType == ecv_ValueType.ecv_ValueNumber)
+						if (cvValue.ValueType == ecv_ValueType.Number)
 						{
 							value = RoundCVValue(cvValue, anIndicator.Decimals).ToString();
 						}

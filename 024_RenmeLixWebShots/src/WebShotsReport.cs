@@ -11,6 +11,8 @@ using System.Diagnostics;
 using RenmeLix.Analysis;
 
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 using RenmeLix.Utility;
 
@@ -35,7 +37,7 @@ namespace RenmeLix.WebShots
 
         #region Constructors
         public WebShotsReport(ICVAnalysis analysis, WebShotsWizard Opener, WebShotsData WSData, string sReportName)
-            : this(analysis, Opener, WSData, sReportName, ecv_ReportType.ecv_ReportHTML)
+            : this(analysis, Opener, WSData, sReportName, ecv_ReportType.WebShots)
         {
             myAssembly = System.Reflection.Assembly.GetExecutingAssembly(); ;
         }
@@ -44,7 +46,7 @@ namespace RenmeLix.WebShots
         /// MakeReport.
         /// </summary>
         public WebShotsReport(ICVAnalysis analysis, WebShotsWizard Opener, WebShotsData WSData)
-            : this(analysis, Opener, WSData, "WebShots.htm", ecv_ReportType.ecv_ReportHTML)
+            : this(analysis, Opener, WSData, "WebShots.htm", ecv_ReportType.WebShots)
         {
             myAssembly = System.Reflection.Assembly.GetExecutingAssembly(); ;
         }
@@ -619,7 +621,7 @@ namespace RenmeLix.WebShots
                     foreach (ICVScenario scenario in analysisData.Scenarios)
                     {
                         cvValue = sourceAssumption.GetValue(scenario);
-                        if (cvValue.ValueType == ecv_ValueType.ecv_ValueNumeric)
+                        if (cvValue.ValueType == ecv_ValueType.Number)
                         {
                             stringValue = (WebShotsProcessor.RoundCVValue(cvValue, sourceAssumption.Decimals).ToString());
                         }

@@ -418,10 +418,10 @@ namespace RenmeLix.WebShots
 
                 // Add the predefined text assumption ys names and types to the helper hashtable.
 
-                _htAssumptionFormat.Add(ecv_RangeType.ecvNumber, _sNUMBER);
-                _htAssumptionFormat.Add(ecv_RangeType.ecvTextList, _sLISTOFTEXT);
-                _htAssumptionFormat.Add(ecv_RangeType.ecvNumberList, _sLISTOFNUMBERS);
-                _htAssumptionFormat.Add(ecv_RangeType.ecvYesNo, _sYESNO);
+                _htAssumptionFormat.Add(ecv_RangeType.Continuous, _sNUMBER);
+                _htAssumptionFormat.Add(ecv_RangeType.ChoiceString, _sLISTOFTEXT);
+                _htAssumptionFormat.Add(ecv_RangeType.ChoiceNumber, _sLISTOFNUMBERS);
+                _htAssumptionFormat.Add(ecv_RangeType.ChoiceBoolean, _sYESNO);
 
                 // Initialize misc objects.
 
@@ -584,14 +584,6 @@ namespace RenmeLix.WebShots
             };
         }
         
-        public ICVAnalysis Analysis
-        {
-            get
-            {
-                return _Analysis;
-            }
-        }
-
         #region Event Handlers
 
         #region Form Events
@@ -1146,7 +1138,7 @@ namespace RenmeLix.WebShots
 
             // If this is not a yes/no assumption.
 
-            if (_WebShotsData.WSAssumptions.CurrentWSAssumption.Assumption.Range.Type != ecv_RangeType.ecvYesNo)
+            if (_WebShotsData.WSAssumptions.CurrentWSAssumption.Assumption.Range.Type != ecv_RangeType.ChoiceBoolean)
             {
                 switch (e.KeyCode)
                 {

@@ -12,6 +12,8 @@ using ActiproSoftware.Wizard;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using RenmeLix.Utility;
 
 using ESRI.ArcGIS.Carto;
@@ -90,8 +92,8 @@ namespace RenmeLix.WebShots
       if (txtbxNewValues.Text != "")
       {
         // Check data type
-        if (theAssumption.Range.Type == ecv_RangeType.ecv_RangeType_Continuous ||
-            theAssumption.Range.Type == ecv_RangeType.ecv_RangeType_Discrete)
+        if (theAssumption.Range.Type == ecv_RangeType.Continuous ||
+            theAssumption.Range.Type == ecv_RangeType.ChoiceNumber)
         {
           _bIgnoreTextChanged = true;
           VerifyNumeric((TextBox) sender);
@@ -566,7 +568,7 @@ namespace RenmeLix.WebShots
       bool bShowReportWarning = true;
         
       // Show browser
-      theDirPath = FolderBrowser.Browse(this, _WebShotsData.ReportsDirPath, ecv_FolderBrowserMode.CVPathSelectFolder);
+      theDirPath = FolderBrowser.Browse(this, _WebShotsData.ReportsDirPath, ecv_FolderBrowserMode.ReportDirectories);
 
       // null means cancelled
       if (theDirPath != null)
@@ -694,7 +696,7 @@ namespace RenmeLix.WebShots
       ecv_RangeType thisRange = _WebShotsData.WSAssumptions.CurrentWSAssumption.Assumption.Range.Type;
 
       // Selections from textbox
-      if (thisRange == ecv_RangeType.ecv_RangeType_Continuous)
+      if (thisRange == ecv_RangeType.Continuous)
       {
         theOptions = GUIHelper.SplitString(txtbxNewValues.Text);
         theControl = (Control) txtbxNewValues;
@@ -742,7 +744,7 @@ namespace RenmeLix.WebShots
       // are.
       switch (theAssumption.Range.Type)
       {
-        case ecv_RangeType.ecv_RangeType_Continuous:
+        case ecv_RangeType.Continuous:
           ArrayList newValues;
           ArrayList filteredValues = new ArrayList();
           string filteredText = null;
@@ -1179,7 +1181,7 @@ namespace RenmeLix.WebShots
       // removed becomes 1, 2, 3, one per line. Other range types go back into lstvwNewValues.
       switch (selectedAssumption.Range.Type)
       {
-        case ecv_RangeType.ecv_RangeType_Continuous:
+        case ecv_RangeType.Continuous:
         {
           ArrayList newList = GUIHelper.SplitString(txtbxNewValues.Text);
           string tString = null;

@@ -20,6 +20,7 @@ namespace RenmeLix.WebShots
 	using RenmeLix.Analysis;
 	using CVCommands = RenmeLix.AnalysisUI.Commands;
 	using RenmeLix.BasicUI;
+	using ProgressBar = RenmeLix.BasicUI.ProgressBar;
 	using RenmeLix.Utility;
 
     /// <summary>
@@ -83,7 +84,7 @@ namespace RenmeLix.WebShots
 			}
 
 			// the left button
-			if ( _WebShotsData.WSAssumptions.CurrentWSAssumption.Assumption.Range.Type != ecv_RangeType.Undefined )
+			if ( _WebShotsData.WSAssumptions.CurrentWSAssumption.Assumption.Range != null )
 			{
 				btnShiftLeft.Enabled = true;
 			}
@@ -793,11 +794,11 @@ namespace RenmeLix.WebShots
 				{
 					switch (theComp.ComponentType)
 					{
-						case ecv_ComponentType.ecvAttribute:
+						case ecv_ComponentType.Attribute:
 							theAttrib = (ICVAttribute)theComp;
 							GetDependentScenarios(theAttrib.Formula, arldependentScenarios, theAttrib.Layer.Name);
 							break;
-						case ecv_ComponentType.ecvIndicator:
+						case ecv_ComponentType.Indicator:
 							theIndicator = (ICVIndicator)theComp;
 							GetDependentScenarios(theIndicator.Formula, arldependentScenarios, "");
 							break;
@@ -887,7 +888,7 @@ namespace RenmeLix.WebShots
 				{
 					switch (theComp.ComponentType)
 					{
-						case ecv_ComponentType.ecvAttribute:
+						case ecv_ComponentType.Attribute:
 							theAttrib = (ICVAttribute)theComp;
 							arlTemp.Add(theAttrib.Name);
 							arlTemp.Add(WSResourceLoader.LoadString("str_Attribute"));
@@ -898,7 +899,7 @@ namespace RenmeLix.WebShots
 								new string[] { strLayer, strKind, System.Environment.NewLine });
 							bItemAdded = true;
 							break;
-						case ecv_ComponentType.ecvIndicator:
+						case ecv_ComponentType.Indicator:
 							theIndicator = (ICVIndicator)theComp;
 							arlTemp.Add(theIndicator.Name);
 							arlTemp.Add(WSResourceLoader.LoadString("str_Indicator"));
@@ -906,7 +907,7 @@ namespace RenmeLix.WebShots
 							strDescription = theIndicator.Description;
 							bItemAdded = true;
 							break;
-						case ecv_ComponentType.ecvChart:
+						case ecv_ComponentType.Chart:
 							theChart = (ICVChart)theComp;
 							arlTemp.Add(theChart.Name);
 							arlTemp.Add(WSResourceLoader.LoadString("str_Chart"));

@@ -12,6 +12,8 @@ using ESRI.ArcGIS.Framework;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using RenmeLix.Utility;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
 
@@ -261,7 +263,7 @@ namespace RenmeLix.WebShots
 			lblUnitsVal.Text = wsAssumptionPage.Assumption.Units;
 			
 			switch (wsAssumptionPage.Assumption.Range.Type) {
-				case ecv_RangeType.ecvRangeContinuous:
+				case ecv_RangeType.Continuous:
 					lblMinVal.Text = wsAssumptionPage.Assumption.MinLabel;
 					lblMaxVal.Text = wsAssumptionPage.Assumption.MaxLabel;
                     lblDecimalsVal.Text = wsAssumptionPage.Assumption.Decimals.ToString();
@@ -285,7 +287,7 @@ namespace RenmeLix.WebShots
 			// True/False list. Other types list their options and use the shift buttons.
 			switch (wsAssumptionPage.Assumption.Range.Type) {
                     //  Continuous.
-				case ecv_RangeType.ecvRangeContinuous:
+				case ecv_RangeType.Continuous:
 					lstvwNewValues.Enabled = true;
 					btnShiftRight.Enabled = false;
 					btnShiftLeft.Enabled = false;
@@ -300,7 +302,7 @@ namespace RenmeLix.WebShots
 					txtbxNewValues.Text  = sText;
 					break;
                 //  Boolean.
-				case ecv_RangeType.ecvRangeLogical:
+				case ecv_RangeType.ChoiceBoolean:
 					btnShiftRight.Enabled = false;
 					btnShiftLeft.Enabled = false;
 					lstvwNewValues.Enabled = false;
@@ -347,7 +349,7 @@ namespace RenmeLix.WebShots
 				AddListViewItem(lstvwUseValues, subItems);
 				// A value in use is taken out of the available values so it never appears on both
 				// sides. Continuous assumptions keep theirs as lines of text.
-				if (wsAssumptionPage.Assumption.Range.Type != ecv_RangeType.ecvRangeContinuous) {
+				if (wsAssumptionPage.Assumption.Range.Type != ecv_RangeType.Continuous) {
 					RemoveListViewItem(lstvwNewValues, str);
 				} else {
 					RemoveTextItem(txtbxNewValues, str);

@@ -26,7 +26,6 @@ namespace RenmeLix.WebShots
   public partial class WebShotsWizard : System.Windows.Forms.Form
   {
 
-    internal ActiproSoftware.Wizard.Wizard wzdWebShots;
 
     private void SaveAnalysisSettings()
     {
@@ -508,10 +507,10 @@ namespace RenmeLix.WebShots
       {
         // Layers are listed only when valid and of overlay source type. Other component types are
         // always listed.
-        if (comp.ComponentType == ecv_ComponentType.cvLayerComponentType)
+        if (comp.ComponentType == ecv_ComponentType.Layer)
         {
           lay = (ICVLayer)comp;
-          if (lay.IsValid & lay.SourceType == ecv_DatasetType.DatasetTypeOverlay)
+          if (lay.IsValid & lay.SourceType == ecv_DatasetType.FeatureClass)
           {
             cbo.Items.Add(new ComboItem(
                 comp, comp.Name));

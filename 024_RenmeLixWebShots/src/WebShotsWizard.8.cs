@@ -2,6 +2,8 @@ using System;
 using System.Windows.Forms;
 
 using RenmeLix.BasicUI;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 
 namespace RenmeLix.WebShots
 {

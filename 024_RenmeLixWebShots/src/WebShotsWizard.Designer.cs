@@ -207,7 +207,7 @@ namespace RenmeLix.WebShots
             this.wzdWebShots.Dock = System.Windows.Forms.DockStyle.Fill;
             this.wzdWebShots.FinishButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdWebShots.FinishButtonTabIndex = 0;
-            this.wzdWebShots.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.Standard;
+            this.wzdWebShots.FormCancelButton = ActiproSoftware.Wizard.WizardCancelButtonDefault.Cancel;
             this.wzdWebShots.HeaderImage = ((System.Drawing.Image)(resources.GetObject("wzdWebShots.HeaderImage")));
             this.wzdWebShots.HelpButtonBackColor = System.Drawing.SystemColors.Control;
             this.wzdWebShots.HelpButtonTabIndex = 100;

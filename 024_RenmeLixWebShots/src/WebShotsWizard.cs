@@ -4,6 +4,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
+using RenmeLix.AnalysisUI;
 
 namespace RenmeLix.WebShots
 {
@@ -286,7 +287,7 @@ namespace RenmeLix.WebShots
             Initialize();
 
             //check that the tool-state is consistent, else clear it
-            string[] names = this._WebShotsTool.Scenarios.Names;
+            string[] names = (string[])this._WebShotsTool.Scenarios.Names.ToArray(typeof(string));
             // With zero remembered scenarios the check is skipped and the tool is kept as it is.
             // Names is still read first, so Scenarios must not be null even when it is empty.
             if (this._WebShotsTool.Scenarios.Count > 0) {

@@ -101,14 +101,14 @@ namespace RenmeLix.WebShots
                 ICVDecisionTool oTool = oAnalysis.Tools[new Guid("E0331DD6-D296-40ed-855F-6C6DCC12CA34")];
 
                 // A missing tool and a disabled tool give the same message.
-                if ((oTool == null) || (oTool.Status == ecv_DecisionToolStatus.ecvDisabled))
+                if ((oTool == null) || (oTool.Status == ecv_DecisionToolStatus.Disabled))
                 {
                     _sMessage = "WebShots Tool is unavailable.";
                     return false;
                 }
 
                 // license is not checked out
-                if (oTool.Status == ecv_DecisionToolStatus.ecvLicensedNotCheckedOut)
+                if (oTool.Status == ecv_DecisionToolStatus.InvalidLicense)
                 {
                     _sMessage = "WebShots tool is unavailable - license required.";
                     return false;

@@ -59,7 +59,7 @@ namespace RenmeLix.WebShots
 			// Initialize our name
 			// Do NOT display the name if we are an expression object
 			//
-			if(_element.ComponentType == ecv_ComponentType.cvExpression)
+			if(_element.ComponentType == (ecv_ComponentType)0) // 004 has no expression components
 			{
 				lblName.Text = "";
 			}

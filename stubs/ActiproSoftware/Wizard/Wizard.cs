@@ -307,6 +307,9 @@ namespace ActiproSoftware.Wizard
             _setAt[(int)button] = Stamp();
             return _set[(int)button] = value;
         }
+
+        /// <summary>Kept; the stand-in's buttons stay as they are while a page changes.</summary>
+        public bool DisableButtonsDuringPageChange { get; set; }
     }
 
     /// <summary>The wizard's pages in order; a page added here also becomes a child control of the wizard.</summary>

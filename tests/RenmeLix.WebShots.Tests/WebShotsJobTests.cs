@@ -26,6 +26,7 @@ namespace RenmeLix.WebShots.Tests
 			HostSession host = new HostSession();
 			analysis = DataViewPresentTests.OpenTwoScenarios(host);
 			DataViewPresentTests.Doubled(analysis);
+			((ICVContinuousRange)analysis.Assumptions["Rate"].Range).SetRange(0, 10, 1, true, true, true, true);
 			foreach (ICVScenario scenario in analysis.Scenarios)
 				((ESRI.ArcGIS.Carto.IMap)scenario.Map).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters;
 			return host;
@@ -99,7 +100,12 @@ namespace RenmeLix.WebShots.Tests
 				Drive(w =>
 				{
 					string name = w.SelectedPage.Name;
-					if (name == last) { if (++same > 20) { log.Add(" stuck " + name); return false; } return true; }
+					if (name == last)
+					{
+						if (++same > 40) { log.Add(" stuck " + name); return false; }
+						if (same % 10 == 0) w.BeginInvoke((Action)w.PerformNextButtonClick);
+						return true;
+					}
 					last = name; same = 0;
 					log.Add("page " + name);
 					foreach (ListView lv in w.SelectedPage.Controls.OfType<ListView>())
@@ -107,7 +113,29 @@ namespace RenmeLix.WebShots.Tests
 						log.Add(" lv " + lv.Name + ": " + string.Join(",", lv.Items.Cast<ListViewItem>().Select(x => x.Text)));
 						foreach (ListViewItem it in lv.Items) if (lv.CheckBoxes) it.Checked = true;
 					}
-					if (name == "wzdFinishPage") { log.Add(" finish"); return false; }
+					if (name == "wzdSetValues")
+					{
+						foreach (string v in new[] { "3", "4" })
+						{
+							Find<TextBox>(w, "txtbxNewValues").Text = v;
+							Button b = Find<Button>(w, "btnShiftRight");
+							log.Add(" t=" + Find<TextBox>(w, "txtbxNewValues").Text + " en=" + b.Enabled + " cs=" + b.CanSelect + " vis=" + b.Visible);
+							b.PerformClick();
+						}
+						log.Add(" use " + string.Join(",", Find<ListView>(w, "lstvwUseValues").Items.Cast<ListViewItem>().Select(x => x.Text)));
+					}
+					foreach (DataGrid g in w.SelectedPage.Controls.OfType<DataGrid>())
+					{
+						CurrencyManager cm = (CurrencyManager)g.BindingContext[g.DataSource, g.DataMember];
+						log.Add(" grid " + g.Name + " rows " + cm.Count);
+						for (int r = 0; r < cm.Count; r++) log.Add("  " + g[r, 0] + "|" + g[r, 1] + "|" + g[r, 2] + "|" + g[r, 3]);
+						if (name == "wzdChooseWebShots") { g[0, 3] = true; g[1, 3] = true; }
+					}
+					if (name == "wzdFinishPage")
+					{
+						log.Add(" finish " + Texts(w.SelectedPage));
+						return false;
+					}
 					w.BeginInvoke((Action)w.PerformNextButtonClick);
 					return true;
 				}, b => { log.Add(" box " + b.GetType().Name + " " + Texts(b)); return false; });

@@ -331,14 +331,19 @@ namespace RenmeLix.WebShots
 						{
 							aScenario = WSData.Analysis.Scenarios[sKey];
 							startingAssumptions = (WebShotAssumptions)StartingValues[sKey];
-							foreach (ICVAssumption anAssumption in startingAssumptions.Assumptions)
+							// The snapshot holds the values by assumption name (SetCVValue lists no
+							// assumptions), so the wizard's assumptions are the ones put back.
+							ArrayList alRestored = new ArrayList();
+							foreach (WSAssumption wsAssumption in WSData.WSAssumptions)
 							{
+								ICVAssumption anAssumption = wsAssumption.Assumption;
+								alRestored.Add(anAssumption);
 								// Each scenario gets all its values back first, then one
 								// AssumptionsChanged call for that scenario before the next one is
 								// restored.
 								anAssumption.SetValue(aScenario, startingAssumptions.GetCVValue(anAssumption));
 							}
-							WSData.Analysis.AssumptionsChanged(startingAssumptions.Assumptions, aScenario);
+							WSData.Analysis.AssumptionsChanged(alRestored, aScenario);
 							ProgressBar.ShowProgressBar("Processing WebShots Data", "...resetting starting analysis values", 0, iMaxValue, true);
 							ProgressBar.Instance.Value = iIncrement;
 							Application.DoEvents();

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
+using System.Xml.Linq;
 using RenmeLix.Analysis;
 using RenmeLix.MxExtension.Tests;
 using RenmeLix.Utility;
@@ -87,59 +88,107 @@ namespace RenmeLix.WebShots.Tests
 			timer.Start();
 		}
 
+		/// <summary>Walks the wizard page by page with Next, giving each page what the user would, to Finish.</summary>
+		private static void WalkToFinish(List<string> pages, List<string> messages)
+		{
+			string last = null;
+			int same = 0;
+			Drive(w =>
+			{
+				string name = w.SelectedPage.Name;
+				if (name == last)
+				{
+					// A page that showed a message and stayed is tried again, as the user would.
+					if (++same > 40) return false;
+					if (same % 10 == 0) w.BeginInvoke((Action)w.PerformNextButtonClick);
+					return true;
+				}
+				last = name;
+				same = 0;
+				pages.Add(name);
+				foreach (ListView lv in w.SelectedPage.Controls.OfType<ListView>().Where(l => l.CheckBoxes))
+					foreach (ListViewItem item in lv.Items) item.Checked = true;
+				if (name == "wzdSetValues")
+				{
+					// The values 3 and 4 for Rate, typed and moved across one at a time.
+					foreach (string v in new[] { "3", "4" })
+					{
+						Find<TextBox>(w, "txtbxNewValues").Text = v;
+						Find<Button>(w, "btnShiftRight").PerformClick();
+					}
+				}
+				if (name == "wzdChooseWebShots")
+				{
+					// Two shots in the slide show: Base with Rate 2 and Base with Rate 3.
+					DataGrid grid = Find<DataGrid>(w, "dgChooseWebShots");
+					grid[0, 3] = true;
+					grid[1, 3] = true;
+				}
+				if (name == "wzdFinishPage")
+				{
+					Find<TextBox>(w, "txtbxWebShotsTitle").Text = "Shots";
+					Find<TextBox>(w, "txtbxWebShotsAuthor").Text = "Planner";
+					Find<CheckBox>(w, "chkbxOpenWebShots").Checked = false;
+					w.BeginInvoke((Action)w.PerformFinishButtonClick);
+					return true;
+				}
+				w.BeginInvoke((Action)w.PerformNextButtonClick);
+				return true;
+			}, box => { messages.Add(Texts(box)); return false; });
+		}
+
+		private static string[] Values(XElement data, string scenario)
+		{
+			return data.Elements("scenarioAssumptionValues").Single(e => (string)e.Element("scenarioName") == scenario)
+				.Descendants("value").Select(v => (string)v.Element("assumptionValue") + "=" + (string)v.Element("itemValue")).ToArray();
+		}
+
 		[Fact]
-		public void Explore()
+		public void The_wizard_writes_the_web_package_with_the_values_each_combination_computed_and_puts_the_assumptions_back()
 		{
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
-				List<string> log = new List<string>();
-				WebShotsWizardCmd cmd = host.Command<WebShotsWizardCmd>();
-				log.Add("enabled " + cmd.Enabled + " " + cmd.Message);
-				string last = null; int same = 0;
-				Drive(w =>
-				{
-					string name = w.SelectedPage.Name;
-					if (name == last)
-					{
-						if (++same > 40) { log.Add(" stuck " + name); return false; }
-						if (same % 10 == 0) w.BeginInvoke((Action)w.PerformNextButtonClick);
-						return true;
-					}
-					last = name; same = 0;
-					log.Add("page " + name);
-					foreach (ListView lv in w.SelectedPage.Controls.OfType<ListView>())
-					{
-						log.Add(" lv " + lv.Name + ": " + string.Join(",", lv.Items.Cast<ListViewItem>().Select(x => x.Text)));
-						foreach (ListViewItem it in lv.Items) if (lv.CheckBoxes) it.Checked = true;
-					}
-					if (name == "wzdSetValues")
-					{
-						foreach (string v in new[] { "3", "4" })
-						{
-							Find<TextBox>(w, "txtbxNewValues").Text = v;
-							Button b = Find<Button>(w, "btnShiftRight");
-							log.Add(" t=" + Find<TextBox>(w, "txtbxNewValues").Text + " en=" + b.Enabled + " cs=" + b.CanSelect + " vis=" + b.Visible);
-							b.PerformClick();
-						}
-						log.Add(" use " + string.Join(",", Find<ListView>(w, "lstvwUseValues").Items.Cast<ListViewItem>().Select(x => x.Text)));
-					}
-					foreach (DataGrid g in w.SelectedPage.Controls.OfType<DataGrid>())
-					{
-						CurrencyManager cm = (CurrencyManager)g.BindingContext[g.DataSource, g.DataMember];
-						log.Add(" grid " + g.Name + " rows " + cm.Count);
-						for (int r = 0; r < cm.Count; r++) log.Add("  " + g[r, 0] + "|" + g[r, 1] + "|" + g[r, 2] + "|" + g[r, 3]);
-						if (name == "wzdChooseWebShots") { g[0, 3] = true; g[1, 3] = true; }
-					}
-					if (name == "wzdFinishPage")
-					{
-						log.Add(" finish " + Texts(w.SelectedPage));
-						return false;
-					}
-					w.BeginInvoke((Action)w.PerformNextButtonClick);
-					return true;
-				}, b => { log.Add(" box " + b.GetType().Name + " " + Texts(b)); return false; });
-				try { cmd.OnClick(); } finally { File.WriteAllLines("/tmp/ws31.log", log); }
+				ICVAssumption rate = analysis.Assumptions["Rate"];
+				List<string> pages = new List<string>(), messages = new List<string>();
+				WalkToFinish(pages, messages);
+				Assert.True(host.App.Bars.FindCommand(WebShotsWizardCmd.ProgId, true).Click());
+
+				Assert.Equal(new[] { "wzdWelcomePage", "wzdChooseScenarios", "wzdChooseAssumptions", "wzdAffectedComponents", "wzdSetValues",
+					"wzdChooseWebShots", "wzdSlideShowOrder", "wzdReportAssumptions", "wzdReportIndicators", "wzdReportCharts",
+					"wzdDescriptions", "wzdLink2Reports", "wzdFinishPage" }, pages);
+				// The scenarios' own values (2 and 5) join the typed ones, and the wizard says so.
+				Assert.Single(messages);
+
+				string folder = Path.Combine(analysis.Path, "WebShots", "Shots");
+				Assert.Contains("<title>Shots</title>", File.ReadAllText(Path.Combine(folder, "WebShots.html")));
+				Assert.True(File.Exists(Path.Combine(folder, "index.htm")));
+				foreach (string scenario in new[] { "Base", "Plan" })
+					foreach (string value in new[] { "2", "3", "4", "5" })
+						Assert.True(new FileInfo(Path.Combine(folder, "images", "Map_" + scenario + "_Rate_" + value + ".jpg")).Length > 0);
+				XElement xml = XElement.Load(Path.Combine(folder, "resources", "WebShotsElementsData.xml"));
+				Assert.Equal("Planner", (string)xml.Element("General").Element("author"));
+				Assert.Equal(new[] { "0", "1" }, xml.Descendants("webShotItem").Where(i => (string)i.Element("isSlideShow") == "True")
+					.Select(i => (string)i.Element("slideNumber")).ToArray());
+				// Doubled is twice Rate plus 3, worked out for every value in both scenarios.
+				XElement doubled = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Doubled").Element("data");
+				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Base"));
+				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Plan"));
+				XElement layer = xml.Element("Layers").Elements("Layer").Single();
+				Assert.Equal("parcels", (string)layer.Element("name"));
+				Assert.True(File.Exists(Path.Combine(folder, (string)layer.Element("image"))));
+
+				// The scenarios have their own values back.
+				Assert.Equal(2.0, rate.GetValue(analysis.Scenarios["Base"]).AsNumber());
+				Assert.Equal(5.0, rate.GetValue(analysis.Scenarios["Plan"]).AsNumber());
+
+				// The settings are saved with the analysis and come back when it opens again.
+				analysis.Save(true);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+				WebShotsDecisionTool tool = (WebShotsDecisionTool)reopened.Tools[new Guid(WebShotsDecisionTool.ClassId)];
+				// The title is not among the saved settings: each run starts from the default title.
+				Assert.Equal("Planner", tool.WebShotsAuthor);
+				Assert.Equal(new[] { "Base", "Plan" }, tool.Scenarios.Names.Cast<string>().ToArray());
 			}
 		}
 	}

@@ -191,5 +191,26 @@ namespace RenmeLix.WebShots.Tests
 				Assert.Equal(new[] { "Base", "Plan" }, tool.Scenarios.Names.Cast<string>().ToArray());
 			}
 		}
+
+		[Fact]
+		public void The_description_editor_gives_the_edited_text_on_OK_and_the_old_one_on_Cancel()
+		{
+			string label = null;
+			When(f => f is frmDescription, f =>
+			{
+				label = Find<Label>(f, "lblDesc_Assumption").Text;
+				Find<TextBox>(f, "txtbxDescription").Text = "  Rate at its high value ";
+				Find<Button>(f, "btnOk").PerformClick();
+			});
+			Assert.Equal("Rate at its high value", frmDescription.Show(null, "Rate", "Base", "4", "old"));
+			Assert.Equal("Assumption: Rate", label);
+
+			When(f => f is frmDescription, f =>
+			{
+				Find<TextBox>(f, "txtbxDescription").Text = "changed";
+				Find<Button>(f, "btnCancel").PerformClick();
+			});
+			Assert.Equal("old", frmDescription.Show(null, "Rate", "Base", "4", " old "));
+		}
 	}
 }

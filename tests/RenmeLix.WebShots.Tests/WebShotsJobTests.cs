@@ -124,6 +124,11 @@ namespace RenmeLix.WebShots.Tests
 					grid[0, 3] = true;
 					grid[1, 3] = true;
 				}
+				if (name == "wzdLink2Reports")
+				{
+					Find<RadioButton>(w, "rdoReportsLink").Checked = true;
+					foreach (ListViewItem item in Find<ListView>(w, "lstvwReports").Items) item.Checked = true;
+				}
 				if (name == "wzdFinishPage")
 				{
 					Find<TextBox>(w, "txtbxWebShotsTitle").Text = "Shots";
@@ -150,6 +155,9 @@ namespace RenmeLix.WebShots.Tests
 			using (HostSession host = Start(out analysis))
 			{
 				ICVAssumption rate = analysis.Assumptions["Rate"];
+				// A report made earlier, in the analysis's Reports folder.
+				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
+				File.WriteAllText(Path.Combine(analysis.Path, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>");
 				List<string> pages = new List<string>(), messages = new List<string>();
 				WalkToFinish(pages, messages);
 				Assert.True(host.App.Bars.FindCommand(WebShotsWizardCmd.ProgId, true).Click());
@@ -177,6 +185,11 @@ namespace RenmeLix.WebShots.Tests
 				XElement layer = xml.Element("Layers").Elements("Layer").Single();
 				Assert.Equal("parcels", (string)layer.Element("name"));
 				Assert.True(File.Exists(Path.Combine(folder, (string)layer.Element("image"))));
+
+				// The report is linked from the presentation.
+				XElement report = xml.Element("Reports").Elements("report").Single();
+				Assert.Equal("Summary", (string)report.Element("name"));
+				Assert.EndsWith("report.htm", (string)report.Element("path"));
 
 				// The scenarios have their own values back.
 				Assert.Equal(2.0, rate.GetValue(analysis.Scenarios["Base"]).AsNumber());

@@ -331,14 +331,19 @@ namespace RenmeLix.WebShots
 						{
 							aScenario = WSData.Analysis.Scenarios[sKey];
 							startingAssumptions = (WebShotAssumptions)StartingValues[sKey];
-							foreach (ICVAssumption anAssumption in startingAssumptions.Assumptions)
+							// The snapshot holds the values by assumption name (SetCVValue lists no
+							// assumptions), so the wizard's assumptions are the ones put back.
+							ArrayList alRestored = new ArrayList();
+							foreach (WSAssumption wsAssumption in WSData.WSAssumptions)
 							{
+								ICVAssumption anAssumption = wsAssumption.Assumption;
+								alRestored.Add(anAssumption);
 								// Each scenario gets all its values back first, then one
 								// AssumptionsChanged call for that scenario before the next one is
 								// restored.
 								anAssumption.SetValue(aScenario, startingAssumptions.GetCVValue(anAssumption));
 							}
-							WSData.Analysis.AssumptionsChanged(startingAssumptions.Assumptions, aScenario);
+							WSData.Analysis.AssumptionsChanged(alRestored, aScenario);
 							ProgressBar.ShowProgressBar("Processing WebShots Data", "...resetting starting analysis values", 0, iMaxValue, true);
 							ProgressBar.Instance.Value = iIncrement;
 							Application.DoEvents();
@@ -601,7 +606,7 @@ namespace RenmeLix.WebShots
 
 				switch (anAssumption.Range.Type)
 				{
-					case ecv_RangeType.ecv_RangeFlag:
+					case ecv_RangeType.ChoiceBoolean:
 						bool bFlagValue = false;
 						try
 						{
@@ -616,8 +621,8 @@ namespace RenmeLix.WebShots
                     	}
 						aValue = new CVValue(bFlagValue);
 						break;
-					case ecv_RangeType.ecv_RangeInteger:
-					case ecv_RangeType.ecv_RangeDecimal:
+					case ecv_RangeType.ChoiceNumber:
+					case ecv_RangeType.Continuous:
 						double iValue = 0;
 						try
 						{
@@ -631,7 +636,7 @@ namespace RenmeLix.WebShots
 						}
 						aValue = new CVValue(iValue);
 						break;
-					case ecv_RangeType.ecv_RangeChoice:
+					case ecv_RangeType.ChoiceString:
 						aValue = new CVValue(sValue);
 						break;
 				}
@@ -730,7 +735,7 @@ namespace RenmeLix.WebShots
 					{
 						ICVValue cvValue = anAssumption.GetValue(aScenario);
 						String value;
-						if (cvValue.ValueType == ecv_ValueType.ecv_ValueNumber)
+						if (cvValue.ValueType == ecv_ValueType.Number)
 						{
 							value = RoundCVValue(cvValue, anAssumption.Decimals).ToString();
 						}
@@ -793,7 +798,7 @@ namespace RenmeLix.WebShots
 						AnalysisUI.CVChartControl chartControl = new AnalysisUI.CVChartControl(chart, pFormsM);
 						chartControl.Size = new Size(375, 375);
 						chartControl.Scenario = aScenario;
-						chartControl.ChartMode = ecv_ChartMode.ecv_ChartForceUIMode; // this ensures a non data-frame relative decomposition...
+						chartControl.ChartMode = ecv_ChartMode.Scenario; // this ensures a non data-frame relative decomposition...
 
 						// Append the assumption name and value to the file name
 						sName = chart.Name + "_" + aScenario.Name;
@@ -842,7 +847,7 @@ namespace RenmeLix.WebShots
 					{
 						ICVValue cvValue = anIndicator.GetValue(aScenario);
 						String value;
-						if (cvValue.ValueType == ecv_ValueType.ecv_ValueNumber)
+						if (cvValue.ValueType == ecv_ValueType.Number)
 						{
 							value = RoundCVValue(cvValue, anIndicator.Decimals).ToString();
 						}

@@ -313,6 +313,9 @@ namespace ActiproSoftware.Wizard
         /// <summary>Colour of the header band behind the page caption.</summary>
         public Color HeaderBackColor { get => _headerBackColor; set { _headerBackColor = value; Invalidate(); } }
         private Color _headerBackColor = Color.White;
+
+        /// <summary>Kept; the stand-in's buttons stay as they are while a page changes.</summary>
+        public bool DisableButtonsDuringPageChange { get; set; }
     }
 
     /// <summary>The wizard's pages in order; a page added here also becomes a child control of the wizard.</summary>

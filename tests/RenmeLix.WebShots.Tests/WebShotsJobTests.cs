@@ -1,0 +1,229 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using RenmeLix.Utility;
+using Xunit;
+using Wizard = ActiproSoftware.Wizard.Wizard;
+
+namespace RenmeLix.WebShots.Tests
+{
+	/// <summary>
+	/// The WebShots wizard as ArcMap runs it: the tool installed in the DecisionTools folder, an analysis with
+	/// the scenarios Base and Plan, the assumption Rate and the indicator Doubled (twice Rate plus 3), the
+	/// command clicked and the wizard driven by its buttons.
+	/// </summary>
+	public class WebShotsJobTests
+	{
+		private static HostSession Start(out ICVAnalysis analysis)
+		{
+			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
+			File.Copy(typeof(WebShotsDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.WebShots.dll"), true);
+			HostSession host = new HostSession();
+			analysis = DataViewPresentTests.OpenTwoScenarios(host);
+			DataViewPresentTests.Doubled(analysis);
+			((ICVContinuousRange)analysis.Assumptions["Rate"].Range).SetRange(0, 10, 1, true, true, true, true);
+			foreach (ICVScenario scenario in analysis.Scenarios)
+				((ESRI.ArcGIS.Carto.IMap)scenario.Map).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters;
+			return host;
+		}
+
+		private static void When(Func<Form, bool> which, Action<Form> act)
+		{
+			Timer timer = new Timer { Interval = 50 };
+			DateTime end = DateTime.Now.AddSeconds(30);
+			timer.Tick += (s, e) =>
+			{
+				Form form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.Modal && which(f));
+				if (form == null && DateTime.Now < end) return;
+				timer.Dispose();
+				if (form != null) act(form);
+			};
+			timer.Start();
+		}
+
+		private static T Find<T>(Control form, string name) where T : Control
+		{
+			return (T)form.Controls.Find(name, true).Single();
+		}
+
+		private static string Texts(Control c)
+		{
+			return c.Text + "|" + string.Join("|", c.Controls.Cast<Control>().Select(Texts));
+		}
+
+		/// <summary>
+		/// Drives the top modal window on each tick: the wizard gets the step for its page (the button clicks go
+		/// through BeginInvoke, so a window they open is answered on a later tick); any other window is given
+		/// to answer. Stops when the wizard is gone.
+		/// </summary>
+		private static void Drive(Func<Wizard, bool> step, Func<Form, bool> answer)
+		{
+			Timer timer = new Timer { Interval = 100 };
+			DateTime end = DateTime.Now.AddSeconds(90);
+			bool seen = false;
+			timer.Tick += (s, e) =>
+			{
+				Form top = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.Modal);
+				if (top is WebShotsWizard)
+				{
+					seen = true;
+					Wizard w = Find<Wizard>(top, "wzdWebShots");
+					if (DateTime.Now > end || !step(w)) top.Close();
+				}
+				else if (top != null)
+				{
+					if (!answer(top)) top.Close();
+				}
+				else if (seen || DateTime.Now > end)
+				{
+					timer.Dispose();
+				}
+			};
+			timer.Start();
+		}
+
+		/// <summary>Walks the wizard page by page with Next, giving each page what the user would, to Finish.</summary>
+		private static void WalkToFinish(List<string> pages, List<string> messages)
+		{
+			string last = null;
+			int same = 0;
+			Drive(w =>
+			{
+				string name = w.SelectedPage.Name;
+				if (name == last)
+				{
+					// A page that showed a message and stayed is tried again, as the user would.
+					if (++same > 40) return false;
+					if (same % 10 == 0) w.BeginInvoke((Action)w.PerformNextButtonClick);
+					return true;
+				}
+				last = name;
+				same = 0;
+				pages.Add(name);
+				foreach (ListView lv in w.SelectedPage.Controls.OfType<ListView>().Where(l => l.CheckBoxes))
+					foreach (ListViewItem item in lv.Items) item.Checked = true;
+				if (name == "wzdSetValues")
+				{
+					// The values 3 and 4 for Rate, typed and moved across one at a time.
+					foreach (string v in new[] { "3", "4" })
+					{
+						Find<TextBox>(w, "txtbxNewValues").Text = v;
+						Find<Button>(w, "btnShiftRight").PerformClick();
+					}
+				}
+				if (name == "wzdChooseWebShots")
+				{
+					// Two shots in the slide show: Base with Rate 2 and Base with Rate 3.
+					DataGrid grid = Find<DataGrid>(w, "dgChooseWebShots");
+					grid[0, 3] = true;
+					grid[1, 3] = true;
+				}
+				if (name == "wzdLink2Reports")
+				{
+					Find<RadioButton>(w, "rdoReportsLink").Checked = true;
+					foreach (ListViewItem item in Find<ListView>(w, "lstvwReports").Items) item.Checked = true;
+				}
+				if (name == "wzdFinishPage")
+				{
+					Find<TextBox>(w, "txtbxWebShotsTitle").Text = "Shots";
+					Find<TextBox>(w, "txtbxWebShotsAuthor").Text = "Planner";
+					Find<CheckBox>(w, "chkbxOpenWebShots").Checked = false;
+					w.BeginInvoke((Action)w.PerformFinishButtonClick);
+					return true;
+				}
+				w.BeginInvoke((Action)w.PerformNextButtonClick);
+				return true;
+			}, box => { messages.Add(Texts(box)); return false; });
+		}
+
+		private static string[] Values(XElement data, string scenario)
+		{
+			return data.Elements("scenarioAssumptionValues").Single(e => (string)e.Element("scenarioName") == scenario)
+				.Descendants("value").Select(v => (string)v.Element("assumptionValue") + "=" + (string)v.Element("itemValue")).ToArray();
+		}
+
+		[Fact]
+		public void The_wizard_writes_the_web_package_with_the_values_each_combination_computed_and_puts_the_assumptions_back()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				ICVAssumption rate = analysis.Assumptions["Rate"];
+				// A report made earlier, in the analysis's Reports folder.
+				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
+				File.WriteAllText(Path.Combine(analysis.Path, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>");
+				List<string> pages = new List<string>(), messages = new List<string>();
+				WalkToFinish(pages, messages);
+				Assert.True(host.App.Bars.FindCommand(WebShotsWizardCmd.ProgId, true).Click());
+
+				Assert.Equal(new[] { "wzdWelcomePage", "wzdChooseScenarios", "wzdChooseAssumptions", "wzdAffectedComponents", "wzdSetValues",
+					"wzdChooseWebShots", "wzdSlideShowOrder", "wzdReportAssumptions", "wzdReportIndicators", "wzdReportCharts",
+					"wzdDescriptions", "wzdLink2Reports", "wzdFinishPage" }, pages);
+				// The scenarios' own values (2 and 5) join the typed ones, and the wizard says so.
+				Assert.Single(messages);
+
+				string folder = Path.Combine(analysis.Path, "WebShots", "Shots");
+				Assert.Contains("<title>Shots</title>", File.ReadAllText(Path.Combine(folder, "WebShots.html")));
+				Assert.True(File.Exists(Path.Combine(folder, "index.htm")));
+				foreach (string scenario in new[] { "Base", "Plan" })
+					foreach (string value in new[] { "2", "3", "4", "5" })
+						Assert.True(new FileInfo(Path.Combine(folder, "images", "Map_" + scenario + "_Rate_" + value + ".jpg")).Length > 0);
+				XElement xml = XElement.Load(Path.Combine(folder, "resources", "WebShotsElementsData.xml"));
+				Assert.Equal("Planner", (string)xml.Element("General").Element("author"));
+				Assert.Equal(new[] { "0", "1" }, xml.Descendants("webShotItem").Where(i => (string)i.Element("isSlideShow") == "True")
+					.Select(i => (string)i.Element("slideNumber")).ToArray());
+				// Doubled is twice Rate plus 3, worked out for every value in both scenarios.
+				XElement doubled = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Doubled").Element("data");
+				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Base"));
+				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Plan"));
+				XElement layer = xml.Element("Layers").Elements("Layer").Single();
+				Assert.Equal("parcels", (string)layer.Element("name"));
+				Assert.True(File.Exists(Path.Combine(folder, (string)layer.Element("image"))));
+
+				// The report is linked from the presentation.
+				XElement report = xml.Element("Reports").Elements("report").Single();
+				Assert.Equal("Summary", (string)report.Element("name"));
+				Assert.EndsWith("report.htm", (string)report.Element("path"));
+
+				// The scenarios have their own values back.
+				Assert.Equal(2.0, rate.GetValue(analysis.Scenarios["Base"]).AsNumber());
+				Assert.Equal(5.0, rate.GetValue(analysis.Scenarios["Plan"]).AsNumber());
+
+				// The settings are saved with the analysis and come back when it opens again.
+				analysis.Save(true);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+				WebShotsDecisionTool tool = (WebShotsDecisionTool)reopened.Tools[new Guid(WebShotsDecisionTool.ClassId)];
+				// The title is not among the saved settings: each run starts from the default title.
+				Assert.Equal("Planner", tool.WebShotsAuthor);
+				Assert.Equal(new[] { "Base", "Plan" }, tool.Scenarios.Names.Cast<string>().ToArray());
+			}
+		}
+
+		[Fact]
+		public void The_description_editor_gives_the_edited_text_on_OK_and_the_old_one_on_Cancel()
+		{
+			string label = null;
+			When(f => f is frmDescription, f =>
+			{
+				label = Find<Label>(f, "lblDesc_Assumption").Text;
+				Find<TextBox>(f, "txtbxDescription").Text = "  Rate at its high value ";
+				Find<Button>(f, "btnOk").PerformClick();
+			});
+			Assert.Equal("Rate at its high value", frmDescription.Show(null, "Rate", "Base", "4", "old"));
+			Assert.Equal("Assumption: Rate", label);
+
+			When(f => f is frmDescription, f =>
+			{
+				Find<TextBox>(f, "txtbxDescription").Text = "changed";
+				Find<Button>(f, "btnCancel").PerformClick();
+			});
+			Assert.Equal("old", frmDescription.Show(null, "Rate", "Base", "4", " old "));
+		}
+	}
+}

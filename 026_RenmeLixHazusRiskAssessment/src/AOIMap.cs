@@ -372,5 +372,26 @@ namespace RenmeLix.HazusRiskAssessment
 			CVHtmlHelper.DisplayTopic(96); // Area of Interest
 		}
 		#endregion
+
+		/// <summary>
+		/// Shows the boundaries of featType whose FIPS codes are in displayedFips, selectable, under
+		/// their hollow, labelled parents, zoomed to them.
+		/// </summary>
+		public AOIMap(HazusBoundaryWorkspace hazusWS, ecv_RABoundaryType featType, ArrayList displayedFips)
+		{
+			InitializeComponent();
+			_hazusWS = hazusWS;
+			_featType = featType;
+			_featTypeStr = GetLayerName(featType);
+			InitializeMapControl();
+
+			_featLyr = AddFeatureLayer(featType, _featTypeStr, displayedFips, ecv_RABoundaryField.Fips);
+			AddParentLayer(displayedFips);
+			if (_featLyr is IGeoFeatureLayer)
+				SetLabelFeatureWeight((IGeoFeatureLayer)_featLyr);
+			((IFeatureLayerSelectionEvents_Event)_featLyr).FeatureLayerSelectionChanged += aoi_featureLayerSelectionChanged;
+			mapCtrl.ZoomToLayer(_featTypeStr, true);
+			aoi_featureLayerSelectionChanged();
+		}
 	}
 }

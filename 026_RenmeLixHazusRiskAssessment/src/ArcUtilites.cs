@@ -452,7 +452,7 @@ namespace RenmeLix.HazusRiskAssessment
         public static IColor CreateRGBColor(int red, int green, int blue)
         {
             //Define an RGB Colour
-            RgbColor color = new RgbColorClass();
+            IRgbColor color = new RgbColorClass();
             color.Red = red;
             color.Green = green;
             color.Blue = blue;
@@ -470,13 +470,13 @@ namespace RenmeLix.HazusRiskAssessment
                 ecv_WorkspaceType wsType = GetWorkspaceType(wsPath);
                 switch (wsType)
                 {
-                    case ecv_WorkspaceType.ecv_WorkspaceType_PersonalGDB:
+                    case ecv_WorkspaceType.PGDB:
                         WorkspaceNameClass wsNameFileClass = new WorkspaceNameClass();
                         wsNameFileClass.WorkspaceFactoryProgID = "esriDataSourcesGDB.AccessWorkspaceFactory";
                         wsNameFileClass.PathName = wsPath;
                         wsName = wsNameFileClass;
                         break;
-                    case ecv_WorkspaceType.ecv_WorkspaceType_FileGDB:
+                    case ecv_WorkspaceType.FileGDB:
                         WorkspaceNameClass wsNameFileGDBClass = new WorkspaceNameClass();
                         wsNameFileGDBClass.WorkspaceFactoryProgID = "esriDataSourcesGDB.FileGDBWorkspaceFactory";
                         wsNameFileGDBClass.PathName = wsPath;
@@ -523,16 +523,16 @@ namespace RenmeLix.HazusRiskAssessment
         public static ecv_WorkspaceType GetWorkspaceType(string path)
         {
             string ext;
-            ecv_WorkspaceType ret = ecv_WorkspaceType.ecv_WorkspaceType_None;
+            ecv_WorkspaceType ret = ecv_WorkspaceType.Unknown;
             ext = System.IO.Path.GetExtension(path).ToLower();
            
             if (ext == ".mdb")
             {
-                ret = ecv_WorkspaceType.ecv_WorkspaceType_PersonalGDB;
+                ret = ecv_WorkspaceType.PGDB;
             }
             else if(ext == ".gdb")
             {
-                ret = ecv_WorkspaceType.ecv_WorkspaceType_FileGDB;
+                ret = ecv_WorkspaceType.FileGDB;
             }
             
             return ret;

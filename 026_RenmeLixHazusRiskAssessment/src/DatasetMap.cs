@@ -151,9 +151,9 @@ namespace RenmeLix.HazusRiskAssessment
 
         // Any extension other than ".gdb", including no extension, is treated as FGDB.
         if (System.IO.Path.GetExtension(gdbName).ToLower() == ".gdb")
-          _wsType = ecv_WorkspaceType.GDB;
+          _wsType = ecv_WorkspaceType.PGDB;
         else
-          _wsType = ecv_WorkspaceType.FGDB;
+          _wsType = ecv_WorkspaceType.FileGDB;
 
         //
         // Default boundary field is Tract...

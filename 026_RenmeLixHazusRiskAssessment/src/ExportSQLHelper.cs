@@ -579,7 +579,7 @@ namespace RenmeLix.HazusRiskAssessment
                     break;
             }
 
-            RenmeLix.Analysis.ArcClass bArqCls = RenmeLix.Analysis.ArcHelper.GetArcClassFromLayer(bldgsLyr);
+            ESRI.ArcGIS.Geodatabase.IClass bArqCls = RenmeLix.Analysis.ArcHelper.GetArcClassFromLayer(bldgsLyr);
            
 
             foreach (DatasetMap.FieldMap fMap in _hzFldMaps)

@@ -290,7 +290,7 @@ namespace RenmeLix.HazusRiskAssessment {
 			AnalysisWorkspace analWS = null;
 			IDatasetName dsName;
 			IDataset analDS = null;
-			bool analDSIsFeature = geomType != ecv_GeometryType.ecvGeometryType_Null;
+			bool analDSIsFeature = geomType != ecv_GeometryType.Null;
 			
 			try {
 				analWS = new AnalysisWorkspace(_analysis);
@@ -371,7 +371,7 @@ namespace RenmeLix.HazusRiskAssessment {
 			string gdbPath = Path.Combine(path, gdbSrcInfo.RelativePath);
 			IWorkspace pWSpace = null;
 			bool workspaceExists;
-			if (gdbSrcInfo.WorkspaceType == ecv_WorkspaceType.ecv_WksFileGDB) {
+			if (gdbSrcInfo.WorkspaceType == ecv_WorkspaceType.FileGDB) {
 				Type factoryType = System.Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory");
 				object factoryObj = Activator.CreateInstance(factoryType);
 				pWSFactory = factoryObj as IWorkspaceFactory;
@@ -655,8 +655,8 @@ namespace RenmeLix.HazusRiskAssessment {
 			// IDs are read through the display table for the scenario, so any layer definition
 			// query applies. The field index is looked up on the underlying table, which assumes
 			// both have the same field order.
-			IDisplayTable dispTable = cvDataset.Layers[0].GetArcLayer(scenario) as IDisplayTable;
-			ITable idTable = GetTable(cvDataset.Layers[0]);
+			IDisplayTable dispTable = ((ICVLayer)cvDataset.Layers[0]).GetArcLayer(scenario) as IDisplayTable;
+			ITable idTable = GetTable((ICVLayer)cvDataset.Layers[0]);
 			
 			if (idTable == null || dispTable == null) return null;
 			
@@ -806,7 +806,7 @@ namespace RenmeLix.HazusRiskAssessment {
 				return true;
 			}
 			
-			ITable targetTable = GetTable(cvDataset.Layers[0]);
+			ITable targetTable = GetTable((ICVLayer)cvDataset.Layers[0]);
 			
 			if (targetTable == null)  return false;
 
@@ -840,7 +840,7 @@ namespace RenmeLix.HazusRiskAssessment {
 			
 			// if the target table has a scenario field, then limit the search to
 			// only the features that haven't been computed yet
-			if (cvDataset.Layers[0].IsDynamic) {
+			if (((ICVLayer)cvDataset.Layers[0]).IsDynamic) {
 				scenarioWhereClause = AnalysisWorkspace.ScenarioFieldName + " = '" + EscapeSqlValue(hazardEvent.ScenarioName) + "'";
 			}
 

@@ -263,7 +263,7 @@ namespace RenmeLix.HazusRiskAssessment
             // Windows authentication, matching the default branch in LoadSettings.
             _raSettingsClone.SQLConnectionInfo.AuthenticationMode = 
                 optSQLAuth.Checked ? ecv_RA_SQLAuthenticationMode.SQLServer 
-                                   : ecv_RA_SQLAuthenticationMode.WindowsAuthentication;
+                                   : ecv_RA_SQLAuthenticationMode.Windows;
             if (authMode != _raSettingsClone.SQLConnectionInfo.AuthenticationMode)
                 _sqlSettingsChanged = true;
         } // end optSQLAuth_CheckedChanged()
@@ -316,7 +316,7 @@ namespace RenmeLix.HazusRiskAssessment
         private void btnBrowseDataDir_Click(object sender, EventArgs e)
         {
             string sPath = FolderBrowser.Browse(this,
-                txtDataDir.Text, ecv_FolderBrowserMode.Custom);
+                txtDataDir.Text, ecv_FolderBrowserMode.AllFolders);
             // An empty result means the browser was cancelled; a path equal to the current one
             // leaves the settings unchanged.
             if (!String.IsNullOrEmpty(sPath) && sPath != txtDataDir.Text)
@@ -335,7 +335,7 @@ namespace RenmeLix.HazusRiskAssessment
         private void btnBrowseRegDir_Click(object sender, EventArgs e)
         {
             string sPath = FolderBrowser.Browse(this,
-                txtRegionsDir.Text, ecv_FolderBrowserMode.Custom);
+                txtRegionsDir.Text, ecv_FolderBrowserMode.AllFolders);
             if (!String.IsNullOrEmpty(sPath) && sPath != txtRegionsDir.Text)
             {
                 txtRegionsDir.Text = sPath;

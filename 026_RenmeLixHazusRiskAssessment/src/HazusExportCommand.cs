@@ -173,14 +173,14 @@ namespace RenmeLix.HazusRiskAssessment
                 //get the tool
                 ICVDecisionTool tool = null;
                 tool = analysis.Tools[new Guid("A8842375-ED65-4fae-A5A5-FFD1EF40B375")];
-                if (tool == null || tool.Status == ecv_DecisionToolStatus.ec_DTS_Disabled)
+                if (tool == null || tool.Status == ecv_DecisionToolStatus.Disabled)
                 {
                     _sMessage = _sCaption + " is unavailable.";
                     return returnValue;
                 }
 
                 //check if its licensed
-                if (tool.Status == ecv_DecisionToolStatus.ec_DTS_MissingLicenses)
+                if (tool.Status == ecv_DecisionToolStatus.InvalidLicense)
                 {
                     _sMessage = _sCaption + " is unavailable - license required.";
                     return returnValue;

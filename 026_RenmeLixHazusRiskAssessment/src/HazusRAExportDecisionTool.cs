@@ -144,7 +144,7 @@ namespace RenmeLix.HazusRiskAssessment
 
         public bool Start(ICVAnalysis analysis, long SecretNumber)
         {
-            _Status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_OK;
+            _Status = ecv_DecisionToolStatus.Enabled;
             _Analysis = analysis;
             // Each Start replaces the export settings with fresh defaults, discarding anything
             // loaded earlier.
@@ -160,7 +160,7 @@ namespace RenmeLix.HazusRiskAssessment
         { // enabled if 'moduleEnabled' is true
             if (moduleEnabled)
                 return Start(analysis, 0);
-            _Status = ecv_DecisionToolStatus.ecv_DecisionToolStatus_NoLicense;
+            _Status = ecv_DecisionToolStatus.InvalidLicense;
             return false;
         }
 
@@ -188,5 +188,12 @@ namespace RenmeLix.HazusRiskAssessment
         /// </summary>
         public ExportSettings Settings { get { return _expSettings; } }
         #endregion
+
+        /// <summary>The settings live in this analysis alone; a template has none to pass on.</summary>
+        public bool LoadFromTemplate(ICVAnalysis templateAnalysis)
+        {
+            return true;
+        }
+
     }
 }

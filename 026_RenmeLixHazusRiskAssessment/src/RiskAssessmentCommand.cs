@@ -159,14 +159,14 @@ namespace RenmeLix.HazusRiskAssessment
                 tool = analysis.Tools[new Guid("A8842375-ED65-4fae-A5A5-FFD1EF40B375")];
                 // A missing tool and a disabled tool share one generic message. Only a missing
                 // license gets its own text, which is why that check comes after this one.
-                if (tool == null || tool.Status == ecv_DecisionToolStatus.ec_DTS_Disabled)
+                if (tool == null || tool.Status == ecv_DecisionToolStatus.Disabled)
                 {
                     _sMessage = _sCaption + " is unavailable.";
                     return returnValue;
                 }
 
                 //check if its licensed
-                if (tool.Status == ecv_DecisionToolStatus.ec_DTS_MissingLicenses)
+                if (tool.Status == ecv_DecisionToolStatus.InvalidLicense)
                 {
                     _sMessage = _sCaption + " is unavailable - license required.";
                     return returnValue;

@@ -16,6 +16,9 @@ using ESRI.ArcGIS.Geodatabase;
 
 using RenmeLix.Analysis;
 using RenmeLix.TemplateUtil;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.HazusRiskAssessment
 {
@@ -164,7 +167,7 @@ namespace RenmeLix.HazusRiskAssessment
             {
                 // In this first pass, components whose category names a hazard that was not
                 // selected are ignored. The second pass below does not apply that category filter.
-                links = _templateAnalysis.Links.GetLinkedElements(ind, null, ecv_LinkType.FixedElementAndChildren);
+                links = _templateAnalysis.Links.GetLinkedElements(ind, null, ecv_LinkType.Precedents);
                 foreach (CVDependency link in links)
                 {
                     if (SkipBasedOnCategory(link.Component, categoriesToSkip))
@@ -203,7 +206,7 @@ namespace RenmeLix.HazusRiskAssessment
                     }
                 }
                 // get indicators that depend on this one
-                links = _templateAnalysis.Links.GetLinkedElements(ind, null, ecv_LinkType.WhoDependsOnThisAndChildren);
+                links = _templateAnalysis.Links.GetLinkedElements(ind, null, ecv_LinkType.Dependents);
                 foreach (CVDependency link in links)
                 {
                     switch (link.Component.ComponentType)
@@ -330,7 +333,7 @@ namespace RenmeLix.HazusRiskAssessment
                     _layers.Add(templateLayer);
 
                     // get any directly linked assumptions or indicators for this layer
-                    ICollection linkedElements = templateLayer.GetLinked(ecv_LinkType.AttributesIndicatorsAssumptions);
+                    ICollection linkedElements = templateLayer.GetLinked(ecv_LinkType.All);
                     foreach (ICVAnalysisComponent outElement in linkedElements)
                     {
                         switch (outElement.ComponentType)
@@ -606,7 +609,7 @@ namespace RenmeLix.HazusRiskAssessment
                                 // Only the AnalysisDefinitionChanged event is masked while indexes
                                 // are built. The old flags are restored on both the cancel path
                                 // and the success path.
-                                _analysis.ActiveDocumentEvents = oldFlags & ~ecv_DocumentEvents.AnalysisDefinitionChanged;
+                                _analysis.ActiveDocumentEvents = oldFlags & ~ecv_DocumentEvents.ContentsChanged;
 
                                 if (!CreateAttributeIndexes())
                                 {
@@ -631,14 +634,14 @@ namespace RenmeLix.HazusRiskAssessment
                                 // When _scenarioNames is empty, the overload without a scenario
                                 // list is used.
                                 if (scenariosToUpdate.Count == 0)
-                                    _analysis.UpdateElements(compsToUpdate, ecv_FormulaExecutionCondition.OnDemandAndAutomatic, false);
+                                    _analysis.UpdateElements(compsToUpdate, ecv_FormulaExecutionCondition.AlwaysExecute, false);
                                 else
-                                    _analysis.UpdateElements(compsToUpdate, ecv_FormulaExecutionCondition.OnDemandAndAutomatic, scenariosToUpdate, false);
+                                    _analysis.UpdateElements(compsToUpdate, ecv_FormulaExecutionCondition.AlwaysExecute, scenariosToUpdate, false);
 
                                 progress.OverallValue += 1;
                             }
 
-                            _analysis.Application.FormsManager.ShowForm(ecv_Form.Tables);
+                            _analysis.Application.FormsManager.ShowForm(ecv_Form.AttributesGrid);
                         }
                     }
                 } 
@@ -756,7 +759,7 @@ namespace RenmeLix.HazusRiskAssessment
                         loader.AddAttribute(att, att.FieldProps.Name);
                     else if (existingLayer != null && existingLayer.Attributes.Contains(att.Name))
                         loader.AddAttribute(att, att.Name);
-                    else if (att.DataType !=ecv_FieldType.Geometry && att.DataType != ecv_FieldType.Unknown)
+                    else if (att.DataType !=ecv_FieldType.Geometry && att.DataType != ecv_FieldType.Blob)
                     {
                         // test on theTable is a hack to get the related attributes into the analysis
                         if (theTable != null && theTable.FindField(att.FieldProps.Name) != -1)
@@ -981,7 +984,7 @@ namespace RenmeLix.HazusRiskAssessment
                 collector = analysis.FormulaEngine.CreateErrorCollector();
                 ind.Formula.Verify(collector);
                 if (collector.Errors.Count > 0)
-                    ind.FormulaConditions = ecv_FormulaExecutionCondition.OnDemand;
+                    ind.FormulaConditions = ecv_FormulaExecutionCondition.Forced;
             }
         }
 

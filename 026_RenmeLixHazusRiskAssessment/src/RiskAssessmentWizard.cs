@@ -12,6 +12,9 @@ using System.Collections;
 using System.Threading;
 using ESRI.ArcGIS.Geometry;
 using ProgressBar = RenmeLix.BasicUI.ProgressBar;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.HazusRiskAssessment
 {
@@ -1231,7 +1234,7 @@ namespace RenmeLix.HazusRiskAssessment
 
         private void btnBrowseDataDir_Click(object sender, EventArgs e)
         {
-            string result = FolderBrowser.Browse(this, _raSettings.HazusDataDirectory, ecv_FolderBrowserMode.Open);
+            string result = FolderBrowser.Browse(this, _raSettings.HazusDataDirectory, ecv_FolderBrowserMode.AllFolders);
 
             if (string.IsNullOrEmpty(result) == false)
             {

@@ -36,7 +36,7 @@ namespace RenmeLix.HazusRiskAssessment
 
     public class Utilities
     {
-        public static IEnumerable<T> IntersectLists<T>(IList<T> list1, IList<T> list2)
+        public static List<T> IntersectLists<T>(IList<T> list1, IList<T> list2)
         {
             if (list1 == null)
                 throw new ArgumentNullException("list1");

@@ -115,7 +115,9 @@ namespace RenmeLix.HazusRiskAssessment
             cmbLayerType = AddCombo("Layer type:", 42);
             cmbRegion = AddCombo("Study region:", 72);
             chkSelected = new CheckBox { Text = "Selected buildings only", Left = 130, Top = 104, Width = 260 };
-            btnDataSource = new Button { Text = "Data Source...", Left = 12, Top = 170, Width = 110 };
+            btnDataSource = new Button { Text = "Data Source...", Left = 100, Top = 170, Width = 110 };
+            btnHelp.Location = new System.Drawing.Point(12, 170);
+            pctLogo.Visible = false;
             btnOK = new Button { Text = "OK", Left = 250, Top = 170, Width = 75, DialogResult = DialogResult.OK };
             btnCancel = new Button { Text = "Cancel", Left = 333, Top = 170, Width = 75, DialogResult = DialogResult.Cancel };
             btnDataSource.Click += btnDataSource_Click;

@@ -12,8 +12,6 @@ namespace ESRI.ArcGIS.Carto
 {
     public enum esriBasicOverposterWeight { esriNoWeight = 0, esriLowWeight = 1, esriMediumWeight = 2, esriHighWeight = 3 }
 
-    public partial interface IElementCollection { int Count { get; } }
-
     public partial interface IAnnotateLayerProperties
     {
         IFeatureLayer FeatureLayer { get; set; }

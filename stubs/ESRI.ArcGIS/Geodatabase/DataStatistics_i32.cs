@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Geodatabase): data statistics' unique values of a field over a
-// cursor, called by part 026 (Hazus risk assessment). Written from the callers, not the real library.
+// cursor, called by parts 017 (Scene) and 026 (Hazus risk assessment). Written from the callers, not the real library.
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -27,34 +27,5 @@ namespace ESRI.ArcGIS.Geodatabase
         public string BrowseName { get; set; }
     }
 
-    /// <summary>The distinct values of a field over a cursor's rows, in the order they come.</summary>
-    public partial interface IDataStatistics
-    {
-        ICursor Cursor { set; }
-        string Field { get; set; }
-        IEnumerator UniqueValues { get; }
-    }
-
-    public partial class DataStatisticsClass : IDataStatistics
-    {
-        private ICursor _cursor;
-        public ICursor Cursor { set { _cursor = value; } }
-        public string Field { get; set; }
-
-        public IEnumerator UniqueValues
-        {
-            get
-            {
-                List<object> values = new List<object>();
-                int index = _cursor.FindField(Field);
-                for (IRow row = _cursor.NextRow(); row != null; row = _cursor.NextRow())
-                {
-                    object v = row.get_Value(index);
-                    if (!values.Contains(v)) values.Add(v);
-                }
-                return values.GetEnumerator();
-            }
-        }
-    }
     public partial class DataStatistics : DataStatisticsClass { }
 }

@@ -110,7 +110,7 @@ namespace RenmeLix.Analysis
 		public string GetReportText()
 		{
 			string sTemplate;
-			Stream stream = _TemplateFile == null ? null : CVResourceLoader.GetStream(_TemplateFile);
+			Stream stream = _Template != null ? _Template : _TemplateFile == null ? null : CVResourceLoader.GetStream(_TemplateFile);
 			if (stream == null)
 				throw new AnalysisException("The report template " + _TemplateFile + " is missing.", ecv_ErrorLevel.Critical);
 			using (StreamReader reader = new StreamReader(stream))
@@ -139,6 +139,17 @@ namespace RenmeLix.Analysis
 			string sFile = Path.Combine(_ReportPath, _ReportName);
 			File.WriteAllText(sFile, GetReportText(), Encoding.UTF8);
 			return sFile;
+		}
+
+		private Stream _Template;
+
+		/// <summary>
+		/// A template given as a stream (a part's own resource), read in place of TemplateFile.
+		/// </summary>
+		public Stream Template
+		{
+			get { return _Template; }
+			set { _Template = value; }
 		}
 	}
 

@@ -7,9 +7,12 @@ using ESRI.ArcGIS.Geodatabase;
 
 using RenmeLix.BasicUI;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
+using RenmeLix.AnalysisUI;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 	/// <summary>
 	/// Dialog for editing assumption values and component descriptions. Edits go to clones of the
 	/// settings, so the live configuration only changes when OK is pressed with the temporary

@@ -390,6 +390,14 @@ namespace RenmeLix.CommonImpacts
         }
 
         #endregion
+        #region Abstract Methods
+        // The component settings are kept in their two lists, not as keyed properties, so the
+        // keyed-property members have nothing to offer.
+        public override object[] GetValidValues(string propertyKey) { return null; }
+        public override Type GetValidType(string propertyKey) { return typeof(string); }
+        public override string GetPropertyLabel(string propertyKey) { return propertyKey; }
+        public override string GetDefaultValue(string propertyKey) { return ""; }
+        #endregion
     }
     #endregion
 }

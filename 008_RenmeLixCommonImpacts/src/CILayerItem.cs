@@ -121,11 +121,11 @@ namespace RenmeLix.CommonImpacts
                 {
                     // Buildings are polygons: buffering line or polygon layers is marked invalid,
                     // while point layers and others stay fully valid.
-                    case (ecv_GeometryType.ecv_Polygon):
+                    case (ecv_GeometryType.Polygon):
                         switch (ItemLayer.GeometryType)
                         {
-                            case (ecv_GeometryType.ecv_Polyline):
-                            case (ecv_GeometryType.ecv_Polygon):
+                            case (ecv_GeometryType.Polyline):
+                            case (ecv_GeometryType.Polygon):
                                 _bBufferIsValid = false;
                                 break;
                             default:
@@ -135,14 +135,14 @@ namespace RenmeLix.CommonImpacts
                     // Buildings are lines: line-on-line is invalid as geometry and is also
                     // unchecked, so it drops out of analysis. A polygon layer is still analysable
                     // but not bufferable.
-                    case (ecv_GeometryType.ecv_Polyline):
+                    case (ecv_GeometryType.Polyline):
                         switch (ItemLayer.GeometryType)
                         {
-                            case (ecv_GeometryType.ecv_Polyline):
+                            case (ecv_GeometryType.Polyline):
                                 _bGeometryIsValid = false;
                                 _bChecked = false;
                                 break;
-                            case (ecv_GeometryType.ecv_Polygon):
+                            case (ecv_GeometryType.Polygon):
                                 // not valid combination
                                 _bBufferIsValid = false;
                                 break;

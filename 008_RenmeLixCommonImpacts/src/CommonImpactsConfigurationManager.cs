@@ -4,6 +4,8 @@ using System.Runtime.InteropServices;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
     using System;
     using System.Windows.Forms;
     using System.Xml.Serialization;

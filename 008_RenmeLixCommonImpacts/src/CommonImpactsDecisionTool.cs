@@ -513,7 +513,7 @@ namespace RenmeLix.CommonImpacts
 		/// <summary>
 		/// Always reports NotCancelled, whatever _Status holds.
 		/// </summary>
-		public ecv_DecisionToolStatus Status { get { return ecv_DecisionToolStatus.ecv_DecisionToolNotCancelled; } }
+		public ecv_DecisionToolStatus Status { get { return ecv_DecisionToolStatus.Enabled; } }
 		#endregion Processing
 		#endregion ICVDecisionTool Members
 
@@ -796,7 +796,7 @@ namespace RenmeLix.CommonImpacts
 				{
 					// Sync with Analysis by sending this message because Analysis
 					// is connected to 'COMMONIMPACTS' report (the server version).
-					_Analysis.Reports.NewReport( Report_ReportName, ecv_ReportType.ecv_ReportTypeCommonImpacts );
+					_Analysis.Reports.NewReport( Report_ReportName, ecv_ReportType.CommonImpactsResults );
 				}
 			}
 			catch(Exception)

@@ -13,6 +13,10 @@ using RenmeLix.AnalysisUI;
 
 namespace RenmeLix.CommonImpacts
 {
+    using CVMath = RenmeLix.Utility.CVMath;
+    using MessageBox = RenmeLix.BasicUI.MessageBox;
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 	public class CommonImpactsReport : CVReport
 	{
 		private CommonImpactsDecisionTool _CommonImpactsTool = null;
@@ -26,7 +30,7 @@ namespace RenmeLix.CommonImpacts
 		public CommonImpactsReport(ICVAnalysis analysis, CommonImpactsDecisionTool CITool): this(analysis, CITool, "Common Impacts Report")
 		{}
 		
-		public CommonImpactsReport(ICVAnalysis analysis, CommonImpactsDecisionTool CITool, string name) : base(analysis, name, ecv_ReportType.HTML)
+		public CommonImpactsReport(ICVAnalysis analysis, CommonImpactsDecisionTool CITool, string name) : base(analysis, name, ecv_ReportType.CommonImpactsResults)
 		{
 			_CommonImpactsTool = CITool;
 		}
@@ -734,7 +738,7 @@ namespace RenmeLix.CommonImpacts
 						break;
 				}
                 if(_Analysis.Scenarios.Count > 1)
-					chartControl.ChartMode = ecv_ChartMode.Scenarios;
+					chartControl.ChartMode = ecv_ChartMode.AllByItem;
 				else
 				{
 					foreach(ICVScenario scenario in chart.Analysis.Scenarios)
@@ -742,7 +746,7 @@ namespace RenmeLix.CommonImpacts
 						chartControl.Scenario = scenario;
 						break;
 					}
-					chartControl.ChartMode = ecv_ChartMode.Single;
+					chartControl.ChartMode = ecv_ChartMode.Scenario;
 				}
 				switch (sRepName)
 				{
@@ -1488,7 +1492,7 @@ namespace RenmeLix.CommonImpacts
 			{
 				ICVAssumption temp = (ICVAssumption)Element;
 
-				if (temp.Range.Type == ecv_RangeType.Number)
+				if (temp.Range.Type == ecv_RangeType.Continuous)
 				{
 					dblTemp = temp.GetValue(Scenario).AsNumber();
 					dblTemp = CVMath.Round(dblTemp, temp.Decimals);

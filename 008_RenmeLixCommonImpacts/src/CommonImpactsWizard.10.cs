@@ -14,6 +14,8 @@ using ESRI.ArcGIS.Geodatabase;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
   public partial class CommonImpactsWizard : System.Windows.Forms.Form
   {
     private void SetRequiredElements()
@@ -207,7 +209,7 @@ namespace RenmeLix.CommonImpacts
         foreach(ICVAlert alert in this.Analysis.Alerts)
           if (alert.LinkType == ElemType && alert.LinkElement.Name == sElemName)
           {
-            if ((ElemType == ecv_ComponentType.ecv_CT_Layer) && (sLayerName != ""))
+            if ((ElemType == ecv_ComponentType.Layer) && (sLayerName != ""))
               sElemName = sLayerName + ":" + sElemName;
             _htCIAlerts[sElemName] = alert;
             break;
@@ -426,7 +428,7 @@ namespace RenmeLix.CommonImpacts
         ErrCollector = this._Analysis.FormulaEngine.CreateErrorCollector();
         oFormula = oParser.Parse(sFormulaString);
 
-        if (Type == ecv_ComponentType.ecv_CT_Layer)
+        if (Type == ecv_ComponentType.Layer)
           oFormula.SetLocalVariable("__layer", HostLayer);
 
         oFormula.Verify(ErrCollector);
@@ -468,9 +470,9 @@ namespace RenmeLix.CommonImpacts
       }
       catch (Exception exc)
       {
-        if (Type == ecv_ComponentType.ecv_CT_Indicator)
+        if (Type == ecv_ComponentType.Indicator)
           sComponentType = "indicator";
-        else if (Type == ecv_ComponentType.ecv_CT_Layer)
+        else if (Type == ecv_ComponentType.Layer)
           sComponentType = HostLayer.Name + " layer attribute";
 
         CVError.ShowError(this,

@@ -13,6 +13,8 @@ using System.Timers;
 using MessageBox = RenmeLix.BasicUI.MessageBox;
 
 namespace RenmeLix.CommonImpacts {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 	public partial class CommonImpactsWizard : System.Windows.Forms.Form {
 		/// <summary>
 		/// Runs once to localize every wizard page and fill the unit combos. Any exception stops

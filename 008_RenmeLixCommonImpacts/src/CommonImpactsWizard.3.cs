@@ -17,6 +17,8 @@ using System.Diagnostics;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 	public partial class CommonImpactsWizard : System.Windows.Forms.Form
 	{
 		#region Wizard Events

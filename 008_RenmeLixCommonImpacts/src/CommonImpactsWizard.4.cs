@@ -17,6 +17,8 @@ using RenmeLix.Utility;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 	public partial class CommonImpactsWizard : System.Windows.Forms.Form
 	{
 		#region Event Handlers - Wizard Navigation
@@ -455,17 +457,17 @@ namespace RenmeLix.CommonImpacts
 						{
 							switch (oItem.ItemLayer.GeometryType)
 							{
-								case ecv_GeometryType.POINT: 
+								case ecv_GeometryType.Point: 
 									_htSLandTypes[_sPOINT] = true;
 									_htSLand_Point.Add(oItem.ItemName, oItem);
 									_htLyrs_SLand.Add(oItem.ItemName, oItem);
 									break;
-								case ecv_GeometryType.ARC: 
+								case ecv_GeometryType.Polyline: 
 									_htSLandTypes[_sLINE] = true;
 									_htSLand_Line.Add(oItem.ItemName, oItem);
 									_htLyrs_SLand.Add(oItem.ItemName, oItem);
 									break;
-								case ecv_GeometryType.POLYGON: 
+								case ecv_GeometryType.Polygon: 
 									_htSLandTypes[_sPOLY] = true;
 									_htSLand_Poly.Add(oItem.ItemName, oItem);
 									_htLyrs_SLand.Add(oItem.ItemName, oItem);
@@ -482,16 +484,16 @@ namespace RenmeLix.CommonImpacts
 						lyrAnalysis = (ICVLayer)((ObjectComboItem)cboBldgsLayer.SelectedItem).Object;				
 					switch (lyrAnalysis.GeometryType)
 					{
-						case ecv_GeometryType.POINT: 
+						case ecv_GeometryType.Point: 
 							AddSummaryRow(_sCHART_SLAND_BLDGPROX,lstvwChartsOut);
 							break;
-						case ecv_GeometryType.ARC: 
+						case ecv_GeometryType.Polyline: 
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]))
 								AddSummaryRow(_sCHART_SLAND_SITES,lstvwChartsOut); 
 							if (Convert.ToBoolean(_htSLandTypes[_sPOLY]))
 								AddSummaryRow(_sCHART_SLAND_DEVPROX,lstvwChartsOut);
 							break;
-						case ecv_GeometryType.POLYGON: 
+						case ecv_GeometryType.Polygon: 
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]))
 								AddSummaryRow(_sCHART_SLAND_SITES,lstvwChartsOut); 
 							if (Convert.ToBoolean(_htSLandTypes[_sLINE]))
@@ -718,13 +720,13 @@ namespace RenmeLix.CommonImpacts
 					{
 						switch (layerCVLayer.GeometryType)
 						{
-							case ecv_GeometryType.POINT:
+							case ecv_GeometryType.Point:
 								alLayers.Add(layerCVLayer);
 								break;
-							case ecv_GeometryType.POLYGON:
+							case ecv_GeometryType.Polygon:
 								alLayers.Add(layerCVLayer);
 								break;
-							case ecv_GeometryType.ARC:
+							case ecv_GeometryType.Polyline:
 								alLayers.Add(layerCVLayer);
 								break;
 						}
@@ -783,9 +785,9 @@ namespace RenmeLix.CommonImpacts
 					{
 						switch(layerCVLayer.GeometryType)
 						{
-							case ecv_GeometryType.POINT:
-							case ecv_GeometryType.POLYGON:
-							case ecv_GeometryType.ARC:
+							case ecv_GeometryType.Point:
+							case ecv_GeometryType.Polygon:
+							case ecv_GeometryType.Polyline:
 								_colLyrs_POI.Add(new CILayerItem(layerCVLayer.Name, layerCVLayer, BuildingsLayer, _Parser, _Errors));
 								_colLyrs_SLand.Add(new CILayerItem(layerCVLayer.Name, layerCVLayer, BuildingsLayer, _Parser, _Errors));
 								break;

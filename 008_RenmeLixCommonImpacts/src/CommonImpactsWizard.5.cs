@@ -142,7 +142,7 @@ namespace RenmeLix.CommonImpacts
 
 						foreach (ICVChartItem CIChartItem in CIChart.Items)
 						{
-							if (CIChartItem.Element.ComponentType == ecv_ComponentType.ecv_ComponentTypeIndicator &&
+							if (CIChartItem.Element.ComponentType == ecv_ComponentType.Indicator &&
 								((ICVIndicator)CIChartItem.Element).Name == sIndicName) 
 							{
 								//keep the user modified item color if form defaults are not specified
@@ -182,8 +182,8 @@ namespace RenmeLix.CommonImpacts
 						Analysis.Charts.Remove(sChartName);
 					}
 
-					CIChart = Analysis.Charts.NewChart(sElemName, sChartSubtitle, ecv_ChartType.ecv_ChartTypeBar);
-                    ECVColorScheme CIColorScheme = GUIHelper.GetColorScheme(CIChart);
+					CIChart = Analysis.Charts.NewChart(sElemName, sChartSubtitle, ecv_ChartType.Bar);
+                    CVColorScheme CIColorScheme = GUIHelper.GetColorScheme(CIChart);
                     // The color is taken at index Items.Count of the scheme, which on a new chart
                     // is the first color.
                     itemColor = CIColorScheme.GetColor(CIChart.Items.Count);
@@ -202,14 +202,14 @@ namespace RenmeLix.CommonImpacts
 						ICVContinuousRange CICRange = null;
 
 						// Each discrete alert choice becomes its own red threshold line.
-						if (CIRange.Type == ecv_RangeType.ecv_RangeTypeDiscrete)
+						if (CIRange.Type == ecv_RangeType.ChoiceNumber)
 						{
 							foreach (int iChoice in ((ICVDiscreteRange)CIRange).Choices)
 							{
 								CIChart.NewLine(CIAlert, CIAlert.Name, System.Drawing.Color.Red, (double)iChoice);
 							}
 						}
-						else if (CIRange.Type == ecv_RangeType.ecv_RangeTypeContinuous)
+						else if (CIRange.Type == ecv_RangeType.Continuous)
 						{
 							CICRange = (ICVContinuousRange)CIRange;					
 							if (CICRange.MinActive)
@@ -285,7 +285,7 @@ namespace RenmeLix.CommonImpacts
 
 				// The formula is verified before the indicator is fetched or created, so a failing
 				// formula leaves no new indicator behind.
-				VerifyFormula(sElemFormulaString, sElemName, ecv_ComponentType.ecv_ComponentTypeIndicator);
+				VerifyFormula(sElemFormulaString, sElemName, ecv_ComponentType.Indicator);
 
 				sIndicatorCategory = CIResourceLoader.LoadString("str_CommonImpactsCategory");
 				sIndicatorDesc = _compConfig.GetDescription(sElemLookup);
@@ -317,7 +317,7 @@ namespace RenmeLix.CommonImpacts
 				CILayerItem layerItem = null;
 				ICVAttribute CIAttribute = null;
 
-				ecv_FieldType elemType = ecv_FieldType.ecv_FieldTypeDouble;
+				ecv_FieldType elemType = ecv_FieldType.Double;
 
 				int iRoundFlag = 0;
 
@@ -329,7 +329,7 @@ namespace RenmeLix.CommonImpacts
                 string sNewIndicLookupString = null;
                 string sDUAttrName = null;
 
-				elemType = ecv_FieldType.ecv_FieldTypeDouble;
+				elemType = ecv_FieldType.Double;
 				sCategory = CIResourceLoader.LoadString("str_CommonImpactsCategory");
 				sFinalFormula = "";
 				sDUAttrName = CIResourceLoader.LoadString("str_commonimpact_RESDWELLINGUNITS");
@@ -371,7 +371,7 @@ namespace RenmeLix.CommonImpacts
 					sTimesFormula = GetFormulaString(sAttributeLookup, layerItem, sElemConversion);
 					// The formula is verified before the layer comment is appended, so only the
 					// bare formula is checked.
-					VerifyFormula(sTimesFormula, sAttributeName, ecv_ComponentType.ecv_ComponentTypeAttribute, lyrImpact);
+					VerifyFormula(sTimesFormula, sAttributeName, ecv_ComponentType.Attribute, lyrImpact);
 
 					sFormulaComment = GetFormulaComment(lyrImpact.Name);
 					sTimesFormula = sTimesFormula + sFormulaComment;
@@ -421,7 +421,7 @@ namespace RenmeLix.CommonImpacts
 				bool bCategory;
 				CILayerItem layerItem = null;
 				ICVAttribute CIAttribute = null;
-				ecv_FieldType elemType = ecv_FieldType.ecv_FieldTypeDouble;							
+				ecv_FieldType elemType = ecv_FieldType.Double;							
 				ICVUnit CIUnit = null;
 
 				string sCategory = null;
@@ -431,7 +431,7 @@ namespace RenmeLix.CommonImpacts
 				string sFinalFormula = null;
 				string sFormulaComment = null;
 
-				elemType = ecv_FieldType.ecv_FieldTypeDouble;
+				elemType = ecv_FieldType.Double;
 				sCategory = CIResourceLoader.LoadString("str_CommonImpactsCategory");
 				sPlusFormula = "";
 
@@ -473,7 +473,7 @@ namespace RenmeLix.CommonImpacts
                         sAttributeLookup = "str_attribute_BUILDINGIMPACTS";
                     }
 					sFormulaComment = GetFormulaString(sAttributeLookup, layerItem,  sTimesFormula, "0", bCategory);
-					VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.ecv_ComponentTypeAttribute, lyrImpact);
+					VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.Attribute, lyrImpact);
 
 					sTimesFormula = GetFormulaComment(lyrImpact.Name);
 					sFormulaComment = sFormulaComment + sTimesFormula;
@@ -522,7 +522,7 @@ namespace RenmeLix.CommonImpacts
                 bool bCategory = false;
                 CILayerItem layerItem = null;
                 ICVAttribute CIAttribute = null;
-                ecv_FieldType elemType = ecv_FieldType.ecv_FieldTypeDouble;
+                ecv_FieldType elemType = ecv_FieldType.Double;
                 ICVUnit CIUnit = null;
 
                 string sCategory = null;
@@ -532,7 +532,7 @@ namespace RenmeLix.CommonImpacts
                 string sFinalFormula = null;
                 string sFormulaComment = null;
 
-                elemType = ecv_FieldType.ecv_FieldTypeDouble;
+                elemType = ecv_FieldType.Double;
                 sCategory = CIResourceLoader.LoadString("str_CommonImpactsCategory");
 
 
@@ -569,7 +569,7 @@ namespace RenmeLix.CommonImpacts
                         bCategory = true;
                     }
                     sFormulaComment = GetFormulaString(sAttributeLookup, layerItem, sTimesFormula, "0", bCategory);
-                    VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.ecv_ComponentTypeAttribute, lyrImpact);
+                    VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.Attribute, lyrImpact);
 
                     sTimesFormula = GetFormulaComment(lyrImpact.Name);
                     sFormulaComment = sFormulaComment + sTimesFormula;
@@ -617,7 +617,7 @@ namespace RenmeLix.CommonImpacts
 				ICVAttribute layerImpActAttribute = null;
 				ICVAttribute siteImpActAttribute = null;
 
-				ecv_FieldType elemType = ecv_FieldType.ecv_FieldTypeDouble;
+				ecv_FieldType elemType = ecv_FieldType.Double;
 				ICVUnit CIUnit = null;
 
 				string sCategory = null;
@@ -629,7 +629,7 @@ namespace RenmeLix.CommonImpacts
 				string sLayerComment = null;
 				string sIndicLookup;
 
-				elemType = ecv_FieldType.ecv_FieldTypeDouble;
+				elemType = ecv_FieldType.Double;
 				sCategory = CIResourceLoader.LoadString("str_CommonImpactsCategory");
 
 				foreach (string sKey in htCurrent.Keys)
@@ -653,7 +653,7 @@ namespace RenmeLix.CommonImpacts
 					layerImpActAttribute = GetAttributeReference(sAttributeName, lyrImpact.Name, elemType);
 					layerImpActAttribute.Description = _compConfig.GetDescription(sAttributeLookup);
 					sFormulaComment = GetFormulaString(sAttributeLookup, layerItem, sTimesFormula);
-					VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.ecv_ComponentTypeAttribute, lyrImpact);
+					VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.Attribute, lyrImpact);
 
 					sLayerComment = GetFormulaComment(lyrImpact.Name);
 					sFormulaComment = sFormulaComment + sLayerComment;
@@ -674,7 +674,7 @@ namespace RenmeLix.CommonImpacts
 						siteImpActAttribute = GetAttributeReference(sAttributeName, lyrImpact.Name, elemType);
 						siteImpActAttribute.Description = _compConfig.GetDescription("str_attribute_IMPACTSLAND");
 						sFormulaComment = GetFormulaString("str_attribute_IMPACTSLAND", layerItem, sTimesFormula, layerImpActAttribute.Name);
-						VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.ecv_ComponentTypeAttribute, lyrImpact);
+						VerifyFormula(sFormulaComment, sAttributeName, ecv_ComponentType.Attribute, lyrImpact);
 
 						sLayerComment = GetFormulaComment(lyrImpact.Name);
 						sFormulaComment = sFormulaComment + sLayerComment;
@@ -727,7 +727,7 @@ namespace RenmeLix.CommonImpacts
 				bool bNew = false;
 				bool bElemFixedAssumption = false;
                 double dMinimum, dMaximum;
-				ecv_RangeType ElemRangeType = ecv_RangeType.ecv_RangeTypeContinuous;
+				ecv_RangeType ElemRangeType = ecv_RangeType.Continuous;
                 int iDecimalsCalculated = 0;
 				
 				AssumptionParams oValues = null;
@@ -811,7 +811,7 @@ namespace RenmeLix.CommonImpacts
 				}
 				
                 sElemDescription = _compConfig.GetDescription(sLookupName);
-                ElemRangeType = ecv_RangeType.ecv_RangeTypeContinuous;
+                ElemRangeType = ecv_RangeType.Continuous;
 				bElemFixedAssumption = false;
 
 				GenerateAssumption(sLookupName, oValues, ElemRangeType, bElemFixedAssumption, sCategory, sElemDescription);
@@ -836,7 +836,7 @@ namespace RenmeLix.CommonImpacts
                 bool bNew = false;
                 bool bElemFixedAssumption = false;
                 double dMinimum, dMaximum;
-                ecv_RangeType ElemRangeType = ecv_RangeType.ecv_RangeTypeContinuous;
+                ecv_RangeType ElemRangeType = ecv_RangeType.Continuous;
 
                 AssumptionParams oValues = null;
                 string sCategory = null;
@@ -872,7 +872,7 @@ namespace RenmeLix.CommonImpacts
                 }
 
                 sElemDescription = _compConfig.GetDescription(sLookupName);
-                ElemRangeType = ecv_RangeType.ecv_RangeTypeContinuous;
+                ElemRangeType = ecv_RangeType.Continuous;
                 bElemFixedAssumption = false;
 
                 GenerateAssumption(sLookupName, oValues, ElemRangeType, bElemFixedAssumption, sCategory, sElemDescription);

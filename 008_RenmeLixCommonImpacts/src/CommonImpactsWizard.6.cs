@@ -327,7 +327,7 @@ namespace RenmeLix.CommonImpacts
 			try
 			{				
 				bool bAssumptionIsDiscrete = false;
-				RenmeLix.Analysis.ecv_RangeType minimumRange = RenmeLix.Analysis.ecv_RangeType.ecvRange0_100;
+				RenmeLix.Analysis.ecv_RangeType minimumRange = RenmeLix.Analysis.ecv_RangeType.Continuous;
 				
                 string strCategory = null;
 				string strDescription = null;
@@ -339,7 +339,7 @@ namespace RenmeLix.CommonImpacts
 					strCategory = this.Analysis.Categories.NewCategory(strCategory);
 
 				strDescription = CIResourceLoader.LoadString("str_assumption_Description");
-				minimumRange = RenmeLix.Analysis.ecv_RangeType.ecvRange0_100;
+				minimumRange = RenmeLix.Analysis.ecv_RangeType.Continuous;
 				bAssumptionIsDiscrete = false;
 
 				foreach (CIAssumptionProperty prop in _compConfig.AssumptionProperties)
@@ -404,7 +404,7 @@ namespace RenmeLix.CommonImpacts
 					translateReqIndicators.Add(localizedName, commonimpactKey);
 				}
 				// Sorting by localized name decides the order in which the charts are created.
-				workingReqIndicators.Sort(new CommonImpactsWizard.StringComparer());
+				workingReqIndicators.Sort(new StringComparer());
 
 				foreach (string item in workingReqIndicators)
 				{
@@ -461,11 +461,11 @@ namespace RenmeLix.CommonImpacts
 					// charts. Any other type produces none.
 					switch (cbLayer.GeometryType)
 					{
-						case RenmeLix.Analysis.ecv_GeometryType.ecvLineType:
+						case RenmeLix.Analysis.ecv_GeometryType.Polyline:
 							bChartGenerated = GenerateChart(_sCHART_SLAND_BLDGPROX, "str_commonimpact_SLAND_BLDGPROX");
 							VerifyChartGenerated(bChartGenerated, "str_commonimpact_SLAND_BLDGPROX");
 							break;
-						case RenmeLix.Analysis.ecv_GeometryType.ecvPolygonType:
+						case RenmeLix.Analysis.ecv_GeometryType.Polygon:
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]) == true)
 							{
 								bChartGenerated = GenerateChart(_sCHART_SLAND_SITES, "str_commonimpact_SLAND_SITES");
@@ -477,7 +477,7 @@ namespace RenmeLix.CommonImpacts
 								VerifyChartGenerated(bChartGenerated, "str_commonimpact_SLAND_DEVPROX");
 							}
 							break;
-						case RenmeLix.Analysis.ecv_GeometryType.ecvMultiPointType:
+						case RenmeLix.Analysis.ecv_GeometryType.MultiPoint:
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]) == true)
 							{
 								bChartGenerated = GenerateChart(_sCHART_SLAND_SITES, "str_commonimpact_SLAND_SITES");

@@ -471,7 +471,7 @@ namespace RenmeLix.CommonImpacts
 
                 switch (lBldgs.GeometryType)
                 {
-                    case ecv_GeometryType.gtPoint:
+                    case ecv_GeometryType.Point:
                         sAttribute = "str_attribute_BUILDINGIMPACTS";
                         sIndName = CIResourceLoader.LoadString("str_commonimpact_SLAND_BLDGPROX");
                         sDescription = CIResourceLoader.CreateString("str_commonimpact_targetdesc", sIndName);
@@ -479,7 +479,7 @@ namespace RenmeLix.CommonImpacts
                         GenerateSumIndicator(sIndName, "str_commonimpact_SLAND_BLDGPROX", sTargetLayerUnits, lBldgs, sAttribute, sDescription, _htLyrs_SLand, iDefaultDecPlace);
                         break;
 
-                    case ecv_GeometryType.gtPolyLine:
+                    case ecv_GeometryType.Polyline:
 
                         if (Convert.ToBoolean(_htSLandTypes[_sPOINT]))
                         {
@@ -525,7 +525,7 @@ namespace RenmeLix.CommonImpacts
                         }
                         break;
 
-                    case ecv_GeometryType.gtPolygon:
+                    case ecv_GeometryType.Polygon:
 
                         if (Convert.ToBoolean(_htSLandTypes[_sPOINT]))
                         {
@@ -765,9 +765,9 @@ namespace RenmeLix.CommonImpacts
                 // Evaluation runs with rebuild-from-scratch so that every new element is computed
                 // fresh. The condition is then restored to full evaluation. If Update throws, the
                 // outer catch runs and the condition is not restored.
-                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecvRebuildFromScratch;
+                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced;
                 Analysis.Scheduler.Update(Analysis.Scheduler.ScheduleElements(_alCommonImpacts, Analysis.Scenarios));
-                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.ecvFullEvaluation;
+                Analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Automatic;
 
                 ProgressBar.HideProgressBar();
                 // A second progress bar run, with range 6, covers the post-processing phase.
@@ -809,10 +809,10 @@ namespace RenmeLix.CommonImpacts
                 {
                     _oProgressBar.Increment("...opening assumptions window");
                     WaitCursor.Show();
-                    if (!Analysis.Application.FormsManager.IsFormVisible(ecv_Form.ecvfAssumptions))
+                    if (!Analysis.Application.FormsManager.IsFormVisible(ecv_Form.AssumptionControl))
                     {
                         // Show the assumptions form
-                        Analysis.Application.FormsManager.ShowForm(ecv_Form.ecvfAssumptions);
+                        Analysis.Application.FormsManager.ShowForm(ecv_Form.AssumptionControl);
                     }
                     ProgressBar.ShowIfOpen();
                     WaitCursor.Show();
@@ -822,10 +822,10 @@ namespace RenmeLix.CommonImpacts
                 {
                     _oProgressBar.Increment("...opening charts window");
                     WaitCursor.Show();
-                    if (!Analysis.Application.FormsManager.IsFormVisible(ecv_Form.ecvfElements))
+                    if (!Analysis.Application.FormsManager.IsFormVisible(ecv_Form.ChartsGrid))
                     {
                         // Show the chart manager
-                        Analysis.Application.FormsManager.ShowForm(ecv_Form.ecvfElements);
+                        Analysis.Application.FormsManager.ShowForm(ecv_Form.ChartsGrid);
                     }
                     ProgressBar.ShowIfOpen();
                     WaitCursor.Show();
@@ -846,7 +846,7 @@ namespace RenmeLix.CommonImpacts
                     // entry is registered and nothing is opened.
                     if (sDocumentPath != "")
                     {
-                        Analysis.Reports.NewReport(_CommonImpactsTool.Report_ReportName, ecv_ReportType.ecvrtWorksheet);
+                        Analysis.Reports.NewReport(_CommonImpactsTool.Report_ReportName, ecv_ReportType.CommonImpactsResults);
                         if (_CommonImpactsTool.OpenReport)
                         {
                             Process.Start(sDocumentPath);

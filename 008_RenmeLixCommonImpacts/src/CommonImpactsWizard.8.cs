@@ -14,6 +14,7 @@ using RenmeLix.Utility;
 
 namespace RenmeLix.CommonImpacts
 {
+    using ProgressBar = RenmeLix.BasicUI.ProgressBar;
     /// <summary>
 	/// Wizard Common Impacts user interface controller.
 	/// </summary>
@@ -49,7 +50,7 @@ namespace RenmeLix.CommonImpacts
                             oProps = (ItemProps)pLinkChart.ChartItems[ColumnKey];
                             switch (oProps.Type)
                             {
-                                case ecv_ComponentType.ecvAssumption:
+                                case ecv_ComponentType.Assumption:
 
                                     // An element from the saved chart that no longer exists in the
                                     // analysis is dropped silently.
@@ -72,7 +73,7 @@ namespace RenmeLix.CommonImpacts
                                     }
                                     break;
 
-                                case ecv_ComponentType.ecvIndicator:
+                                case ecv_ComponentType.Indicator:
 
                                     if (this.Analysis.Indicators.Contains(oProps.Name))
                                     {
@@ -138,7 +139,7 @@ namespace RenmeLix.CommonImpacts
                         {
                             // An alert is stored before each removal so the report can list what
                             // was replaced.
-                            StoreAlert(sElementName, ecv_ComponentType.ecvAssumption);
+                            StoreAlert(sElementName, ecv_ComponentType.Assumption);
                             this.Analysis.Assumptions.Remove(sElementName);
                         }
                     }
@@ -177,57 +178,57 @@ namespace RenmeLix.CommonImpacts
                             // below may look for the previous layer's attribute.
                             switch (_CommonImpactsTool.BuildingAreaLayer.GeometryType)
                             {
-                                case ecv_GeometryType.ecvPoint:
+                                case ecv_GeometryType.Point:
                                     // Point building layers also carry a per-layer building
                                     // impacts attribute, which is removed before the overlap
                                     // attribute.
                                     sAttributeName = CIResourceLoader.CreateString("str_attribute_BUILDINGIMPACTS", SLName);
                                     if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                                     {
-                                        StoreAlert(sAttributeName, ecv_ComponentType.ecvAttribute, _CommonImpactsTool.BuildingAreaLayer.Name);
+                                        StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
                                         this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.DeleteAttribute(sAttributeName);
                                     }
 
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
-                                        case ecv_GeometryType.ecvPoint:
+                                        case ecv_GeometryType.Point:
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName);
 
                                             break;
                                     }
                                     break;
 
-                                case ecv_GeometryType.ecvLine:
+                                case ecv_GeometryType.Polyline:
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
-                                        case ecv_GeometryType.ecvPoint:
+                                        case ecv_GeometryType.Point:
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName);
 
                                             break;
 
-                                        case ecv_GeometryType.ecvPolygon:
+                                        case ecv_GeometryType.Polygon:
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_LENGTHDEV", SLName);
 
                                             break;
                                     }
                                     break;
 
-                                case ecv_GeometryType.ecvPolygon:
+                                case ecv_GeometryType.Polygon:
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
-                                        case ecv_GeometryType.ecvPoint:
+                                        case ecv_GeometryType.Point:
                                             //Sensitive Land has Point geometry
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName);
                                             
                                             break;
 
-                                        case ecv_GeometryType.ecvLine:
+                                        case ecv_GeometryType.Polyline:
                                             //Sensitive Land has Line geometry
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_LENGTHSLAND", SLName);
                                             
                                             break;
 
-                                        case ecv_GeometryType.ecvPolygon:
+                                        case ecv_GeometryType.Polygon:
                                             //Sensitive Land has Polygon geometry
                                             sAttributeName = CIResourceLoader.CreateString("str_attribute_OVERLAPAREA", SLName);
 
@@ -239,7 +240,7 @@ namespace RenmeLix.CommonImpacts
 
                             if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                             {
-                                StoreAlert(sAttributeName, ecv_ComponentType.ecvAttribute, _CommonImpactsTool.BuildingAreaLayer.Name);
+                                StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
                                 this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.DeleteAttribute(sAttributeName);
                             }
                         }
@@ -262,7 +263,7 @@ namespace RenmeLix.CommonImpacts
                         sAttributeName = CIResourceLoader.CreateString("str_attribute_PROXPOI", sPOIName);
                         if (this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.Contains(sAttributeName))
                         {
-                            StoreAlert(sAttributeName, ecv_ComponentType.ecvAttribute, _CommonImpactsTool.CommonImpactsLayer.Name);
+                            StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.CommonImpactsLayer.Name);
                             this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.DeleteAttribute(sAttributeName);
                         }
                     }
@@ -275,7 +276,7 @@ namespace RenmeLix.CommonImpacts
                     if (sIndName.Length > 50) sIndName = sIndName.Substring(0, 50);
                     if (this.Analysis.Indicators.Contains(sIndName))
                     {
-                        StoreAlert(sIndName, ecv_ComponentType.ecvIndicator);
+                        StoreAlert(sIndName, ecv_ComponentType.Indicator);
                         this.Analysis.Indicators.Remove(sIndName);
                     }
 
@@ -373,7 +374,7 @@ namespace RenmeLix.CommonImpacts
                     // this only costs a lookup.
                     if (System.Convert.ToBoolean(htTaxAssumptions[sTaxAssumption]) & this.Analysis.Assumptions.Contains(sElementName))
                     {
-                        StoreAlert(sElementName, ecv_ComponentType.ecvAssumption);
+                        StoreAlert(sElementName, ecv_ComponentType.Assumption);
                         this.Analysis.Assumptions.Remove(sElementName);
                     }
                 }
@@ -388,7 +389,7 @@ namespace RenmeLix.CommonImpacts
                 if (this.Analysis.Layers.Contains(_CommonImpactsTool.CommonImpactsLayer) && 
                     this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.Contains(sAttributeName))
                 {
-                    StoreAlert(sAttributeName, ecv_ComponentType.ecvAttribute, _CommonImpactsTool.CommonImpactsLayer.Name);
+                    StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.CommonImpactsLayer.Name);
                     this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.DeleteAttribute(sAttributeName);
                 }
                 //Remove Combined Commercial Taxes indicator
@@ -399,7 +400,7 @@ namespace RenmeLix.CommonImpacts
                     sAttributeName = CIResourceLoader.LoadString("str_attribute_COMFATAX");
                     if (this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.Contains(sAttributeName))
                     {
-                        StoreAlert(sAttributeName, ecv_ComponentType.ecvAttribute, _CommonImpactsTool.CommonImpactsLayer.Name);
+                        StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.CommonImpactsLayer.Name);
                         this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.DeleteAttribute(sAttributeName);
                     }
 

@@ -84,7 +84,7 @@ namespace RenmeLix.CommonImpacts
                     theAssumption.IsTied = false;
 
                     // RESTORE ALERT (INACTIVE OR ACTIVE)
-                    RestoreAlert(theAssumption.Name, ecv_ComponentType.ecv_COMPONENT_TYPE_ASSUMPTION, theAssumption);
+                    RestoreAlert(theAssumption.Name, ecv_ComponentType.Assumption, theAssumption);
                 }
 
                 return theAssumption;
@@ -127,7 +127,7 @@ namespace RenmeLix.CommonImpacts
                     theAttribute = this.Analysis.Layers[sLayerName].Attributes.NewAttribute(sTruncName, ElemFieldType);
 
                     // RESTORE ALERT (INACTIVE OR ACTIVE)
-                    RestoreAlert(sTruncName, ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE, theAttribute, sLayerName);
+                    RestoreAlert(sTruncName, ecv_ComponentType.Attribute, theAttribute, sLayerName);
                 }
 
                 return theAttribute;
@@ -184,7 +184,7 @@ namespace RenmeLix.CommonImpacts
                     theIndicator = this.Analysis.Indicators.NewIndicator(sTruncName, sElemCategory, sElemDescription);
 
                     // RESTORE ALERT (INACTIVE OR ACTIVE)
-                    RestoreAlert(sTruncName, ecv_ComponentType.ecv_COMPONENT_TYPE_INDICATOR, theIndicator);
+                    RestoreAlert(sTruncName, ecv_ComponentType.Indicator, theIndicator);
                 }
 
                 return theIndicator;
@@ -207,10 +207,10 @@ namespace RenmeLix.CommonImpacts
                 ArrayList aAttrList = new ArrayList();
                 foreach (ICVAttribute attr in fields)
                 {
-                    if (attr.DataType == ecv_FieldType.ecv_FIELD_TYPE_FLOAT ||
-                        attr.DataType == ecv_FieldType.ecv_FIELD_TYPE_DOUBLE ||
-                        attr.DataType == ecv_FieldType.ecv_FIELD_TYPE_LONG ||
-                        attr.DataType == ecv_FieldType.ecv_FIELD_TYPE_SHORT)
+                    if (attr.DataType == ecv_FieldType.Single ||
+                        attr.DataType == ecv_FieldType.Double ||
+                        attr.DataType == ecv_FieldType.Integer ||
+                        attr.DataType == ecv_FieldType.SmallInteger)
                     {
                         aAttrList.Add(attr);
                     }
@@ -287,12 +287,12 @@ namespace RenmeLix.CommonImpacts
 
             foreach (ICVAnalysisComponent theItem in items)
             {
-                if (theItem.ComponentType == ecv_ComponentType.ecv_COMPONENT_TYPE_LAYER)
+                if (theItem.ComponentType == ecv_ComponentType.Layer)
                 {
                     theLayer = (ICVLayer)theItem;
                     // This uses the non-short-circuit &, so SourceType is read even when IsValid
                     // is false.
-                    if (theLayer.IsValid & theLayer.SourceType == ecv_DatasetType.ecv_DATASET_FLAT_GIS_DATASET)
+                    if (theLayer.IsValid & theLayer.SourceType == ecv_DatasetType.FeatureClass)
                     {
                         cbo.Items.Add(new ObjectComboItem(theItem, theItem.Name));
                     }
@@ -429,7 +429,7 @@ namespace RenmeLix.CommonImpacts
                 {
                     // The alert must be captured before Remove, while the indicator it is linked
                     // to still exists.
-                    StoreAlert(sChartTitle, ecv_ComponentType.ecv_COMPONENT_TYPE_INDICATOR);
+                    StoreAlert(sChartTitle, ecv_ComponentType.Indicator);
                     this.Analysis.Indicators.Remove(sChartTitle);
                 }
 
@@ -456,9 +456,9 @@ namespace RenmeLix.CommonImpacts
                         case "SLAND_REACHES":
                             // Reaches are always removed for point or polygon layers. For line
                             // layers they are removed only when the line type is not selected.
-                            if (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POINT |
-                                theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POLY |
-                                (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_LINE & !System.Convert.ToBoolean(_htSLandTypes[_sLINE])))
+                            if (theBldgsLayer.GeometryType == ecv_GeometryType.Point |
+                                theBldgsLayer.GeometryType == ecv_GeometryType.Polygon |
+                                (theBldgsLayer.GeometryType == ecv_GeometryType.Polyline & !System.Convert.ToBoolean(_htSLandTypes[_sLINE])))
                             {
                                 bRemove = true;
                             }
@@ -466,9 +466,9 @@ namespace RenmeLix.CommonImpacts
                         case "SLAND_AREAS":
                             // Areas follow the same rule as reaches, except that a line layer
                             // depends on the polygon type flag.
-                            if (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POINT |
-                                theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POLY |
-                                (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_LINE & !System.Convert.ToBoolean(_htSLandTypes[_sPOLY])))
+                            if (theBldgsLayer.GeometryType == ecv_GeometryType.Point |
+                                theBldgsLayer.GeometryType == ecv_GeometryType.Polygon |
+                                (theBldgsLayer.GeometryType == ecv_GeometryType.Polyline & !System.Convert.ToBoolean(_htSLandTypes[_sPOLY])))
                             {
                                 bRemove = true;
                             }
@@ -476,16 +476,16 @@ namespace RenmeLix.CommonImpacts
                         case "SLAND_DEVPROX":
                             // Development proximity is kept only for polygon layers whose polygon
                             // type is selected.
-                            if (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POINT |
-                                theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_LINE |
-                                (theBldgsLayer.GeometryType == ecv_GeometryType.ecv_GEOMETRY_POLY & !System.Convert.ToBoolean(_htSLandTypes[_sPOLY])))
+                            if (theBldgsLayer.GeometryType == ecv_GeometryType.Point |
+                                theBldgsLayer.GeometryType == ecv_GeometryType.Polyline |
+                                (theBldgsLayer.GeometryType == ecv_GeometryType.Polygon & !System.Convert.ToBoolean(_htSLandTypes[_sPOLY])))
                             {
                                 bRemove = true;
                             }
                             break;
                         case "SLAND_BLDGPROX":
                             // Building proximity is kept only for point layers.
-                            if (theBldgsLayer.GeometryType != ecv_GeometryType.ecv_GEOMETRY_POINT)
+                            if (theBldgsLayer.GeometryType != ecv_GeometryType.Point)
                             {
                                 bRemove = true;
                             }
@@ -576,7 +576,7 @@ namespace RenmeLix.CommonImpacts
         private void RestoreAlert(string sElemName, ecv_ComponentType ElemType, ICVElement theLinkElement, string sLayerName)
         {
             // add layer name to attribute name
-            if (ElemType == ecv_ComponentType.ecv_COMPONENT_TYPE_ATTRIBUTE & sLayerName != "")
+            if (ElemType == ecv_ComponentType.Attribute & sLayerName != "")
             {
                 // Attribute alerts are keyed as "layer:attribute", because the same attribute name
                 // can exist on several layers.

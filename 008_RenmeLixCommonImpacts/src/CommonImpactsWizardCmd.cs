@@ -87,9 +87,9 @@ namespace RenmeLix.CommonImpacts
                     // Looks up the Common Impacts decision tool by its fixed GUID; a null result
                     // is treated the same as an unavailable tool.
                     ICVDecisionTool tool = analysis.Tools[new Guid("16B6F87A-C314-4fc1-9825-043084905F67")];
-                    if (tool == null || tool.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_Unavailable)
+                    if (tool == null || tool.Status == ecv_DecisionToolStatus.Disabled)
                         _sMessage = "Common Impacts Tool is unavailable.";
-                    else if (tool.Status == ecv_DecisionToolStatus.ecv_DecisionToolStatus_TrialExpired)
+                    else if (tool.Status == ecv_DecisionToolStatus.InvalidLicense)
                         _sMessage = "Common Impacts tool is unavailable - license required.";
                     else if (analysis.EditingAnalysisWorkspace)
                         _sMessage = "Common Impacts tool is unavailable - please end your editing session before using the Common Impacts Wizard.";

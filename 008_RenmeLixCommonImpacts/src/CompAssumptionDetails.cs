@@ -8,6 +8,8 @@ using RenmeLix.BasicUI;
 
 namespace RenmeLix.CommonImpacts
 {
+    using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+    using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
   /// <summary>
   /// Dialog for editing the properties and source references of an assumption.
   /// </summary>

@@ -105,10 +105,10 @@ namespace RenmeLix.CustomImpacts {
 				ecv_GeometryType eBuildingsType = ((ICVAnalysisComponent)ItemLayer).Analysis.Layers[value].GeometryType;
 
 				// Buildings lines
-				if( eBuildingsType == ecv_GeometryType.ecvLine )
+				if( eBuildingsType == ecv_GeometryType.Polyline )
 				{
 					// Impact lines - geometry is invalid
-					if( ItemLayer.GeometryType == ecv_GeometryType.ecvLine )
+					if( ItemLayer.GeometryType == ecv_GeometryType.Polyline )
 					{
 						// Line against line cannot be measured, so the item is also unchecked and
 						// is dropped from the selection.
@@ -116,18 +116,18 @@ namespace RenmeLix.CustomImpacts {
 						_bChecked = false;
 					}
 					// Impact areas - buffering is not available
-					else if( ItemLayer.GeometryType == ecv_GeometryType.ecvPolygon )
+					else if( ItemLayer.GeometryType == ecv_GeometryType.Polygon )
 					{
 						_bBufferIsValid = false;
 					}
 				}
 
 				// Buildings polygons
-				else if( eBuildingsType == ecv_GeometryType.ecvPolygon )
+				else if( eBuildingsType == ecv_GeometryType.Polygon )
 				{
 					// Impact lines and areas - buffering is not available
-					if( ItemLayer.GeometryType == ecv_GeometryType.ecvLine ||
-						ItemLayer.GeometryType == ecv_GeometryType.ecvPolygon )
+					if( ItemLayer.GeometryType == ecv_GeometryType.Polyline ||
+						ItemLayer.GeometryType == ecv_GeometryType.Polygon )
 					{
 						_bBufferIsValid = false;
 					}

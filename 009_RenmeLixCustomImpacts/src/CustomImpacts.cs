@@ -330,7 +330,7 @@ namespace RenmeLix.CustomImpacts
 		public RenmeLix.Analysis.ecv_DecisionToolStatus Status
 		{
 			// Always reports OK regardless of whether Start has been called.
-			get {return ecv_DecisionToolStatus.ecv_DecisionToolStatus_OK;}
+			get {return ecv_DecisionToolStatus.Enabled;}
 		}
 
 	

@@ -897,7 +897,7 @@ namespace RenmeLix.CustomImpacts
             // 
             this.cboPOI_Units.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
             this.cboPOI_Units.Items.AddRange(new object[] {
-            this._sDEFAULTUNITS,
+            CustomImpactsWizard._sDEFAULTUNITS,
             "kilometers",
             "meters",
             "miles",

@@ -137,14 +137,6 @@ namespace RenmeLix.CustomImpacts
             return table;
         }
 
-        ICVAnalysis Analysis
-        {
-            get
-            {
-                return _Analysis;
-            }
-        }
-
         internal string BuildingsLayer
         {
             get
@@ -580,11 +572,11 @@ namespace RenmeLix.CustomImpacts
                     // String fields, and any field when the distribution option is chosen, are
                     // read with a full cursor scan. Numeric fields on non-feature-class sources
                     // use the capped unique-value lookup instead.
-                    if (_Attribute.DataType == ecv_FieldType.ecv_STRING || classifyDistributionRadioBtn.Checked == true)
+                    if (_Attribute.DataType == ecv_FieldType.String || classifyDistributionRadioBtn.Checked == true)
                     {
                         cursor = RenmeLix.Analysis.ArcHelper.QueryDataset(_Attribute.Layer.GetArcLayer(), "", _Attribute.FieldName, true);
                     }
-                    else if (Analysis.GdbEngine.LocalDatasetType(_Attribute.Layer.GetArcLayer()) != ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass)
+                    else if (_Attribute.Layer.SourceType != ecv_DatasetType.FeatureClass)
                     {
                         // Asking for up to 20 and then up to 21 unique values shows whether the
                         // field has more than 20. Only a count of exactly 21 sets over20values
@@ -598,7 +590,7 @@ namespace RenmeLix.CustomImpacts
                     }
                     // _NumericAttr is only ever cleared here and is never set back to true in this
                     // method.
-                    if (_Attribute.DataType == ecv_FieldType.ecv_STRING)
+                    if (_Attribute.DataType == ecv_FieldType.String)
                     {
                         _NumericAttr = false;
                     }

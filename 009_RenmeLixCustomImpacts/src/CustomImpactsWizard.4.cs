@@ -338,13 +338,13 @@ namespace RenmeLix.CustomImpacts
 					{
 						switch(_layer.GeometryType)
 						{
-							case ecv_GeometryType.ecv_GeometryTypePoint:
+							case ecv_GeometryType.Point:
 								_alDynamicLayers.Add(_layer);
 								break;
-							case ecv_GeometryType.ecv_GeometryTypeArea:
+							case ecv_GeometryType.Polygon:
 								_alDynamicLayers.Add(_layer);
 								break;
-							case ecv_GeometryType.ecv_GeometryTypeLine:
+							case ecv_GeometryType.Polyline:
 								_alDynamicLayers.Add(_layer);
 								break;
 							default:
@@ -359,14 +359,14 @@ namespace RenmeLix.CustomImpacts
 					// && binds tighter than ||, so each half checks validity on its own. Area and
 					// line layers go into both lists; point and multipoint layers go only into
 					// _alLayers.
-					if(layer.IsValid && layer.GeometryType == ecv_GeometryType.ecv_GeometryTypeArea ||
-						layer.IsValid && layer.GeometryType == ecv_GeometryType.ecv_GeometryTypeLine)
+					if(layer.IsValid && layer.GeometryType == ecv_GeometryType.Polygon ||
+						layer.IsValid && layer.GeometryType == ecv_GeometryType.Polyline)
 					{
 						_alPolyLayers.Add(layer);
 						_alLayers.Add(layer);
 					}
-					else if(layer.IsValid && layer.GeometryType == ecv_GeometryType.ecv_GeometryTypePoint ||
-						layer.IsValid && layer.GeometryType == ecv_GeometryType.ecv_GeometryTypeMultipoint)
+					else if(layer.IsValid && layer.GeometryType == ecv_GeometryType.Point ||
+						layer.IsValid && layer.GeometryType == ecv_GeometryType.MultiPoint)
 					{
 						_alLayers.Add(layer);
 					}
@@ -468,7 +468,7 @@ namespace RenmeLix.CustomImpacts
 		#region assumption_generation
 
 		private void GenerateAssumption(string sLookupName, 
-			CustomImpactsWizard.AssumptionParams oValues, 
+			AssumptionParams oValues, 
 			RenmeLix.Analysis.ecv_RangeType ElemRangeType, 
 			bool bElemFixedAssumption, 
 			string sCategory, 
@@ -556,9 +556,9 @@ namespace RenmeLix.CustomImpacts
 				//Create new Chart
 
 				if(!classifyAndCount)
-					_oChart = this.Analysis.Charts.NewChart(newName, newTitle, RenmeLix.Analysis.ecv_ChartType.ecv_ChartTypeBar);
+					_oChart = this.Analysis.Charts.NewChart(newName, newTitle, RenmeLix.Analysis.ecv_ChartType.Bar);
 				else
-					_oChart = this.Analysis.Charts.NewChart(newName, newTitle, RenmeLix.Analysis.ecv_ChartType.ecv_ChartTypeUnivariateHistogram);
+					_oChart = this.Analysis.Charts.NewChart(newName, newTitle, RenmeLix.Analysis.ecv_ChartType.Column);
 				
 				// The colour is picked by the current item count, so each added item gets the next
 				// colour of the scheme.
@@ -641,7 +641,7 @@ namespace RenmeLix.CustomImpacts
 				string sElemCategory = null;
 				string sElemDescription = null;
 
-				VerifyFormula(sElemFormulaString, sElemName, RenmeLix.Analysis.ecv_ComponentType.ecv_ComponentTypeIndicator);
+				VerifyFormula(sElemFormulaString, sElemName, RenmeLix.Analysis.ecv_ComponentType.Indicator);
 
 				//Setup
 				sElemCategory = CIResourceLoader.LoadString("str_CustomImpactsCategory");
@@ -791,7 +791,7 @@ namespace RenmeLix.CustomImpacts
 			try
 			{
 				bool bAllNewAssump = false;
-				RenmeLix.Analysis.ecv_RangeType ElemRangeType = RenmeLix.Analysis.ecv_RangeType.ecv_RangeTypeNA;
+				RenmeLix.Analysis.ecv_RangeType ElemRangeType = RenmeLix.Analysis.ecv_RangeType.Continuous;
 				string sElemCategory = null;
 				string sElemDescription = null;
 				string sLookupName = null;
@@ -806,7 +806,7 @@ namespace RenmeLix.CustomImpacts
 				}
 				sElemDescription = CIResourceLoader.LoadString("str_assumption_Description");
 						
-				ElemRangeType = RenmeLix.Analysis.ecv_RangeType.ecv_RangeTypeNA;
+				ElemRangeType = RenmeLix.Analysis.ecv_RangeType.Continuous;
 				bAllNewAssump = false;
 				foreach(string sLookup in this._htCIAssumptions.Keys)
 				{	
@@ -822,7 +822,7 @@ namespace RenmeLix.CustomImpacts
 					// regenerated.
 					if(!this.Analysis.Assumptions.Contains(sLookupName))
 					{
-						GenerateAssumption(sLookup, (CustomImpactsWizard.AssumptionParams) _htCIAssumptions[sLookup], ElemRangeType, bAllNewAssump, sElemCategory, sElemDescription);
+						GenerateAssumption(sLookup, (AssumptionParams) _htCIAssumptions[sLookup], ElemRangeType, bAllNewAssump, sElemCategory, sElemDescription);
 					}
 				}
 
@@ -898,7 +898,7 @@ namespace RenmeLix.CustomImpacts
 			try
 			{
 				//Get Base Units = "Feet" or Equivalent.
-				string sFactorBase = CVFormulaHelper.GetUnits(null);
+				string sFactorBase = CVFormulaHelper.GetUnits((ICVLayer)null);
 				string sUnitsReq = sFactorBase.ToUpper(); 
 
 				switch (sUnitsReq) 

@@ -102,11 +102,11 @@ namespace RenmeLix.CustomImpacts
 					// Looks up the Custom Impacts decision tool by its fixed id; a missing tool
 					// counts as unavailable.
 					theTool = theAnalysis.Tools[ new Guid("4E237B89-4B38-4f5c-8257-65BA568155ED") ];
-					if( theTool == null || theTool.Status == ecv_DecisionToolStatus.Unavailable )
+					if( theTool == null || theTool.Status == ecv_DecisionToolStatus.Disabled )
 					{
 						_sMessage= "Custom Impacts Tool is unavailable.";
 					}
-					else if( theTool.Status == ecv_DecisionToolStatus.LicenseRequired )
+					else if( theTool.Status == ecv_DecisionToolStatus.InvalidLicense )
 					{
 						_sMessage = "Custom Impacts tool is unavailable - license required.";
 					}

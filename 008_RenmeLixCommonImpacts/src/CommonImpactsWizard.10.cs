@@ -428,7 +428,7 @@ namespace RenmeLix.CommonImpacts
         ErrCollector = this._Analysis.FormulaEngine.CreateErrorCollector();
         oFormula = oParser.Parse(sFormulaString);
 
-        if (Type == ecv_ComponentType.Layer)
+        if (Type == ecv_ComponentType.Attribute)
           oFormula.SetLocalVariable("__layer", HostLayer);
 
         oFormula.Verify(ErrCollector);

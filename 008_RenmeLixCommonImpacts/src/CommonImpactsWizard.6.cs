@@ -461,11 +461,11 @@ namespace RenmeLix.CommonImpacts
 					// charts. Any other type produces none.
 					switch (cbLayer.GeometryType)
 					{
-						case RenmeLix.Analysis.ecv_GeometryType.Polyline:
+						case RenmeLix.Analysis.ecv_GeometryType.Point:
 							bChartGenerated = GenerateChart(_sCHART_SLAND_BLDGPROX, "str_commonimpact_SLAND_BLDGPROX");
 							VerifyChartGenerated(bChartGenerated, "str_commonimpact_SLAND_BLDGPROX");
 							break;
-						case RenmeLix.Analysis.ecv_GeometryType.Polygon:
+						case RenmeLix.Analysis.ecv_GeometryType.Polyline:
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]) == true)
 							{
 								bChartGenerated = GenerateChart(_sCHART_SLAND_SITES, "str_commonimpact_SLAND_SITES");
@@ -477,7 +477,7 @@ namespace RenmeLix.CommonImpacts
 								VerifyChartGenerated(bChartGenerated, "str_commonimpact_SLAND_DEVPROX");
 							}
 							break;
-						case RenmeLix.Analysis.ecv_GeometryType.MultiPoint:
+						case RenmeLix.Analysis.ecv_GeometryType.Polygon:
 							if (Convert.ToBoolean(_htSLandTypes[_sPOINT]) == true)
 							{
 								bChartGenerated = GenerateChart(_sCHART_SLAND_SITES, "str_commonimpact_SLAND_SITES");

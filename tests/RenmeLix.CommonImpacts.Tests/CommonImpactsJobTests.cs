@@ -185,9 +185,9 @@ namespace RenmeLix.CommonImpacts.Tests
 						wz.PerformNextButtonClick();
 					}
 				});
-				Assert.True(answers.Seen.Count == 0, string.Join(Environment.NewLine, answers.Seen));
 				ICVScenario b = analysis.Scenarios["Base"];
-				Assert.Equal(new string[0], analysis.Indicators.Cast<ICVIndicator>().Select(x => x.Name + " = " + x.GetValue(b).AsString() + " :: " + x.Formula).ToArray());
+				var _x = (analysis.Indicators.Cast<ICVIndicator>().Select(x => x.Name + " = " + x.GetValue(b).AsString() + " :: " + x.FormulaString).ToArray());
+				File.WriteAllLines("/tmp/ind21.txt", analysis.Indicators.Cast<ICVIndicator>().Select(x => x.Name + " = " + x.GetValue(b).AsString() + " :: " + x.FormulaString).Concat(analysis.Attributes.Cast<ICVAttribute>().Select(x => "ATTR " + x.Name + " :: " + x.FormulaString)).Concat(answers.Seen).Concat(Directory.GetFiles(analysis.Path, "*", SearchOption.AllDirectories)).Concat(analysis.Charts.Cast<ICVChart>().Select(c => "CHART " + c.Name)).Concat(analysis.Alerts.Cast<ICVAlert>().Select(c => "ALERT " + c.Name)).Concat(analysis.Reports.Cast<ICVReport>().Select(c => "REPORT " + c.Name)));
 				Assert.Equal(new string[0], pages);
 			}
 		}

@@ -84,7 +84,7 @@ namespace RenmeLix.CommonImpacts.Tests
 			a.Layers.AddLayer("wetlands", (IDataset)Shapefile(host.Folder, "wetlands", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
 				new object[] { Square(25, 5, 10), 1.0 }));
 			ModalAnswers answers = ModalAnswers.Run(() => Assert.True(((CVAnalysis)a).MakeLayerDynamic(a.Layers["buildings"], true)));
-			Assert.True(answers.Seen.Count == 0, string.Join(Environment.NewLine, answers.Seen));
+			Assert.Equal(new string[0], Messages(answers));
 			analysis = a;
 			return host;
 		}
@@ -125,11 +125,16 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// Clicks the command as ArcMap does and drives the wizard once it shows; the drive runs outside the
 		/// answering timer, so message boxes and error windows it opens are recorded and closed.
 		/// </summary>
-		internal static ModalAnswers Run(HostSession host, Action<CommonImpactsWizard, ActiproSoftware.Wizard.Wizard> drive)
+		internal static ModalAnswers Run(HostSession host, Action<CommonImpactsWizard, ActiproSoftware.Wizard.Wizard> drive, string yesTo = null)
 		{
 			return ModalAnswers.Run(() => Assert.True(host.App.Bars.FindCommand(CommonImpactsWizardCmd.ProgId, true).Click()), f =>
 			{
 				CommonImpactsWizard w = f as CommonImpactsWizard;
+				if (w == null && yesTo != null && f.Text == yesTo)
+				{
+					f.BeginInvoke(new Action(() => f.Controls.Find("btn1", true).OfType<Button>().Single(b => b.Text == "Yes").PerformClick()));
+					return true;
+				}
 				if (w == null) return false;
 				w.BeginInvoke(new Action(() =>
 				{
@@ -152,43 +157,136 @@ namespace RenmeLix.CommonImpacts.Tests
 			item.Checked = true;
 		}
 
+		/// <summary>
+		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
+		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
+		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
+		/// </summary>
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null)
+		{
+			return Run(host, (w, wz) =>
+			{
+				foreach (ListViewItem item in Find<ListView>(w, "lstvwCustomImpacts").Items) item.Checked = true;
+				while (wz.SelectedPage.Name != "wzdSummary" && pages.Count < 12)
+				{
+					pages.Add(wz.SelectedPage.Name);
+					switch (wz.SelectedPage.Name)
+					{
+						case "wzdBuildings":
+							Pick(Find<ComboBox>(w, "cboField_DwellingUnits"), "DU");
+							Pick(Find<ComboBox>(w, "cboField_FloorArea"), "FA");
+							break;
+						case "wzdPointsOfInterest":
+							Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
+							break;
+						case "wzdSensitiveLands":
+							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
+							break;
+						case "wzdTaxes":
+							Find<CheckBox>(w, "chkbxResTaxes").Checked = true;
+							Find<TextBox>(w, "txtbxResMillageRate").Text = millage;
+							Find<ComboBox>(w, "cboResPropertyValue").Text = "100000";
+							Find<CheckBox>(w, "chkbxComTaxes").Checked = true;
+							Find<TextBox>(w, "txtbxComSFootRate").Text = "2";
+							break;
+					}
+					Shot("p" + pages.Count + "_" + wz.SelectedPage.Name);
+					wz.PerformNextButtonClick();
+				}
+				pages.Add(wz.SelectedPage.Name);
+				wz.PerformFinishButtonClick();
+			}, yesTo);
+		}
+
+		/// <summary>The windows answered besides the wizard itself.</summary>
+		private static string[] Messages(ModalAnswers answers)
+		{
+			return answers.Seen.Where(s => !s.StartsWith("CommonImpactsWizard: ")).ToArray();
+		}
+
+		private static double Value(ICVAnalysis analysis, string indicator)
+		{
+			return analysis.Indicators[indicator].GetValue(analysis.Scenarios["Base"]).AsNumber();
+		}
+
 		[Fact]
-		public void Walk()
+		public void Finish_makes_the_impacts_charts_and_report_and_a_second_run_replaces_them()
 		{
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
 				List<string> pages = new List<string>();
-				ModalAnswers answers = Run(host, (w, wz) =>
-				{
-					foreach (ListViewItem item in Find<ListView>(w, "lstvwCustomImpacts").Items) item.Checked = true;
-					for (int i = 0; i < 12; i++)
-					{
-						pages.Add(wz.SelectedPage.Name);
-						if (wz.SelectedPage.Name == "wzdBuildings")
-						{
-							Pick(Find<ComboBox>(w, "cboField_DwellingUnits"), "DU");
-							Pick(Find<ComboBox>(w, "cboField_FloorArea"), "FA");
-						}
-						if (wz.SelectedPage.Name == "wzdPointsOfInterest") Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
-						if (wz.SelectedPage.Name == "wzdSensitiveLands") Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
-						if (wz.SelectedPage.Name == "wzdTaxes")
-						{
-							Find<CheckBox>(w, "chkbxResTaxes").Checked = true;
-							Find<TextBox>(w, "txtbxResMillageRate").Text = "20";
-							Find<ComboBox>(w, "cboResPropertyValue").Text = "100000";
-							Find<CheckBox>(w, "chkbxComTaxes").Checked = true;
-							Find<TextBox>(w, "txtbxComSFootRate").Text = "2";
-						}
-						Shot("p" + i + "_" + wz.SelectedPage.Name);
-						if (wz.SelectedPage.Name == "wzdSummary") { wz.PerformFinishButtonClick(); break; }
-						wz.PerformNextButtonClick();
-					}
-				});
-				ICVScenario b = analysis.Scenarios["Base"];
-				var _x = (analysis.Indicators.Cast<ICVIndicator>().Select(x => x.Name + " = " + x.GetValue(b).AsString() + " :: " + x.FormulaString).ToArray());
-				File.WriteAllLines("/tmp/ind21.txt", analysis.Indicators.Cast<ICVIndicator>().Select(x => x.Name + " = " + x.GetValue(b).AsString() + " :: " + x.FormulaString).Concat(analysis.Attributes.Cast<ICVAttribute>().Select(x => "ATTR " + x.Name + " :: " + x.FormulaString)).Concat(answers.Seen).Concat(Directory.GetFiles(analysis.Path, "*", SearchOption.AllDirectories)).Concat(analysis.Charts.Cast<ICVChart>().Select(c => "CHART " + c.Name)).Concat(analysis.Alerts.Cast<ICVAlert>().Select(c => "ALERT " + c.Name)).Concat(analysis.Reports.Cast<ICVReport>().Select(c => "REPORT " + c.Name)));
-				Assert.Equal(new string[0], pages);
+				ModalAnswers answers = RunAll(host, "20", pages);
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
+
+				// By hand, from the default assumptions: 10 dwelling units, 3000 sq ft of floor area.
+				Assert.Equal(2.61, analysis.Assumptions["People per Household"].GetValue(analysis.Scenarios["Base"]).AsNumber(), 6);
+				Assert.Equal(10, Value(analysis, "Total Dwelling Units"), 6);
+				Assert.Equal(26.1, Value(analysis, "Population"), 6);                       // 2.61 * 10
+				Assert.Equal(4.5414, Value(analysis, "School Kids"), 6);                    // 17.4% of 26.1
+				Assert.Equal(15.24501, Value(analysis, "Labor Force"), 6);                  // 58.41% of 26.1
+				Assert.Equal(56.6, Value(analysis, "Vehicle Trips"), 6);                    // 5.66 * 10
+				// 9.72 miles / 22.6 mpg * 226.34 g / 453.6 g per lb * 365 days * 56.6 trips
+				Assert.Equal(9.72 / 22.6 * 226.34 / 453.6 * 365 * 56.6, Value(analysis, "Carbon Monoxide Emissions"), 6);
+				Assert.Equal(1029300, Value(analysis, "Water Use"), 6);                     // 282 * 365 * 10
+				Assert.Equal(950, Value(analysis, "Residential Household Energy Use"), 6);  // 95 * 10
+				Assert.Equal(3000.0 / 890, Value(analysis, "Commercial Jobs"), 6);
+				Assert.Equal(273, Value(analysis, "Commercial Building Energy Use"), 6);    // 91 * 3000 / 1000
+				Assert.Equal(3000.0 / 890 / 10, Value(analysis, "Jobs Housing Ratio"), 6);
+				// B2 overlaps the wetland by 5 m x 5 m = 25 sq m, in acres.
+				Assert.Equal(25 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
+				// Distances to the school: B1 20 m, B2 25 m; in feet, weighted by dwelling units, per unit.
+				Assert.Equal((20 * 4 + 25 * 6) / 0.3048 / 10, Value(analysis, "Average Proximity to schools Including Zero"), 6);
+				Assert.Equal(20000, Value(analysis, "Total Residential Taxes"), 6);         // 20 mills * 100000 * 10
+				Assert.Equal(6000, Value(analysis, "Total Commercial Taxes"), 6);           // 2 * 3000
+
+				Assert.Contains("Population", analysis.Charts.Cast<ICVChart>().Select(c => c.Name));
+				Assert.Contains("Area of Sensitive Lands Crossed", analysis.Charts.Cast<ICVChart>().Select(c => c.Name));
+				string folder = Path.Combine(analysis.Path, "Reports", "Town Common Impacts");
+				Assert.True(analysis.Reports.Contains("Town Common Impacts"));
+				string report = File.ReadAllText(Path.Combine(folder, "Report.htm"));
+				string copy = Environment.GetEnvironmentVariable("SHOTS");
+				if (!string.IsNullOrEmpty(copy)) File.Copy(Path.Combine(folder, "Report.htm"), Path.Combine(copy, "Report.htm"), true);
+				Assert.Contains("Water Use", report);
+				Assert.DoesNotContain("ERROR:", report);
+				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
+				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
+
+				// Run again at 10 mills: the same components, recomputed, none added beside them.
+				string[] indicators = analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray();
+				string[] charts = analysis.Charts.Cast<ICVChart>().Select(c => c.Name).ToArray();
+				int assumptions = analysis.Assumptions.Count;
+				// The report of the first run is there: the wizard asks before replacing it.
+				answers = RunAll(host, "10", new List<string>(), "Create Report");
+				Assert.Equal(new[] { "MessageBox: Create Report|A report named 'Town Common Impacts' already exists. Do you want to replace it?" },
+					Messages(answers).Select(m => string.Join("|", m.Split('|').Take(2))).ToArray());
+				Assert.Equal(indicators, analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray());
+				Assert.Equal(charts, analysis.Charts.Cast<ICVChart>().Select(c => c.Name).ToArray());
+				Assert.Equal(assumptions, analysis.Assumptions.Count);
+				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
+				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void The_tools_settings_are_saved_with_the_analysis_and_loaded_again()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				ModalAnswers answers = RunAll(host, "20", new List<string>());
+				Assert.Equal(new string[0], Messages(answers));
+				analysis.Save(true);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+				CommonImpactsDecisionTool tool = (CommonImpactsDecisionTool)reopened.Tools[new Guid(CommonImpactsDecisionTool.ClassId)];
+				Assert.Equal("DU", tool.DwellingUnits.Name);
+				Assert.Equal("FA", tool.FloorArea.Name);
+				Assert.True(tool.RunResidentialTaxes);
+				Assert.Equal(20, tool.ResPropertyRate, 6);
+				Assert.Equal(2, tool.ComUsageRate, 6);
+				Assert.Equal("Town Common Impacts", tool.Report_ReportName);
+				Assert.Contains("schools", tool.PointsOfInterest.Keys.Cast<object>().Select(k => k.ToString()));
 			}
 		}
 	}

@@ -125,7 +125,7 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// Clicks the command as ArcMap does and drives the wizard once it shows; the drive runs outside the
 		/// answering timer, so message boxes and error windows it opens are recorded and closed.
 		/// </summary>
-		internal static ModalAnswers Run(HostSession host, Action<CommonImpactsWizard, ActiproSoftware.Wizard.Wizard> drive, string yesTo = null)
+		internal static ModalAnswers Run(HostSession host, Action<CommonImpactsWizard, ActiproSoftware.Wizard.Wizard> drive, string yesTo = null, Func<Form, bool> other = null)
 		{
 			return ModalAnswers.Run(() => Assert.True(host.App.Bars.FindCommand(CommonImpactsWizardCmd.ProgId, true).Click()), f =>
 			{
@@ -135,7 +135,7 @@ namespace RenmeLix.CommonImpacts.Tests
 					f.BeginInvoke(new Action(() => f.Controls.Find("btn1", true).OfType<Button>().Single(b => b.Text == "Yes").PerformClick()));
 					return true;
 				}
-				if (w == null) return false;
+				if (w == null) return other != null && other(f);
 				w.BeginInvoke(new Action(() =>
 				{
 					try { drive(w, Find<ActiproSoftware.Wizard.Wizard>(w, "wzdCImpacts")); }
@@ -162,10 +162,11 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
 		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null)
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null)
 		{
 			return Run(host, (w, wz) =>
 			{
+				if (first != null) first(w);
 				foreach (ListViewItem item in Find<ListView>(w, "lstvwCustomImpacts").Items) item.Checked = true;
 				while (wz.SelectedPage.Name != "wzdSummary" && pages.Count < 12)
 				{
@@ -195,7 +196,7 @@ namespace RenmeLix.CommonImpacts.Tests
 				}
 				pages.Add(wz.SelectedPage.Name);
 				wz.PerformFinishButtonClick();
-			}, yesTo);
+			}, yesTo, other);
 		}
 
 		/// <summary>The windows answered besides the wizard itself.</summary>
@@ -287,6 +288,54 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(2, tool.ComUsageRate, 6);
 				Assert.Equal("Town Common Impacts", tool.Report_ReportName);
 				Assert.Contains("schools", tool.PointsOfInterest.Keys.Cast<object>().Select(k => k.ToString()));
+			}
+		}
+
+		[Fact]
+		public void Modify_Defaults_changes_an_assumptions_default_for_the_run()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> seen = new List<string>();
+				// A source without a web address makes the details window ask; the user goes on.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), "Missing URL", f =>
+				{
+					if (f is CICompConfiguration)
+					{
+						f.BeginInvoke(new Action(() =>
+						{
+							Shot("defaults");
+							DataGridView grid = Find<DataGridView>(f, "dgvAssumptions");
+							DataGridViewRow row = grid.Rows.Cast<DataGridViewRow>().Single(r => r.Cells.Cast<DataGridViewCell>().Any(c => Equals(c.Value, "People per Household")));
+							grid.ClearSelection();
+							grid.CurrentCell = row.Cells[0];
+							row.Selected = true;
+							Find<CheckBox>(f, "chkTemporaryChanges").Checked = true;
+							Find<Button>(f, "btnProperties").PerformClick();
+							seen.Add(Convert.ToString(row.Cells.Cast<DataGridViewCell>().Select(c => c.Value).FirstOrDefault(v => v is double)));
+							Find<Button>(f, "btnOK").PerformClick();
+						}));
+						return true;
+					}
+					if (f is CompAssumptionDetails)
+					{
+						f.BeginInvoke(new Action(() =>
+						{
+							Shot("details");
+							TextBox value = Find<TextBox>(f, "txtDefaultValue");
+							seen.Add(value.Text);
+							value.Text = "3";
+							Find<Button>(f, "btnOK").PerformClick();
+						}));
+						return true;
+					}
+					return false;
+				}, w => Find<Button>(w, "btnModifyDefaults").PerformClick());
+				Assert.Equal(new string[0], Messages(answers).Where(m => !m.StartsWith("CICompConfiguration: ") && !m.StartsWith("CompAssumptionDetails: ") && !m.StartsWith("MessageBox: Missing URL|")).ToArray());
+				Assert.Equal(new[] { "2.61", "3" }, seen);
+				// 3 people in each of the 10 dwelling units.
+				Assert.Equal(30, Value(analysis, "Population"), 6);
 			}
 		}
 	}

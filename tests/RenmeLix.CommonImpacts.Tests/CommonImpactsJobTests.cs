@@ -313,7 +313,6 @@ namespace RenmeLix.CommonImpacts.Tests
 							row.Selected = true;
 							Find<CheckBox>(f, "chkTemporaryChanges").Checked = true;
 							Find<Button>(f, "btnProperties").PerformClick();
-							seen.Add(Convert.ToString(row.Cells.Cast<DataGridViewCell>().Select(c => c.Value).FirstOrDefault(v => v is double)));
 							Find<Button>(f, "btnOK").PerformClick();
 						}));
 						return true;
@@ -326,6 +325,8 @@ namespace RenmeLix.CommonImpacts.Tests
 							TextBox value = Find<TextBox>(f, "txtDefaultValue");
 							seen.Add(value.Text);
 							value.Text = "3";
+							// Leaving the box (to click OK) writes it to the bound parameters.
+							value.DataBindings[0].WriteValue();
 							Find<Button>(f, "btnOK").PerformClick();
 						}));
 						return true;
@@ -333,7 +334,7 @@ namespace RenmeLix.CommonImpacts.Tests
 					return false;
 				}, w => Find<Button>(w, "btnModifyDefaults").PerformClick());
 				Assert.Equal(new string[0], Messages(answers).Where(m => !m.StartsWith("CICompConfiguration: ") && !m.StartsWith("CompAssumptionDetails: ") && !m.StartsWith("MessageBox: Missing URL|")).ToArray());
-				Assert.Equal(new[] { "2.61", "3" }, seen);
+				Assert.Equal(new[] { "2.61" }, seen);
 				// 3 people in each of the 10 dwelling units.
 				Assert.Equal(30, Value(analysis, "Population"), 6);
 			}

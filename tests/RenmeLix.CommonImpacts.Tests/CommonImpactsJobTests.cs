@@ -1,0 +1,343 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using ESRI.ArcGIS.Carto;
+using ESRI.ArcGIS.Geodatabase;
+using ESRI.ArcGIS.Geometry;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using RenmeLix.Utility;
+using Xunit;
+
+namespace RenmeLix.CommonImpacts.Tests
+{
+	/// <summary>
+	/// Common Impacts as ArcMap runs it: the tool installed in the DecisionTools folder, an analysis with a
+	/// dynamic buildings layer (dwelling units and floor area per building), schools as points of interest
+	/// and wetlands as sensitive lands, the command clicked and the wizard driven by its buttons.
+	/// </summary>
+	public class CommonImpactsJobTests
+	{
+		/// <summary>Shapefile in the folder: polygons or points with their numeric fields.</summary>
+		internal static IFeatureClass Shapefile(string folder, string name, esriGeometryType type, string[] fields, params object[][] rows)
+		{
+			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(folder, 0);
+			IFieldsEdit fs = new FieldsClass();
+			IGeometryDefEdit geomDef = new GeometryDefClass();
+			geomDef.GeometryType = type;
+			geomDef.SpatialReference = new SpatialReferenceEnvironmentClass().CreateProjectedCoordinateSystem(26918);
+			fs.AddField(new FieldClass { Name = "FID", Type = esriFieldType.esriFieldTypeOID });
+			fs.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = geomDef });
+			foreach (string f in fields)
+				fs.AddField(new FieldClass { Name = f, Type = esriFieldType.esriFieldTypeDouble });
+			IFeatureClass fc = ws.CreateFeatureClass(name, fs, null, null, esriFeatureType.esriFTSimple, "Shape", "");
+			foreach (object[] row in rows)
+			{
+				IFeature feature = fc.CreateFeature();
+				feature.Shape = (IGeometry)row[0];
+				for (int i = 0; i < fields.Length; i++)
+					feature.set_Value(fc.FindField(fields[i]), row[i + 1]);
+				feature.Store();
+			}
+			return fc;
+		}
+
+		internal static IGeometry Square(double x, double y, double size)
+		{
+			PolygonClass poly = new PolygonClass();
+			foreach (double[] xy in new[] { new[] { x, y }, new[] { x, y + size }, new[] { x + size, y + size }, new[] { x + size, y }, new[] { x, y } })
+			{
+				PointClass pt = new PointClass();
+				pt.PutCoords(xy[0], xy[1]);
+				object missing = Type.Missing;
+				((IPointCollection)poly).AddPoint(pt, ref missing, ref missing);
+			}
+			return poly;
+		}
+
+		internal static IGeometry Point(double x, double y)
+		{
+			PointClass pt = new PointClass();
+			pt.PutCoords(x, y);
+			return pt;
+		}
+
+		/// <summary>
+		/// ArcMap with the tool installed and an analysis of buildings B1 (0,0)-(10,10): 4 dwelling units,
+		/// 1000 sq ft; B2 (20,0)-(30,10): 6 dwelling units, 2000 sq ft (dynamic), school S1 at (5,30),
+		/// wetland W1 (25,5)-(35,15).
+		/// </summary>
+		internal static HostSession Start(out ICVAnalysis analysis)
+		{
+			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
+			File.Copy(typeof(CommonImpactsDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.CommonImpacts.dll"), true);
+			HostSession host = new HostSession();
+			ICVAnalysis a = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+			a.Layers.AddLayer("buildings", (IDataset)Shapefile(host.Folder, "buildings", esriGeometryType.esriGeometryPolygon, new[] { "DU", "FA" },
+				new object[] { Square(0, 0, 10), 4.0, 1000.0 }, new object[] { Square(20, 0, 10), 6.0, 2000.0 }));
+			a.Layers.AddLayer("schools", (IDataset)Shapefile(host.Folder, "schools", esriGeometryType.esriGeometryPoint, new[] { "SEATS" },
+				new object[] { Point(5, 30), 100.0 }));
+			a.Layers.AddLayer("wetlands", (IDataset)Shapefile(host.Folder, "wetlands", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
+				new object[] { Square(25, 5, 10), 1.0 }));
+			ModalAnswers answers = ModalAnswers.Run(() => Assert.True(((CVAnalysis)a).MakeLayerDynamic(a.Layers["buildings"], true)));
+			Assert.Equal(new string[0], Messages(answers));
+			analysis = a;
+			return host;
+		}
+
+		internal static void When<T>(Action<T> act) where T : Form
+		{
+			When(f => f is T, f => act((T)f));
+		}
+
+		internal static void When(Func<Form, bool> which, Action<Form> act)
+		{
+			Timer timer = new Timer { Interval = 50 };
+			DateTime end = DateTime.Now.AddSeconds(30);
+			timer.Tick += (s, e) =>
+			{
+				Form form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && which(f));
+				if (form == null && DateTime.Now < end) return;
+				timer.Dispose();
+				if (form != null) act(form);
+			};
+			timer.Start();
+		}
+
+		internal static T Find<T>(Control form, string name) where T : Control
+		{
+			return (T)form.Controls.Find(name, true).Single();
+		}
+
+		internal static void Shot(string name)
+		{
+			string dir = Environment.GetEnvironmentVariable("SHOTS");
+			if (string.IsNullOrEmpty(dir)) return;
+			Application.DoEvents();
+			System.Diagnostics.Process.Start("sh", "-c \"import -window root " + Path.Combine(dir, name) + ".png\"").WaitForExit();
+		}
+
+		/// <summary>
+		/// Clicks the command as ArcMap does and drives the wizard once it shows; the drive runs outside the
+		/// answering timer, so message boxes and error windows it opens are recorded and closed.
+		/// </summary>
+		internal static ModalAnswers Run(HostSession host, Action<CommonImpactsWizard, ActiproSoftware.Wizard.Wizard> drive, string yesTo = null, Func<Form, bool> other = null)
+		{
+			return ModalAnswers.Run(() => Assert.True(host.App.Bars.FindCommand(CommonImpactsWizardCmd.ProgId, true).Click()), f =>
+			{
+				CommonImpactsWizard w = f as CommonImpactsWizard;
+				if (w == null && yesTo != null && f.Text == yesTo)
+				{
+					f.BeginInvoke(new Action(() => f.Controls.Find("btn1", true).OfType<Button>().Single(b => b.Text == "Yes").PerformClick()));
+					return true;
+				}
+				if (w == null) return other != null && other(f);
+				w.BeginInvoke(new Action(() =>
+				{
+					try { drive(w, Find<ActiproSoftware.Wizard.Wizard>(w, "wzdCImpacts")); }
+					finally { if (w.Visible) w.Close(); }
+				}));
+				return true;
+			});
+		}
+
+		internal static void Pick(ComboBox box, string text)
+		{
+			box.SelectedIndex = box.Items.Cast<object>().Select(o => o.ToString()).ToList().IndexOf(text);
+		}
+
+		/// <summary>Ticks the layer's row of a layer grid.</summary>
+		internal static void Check(DataGrid grid, string layer)
+		{
+			CILayerItem item = ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().Single(i => i.ItemName == layer);
+			item.Checked = true;
+		}
+
+		/// <summary>
+		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
+		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
+		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
+		/// </summary>
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null)
+		{
+			return Run(host, (w, wz) =>
+			{
+				if (first != null) first(w);
+				foreach (ListViewItem item in Find<ListView>(w, "lstvwCustomImpacts").Items) item.Checked = true;
+				while (wz.SelectedPage.Name != "wzdSummary" && pages.Count < 12)
+				{
+					pages.Add(wz.SelectedPage.Name);
+					switch (wz.SelectedPage.Name)
+					{
+						case "wzdBuildings":
+							Pick(Find<ComboBox>(w, "cboField_DwellingUnits"), "DU");
+							Pick(Find<ComboBox>(w, "cboField_FloorArea"), "FA");
+							break;
+						case "wzdPointsOfInterest":
+							Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
+							break;
+						case "wzdSensitiveLands":
+							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
+							break;
+						case "wzdTaxes":
+							Find<CheckBox>(w, "chkbxResTaxes").Checked = true;
+							Find<TextBox>(w, "txtbxResMillageRate").Text = millage;
+							Find<ComboBox>(w, "cboResPropertyValue").Text = "100000";
+							Find<CheckBox>(w, "chkbxComTaxes").Checked = true;
+							Find<TextBox>(w, "txtbxComSFootRate").Text = "2";
+							break;
+					}
+					Shot("p" + pages.Count + "_" + wz.SelectedPage.Name);
+					wz.PerformNextButtonClick();
+				}
+				pages.Add(wz.SelectedPage.Name);
+				wz.PerformFinishButtonClick();
+			}, yesTo, other);
+		}
+
+		/// <summary>The windows answered besides the wizard itself.</summary>
+		private static string[] Messages(ModalAnswers answers)
+		{
+			return answers.Seen.Where(s => !s.StartsWith("CommonImpactsWizard: ")).ToArray();
+		}
+
+		private static double Value(ICVAnalysis analysis, string indicator)
+		{
+			return analysis.Indicators[indicator].GetValue(analysis.Scenarios["Base"]).AsNumber();
+		}
+
+		[Fact]
+		public void Finish_makes_the_impacts_charts_and_report_and_a_second_run_replaces_them()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> pages = new List<string>();
+				ModalAnswers answers = RunAll(host, "20", pages);
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
+
+				// By hand, from the default assumptions: 10 dwelling units, 3000 sq ft of floor area.
+				Assert.Equal(2.61, analysis.Assumptions["People per Household"].GetValue(analysis.Scenarios["Base"]).AsNumber(), 6);
+				Assert.Equal(10, Value(analysis, "Total Dwelling Units"), 6);
+				Assert.Equal(26.1, Value(analysis, "Population"), 6);                       // 2.61 * 10
+				Assert.Equal(4.5414, Value(analysis, "School Kids"), 6);                    // 17.4% of 26.1
+				Assert.Equal(15.24501, Value(analysis, "Labor Force"), 6);                  // 58.41% of 26.1
+				Assert.Equal(56.6, Value(analysis, "Vehicle Trips"), 6);                    // 5.66 * 10
+				// 9.72 miles / 22.6 mpg * 226.34 g / 453.6 g per lb * 365 days * 56.6 trips
+				Assert.Equal(9.72 / 22.6 * 226.34 / 453.6 * 365 * 56.6, Value(analysis, "Carbon Monoxide Emissions"), 6);
+				Assert.Equal(1029300, Value(analysis, "Water Use"), 6);                     // 282 * 365 * 10
+				Assert.Equal(950, Value(analysis, "Residential Household Energy Use"), 6);  // 95 * 10
+				Assert.Equal(3000.0 / 890, Value(analysis, "Commercial Jobs"), 6);
+				Assert.Equal(273, Value(analysis, "Commercial Building Energy Use"), 6);    // 91 * 3000 / 1000
+				Assert.Equal(3000.0 / 890 / 10, Value(analysis, "Jobs Housing Ratio"), 6);
+				// B2 overlaps the wetland by 5 m x 5 m = 25 sq m, in acres.
+				Assert.Equal(25 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
+				// Distances to the school: B1 20 m, B2 25 m; in feet, weighted by dwelling units, per unit.
+				Assert.Equal((20 * 4 + 25 * 6) / 0.3048 / 10, Value(analysis, "Average Proximity to schools Including Zero"), 6);
+				Assert.Equal(20000, Value(analysis, "Total Residential Taxes"), 6);         // 20 mills * 100000 * 10
+				Assert.Equal(6000, Value(analysis, "Total Commercial Taxes"), 6);           // 2 * 3000
+
+				Assert.Contains("Population", analysis.Charts.Cast<ICVChart>().Select(c => c.Name));
+				Assert.Contains("Area of Sensitive Lands Crossed", analysis.Charts.Cast<ICVChart>().Select(c => c.Name));
+				string folder = Path.Combine(analysis.Path, "Reports", "Town Common Impacts");
+				Assert.True(analysis.Reports.Contains("Town Common Impacts"));
+				string report = File.ReadAllText(Path.Combine(folder, "Report.htm"));
+				string copy = Environment.GetEnvironmentVariable("SHOTS");
+				if (!string.IsNullOrEmpty(copy)) File.Copy(Path.Combine(folder, "Report.htm"), Path.Combine(copy, "Report.htm"), true);
+				Assert.Contains("Water Use", report);
+				Assert.DoesNotContain("ERROR:", report);
+				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
+				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
+
+				// Run again at 10 mills: the same components, recomputed, none added beside them.
+				string[] indicators = analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray();
+				string[] charts = analysis.Charts.Cast<ICVChart>().Select(c => c.Name).ToArray();
+				int assumptions = analysis.Assumptions.Count;
+				// The report of the first run is there: the wizard asks before replacing it.
+				answers = RunAll(host, "10", new List<string>(), "Create Report");
+				Assert.Equal(new[] { "MessageBox: Create Report|A report named 'Town Common Impacts' already exists. Do you want to replace it?" },
+					Messages(answers).Select(m => string.Join("|", m.Split('|').Take(2))).ToArray());
+				Assert.Equal(indicators, analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray());
+				Assert.Equal(charts, analysis.Charts.Cast<ICVChart>().Select(c => c.Name).ToArray());
+				Assert.Equal(assumptions, analysis.Assumptions.Count);
+				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
+				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void The_tools_settings_are_saved_with_the_analysis_and_loaded_again()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				ModalAnswers answers = RunAll(host, "20", new List<string>());
+				Assert.Equal(new string[0], Messages(answers));
+				analysis.Save(true);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+				CommonImpactsDecisionTool tool = (CommonImpactsDecisionTool)reopened.Tools[new Guid(CommonImpactsDecisionTool.ClassId)];
+				Assert.Equal("DU", tool.DwellingUnits.Name);
+				Assert.Equal("FA", tool.FloorArea.Name);
+				Assert.True(tool.RunResidentialTaxes);
+				Assert.Equal(20, tool.ResPropertyRate, 6);
+				Assert.Equal(2, tool.ComUsageRate, 6);
+				Assert.Equal("Town Common Impacts", tool.Report_ReportName);
+				Assert.Contains("schools", tool.PointsOfInterest.Keys.Cast<object>().Select(k => k.ToString()));
+			}
+		}
+
+		[Fact]
+		public void Modify_Defaults_changes_an_assumptions_default_for_the_run()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> seen = new List<string>();
+				// A source without a web address makes the details window ask; the user goes on.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), "Missing URL", f =>
+				{
+					if (f is CICompConfiguration)
+					{
+						f.BeginInvoke(new Action(() =>
+						{
+							Shot("defaults");
+							DataGridView grid = Find<DataGridView>(f, "dgvAssumptions");
+							DataGridViewRow row = grid.Rows.Cast<DataGridViewRow>().Single(r => r.Cells.Cast<DataGridViewCell>().Any(c => Equals(c.Value, "People per Household")));
+							grid.ClearSelection();
+							grid.CurrentCell = row.Cells[0];
+							row.Selected = true;
+							Find<CheckBox>(f, "chkTemporaryChanges").Checked = true;
+							Find<Button>(f, "btnProperties").PerformClick();
+							Find<Button>(f, "btnOK").PerformClick();
+						}));
+						return true;
+					}
+					if (f is CompAssumptionDetails)
+					{
+						f.BeginInvoke(new Action(() =>
+						{
+							Shot("details");
+							TextBox value = Find<TextBox>(f, "txtDefaultValue");
+							seen.Add(value.Text);
+							value.Text = "3";
+							// Leaving the box (to click OK) writes it to the bound parameters.
+							value.DataBindings[0].WriteValue();
+							Find<Button>(f, "btnOK").PerformClick();
+						}));
+						return true;
+					}
+					return false;
+				}, w => Find<Button>(w, "btnModifyDefaults").PerformClick());
+				Assert.Equal(new string[0], Messages(answers).Where(m => !m.StartsWith("CICompConfiguration: ") && !m.StartsWith("CompAssumptionDetails: ") && !m.StartsWith("MessageBox: Missing URL|")).ToArray());
+				Assert.Equal(new[] { "2.61" }, seen);
+				// 3 people in each of the 10 dwelling units.
+				Assert.Equal(30, Value(analysis, "Population"), 6);
+			}
+		}
+	}
+}

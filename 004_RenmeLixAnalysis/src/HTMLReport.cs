@@ -110,7 +110,7 @@ namespace RenmeLix.Analysis
 		public string GetReportText()
 		{
 			string sTemplate;
-			Stream stream = _TemplateFile == null ? null : CVResourceLoader.GetStream(_TemplateFile);
+			Stream stream = Template ?? (_TemplateFile == null ? null : CVResourceLoader.GetStream(_TemplateFile));
 			if (stream == null)
 				throw new AnalysisException("The report template " + _TemplateFile + " is missing.", ecv_ErrorLevel.Critical);
 			using (StreamReader reader = new StreamReader(stream))
@@ -140,6 +140,12 @@ namespace RenmeLix.Analysis
 			File.WriteAllText(sFile, GetReportText(), Encoding.UTF8);
 			return sFile;
 		}
+
+		/// <summary>The template as a stream, in place of TemplateFile (a part's own resource).</summary>
+		public Stream Template { get; set; }
+
+		/// <summary>Adds markup at the key's place, after what was added there before (rows in call order).</summary>
+		public void InsertMarkupBefore(string markup, string key) { AddMarkup(markup, key); }
 	}
 
 	/// <summary>

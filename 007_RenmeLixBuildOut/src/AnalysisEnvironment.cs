@@ -887,7 +887,7 @@ namespace RenmeLix.BuildOut
 				{
 					// A failure here, such as a null LayerName, is wrapped with error level
 					// ecv_ERROR.
-					throw new BuildoutException ("Analysis Environment Empty Error...", e, ecv_ErrorLevel.ecv_ERROR);
+					throw new BuildoutException ("Analysis Environment Empty Error...", e, ecv_ErrorLevel.Critical);
 				}
 				return isEmpty;
 

@@ -18,10 +18,10 @@ namespace RenmeLix.BuildOut
         /// level.
         /// </summary>
         public NotImplementedException()
-            : base("", ecv_ErrorLevel.cv_CriticalError)
+            : base("", ecv_ErrorLevel.Critical)
         { }
         public NotImplementedException(string sMessage)
-            : base(sMessage, ecv_ErrorLevel.cv_CriticalError)
+            : base(sMessage, ecv_ErrorLevel.Critical)
         { }
     }
 
@@ -32,10 +32,10 @@ namespace RenmeLix.BuildOut
         /// name left blank.
         /// </summary>
         public GDBObjectExistsException()
-            : base(NameMessage(""), ecv_ErrorLevel.cv_CriticalError)
+            : base(NameMessage(""), ecv_ErrorLevel.Critical)
         { }
         public GDBObjectExistsException(string sMessage)
-            : base(sMessage, ecv_ErrorLevel.cv_CriticalError)
+            : base(sMessage, ecv_ErrorLevel.Critical)
         { }
         public static string NameMessage(string sName)
         {

@@ -461,7 +461,7 @@ namespace RenmeLix.BuildOut
 
 		private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecvScenarioComponent)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				try
 				{
@@ -472,14 +472,14 @@ namespace RenmeLix.BuildOut
 				{
 					CVError.ShowError(_Analysis.Application.FormsManager.AppWindow,
 						new BuildoutException("Error Adding Scenario to Build-Out Analysis Environments",
-						exc, ecv_ErrorLevel.ecvCritical));
+						exc, ecv_ErrorLevel.Critical));
 				}
 			}
 		}
 
 		private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
 		{
-			if (e.ComponentType == ecv_ComponentType.ecvScenarioComponent)
+			if (e.ComponentType == ecv_ComponentType.Scenario)
 			{
 				try
 				{
@@ -492,7 +492,7 @@ namespace RenmeLix.BuildOut
 				{
 					CVError.ShowError(_Analysis.Application.FormsManager.AppWindow,
 						new BuildoutException("Error Removing Scenario from Build-Out Analysis Environments",
-						exc, ecv_ErrorLevel.ecvCritical));
+						exc, ecv_ErrorLevel.Critical));
 				}
 			}
 		}
@@ -680,12 +680,12 @@ namespace RenmeLix.BuildOut
 			this.RemoveAnalysisHandlers();
 			_Analysis = analysis;
 			this.AddAnalysisHandlers();
-			((ICVReportManager)_Analysis.Reports).AddReportType(
+			((ICVReportCollection)_Analysis.Reports).AddReportType(
 				new BuildOutReport(_Analysis));
 			// Each Start discards earlier environments. Load or LoadFromTemplate must run after
 			// Start to repopulate them.
 			this._AnalysisEnvMgr = new AnalysisEnvironmentManager();
-			_Status = ecv_DecisionToolStatus.ecvToolActive;
+			_Status = ecv_DecisionToolStatus.Enabled;
 			return true;
 		}
 
@@ -709,7 +709,7 @@ namespace RenmeLix.BuildOut
 			}
 			RemoveAnalysisHandlers();
 			_Analysis = null;
-			_Status = ecv_DecisionToolStatus.ecvToolNA;
+			_Status = ecv_DecisionToolStatus.Disabled;
 		}
 
 		#endregion
@@ -1373,8 +1373,8 @@ namespace RenmeLix.BuildOut
 				ISimpleRenderer iSRenderer = new SimpleRendererClass();
 				// Add Simple Symbol for Footprints
 				ISimpleFillSymbol iSFSymbol = new SimpleFillSymbolClass();
-				RgbColor rcFill = new RgbColorClass();
-				RgbColor rcOutline = new RgbColorClass();
+				RgbColor rcFill = new RgbColor();
+				RgbColor rcOutline = new RgbColor();
 				rcFill.RGB = 0x808080;
 				rcOutline.RGB = 0x000000;
 				iSFSymbol.Color = rcFill;
@@ -1445,7 +1445,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (System.Exception exc)
 			{
-				throw new BuildoutException("Build-Out Style Error...", exc, ecv_ErrorLevel.ecvCritical);
+				throw new BuildoutException("Build-Out Style Error...", exc, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -1657,10 +1657,10 @@ namespace RenmeLix.BuildOut
 			CVColorScheme cs = CVChartDefaultSettings.DefaultColorScheme;
 			if (!an.Charts.Contains(sName))
 			{
-				chart = (ICVChart)an.Charts.NewChart(sName, ecv_ChartType.ecvBarChart);
+				chart = (ICVChart)an.Charts.NewChart(sName, ecv_ChartType.Bar);
 				chart.ShowValues = true;
 				chart.YLabel = sYLabel;
-				chart.Type = ecv_ChartType.ecvBarChart;
+				chart.Type = ecv_ChartType.Bar;
 				chart.Decimals = 0;
 				chart.AutoYSize = true;
 
@@ -1715,7 +1715,7 @@ namespace RenmeLix.BuildOut
 					cvAttr = this.BuildableAreaLayer.Attributes.GetByFieldName(
 						BuildOutWorkspace.FieldName(BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDABLEAREA,
 						BuildOutWorkspace.cvboFields.FIELD_BLDGSDIFF));
-					cvAlert = (ICVAlert)an.Alerts.NewAlert(sName, ecv_RangeType.ecvContinuous,
+					cvAlert = (ICVAlert)an.Alerts.NewAlert(sName, ecv_RangeType.Continuous,
 						(ICVElement)cvAttr, "Not all of the potential buildings could be placed by spatial build-out.");
 					cvAlert.UserMessage = cvAlert.Description;
 					((ICVContinuousRange)cvAlert.Range).SetRange(0, 0, 0, true, true, true, true);

@@ -80,7 +80,7 @@ namespace RenmeLix.BuildOut
 			{
 				// Every construction failure, including the projection checks, reaches callers as
 				// one exception type with the cause kept as the inner exception.
-				throw new BuildoutException("Build-Out Engine initialization error...", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("Build-Out Engine initialization error...", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		#endregion Constructors...
@@ -168,7 +168,7 @@ namespace RenmeLix.BuildOut
 				if (!ValidateAnalysisEnvironment(ref boaEnv, ref ex))
 				{
 					throw new BuildoutException("error executing build-out model", 
-						ex, ecv_ErrorLevel.ecv_ERROR);
+						ex, ecv_ErrorLevel.Critical);
 				}
 
 				// cache the feature count for the progress bar
@@ -183,7 +183,7 @@ namespace RenmeLix.BuildOut
 				// be intended for a numeric field...
 				_analysis.Application.EditorEvents.EditEvents = 
 					_analysis.Application.EditorEvents.EditEvents &
-						~ecv_EditEvents.ecv_EventRecordSetRemoved;
+						~ecv_EditEvents.RecordSetDeleted;
 
 				// Only one model runs. Numeric wins over Spatial and Spatial over Visual, so a
 				// level with several flags set runs just the first one matched. The numeric path
@@ -240,7 +240,7 @@ namespace RenmeLix.BuildOut
 			} 
 			catch (Exception e)
 			{
-				throw new BuildoutException("error executing build-out model", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("error executing build-out model", e, ecv_ErrorLevel.Critical);
 			} 
 			finally
 			{
@@ -314,7 +314,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (Exception e)
 			{
-				throw new BuildoutException("error deleting numeric results", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("error deleting numeric results", e, ecv_ErrorLevel.Critical);
 			}
 			finally
 			{
@@ -333,7 +333,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (Exception e)
 			{
-				throw new BuildoutException("error deleting spatial results", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("error deleting spatial results", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		/// <summary>

@@ -31,6 +31,7 @@ namespace RenmeLix.BuildOut
     [Flags]
     public enum ecv_BuildOutExecution
     {
+        None = 0,
         Numeric = 1,
         Spatial = 2,
         Visual = 4

@@ -18,11 +18,11 @@ using RenmeLix.Utility;
 
 namespace RenmeLix.BuildOut
 {
-	public interface IBuildOutLayerParameter : ILayerParameter
+	public partial interface IBuildOutLayerParameter : ILayerParameter
 	{
 	}
 
-	public interface IInputLayerParameter : IBuildOutLayerParameter
+	public partial interface IInputLayerParameter : IBuildOutLayerParameter
 	{
 	}
 #region BuildOutLayerParameter
@@ -339,7 +339,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (System.Exception e)
 			{
-				throw new BuildoutException("error loading renderer classes", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("error loading renderer classes", e, ecv_ErrorLevel.Critical);
 			}
 			return aNewUVR;
 		}
@@ -1157,7 +1157,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (System.Exception e)
 			{
-				throw new BuildoutException("error loading rules to renderer classes...", e, ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("error loading rules to renderer classes...", e, ecv_ErrorLevel.Critical);
 			}
 		}
 		#endregion

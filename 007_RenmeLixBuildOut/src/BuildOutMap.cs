@@ -172,7 +172,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch(Exception ex)
 			{	
-				throw new BuildoutException("Feature Layer Error: " + "LayerID:" + layerID, ex, ecv_ErrorLevel.ecv_ErrorLevel_Critical);
+				throw new BuildoutException("Feature Layer Error: " + "LayerID:" + layerID, ex, ecv_ErrorLevel.Critical);
 			}
 
 		}

@@ -22,7 +22,7 @@ namespace RenmeLix.BuildOut
 
         public BuildOutReport(ICVAnalysis analysis) : this(analysis,"") {}
 
-        public BuildOutReport(ICVAnalysis analysis, string name): base(analysis, name, ecv_ReportType.ecvReportHTML)
+        public BuildOutReport(ICVAnalysis analysis, string name): base(analysis, name, ecv_ReportType.BuildOutResults)
         {}
 
         public IBuildOutAnalysisEnvironment Environment

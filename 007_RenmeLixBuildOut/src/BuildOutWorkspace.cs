@@ -666,7 +666,7 @@ namespace RenmeLix.BuildOut
 				{
 					// Do nothing
 				}
-				Utility.CVException xe = new BuildoutException("Build-Out Schema Creation Failed...", xcpt, ecv_ErrorLevel.ecv_ErrorLevelFailed);					
+				Utility.CVException xe = new BuildoutException("Build-Out Schema Creation Failed...", xcpt, ecv_ErrorLevel.Critical);					
 				RenmeLix.BasicUI.CVError.ShowError(null, xe);
 				aBool = false;
 			}
@@ -840,7 +840,7 @@ namespace RenmeLix.BuildOut
 					// removed does not stop the rest from being tried.
 					if (!DeleteObjectClass(xClass))
 					{
-						RenmeLix.BasicUI.CVError.ShowError(null, new BuildoutException("Object class deletion failed", ecv_ErrorLevel.ecv_ErrorLevelInformation));
+						RenmeLix.BasicUI.CVError.ShowError(null, new BuildoutException("Object class deletion failed", ecv_ErrorLevel.Information));
 						bSuccess = false;
 					}					
 				}
@@ -850,7 +850,7 @@ namespace RenmeLix.BuildOut
 				{
 					if (!DeleteDomain(xDomain))
 					{
-						RenmeLix.BasicUI.CVError.ShowError(null, new BuildoutException("Domain deletion failed", ecv_ErrorLevel.ecv_ErrorLevelInformation));
+						RenmeLix.BasicUI.CVError.ShowError(null, new BuildoutException("Domain deletion failed", ecv_ErrorLevel.Information));
 						bSuccess = false;
 					}
 				}
@@ -858,7 +858,7 @@ namespace RenmeLix.BuildOut
 			catch (System.Exception xcpt)
 			{
 				// Trouble...
-				Utility.CVException xe = new BuildoutException("Build-Out Schema Clear Failed...", xcpt, ecv_ErrorLevel.ecv_ErrorLevelFailed);					
+				Utility.CVException xe = new BuildoutException("Build-Out Schema Clear Failed...", xcpt, ecv_ErrorLevel.Critical);					
 				RenmeLix.BasicUI.CVError.ShowError(null, xe);
 				bSuccess = false;
 			}
@@ -1046,7 +1046,7 @@ namespace RenmeLix.BuildOut
 			try
 			{
 				#region Setup Schema
-				pOCC = new Utility.ObjectClassCreator();
+				pOCC = new ObjectClassCreator();
 				pOCC.ClassName = sClassName;
 				pOCC.ClassAliasName = xmlObjectClass.Attributes["aliasName"].Value;
 				pOCC.DatasetType =  GetDatasetType(xmlObjectClass);
@@ -1186,7 +1186,7 @@ namespace RenmeLix.BuildOut
 			try
 			{
 				#region Setup Schema
-				pFCC = new Utility.FeatureClassCreator();
+				pFCC = new FeatureClassCreator();
 				pFCC.ClassName = sClassName;
 				pFCC.ClassAliasName = xmlObjectClass.Attributes["aliasName"].Value;
 				pFCC.DatasetType = GetDatasetType(xmlObjectClass);

@@ -7,7 +7,7 @@ using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.Geometry;
 
 using RenmeLix.Utility;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 
 
 namespace RenmeLix.BuildOut
@@ -73,37 +73,37 @@ namespace RenmeLix.BuildOut
             // Fourteen fields are required and checked here; the mixed-use pair is deliberately
             // left out.
             if (_iLUC == -1)
-				throw new BuildoutException("can't find 'landusecode' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'landusecode' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iPID == -1) 
-				throw new BuildoutException("can't find 'parentobjectid' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'parentobjectid' field in feature buffer", ecv_ErrorLevel.Critical);
 
 			if (_iNDU == -1) 
-				throw new BuildoutException("can't find 'Numericdwellingunits' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'Numericdwellingunits' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iNFA == -1) 
-				throw new BuildoutException("can't find 'Numericfloorarea' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'Numericfloorarea' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iNBS == -1) 
-				throw new BuildoutException("can't find 'Numericbuildings' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'Numericbuildings' field in feature buffer", ecv_ErrorLevel.Critical);
 			
 			if (_iSDU == -1) 
-				throw new BuildoutException("can't find 'spatialdwellingunits' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'spatialdwellingunits' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iSFA == -1) 
-				throw new BuildoutException("can't find 'spatialfloorarea' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'spatialfloorarea' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iSBS == -1) 
-				throw new BuildoutException("can't find 'spatialbuildings' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'spatialbuildings' field in feature buffer", ecv_ErrorLevel.Critical);
 
 			if (_iEDU == -1) 
-				throw new BuildoutException("can't find 'existingdwellingunits' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'existingdwellingunits' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iEFA == -1) 
-				throw new BuildoutException("can't find 'existingfloorarea' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'existingfloorarea' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iEBS == -1) 
-				throw new BuildoutException("can't find 'existingbuildings' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'existingbuildings' field in feature buffer", ecv_ErrorLevel.Critical);
 			
 			if (_iDDU == -1) 
-				throw new BuildoutException("can't find 'dwellingunitsdifference' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'dwellingunitsdifference' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iDFA == -1) 
-				throw new BuildoutException("can't find 'floorareadifference' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'floorareadifference' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iDBS == -1) 
-				throw new BuildoutException("can't find 'buildingsdifference' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'buildingsdifference' field in feature buffer", ecv_ErrorLevel.Critical);
 		}
 
 		~BuildableAreaBuffer()

@@ -10,7 +10,7 @@ using ESRI.ArcGIS.Editor;
 
 using RenmeLix.Utility;
 using RenmeLix.BasicUI;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 
 namespace RenmeLix.BuildOut
 {
@@ -58,21 +58,21 @@ namespace RenmeLix.BuildOut
 
 			// All eight fields are required; construction fails on the first one missing.
 			if (_iLUC == -1) 
-				throw new BuildoutException("can't find 'landusecode' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'landusecode' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iPID == -1) 
-				throw new BuildoutException("can't find 'parentobjectid' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'parentobjectid' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iBUC == -1) 
-				throw new BuildoutException("can't find 'buildingusecode' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'buildingusecode' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iDU == -1) 
-				throw new BuildoutException("can't find 'dwellingunits' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'dwellingunits' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iFA == -1) 
-				throw new BuildoutException("can't find 'floorarea' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'floorarea' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iFlr == -1) 
-				throw new BuildoutException("can't find 'floors' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'floors' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iFPA == -1) 
-				throw new BuildoutException("can't find 'footprintarea' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'footprintarea' field in feature buffer", ecv_ErrorLevel.Critical);
 			if (_iDDD == -1) 
-				throw new BuildoutException("can't find 'dddmodel' field in feature buffer", ecv_ErrorLevel.ecv_ERROR);
+				throw new BuildoutException("can't find 'dddmodel' field in feature buffer", ecv_ErrorLevel.Critical);
 		}
 
 		public void Dispose()

@@ -11,7 +11,7 @@ using ESRI.ArcGIS;
 using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geometry;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 
 namespace RenmeLix.BuildOut 
 {

@@ -5,7 +5,7 @@ using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Geodatabase;
-using ESRI.ArcGIS.System;
+using ESRI.ArcGIS.esriSystem;
 using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using ESRI.ArcGIS.ADF.BaseClasses;
@@ -20,7 +20,7 @@ using Label = System.Windows.Forms.Label;
 using ListBox = System.Windows.Forms.ListBox;
 using ProgressBar = System.Windows.Forms.ProgressBar;
 using TextBox = System.Windows.Forms.TextBox;
-using ProgressMonitor;
+using RenmeLix.ProgressMonitor;
 
 namespace RenmeLix.BuildOut
 {

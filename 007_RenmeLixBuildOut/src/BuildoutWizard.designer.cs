@@ -16,7 +16,7 @@ using ESRI.ArcGIS.ADF.CATIDs;
 
 using RenmeLix.Utility;
 using RenmeLix.Analysis;
-using RenmeLix.Analysis.UI;
+using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
 using Microsoft.VisualBasic;
 using ActiproSoftware.Wizard;
@@ -182,9 +182,9 @@ namespace RenmeLix.BuildOut
     {
         foreach (LandUseParameter luRule in _landUseRules)
         {
-            if (luRule.ResidentialDensityType != ecv_BuildOutDensityType.None &&
+            if (luRule.ResidentialDensityType != ecv_BuildOutDensityTypes.NONE &&
               luRule.ResidentialDensityValue > 0 &&
-              luRule.NonResidentialDensityType != ecv_BuildOutDensityType.None &&
+              luRule.NonResidentialDensityType != ecv_BuildOutDensityTypes.NONE &&
               luRule.NonResidentialDensityValue > 0)
             {
                 return true;
@@ -199,9 +199,9 @@ namespace RenmeLix.BuildOut
         lnkMixedUsePercent.Enabled = true;
         foreach (LandUseParameter luRule in _landUseRules)
         {
-            if (luRule.ResidentialDensityType != ecv_BuildOutDensityType.None &&
+            if (luRule.ResidentialDensityType != ecv_BuildOutDensityTypes.NONE &&
               luRule.ResidentialDensityValue > 0 &&
-              luRule.NonResidentialDensityType != ecv_BuildOutDensityType.None &&
+              luRule.NonResidentialDensityType != ecv_BuildOutDensityTypes.NONE &&
               luRule.NonResidentialDensityValue > 0)
             {
                 luRules.Add(luRule);

@@ -232,7 +232,7 @@ namespace RenmeLix.BuildOut
             }
             catch (Exception ex)
             {
-                throw new Utility.ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.ecvErrorFatal);
+                throw new Utility.ArcException("Error finding Scenario 360 Extension: ", ex, ecv_ErrorLevel.Fatal);
             }
         }
         public static ESRI.ArcGIS.esriSystem.IExtension FindMxExtension(IApplication App, String sUID)
@@ -245,7 +245,7 @@ namespace RenmeLix.BuildOut
             }
             catch (Exception ex)
             {
-                throw new Utility.ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.ecvErrorFatal);
+                throw new Utility.ArcException("Error finding MX Extension: " + sUID, ex, ecv_ErrorLevel.Fatal);
             }
         }
         public static ESRI.ArcGIS.esriSystem.IExtension FindMxExtensionByName(IApplication App, String sName)
@@ -256,7 +256,7 @@ namespace RenmeLix.BuildOut
             }
             catch (Exception ex)
             {
-                throw new Utility.ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.ecvErrorFatal);
+                throw new Utility.ArcException("Error finding MX Extension: " + sName, ex, ecv_ErrorLevel.Fatal);
             }
         }
         #endregion

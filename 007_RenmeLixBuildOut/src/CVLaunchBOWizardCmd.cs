@@ -259,7 +259,7 @@ namespace RenmeLix.BuildOut
                     if (boaTool.SetupAnalysis((IFeatureRenderer)javb_changerules) == false)
                     {
                         // setup cancelled
-                        throw new BuildoutException("Build-Out Analysis setup failed", RenmeLix.Utility.ecv_ErrorLevel.ecvErrorFatal);
+                        throw new BuildoutException("Build-Out Analysis setup failed", RenmeLix.Utility.ecv_ErrorLevel.Fatal);
                     }
                 }
                 catch (Exception ex)
@@ -269,7 +269,7 @@ namespace RenmeLix.BuildOut
                         boaEnv.BuildOutWorkspace.ClearSchema();
                     // The message records whether the schema was cleared, which helps tell a
                     // partial state apart when diagnosing.
-                    throw new BuildoutException("Analysis Setup Cleaned up: " + bCreatedSchema.ToString(), ex, RenmeLix.Utility.ecv_ErrorLevel.ecvErrorFatal);
+                    throw new BuildoutException("Analysis Setup Cleaned up: " + bCreatedSchema.ToString(), ex, RenmeLix.Utility.ecv_ErrorLevel.Fatal);
                 }
 
                 // push the rules "changes" from the building model to the GUI model.
@@ -289,7 +289,7 @@ namespace RenmeLix.BuildOut
                     // always closed.
                     analysis.DecisionToolFinish("Build-Out", true);
                     // this avoids any update to the canvas after the edit that the wizard performems when copying building model to boaEnv.InputLayer.
-                    analysis.Application.EditorEvents.EditEvents &= ~ecv_EditEvents.ecvOnChangeFeature;
+                    analysis.Application.EditorEvents.EditEvents &= ~ecv_EditEvents.RecordModified;
                     sReason = "completed";
                 }
                 else // save for later run is an "outcome"
@@ -310,7 +310,7 @@ namespace RenmeLix.BuildOut
                 // then throw again from inside the handler.
                 m_ProgressMonitorForm.Hide(analysis.Application.FormsManager.AppWindow);
                 WaitCursor.Clear();
-                CVError.ShowError(AppWindow, new RenmeLix.Utility.ExtensionException("Build-Out Wizard Launch Error", exc, RenmeLix.Utility.ecv_ErrorLevel.ecvErrorFatal));
+                CVError.ShowError(AppWindow, new RenmeLix.Utility.ExtensionException("Build-Out Wizard Launch Error", exc, RenmeLix.Utility.ecv_ErrorLevel.Fatal));
                 return;
             }
             finally
@@ -515,7 +515,7 @@ namespace RenmeLix.BuildOut
             catch (Exception ex)
             {
                 wizardResult = DialogResult.Cancel;
-                CVError.ShowError(AppWindow, new RenmeLix.Utility.ExtensionException("Build-Out Wizard Launch Error", ex, RenmeLix.Utility.ecv_ErrorLevel.ecvErrorFatal));
+                CVError.ShowError(AppWindow, new RenmeLix.Utility.ExtensionException("Build-Out Wizard Launch Error", ex, RenmeLix.Utility.ecv_ErrorLevel.Fatal));
             }
             finally
             {
@@ -607,7 +607,7 @@ namespace RenmeLix.BuildOut
             sReportName = "Build-Out " + StringMod.ValidateName(BOAEnv.Name) + " " + System.DateTime.Now.ToShortDateString().Replace("/", ".");
             if (analysis.Reports.Contains(sReportName))
                 sReportName = sReportName + " 2";
-            focusReport = (BuildOutReport)(analysis.Reports.NewReport(sReportName, ecv_ReportType.ecvReportTypeBuildOut));
+            focusReport = (BuildOutReport)(analysis.Reports.NewReport(sReportName, ecv_ReportType.BuildOutResults));
             focusReport.Environment = BOAEnv;
 
             // build complete path for new report
@@ -717,7 +717,7 @@ namespace RenmeLix.BuildOut
                 if (bOperationPending) editor.AbortOperation();
                 WaitCursor.Clear();
                 System.Windows.Forms.Application.UseWaitCursor = false;
-                CVError.ShowError(AppWindow, "Build-Out Model Execution Failed.", e, RenmeLix.Utility.ecv_ErrorLevel.ecvErrorFatal);
+                CVError.ShowError(AppWindow, "Build-Out Model Execution Failed.", e, RenmeLix.Utility.ecv_ErrorLevel.Fatal);
                 bStopSuccessful = false;
             }
             finally

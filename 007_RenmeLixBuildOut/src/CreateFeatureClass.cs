@@ -65,7 +65,7 @@ namespace RenmeLix.BuildOut
         MAP_ALIAS_NAME
     }
 
-    public interface IBuildOutLayerParameter : ILayerParameter
+    public partial interface IBuildOutLayerParameter : ILayerParameter
     {
         RenmeLix.Analysis.ICVUnit Units
         {
@@ -129,7 +129,7 @@ namespace RenmeLix.BuildOut
         }
     }
 
-    public interface IInputLayerParameter : IBuildOutLayerParameter, ILayerParameter
+    public partial interface IInputLayerParameter : IBuildOutLayerParameter, ILayerParameter
     {
         string IDAttribute
         {

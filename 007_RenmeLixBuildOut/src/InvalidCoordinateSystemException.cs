@@ -15,9 +15,9 @@ namespace RenmeLix.BuildOut
 			ProjectedCoordinateSystem=2
 		}
 
-		public InvalidCoordinateSystemException(string sMessage) : base (sMessage, ecv_ErrorLevel.Normal)
+		public InvalidCoordinateSystemException(string sMessage) : base (sMessage, ecv_ErrorLevel.Information)
 		{}
-		public InvalidCoordinateSystemException(string sMessage, Exception ex) : base (sMessage, ex, ecv_ErrorLevel.Normal)
+		public InvalidCoordinateSystemException(string sMessage, Exception ex) : base (sMessage, ex, ecv_ErrorLevel.Information)
 		{}
 		/// <summary>
 		/// Message uses the enum member name as written, for example "ProjectedCoordinateSystem".

@@ -9,10 +9,10 @@ namespace RenmeLix.BuildOut
 	/// </summary>
 	public class InvalidWorkspaceTypeException: RenmeLix.BuildOut.BuildoutException
 	{
-		public InvalidWorkspaceTypeException(string sMessage): base(sMessage, ecv_ErrorLevel.Normal)
+		public InvalidWorkspaceTypeException(string sMessage): base(sMessage, ecv_ErrorLevel.Information)
 		{
 		}
-		public InvalidWorkspaceTypeException(string sMessage, Exception ex): base(sMessage, ex, ecv_ErrorLevel.Normal)
+		public InvalidWorkspaceTypeException(string sMessage, Exception ex): base(sMessage, ex, ecv_ErrorLevel.Information)
 		{
 		}
 		/// <summary>

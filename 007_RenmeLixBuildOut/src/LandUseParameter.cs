@@ -558,7 +558,7 @@ namespace RenmeLix.BuildOut
             }
             catch (Exception e)
             {
-                throw new BuildoutException("populated row buffer failed", e, ecv_ErrorLevel.ecv_MESSAGE_ERROR);
+                throw new BuildoutException("populated row buffer failed", e, ecv_ErrorLevel.Critical);
             }
         }/* PopulateRowBuffer */
 

@@ -168,7 +168,7 @@ namespace RenmeLix.BuildOut
                     } 
                     catch (Exception e)
                     {
-                        throw new ArcException("error getting layerpropertiesextension",e, ecv_ErrorLevel.ecv_ErrorLevelSEVERE);
+                        throw new ArcException("error getting layerpropertiesextension",e, ecv_ErrorLevel.Critical);
                     }
                 }
 

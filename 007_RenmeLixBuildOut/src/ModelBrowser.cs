@@ -21,6 +21,9 @@ using System.Data.OleDb;
 using Microsoft.Win32;
 
 using RenmeLix.BasicUI;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
+using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 using ESRI.ArcGIS.Geometry;
 using ESRI.ArcGIS.Carto;
 

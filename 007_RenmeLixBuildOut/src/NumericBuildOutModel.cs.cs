@@ -451,7 +451,7 @@ namespace RenmeLix.BuildOut
 
 												// A local is passed because the call takes the
 												// statistics by ref.
-												if (aModifiedLUEnv.SpatialBuildingType == ecv_BuildOutSpatialBldgShapeModel.POINT)
+												if (aModifiedLUEnv.SpatialBuildingType == ecv_BuildOutSpatialBuildingType.POINTS)
 												{
 													LandUseStatistics stats1 = aLUEnv.Statistics;
 													_SpatialModel.LoadBuildingPoints(_fclsBldgs, totBldgs, aModifiedLUEnv, ref stats1, bVisual);
@@ -518,7 +518,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (Exception e)
 			{
-				throw new BuildoutException("error executing numeric build-out model", e, RenmeLix.Utility.ecv_ErrorLevel.Error);
+				throw new BuildoutException("error executing numeric build-out model", e, RenmeLix.Utility.ecv_ErrorLevel.Critical);
 			}
 			
 			finally
@@ -885,7 +885,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (System.Exception e)
 			{
-				throw new BuildoutException("numeric construct constraint area failed.", e, ecv_ErrorLevel.Error);			
+				throw new BuildoutException("numeric construct constraint area failed.", e, ecv_ErrorLevel.Critical);			
 			}
 		}
 

@@ -196,7 +196,7 @@ namespace RenmeLix.BuildOut
 					{
 						// error if no land use rule set is found for this land use
 						retStats.Errors.Add(new CalculationFailure(pFeature.OID, 
-							new BuildoutException( "No land use rule parameter found for use code: " + sAreaUseCode, ecv_ErrorLevel.ecvPRIORITY_HIGH)));
+							new BuildoutException( "No land use rule parameter found for use code: " + sAreaUseCode, ecv_ErrorLevel.Critical)));
 					}
 					else
 					{
@@ -336,7 +336,7 @@ namespace RenmeLix.BuildOut
 					
 
 								// write out the buildings of this study area or record in study area
-								if (aClonedLUParam.SpatialBuildingType == ecv_SpatialBuildType.UsePoints)
+								if (aClonedLUParam.SpatialBuildingType == ecv_BuildOutSpatialBuildingType.POINTS)
 								{
 									// Statistics go to the original rule, not the clone, so totals
 									// stay per use code across study areas.
@@ -381,7 +381,7 @@ namespace RenmeLix.BuildOut
 			} 
 			catch (Exception outer)
 			{
-				throw new BuildoutException("error executing spatial build-out model", outer, ecv_ErrorLevel.ecvPRIORITY_ABORT);
+				throw new BuildoutException("error executing spatial build-out model", outer, ecv_ErrorLevel.Fatal);
 			}
 			finally
 			{
@@ -430,7 +430,7 @@ namespace RenmeLix.BuildOut
 			} 
 			catch (Exception e) 
 			{
-				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.ecvPRIORITY_ABORT);
+				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.Fatal);
 			} 
 		}
 		
@@ -504,7 +504,7 @@ namespace RenmeLix.BuildOut
 			} 
 			catch (Exception e) 
 			{
-				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.ecvPRIORITY_ABORT);
+				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.Fatal);
 			} 
 			finally 
 			{
@@ -597,7 +597,7 @@ namespace RenmeLix.BuildOut
 			}
 			catch (Exception e) 
 			{
-				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.ecvPRIORITY_ABORT);
+				throw new BuildoutException("Spatial Build-Out : Place Buildings Error", e, ecv_ErrorLevel.Fatal);
 			} 
 			finally 
 			{

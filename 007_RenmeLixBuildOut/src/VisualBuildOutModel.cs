@@ -135,7 +135,7 @@ namespace RenmeLix.BuildOut
 					{
 						// error if no land use rule set is found for this land use
 						retStats.Errors.Add(new CalculationFailure(pFeature.OID, 
-							new BuildoutException( "No land use rule parameter found for use code: " + sBldgUseCode, ecv_ErrorLevel.ecvPRIORITY_HIGH)));
+							new BuildoutException( "No land use rule parameter found for use code: " + sBldgUseCode, ecv_ErrorLevel.Critical)));
 					}
 					else
 					{
@@ -206,7 +206,7 @@ namespace RenmeLix.BuildOut
 			} 
 			catch (Exception outer) 
 			{
-				throw new BuildoutException("error executing visual build-out model", outer, ecv_ErrorLevel.ecvPRIORITY_ABORT);
+				throw new BuildoutException("error executing visual build-out model", outer, ecv_ErrorLevel.Fatal);
 			}
 			finally
 			{

@@ -160,6 +160,7 @@ namespace ArcMap
         public IContentsView[] ContentsView { get { return new IContentsView[] { Contents }; } }
         public IOperationStack OperationStack { get { return Operations; } }
         public void UpdateContents() { App.Toc.Rebuild(); }
+        public ESRI.ArcGIS.Display.IStyleGallery StyleGallery { get; } = new ESRI.ArcGIS.Framework.StyleGalleryClass();
     }
 
     internal sealed class SxHostDocument : HostDocument, ISxDocument

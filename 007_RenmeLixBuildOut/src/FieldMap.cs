@@ -1,0 +1,22 @@
+using ESRI.ArcGIS.Geodatabase;
+
+namespace RenmeLix.BuildOut
+{
+    /// <summary>
+    /// One field of a build-out object class as the schema describes it.
+    /// </summary>
+    public class FieldMap
+    {
+        public FieldMap(string sName, string sAlias, string sModel, esriFieldType eType, object oDefault, string sDomain)
+        {
+            Name = sName; AliasName = sAlias; ModelName = sModel; FieldType = eType; DefaultValue = oDefault; DomainName = sDomain;
+        }
+
+        public string Name { get; }
+        public string AliasName { get; }
+        public string ModelName { get; }
+        public esriFieldType FieldType { get; }
+        public object DefaultValue { get; }
+        public string DomainName { get; }
+    }
+}

@@ -151,6 +151,9 @@ namespace RenmeLix.Analysis
 			get { return _Template; }
 			set { _Template = value; }
 		}
+
+		/// <summary>Adds markup at the key's place, after what was added there before (rows in call order).</summary>
+		public void InsertMarkupBefore(string markup, string key) { AddMarkup(markup, key); }
 	}
 
 	/// <summary>

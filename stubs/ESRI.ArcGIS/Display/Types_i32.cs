@@ -1,19 +1,13 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): colour ramps (algorithmic ramps between two colours, their
-// colours enumerated) and the style gallery's items and storage, with the members part 026 (Hazus risk
+// colours enumerated) and the style gallery's default style folder, with the members part 026 (Hazus risk
 // assessment) calls. Written from the callers, not the real library. The ramp blends the two colours in RGB
-// whatever its algorithm; no style files ship with the stand-in, so the gallery lists no items.
+// whatever its algorithm.
 using System;
 using System.Collections.Generic;
 
 namespace ESRI.ArcGIS.Display
 {
     public enum esriColorRampAlgorithm { esriHSVAlgorithm = 0, esriCIELabAlgorithm = 1, esriLabLChAlgorithm = 2 }
-
-    public partial interface IEnumColors
-    {
-        void Reset();
-        IColor Next();
-    }
 
     public partial interface IColorRamp
     {
@@ -28,15 +22,6 @@ namespace ESRI.ArcGIS.Display
         esriColorRampAlgorithm Algorithm { get; set; }
         IColor FromColor { get; set; }
         IColor ToColor { get; set; }
-    }
-
-    internal class EnumColors : IEnumColors
-    {
-        private readonly List<IColor> _colors;
-        private int _next;
-        internal EnumColors(List<IColor> colors) { _colors = colors; }
-        public void Reset() { _next = 0; }
-        public IColor Next() { return _next < _colors.Count ? _colors[_next++] : null; }
     }
 
     public partial class AlgorithmicColorRampClass : IAlgorithmicColorRamp
@@ -70,23 +55,6 @@ namespace ESRI.ArcGIS.Display
         public IEnumColors Colors { get { return new EnumColors(_colors); } }
     }
 
-    public partial interface IStyleGalleryItem
-    {
-        string Name { get; set; }
-        object Item { get; set; }
-    }
-
-    public partial interface IEnumStyleGalleryItem
-    {
-        void Reset();
-        IStyleGalleryItem Next();
-    }
-
-    public partial interface IStyleGallery
-    {
-        IEnumStyleGalleryItem get_Items(string className, string styleSet, string category);
-    }
-
     public partial interface IStyleGalleryStorage
     {
         string DefaultStylePath { get; }
@@ -99,14 +67,6 @@ namespace ESRI.ArcGIS.Framework
 
     public partial class StyleGalleryClass : IStyleGalleryStorage
     {
-        private class NoItems : IEnumStyleGalleryItem
-        {
-            public void Reset() { }
-            public IStyleGalleryItem Next() { return null; }
-        }
-
-        public IEnumStyleGalleryItem get_Items(string className, string styleSet, string category) { return new NoItems(); }
-
         /// <summary>The Styles folder beside the program, ending in a separator as the callers expect.</summary>
         public string DefaultStylePath
         {

@@ -185,12 +185,12 @@ Public Class LUDDataManager
     ''' Only the first three params below are returned by ReservedPerFeatureList. The last three
     ''' serve only as template value keys.
     ''' </summary>
-    Private _PARAM_MISC_LANDUSENAME As AttributeParams = New AttributeParams(_sLANDUSENAME, ecv_ValueType.evt_String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LANDUSENAME_Description"), 0, "", False, 50, True)
-    Private _PARAM_MISC_LBCSFUNCTION As AttributeParams = New AttributeParams("LU LBCS Function", ecv_ValueType.evt_String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LBCS_FUNCTION_Description"), 0, "", False, 5)
-    Private _PARAM_MISC_LBCSACTIVITY As AttributeParams = New AttributeParams("LU LBCS Activity", ecv_ValueType.evt_String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LBCS_ACTIVITY_Description"), 0, "", False, 5)
-    Private _PARAM_MISC_DUPERACRE As AttributeParams = New AttributeParams("LU Dwelling Density", ecv_ValueType.evt_Double, "du / acre", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_DUPERACRE_Description"), 2, "", False)
-    Private _PARAM_MISC_FAR As AttributeParams = New AttributeParams("LU FAR", ecv_ValueType.evt_Double, "far", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_FAR_Description"), 2, "", False)
-    Private _PARAM_MISC_SQFTPEREE As AttributeParams = New AttributeParams("LU Employee Density", ecv_ValueType.evt_Double, "sq ft / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_SQFTPEREE_Description"), 2, "", False)
+    Private _PARAM_MISC_LANDUSENAME As AttributeParams = New AttributeParams(_sLANDUSENAME, ecv_ValueType.String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LANDUSENAME_Description"), 0, "", False, 50, True)
+    Private _PARAM_MISC_LBCSFUNCTION As AttributeParams = New AttributeParams("LU LBCS Function", ecv_ValueType.String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LBCS_FUNCTION_Description"), 0, "", False, 5)
+    Private _PARAM_MISC_LBCSACTIVITY As AttributeParams = New AttributeParams("LU LBCS Activity", ecv_ValueType.String, "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_LBCS_ACTIVITY_Description"), 0, "", False, 5)
+    Private _PARAM_MISC_DUPERACRE As AttributeParams = New AttributeParams("LU Dwelling Density", ecv_ValueType.Number, "du / acre", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_DUPERACRE_Description"), 2, "", False)
+    Private _PARAM_MISC_FAR As AttributeParams = New AttributeParams("LU FAR", ecv_ValueType.Number, "far", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MISC_FAR_Description"), 2, "", False)
+    Private _PARAM_MISC_SQFTPEREE As AttributeParams = New AttributeParams("LU Employee Density", ecv_ValueType.Number, "sq ft / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_SQFTPEREE_Description"), 2, "", False)
 
     ''' <summary>Collection of reserved miscellaneous attribute parameters.</summary>
     Public ReadOnly Property ReservedPerFeatureList() As AttributeParamsList
@@ -208,7 +208,7 @@ Public Class LUDDataManager
 
     Private _ReservedPerCAList As New AttributeParamsList
 
-    Private _PARAM_PERAREA_TAXPERSQFT As AttributeParams = New AttributeParams("LU Com Tax Rate", ecv_ValueType.evt_Double, "dollars / sq ft", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_TAXPERSQFT_Description"), 2, "", False, 50, False, "LU Com Taxes", "dollars", 0)
+    Private _PARAM_PERAREA_TAXPERSQFT As AttributeParams = New AttributeParams("LU Com Tax Rate", ecv_ValueType.Number, "dollars / sq ft", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_TAXPERSQFT_Description"), 2, "", False, 50, False, "LU Com Taxes", "dollars", 0)
 
     ''' <summary>Collection of reserved per floor area attribute parameters.</summary>
     Public ReadOnly Property ReservedPerCAList() As AttributeParamsList
@@ -223,9 +223,9 @@ Public Class LUDDataManager
 
     Private _ReservedPerEEList As New AttributeParamsList
 
-    Private _PARAM_PEREE_H2OPERDAYPEREE As AttributeParams = New AttributeParams("LU EE Water Use", ecv_ValueType.evt_Double, "gallons / day / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_H2OPERDAYPEREE_Description"), 2, "", False, 50, False, "LU Com Water Use", "gallons / day", 0)
-    Private _PARAM_PEREE_VTDPEREE As AttributeParams = New AttributeParams("LU EE VTD", ecv_ValueType.evt_Double, "vtd / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_VTDPEREE_Description"), 2, "", False, 50, False, "LU Com VTD", "vtd", 0)
-    Private _PARAM_PEREE_WWPERDAYPEREE As AttributeParams = New AttributeParams("LU EE Waste Water", ecv_ValueType.evt_Double, "gallons / day / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_WWPERDAYPEREE_Description"), 2, "", False, 50, False, "LU Com Waste Water", "gallons / day", 0)
+    Private _PARAM_PEREE_H2OPERDAYPEREE As AttributeParams = New AttributeParams("LU EE Water Use", ecv_ValueType.Number, "gallons / day / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_H2OPERDAYPEREE_Description"), 2, "", False, 50, False, "LU Com Water Use", "gallons / day", 0)
+    Private _PARAM_PEREE_VTDPEREE As AttributeParams = New AttributeParams("LU EE VTD", ecv_ValueType.Number, "vtd / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_VTDPEREE_Description"), 2, "", False, 50, False, "LU Com VTD", "vtd", 0)
+    Private _PARAM_PEREE_WWPERDAYPEREE As AttributeParams = New AttributeParams("LU EE Waste Water", ecv_ValueType.Number, "gallons / day / ee", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERAREA_WWPERDAYPEREE_Description"), 2, "", False, 50, False, "LU Com Waste Water", "gallons / day", 0)
 
     ''' <summary>Collection of reserved per employee attribute parameters.</summary>
     Public ReadOnly Property ReservedPerEEList() As AttributeParamsList
@@ -242,12 +242,12 @@ Public Class LUDDataManager
 
     Private _ReservedPerHHList As New AttributeParamsList
 
-    Private _PARAM_PERHH_PERSONSPERDU As AttributeParams = New AttributeParams("LU Residents per DU", ecv_ValueType.evt_Double, "residents / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_PERSONSPERDU_Description"), 2, "", False, 50, False, "LU Residents", "residents", 0)
-    Private _PARAM_PERHH_STUDENTSPERDU As AttributeParams = New AttributeParams("LU Children per DU", ecv_ValueType.evt_Double, "children / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_STUDENTSPERDU_Description"), 2, "", False, 50, False, "LU Children", "school children", 0)
-    Private _PARAM_PERHH_H2OPERDAYPERDU As AttributeParams = New AttributeParams("LU Water Use per DU", ecv_ValueType.evt_Double, "gallons / day / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_H2OPERDAYPERDU_Description"), 2, "", False, 50, False, "LU Res Water Use", "gallons / day", 0)
-    Private _PARAM_PERHH_TAXPERDU As AttributeParams = New AttributeParams("LU Tax Rate per DU", ecv_ValueType.evt_Double, "dollars / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_TAXPERDU_Description"), 2, "", False, 50, False, "LU Res Taxes", "dollars", 0)
-    Private _PARAM_PERHH_VTDPERDU As AttributeParams = New AttributeParams("LU VTD per DU", ecv_ValueType.evt_Double, "vtd / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_VTDPERDU_Description"), 2, "", False, 50, False, "LU Res VTD", "vtd", 0)
-    Private _PARAM_PERHH_WWPERDAYPERDU As AttributeParams = New AttributeParams("LU Waste Water per DU", ecv_ValueType.evt_Double, "gallons / day / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_WWPERDAYPERDU_Description"), 2, "", False, 50, False, "LU Res Waste Water", "gallons", 0)
+    Private _PARAM_PERHH_PERSONSPERDU As AttributeParams = New AttributeParams("LU Residents per DU", ecv_ValueType.Number, "residents / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_PERSONSPERDU_Description"), 2, "", False, 50, False, "LU Residents", "residents", 0)
+    Private _PARAM_PERHH_STUDENTSPERDU As AttributeParams = New AttributeParams("LU Children per DU", ecv_ValueType.Number, "children / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_STUDENTSPERDU_Description"), 2, "", False, 50, False, "LU Children", "school children", 0)
+    Private _PARAM_PERHH_H2OPERDAYPERDU As AttributeParams = New AttributeParams("LU Water Use per DU", ecv_ValueType.Number, "gallons / day / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_H2OPERDAYPERDU_Description"), 2, "", False, 50, False, "LU Res Water Use", "gallons / day", 0)
+    Private _PARAM_PERHH_TAXPERDU As AttributeParams = New AttributeParams("LU Tax Rate per DU", ecv_ValueType.Number, "dollars / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_TAXPERDU_Description"), 2, "", False, 50, False, "LU Res Taxes", "dollars", 0)
+    Private _PARAM_PERHH_VTDPERDU As AttributeParams = New AttributeParams("LU VTD per DU", ecv_ValueType.Number, "vtd / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_VTDPERDU_Description"), 2, "", False, 50, False, "LU Res VTD", "vtd", 0)
+    Private _PARAM_PERHH_WWPERDAYPERDU As AttributeParams = New AttributeParams("LU Waste Water per DU", ecv_ValueType.Number, "gallons / day / du", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_PERHH_WWPERDAYPERDU_Description"), 2, "", False, 50, False, "LU Res Waste Water", "gallons", 0)
 
     ''' <summary>Collection of reserved per household attribute parameters.</summary>
     Public ReadOnly Property ReservedPerHHList() As AttributeParamsList
@@ -458,7 +458,7 @@ Public Class LUDDataManager
         Catch Exc As Exception
             ' An exception part way through leaves LayerHash holding only the entries written so
             ' far, because it was cleared first.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_SaveAnalysisSettings"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_SaveAnalysisSettings"), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -477,13 +477,13 @@ Public Class LUDDataManager
             Dim PerItem As ModelAttrItem = Nothing
             Dim sModelValue As String = ""
             ' Boolean params are skipped entirely, and no item is created for them.
-            If aParam.ValueType <> ecv_ValueType.evt_Boolean Then
+            If aParam.ValueType <> ecv_ValueType.Boolean Then
                 Select Case aParam.ValueType
-                    Case ecv_ValueType.evt_Double
+                    Case ecv_ValueType.Number
                         ' Passing through Double normalizes the number, but ToString uses the
                         ' current culture, so 0.25 may be written with a comma.
                         sModelValue = Convert.ToDouble(htValues(aParam)).ToString()
-                    Case ecv_ValueType.evt_String, ecv_ValueType.evt_Integer
+                    Case ecv_ValueType.String, ecv_ValueType.Number
                         sModelValue = Convert.ToString(htValues(aParam))
                 End Select
                 ' An item already in the collection keeps its identity and only takes the new
@@ -500,7 +500,7 @@ Public Class LUDDataManager
         Catch Exc As Exception
             ' Errors are reported per item, so one bad template value does not stop the other
             ' items.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_AddTemplatePerFeatureItem", aParam.Name), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_AddTemplatePerFeatureItem", aParam.Name), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -511,11 +511,11 @@ Public Class LUDDataManager
         Try
             Dim MetaItem As ModelMetaItem = Nothing
             Dim sModelValue As String = ""
-            If aParam.ValueType <> ecv_ValueType.evt_Boolean Then
+            If aParam.ValueType <> ecv_ValueType.Boolean Then
                 Select Case aParam.ValueType
-                    Case ecv_ValueType.evt_Double
+                    Case ecv_ValueType.Number
                         sModelValue = Convert.ToDouble(htValues(aParam)).ToString()
-                    Case ecv_ValueType.evt_String, ecv_ValueType.evt_Integer
+                    Case ecv_ValueType.String, ecv_ValueType.Number
                         sModelValue = Convert.ToString(htValues(aParam))
                 End Select
                 ' An existing item keeps its identity and only takes the new value.
@@ -529,7 +529,7 @@ Public Class LUDDataManager
                 End If
             End If
         Catch Exc As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_AddTemplateMetaItem", aParam.Name), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_AddTemplateMetaItem", aParam.Name), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -583,7 +583,7 @@ Public Class LUDDataManager
                     sLayerId = ""
                     sUnits = ""
                     sCategory = ""
-                    VType = ecv_ValueType.evt_Double
+                    VType = ecv_ValueType.Number
 
                     For Each sID As String In htItem.Keys
                         If sID = _sMAI_ATTRIBUTEID Then
@@ -619,7 +619,7 @@ Public Class LUDDataManager
 
                     aModelPerFeatureItem = Nothing
                     ' Boolean-typed items are never restored. The template builders skip them too.
-                    If Not VType = ecv_ValueType.evt_Boolean Then
+                    If Not VType = ecv_ValueType.Boolean Then
                         If sAttrId <> "" Then
                             ' New Guid throws FormatException on a malformed ID. The catch then
                             ' abandons the rest of this collection.
@@ -728,7 +728,7 @@ Public Class LUDDataManager
             End If
         Catch Exc As Exception
             ' One bad item ends this collection's load. Items merged before it stay in place.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_LoadModelPerFeatureCollection"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_LoadModelPerFeatureCollection"), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -798,7 +798,7 @@ Public Class LUDDataManager
                     iLength = 50
                     iTotalsDecimals = 2
                     TotalsAttr = Nothing
-                    VType = ecv_ValueType.evt_Double
+                    VType = ecv_ValueType.Number
                     sDesc = ""
                     sUnits = ""
                     sDefaultValue = ""
@@ -869,7 +869,7 @@ Public Class LUDDataManager
                     End If
 
                     aMetaItem = Nothing
-                    If Not VType = ecv_ValueType.evt_Boolean Then
+                    If Not VType = ecv_ValueType.Boolean Then
                         ' Bound to aLayer only when the stored layer ID matches it. Otherwise the
                         ' item is layer-free.
                         If sName <> "" AndAlso Not aLayer Is Nothing AndAlso sLayerId <> "" AndAlso aLayer.ID = New Guid(sLayerId) Then
@@ -997,7 +997,7 @@ Public Class LUDDataManager
             End If
         Catch Exc As Exception
             ' One bad item ends this collection's load. Items merged before it stay in place.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadModelMetaCollection"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadModelMetaCollection"), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1087,7 +1087,7 @@ Public Class LUDDataManager
 
         Catch Exc As Exception
             ' The model name in the message identifies which stored model failed.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_LoadLUDModelPropertiesItem", sLUMP_ModelName), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_LoadLUDModelPropertiesItem", sLUMP_ModelName), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1130,7 +1130,7 @@ Public Class LUDDataManager
                 End If
             Next
         Catch Exc As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_GetHash_ModelPerFeatureCollection"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_GetHash_ModelPerFeatureCollection"), Exc, ecv_ErrorLevel.Critical)
         End Try
         Return retHash
     End Function
@@ -1176,7 +1176,7 @@ Public Class LUDDataManager
                 End If
             Next
         Catch Exc As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_GetHash_ModelMetaCollection"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_GetHash_ModelMetaCollection"), Exc, ecv_ErrorLevel.Critical)
         End Try
         Return retHash
     End Function
@@ -1227,7 +1227,7 @@ Public Class LUDDataManager
             htOut.Add(_sLUMP_DEFAULTMODEL, anItem.DefaultModel.ToString())
 
         Catch Exc As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_SaveLUDModelProperties", anItem.Name), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_DataManager_SaveLUDModelProperties", anItem.Name), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1284,7 +1284,7 @@ Public Class LUDDataManager
 
         Catch Exc As Exception
             ' On failure, the trimmed input is returned without a number.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), Exc, ecv_ErrorLevel.Critical)
         End Try
         Return inString
     End Function
@@ -1536,7 +1536,7 @@ Public Class LUDDataManager
         Catch Exc As Exception
             ' A failure stops at the current layer. Layers already restored keep their loaded
             ' settings.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadAnalysisSettings"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadAnalysisSettings"), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1778,7 +1778,7 @@ Public Class LUDDataManager
         Catch Exc As Exception
             ' An error here can leave LandUseTemplates holding only the templates added before the
             ' failure.
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadLandUseTemplates"), Exc, ecv_ErrorLevel.ErrorLevelFour)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_DataManager_LoadLandUseTemplates"), Exc, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 

@@ -70,13 +70,13 @@ Public Class LUDDecisionTool
         End Get
     End Property
 
-    Public ReadOnly Property CommandID() As String
+    Public ReadOnly Property CommandID() As String Implements ICVDecisionTool.CommandID
         Get
             Return "RenmeLix.LandUseDesigner.LandUseDesignerCmd"
         End Get
     End Property
 
-    Public ReadOnly Property CommandCategory() As String
+    Public ReadOnly Property CommandCategory() As String Implements ICVDecisionTool.CommandCategory
         Get
             Return "2cvdecision"
         End Get
@@ -192,7 +192,7 @@ Public Class LUDDecisionTool
 
     Public ReadOnly Property Status() As RenmeLix.Analysis.ecv_DecisionToolStatus Implements RenmeLix.Analysis.ICVDecisionTool.Status
         Get
-            Return ecv_DecisionToolStatus.ecv_DECISIONTOOLSTATUS_AVAILABLE
+            Return ecv_DecisionToolStatus.Enabled
         End Get
     End Property
 

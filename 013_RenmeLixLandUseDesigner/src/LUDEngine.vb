@@ -57,56 +57,56 @@ Public Class LUDEngine
 
     '''  LUD-specific parameters mapped to the LUD tables
     Private _PARAM_USAGE_MODE As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_UsageMode"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_UsageMode"), ecv_ValueType.Number, _
         "", "Land-Use Designer", "Usage Mode", 0)
     Private _PARAM_DYNAMIC_AREA As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_DynamicArea"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_DynamicArea"), ecv_ValueType.Number, _
         "", "Land-Use Designer", "Dynamic Area", 0)
     ''' <summary>
     ''' Built in the constructor, because its units depend on the layer's model properties.
     ''' </summary>
     Private _PARAM_TOTALCOMMERCIALAREA As AttributeParams
     Private _PARAM_CALCCA As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ExistingCA"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ExistingCA"), ecv_ValueType.Number, _
         "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_CALCCA_Description"), 0)
     Private _PARAM_CALCDU As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ExistingDU"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ExistingDU"), ecv_ValueType.Number, _
         "dwelling units", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_CALCDU_Description"), 0)
     Private _PARAM_CALCEE As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ExistingEE"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ExistingEE"), ecv_ValueType.Number, _
         "employees", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_CALCEE_Description"), 0)
     Private _PARAM_EXISTINGCA As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ExistingCA"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ExistingCA"), ecv_ValueType.Number, _
         "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_EXISTINGCA_Description"), 0)
     Private _PARAM_EXISTINGDU As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ExistingDU"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ExistingDU"), ecv_ValueType.Number, _
         "dwelling units", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_EXISTINGDU_Description"), 0)
     Private _PARAM_EXISTINGEE As AttributeParams = New AttributeParams( _
-       LUDResourceLoader.LoadString("str_PARAM_ExistingEE"), ecv_ValueType.FieldValue, _
+       LUDResourceLoader.LoadString("str_PARAM_ExistingEE"), ecv_ValueType.Number, _
        "employees", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_EXISTINGEE_Description"), 0)
     Private _PARAM_TOTALDWELLINGUNITS As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_TotalDU"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_TotalDU"), ecv_ValueType.Number, _
         "dwelling units", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALDWELLINGUNITS_Description"), 0)
     Private _PARAM_TOTALEMPLOYEES As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_TotalEE"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_TotalEE"), ecv_ValueType.Number, _
         "employees", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALEMPLOYEES_Description"), 0)
     Private _PARAM_MODELDWELLINGUNITS_COUNT As AttributeParams = New AttributeParams( _
-       LUDResourceLoader.LoadString("str_PARAM_ModelDUCount"), ecv_ValueType.FieldValue, _
+       LUDResourceLoader.LoadString("str_PARAM_ModelDUCount"), ecv_ValueType.Number, _
        "dwelling units", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELDWELLINGUNITSCOUNT_Description"), 0)
     Private _PARAM_MODELDWELLINGUNITS_DENSITY As AttributeParams = New AttributeParams( _
-       LUDResourceLoader.LoadString("str_PARAM_ModelDUDensity"), ecv_ValueType.FieldValue, _
+       LUDResourceLoader.LoadString("str_PARAM_ModelDUDensity"), ecv_ValueType.Number, _
        "dwelling units per area", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELDWELLINGUNITSDENSITY_Description"), 0)
     Private _PARAM_MODELFAR As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ModelFAR"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ModelFAR"), ecv_ValueType.Number, _
         "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELCOMMERCIALAREA_Description"), 2)
     Private _PARAM_MODEL_FA_COUNT As AttributeParams = New AttributeParams( _
-         LUDResourceLoader.LoadString("str_PARAM_ModelFACount"), ecv_ValueType.FieldValue, _
+         LUDResourceLoader.LoadString("str_PARAM_ModelFACount"), ecv_ValueType.Number, _
          "", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELCOMMERCIALAREA_Description"), 2)
     Private _PARAM_MODELEECOUNT As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ModelEECount"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ModelEECount"), ecv_ValueType.Number, _
         "employees", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELEMPLOYEES_Description"), 0)
     Private _PARAM_MODELEEDENSITY As AttributeParams = New AttributeParams( _
-        LUDResourceLoader.LoadString("str_PARAM_ModelEEDensity"), ecv_ValueType.FieldValue, _
+        LUDResourceLoader.LoadString("str_PARAM_ModelEEDensity"), ecv_ValueType.Number, _
         "employees", LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_MODELEMPLOYEES_Description"), 0)
 #End Region
 
@@ -135,9 +135,9 @@ Public Class LUDEngine
         ' the map's area units are used.
         Dim props As LUDModelProperties = _luLayerList.GetLandUseLayer(_currentLayer).LUDModelPropList.GetLUDModelProperties(LUDDataManager._sTEMPLATE_COMMERCIALRETAIL, _currentLayer)
         If props IsNot Nothing AndAlso props.CommArea_Units IsNot Nothing Then
-            _PARAM_TOTALCOMMERCIALAREA = New AttributeParams(LUDResourceLoader.LoadString("str_PARAM_TotalCA"), ecv_ValueType.FieldValue, props.CommArea_Units.PluralName, LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALCOMMERCIALAREA_Description"), 0)
+            _PARAM_TOTALCOMMERCIALAREA = New AttributeParams(LUDResourceLoader.LoadString("str_PARAM_TotalCA"), ecv_ValueType.Number, props.CommArea_Units.PluralName, LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALCOMMERCIALAREA_Description"), 0)
         Else
-            _PARAM_TOTALCOMMERCIALAREA = New AttributeParams(LUDResourceLoader.LoadString("str_PARAM_TotalCA"), ecv_ValueType.FieldValue, GetAreaUnits(), LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALCOMMERCIALAREA_Description"), 0)
+            _PARAM_TOTALCOMMERCIALAREA = New AttributeParams(LUDResourceLoader.LoadString("str_PARAM_TotalCA"), ecv_ValueType.Number, GetAreaUnits(), LUDResourceLoader.LoadString("str_LUDCategory"), LUDResourceLoader.LoadString("str_TOTALCOMMERCIALAREA_Description"), 0)
         End If
 
     End Sub
@@ -224,7 +224,7 @@ Public Class LUDEngine
             ExecutionOrder.AddRange(_indicatorsQueue)
 
             ' Code that allows the in-place process to work without creating scenarios.
-            _analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.All
+            _analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.AlwaysExecute
             ' Execution conditions are All only around scheduling and updating, and are set back
             ' to None afterwards. An exception in either call goes to the Catch with conditions
             ' still All.
@@ -233,7 +233,7 @@ Public Class LUDEngine
             _analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.None
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.LoadString("err_LUDEngine_ProcessLandUse"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.LoadString("err_LUDEngine_ProcessLandUse"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -331,7 +331,7 @@ Public Class LUDEngine
         Catch ex As Exception
             If Not aProgressMonitor Is Nothing Then aProgressMonitor.Hide()
             WaitCursor.Pop()
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessLandUseLayer", aLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessLandUseLayer", aLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -352,7 +352,7 @@ Public Class LUDEngine
         fieldName = layer.Attributes(_sLANDUSENAME).FieldName
         uvRenderer = New UniqueValueRenderer
         uvRenderer.FieldCount = 1
-        uvRenderer.Field(0) = fieldName
+        uvRenderer.set_Field(0, fieldName)
         uvRenderer.ColorScheme = "Custom"
 
         ' Grab the selected LU models
@@ -424,7 +424,7 @@ Public Class LUDEngine
         uvRenderer.AddValue(luModelName, Nothing, symbol)
         ' Only named values get a legend label. The default symbol's value has none.
         If luModelName IsNot Nothing Then
-            uvRenderer.Label(luModelName) = luModelName
+            uvRenderer.set_Label(luModelName, luModelName)
         End If
 
         Return symbolColor
@@ -504,7 +504,7 @@ Public Class LUDEngine
 
         ' Creates the ESRI symbol based on the input parameters.
         Select Case geometryType
-            Case ecv_GeometryType.cvGeometryPoint
+            Case ecv_GeometryType.Point
                 Dim s As SimpleMarkerSymbol = New SimpleMarkerSymbol()
                 s.Color = color
                 s.Size = 5
@@ -512,7 +512,7 @@ Public Class LUDEngine
                 s.OutlineSize = 1
                 s.OutlineColor = outlineColor
                 symbol = CType(s, ISymbol)
-            Case ecv_GeometryType.cvGeometryPolygon
+            Case ecv_GeometryType.Polygon
                 Dim s As SimpleFillSymbol = New SimpleFillSymbol
                 s.Style = ESRI.ArcGIS.Display.esriSimpleFillStyle.esriSFSSolid
                 s.Color = color
@@ -537,7 +537,7 @@ Public Class LUDEngine
             If anIndicator Is Nothing Then Exit Sub
 
             Dim aChart As ICVChart = Nothing
-            Dim aChartType As ecv_ChartType = ecv_ChartType.BarChart
+            Dim aChartType As ecv_ChartType = ecv_ChartType.Bar
             Dim ChartitemsQueue As New ArrayList()
 
 
@@ -642,7 +642,7 @@ Public Class LUDEngine
                 Dim anIndicatorRange As ICVRange = anAlert.Range
 
                 ' A discrete range draws one red line per choice.
-                If anIndicatorRange.Type = ecv_RangeType.Discrete Then
+                If anIndicatorRange.Type = ecv_RangeType.ChoiceNumber Then
                     For Each choiceVal As Integer In CType(anIndicatorRange, ICVDiscreteRange).Choices
                         aChart.NewLine(anAlert, anAlert.Name, Color.Red, CDbl(choiceVal))
                     Next
@@ -688,7 +688,7 @@ Public Class LUDEngine
             End Select
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GenerateChart", anIndicator.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GenerateChart", anIndicator.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -710,7 +710,7 @@ Public Class LUDEngine
 
             ' A failed check only shows an error. The indicator is still created with this
             ' formula.
-            VerifyFormula(sElemFormulaString, sElemName, ecv_ComponentType.cvtIndicator)
+            VerifyFormula(sElemFormulaString, sElemName, ecv_ComponentType.Indicator)
 
             ' Category
             If aLayer IsNot Nothing Then
@@ -740,10 +740,10 @@ Public Class LUDEngine
             _processElements.Add(anIndicator)
             ' Called only after SetFormulaString and LinkFormula, so a restored alert links to an
             ' indicator that already has its formula.
-            RestoreAlert(anIndicator.Name, ecv_ComponentType.cvtIndicator, anIndicator)
+            RestoreAlert(anIndicator.Name, ecv_ComponentType.Indicator, anIndicator)
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GenerateIndicator", sElemName), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GenerateIndicator", sElemName), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return anIndicator
@@ -949,7 +949,7 @@ Public Class LUDEngine
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_InitializeBaseAttributes", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_InitializeBaseAttributes", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -1054,7 +1054,7 @@ Public Class LUDEngine
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessDerivedAttributes", _currentLayer.Name, Environment.NewLine), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessDerivedAttributes", _currentLayer.Name, Environment.NewLine), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1077,7 +1077,7 @@ Public Class LUDEngine
 
         totalUnitsFormulaString = String.Format("[ Attribute:{0}:{1}]", _currentLayer.Name, totalUnitsAttrName)
 
-        If aModelItem.ValueType = ecv_ValueType.FieldValue Then
+        If aModelItem.ValueType = ecv_ValueType.Number Then
             ' A rate item is multiplied by the unit count. For example, 2.5 residents per DU
             ' across 40 dwelling units gives 100. A boolean item passes the count through when
             ' true and 0 when false.
@@ -1225,9 +1225,9 @@ Public Class LUDEngine
                     sketchStyle.ClearFields()
 
                     ' Point layers get a placeholder point at (0, 0) as the style shape.
-                    If luLayer.Layer.GeometryType = ecv_GeometryType.cvGeometryPoint Then
+                    If luLayer.Layer.GeometryType = ecv_GeometryType.Point Then
 
-                        Dim aPoint As ESRI.ArcGIS.Geometry.IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim aPoint As ESRI.ArcGIS.Geometry.IPoint = New ESRI.ArcGIS.Geometry.PointClass
                         aPoint.X = 0
                         aPoint.Y = 0
                         Dim geom As ESRI.ArcGIS.Geometry.IGeometry = Nothing
@@ -1260,7 +1260,7 @@ Public Class LUDEngine
                                 sketchStyle.SetFieldIncluded(fieldName, True)
                             End If
                         Catch ex As Exception
-                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", fieldName), ex, ecv_ErrorLevel.Error)
+                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", fieldName), ex, ecv_ErrorLevel.Critical)
                         End Try
                     End If
 
@@ -1280,7 +1280,7 @@ Public Class LUDEngine
                                 sketchStyle.SetFieldValue(fieldName, Double.Parse(modelProp.FAR), True)
                             End If
                         Catch ex As Exception
-                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", attrName), ex, ecv_ErrorLevel.Error)
+                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", attrName), ex, ecv_ErrorLevel.Critical)
                         End Try
                     End If
 
@@ -1297,7 +1297,7 @@ Public Class LUDEngine
                                 sketchStyle.SetFieldValue(_processData.ModelEEDensity.FieldName, Double.Parse(modelProp.SpacePerEE), True)
                             End If
                         Catch ex As Exception
-                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", attrName), ex, ecv_ErrorLevel.Error)
+                            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", attrName), ex, ecv_ErrorLevel.Critical)
                         End Try
                     End If
 
@@ -1322,18 +1322,18 @@ Public Class LUDEngine
                                 ' style pass for all remaining models. Other value types leave
                                 ' fieldValue Nothing and are skipped.
                                 Select Case aModelItem.ValueType
-                                    Case ecv_ValueType.FieldValue
+                                    Case ecv_ValueType.Number
                                         fieldValue = Double.Parse(aModelItem.Value)
-                                    Case ecv_ValueType.Expression
+                                    Case ecv_ValueType.Boolean
                                         fieldValue = Boolean.Parse(aModelItem.Value)
-                                    Case ecv_ValueType.TextString
+                                    Case ecv_ValueType.String
                                         fieldValue = aModelItem.Value
                                 End Select
                                 If Not fieldValue Is Nothing Then
                                     Try
                                         sketchStyle.SetFieldValue(aModelItem.Attribute.FieldName, fieldValue, True)
                                     Catch ex As Exception
-                                        CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", aModelItem.Name), ex, ecv_ErrorLevel.Error)
+                                        CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles_SetProperty", aModelItem.Name), ex, ecv_ErrorLevel.Critical)
                                     End Try
                                 End If
                             End If
@@ -1356,7 +1356,7 @@ Public Class LUDEngine
 
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessStyles", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -1523,7 +1523,7 @@ Public Class LUDEngine
 
             Next lupLuppt
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessSummaryIndicators", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_ProcessSummaryIndicators", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -1572,7 +1572,7 @@ Public Class LUDEngine
             For Each anIndicator As ICVIndicator In anIndicatorArrayList
                 ' The alert has to be captured before removal, because removal is what drops it
                 ' from the analysis.
-                StoreAlert(anIndicator.Name, ecv_ComponentType.cvtIndicator)
+                StoreAlert(anIndicator.Name, ecv_ComponentType.Indicator)
                 _analysis.Indicators.Remove(anIndicator)
             Next anIndicator
 
@@ -1583,7 +1583,7 @@ Public Class LUDEngine
             Next aChart
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_RemoveOldElements", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_RemoveOldElements", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1656,7 +1656,7 @@ Public Class LUDEngine
                     If cursor Is Nothing Then Throw New Exception("Invalid layer or invalid Land-Use name")
 
                 Catch ex As Exception
-                    CVError.ShowError(_formsManager.AppWindow, "Invalid layer or invalid Land-Use name", ex, ecv_ErrorLevel.Error)
+                    CVError.ShowError(_formsManager.AppWindow, "Invalid layer or invalid Land-Use name", ex, ecv_ErrorLevel.Critical)
                     Exit Sub
                 End Try
 
@@ -1743,7 +1743,7 @@ Public Class LUDEngine
                         For Each item As ICVLUDModelItem In modelItemFieldIndexPairs.Keys
                             Try
                                 bSetAttribute = False
-                                fieldValue = feature.Value(modelItemFieldIndexPairs(item))
+                                fieldValue = feature.get_Value(modelItemFieldIndexPairs(item))
 
                                 ' A null cell is always filled, whatever the attribute's data
                                 ' type.
@@ -1755,12 +1755,12 @@ Public Class LUDEngine
                                     ' converted to the attribute's DataType.
 
                                     Select Case item.Attribute.DataType
-                                        Case ecv_FieldType.Float
+                                        Case ecv_FieldType.Single
                                             ' A Float field that holds any runtime type other than
                                             ' Double counts as different and is rewritten. The
                                             ' other numeric cases follow the same rule with their
                                             ' own type.
-                                            If Not (TypeOf fieldValue Is Double) OrElse Convert.ToDouble(fieldValue) <> Convert.ToDouble(GetFieldValue(item.Value, ecv_FieldType.Float)) Then
+                                            If Not (TypeOf fieldValue Is Double) OrElse Convert.ToDouble(fieldValue) <> Convert.ToDouble(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.Integer
@@ -1768,19 +1768,19 @@ Public Class LUDEngine
                                             ' rounded by Convert.ToInt32, so a stored 3 and an
                                             ' item value of "2.6" compare equal and the row is
                                             ' left alone.
-                                            If Not (TypeOf fieldValue Is Integer) OrElse Convert.ToInt32(fieldValue) <> Convert.ToInt32(GetFieldValue(item.Value, ecv_FieldType.Float)) Then
+                                            If Not (TypeOf fieldValue Is Integer) OrElse Convert.ToInt32(fieldValue) <> Convert.ToInt32(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.Single
-                                            If Not (TypeOf fieldValue Is Single) OrElse Convert.ToSingle(fieldValue) <> Convert.ToSingle(GetFieldValue(item.Value, ecv_FieldType.Float)) Then
+                                            If Not (TypeOf fieldValue Is Single) OrElse Convert.ToSingle(fieldValue) <> Convert.ToSingle(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
                                                 bSetAttribute = True
                                             End If
-                                        Case ecv_FieldType.Small
-                                            If Not (TypeOf fieldValue Is Int16) OrElse Convert.ToInt16(fieldValue) <> Convert.ToInt16(GetFieldValue(item.Value, ecv_FieldType.Float)) Then
+                                        Case ecv_FieldType.SmallInteger
+                                            If Not (TypeOf fieldValue Is Int16) OrElse Convert.ToInt16(fieldValue) <> Convert.ToInt16(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.String
-                                            If TypeOf fieldValue Is String AndAlso Convert.ToString(fieldValue) <> Convert.ToString(GetFieldValue(item.Value, ecv_FieldType.Float)) Then
+                                            If TypeOf fieldValue Is String AndAlso Convert.ToString(fieldValue) <> Convert.ToString(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
                                                 bSetAttribute = True
                                             End If
 
@@ -1789,24 +1789,24 @@ Public Class LUDEngine
 
                                 If bSetAttribute Then
                                     If Not cvAttributes.Contains(item.Attribute) Then cvAttributes.Add(item.Attribute)
-                                    feature.Value(modelItemFieldIndexPairs(item)) = GetFieldValue(item.Value, item.Attribute.DataType)
+                                    feature.set_Value(modelItemFieldIndexPairs(item), GetFieldValue(item.Value, item.Attribute.DataType))
                                 End If
 
                             Catch ex As Exception
                                 ' Any failure on one item ends the whole sync. Later features and
                                 ' land uses keep their old values, and UpdateAnalysis is not
                                 ' reached.
-                                CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_AddLUValue", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+                                CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_AddLUValue", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
                                 Exit Sub
                             End Try
                         Next item
 
-                        If modelPerDUCountFieldIndex >= 0 Then feature.Value(modelPerDUCountFieldIndex) = modelPerDUCountValue
-                        If modelPerDUDensityFieldIndex >= 0 Then feature.Value(modelPerDUDensityFieldIndex) = modelPerDUDensityValue
-                        If modelPerAreaCountFieldIndex >= 0 Then feature.Value(modelPerAreaCountFieldIndex) = modelPerAreaCountValue
-                        If modelPerAreaDensityFieldIndex >= 0 Then feature.Value(modelPerAreaDensityFieldIndex) = modelPerAreaDensityValue
-                        If modelPerEECountFieldIndex >= 0 Then feature.Value(modelPerEECountFieldIndex) = modelPerEECountValue
-                        If modelPerEEDensityFieldIndex >= 0 Then feature.Value(modelPerEEDensityFieldIndex) = modelPerEEDensityValue
+                        If modelPerDUCountFieldIndex >= 0 Then feature.set_Value(modelPerDUCountFieldIndex, modelPerDUCountValue)
+                        If modelPerDUDensityFieldIndex >= 0 Then feature.set_Value(modelPerDUDensityFieldIndex, modelPerDUDensityValue)
+                        If modelPerAreaCountFieldIndex >= 0 Then feature.set_Value(modelPerAreaCountFieldIndex, modelPerAreaCountValue)
+                        If modelPerAreaDensityFieldIndex >= 0 Then feature.set_Value(modelPerAreaDensityFieldIndex, modelPerAreaDensityValue)
+                        If modelPerEECountFieldIndex >= 0 Then feature.set_Value(modelPerEECountFieldIndex, modelPerEECountValue)
+                        If modelPerEEDensityFieldIndex >= 0 Then feature.set_Value(modelPerEEDensityFieldIndex, modelPerEEDensityValue)
 
                         Try
                             ' RowUpdate sees the edited row before UpdateRow stores it.
@@ -1818,7 +1818,7 @@ Public Class LUDEngine
                             ' GetNext
                             feature = cursor.NextRow()
                         Catch ex As Exception
-                            CVError.ShowError(_formsManager.AppWindow, "Error updating the records for the layer '" & _currentLayer.Name & "'.", ex, ecv_ErrorLevel.Error)
+                            CVError.ShowError(_formsManager.AppWindow, "Error updating the records for the layer '" & _currentLayer.Name & "'.", ex, ecv_ErrorLevel.Critical)
                             Exit Sub
                         End Try
                     End While
@@ -1830,7 +1830,7 @@ Public Class LUDEngine
             _analysis.UpdateAnalysis(False)
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_SyncExistingLandUses", _currentLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_SyncExistingLandUses", _currentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1853,7 +1853,7 @@ Public Class LUDEngine
 
                     ' The alert is keyed "layer:name" so it can be re-linked to the new attribute
                     ' below.
-                    StoreAlert(sParamName, ecv_ComponentType.cvtLayerAttribute, aLayer.Name)
+                    StoreAlert(sParamName, ecv_ComponentType.Attribute, aLayer.Name)
                     aLayer.Attributes.DeleteAttribute(sParamName)
 
                 End If
@@ -1864,13 +1864,13 @@ Public Class LUDEngine
                     ' Nothing otherwise. Length 50 is temporary and is replaced just below.
                     Case ecv_FieldType.String
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, "", 50, True)
-                    Case ecv_FieldType.Small, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Float
+                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Single
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, 0, 50, True)
                     Case Else
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, Nothing, 50, True)
                 End Select
 
-                If Not aAttribute Is Nothing AndAlso aParam.ValueType = ecv_ValueType.Expression Then
+                If Not aAttribute Is Nothing AndAlso aParam.ValueType = ecv_ValueType.Boolean Then
                     aAttribute.IsBoolean = True
                 End If
 
@@ -1895,11 +1895,11 @@ Public Class LUDEngine
             End If
 
             If Not aAttribute Is Nothing Then
-                RestoreAlert(aParam.Name, ecv_ComponentType.cvtLayerAttribute, aAttribute, aAttribute.Layer.Name)
+                RestoreAlert(aParam.Name, ecv_ComponentType.Attribute, aAttribute, aAttribute.Layer.Name)
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_CreateParamAttribute", aParam.Name, aLayer.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_CreateParamAttribute", aParam.Name, aLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return aAttribute
@@ -1936,15 +1936,15 @@ Public Class LUDEngine
         Dim result As ESRI.ArcGIS.Geometry.esriGeometryType = Nothing
         ' Any geometry type not listed yields the enum's default value.
         Select Case aLayer.GeometryType
-            Case ecv_GeometryType.cvGeometryMultiPoint
+            Case ecv_GeometryType.MultiPoint
                 result = esriGeometryType.esriGeometryMultipoint
-            Case ecv_GeometryType.cvGeometryNone
+            Case ecv_GeometryType.Null
                 result = esriGeometryType.esriGeometryNull
-            Case ecv_GeometryType.cvGeometryPoint
+            Case ecv_GeometryType.Point
                 result = esriGeometryType.esriGeometryPoint
-            Case ecv_GeometryType.cvGeometryPolygon
+            Case ecv_GeometryType.Polygon
                 result = esriGeometryType.esriGeometryPolygon
-            Case ecv_GeometryType.cvGeometryPolyline
+            Case ecv_GeometryType.Polyline
                 result = esriGeometryType.esriGeometryPolyline
         End Select
         Return result
@@ -1967,7 +1967,7 @@ Public Class LUDEngine
 
         Try
             Select Case aType
-                Case ecv_FieldType.Float
+                Case ecv_FieldType.Single
                     dResult = Nothing
                     Double.TryParse(sValue, dResult)
                     aReturnValue = dResult
@@ -1979,7 +1979,7 @@ Public Class LUDEngine
                     sResult = Nothing
                     Single.TryParse(sValue, sResult)
                     aReturnValue = sResult
-                Case ecv_FieldType.Small
+                Case ecv_FieldType.SmallInteger
                     i16Result = Nothing
                     Int16.TryParse(sValue, i16Result)
                     aReturnValue = i16Result
@@ -1989,7 +1989,7 @@ Public Class LUDEngine
             End Select
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetFieldValue", sValue), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetFieldValue", sValue), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return aReturnValue
@@ -2009,7 +2009,7 @@ Public Class LUDEngine
             sComment = sComment & LUDResourceLoader.CreateString("str_AttributeFormulaComment", sLayerName)
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetFormulaComment", sLayerName), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetFormulaComment", sLayerName), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return sComment
@@ -2024,7 +2024,7 @@ Public Class LUDEngine
 
         If anElement IsNot Nothing Then
             anElementList.Add(anElement)
-            result = RenmeLix.AnalysisUI.FormulaHelper.CreateElementString(anElementList, -1)
+            result = RenmeLix.AnalysisUI.FormulaHelper.CreateElementString(anElementList, ecv_ComponentType.All)
         End If
 
         Return result
@@ -2057,11 +2057,11 @@ Public Class LUDEngine
             Else
                 ' Create a new Element.
                 anIndicator = _analysis.Indicators.NewIndicator(sNewName, sElemCategory, sElemDescription, "", "")
-                RestoreAlert(sNewName, ecv_ComponentType.cvtIndicator, anIndicator)
+                RestoreAlert(sNewName, ecv_ComponentType.Indicator, anIndicator)
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetIndicatorReference", sElemName), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetIndicatorReference", sElemName), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return anIndicator
@@ -2115,7 +2115,7 @@ Public Class LUDEngine
             dResult = firstNonZeroIntValue / 5
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetYStep", Convert.ToString(theValue)), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_GetYStep", Convert.ToString(theValue)), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return dResult
@@ -2157,7 +2157,7 @@ Public Class LUDEngine
         Try
             ' Layer attributes are keyed "layer:name" and indicators by bare name. The key must be
             ' built the same way as in StoreAlert.
-            If ElemType = ecv_ComponentType.cvtLayerAttribute And sLayerName <> "" Then
+            If ElemType = ecv_ComponentType.Attribute And sLayerName <> "" Then
                 sElemName = sLayerName & ":" & sElemName
             End If
 
@@ -2170,7 +2170,7 @@ Public Class LUDEngine
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_RestoreAlert", sElemName), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_RestoreAlert", sElemName), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2185,14 +2185,14 @@ Public Class LUDEngine
                 ' The layer comment is appended before verification, so the verified text is
                 ' exactly the text that is stored.
                 sFormulaString = sFormulaString + GetFormulaComment(_currentLayer.Name)
-                VerifyFormula(sFormulaString, CType(anAttribute, ICVAnalysisComponent).Name, ecv_ComponentType.cvtLayerAttribute, _currentLayer)
+                VerifyFormula(sFormulaString, CType(anAttribute, ICVAnalysisComponent).Name, ecv_ComponentType.Attribute, _currentLayer)
                 anAttribute.SetFormulaString(sFormulaString)
                 anAttribute.LinkFormula()
                 _analysis.RaiseComponentChanged(New ComponentEventArgs(anAttribute))
                 _processElements.Add(anAttribute)
             End If
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_SetAttributeFormula", CType(anAttribute, ICVAnalysisComponent).Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_SetAttributeFormula", CType(anAttribute, ICVAnalysisComponent).Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     ''' <summary>
@@ -2222,7 +2222,7 @@ Public Class LUDEngine
                 If anAlert.LinkType = ElemType And anAlert.LinkElement.Name = sElemName Then
                     ' The bare name is compared first. The layer prefix is added only to build the
                     ' storage key.
-                    If ElemType = ecv_ComponentType.cvtLayerAttribute And sLayerName <> "" Then
+                    If ElemType = ecv_ComponentType.Attribute And sLayerName <> "" Then
                         sElemName = sLayerName & ":" & sElemName
                     End If
                     _alerts(sElemName) = anAlert
@@ -2232,7 +2232,7 @@ Public Class LUDEngine
             Next anAlert
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_StoreAlert", sElemName), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_StoreAlert", sElemName), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2260,7 +2260,7 @@ Public Class LUDEngine
             aErrorCollector = _analysis.FormulaEngine.CreateErrorCollector()
             aFormula = aFormulaParser.Parse(sFormulaString, True)
 
-            If Type = ecv_ComponentType.cvtLayerAttribute Then
+            If Type = ecv_ComponentType.Attribute Then
                 ' Only layer attributes get __layer, and for them HostLayer must be set, since the
                 ' error message also reads HostLayer.Name.
                 aFormula.SetLocalVariable("__layer", HostLayer)
@@ -2311,15 +2311,15 @@ Public Class LUDEngine
             ' Quiet mode returns False with no message. Otherwise the error is shown and False is
             ' still returned.
             If Not bQuietValidate Then
-                If Type = ecv_ComponentType.cvtIndicator Then
+                If Type = ecv_ComponentType.Indicator Then
                     sType = "indicator"
-                ElseIf Type = ecv_ComponentType.cvtLayerAttribute Then
+                ElseIf Type = ecv_ComponentType.Attribute Then
                     sType = HostLayer.Name & " layer attribute"
                 Else
                     sType = "(unknown)"
                 End If
 
-                CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_VerifyFormula", sType, sComponentName), ex, ecv_ErrorLevel.Error)
+                CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_VerifyFormula", sType, sComponentName), ex, ecv_ErrorLevel.Critical)
             Else
                 Return bResult
             End If
@@ -2366,13 +2366,13 @@ Public Class LUDEngine
                     Case ecv_FieldType.String
                         ' Only strings use the item's own length. Numeric and other types get 50.
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, "", aModelItem.Length, True)
-                    Case ecv_FieldType.Small, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Float
+                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Single
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, 0, 50, True)
                     Case Else
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, Nothing, 50, True)
                 End Select
 
-                If Not anAttribute Is Nothing AndAlso aModelItem.ValueType = ecv_ValueType.Expression Then
+                If Not anAttribute Is Nothing AndAlso aModelItem.ValueType = ecv_ValueType.Boolean Then
                     anAttribute.IsBoolean = True
                 End If
 
@@ -2380,7 +2380,7 @@ Public Class LUDEngine
                 aModelItem.ResetAttribute()
 
                 If Not anAttribute Is Nothing Then
-                    RestoreAlert(aModelItem.Name, ecv_ComponentType.cvtLayerAttribute, anAttribute, anAttribute.Layer.Name)
+                    RestoreAlert(aModelItem.Name, ecv_ComponentType.Attribute, anAttribute, anAttribute.Layer.Name)
                 End If
 
                 If Not anAttribute Is Nothing AndAlso Not Me._attributesQueue.Contains(anAttribute) Then
@@ -2391,7 +2391,7 @@ Public Class LUDEngine
             End If
 
         Catch ex As Exception
-            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_VerifyItemAttribute", aModelItem.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(_formsManager.AppWindow, LUDResourceLoader.CreateString("err_LUDEngine_VerifyItemAttribute", aModelItem.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub

@@ -869,9 +869,9 @@ Public Class LUDModelProperties
                         sTypeName = Sketch.XmlPersist.GetTypeName(aStyle.GetFieldValue(fieldname))
                         Select Case sTypeName
                             Case "double", "float", "int", "short", "long", "uint", "ulong", "ushort"
-                                ItemValueType = CVAnalysis.ecv_ValueType.Numeric
+                                ItemValueType = CVAnalysis.ecv_ValueType.Number
                             Case "string"
-                                ItemValueType = CVAnalysis.ecv_ValueType.TextString
+                                ItemValueType = CVAnalysis.ecv_ValueType.String
                             Case "bool"
                                 ItemValueType = CVAnalysis.ecv_ValueType.Boolean
                         End Select
@@ -888,7 +888,7 @@ Public Class LUDModelProperties
 
         Catch e As Exception
             CVError.ShowError(Me._formsManager.AppWindow, LUDResourceLoader.LoadString("err_LUDModelProperties_ApplyStyleValues"), _
-                            e, ecv_ErrorLevel.Detailed)
+                            e, ecv_ErrorLevel.Debug)
         End Try
 
         Return bReturnValue
@@ -965,7 +965,7 @@ Public Class LUDModelProperties
             CVError.ShowError(Me._formsManager.AppWindow, _
                     LUDResourceLoader.CreateString("err_LUDModelProperties_ExportToNewModel", _
                     New String() {Me.Name}), _
-                    e, ecv_ErrorLevel.Detailed)
+                    e, ecv_ErrorLevel.Debug)
         End Try
 
         Return NewModel
@@ -1004,7 +1004,7 @@ Public Class LUDModelProperties
         Catch e As Exception
             CVError.ShowError(Me._formsManager.AppWindow, _
                     LUDResourceLoader.CreateString("err_LUDModelProperties_ExportToTemplate", New String() {Me.Name}), _
-                    e, ecv_ErrorLevel.Detailed)
+                    e, ecv_ErrorLevel.Debug)
         End Try
 
         Return MetaModel
@@ -1259,8 +1259,8 @@ Public Class LUDModelProperties
                                                 Else
                                                     Select Case attribute.DataType
                                                         Case CVAnalysis.ecv_FieldType.Double, _
-                                                            CVAnalysis.ecv_FieldType.Long, _
-                                                            CVAnalysis.ecv_FieldType.Short, _
+                                                            CVAnalysis.ecv_FieldType.Integer, _
+                                                            CVAnalysis.ecv_FieldType.SmallInteger, _
                                                             CVAnalysis.ecv_FieldType.Single
                                                             bIsValid = True
                                                     End Select
@@ -1309,7 +1309,7 @@ Public Class LUDModelProperties
             CVError.ShowError(Me._formsManager.AppWindow, _
                     LUDResourceLoader.CreateString("err_LUDModelProperties_PopulatePerFeatureCollection", _
                     New String() {Me.Name}), _
-                    e, ecv_ErrorLevel.Detailed)
+                    e, ecv_ErrorLevel.Debug)
         End Try
     End Sub
 
@@ -1332,7 +1332,7 @@ Public Class LUDModelProperties
             CVError.ShowError(Me._formsManager.AppWindow, _
                     LUDResourceLoader.CreateString("err_LUDModelProperties_PopulateMetaCollection", _
                     New String() {Me.Name}), _
-                    e, ecv_ErrorLevel.Detailed)
+                    e, ecv_ErrorLevel.Debug)
         End Try
     End Sub
 

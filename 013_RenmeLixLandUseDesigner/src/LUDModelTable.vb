@@ -210,7 +210,7 @@ Public Class LUDModelTable
             Return dt
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_CreateDataTable", CurrentLayer.Name), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_CreateDataTable", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
             Return dt
         End Try
 
@@ -298,7 +298,7 @@ Public Class LUDModelTable
             Return ts
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_CreateTableStyle", CurrentLayer.Name), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_CreateTableStyle", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
             Return ts
         End Try
 
@@ -611,7 +611,7 @@ Public Class LUDModelTable
             MyBase.OnLoad(e)
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_OnLoad", CurrentLayer.Name), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_OnLoad", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -639,7 +639,7 @@ Public Class LUDModelTable
             tslblLULayer.Margin = newToolBarLabelMargin
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_ModelTable_Base_Resize"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_ModelTable_Base_Resize"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -706,7 +706,7 @@ Public Class LUDModelTable
                 End If
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_dgLUModels_MouseUp"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_dgLUModels_MouseUp"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -719,7 +719,7 @@ Public Class LUDModelTable
             _htHasEdits(CurrentLayer) = True
             dgLUModels.Refresh()
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_miIncludeItem_Click"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_miIncludeItem_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -731,7 +731,7 @@ Public Class LUDModelTable
             _htHasEdits(CurrentLayer) = True
             dgLUModels.Refresh()
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_miRemoveItem_Click"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_miRemoveItem_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -782,7 +782,7 @@ Public Class LUDModelTable
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnSaveExit_Click"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnSaveExit_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -814,7 +814,7 @@ Public Class LUDModelTable
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnCancel_Click"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnCancel_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -868,7 +868,7 @@ Public Class LUDModelTable
             End If
         Catch ex As Exception
             RenmeLix.BasicUI.WaitCursor.Pop()
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnApplyChanges_Click"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_ModelTable_btnApplyChanges_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -945,7 +945,7 @@ Public Class LUDModelTable
             dgLUModels.Refresh()
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_InitializeTable", sLayerName), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_InitializeTable", sLayerName), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -1032,7 +1032,7 @@ Public Class LUDModelTable
             Return True
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_ModelTable_SaveChanges"), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_ModelTable_SaveChanges"), ex, ecv_ErrorLevel.Critical)
             ' The error has already been shown. Callers use False to keep the form open.
             Return False
         End Try
@@ -1084,7 +1084,7 @@ Public Class LUDModelTable
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), ex, ecv_ErrorLevel.Critical)
         End Try
 
         ' On failure, such as a run of digits too long for Int32, the trimmed input comes back
@@ -1140,11 +1140,11 @@ Public Class LUDModelTable
             End If
 
             For Each component As ICVAnalysisComponent In items
-                If component.ComponentType = ecv_ComponentType.ecvLayer Then
+                If component.ComponentType = ecv_ComponentType.Layer Then
                     ' Only show data layers
                     lyrAnalysis = DirectCast(component, ICVLayer)
                     ' Both conditions are evaluated, since And does not short-circuit.
-                    If lyrAnalysis.IsValid And lyrAnalysis.SourceType = ecv_DatasetType.ecvArcGeodatabase Then
+                    If lyrAnalysis.IsValid And lyrAnalysis.SourceType = ecv_DatasetType.FeatureClass Then
                         cbo.Items.Add(New ObjectComboItem(component, component.Name))
                     End If
                 Else
@@ -1165,7 +1165,7 @@ Public Class LUDModelTable
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region

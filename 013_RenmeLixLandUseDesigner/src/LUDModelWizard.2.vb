@@ -204,7 +204,7 @@ Partial Public Class LUDModelWizard
 
             tStyle.MappingName = sMappingName
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_CreateTableStyle"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_CreateTableStyle"), ex, ecv_ErrorLevel.Critical)
         End Try
 
         CreateTableStyle = tStyle
@@ -374,7 +374,7 @@ Partial Public Class LUDModelWizard
             _currentModelName = txtbxLUModelName.Text
             MyBase.OnLoad(e)
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_Onload"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_Onload"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -410,7 +410,7 @@ Partial Public Class LUDModelWizard
             End If
         Catch ex As Exception
             '   Error message
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wzdLUDModelProperties_FinishButtonClick"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wzdLUDModelProperties_FinishButtonClick"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -480,7 +480,7 @@ Partial Public Class LUDModelWizard
                 Exit Sub
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_btnBack_Click"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_btnBack_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -509,7 +509,7 @@ Partial Public Class LUDModelWizard
                 Exit Sub
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_btnNext_Click"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_btnNext_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -575,7 +575,7 @@ Partial Public Class LUDModelWizard
             ' Cleared even when the tab has no name, so no stale row survives a tab change.
             _clickRow = -1
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_tabctrlSettings_SelectedIndexChanged"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_tabctrlSettings_SelectedIndexChanged"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -644,7 +644,7 @@ Partial Public Class LUDModelWizard
                 InitializeProperties()
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wpgNewLUDModel_NextButtonClick"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wpgNewLUDModel_NextButtonClick"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -691,7 +691,7 @@ Partial Public Class LUDModelWizard
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wzdLUDModelProperties_AfterPageSelect"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_wzdLUDModelProperties_AfterPageSelect"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -790,7 +790,7 @@ Partial Public Class LUDModelWizard
             ResetDatagridControls(aDataGrid)
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_Click"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -809,7 +809,7 @@ Partial Public Class LUDModelWizard
             ResetDatagridControls(aDataGrid)
             _afterCurrentCellChanged = True
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_CurrentCellChanged"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_CurrentCellChanged"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -892,7 +892,7 @@ Partial Public Class LUDModelWizard
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_MouseMove"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ItemDataGrid_MouseMove"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 

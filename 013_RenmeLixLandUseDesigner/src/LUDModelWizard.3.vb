@@ -200,22 +200,22 @@ Partial Public Class LUDModelWizard
                 ' Only yes/no and numeric attributes are added to a table. Attributes of any
                 ' other field type are created on the layer but appear in no grid.
                 If attribute.IsBoolean Or _
-                   attribute.DataType = ecv_FieldType.eFTShort Or _
-                   attribute.DataType = ecv_FieldType.eFTLong Or _
-                   attribute.DataType = ecv_FieldType.eFTInteger Or _
-                   attribute.DataType = ecv_FieldType.eFTByte Or _
-                   attribute.DataType = ecv_FieldType.eFTDouble Then
+                   attribute.DataType = ecv_FieldType.SmallInteger Or _
+                   attribute.DataType = ecv_FieldType.Integer Or _
+                   attribute.DataType = ecv_FieldType.Integer Or _
+                   attribute.DataType = ecv_FieldType.SmallInteger Or _
+                   attribute.DataType = ecv_FieldType.Double Then
 
                     ' IsBoolean is tested before DataType, so a boolean attribute becomes
                     ' YesNo whatever its underlying field type is.
                     If (attribute.IsBoolean) Then
-                        valueType = ecv_ValueType.ecvYesNo
+                        valueType = ecv_ValueType.Boolean
                     Else
                         Select Case attribute.DataType
-                            Case ecv_FieldType.eFTByte, ecv_FieldType.eFTLong, ecv_FieldType.eFTInteger, ecv_FieldType.eFTShort
-                                valueType = ecv_ValueType.ecvInteger
-                            Case ecv_FieldType.eFTDouble
-                                valueType = ecv_ValueType.ecvDouble
+                            Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Integer, ecv_FieldType.SmallInteger
+                                valueType = ecv_ValueType.Number
+                            Case ecv_FieldType.Double
+                                valueType = ecv_ValueType.Number
                         End Select
                     End If
 
@@ -593,7 +593,7 @@ Partial Public Class LUDModelWizard
     Private Sub ChangeUsageInput(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Only polygon layers switch between the density and count panels and record
         ' UsageMode. For other layers only the alerts are refreshed.
-        If Not _ludModelProperties Is Nothing AndAlso _ludModelProperties.Layer.GeometryType = ecv_GeometryType.eGTPolygon Then
+        If Not _ludModelProperties Is Nothing AndAlso _ludModelProperties.Layer.GeometryType = ecv_GeometryType.Polygon Then
             pnlSpecifyDensity.Visible = rdoSpecifyDensity.Checked
             pnlSpecifyDensity.Enabled = rdoSpecifyDensity.Checked
             pnlSpecifyCount.Visible = rdoSpecifyCount.Checked

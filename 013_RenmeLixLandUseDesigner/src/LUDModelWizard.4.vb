@@ -123,7 +123,7 @@ Partial Public Class LUDModelWizard
             Return True
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_Apply"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_Apply"), ex, ecv_ErrorLevel.Critical)
 
             Return False
         End Try
@@ -344,7 +344,7 @@ Partial Public Class LUDModelWizard
             tabctrlSettings.SelectedTab = tpgBaseProps
             btnNext.Visible = True
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_InitializeProperties"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_InitializeProperties"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -491,7 +491,7 @@ Partial Public Class LUDModelWizard
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_PopulateControls"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_PopulateControls"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -669,7 +669,7 @@ Partial Public Class LUDModelWizard
             End If ' not ignore check
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetDatagridControls"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetDatagridControls"), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -786,7 +786,7 @@ Partial Public Class LUDModelWizard
                 Loop
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetUnitsCombo"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetUnitsCombo"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -909,7 +909,7 @@ Partial Public Class LUDModelWizard
                 End If
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetUsageCombo"), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_ResetUsageCombo"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Sub AddListViewItem(ByVal theListView As ListView, ByVal alList As ArrayList, ByVal aTag As Object)
@@ -949,7 +949,7 @@ Partial Public Class LUDModelWizard
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddListViewItem", theListView.Name), ex, ecv_ErrorLevel.Error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddListViewItem", theListView.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
     Private Function AppendNumber(ByVal inString As String) As String

@@ -154,7 +154,7 @@ Partial Public Class LUDModelWizard
 
 		frmEditAttribute = New EditCalculatedAttribute(FormsMgr)
 
-		frmEditAttribute.Mode = EditElementMode.edit
+		frmEditAttribute.Mode = EditElementMode.EditElement
 
 		frmEditAttribute.Attribute = Attribute
 		frmEditAttribute.InitialEditFormula = bEditFormula
@@ -208,7 +208,7 @@ Partial Public Class LUDModelWizard
 			' On an error the layers gathered so far are still returned.
 			For Each lyr As ICVLayer In lyrs
 				If lyr.IsValid Then
-					If lyr.GeometryType = ecv_GeometryType.Polygon OrElse lyr.GeometryType = ecv_GeometryType.MultiPolygon Then
+					If lyr.GeometryType = ecv_GeometryType.Polygon OrElse lyr.GeometryType = ecv_GeometryType.Polygon Then
 						lyrsRet.Add(lyr)
 					End If
 				End If
@@ -319,7 +319,7 @@ Partial Public Class LUDModelWizard
 		Try
 			For Each fld As ICVAttribute In fields
 				' Only Float, Double, Integer and ShortInteger fields count as numeric.
-				If fld.DataType = ecv_FieldType.Float OrElse fld.DataType = ecv_FieldType.[Double] OrElse fld.DataType = ecv_FieldType.[Integer] OrElse fld.DataType = ecv_FieldType.ShortInteger Then
+				If fld.DataType = ecv_FieldType.Single OrElse fld.DataType = ecv_FieldType.[Double] OrElse fld.DataType = ecv_FieldType.[Integer] OrElse fld.DataType = ecv_FieldType.SmallInteger Then
 					fieldsRet.Add(fld)
 				End If
 			Next
@@ -364,14 +364,14 @@ Partial Public Class LUDModelWizard
 		If bClear Then cbo.Items.Clear()
 
 		For Each obj As ICVAnalysisComponent In items
-			If obj.ComponentType = ecv_ComponentType.eclComponentTypeLayer Then
+			If obj.ComponentType = ecv_ComponentType.Layer Then
 				aLayer = CType(obj, ICVLayer)
 				' Only valid layers backed by an ArcGIS feature class are listed. Other layers are
 				' skipped silently.
-				If aLayer.IsValid And aLayer.SourceType = ecv_DatasetType.ArcGISFeatureClass Then
+				If aLayer.IsValid And aLayer.SourceType = ecv_DatasetType.FeatureClass Then
 					cbo.Items.Add(New ObjectComboItem(obj, obj.Name))
 				End If
-			ElseIf obj.ComponentType = ecv_ComponentType.eclComponentTypeUnit Then
+			ElseIf obj.ComponentType = ecv_ComponentType.Unit Then
                 ' Special case for units because of legacy use of Unit.Name for Units Layer attribute setting
                 aUnit = CType(obj, ICVUnit)
                 ' Units show the singular or plural name. The item still holds the unit object
@@ -409,12 +409,12 @@ Partial Public Class LUDModelWizard
         If bClear Then cbo.Items.Clear()
 
         For Each obj As ICVAnalysisComponent In items
-            If obj.ComponentType = ecv_ComponentType.eclComponentTypeLayer Then
+            If obj.ComponentType = ecv_ComponentType.Layer Then
                 aLayer = CType(obj, ICVLayer)
-                If aLayer.IsValid And aLayer.SourceType = ecv_DatasetType.ArcGISFeatureClass Then
+                If aLayer.IsValid And aLayer.SourceType = ecv_DatasetType.FeatureClass Then
                     cbo.Items.Add(New ObjectComboItem(obj, obj.Name))
                 End If
-            ElseIf obj.ComponentType = ecv_ComponentType.eclComponentTypeUnit Then
+            ElseIf obj.ComponentType = ecv_ComponentType.Unit Then
                 ' Special case for units because of legacy use of Unit.Name for Units Layer attribute setting
                 aUnit = CType(obj, ICVUnit)
                 If bPluralUnits = False Then
@@ -472,7 +472,7 @@ Partial Public Class LUDModelWizard
 		Dim attribute As ICVAttribute = Nothing
 
 		Try
-			frmEditAttribute.Mode = EditElementMode.[New]
+			frmEditAttribute.Mode = EditElementMode.NewElement
 			frmEditAttribute.LayerName = _ludModelProperties.Layer.Name
 			frmEditAttribute.DefaultCategory = sDefaultCategory
 

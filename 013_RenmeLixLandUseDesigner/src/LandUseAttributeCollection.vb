@@ -49,7 +49,7 @@ Public Class ModelPerFeatureCollection
 
         ' The cast cannot fail, because OnValidate lets only ModelAttrItem objects into the
         ' list. The first match ends the search.
-        For Each item In List
+        For Each item As Object In List
             If CType(item, ModelAttrItem).Name = sAttributeName Then
                 bRetval = True
                 Exit For
@@ -473,7 +473,7 @@ Public Class ModelMetaCollection
     Public Function ContainsItem(ByVal sAttrName As String) As Boolean Implements ICVModelItemCollection.ContainsItem
         Dim bRetval As Boolean = False
 
-        For Each item In List
+        For Each item As Object In List
             If CType(item, ModelMetaItem).Name = sAttrName Then
                 bRetval = True
                 Exit For
@@ -504,7 +504,7 @@ Public Class ModelMetaCollection
     Public Function GetItem(ByVal sAttrName As String) As ModelMetaItem
         Dim lReturnItem As ModelMetaItem = Nothing
 
-        For Each item In List
+        For Each item As Object In List
             If CType(item, ModelMetaItem).Name = sAttrName Then
                 lReturnItem = CType(item, ModelMetaItem)
                 Exit For
@@ -516,7 +516,7 @@ Public Class ModelMetaCollection
     Public Function GetModelItem(ByVal sAttrName As String) As ICVLUDModelItem Implements ICVModelItemCollection.GetModelItem
         Dim lReturnItem As ModelMetaItem = Nothing
 
-        For Each item In List
+        For Each item As Object In List
             If CType(item, ModelMetaItem).Name = sAttrName Then
                 lReturnItem = CType(item, ModelMetaItem)
                 Exit For
@@ -840,10 +840,10 @@ Public Class LandUseAttributeCollection
 
         Dim lAttr As ICVAttribute
         For Each lAttr In Layer.Attributes
-            If lAttr.DataType = ecv_FieldType.ecvDouble OrElse
-                    lAttr.DataType = ecv_FieldType.ecvLong OrElse
-                    lAttr.DataType = ecv_FieldType.ecvShort OrElse
-                    lAttr.DataType = ecv_FieldType.ecvString Then
+            If lAttr.DataType = ecv_FieldType.Double OrElse
+                    lAttr.DataType = ecv_FieldType.Integer OrElse
+                    lAttr.DataType = ecv_FieldType.SmallInteger OrElse
+                    lAttr.DataType = ecv_FieldType.String Then
                 ' Adding through List runs OnValidate and OnInsert, so each new item passes
                 ' the same type check as later additions.
                 List.Add(New LandUseAttributeItem(FormsManager, lAttr))
@@ -935,7 +935,7 @@ Public Class LandUseAttributeCollection
             ' exception.
             Dim lMsg = LUDResourceLoader.CreateString("err_LandUseAttributeCollection_GetExcludedCharts",
                                                       Layer.Name)
-            CVError.ShowError(FormsManager.AppWindow, lMsg, ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, lMsg, ex, ecv_ErrorLevel.Critical)
         End Try
         Return lResultList
     End Function
@@ -971,7 +971,7 @@ Public Class LandUseAttributeCollection
         Catch ex As Exception
             Dim lMsg = LUDResourceLoader.CreateString("err_LandUseAttributeCollection_GetRetainedCharts",
                                                       Layer.Name)
-            CVError.ShowError(FormsManager.AppWindow, lMsg, ex, ecv_ErrorLevel.ecvError)
+            CVError.ShowError(FormsManager.AppWindow, lMsg, ex, ecv_ErrorLevel.Critical)
         End Try
         Return lResultList
     End Function
@@ -982,7 +982,7 @@ Public Class LandUseAttributeCollection
         Dim lResultItem As LandUseAttributeItem = Nothing
 
         lResultItem = Nothing
-        For Each item In List
+        For Each item As Object In List
             If CType(item, LandUseAttributeItem).AttributeName = sAttributeName Then
                 lResultItem = CType(item, LandUseAttributeItem)
                 Exit For
@@ -1045,7 +1045,7 @@ Public Class LandUseAttributeCollection
         ' Returns False for an empty collection and stops at the first checked item.
         Dim bReturn As Boolean = False
 
-        For Each item In List
+        For Each item As Object In List
             If CType(item, LandUseAttributeItem).Checked Then
                 bReturn = True
                 Exit For

@@ -475,7 +475,7 @@ Public Class LandUseDesigner
             'Sets the mapping name for the entire datagrid
             tabStyle.MappingName = "LandUseAttributeCollection"
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_CreateTableStyle"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_CreateTableStyle"), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return tabStyle
@@ -507,7 +507,7 @@ Public Class LandUseDesigner
             _attributesModified = True
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnTableView_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnTableView_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -569,7 +569,7 @@ Public Class LandUseDesigner
             CheckListedModels()
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnProperties_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnProperties_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -659,7 +659,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(aFormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_Show"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(aFormsManager.AppWindow, LUDResourceLoader.LoadString("err_Properties_Show"), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return modelProps
@@ -689,7 +689,7 @@ Public Class LandUseDesigner
             MyBase.OnLoad(e)
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_OnLoad"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_OnLoad"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -791,7 +791,7 @@ Public Class LandUseDesigner
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_btnApplyChanges_Click", _
-             CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+             CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -824,7 +824,7 @@ Public Class LandUseDesigner
                 Me.Close()
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnCancel_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnCancel_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -846,7 +846,7 @@ Public Class LandUseDesigner
 
         Catch ex As Exception
             CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_btnSave_Click", _
-             CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+             CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -914,7 +914,7 @@ Public Class LandUseDesigner
             Me.Close()
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnSaveExit_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_btnSaveExit_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -961,7 +961,7 @@ Public Class LandUseDesigner
             tscboLandUseLayer.Text = CurrentLayer.Name
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tscboLandUseLayer_Leave"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tscboLandUseLayer_Leave"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -984,7 +984,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tscboLandUseLayer_SelectedIndexChanged"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tscboLandUseLayer_SelectedIndexChanged"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1018,7 +1018,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_chkbxPredefined_CheckedChanged"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_chkbxPredefined_CheckedChanged"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1043,15 +1043,15 @@ Public Class LandUseDesigner
             If _sortAscending(e.Column) Then
                 ' A column's flag flips on each click, so clicks alternate ascending and
                 ' descending, starting ascending.
-                Me.lstvwLUModels.ListViewItemSorter = New ListViewItemSortA(e.Column)
+                Me.lstvwLUModels.ListViewItemSorter = New ListViewItemSorter(e.Column, True)
             Else
-                Me.lstvwLUModels.ListViewItemSorter = New ListViewItemSortD(e.Column)
+                Me.lstvwLUModels.ListViewItemSorter = New ListViewItemSorter(e.Column, False)
             End If
 
             _sortAscending(e.Column) = Not _sortAscending(e.Column)
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_lstvwLUModels_ColumnClick"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_lstvwLUModels_ColumnClick"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1093,7 +1093,7 @@ Public Class LandUseDesigner
             _attributesModified = True
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_lstvwLUModels_ItemCheck"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_lstvwLUModels_ItemCheck"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1186,7 +1186,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_mnuImportLayer_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_mnuImportLayer_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1237,7 +1237,7 @@ Public Class LandUseDesigner
                 End If
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_mnuImportPredefined_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_mnuImportPredefined_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1314,7 +1314,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tsbtnCopy_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_tsbtnCopy_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1372,7 +1372,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnDuplicate_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnDuplicate_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1430,7 +1430,7 @@ Public Class LandUseDesigner
             CheckListedModels()
             UpdateRunStatus(True)
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnNew_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnNew_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1512,7 +1512,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnRevert_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_tsbtnRevert_Click", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -1600,7 +1600,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_dgSummaryIndicators_Click"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_dgSummaryIndicators_Click"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1653,7 +1653,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_dgSummaryIndicators_MouseMove"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_dgSummaryIndicators_MouseMove"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1827,7 +1827,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_AdjustDefaultModels"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_AdjustDefaultModels"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1896,7 +1896,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_CheckListedModels"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_CheckListedModels"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -1942,7 +1942,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_DeleteModels", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_DeleteModels", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2095,7 +2095,7 @@ Public Class LandUseDesigner
             UpdateRunStatus(_landUseLayerList.GetLandUseLayer(CurrentLayer).NeedsProcessing)
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_InitializeRunStatus"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_InitializeRunStatus"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2163,7 +2163,7 @@ Public Class LandUseDesigner
             chkbxRetainChartSettings.Checked = myLUS.RetainChartSettings
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_PopulateForm"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_PopulateForm"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2224,7 +2224,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetUnitsCombo"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetUnitsCombo"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2375,7 +2375,7 @@ Public Class LandUseDesigner
             AdjustDefaultModels(CurrentLayer)
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ShowCurrentModels"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ShowCurrentModels"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2494,7 +2494,7 @@ Public Class LandUseDesigner
                     ' with the same item name add nothing.
                     If aLUDItem.IncludeInModel AndAlso Not aIndicatorList.ContainsName(aLUDItem.Name) Then
                         '  include all possible models
-                        If aLUDItem.ValueType = ecv_ValueType.Attribute OrElse aLUDItem.ValueType = ecv_ValueType.Number Then
+                        If aLUDItem.ValueType = ecv_ValueType.Value OrElse aLUDItem.ValueType = ecv_ValueType.Number Then
                             aIndicatorList.Add(aLUDItem)
                         End If
                     End If
@@ -2510,11 +2510,11 @@ Public Class LandUseDesigner
             ' Remove any items no longer needed
             For Each aSummaryAttr As LandUseAttributeItem In CurrentLUAttributeCollection
                 ' Do not allow any non-numeric indicators
-                If Not aSummaryItems.Contains(aSummaryAttr.AttributeName) OrElse (aSummaryAttr.Attribute IsNot Nothing AndAlso (aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_blob OrElse _
-                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_date OrElse _
-                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_geometry OrElse _
-                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_oid OrElse _
-                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_string)) OrElse _
+                If Not aSummaryItems.Contains(aSummaryAttr.AttributeName) OrElse (aSummaryAttr.Attribute IsNot Nothing AndAlso (aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.Blob OrElse _
+                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.Date OrElse _
+                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.Geometry OrElse _
+                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.OID OrElse _
+                   aSummaryAttr.Attribute.DataType = RenmeLix.Analysis.ecv_FieldType.String)) OrElse _
                    (aSummaryAttr.AttributeName.StartsWith("LU Total ") OrElse aSummaryAttr.AttributeName = LUDResourceLoader.LoadString("str_PARAM_DynamicArea") OrElse _
                     isInvisibleAttribute(aSummaryAttr.AttributeName)) Then aRemoveList.Add(aSummaryAttr)
             Next
@@ -2554,7 +2554,7 @@ Public Class LandUseDesigner
             dgSummaryIndicators.Refresh()
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ShowCurrentSummaryIndicators"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ShowCurrentSummaryIndicators"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2577,7 +2577,7 @@ Public Class LandUseDesigner
             Next
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_SortLUAttributes"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_SortLUAttributes"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2606,7 +2606,7 @@ Public Class LandUseDesigner
             ShowCurrentSummaryIndicators()
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_SyncImportedModels"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_SyncImportedModels"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2737,7 +2737,7 @@ Public Class LandUseDesigner
                 Next
             End If
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_SyncLayerModels", aSyncModel.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_SyncLayerModels", aSyncModel.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2821,7 +2821,7 @@ Public Class LandUseDesigner
                 End If
             Next
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_SyncModelItems"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_SyncModelItems"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2860,7 +2860,7 @@ Public Class LandUseDesigner
             SetRunButton()
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_VerifyControlSettings"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_VerifyControlSettings"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2896,7 +2896,7 @@ Public Class LandUseDesigner
         Catch ex As Exception
             ' WaitCursor is popped on both paths to match the Push above.
             WaitCursor.Pop()
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ProcessLandUse", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ProcessLandUse", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2924,7 +2924,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_StartEditSession", CurrentLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_StartEditSession", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -2973,7 +2973,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddListViewItem", theListView.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddListViewItem", theListView.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3003,7 +3003,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddSummaryItem", sAttributeName), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddSummaryItem", sAttributeName), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3030,7 +3030,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddSummaryItem", sAttributeName), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AddSummaryItem", sAttributeName), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 #End Region
@@ -3110,7 +3110,7 @@ Public Class LandUseDesigner
 
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return inString
@@ -3178,7 +3178,7 @@ Public Class LandUseDesigner
 
         Catch ex As Exception
             WaitCursor.Pop()
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ExportLUModels2File"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ExportLUModels2File"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3201,7 +3201,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_GetNumericAttribute", sAttributeName, aLayer.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_GetNumericAttribute", sAttributeName, aLayer.Name), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return aLUPropAttribute
@@ -3247,7 +3247,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_GetStyle", sStyleName), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_GetStyle", sStyleName), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return aStyle
@@ -3277,16 +3277,16 @@ Public Class LandUseDesigner
         Try
 
             For Each aField As RenmeLix.Analysis.ICVAttribute In fields
-                If aField.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_short Or _
-                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_single Or _
-                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_long Or _
-                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.ecv_fieldtype_double Then
+                If aField.DataType = RenmeLix.Analysis.ecv_FieldType.SmallInteger Or _
+                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.Single Or _
+                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.Integer Or _
+                 aField.DataType = RenmeLix.Analysis.ecv_FieldType.Double Then
                     numfields.Add(aField)
                 End If
             Next
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_GetNumericFields"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_GetNumericFields"), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return numfields
@@ -3390,7 +3390,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ImportLUModelFile"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ImportLUModelFile"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3423,13 +3423,13 @@ Public Class LandUseDesigner
             If bClear Then cbo.Items.Clear()
 
             For Each aComponent As RenmeLix.Analysis.ICVAnalysisComponent In items
-                If aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.ecv_layer Then
+                If aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.Layer Then
                     aLayer = CType(aComponent, RenmeLix.Analysis.ICVLayer)
 
-                    If aLayer.IsValid And aLayer.SourceType = RenmeLix.Analysis.ecv_DatasetType.ecv_fgdb_feature_class Then
+                    If aLayer.IsValid And aLayer.SourceType = RenmeLix.Analysis.ecv_DatasetType.FeatureClass Then
                         cbo.Items.Add(New ObjectComboItem(aComponent, aComponent.Name))
                     End If
-                ElseIf aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.ecv_unit Then
+                ElseIf aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.Unit Then
                     aUnit = CType(aComponent, RenmeLix.Analysis.ICVUnit)
                     If Not bPluralUnits Then
                         cbo.Items.Add(New ObjectComboItem(aUnit, aUnit.Name))
@@ -3447,7 +3447,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3459,10 +3459,10 @@ Public Class LandUseDesigner
             If bClear Then cbo.Items.Clear()
 
             For Each aComponent As RenmeLix.Analysis.ICVAnalysisComponent In items
-                If aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.ecv_layer Then
+                If aComponent.ComponentType = RenmeLix.Analysis.ecv_ComponentType.Layer Then
                     aLayer = CType(aComponent, RenmeLix.Analysis.ICVLayer)
 
-                    If aLayer.IsValid And aLayer.SourceType = RenmeLix.Analysis.ecv_DatasetType.ecv_fgdb_feature_class Then
+                    If aLayer.IsValid And aLayer.SourceType = RenmeLix.Analysis.ecv_DatasetType.FeatureClass Then
                         cbo.Items.Add(New ObjectComboItem(aComponent, aComponent.Name))
                     End If
                 Else
@@ -3481,7 +3481,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListComponents", cbo.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3507,7 +3507,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListViewCheck", theListView.Name), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_ListViewCheck", theListView.Name), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3528,7 +3528,7 @@ Public Class LandUseDesigner
             Next
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_LocateOtherLayerModels"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_LocateOtherLayerModels"), ex, ecv_ErrorLevel.Critical)
         End Try
 
         Return modelsFound
@@ -3553,7 +3553,7 @@ Public Class LandUseDesigner
             Next
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetAnalysisCategories"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetAnalysisCategories"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3648,7 +3648,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetUsageCombo"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ResetUsageCombo"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -3722,7 +3722,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
-            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_VerifyComboNumeric"), ex, ecv_ErrorLevel.ecv_error)
+            CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_VerifyComboNumeric"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 

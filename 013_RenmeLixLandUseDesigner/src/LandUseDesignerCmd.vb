@@ -85,10 +85,10 @@ Public Class LandUseDesignerCmd
             Dim pLUModelTool As ICVDecisionTool = Nothing
             pLUModelTool = pAnalysis.Tools.Item(New Guid(LUDDecisionTool.ClassId))
             If pLUModelTool Is Nothing _
-                OrElse pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.ecv_DECISIONTOOLSTATUS_UNAVAILABLE Then
+                OrElse pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.Disabled Then
                 _sMessage = "The Land-Use Designer is unavailable."
                 Return False
-            ElseIf (pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.ecv_DECISIONTOOLSTATUS_NOLICENSE) Then
+            ElseIf (pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.InvalidLicense) Then
                 _sMessage = "The Land-Use Designer tool is unavailable - license required."
                 Return False
             ElseIf (pAnalysis.EditingAnalysisWorkspace = True) Then
@@ -101,7 +101,7 @@ Public Class LandUseDesignerCmd
                 If oLayer.IsValid Then
                     Select Case oLayer.GeometryType
                         ' Layers of unknown geometry also enable the designer.
-                        Case RenmeLix.Analysis.ecv_GeometryType.ecv_GEOM_POLYGON, RenmeLix.Analysis.ecv_GeometryType.ecv_GEOM_UNKNOWN
+                        Case RenmeLix.Analysis.ecv_GeometryType.Polygon, RenmeLix.Analysis.ecv_GeometryType.Null
                             bHasDynamicPolygonLayer = True
                     End Select
                 End If
@@ -133,7 +133,7 @@ Public Class LandUseDesignerCmd
             w.ShowDialog(AppWindow)
 
         Catch exc As Exception
-            CVError.ShowError(Nothing, LUDResourceLoader.LoadString("err_CommandOnClick"), exc, ecv_ErrorLevel.ecv_ERROR_FATAL)
+            CVError.ShowError(Nothing, LUDResourceLoader.LoadString("err_CommandOnClick"), exc, ecv_ErrorLevel.Fatal)
         Finally
             ' Runs whether the dialog closed normally or threw, so the culture is always
             ' restored.

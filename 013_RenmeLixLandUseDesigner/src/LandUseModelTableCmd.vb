@@ -87,10 +87,10 @@ Public Class LandUseModelTableCmd
             Dim pLUModelTool As ICVDecisionTool = Nothing
             pLUModelTool = pAnalysis.Tools.Item(New Guid(LUDDecisionTool.ClassId))
             If pLUModelTool Is Nothing _
-                OrElse pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.ecv_DECISIONTOOLSTATUS_UNAVAILABLE Then
+                OrElse pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.Disabled Then
                 _sMessage = "The Land-Use Designer is unavailable."
                 Return False
-            ElseIf (pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.ecv_DECISIONTOOLSTATUS_NOLICENSE) Then
+            ElseIf (pLUModelTool.Status = RenmeLix.Analysis.ecv_DecisionToolStatus.InvalidLicense) Then
                 _sMessage = "The Land-Use Designer tool is unavailable - license required."
                 Return False
             ElseIf (pAnalysis.EditingAnalysisWorkspace = True) Then
@@ -104,7 +104,7 @@ Public Class LandUseModelTableCmd
             For Each oLayer As ICVLayer In pAnalysis.Layers.DynamicLayers
                 If oLayer.IsValid Then
                     Select Case oLayer.GeometryType
-                        Case RenmeLix.Analysis.ecv_GeometryType.ecv_GEOM_POLYGON
+                        Case RenmeLix.Analysis.ecv_GeometryType.Polygon
                             bHasDynamicPolygonLayer = True
                     End Select
                 End If
@@ -153,7 +153,7 @@ Public Class LandUseModelTableCmd
             w.ShowDialog(AppWindow)
 
         Catch exc As Exception
-            CVError.ShowError(Nothing, LUDResourceLoader.LoadString("err_CommandOnClick"), exc, ecv_ErrorLevel.ecv_ERROR_FATAL)
+            CVError.ShowError(Nothing, LUDResourceLoader.LoadString("err_CommandOnClick"), exc, ecv_ErrorLevel.Fatal)
 
         Finally
             ' Restores the user's culture even when the dialog throws.

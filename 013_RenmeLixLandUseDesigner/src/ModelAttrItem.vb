@@ -797,13 +797,13 @@ Public Class ModelAttrItem
         Get
             Dim str As String = ""
             Select Case ValueType
-                Case ecv_ValueType.ecv_BooleanValue
+                Case ecv_ValueType.Boolean
                     str = "BOOLEAN".ToUpper
-                Case ecv_ValueType.ecv_NumberValue
+                Case ecv_ValueType.Number
                     str = "NUMBER".ToUpper
-                Case ecv_ValueType.ecv_StringValue
+                Case ecv_ValueType.String
                     str = "STRING".ToUpper
-                Case ecv_ValueType.ecv_Value
+                Case ecv_ValueType.Value
                     str = "VALUE".ToUpper
             End Select
             ValueTypeString = str
@@ -814,13 +814,13 @@ Public Class ModelAttrItem
             Dim str As String = Value.Trim.ToUpper
             Select Case str
                 Case "BOOLEAN"
-                    _valueType = ecv_ValueType.ecv_BooleanValue
+                    _valueType = ecv_ValueType.Boolean
                 Case "NUMBER"
-                    _valueType = ecv_ValueType.ecv_NumberValue
+                    _valueType = ecv_ValueType.Number
                 Case "STRING"
-                    _valueType = ecv_ValueType.ecv_StringValue
+                    _valueType = ecv_ValueType.String
                 Case "VALUE"
-                    _valueType = ecv_ValueType.ecv_Value
+                    _valueType = ecv_ValueType.Value
             End Select
         End Set
     End Property
@@ -944,10 +944,10 @@ Public Class ModelAttrItem
                 ' Number item needs a Double, Long, Single or Short field, and a String item
                 ' needs a String field. An item whose stored value type is ecv_Value never
                 ' matches, so it always ends up with no attribute here.
-                If ((_valueType = ecv_ValueType.ecv_BooleanValue AndAlso attrTemp.IsBoolean = True) OrElse
-                    (_valueType = ecv_ValueType.ecv_NumberValue AndAlso (attrTemp.DataType = ecv_FieldType.ecv_DoubleFieldType OrElse
-                    attrTemp.DataType = ecv_FieldType.ecv_LongFieldType OrElse attrTemp.DataType = ecv_FieldType.ecv_SingleFieldType OrElse
-                    attrTemp.DataType = ecv_FieldType.ecv_ShortFieldType)) OrElse (_valueType = ecv_ValueType.ecv_StringValue AndAlso attrTemp.DataType = ecv_FieldType.ecv_StringFieldType)) Then
+                If ((_valueType = ecv_ValueType.Boolean AndAlso attrTemp.IsBoolean = True) OrElse
+                    (_valueType = ecv_ValueType.Number AndAlso (attrTemp.DataType = ecv_FieldType.Double OrElse
+                    attrTemp.DataType = ecv_FieldType.Integer OrElse attrTemp.DataType = ecv_FieldType.Single OrElse
+                    attrTemp.DataType = ecv_FieldType.SmallInteger)) OrElse (_valueType = ecv_ValueType.String AndAlso attrTemp.DataType = ecv_FieldType.String)) Then
 
                     ' Metadata is synchronised only when the binding changes. Finding the same
                     ' attribute again does nothing further but still counts as success.
@@ -1007,7 +1007,7 @@ Public Class ModelAttrItem
             Dim sRet As String = ""
             ' Boolean items are judged on their value type alone. The bound field type is not
             ' consulted.
-            If ValueType = ecv_ValueType.ecv_BooleanValue Then
+            If ValueType = ecv_ValueType.Boolean Then
                 Dim bTemp As Boolean = False
                 ' Boolean.TryParse accepts "true" and "false" in any case, and "yes" and "no"
                 ' are handled next. Anything else, including an empty string, becomes "no".
@@ -1032,7 +1032,7 @@ Public Class ModelAttrItem
                 If Not Attribute Is Nothing Then
                     Dim eTmp As ecv_FieldType = Attribute.DataType
                     Select Case eTmp
-                        Case ecv_FieldType.ecv_DoubleFieldType
+                        Case ecv_FieldType.Double
                             Dim dTemp As Double = 0
                             ' Double.TryParse and ToString use the current culture. Example:
                             ' "3.50" gives "3.5", and "abc" gives "0".
@@ -1041,7 +1041,7 @@ Public Class ModelAttrItem
                             Else
                                 sRet = "0"
                             End If
-                        Case ecv_FieldType.ecv_LongFieldType
+                        Case ecv_FieldType.Integer
                             Dim dTemp As Integer = 0
                             ' Integer.TryParse rejects fractions and out-of-range numbers, so
                             ' "3.5" or "3000000000" gives "0".
@@ -1050,7 +1050,7 @@ Public Class ModelAttrItem
                             Else
                                 sRet = "0"
                             End If
-                        Case ecv_FieldType.ecv_ShortFieldType
+                        Case ecv_FieldType.SmallInteger
                             Dim dTemp As Short = 0
                             ' The Short range is -32768 to 32767, so "40000" gives "0".
                             If Short.TryParse(sInValue, dTemp) Then
@@ -1058,14 +1058,14 @@ Public Class ModelAttrItem
                             Else
                                 sRet = "0"
                             End If
-                        Case ecv_FieldType.ecv_SingleFieldType
+                        Case ecv_FieldType.Single
                             Dim dTemp As Single = 0
                             If Single.TryParse(sInValue, dTemp) Then
                                 sRet = dTemp.ToString
                             Else
                                 sRet = "0"
                             End If
-                        Case ecv_FieldType.ecv_StringFieldType
+                        Case ecv_FieldType.String
                             ' Text longer than the attribute's length is cut. Example: with
                             ' length 5, "Residential" becomes "Resid".
                             If sInValue.Length > Attribute.Length Then
@@ -1080,14 +1080,14 @@ Public Class ModelAttrItem
                     End Select
                 Else
                     Select Case ValueType
-                        Case ecv_ValueType.ecv_NumberValue
+                        Case ecv_ValueType.Number
                             Dim dTemp As Double = 0
                             If Double.TryParse(sInValue, dTemp) Then
                                 sRet = dTemp.ToString
                             Else
                                 sRet = "0"
                             End If
-                        Case ecv_ValueType.ecv_StringValue
+                        Case ecv_ValueType.String
                             ' Without a bound attribute, strings are not cut to the private
                             ' length.
                             sRet = sInValue
@@ -1167,7 +1167,7 @@ Public Class ModelAttrItem
             ' cached binding; it goes through ResetAttribute instead, which never accepts that
             ' type.
             If Not Attribute Is Nothing AndAlso
-                Not ValueType = ecv_ValueType.ecv_Value Then
+                Not ValueType = ecv_ValueType.Value Then
                 bRet = True
             ElseIf Not Layer Is Nothing Then
                 bRet = ResetAttribute()
@@ -1215,7 +1215,7 @@ Public Class ModelAttrItem
     <XmlIgnore()>
     Public ReadOnly Property DataType() As ecv_FieldType Implements ICVLUDModelItem.DataType
         Get
-            Dim eRet As ecv_FieldType = ecv_FieldType.ecv_DoubleFieldType
+            Dim eRet As ecv_FieldType = ecv_FieldType.Double
             ' Reads the field rather than the Attribute property, so no lookup is triggered.
             ' An unresolved item reports the type derived from its stored value type. Example:
             ' an unresolved Boolean item reports a Short field.
@@ -1224,12 +1224,12 @@ Public Class ModelAttrItem
             Else
                 ' ecv_Value keeps the Double default.
                 Select Case _valueType
-                    Case ecv_ValueType.ecv_BooleanValue
-                        eRet = ecv_FieldType.ecv_ShortFieldType
-                    Case ecv_ValueType.ecv_NumberValue
-                        eRet = ecv_FieldType.ecv_DoubleFieldType
-                    Case ecv_ValueType.ecv_StringValue
-                        eRet = ecv_FieldType.ecv_StringFieldType
+                    Case ecv_ValueType.Boolean
+                        eRet = ecv_FieldType.SmallInteger
+                    Case ecv_ValueType.Number
+                        eRet = ecv_FieldType.Double
+                    Case ecv_ValueType.String
+                        eRet = ecv_FieldType.String
                 End Select
             End If
             DataType = eRet
@@ -1513,25 +1513,25 @@ Public Class ModelAttrItem
     <XmlIgnore()>
     Public ReadOnly Property ValueType() As ecv_ValueType Implements ICVLUDModelItem.ValueType
         Get
-            Dim eRet As ecv_ValueType = ecv_ValueType.ecv_Value
+            Dim eRet As ecv_ValueType = ecv_ValueType.Value
             ' Uses the field rather than the Attribute property, so reading the type never
             ' triggers a lookup.
             If Not _attribute Is Nothing Then
                 Select Case _attribute.DataType
                     ' Numeric fields flagged IsBoolean are reported as Boolean; all other
                     ' numeric fields are reported as Number.
-                    Case ecv_FieldType.ecv_ShortFieldType, ecv_FieldType.ecv_LongFieldType, ecv_FieldType.ecv_SingleFieldType, ecv_FieldType.ecv_DoubleFieldType
+                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Double
                         If (_attribute.IsBoolean) Then
-                            eRet = ecv_ValueType.ecv_BooleanValue
+                            eRet = ecv_ValueType.Boolean
                         Else
-                            eRet = ecv_ValueType.ecv_NumberValue
+                            eRet = ecv_ValueType.Number
                         End If
-                    Case ecv_FieldType.ecv_StringFieldType
-                        eRet = ecv_ValueType.ecv_StringValue
+                    Case ecv_FieldType.String
+                        eRet = ecv_ValueType.String
                     Case Else
                         ' Other field types give ecv_Value, which ResetAttribute never
                         ' accepts.
-                        eRet = ecv_ValueType.ecv_Value
+                        eRet = ecv_ValueType.Value
                 End Select
             Else
                 eRet = _valueType
@@ -1583,6 +1583,6 @@ Public Class ModelAttrItem
     Private _units As String = ""
     Private _validatedValue As String = ""
     Private _value As String = ""
-    Private _valueType As ecv_ValueType = ecv_ValueType.ecv_NumberValue
+    Private _valueType As ecv_ValueType = ecv_ValueType.Number
     Private _visible As Boolean = True
 End Class

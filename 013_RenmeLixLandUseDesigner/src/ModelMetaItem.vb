@@ -467,15 +467,15 @@ Public Class ModelMetaItem
                                    ' Numeric field types map to Number unless the field carries
                                    ' the boolean flag. A boolean item can only match a numeric
                                    ' field with that flag.
-                                   Case ecv_FieldType.ecv_FieldTypeShort, ecv_FieldType.ecv_FieldTypeInteger, ecv_FieldType.ecv_FieldTypeFloat, ecv_FieldType.ecv_FieldTypeDouble
+                                   Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Double
                                        ' Need to make sure this is not a boolean value
                                        If Attribute.IsBoolean Then
-                                           aValueType = ecv_ValueType.ecv_ValueTypeBoolean
+                                           aValueType = ecv_ValueType.Boolean
                                        Else
-                                           aValueType = ecv_ValueType.ecv_ValueTypeNumber
+                                           aValueType = ecv_ValueType.Number
                                        End If
-                                   Case ecv_FieldType.ecv_FieldTypeString
-                                       aValueType = ecv_ValueType.ecv_ValueTypeString
+                                   Case ecv_FieldType.String
+                                       aValueType = ecv_ValueType.String
                                    Case Else
                                        aValueType = Nothing
                                End Select
@@ -532,22 +532,22 @@ Public Class ModelMetaItem
                        If Not TotalsAttribute Is Nothing Then
                            aValueType = Nothing
                            Select Case TotalsAttribute.DataType
-                               Case ecv_FieldType.ecv_FieldTypeShort, ecv_FieldType.ecv_FieldTypeInteger, ecv_FieldType.ecv_FieldTypeFloat, ecv_FieldType.ecv_FieldTypeDouble
+                               Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Double
                                    ' Need to make sure this is not a boolean value
                                    If TotalsAttribute.IsBoolean Then
-                                       aValueType = ecv_ValueType.ecv_ValueTypeBoolean
+                                       aValueType = ecv_ValueType.Boolean
                                    Else
-                                       aValueType = ecv_ValueType.ecv_ValueTypeNumber
+                                       aValueType = ecv_ValueType.Number
                                    End If
-                               Case ecv_FieldType.ecv_FieldTypeString
-                                   aValueType = ecv_ValueType.ecv_ValueTypeString
+                               Case ecv_FieldType.String
+                                   aValueType = ecv_ValueType.String
                                Case Else
                                    aValueType = Nothing
                            End Select
 
                            ' Only a numeric field without the boolean flag is accepted as the
                            ' totals field.
-                           If aValueType <> ecv_ValueType.ecv_ValueTypeNumber Then
+                           If aValueType <> ecv_ValueType.Number Then
                                _TotalsAttribute = Nothing
                            End If
                        End If
@@ -1014,13 +1014,13 @@ Public Class ModelMetaItem
            Get
                Dim sVal As String = ""
                Select Case ValueType
-                   Case ecv_ValueType.ecv_ValueTypeBoolean
+                   Case ecv_ValueType.Boolean
                        sVal = "BOOLEAN".ToUpper
-                   Case ecv_ValueType.ecv_ValueTypeNumber
+                   Case ecv_ValueType.Number
                        sVal = "NUMBER".ToUpper
-                   Case ecv_ValueType.ecv_ValueTypeString
+                   Case ecv_ValueType.String
                        sVal = "STRING".ToUpper
-                   Case ecv_ValueType.ecv_ValueTypeValue
+                   Case ecv_ValueType.Value
                        sVal = "VALUE".ToUpper
                End Select
 
@@ -1031,16 +1031,16 @@ Public Class ModelMetaItem
 
                Select Case uCase
                    Case "BOOLEAN"
-                       _ValueType = ecv_ValueType.ecv_ValueTypeBoolean
+                       _ValueType = ecv_ValueType.Boolean
 
                    Case "NUMBER"
-                       _ValueType = ecv_ValueType.ecv_ValueTypeNumber
+                       _ValueType = ecv_ValueType.Number
 
                    Case "STRING"
-                       _ValueType = ecv_ValueType.ecv_ValueTypeString
+                       _ValueType = ecv_ValueType.String
 
                    Case "VALUE"
-                       _ValueType = ecv_ValueType.ecv_ValueTypeValue
+                       _ValueType = ecv_ValueType.Value
 
                End Select
 
@@ -1101,7 +1101,7 @@ Public Class ModelMetaItem
        Private _sValue As String = ""
        Private _TotalsAttribute As ICVAttribute = Nothing
        Private _TotalsAttrID As System.Guid
-       Private _ValueType As ecv_ValueType = ecv_ValueType.ecv_ValueTypeNumber
+       Private _ValueType As ecv_ValueType = ecv_ValueType.Number
        Private _visible As Boolean = True
 
 #End Region
@@ -1179,10 +1179,10 @@ Public Class ModelMetaItem
                If Not Attribute Is Nothing AndAlso _
                    IsFormulaBased = IsDynamic Then
                    If Attribute.IsBoolean OrElse _
-                       Attribute.DataType = ecv_FieldType.ecv_FieldTypeDouble OrElse _
-                       Attribute.DataType = ecv_FieldType.ecv_FieldTypeInteger OrElse _
-                       Attribute.DataType = ecv_FieldType.ecv_FieldTypeFloat OrElse _
-                       Attribute.DataType = ecv_FieldType.ecv_FieldTypeShort Then
+                       Attribute.DataType = ecv_FieldType.Double OrElse _
+                       Attribute.DataType = ecv_FieldType.Integer OrElse _
+                       Attribute.DataType = ecv_FieldType.Single OrElse _
+                       Attribute.DataType = ecv_FieldType.SmallInteger Then
 
                        bExists = True
                    End If
@@ -1222,18 +1222,18 @@ Public Class ModelMetaItem
        Public ReadOnly Property DataType() As ecv_FieldType Implements ICVLUDModelItem.DataType
            Get
                ' Find the default DataType for a given ValueType
-               Dim aReturn As ecv_FieldType = ecv_FieldType.ecv_FieldTypeDouble
+               Dim aReturn As ecv_FieldType = ecv_FieldType.Double
 
                If Not _Attribute Is Nothing Then
                    aReturn = _Attribute.DataType
                Else
                    Select Case _ValueType
-                       Case ecv_ValueType.ecv_ValueTypeBoolean
-                           aReturn = ecv_FieldType.ecv_FieldTypeShort
-                       Case ecv_ValueType.ecv_ValueTypeNumber
-                           aReturn = ecv_FieldType.ecv_FieldTypeDouble
-                       Case ecv_ValueType.ecv_ValueTypeString
-                           aReturn = ecv_FieldType.ecv_FieldTypeString
+                       Case ecv_ValueType.Boolean
+                           aReturn = ecv_FieldType.SmallInteger
+                       Case ecv_ValueType.Number
+                           aReturn = ecv_FieldType.Double
+                       Case ecv_ValueType.String
+                           aReturn = ecv_FieldType.String
                    End Select
                End If
                Return aReturn
@@ -1373,14 +1373,14 @@ Public Class ModelMetaItem
                    Dim aAttr As ICVAttribute = Nothing
                    aAttr = Layer.Attributes.Item(_sAttrName)
 
-                   If ((_ValueType = ecv_ValueType.ecv_ValueTypeBoolean AndAlso aAttr.IsBoolean) OrElse _
-                           (_ValueType = ecv_ValueType.ecv_ValueTypeNumber AndAlso _
-                               (aAttr.DataType = ecv_FieldType.ecv_FieldTypeDouble OrElse _
-                                   aAttr.DataType = ecv_FieldType.ecv_FieldTypeInteger OrElse _
-                                   aAttr.DataType = ecv_FieldType.ecv_FieldTypeFloat OrElse _
-                                   aAttr.DataType = ecv_FieldType.ecv_FieldTypeShort)) OrElse _
-                       (_ValueType = ecv_ValueType.ecv_ValueTypeString AndAlso _
-                           aAttr.DataType = ecv_FieldType.ecv_FieldTypeString)) Then
+                   If ((_ValueType = ecv_ValueType.Boolean AndAlso aAttr.IsBoolean) OrElse _
+                           (_ValueType = ecv_ValueType.Number AndAlso _
+                               (aAttr.DataType = ecv_FieldType.Double OrElse _
+                                   aAttr.DataType = ecv_FieldType.Integer OrElse _
+                                   aAttr.DataType = ecv_FieldType.Single OrElse _
+                                   aAttr.DataType = ecv_FieldType.SmallInteger)) OrElse _
+                       (_ValueType = ecv_ValueType.String AndAlso _
+                           aAttr.DataType = ecv_FieldType.String)) Then
 
                        ' Is the Attribute found either a Formula- or non-Formula-based Attribute
                        If aAttr.HasFormula = IsFormulaBased Then
@@ -1481,7 +1481,7 @@ Public Class ModelMetaItem
            Try
                ' Need to determine the ValueType and take 
                ' appropriate action
-               If ValueType = ecv_ValueType.ecv_ValueTypeBoolean Then
+               If ValueType = ecv_ValueType.Boolean Then
                    Dim bValue As Boolean = False
                    ' Boolean.TryParse covers "true" and "false"; the fallback below adds "yes"
                    ' and "no" in any case, and treats anything else as "no".
@@ -1508,7 +1508,7 @@ Public Class ModelMetaItem
                    ' Look to the underlying Attribute data type (could be a formula Attribute)
                    If Not Attribute Is Nothing Then
                        Select Case Attribute.DataType
-                           Case ecv_FieldType.ecv_FieldTypeDouble
+                           Case ecv_FieldType.Double
                                Dim fValue As Double = 0.0
                                If Double.TryParse(sInValue, fValue) Then
                                    sReturn = fValue.ToString
@@ -1516,7 +1516,7 @@ Public Class ModelMetaItem
                                    sReturn = "0"
                                End If
                            ' "12.5" fails Integer.TryParse and gives "0"; "007" gives "7".
-                           Case ecv_FieldType.ecv_FieldTypeInteger
+                           Case ecv_FieldType.Integer
                                Dim fValue As Integer = 0
                                If Integer.TryParse(sInValue, fValue) Then
                                    sReturn = fValue.ToString
@@ -1525,21 +1525,21 @@ Public Class ModelMetaItem
                                End If
                            ' A value outside the Short range, such as "40000", fails to parse and
                            ' gives "0".
-                           Case ecv_FieldType.ecv_FieldTypeShort
+                           Case ecv_FieldType.SmallInteger
                                Dim fValue As Short = 0
                                If Short.TryParse(sInValue, fValue) Then
                                    sReturn = fValue.ToString
                                Else
                                    sReturn = "0"
                                End If
-                           Case ecv_FieldType.ecv_FieldTypeFloat
+                           Case ecv_FieldType.Single
                                Dim fValue As Single = 0.0F
                                If Single.TryParse(sInValue, fValue) Then
                                    sReturn = fValue.ToString
                                Else
                                    sReturn = "0"
                                End If
-                           Case ecv_FieldType.ecv_FieldTypeString
+                           Case ecv_FieldType.String
                                ' Strings are cut to the field's length. With length 10,
                                ' "Residential zone" becomes "Residentia". String items with no
                                ' bound field are never cut.
@@ -1556,14 +1556,14 @@ Public Class ModelMetaItem
                        ' No Attribute bound to the MetaItem
                        ' All data types should be valid. "No data type" is a string
                        Select Case ValueType
-                           Case ecv_ValueType.ecv_ValueTypeNumber
+                           Case ecv_ValueType.Number
                                Dim dValue As Double = 0.0
                                If Double.TryParse(sInValue, dValue) Then
                                    sReturn = dValue.ToString
                                Else
                                    sReturn = "0"
                                End If
-                           Case ecv_ValueType.ecv_ValueTypeString
+                           Case ecv_ValueType.String
                                sReturn = sInValue
                            ' Boolean is handled above, so only the Value type reaches this
                            ' branch, and it yields the empty string when no field is bound.

@@ -104,7 +104,7 @@ Public Class SelectLayersDialog
             MyBase.OnLoad(e)
 
         Catch ex As Exception
-            CVError.ShowError(Me.FormsManager.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_OnLoad"), ex, ecv_ErrorLevel.ecv_errlvlError)
+            CVError.ShowError(Me.FormsManager.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_OnLoad"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -141,7 +141,7 @@ Public Class SelectLayersDialog
 
         Catch ex As Exception
 
-            CVError.ShowError(Me.FormsManager.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_lstLayers_SelectedIndexChanged"), ex, ecv_ErrorLevel.ecv_errlvlError)
+            CVError.ShowError(Me.FormsManager.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_lstLayers_SelectedIndexChanged"), ex, ecv_ErrorLevel.Critical)
 
         End Try
 
@@ -167,7 +167,7 @@ Public Class SelectLayersDialog
 
         Catch ex As Exception
             'Standard Practice
-            CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_Show"), ex, ecv_ErrorLevel.ecv_errlvlError)
+            CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_Show"), ex, ecv_ErrorLevel.Critical)
         End Try
         ' Returns Nothing when the dialog is cancelled, closed without OK, or fails.
         Return retVal
@@ -217,7 +217,7 @@ Public Class SelectLayersDialog
             ' Errors here use the dialog itself as the owner window, not AppWindow.
             CVError.ShowError(Me, _
                               LUDResourceLoader.CreateString("err_SelectLayers_AddListViewItem", theListView.Name), _
-                              ex, ecv_ErrorLevel.ecv_errlvlError)
+                              ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub
@@ -232,28 +232,28 @@ Public Class SelectLayersDialog
     Public Function GetLayerType(ByVal aLayer As ICVLayer) As String
         Dim sLayerType As String = "Unknown"
         Select Case aLayer.SourceType
-            Case ecv_DatasetType.ecv_dstypInterchange
+            Case ecv_DatasetType.CAD
                 sLayerType = "CAD Layer"
-            Case ecv_DatasetType.ecv_dstypRaster
+            Case ecv_DatasetType.Raster
                 sLayerType = "Raster"
-            Case ecv_DatasetType.ecv_dstypRoutingSchema
+            Case ecv_DatasetType.NetworkDataset
                 sLayerType = "Network Analysis Dataset"
-            Case ecv_DatasetType.ecv_dstypRoutingTable
+            Case ecv_DatasetType.NetworkAnalysisClass
                 sLayerType = "Network Dataset"
-            Case ecv_DatasetType.ecv_dstypTable
+            Case ecv_DatasetType.TableClass
                 sLayerType = "Table"
-            Case ecv_DatasetType.ecv_dstypTIN
+            Case ecv_DatasetType.TIN
                 sLayerType = "TIN"
-            Case ecv_DatasetType.ecv_dstypVector
+            Case ecv_DatasetType.FeatureClass
                 'Look at the features to get a better class
                 Select Case aLayer.GeometryType
-                    Case RenmeLix.Analysis.ecv_GeometryType.ecv_geomtypMultiPoint
+                    Case RenmeLix.Analysis.ecv_GeometryType.MultiPoint
                         sLayerType = "MultiPoint"
-                    Case RenmeLix.Analysis.ecv_GeometryType.ecv_geomtypPoint
+                    Case RenmeLix.Analysis.ecv_GeometryType.Point
                         sLayerType = "Point"
-                    Case RenmeLix.Analysis.ecv_GeometryType.ecv_geomtypPolygon
+                    Case RenmeLix.Analysis.ecv_GeometryType.Polygon
                         sLayerType = "Polygon"
-                    Case RenmeLix.Analysis.ecv_GeometryType.ecv_geomtypPolyline
+                    Case RenmeLix.Analysis.ecv_GeometryType.Polyline
                         sLayerType = "Polyline"
                 End Select
         End Select

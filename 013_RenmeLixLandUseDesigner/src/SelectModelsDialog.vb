@@ -29,7 +29,7 @@ Public Class SelectModelsDialog
         MyClass.New()
         _FormsManager = FormsMgr
         _LandUseLayerList = aLULayerList
-        _SelectMode = LandUseDesigner.SelectMode.LayerBased
+        _SelectMode = SelectMode.LayerBased
         _CurrentLayer = CurrentLayer
         Initialize()
     End Sub
@@ -43,13 +43,13 @@ Public Class SelectModelsDialog
     Private Sub Initialize()
         ' Set the language-specific strings
         Select Case SelectMode
-            Case LandUseDesigner.SelectMode.ListBased
+            Case SelectMode.ListBased
                 Me.Text = LUDResourceLoader.LoadString("title_FileImport")
                 lblMessage.Text = DialogMessage
                 lblMessage.Visible = True
                 lblLayer.Visible = False
                 cboLayer.Visible = False
-            Case LandUseDesigner.SelectMode.LayerBased
+            Case SelectMode.LayerBased
                 Me.Text = LUDResourceLoader.LoadString("title_LayerImport")
                 lblMessage.Visible = False
                 lblLayer.Visible = True
@@ -110,7 +110,7 @@ Public Class SelectModelsDialog
         Catch ex As Exception
             ' Errors are shown rather than thrown, so the caller keeps adding further items.
             RenmeLix.BasicUI.CVError.ShowError(Me, LUDResourceLoader.CreateString("err_SelectModels_AddListViewItem", _
-                theListView.Name), ex, Utility.ecv_ErrorLevel.High)
+                theListView.Name), ex, Utility.ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -127,7 +127,7 @@ Public Class SelectModelsDialog
         For Each cvAnalysisComponent In items
             If cvAnalysisComponent.ComponentType = Analysis.ecv_ComponentType.Layer Then
                 theLayer = CType(cvAnalysisComponent, Analysis.ICVLayer)
-                If theLayer.IsValid And theLayer.SourceType = Analysis.ecv_DatasetType.Geography Then
+                If theLayer.IsValid And theLayer.SourceType = Analysis.ecv_DatasetType.FeatureClass Then
                     cbo.Items.Add(New ObjectComboItem(cvAnalysisComponent, cvAnalysisComponent.Name))
                 End If
             Else
@@ -207,7 +207,7 @@ Public Class SelectModelsDialog
 #Region "Overrides"
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         Select Case SelectMode
-            Case LandUseDesigner.SelectMode.LayerBased
+            Case SelectMode.LayerBased
 
                 Dim alLayer As New ArrayList
 
@@ -286,7 +286,7 @@ Public Class SelectModelsDialog
 
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(Me, LUDResourceLoader.LoadString("err_SelectModels_lstvwModels_ItemCheck"), _
-                    ex, Utility.ecv_ErrorLevel.High)
+                    ex, Utility.ecv_ErrorLevel.Critical)
         End Try
     End Sub
 
@@ -333,7 +333,7 @@ Public Class SelectModelsDialog
 
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectModels_Show_File"), ex, _
-                Utility.ecv_ErrorLevel.High)
+                Utility.ecv_ErrorLevel.Critical)
         End Try
         Return theModels
 
@@ -354,7 +354,7 @@ Public Class SelectModelsDialog
 
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectModels_Show_Layer"), ex, _
-                Utility.ecv_ErrorLevel.High)
+                Utility.ecv_ErrorLevel.Critical)
         End Try
         Return theModels
 

@@ -31,7 +31,7 @@ Public Class AttributeParams
     ''' <summary>Defines the metadata for an attribute with mostly default values.</summary>
     Public Sub New()
         _sName = ""
-        _valueType = ecv_ValueType.cvValueTypeDouble
+        _valueType = ecv_ValueType.Number
         _sUnits = ""
         _sDescription = ""
         _iDecimals = 2
@@ -184,14 +184,14 @@ Public Class AttributeParams
         Get
             ' Long maps to an integer field and Boolean to a boolean field. Any other value
             ' type falls through to the Double default.
-            Dim ecvFieldTypeToUse As ecv_FieldType = ecv_FieldType.cvFieldTypeDouble
+            Dim ecvFieldTypeToUse As ecv_FieldType = ecv_FieldType.Double
             Select Case _valueType
-                Case ecv_ValueType.cvValueTypeBoolean
-                    ecvFieldTypeToUse = ecv_FieldType.cvFieldTypeBoolean
-                Case ecv_ValueType.cvValueTypeDouble
-                    ecvFieldTypeToUse = ecv_FieldType.cvFieldTypeDouble
-                Case ecv_ValueType.cvValueTypeLong
-                    ecvFieldTypeToUse = ecv_FieldType.cvFieldTypeInteger
+                Case ecv_ValueType.Boolean
+                    ecvFieldTypeToUse = ecv_FieldType.SmallInteger
+                Case ecv_ValueType.Number
+                    ecvFieldTypeToUse = ecv_FieldType.Double
+                Case ecv_ValueType.Number
+                    ecvFieldTypeToUse = ecv_FieldType.Integer
             End Select
             Return ecvFieldTypeToUse
         End Get
@@ -1238,7 +1238,7 @@ Public Class LandUseLayerList
         For Each aLayer As ICVLayer In _Analysis.Layers.DynamicLayers
             If aLayer.IsValid Then
                 Select Case aLayer.GeometryType
-                    Case ecv_GeometryType.cvGeometryTypeLine, ecv_GeometryType.cvGeometryTypePolygon
+                    Case ecv_GeometryType.Polyline, ecv_GeometryType.Polygon
                         Add(New LandUseLayer(_formsManager, aLayer))
                     Case Else
                         'Other geometry types are not used by Land Use designer

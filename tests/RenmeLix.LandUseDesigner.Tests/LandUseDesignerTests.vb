@@ -30,6 +30,7 @@ Public Class LandUseDesignerTests
         Dim model As LUDModelProperties = template.ExportToNewModel(template.Name, layer)
         model.ModelSource = template
         model.Initialize(host.Extension.FormsManager, dm.ReservedPerFeatureList, dm.ReservedPerHHList, dm.ReservedPerCAList, dm.ReservedPerEEList, New ArrayList)
+        model.Checked = True
         dm.LandUseLayerList.GetLandUseLayer(layer).LUDModelPropList.Add(model)
         Return model
     End Function

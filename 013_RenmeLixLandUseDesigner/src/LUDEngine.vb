@@ -1755,12 +1755,12 @@ Public Class LUDEngine
                                     ' converted to the attribute's DataType.
 
                                     Select Case item.Attribute.DataType
-                                        Case ecv_FieldType.Single
+                                        Case ecv_FieldType.Double
                                             ' A Float field that holds any runtime type other than
                                             ' Double counts as different and is rewritten. The
                                             ' other numeric cases follow the same rule with their
                                             ' own type.
-                                            If Not (TypeOf fieldValue Is Double) OrElse Convert.ToDouble(fieldValue) <> Convert.ToDouble(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
+                                            If Not (TypeOf fieldValue Is Double) OrElse Convert.ToDouble(fieldValue) <> Convert.ToDouble(GetFieldValue(item.Value, ecv_FieldType.Double)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.Integer
@@ -1768,19 +1768,19 @@ Public Class LUDEngine
                                             ' rounded by Convert.ToInt32, so a stored 3 and an
                                             ' item value of "2.6" compare equal and the row is
                                             ' left alone.
-                                            If Not (TypeOf fieldValue Is Integer) OrElse Convert.ToInt32(fieldValue) <> Convert.ToInt32(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
+                                            If Not (TypeOf fieldValue Is Integer) OrElse Convert.ToInt32(fieldValue) <> Convert.ToInt32(GetFieldValue(item.Value, ecv_FieldType.Double)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.Single
-                                            If Not (TypeOf fieldValue Is Single) OrElse Convert.ToSingle(fieldValue) <> Convert.ToSingle(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
+                                            If Not (TypeOf fieldValue Is Single) OrElse Convert.ToSingle(fieldValue) <> Convert.ToSingle(GetFieldValue(item.Value, ecv_FieldType.Double)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.SmallInteger
-                                            If Not (TypeOf fieldValue Is Int16) OrElse Convert.ToInt16(fieldValue) <> Convert.ToInt16(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
+                                            If Not (TypeOf fieldValue Is Int16) OrElse Convert.ToInt16(fieldValue) <> Convert.ToInt16(GetFieldValue(item.Value, ecv_FieldType.Double)) Then
                                                 bSetAttribute = True
                                             End If
                                         Case ecv_FieldType.String
-                                            If TypeOf fieldValue Is String AndAlso Convert.ToString(fieldValue) <> Convert.ToString(GetFieldValue(item.Value, ecv_FieldType.Single)) Then
+                                            If TypeOf fieldValue Is String AndAlso Convert.ToString(fieldValue) <> Convert.ToString(GetFieldValue(item.Value, ecv_FieldType.Double)) Then
                                                 bSetAttribute = True
                                             End If
 
@@ -1864,7 +1864,7 @@ Public Class LUDEngine
                     ' Nothing otherwise. Length 50 is temporary and is replaced just below.
                     Case ecv_FieldType.String
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, "", 50, True)
-                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Single
+                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Double
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, 0, 50, True)
                     Case Else
                         aAttribute = aLayer.Attributes.NewAttribute(sParamName, aParam.DataType, Nothing, 50, True)
@@ -1967,7 +1967,7 @@ Public Class LUDEngine
 
         Try
             Select Case aType
-                Case ecv_FieldType.Single
+                Case ecv_FieldType.Double
                     dResult = Nothing
                     Double.TryParse(sValue, dResult)
                     aReturnValue = dResult
@@ -2366,7 +2366,7 @@ Public Class LUDEngine
                     Case ecv_FieldType.String
                         ' Only strings use the item's own length. Numeric and other types get 50.
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, "", aModelItem.Length, True)
-                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Single
+                    Case ecv_FieldType.SmallInteger, ecv_FieldType.Integer, ecv_FieldType.Single, ecv_FieldType.Double
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, 0, 50, True)
                     Case Else
                         anAttribute = layerToWorkWith.Attributes.NewAttribute(aModelItem.Name, aModelItem.DataType, Nothing, 50, True)

@@ -52,15 +52,31 @@ Public Class LandUseDesignerTests
     Public Sub The_engine_gives_each_parcel_the_dwelling_units_of_its_land_use()
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            For Each scenario As ICVScenario In analysis.Scenarios
+                CType(scenario.Map, IMap).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters
+            Next
             Dim parcels As ICVLayer = analysis.Layers("parcels")
             Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
             dm.LoadLandUseSettings()
-            Dim model As LUDModelProperties = AddModel(host, dm, parcels, "LU Res Med Density")
-            Dim engine As New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels)
-            Dim answers As ModalAnswers = ModalAnswers.Run(Sub() engine.ProcessLandUse())
-            Assert.True(answers.Seen.Count = 0, String.Join(Environment.NewLine, answers.Seen))
-            Dim names = parcels.Attributes.Cast(Of ICVAttribute).Select(Function(a) CType(a, ICVAnalysisComponent).Name).ToList()
-            Assert.Contains("LU Dwelling Units", names)
+            AddModel(host, dm, parcels, "LU Res Med Density")
+            Dim answers As ModalAnswers = ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse())
+
+            ' Parcel A is given the land use; B keeps none.
+            Dim fc As IFeatureClass = CType(parcels.GetArcLayer("Base"), IFeatureLayer).FeatureClass
+            Dim iName As Integer = fc.FindField(parcels.Attributes("LU Land Use Name").FieldName)
+            Dim cursor As ICursor = CType(fc, ITable).Update(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, False)
+            Dim row As IRow = cursor.NextRow
+            Do Until row Is Nothing
+                row.set_Value(iName, "LU Res Med Density")
+                cursor.UpdateRow(row)
+                row = cursor.NextRow
+            Loop
+            answers.Seen.AddRange(ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse()).Seen)
+
+            ' 4 dwelling units an acre on 25 square meters: 4 * 25 / 4046.86 = 0.0247; B none.
+            Dim du As Dictionary(Of String, Object) = Values(analysis, "Base", parcels.Attributes("LU Dwelling Units").FieldName)
+            Assert.True(Math.Abs(Convert.ToDouble(du("A")) - 4 * 25 / 4046.8564224) < 0.0001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "A=" & Convert.ToString(du("A")))
+            Assert.Equal(0.0, Convert.ToDouble(If(IsDBNull(du("B")), 0, du("B"))))
         End Using
     End Sub
 End Class

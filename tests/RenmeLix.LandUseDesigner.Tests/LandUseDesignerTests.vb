@@ -79,4 +79,40 @@ Public Class LandUseDesignerTests
             Assert.Equal(0.0, Convert.ToDouble(If(IsDBNull(du("B")), 0, du("B"))))
         End Using
     End Sub
+    <Fact>
+    Public Sub Models_are_saved_with_the_analysis_and_shown_by_the_designer_from_its_command()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
+            dm.LoadLandUseSettings()
+            AddModel(host, dm, parcels, "LU Office")
+            dm.SaveAnalysisSettings(parcels)
+
+            ' Saved with the analysis and loaded into the tool of the next session.
+            Dim settings As New Hashtable
+            Tool(analysis).Save(settings)
+            Dim loaded As New LUDDecisionTool
+            loaded.Start(analysis, True)
+            loaded.Load(settings)
+            Dim dm2 As New LUDDataManager(host.Extension.FormsManager, loaded)
+            dm2.LoadLandUseSettings()
+            Dim model As LUDModelProperties = dm2.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single()
+            Assert.Equal("LU Office", model.Name)
+            Assert.Equal(dm.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single().FAR, model.FAR)
+
+            ' The designer, opened by its command, lists the parcels' model.
+            Dim listed As New List(Of String)
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseDesignerCmd)().OnClick,
+                Function(f As Form)
+                    Dim d As LandUseDesigner = TryCast(f, LandUseDesigner)
+                    If d Is Nothing Then Return False
+                    listed.AddRange(d.lstvwLUModels.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                    d.btnCancel.PerformClick()
+                    Return True
+                End Function)
+            Assert.True(answers.Has("LandUseDesigner"), String.Join(Environment.NewLine, answers.Seen))
+            Assert.Contains("LU Office", listed)
+        End Using
+    End Sub
 End Class

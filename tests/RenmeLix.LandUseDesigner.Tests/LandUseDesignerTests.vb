@@ -113,6 +113,15 @@ Public Class LandUseDesignerTests
                 End Function)
             Assert.True(answers.Has("LandUseDesigner"), String.Join(Environment.NewLine, answers.Seen))
             Assert.Contains("LU Office", listed)
+
+            ' The models table, opened by its command, shows them without an error.
+            answers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+                Function(f As Form)
+                    If Not TypeOf f Is LUDModelTable Then Return False
+                    CType(f, LUDModelTable).btnCancel.PerformClick()
+                    Return True
+                End Function)
+            Assert.True(answers.Has("LUDModelTable") AndAlso Not answers.Has("MessageBox"), String.Join(Environment.NewLine, answers.Seen))
         End Using
     End Sub
 End Class

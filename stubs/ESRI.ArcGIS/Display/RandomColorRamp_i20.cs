@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): a random colour ramp (hue, saturation and value drawn at
-// random within the given ranges, repeatable with a seed) and its colour cursor, used by 007's land-use renderer.
+// random within the given ranges, repeatable with a seed) and its colour cursor, used by the land-use renderers of 007 and 013.
 // Written from the callers, not the real library.
 using System;
 using System.Collections.Generic;
@@ -65,4 +65,6 @@ namespace ESRI.ArcGIS.Display
             ok = Size > 0;
         }
     }
+
+    public class RandomColorRamp : RandomColorRampClass { }
 }

@@ -1,1 +1,0 @@
-// The presentation pages need no plug-in; kept so older pages that include this file still load.

@@ -1,6 +1,9 @@
 // Stand-in for the ArcMap host program: the map window. It draws the focus map's layers plainly (MapSupport.Draw)
-// and hands its mouse events to the application's current tool (ITool), in the map's device pixels.
+// and hands its mouse events to the application's current tool (ITool), in the map's device pixels. A rubber-band
+// polygon a tool asks for (RubberPolygonClass.TrackNew) is drawn here by the user, as in ArcMap: each click adds a
+// vertex, a double-click ends it, Escape drops it.
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using ESRI.ArcGIS.SystemUI;
@@ -16,6 +19,43 @@ namespace ArcMap
             _app = app;
             SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.UserPaint | ControlStyles.ResizeRedraw, true);
             BackColor = Color.White;
+            ESRI.ArcGIS.Display.RubberPolygonClass.Tracker = display => TrackPolygon();
+        }
+
+        private List<Point> _track;
+        private bool _trackDone;
+
+        /// <summary>The polygon the user draws from where the mouse is (null when dropped or with fewer than three vertices).</summary>
+        private ESRI.ArcGIS.Geometry.IGeometry TrackPolygon()
+        {
+            ESRI.ArcGIS.Carto.IActiveView view = _app.HostDoc == null ? null : _app.HostDoc.FocusMap as ESRI.ArcGIS.Carto.IActiveView;
+            if (view == null) return null;
+            _track = new List<Point> { PointToClient(MousePosition) };
+            _trackDone = false;
+            while (!_trackDone && !IsDisposed)
+            {
+                Application.DoEvents();
+                System.Threading.Thread.Sleep(10);
+            }
+            List<Point> track = _track;
+            _track = null;
+            Invalidate();
+            if (track == null || track.Count < 3) return null;
+            ESRI.ArcGIS.Geometry.PolygonClass polygon = new ESRI.ArcGIS.Geometry.PolygonClass();
+            object missing = Type.Missing;
+            foreach (Point w in track)
+            {
+                Point p = MapSupport.ToDevice(_app.HostDoc.FocusMap, ClientRectangle, w.X, w.Y);
+                ((ESRI.ArcGIS.Geometry.IPointCollection)polygon).AddPoint(view.ScreenDisplay.DisplayTransformation.ToMapPoint(p.X, p.Y), ref missing, ref missing);
+            }
+            polygon.Close();
+            return polygon;
+        }
+
+        protected override void OnKeyDown(KeyEventArgs e)
+        {
+            base.OnKeyDown(e);
+            if (_track != null && e.KeyCode == Keys.Escape) { _track = null; _trackDone = true; }
         }
 
         protected override void OnPaint(PaintEventArgs e)
@@ -30,6 +70,7 @@ namespace ArcMap
                 e.Graphics.DrawString("Drawing failed: " + ex.Message, Font, Brushes.DarkRed, 8, 8);
                 Console.Error.WriteLine("ArcMap: drawing failed: " + ex);
             }
+            if (_track != null && _track.Count > 1) e.Graphics.DrawLines(Pens.Black, _track.ToArray());
         }
 
         private ESRI.ArcGIS.Carto.IMap _shownMap;
@@ -82,6 +123,7 @@ namespace ArcMap
         {
             base.OnMouseDown(e);
             Focus();
+            if (_track != null) { _track.Add(e.Location); Invalidate(); return; }
             Point p = Device(e);
             if (e.Button == MouseButtons.Right) ToTool(t => t.OnContextMenu(p.X, p.Y));
             ToTool(t => t.OnMouseDown(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
@@ -90,6 +132,7 @@ namespace ArcMap
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
+            if (_track != null) return;
             Point p = Device(e);
             ToTool(t => t.OnMouseMove(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
         }
@@ -97,6 +140,7 @@ namespace ArcMap
         protected override void OnMouseUp(MouseEventArgs e)
         {
             base.OnMouseUp(e);
+            if (_track != null) return;
             Point p = Device(e);
             ToTool(t => t.OnMouseUp(ButtonOf(e.Button), HostApplication.ShiftState(ModifierKeys), p.X, p.Y));
             Invalidate();
@@ -105,6 +149,7 @@ namespace ArcMap
         protected override void OnDoubleClick(EventArgs e)
         {
             base.OnDoubleClick(e);
+            if (_track != null) { _trackDone = true; return; }
             ToTool(t => t.OnDblClick());
             Invalidate();
         }

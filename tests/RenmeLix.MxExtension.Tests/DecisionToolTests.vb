@@ -55,6 +55,10 @@ Public Class DecisionToolTests
             End Using
         Finally
             File.Delete(sTool)
+            ' Uninstalled as setup's uninstall would: its classes leave the registry (and the Tools menu of later hosts).
+            For Each t As Type In GetType(RenmeLix.Allocator.AllocatorDecisionTool).Assembly.GetTypes()
+                Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\{" & t.GUID.ToString() & "}", False)
+            Next
             server.Shutdown()
             If saved Is Nothing Then
                 Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(RenmeLix.License.LicenseRegistry.LicenseKey, False)

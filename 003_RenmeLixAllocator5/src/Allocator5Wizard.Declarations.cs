@@ -120,10 +120,8 @@ namespace RenmeLix.Allocator5
             return null;
         }
 
-        private System.Drawing.SizeF AutoScaleDimensions;
         private System.Windows.Forms.DataGridViewComboBoxColumn CapTableCapacityAttributeColumn;
         private System.Windows.Forms.DataGridViewTextBoxColumn CapTableLandUsesColumn;
-        private System.Drawing.Size ClientSize;
         private System.Windows.Forms.DataGridViewComboBoxColumn DesTableDesAttributeColumn;
         private System.Windows.Forms.DataGridViewTextBoxColumn DesTableLandUsesColumn;
         private System.Windows.Forms.DataGridViewComboBoxColumn GrowthAmountColumn;

@@ -29,8 +29,7 @@ namespace RenmeLix.Publish.Tests
 	/// </summary>
 	public class PublishTests : IDisposable
 	{
-		private readonly LicenseServer.RefusingLicenseServer _server = new LicenseServer.RefusingLicenseServer();
-		private readonly RenmeLix.License.LicenseRegistrySettings _savedLicence;
+		private readonly RefusedLicence _licence;
 		private readonly string _toolDll;
 		private readonly HostSession _host;
 		private readonly CVAnalysis _analysis;
@@ -43,12 +42,7 @@ namespace RenmeLix.Publish.Tests
 			_toolDll = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Publish.dll");
 			File.Copy(typeof(PublishTool).Assembly.Location, _toolDll, true);
 			// A network licence at the licence server stand-in of this machine, which refuses every tool.
-			_savedLicence = RenmeLix.License.LicenseRegistry.ReadLicenseSetting();
-			_server.StartLisen(0);
-			RenmeLix.License.LicenseRegistry.SaveLicenseSetting(new RenmeLix.License.LicenseRegistrySettings
-			{
-				Type = RenmeLix.License.ecv_LicType.Network, ServerName = "localhost", ServerPort = _server.Port, File = ""
-			});
+			_licence = new RefusedLicence();
 			_host = new HostSession();
 			_analysis = (CVAnalysis)_host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(_host.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			_analysis.Document.Extent = new CVExtent(0, 0, 60, 60);
@@ -69,11 +63,7 @@ namespace RenmeLix.Publish.Tests
 		{
 			_host.Dispose();
 			File.Delete(_toolDll);
-			_server.Shutdown();
-			if (_savedLicence == null)
-				Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(RenmeLix.License.LicenseRegistry.LicenseKey, false);
-			else
-				RenmeLix.License.LicenseRegistry.SaveLicenseSetting(_savedLicence);
+			_licence.Dispose();
 		}
 
 		/// <summary>Clicks Publish Analysis and answers its file dialog with the .psc; the windows seen come back.</summary>

@@ -152,25 +152,11 @@ Public Class ToolsMenuTests
     <Fact>
     Public Sub Tool_licences_shows_the_licence_the_server_refuses()
         ' A network licence at the licence server stand-in of this machine, which refuses it.
-        Dim saved As RenmeLix.License.LicenseRegistrySettings = RenmeLix.License.LicenseRegistry.ReadLicenseSetting()
-        Dim server As New LicenseServer.RefusingLicenseServer
-        server.StartLisen(0)
-        Try
-            RenmeLix.License.LicenseRegistry.SaveLicenseSetting(New RenmeLix.License.LicenseRegistrySettings With {
-                .Type = RenmeLix.License.ecv_LicType.Network, .ServerName = "localhost", .ServerPort = server.Port, .File = ""})
-            Using host As New HostSession()
-                Dim cmd As CVToolLicensesCmd = host.Command(Of CVToolLicensesCmd)()
-                Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick)
-                Assert.True(answers.Has("ToolLicense"), String.Join(Environment.NewLine, answers.Seen))
-            End Using
-        Finally
-            server.Shutdown()
-            If saved Is Nothing Then
-                Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(RenmeLix.License.LicenseRegistry.LicenseKey, False)
-            Else
-                RenmeLix.License.LicenseRegistry.SaveLicenseSetting(saved)
-            End If
-        End Try
+        Using licence As New RefusedLicence(), host As New HostSession()
+            Dim cmd As CVToolLicensesCmd = host.Command(Of CVToolLicensesCmd)()
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick)
+            Assert.True(answers.Has("ToolLicense"), String.Join(Environment.NewLine, answers.Seen))
+        End Using
     End Sub
 
     <Fact>

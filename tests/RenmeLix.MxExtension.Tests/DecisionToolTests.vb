@@ -26,13 +26,8 @@ Public Class DecisionToolTests
         Dim sTool As String = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Allocator.dll")
         File.Copy(GetType(RenmeLix.Allocator.AllocatorDecisionTool).Assembly.Location, sTool, True)
         ' A network licence at the licence server stand-in of this machine, which refuses every tool.
-        Dim saved As RenmeLix.License.LicenseRegistrySettings = RenmeLix.License.LicenseRegistry.ReadLicenseSetting()
-        Dim server As New LicenseServer.RefusingLicenseServer
-        server.StartLisen(0)
         Try
-            RenmeLix.License.LicenseRegistry.SaveLicenseSetting(New RenmeLix.License.LicenseRegistrySettings With {
-                .Type = RenmeLix.License.ecv_LicType.Network, .ServerName = "localhost", .ServerPort = server.Port, .File = ""})
-            Using host As New HostSession()
+            Using licence As New RefusedLicence(), host As New HostSession()
                 Dim sCaption As String = New RenmeLix.Allocator.AllocatorWizardCmd().Caption
                 Assert.Equal({sCaption, New CVToolLicensesCmd().Caption, New CVToolsToolbarCmd().Caption}, Captions(host, CVToolsMenu.ProgId))
                 Assert.Equal({sCaption}, Captions(host, CVDecisionToolsToolbar.ProgId))
@@ -59,12 +54,6 @@ Public Class DecisionToolTests
             For Each t As Type In GetType(RenmeLix.Allocator.AllocatorDecisionTool).Assembly.GetTypes()
                 Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\{" & t.GUID.ToString() & "}", False)
             Next
-            server.Shutdown()
-            If saved Is Nothing Then
-                Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(RenmeLix.License.LicenseRegistry.LicenseKey, False)
-            Else
-                RenmeLix.License.LicenseRegistry.SaveLicenseSetting(saved)
-            End If
         End Try
     End Sub
 End Class

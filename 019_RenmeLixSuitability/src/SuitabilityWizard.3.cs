@@ -444,12 +444,17 @@ namespace RenmeLix.Suitability
 
 					case "wzdFactors_New":
 					{
+						// The designer starts Back and Next off on the factor pages, the summary
+						// page and the delete page; they come on once the page shows.
+						this.wzdSuitability.BackButtonEnabled = true;
+						this.wzdSuitability.NextButtonEnabled = true;
 						this.txtbxFactorName.Focus();
 						break;
 					}
 
 					case "wzdFactors_VariableWeighting":
 					{
+						this.wzdSuitability.NextButtonEnabled = true;
 						// A requirement factor cannot be weighted, so weighting is forced off and
 						// the summary page is rebuilt right away.
 						if (this.rdoFactor_Requirement.Checked)
@@ -482,12 +487,15 @@ namespace RenmeLix.Suitability
 
 					case "wzdFactorSummary":
 					{
+						this.wzdSuitability.BackButtonEnabled = true;
 						showSummary();
 						break;
 					}
 
 					case "wzdDeleteSuitability":
 					{
+						this.wzdSuitability.BackButtonEnabled = true;
+						this.wzdSuitability.FinishButtonEnabled = true;
 						foreach (Control oControl in this.wzdSuitability.Controls)
 						{
 							if (oControl.Name == "finishButton")

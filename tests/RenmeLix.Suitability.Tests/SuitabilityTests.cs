@@ -150,8 +150,16 @@ namespace RenmeLix.Suitability.Tests
 		private static void Next(Form f, string page)
 		{
 			Wizard w = Find<Wizard>(f, "wzdSuitability");
-			w.PerformNextButtonClick();
+			Press(w, w.NextButtonText);
 			Assert.Equal(page, w.SelectedPage.Name);
+		}
+
+		/// <summary>Clicks a button of the wizard as the mouse does: it must show and be enabled.</summary>
+		private static void Press(Wizard w, string text)
+		{
+			Button b = w.Controls.OfType<Button>().Single(c => c.Text == text);
+			Assert.True(b.Visible && b.Enabled, text + " is off on " + w.SelectedPage.Name);
+			b.PerformClick();
 		}
 
 		private static void Select(ComboBox combo, string text)
@@ -182,7 +190,7 @@ namespace RenmeLix.Suitability.Tests
 				AddFactor(f, "Zoned", "rdoFactor_Overlap", () => Select(Find<ComboBox>(f, "cboFactor_OverlapLayer"), "zones"));
 				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
 				Find<CheckBox>(f, "chkCreateAttributeIndex").Checked = index;
-				w.PerformFinishButtonClick();
+				Press(w, w.FinishButtonText);
 			});
 		}
 
@@ -246,7 +254,7 @@ namespace RenmeLix.Suitability.Tests
 				factors.Items.Cast<ListViewItem>().Single(i => i.Text == "Zoned").Selected = true;
 				Find<Button>(f, "btnDeleteFactor").PerformClick();
 				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
-				w.PerformFinishButtonClick();
+				Press(w, w.FinishButtonText);
 			});
 			Assert.Single(seen);
 			Assert.DoesNotContain("Zoned", parcels.Attributes["Homesite Raw Score"].FormulaString);
@@ -259,7 +267,7 @@ namespace RenmeLix.Suitability.Tests
 			{
 				Pick(f, "Del", "wzdDeleteSuitability");
 				Assert.Contains("Housing Value", Find<ListView>(f, "lstvwDeleteElements").Items.Cast<ListViewItem>().Select(i => i.Text));
-				w.PerformFinishButtonClick();
+				Press(w, w.FinishButtonText);
 			}, f =>
 			{
 				Button yes = All(f).OfType<Button>().FirstOrDefault(b => b.Visible && b.Text.Replace("&", "") == "Yes");
@@ -325,7 +333,7 @@ namespace RenmeLix.Suitability.Tests
 					Select(Find<ComboBox>(f, "cboFactor_OverlapRule"), "Lower");
 				});
 				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
-				w.PerformFinishButtonClick();
+				Press(w, w.FinishButtonText);
 			});
 			Assert.True(seen.Count == 1, Table(seen));
 			ICVLayer parcels = _analysis.Layers["parcels"];

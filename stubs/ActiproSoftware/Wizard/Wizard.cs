@@ -33,6 +33,7 @@ namespace ActiproSoftware.Wizard
             _finish = NewButton("&Finish", 3, (s, e) => PerformFinishButtonClick());
             _cancel = NewButton("Cancel", 4, (s, e) => PerformCancelButtonClick());
             _help = NewButton("&Help", 5, null);
+            _back.Name = "backButton"; _next.Name = "nextButton"; _finish.Name = "finishButton"; _cancel.Name = "cancelButton"; _help.Name = "helpButton";
             Size = new Size(520, 400);
             SetStyle(ControlStyles.ResizeRedraw | ControlStyles.OptimizedDoubleBuffer, true);
             UpdateButtons();
@@ -126,7 +127,7 @@ namespace ActiproSoftware.Wizard
         public bool NextButtonTabStop { get => _next.TabStop; set => _next.TabStop = value; }
         public bool HelpButtonAlignLeft { get => _helpAlignLeft; set { _helpAlignLeft = value; PerformLayout(); } }
 
-        /// <summary>Enabled state of the Next button; it holds on later pages until a page's own setting is set after it.</summary>
+        /// <summary>Enabled state of the Next button; it holds on later pages until a page's own True/False setting takes effect (set, or its page selected).</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public bool NextButtonEnabled { get => _next.Enabled; set => _next.Enabled = Set(WizardButtonType.Next, value); }
 
@@ -189,6 +190,7 @@ namespace ActiproSoftware.Wizard
         private void ShowPage(WizardPage page)
         {
             if (_selected != null && _selected != page) _selected.Visible = false;
+            if (page != null && page != _selected) page.Selecting();
             _selected = page;
             if (page != null)
             {
@@ -316,6 +318,10 @@ namespace ActiproSoftware.Wizard
 
         /// <summary>Kept; the stand-in's buttons stay as they are while a page changes.</summary>
         public bool DisableButtonsDuringPageChange { get; set; }
+
+        /// <summary>Enabled state of the Back button, as NextButtonEnabled.</summary>
+        [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+        public bool BackButtonEnabled { get => _back.Enabled; set => _back.Enabled = Set(WizardButtonType.Back, value); }
     }
 
     /// <summary>The wizard's pages in order; a page added here also becomes a child control of the wizard.</summary>

@@ -444,8 +444,9 @@ namespace RenmeLix.Suitability
 
 					case "wzdFactors_New":
 					{
-						// The designer starts Back and Next off on the factor pages, the summary
-						// page and the delete page; they come on once the page shows.
+						// The designer starts Back and Next (the delete page's Finish too) off on
+						// this page and the ones below; the wizard's own setting, made once the
+						// page shows, turns them on.
 						this.wzdSuitability.BackButtonEnabled = true;
 						this.wzdSuitability.NextButtonEnabled = true;
 						this.txtbxFactorName.Focus();

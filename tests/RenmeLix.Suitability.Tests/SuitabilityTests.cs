@@ -147,10 +147,14 @@ namespace RenmeLix.Suitability.Tests
 			Next(f, "wzdFactorSummary");
 		}
 
-		private static void Next(Form f, string page)
+		private static void Next(Form f, string page) { Go(f, page, w => w.NextButtonText); }
+
+		private static void Back(Form f, string page) { Go(f, page, w => w.BackButtonText); }
+
+		private static void Go(Form f, string page, Func<Wizard, string> button)
 		{
 			Wizard w = Find<Wizard>(f, "wzdSuitability");
-			Press(w, w.NextButtonText);
+			Press(w, button(w));
 			Assert.Equal(page, w.SelectedPage.Name);
 		}
 
@@ -245,27 +249,48 @@ namespace RenmeLix.Suitability.Tests
 			Assert.Equal(new[] { 1250.0, 865.39, 0 }, Values("Homesite Raw Score"));
 			Assert.Equal(new[] { 100.0, 69.23, 0 }, Values("Homesite"));
 
-			// Edit: the Zoned factor is deleted from the measure; the others stay.
+			// Edit: the Zoned factor is deleted from the measure (and stays deleted over Back to the
+			// start page and Next); Water, opened and left by Back, then turned round: farther is better.
 			seen = Wizard((f, w) =>
 			{
 				Pick(f, "Edit", "wzdFactorSummary");
 				ListView factors = Find<ListView>(f, "lstvwFactorSummary");
-				Assert.Equal(new[] { "Housing", "Water", "Zoned" }, factors.Items.Cast<ListViewItem>().Select(i => i.Text).OrderBy(s => s).ToArray());
+				Func<string[]> names = () => factors.Items.Cast<ListViewItem>().Select(i => i.Text).OrderBy(s => s).ToArray();
+				Assert.Equal(new[] { "Housing", "Water", "Zoned" }, names());
 				factors.Items.Cast<ListViewItem>().Single(i => i.Text == "Zoned").Selected = true;
 				Find<Button>(f, "btnDeleteFactor").PerformClick();
+				Back(f, "wzdStart");
+				Next(f, "wzdFactorSummary");
+				Assert.Equal(new[] { "Housing", "Water" }, names());
+				Action editWater = () =>
+				{
+					factors.Items.Cast<ListViewItem>().Single(i => i.Text == "Water").Selected = true;
+					Find<Button>(f, "btnEditFactor").PerformClick();
+					Assert.Equal("wzdFactors_New", w.SelectedPage.Name);
+				};
+				editWater();
+				Back(f, "wzdFactorSummary");
+				editWater();
+				Select(Find<ComboBox>(f, "cboFactor_ProximityRule"), "Lower");
+				Next(f, "wzdFactors_VariableWeighting");
+				Next(f, "wzdFactorSummary");
 				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
 				Press(w, w.FinishButtonText);
 			});
 			Assert.Single(seen);
 			Assert.DoesNotContain("Zoned", parcels.Attributes["Homesite Raw Score"].FormulaString);
 			Assert.False(parcels.Attributes.Contains("Zoned"));
-			// Raw 750, 865.39, 0 gives 86.67, 100, 0.
-			Assert.Equal(new[] { 86.67, 100, 0 }, Values("Homesite"));
+			// Water now 0, 26.92, 100 (15, 21.21, 38.08 away); raw 250, 634.6, 500 scaled over the
+			// parcels gives 0, 100 and (500 - 250) / (634.6 - 250) = 65.
+			Assert.Equal(new[] { 0.0, 26.92, 100 }, Values("Water"));
+			Assert.Equal(new[] { 0.0, 100, 65 }, Values("Homesite"));
 
 			// Delete: the measure goes with its factors once the question is answered Yes.
 			seen = Wizard((f, w) =>
 			{
 				Pick(f, "Del", "wzdDeleteSuitability");
+				Back(f, "wzdStart");
+				Next(f, "wzdDeleteSuitability");
 				Assert.Contains("Housing Value", Find<ListView>(f, "lstvwDeleteElements").Items.Cast<ListViewItem>().Select(i => i.Text));
 				Press(w, w.FinishButtonText);
 			}, f =>

@@ -444,12 +444,18 @@ namespace RenmeLix.Suitability
 
 					case "wzdFactors_New":
 					{
+						// The designer starts Back and Next (the delete page's Finish too) off on
+						// this page and the ones below; the wizard's own setting, made once the
+						// page shows, turns them on.
+						this.wzdSuitability.BackButtonEnabled = true;
+						this.wzdSuitability.NextButtonEnabled = true;
 						this.txtbxFactorName.Focus();
 						break;
 					}
 
 					case "wzdFactors_VariableWeighting":
 					{
+						this.wzdSuitability.NextButtonEnabled = true;
 						// A requirement factor cannot be weighted, so weighting is forced off and
 						// the summary page is rebuilt right away.
 						if (this.rdoFactor_Requirement.Checked)
@@ -482,12 +488,15 @@ namespace RenmeLix.Suitability
 
 					case "wzdFactorSummary":
 					{
+						this.wzdSuitability.BackButtonEnabled = true;
 						showSummary();
 						break;
 					}
 
 					case "wzdDeleteSuitability":
 					{
+						this.wzdSuitability.BackButtonEnabled = true;
+						this.wzdSuitability.FinishButtonEnabled = true;
 						foreach (Control oControl in this.wzdSuitability.Controls)
 						{
 							if (oControl.Name == "finishButton")

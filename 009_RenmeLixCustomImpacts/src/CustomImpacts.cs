@@ -278,6 +278,8 @@ namespace RenmeLix.CustomImpacts
 		{
 			// Returns false when no CustomImpact has been assigned; this class never creates one,
 			// so Load fails until one is set.
+			// The model's indicator names are read back under the key Save writes them under.
+			CustomImpactNames = (System.Collections.Hashtable)settings[_sCustomImpact];
 			if (_CustomImpact == null) return(false);
 			_CustomImpact.Load(settings);
 			return(true);

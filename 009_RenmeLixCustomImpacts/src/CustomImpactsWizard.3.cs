@@ -608,7 +608,7 @@ namespace RenmeLix.CustomImpacts
                             // list holds strings, because raw values are added as objects.
                             if (obj != null &&  ! DBNull.Value.Equals(obj) && ! _DistinctAttr.Contains(obj.ToString()))
                             {
-                                _DistinctAttr.Add(obj);
+                                _DistinctAttr.Add(obj.ToString());
                                 count = count + 1;
                             }
                             row = cursor.NextRow();

@@ -76,27 +76,31 @@ namespace RenmeLix.CustomImpacts
 			ListAttributes(_SecondLayer, attrComboBox_classify, false);
 		}
 
-		// The class breaks of the grid belong to one attribute and number of classes.
-		private void numClasses_ComboBox_SelectedIndexChanged(object sender, EventArgs e) { _ClassifyDataTable.Rows.Clear(); }
-		private void attributeComboBox_classify2_SelectedIndexChanged(object sender, EventArgs e) { _ClassifyDataTable.Rows.Clear(); }
+		// The grid's classes follow the numeric attribute and the number of classes chosen.
+		private void numClasses_ComboBox_SelectedIndexChanged(object sender, EventArgs e) { ClassifyAttribute(); }
+		private void attributeComboBox_classify2_SelectedIndexChanged(object sender, EventArgs e) { ClassifyAttribute(); }
+		private void classifyBtn_Click(object sender, EventArgs e) { ClassifyAttribute(); }
 
 		private void classifyDistributionRadioBtn_CheckedChanged(object sender, EventArgs e)
 		{
 			bool bManual = classifyDistributionRadioBtn.Checked;
 			attributeComboBox_classify.Enabled = !bManual;
-			attributeComboBox_classify2.Enabled = numClasses_ComboBox.Enabled = classifyBtn.Enabled = dgClassify.Enabled = bManual;
+			attributeComboBox_classify2.Enabled = numClasses_ComboBox.Enabled = dgClassify.Enabled = bManual;
+			ClassifyAttribute();
 		}
 
 		/// <summary>
 		/// Fills the grid with the upper bounds of equal classes of the numeric attribute, each with
 		/// a class name the user may change.
 		/// </summary>
-		private void classifyBtn_Click(object sender, EventArgs e)
+		private void ClassifyAttribute()
 		{
 			try
 			{
-				QueryForDistinctAttributeValues(_BuildingsLayer, attributeComboBox_classify2.Text);
 				_ClassifyDataTable.Rows.Clear();
+				if (!classifyDistributionRadioBtn.Checked || attributeComboBox_classify2.Text == "" || numClasses_ComboBox.Text == "")
+					return;
+				QueryForDistinctAttributeValues(_BuildingsLayer, attributeComboBox_classify2.Text);
 				int i = 1;
 				foreach (string sBreak in _DistinctAttr)
 				{

@@ -58,6 +58,9 @@ namespace RenmeLix.CustomImpacts.Tests
 			{
 				CustomImpactsWizard w = f as CustomImpactsWizard;
 				if (w == null) return false;
+				// The answering timer closes a window it has handed on; the wizard stays while it is driven.
+				bool driving = true;
+				w.FormClosing += (s, e) => e.Cancel = driving;
 				w.BeginInvoke(new Action(() =>
 				{
 					try
@@ -73,25 +76,30 @@ namespace RenmeLix.CustomImpacts.Tests
 						}
 						pages.Add(wz.SelectedPage.Name);
 						Shot(w, model + "_" + wz.SelectedPage.Name);
+						driving = false;
 						wz.PerformFinishButtonClick();
 					}
-					finally { if (w.Visible) w.Close(); }
+					finally
+					{
+						driving = false;
+						if (w.Visible) w.Close();
+					}
 				}));
 				return true;
 			});
 		}
 
-		/// <summary>The wizard as drawn, when SHOTS names a folder.</summary>
+		/// <summary>
+		/// The screen under Xvfb, when SHOTS names a folder; the windows go on drawing while it is taken.
+		/// </summary>
 		private static void Shot(Form w, string name)
 		{
 			string dir = Environment.GetEnvironmentVariable("SHOTS");
 			if (string.IsNullOrEmpty(dir)) return;
-			Application.DoEvents();
-			using (System.Drawing.Bitmap b = new System.Drawing.Bitmap(w.Width, w.Height))
-			{
-				w.DrawToBitmap(b, new System.Drawing.Rectangle(0, 0, w.Width, w.Height));
-				b.Save(Path.Combine(dir, name + ".png"));
-			}
+			DateTime until = DateTime.Now.AddMilliseconds(500);
+			while (DateTime.Now < until) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+			System.Diagnostics.Process p = System.Diagnostics.Process.Start("sh", "-c \"import -window root " + Path.Combine(dir, name) + ".png\"");
+			while (!p.HasExited) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
 		}
 
 		private static T Find<T>(Control form, string name) where T : Control { return C.Find<T>(form, name); }

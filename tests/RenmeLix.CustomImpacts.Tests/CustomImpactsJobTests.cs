@@ -54,7 +54,12 @@ namespace RenmeLix.CustomImpacts.Tests
 		/// </summary>
 		private static ModalAnswers Run(HostSession host, string model, Action<CustomImpactsWizard> fill, List<string> pages)
 		{
-			return ModalAnswers.Run(() => Assert.True(host.App.Bars.FindCommand(CustomImpactsWizardCmd.ProgId, true).Click()), f =>
+			// The wizard's command as ArcMap places it on the Tools menu from the decision tool.
+			ArcMap.BarItem tools = (ArcMap.BarItem)host.App.Bars.Find(RenmeLix.MxExtension.CVToolsMenu.ProgId, false, false);
+			ToolStrip strip = new ToolStrip();
+			host.App.Bars.AddItems(tools.Definition, strip.Items, false, 0);
+			ToolStripItem item = strip.Items.Cast<ToolStripItem>().Single(i => i.Text == new CustomImpactsWizardCmd().Caption);
+			return ModalAnswers.Run(() => item.PerformClick(), f =>
 			{
 				CustomImpactsWizard w = f as CustomImpactsWizard;
 				if (w == null) return false;

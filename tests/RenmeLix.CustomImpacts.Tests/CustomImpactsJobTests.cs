@@ -157,11 +157,14 @@ namespace RenmeLix.CustomImpacts.Tests
 				});
 				Assert.Equal(9, Value(analysis, "Total Trees"));
 
-				// Add amounts: 2 per square foot of floor area, 1000 + 2000 + 500.
+				// Add amounts: the assumption's 2 gallons per square foot of floor area, 1000 + 2000 + 500.
+				ICVAssumption gallons = analysis.Assumptions.NewAssumption("Gallons per sq ft", ecv_RangeType.Continuous);
+				gallons.SetValue(analysis.Scenarios["Base"], new CVValue(2.0));
 				RunClean(host, "perFeatureAttrRadioBtn", "wzdAddAmts2", w =>
 				{
 					C.Pick(Find<ComboBox>(w, "attributeComboBox_addAmts"), "FA");
-					Find<TextBox>(w, "exactNumTextBox_addAmts").Text = "2";
+					Find<RadioButton>(w, "variableAssumRadioBtn_addAmts").Checked = true;
+					C.Pick(Find<ComboBox>(w, "assumptionComboBox_addAmts"), "Gallons per sq ft");
 					Find<TextBox>(w, "nameOfItem_addAmts").Text = "Water";
 				});
 				Assert.Equal(7000, Value(analysis, "Total Water"));

@@ -62,7 +62,8 @@ namespace RenmeLix.CustomImpacts.Tests
 			return ModalAnswers.Run(() => item.PerformClick(), f =>
 			{
 				CustomImpactsWizard w = f as CustomImpactsWizard;
-				if (w == null) return false;
+				// The New Assumption window is answered by the drive.
+				if (w == null) return f.Name == "EditAssumption";
 				// The answering timer closes a window it has handed on; the wizard stays while it is driven.
 				bool driving = true;
 				w.FormClosing += (s, e) => e.Cancel = driving;
@@ -107,6 +108,11 @@ namespace RenmeLix.CustomImpacts.Tests
 			while (!p.HasExited) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
 		}
 
+		private static T Field<T>(Form form, string name)
+		{
+			return (T)form.GetType().GetField(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(form);
+		}
+
 		private static T Find<T>(Control form, string name) where T : Control { return C.Find<T>(form, name); }
 
 		private static double Value(ICVAnalysis analysis, string indicator)
@@ -119,7 +125,7 @@ namespace RenmeLix.CustomImpacts.Tests
 		{
 			List<string> pages = new List<string>();
 			ModalAnswers answers = Run(host, model, fill, pages);
-			Assert.Equal(new string[0], answers.Seen.Where(s => !s.StartsWith("CustomImpactsWizard: ")).ToArray());
+			Assert.Equal(new string[0], answers.Seen.Where(s => !s.StartsWith("CustomImpactsWizard: ") && !s.StartsWith("EditAssumption: ")).ToArray());
 			Assert.Equal(new[] { "wzdModelType", page, "wzdOutputs" }, pages);
 		}
 
@@ -139,15 +145,26 @@ namespace RenmeLix.CustomImpacts.Tests
 				RunClean(host, "featuresBasedRadioBtn", "wzdCountFeaturesLoc", w => C.Pick(Find<ComboBox>(w, "secondLyrComboBox"), "wetlands"));
 				Assert.Equal(1, Value(analysis, "buildings contained in wetlands"));
 
-				// Near a point of interest, within 23 m: B1 20 m, B2 25 m, B3 22 m.
+				// Near a point of interest, within the 23 m of an assumption made by New Assumption: B1 20 m,
+				// B2 25 m, B3 22 m.
 				RunClean(host, "featuresBasedRadioBtn", "wzdCountFeaturesLoc", w =>
 				{
 					Find<RadioButton>(w, "nearFeatureRadioBtn").Checked = true;
 					C.Pick(Find<ComboBox>(w, "secondLyrComboBox2"), "poi");
-					Find<TextBox>(w, "exactNumTextBox").Text = "23";
 					Find<ComboBox>(w, "cboPOI_Units").Text = "meters";
+					w.BeginInvoke(new Action(() =>
+					{
+						Form d = Application.OpenForms.Cast<Form>().Last(f => f.Name == "EditAssumption");
+						Field<TextBox>(d, "txtName").Text = "Near distance";
+						Field<TextBox>(d, "txtDefault").Text = "23";
+						d.AcceptButton.PerformClick();
+					}));
+					Find<Button>(w, "btnNewAssump_CntFeatures").PerformClick();
+					Assert.True(Find<RadioButton>(w, "assumptionRadioBtn").Checked);
+					Assert.Equal("Near distance", Find<ComboBox>(w, "assumptionComboBox").Text);
 				});
 				Assert.Equal(2, Value(analysis, "buildings near poi"));
+				Assert.Contains("Near distance", analysis.Indicators["buildings near poi"].FormulaString);
 
 				// Count items: 3 trees in each of the 3 buildings.
 				RunClean(host, "itemsRadioBtn", "wzdCountItems", w =>

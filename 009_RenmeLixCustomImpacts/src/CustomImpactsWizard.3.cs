@@ -604,8 +604,8 @@ namespace RenmeLix.CustomImpacts
                         while (row != null)
                         {
                             obj = row.get_Value(index);
-                            // Duplicates are found by string form. This check only works while the
-                            // list holds strings, because raw values are added as objects.
+                            // Duplicates are found by string form, so the values are kept as
+                            // strings, as the summary's class names are read.
                             if (obj != null &&  ! DBNull.Value.Equals(obj) && ! _DistinctAttr.Contains(obj.ToString()))
                             {
                                 _DistinctAttr.Add(obj.ToString());

@@ -27,6 +27,9 @@ namespace RenmeLix.CustomImpacts
 			{
 				//Cleanup irregularities from previous run 				
 				lstvwAssumptionsOut.Clear();
+				// The outputs of a pass before Back are not this pass's.
+				_htCIIndicators.Clear();
+				_htCIAttributes.Clear();
                 // Clear removes columns as well as items, so the header must be added back before
                 // any rows.
                 lstvwAssumptionsOut.Columns.AddRange(new ColumnHeader[] { this.chAssumptions });

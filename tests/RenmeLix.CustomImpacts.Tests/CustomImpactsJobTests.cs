@@ -52,7 +52,7 @@ namespace RenmeLix.CustomImpacts.Tests
 		/// Clicks the command, picks the model type, fills its page, goes on to the outputs page and
 		/// finishes; the pages seen are noted.
 		/// </summary>
-		private static ModalAnswers Run(HostSession host, string model, Action<CustomImpactsWizard> fill, List<string> pages)
+		private static ModalAnswers Run(HostSession host, string model, Action<CustomImpactsWizard> fill, List<string> pages, Action<CustomImpactsWizard> back)
 		{
 			// The wizard's command as ArcMap places it on the Tools menu from the decision tool.
 			ArcMap.BarItem tools = (ArcMap.BarItem)host.App.Bars.Find(RenmeLix.MxExtension.CVToolsMenu.ProgId, false, false);
@@ -82,6 +82,15 @@ namespace RenmeLix.CustomImpacts.Tests
 						}
 						pages.Add(wz.SelectedPage.Name);
 						Shot(w, model + "_" + wz.SelectedPage.Name);
+						if (back != null)
+						{
+							// Back to the model's page for a change, and on to the outputs again.
+							wz.PerformBackButtonClick();
+							pages.Add(wz.SelectedPage.Name);
+							back(w);
+							wz.PerformNextButtonClick();
+							pages.Add(wz.SelectedPage.Name);
+						}
 						driving = false;
 						wz.PerformFinishButtonClick();
 					}
@@ -121,12 +130,12 @@ namespace RenmeLix.CustomImpacts.Tests
 			return analysis.Indicators[indicator].GetValue(analysis.Scenarios["Base"]).AsNumber();
 		}
 
-		private static void RunClean(HostSession host, string model, string page, Action<CustomImpactsWizard> fill)
+		private static void RunClean(HostSession host, string model, string page, Action<CustomImpactsWizard> fill, Action<CustomImpactsWizard> back = null)
 		{
 			List<string> pages = new List<string>();
-			ModalAnswers answers = Run(host, model, fill, pages);
+			ModalAnswers answers = Run(host, model, fill, pages, back);
 			Assert.Equal(new string[0], answers.Seen.Where(s => !s.StartsWith("CustomImpactsWizard: ") && !s.StartsWith("EditAssumption: ")).ToArray());
-			Assert.Equal(new[] { "wzdModelType", page, "wzdOutputs" }, pages);
+			Assert.Equal(back == null ? new[] { "wzdModelType", page, "wzdOutputs" } : new[] { "wzdModelType", page, "wzdOutputs", page, "wzdOutputs" }, pages);
 		}
 
 		[Fact]
@@ -166,13 +175,15 @@ namespace RenmeLix.CustomImpacts.Tests
 				Assert.Equal(2, Value(analysis, "buildings near poi"));
 				Assert.Contains("Near distance", analysis.Indicators["buildings near poi"].FormulaString);
 
-				// Count items: 3 trees in each of the 3 buildings.
+				// Count items: 3 trees in each of the 3 buildings, named Shrubs at first and renamed after Back.
 				RunClean(host, "itemsRadioBtn", "wzdCountItems", w =>
 				{
-					Find<TextBox>(w, "nameOfItem").Text = "Trees";
+					Find<TextBox>(w, "nameOfItem").Text = "Shrubs";
 					Find<TextBox>(w, "useExactNumTextBox").Text = "3";
-				});
+				}, w => Find<TextBox>(w, "nameOfItem").Text = "Trees");
 				Assert.Equal(9, Value(analysis, "Total Trees"));
+				Assert.False(analysis.Indicators.Contains("Total Shrubs"));
+				Assert.Contains("Total Trees - Custom Impacts", analysis.Charts.Cast<ICVChart>().Select(c => c.Name));
 
 				// Add amounts: the assumption's 2 gallons per square foot of floor area, 1000 + 2000 + 500.
 				ICVAssumption gallons = analysis.Assumptions.NewAssumption("Gallons per sq ft", ecv_RangeType.Continuous);

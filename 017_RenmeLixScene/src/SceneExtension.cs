@@ -197,6 +197,12 @@ namespace RenmeLix.Scene
 			_ActiveAnalysis = analysis;
 			analysis.Start();
 			if (AnalysisLoaded != null) AnalysisLoaded(this, new AnalysisEventArgs(analysis));
+			// An analysis with no scene settings saved yet (shown in a scene for the first time,
+			// or set up with neither surface nor layer): Scene Setup opens as its initial setup,
+			// which offers the Build-Out buildings' models for symbology.
+			if (analysis.GetExtendedProperties("3DScene").Count == 0)
+				using (SceneSetup setup = new SceneSetup(analysis, true))
+					setup.ShowDialog(new Win32Window(new IntPtr(_App.hWnd)));
 			return analysis;
 		}
 

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
@@ -32,11 +33,13 @@ namespace RenmeLix.Scene.Tests
 		public readonly SceneExtension Extension;
 
 		/// <param name="handOff">ArcMap hands the analysis on (View in ArcScene) before ArcScene starts.</param>
-		public ScenePlan(bool handOff = false)
+		/// <param name="sceneSetUp">The analysis was set up in a scene before, with no base heights layer, so no initial Scene Setup opens.</param>
+		public ScenePlan(bool handOff = false, bool sceneSetUp = true)
 		{
 			Analysis = Map.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Map.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			Analysis.Layers.AddLayer("parcels", (IDataset)DynamicLayerTests.ParcelsShapefile(Map.Folder));
 			Analysis.Scenarios.NewScenario("Plan", false, Analysis.Scenarios["Base"]);
+			if (sceneSetUp) Analysis.SetExtendedProperties("3DScene", new Hashtable { { "LayerID", Guid.Empty.ToString() } });
 			Analysis.Save(true);
 			if (handOff)
 			{
@@ -239,22 +242,126 @@ namespace RenmeLix.Scene.Tests
 			}
 		}
 
+		/// <summary>A TIN as the stand-in reads it (an ASCII grid): nodes every 10 from x 0 to 40 and y 0 to 20, height 100 at y 0 and 100 + y + x at y 10 and 20.</summary>
+		private static string Terrain(string folder)
+		{
+			string path = Path.Combine(folder, "terrain.asc");
+			File.WriteAllText(path, "ncols 5\nnrows 3\nxllcorner -5\nyllcorner -5\ncellsize 10\nNODATA_value -9999\n120 130 140 150 160\n110 120 130 140 150\n100 100 100 100 100\n");
+			return path;
+		}
+
 		[Fact]
-		public void Scene_Setup_saves_its_settings_with_the_analysis()
+		public void Scene_Setup_bases_the_scene_on_a_TIN_browsed_on_disk_and_lists_it_again_from_the_analysis()
 		{
 			using (ScenePlan plan = new ScenePlan())
 			{
+				Terrain(plan.Map.Folder);
 				ICVAnalysis scene = plan.Open();
-				ModalAnswers answers = ModalAnswers.Run(plan.Scene.Command<SetupSceneCmd>().OnClick, f =>
+				SetupSceneCmd cmd = plan.Scene.Command<SetupSceneCmd>();
+				string current = Environment.CurrentDirectory;
+				// the catalog dialog starts in the current folder
+				Environment.CurrentDirectory = plan.Map.Folder;
+				try
+				{
+					ModalAnswers.Run(cmd.OnClick, f =>
+					{
+						if (f.Name == "SceneSetup")
+						{
+							f.BeginInvoke((Action)(() =>
+							{
+								((Button)DataViewPresentTests.FindControl(f, "btnBrowseBaseHeight")).PerformClick();
+								((Button)DataViewPresentTests.FindControl(f, "btnOK")).PerformClick();
+							}));
+							return true;
+						}
+						ListBox items = f.Controls.OfType<ListBox>().Single();
+						items.SelectedItem = items.Items.Cast<object>().Single(i => i.ToString().StartsWith("terrain.asc"));
+						f.BeginInvoke((Action)((Button)DataViewPresentTests.FindControl(f, "Add")).PerformClick);
+						return true;
+					});
+				}
+				finally
+				{
+					Environment.CurrentDirectory = current;
+				}
+				IDictionary saved = scene.GetExtendedProperties("3DScene");
+				Assert.Equal("terrain.asc", saved["Name"]);
+				Assert.Equal(Path.GetFullPath(plan.Map.Folder).TrimEnd('/'), saved["WSNPathName"]);
+				// the scene's layers stand on the TIN, heights interpolated in its triangles
+				I3DProperties props = ArcHelper.Get3DLayerProps(SceneLayer(plan, "parcels"));
+				Assert.Equal(esriBaseOption.esriBaseOptionSurface, props.BaseOption);
+				Assert.Equal(112.0, props.BaseSurface.get_Z(5, 7), 6);
+				Assert.Equal(120.0, props.BaseSurface.get_Z(25, 5), 6);
+				Assert.True(double.IsNaN(props.BaseSurface.get_Z(45, 5)));
+
+				string listed = null;
+				ModalAnswers.Run(cmd.OnClick, f => { listed = DataViewPresentTests.FindControl(f, "cboBaseHeightLayer").Text; return false; });
+				Assert.Equal("terrain", listed);
+			}
+		}
+
+		[Fact]
+		public void First_scene_of_an_analysis_sets_up_the_Build_Out_buildings_models_on_its_TIN_where_alerts_stand()
+		{
+			using (ScenePlan plan = new ScenePlan(sceneSetUp: false))
+			{
+				string folder = plan.Map.Folder;
+				Terrain(folder);
+				string house = Path.Combine(folder, "house.dae");
+				File.WriteAllText(house, "<COLLADA/>");
+				TinNameClass tin = new TinNameClass { Name = "terrain.asc", WorkspaceName = new WorkspaceNameClass { PathName = folder, WorkspaceFactoryProgID = "esriDataSourcesFile.TinWorkspaceFactory" } };
+				RenmeLix.Analysis.ArcHelper.AddLayer(plan.Analysis, "terrain", new CVDatasetProps((IDataset)((IName)tin).Open(), ecv_Valid.True), "");
+				ICVLayer terrain = plan.Analysis.Layers["terrain"];
+				ICVLayer buildings = plan.Analysis.Layers.AddLayer("buildings", (IDataset)Buildings(folder, house));
+				// the Build-Out tool's settings as it saves them with the analysis
+				((IGeoFeatureLayer)plan.Analysis.Layers["parcels"].GetArcLayer("Base")).Renderer = new SimpleRendererClass { Symbol = (ISymbol)new SimpleFillSymbolClass() };
+				plan.Analysis.Tools.SetToolSettings(new Guid(RenmeLix.BuildOut.BuildOutDecisionTool.ClassId), new Hashtable { { "VERSION", new Version(3, 0, 0, 0) }, { "BUILDINGS_LAYERID", buildings.ID.ToString() } });
+				plan.Analysis.Save(true);
+
+				ICVAnalysis scene = null;
+				bool offered = false;
+				ModalAnswers answers = ModalAnswers.Run(() => scene = plan.Open(), f =>
 				{
 					if (f.Name != "SceneSetup") return false;
-					Button ok = (Button)DataViewPresentTests.FindControl(f, "btnOK");
-					f.BeginInvoke((Action)ok.PerformClick);
+					offered = DataViewPresentTests.FindControl(f, "grpSymbology").Visible;
+					ComboBox surfaces = (ComboBox)DataViewPresentTests.FindControl(f, "cboBaseHeightLayer");
+					surfaces.SelectedItem = surfaces.Items.Cast<object>().Single(i => i.ToString() == "terrain");
+					f.BeginInvoke((Action)((Button)DataViewPresentTests.FindControl(f, "btnOK")).PerformClick);
 					return true;
 				});
 				Assert.True(answers.Has("SceneSetup"), string.Join(Environment.NewLine, answers.Seen));
-				Assert.NotNull(scene.GetExtendedProperties("3DScene"));
+				Assert.True(offered);
+				Assert.Equal(terrain.ID.ToString(), scene.GetExtendedProperties("3DScene")["LayerID"]);
+				// the buildings show their model files
+				IUniqueValueRenderer renderer = (IUniqueValueRenderer)((IGeoFeatureLayer)SceneLayer(plan, "buildings")).Renderer;
+				Assert.Equal(1, renderer.ValueCount);
+				Assert.Equal(house, ((MultiPatchClass)((IMarker3DSymbol)renderer.get_Symbol(house)).Shape).SourceFile);
+
+				// an alert on a parcel is drawn standing on the TIN
+				ICVLayer parcels = scene.Layers["parcels"];
+				IFeatureClass fc = ((IFeatureLayer)parcels.GetArcLayer("Base")).FeatureClass;
+				ICVAttribute label = parcels.Dataset.Attributes.NewAttributeWrapper("Label", new CVFieldProps(fc.Fields.get_Field(fc.FindField("LABEL"))));
+				ICVAlert alert = scene.Alerts.NewAlert("Parcel P4", ecv_RangeType.ChoiceString, label);
+				((ICVDiscreteRange)alert.Range).Default = new CVValue("P4");
+				alert.AlertInRange = true;
+				plan.Scene.Command<ViewAlertsCmd>().OnClick();
+				plan.Scene.Command<RunAllAlertsCmd>().OnClick();
+				IGraphicsContainer3D alerts = (IGraphicsContainer3D)SceneLayer(plan, "Alert Graphics");
+				Assert.Equal(1, alerts.ElementCount);
+				IPointCollection outline = (IPointCollection)((MultiPatchClass)alerts.get_Element(0).Geometry).Footprint;
+				Assert.Equal(6, outline.PointCount);
+				for (int i = 0; i < outline.PointCount; i++)
+				{
+					IPoint p = outline.get_Point(i);
+					Assert.Equal(p.Y == 0 ? 100 : 110 + p.X, p.Z, 6);
+				}
 			}
+		}
+
+		private static ILayer SceneLayer(ScenePlan plan, string name)
+		{
+			IMap map = plan.Scene.App.HostDoc.FocusMap;
+			return Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i)).Single(l => l.Name == name);
 		}
 
 		[Fact]
@@ -269,7 +376,7 @@ namespace RenmeLix.Scene.Tests
 				IFeatureClass fc = Buildings(plan.Map.Folder, house, barn);
 				IFeatureLayer layer = new FeatureLayerClass { FeatureClass = fc, Name = "buildings" };
 				ICVAnalysis scene = plan.Open();
-				SetupAdvancedSymbol.CreateSymbology(scene, layer, "MODEL", 12, "ANGLE", esriSymbolRotationType.esriRotateSymbolArithmetic);
+				SetupAdvancedSymbol.CreateSymbology(scene, layer, "DDD_MODEL", 12, "ANGLE", esriSymbolRotationType.esriRotateSymbolArithmetic);
 
 				IUniqueValueRenderer renderer = (IUniqueValueRenderer)((IGeoFeatureLayer)layer).Renderer;
 				Assert.Equal(2, renderer.ValueCount);
@@ -284,7 +391,7 @@ namespace RenmeLix.Scene.Tests
 			}
 		}
 
-		/// <summary>Two buildings (points) whose MODEL names a 3D model file and ANGLE turns it.</summary>
+		/// <summary>Buildings (points at x 5, 25 …, y 5) whose DDD_MODEL names a 3D model file and ANGLE turns it.</summary>
 		private static IFeatureClass Buildings(string folder, params string[] models)
 		{
 			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(folder, 0);
@@ -293,7 +400,7 @@ namespace RenmeLix.Scene.Tests
 			geomDef.GeometryType = esriGeometryType.esriGeometryPoint;
 			fields.AddField(new FieldClass { Name = "FID", Type = esriFieldType.esriFieldTypeOID });
 			fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = geomDef });
-			fields.AddField(new FieldClass { Name = "MODEL", Type = esriFieldType.esriFieldTypeString });
+			fields.AddField(new FieldClass { Name = "DDD_MODEL", Type = esriFieldType.esriFieldTypeString });
 			fields.AddField(new FieldClass { Name = "ANGLE", Type = esriFieldType.esriFieldTypeDouble });
 			IFeatureClass fc = ws.CreateFeatureClass("buildings", fields, null, null, esriFeatureType.esriFTSimple, "Shape", "");
 			for (int i = 0; i < models.Length; i++)
@@ -302,7 +409,7 @@ namespace RenmeLix.Scene.Tests
 				PointClass pt = new PointClass();
 				pt.PutCoords(5 + 20 * i, 5);
 				f.Shape = pt;
-				f.set_Value(fc.FindField("MODEL"), models[i]);
+				f.set_Value(fc.FindField("DDD_MODEL"), models[i]);
 				f.set_Value(fc.FindField("ANGLE"), 45.0 * i);
 				f.Store();
 			}
@@ -325,8 +432,7 @@ namespace RenmeLix.Scene.Tests
 				alert.AlertInRange = true;
 				alert.Color = System.Drawing.Color.Red;
 
-				IMap map = plan.Scene.App.HostDoc.FocusMap;
-				IGraphicsContainer3D alerts = (IGraphicsContainer3D)Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i)).Single(l => l.Name == "Alert Graphics");
+				IGraphicsContainer3D alerts = (IGraphicsContainer3D)SceneLayer(plan, "Alert Graphics");
 				// the alerts window draws the alerts it lists
 				plan.Scene.Command<ViewAlertsCmd>().OnClick();
 				Assert.True(plan.Extension.FormsManager.IsFormVisible(ecv_Form.Alerts));

@@ -41,6 +41,7 @@ namespace ESRI.ArcGIS.Analyst3D
         void AddElements(IElementCollection elements);
         void DeleteElement(IElement element);
         void DeleteAllElements();
+        IElement get_Element(int index);
     }
 
     public partial class GraphicsLayer3DClass : LayerBase, IGraphicsContainer3D
@@ -63,6 +64,7 @@ namespace ESRI.ArcGIS.Analyst3D
         }
         public void DeleteElement(IElement element) { _elements.Remove(element); }
         public void DeleteAllElements() { _elements.Clear(); }
+        public IElement get_Element(int index) { return _elements[index]; }
     }
     public partial class GraphicsLayer3D : GraphicsLayer3DClass { }
 

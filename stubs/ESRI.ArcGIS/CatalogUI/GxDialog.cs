@@ -140,6 +140,9 @@ namespace ESRI.ArcGIS.CatalogUI
             IEnumDatasetName names = GxDialogClass.OpenWorkspace(folder).get_DatasetNames(esriDatasetType.esriDTAny);
             for (IDatasetName n = names.Next(); n != null; n = names.Next())
                 if (_dialog.ObjectFilter == null || _dialog.ObjectFilter.CanDisplayObject(n)) _items.Items.Add(new Entry { Name = n });
+            if (!gdb)
+                foreach (IDatasetName n in GridTin.NamesIn(folder))
+                    if (_dialog.ObjectFilter != null && _dialog.ObjectFilter.CanDisplayObject(n)) _items.Items.Add(new Entry { Name = n });
         }
 
         /// <summary>Enters a chosen folder, or closes with the chosen datasets.</summary>

@@ -590,6 +590,7 @@ namespace ESRI.ArcGIS.Geodatabase
                 if (p.Contains("IMS")) return "IMS Feature Service Workspace";
                 if (p.Contains("Shapefile")) return "Shapefiles";
                 if (p.Contains("Raster")) return "Raster Data";
+                if (p.Contains("Tin")) return "TIN Data";
                 return "Folder";
             }
         }

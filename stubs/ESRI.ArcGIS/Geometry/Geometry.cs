@@ -559,7 +559,7 @@ namespace ESRI.ArcGIS.Geometry
         {
             foreach (List<Coordinate> p in Parts)
             {
-                if (i < p.Count) return new PointClass { X = p[i].X, Y = p[i].Y, SpatialReference = SpatialReference };
+                if (i < p.Count) return new PointClass { X = p[i].X, Y = p[i].Y, Z = double.IsNaN(p[i].Z) ? 0 : p[i].Z, SpatialReference = SpatialReference };
                 i -= p.Count;
             }
             throw new ArgumentOutOfRangeException("i");

@@ -60,7 +60,7 @@ namespace ESRI.ArcGIS.Geometry
         {
             foreach (List<Coordinate> part in Parts)
             {
-                if (i < part.Count) { part[i] = new Coordinate(p.X, p.Y); return; }
+                if (i < part.Count) { part[i] = new CoordinateZ(p.X, p.Y, p.Z); return; }
                 i -= part.Count;
             }
             throw new ArgumentOutOfRangeException("i");

@@ -365,7 +365,7 @@ namespace RenmeLix.Scene.Tests
 		}
 
 		[Fact]
-		public void Symbology_gives_each_model_file_a_3D_model_symbol_turned_by_the_rotation_field()
+		public void Symbology_wizard_gives_each_model_file_a_3D_model_symbol_turned_by_the_rotation_field()
 		{
 			using (ScenePlan plan = new ScenePlan())
 			{
@@ -375,8 +375,28 @@ namespace RenmeLix.Scene.Tests
 				File.WriteAllText(barn, "<COLLADA/>");
 				IFeatureClass fc = Buildings(plan.Map.Folder, house, barn);
 				IFeatureLayer layer = new FeatureLayerClass { FeatureClass = fc, Name = "buildings" };
-				ICVAnalysis scene = plan.Open();
-				SetupAdvancedSymbol.CreateSymbology(scene, layer, "DDD_MODEL", 12, "ANGLE", esriSymbolRotationType.esriRotateSymbolArithmetic);
+				plan.Open();
+				plan.Scene.App.HostDoc.FocusMap.AddLayer(layer);
+				SymbologyWizardCmd cmd = plan.Scene.Command<SymbologyWizardCmd>();
+				ModalAnswers answers = ModalAnswers.Run(cmd.OnClick, f =>
+				{
+					if (f.Name != "SetupAdvancedSymbol") return false;
+					ActiproSoftware.Wizard.Wizard wizard = (ActiproSoftware.Wizard.Wizard)DataViewPresentTests.FindControl(f, "wzdSymbol");
+					f.BeginInvoke((Action)(() =>
+					{
+						Choose(f, "cboLayer", "buildings");
+						wizard.PerformNextButtonClick();
+						Choose(f, "cboField", "DDD_MODEL");
+						wizard.PerformNextButtonClick();
+						Choose(f, "cboAngle", "ANGLE");
+						((RadioButton)DataViewPresentTests.FindControl(f, "rdoArithmetic")).Checked = true;
+						wizard.PerformNextButtonClick();
+						((NumericUpDown)DataViewPresentTests.FindControl(f, "udSize")).Value = 12;
+						wizard.PerformFinishButtonClick();
+					}));
+					return true;
+				});
+				Assert.True(answers.Has("SetupAdvancedSymbol"), string.Join(Environment.NewLine, answers.Seen));
 
 				IUniqueValueRenderer renderer = (IUniqueValueRenderer)((IGeoFeatureLayer)layer).Renderer;
 				Assert.Equal(2, renderer.ValueCount);
@@ -389,6 +409,12 @@ namespace RenmeLix.Scene.Tests
 				Assert.Equal("ANGLE", ((IRotationRenderer)renderer).RotationField);
 				Assert.Equal(esriSymbolRotationType.esriRotateSymbolArithmetic, ((IRotationRenderer)renderer).RotationType);
 			}
+		}
+
+		private static void Choose(Control form, string combo, string item)
+		{
+			ComboBox box = (ComboBox)DataViewPresentTests.FindControl(form, combo);
+			box.SelectedItem = box.Items.Cast<object>().Single(i => i.ToString() == item);
 		}
 
 		/// <summary>Buildings (points at x 5, 25 …, y 5) whose DDD_MODEL names a 3D model file and ANGLE turns it.</summary>

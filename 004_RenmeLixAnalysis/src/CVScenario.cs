@@ -231,6 +231,11 @@ namespace RenmeLix.Analysis
 			bool bEvents = _Analysis != null && (_Analysis.ActiveDocumentEvents & ecv_DocumentEvents.ItemAdded) != 0;
 			if (Item is IDataLayer && bEvents)
 				AddAnalysisLayer(Item);
+			// A group layer comes with its layers (the map tells only of the group).
+			else if (Item is ICompositeLayer && bEvents)
+				for (int i = 0; i < ((ICompositeLayer)Item).Count; i++)
+					if (((ICompositeLayer)Item).get_Layer(i) is IDataLayer)
+						AddAnalysisLayer(((ICompositeLayer)Item).get_Layer(i));
 			if (layer != null)
 				_DrawingDirty.Add(ArcHelper.GetLayerId(layer));
 			// The copies the document adds to the other scenarios are not handed on again.

@@ -237,6 +237,10 @@ namespace RenmeLix.BuildOut
 					// value stays null when no branch matched.
 					boStats.AddErrors(tModelStatistics.Errors);
 				}
+				// The new rows are tagged with the scenario, by which the scenario's layers, the next
+				// run's deletion and the later levels find them.
+				foreach (IFeatureClass fcls in new IFeatureClass[] { _fclsArea, _fclsBldgs, _fclsFoots })
+					AnalysisWorkspace.UpdateScenarioName((ITable)fcls, "is null", boaEnv.Name);
 			} 
 			catch (Exception e)
 			{

@@ -1,5 +1,8 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using ESRI.ArcGIS.Editor;
 using System.IO;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geodatabase;
@@ -22,6 +25,96 @@ namespace RenmeLix.BuildOut.Tests
 			rule.CompositeBuildoutEfficiencyPercent = 100;
 			rule.DwellingUnitsPerBuilding = 1;
 			return rule;
+		}
+
+		private static LandUseParameter Commercial(string sCode, double dFAR)
+		{
+			LandUseParameter rule = new LandUseParameter(sCode);
+			rule.ResidentialMeasurement = "None";
+			rule.NonResidentialMeasurement = "FAR";
+			rule.NonResidentialDensityValue = dFAR;
+			rule.BuildingFootprintArea = 10000;
+			rule.BuildingFootprintUnits = CVUnits.Instance["sq feet"];
+			rule.FloorsPerBuilding = 2;
+			return rule;
+		}
+
+		/// <summary>The build-out as the wizard's OK runs it: in one edit operation of ArcMap's editor.</summary>
+		private static ModelStatistics Run(HostSession host, IBuildOutAnalysisEnvironment env)
+		{
+			IEditor editor = (IEditor)host.App.FindExtensionByName("ESRI Object Editor");
+			editor.StartEditing(env.BuildOutWorkspace.Workspace);
+			editor.StartOperation();
+			ModelStatistics result;
+			using (BuildOutEngine engine = new BuildOutEngine(env.BuildOutWorkspace))
+				result = engine.Execute(env);
+			editor.StopOperation("Build-Out");
+			editor.StopEditing(true);
+			return result;
+		}
+
+		/// <summary>The Buildable Area rows by use code: numeric dwelling units, floor area, buildings.</summary>
+		private static Dictionary<string, double[]> Results(IBuildOutAnalysisEnvironment env)
+		{
+			Dictionary<string, double[]> rows = new Dictionary<string, double[]>();
+			ITable table = (ITable)env.BuildOutWorkspace.OpenObjectClass(BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDABLEAREA);
+			ICursor cursor = table.Search(null, false);
+			for (IRow row = cursor.NextRow(); row != null; row = cursor.NextRow())
+				rows.Add(Convert.ToString(row.get_Value(table.FindField("USE_CODE"))), new[] {
+					Convert.ToDouble(row.get_Value(table.FindField("NUMERIC_DWELLING_UNITS"))),
+					Convert.ToDouble(row.get_Value(table.FindField("NUMERIC_FLOOR_AREA"))),
+					Convert.ToDouble(row.get_Value(table.FindField("NUMERIC_BUILDINGS"))) });
+			return rows;
+		}
+
+		[Fact]
+		public void Numeric_build_out_applies_density_FAR_mixed_use_constraints_and_minimum_lot_size()
+		{
+			string sTool = BuildOutInput.InstallTool();
+			try
+			{
+				using (HostSession host = new HostSession())
+				{
+					// three 100 m squares (2.471 acres); the wetland takes the left half of R
+					ICVAnalysis analysis = BuildOutInput.Open(host, "R", "C", "M");
+					LandUseParameter mixed = Residential("M", 10);
+					mixed.NonResidentialMeasurement = "FAR";
+					mixed.NonResidentialDensityValue = 0.5;
+					mixed.ResidentialUsePercent = 50;
+					mixed.NonResidentialUsePercent = 50;
+					mixed.DwellingUnitsPerBuilding = 4;
+					mixed.BuildingFootprintArea = 10000;
+					mixed.FloorsPerBuilding = 2;
+					IBuildOutAnalysisEnvironment env = BuildOutInput.Environment(analysis, Residential("R", 4), Commercial("C", 0.5), mixed);
+					env.ConstraintLayers.Add(new ConstraintLayerParameter(BuildOutInput.Layer(analysis, "wetlands"), false, ""));
+					env.ExecutionLevel = ecv_BuildOutExecution.Numeric;
+
+					Assert.Empty(Run(host, env).Errors);
+					Dictionary<string, double[]> rows = Results(env);
+					// R: 5000 m2 = 1.2355 acres x 4 DU = 4.94 -> 4 DU in 4 buildings, no floor area
+					Assert.Equal(new double[] { 4, 0, 4 }, rows["R"]);
+					// C: 10000 m2 x FAR 0.5 = 5000 m2 = 53819.6 sq ft; 20000 sq ft a building -> 2 + 1
+					Assert.Equal(0, rows["C"][0]);
+					Assert.Equal(5000 / 0.092903, rows["C"][1], 1);
+					Assert.Equal(3, rows["C"][2]);
+					// M: half residential 1.2355 acres x 10 = 12 DU (3 buildings of 4), half at FAR 0.5 =
+					// 2500 m2 = 26909.8 sq ft (2 buildings of 20000 sq ft)
+					Assert.Equal(12, rows["M"][0]);
+					Assert.Equal(2500 / 0.092903, rows["M"][1], 1);
+					Assert.Equal(5, rows["M"][2]);
+
+					// a minimum lot of 2 acres leaves out R's 1.2355 acres; the run replaces the last one
+					env.UseMinLotSize = true;
+					env.MinLotSize = 2;
+					env.MinLotSizeUnit = CVUnits.Instance["acres"];
+					Run(host, env);
+					Assert.Equal(new[] { "C", "M" }, Results(env).Keys.OrderBy(k => k));
+				}
+			}
+			finally
+			{
+				File.Delete(sTool);
+			}
 		}
 
 		[Fact]

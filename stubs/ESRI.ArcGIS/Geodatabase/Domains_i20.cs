@@ -123,7 +123,8 @@ namespace ESRI.ArcGIS.Geodatabase
     {
         public IDomain Domain { get; set; }
         public bool DomainFixed { get; set; }
-        public string ModelName { get; set; }
+        public string ModelName { get { return _modelName ?? ""; } set { _modelName = value; } }
+        private string _modelName;
     }
 
     /// <summary>Looks a name up in the workspace: <c>NameExists[type, name]</c>.</summary>

@@ -399,6 +399,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     new XAttribute("Length", f.Length), new XAttribute("Precision", f.Precision), new XAttribute("Scale", f.Scale),
                     new XAttribute("Nullable", f.IsNullable), new XAttribute("Required", f.Required), new XAttribute("Editable", f.Editable));
                 if (f.DefaultValue != null && !(f.DefaultValue is DBNull)) fe.Add(new XAttribute("Default", ToText(f.DefaultValue)));
+                if (f is IModelInfo && ((IModelInfo)f).ModelName != "") fe.Add(new XAttribute("ModelName", ((IModelInfo)f).ModelName));
                 if (f.GeometryDef != null)
                 {
                     fe.Add(new XAttribute("GeometryType", f.GeometryDef.GeometryType.ToString()));
@@ -462,6 +463,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     Editable = (bool)fe.Attribute("Editable")
                 };
                 if (fe.Attribute("Default") != null) f.DefaultValue = FromText(f, (string)fe.Attribute("Default"), null);
+                f.ModelName = (string)fe.Attribute("ModelName");
                 if (fe.Attribute("GeometryType") != null)
                 {
                     GeometryDefClass gd = new GeometryDefClass { GeometryType = (esriGeometryType)Enum.Parse(typeof(esriGeometryType), (string)fe.Attribute("GeometryType")) };

@@ -45,8 +45,8 @@ namespace RenmeLix.BuildOut.Tests
 				Add(landuse, Rectangle(i * 200, 0, 100, 100), codes[i], i + 1);
 			IFeatureClass roads = Create(ws, "roads", esriGeometryType.esriGeometryPolyline, "NAME");
 			PolylineClass road = new PolylineClass();
-			road.AddPoint(Point(-20, -10), ref missing, ref missing);
-			road.AddPoint(Point(200 * codes.Length, -10), ref missing, ref missing);
+			road.AddPoint(Point(-20, 50), ref missing, ref missing);
+			road.AddPoint(Point(200 * codes.Length, 50), ref missing, ref missing);
 			Add(roads, road, "Main", 1);
 			IFeatureClass constraint = Create(ws, "wetlands", esriGeometryType.esriGeometryPolygon, "NAME");
 			Add(constraint, Rectangle(0, 0, 50, 100), "W", 1);
@@ -140,6 +140,12 @@ namespace RenmeLix.BuildOut.Tests
 			PointClass p = new PointClass();
 			p.PutCoords(X0 + x, Y0 + y);
 			return p;
+		}
+
+		/// <summary>The land-use square at that x offset.</summary>
+		public static IGeometry Square(double x)
+		{
+			return Rectangle(x, 0, 100, 100);
 		}
 
 		private static IGeometry Rectangle(double x, double y, double w, double h)

@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using ESRI.ArcGIS.Editor;
+using ESRI.ArcGIS.Geometry;
 using System.IO;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geodatabase;
@@ -109,6 +110,79 @@ namespace RenmeLix.BuildOut.Tests
 					env.MinLotSizeUnit = CVUnits.Instance["acres"];
 					Run(host, env);
 					Assert.Equal(new[] { "C", "M" }, Results(env).Keys.OrderBy(k => k));
+				}
+			}
+			finally
+			{
+				File.Delete(sTool);
+			}
+		}
+
+		/// <summary>The shapes of a build-out class by use code.</summary>
+		private static List<KeyValuePair<string, IFeature>> Features(IBuildOutAnalysisEnvironment env, BuildOutWorkspace.cvboObjectClasses eClass)
+		{
+			List<KeyValuePair<string, IFeature>> list = new List<KeyValuePair<string, IFeature>>();
+			IFeatureClass fc = (IFeatureClass)env.BuildOutWorkspace.OpenObjectClass(eClass);
+			IFeatureCursor cursor = fc.Search(env.StorageQueryFilter, false);
+			for (IFeature f = cursor.NextFeature(); f != null; f = cursor.NextFeature())
+				list.Add(new KeyValuePair<string, IFeature>(Convert.ToString(f.get_Value(fc.FindField("USE_CODE"))), f));
+			return list;
+		}
+
+		private static LandUseParameter Spatial(LandUseParameter rule, ecv_BuildOutSpatialLayoutPatterns ePattern, ecv_BuildOutSpatialBuildingType eType)
+		{
+			rule.SpatialLayoutPattern = ePattern;
+			rule.SpatialBuildingType = eType;
+			rule.MinimumBuildingSeparation = 5;
+			rule.MinimumBuildingSeparationUnits = CVUnits.Instance["meter"];
+			rule.SpatialLayoutRoadSetbackDistance = 10;
+			rule.SpatialLayoutRoadSetbackUnits = CVUnits.Instance["meter"];
+			return rule;
+		}
+
+		[Fact]
+		public void Spatial_build_out_places_points_and_footprints_at_random_on_a_grid_and_along_roads_and_visual_gives_each_a_model()
+		{
+			string sTool = BuildOutInput.InstallTool();
+			try
+			{
+				using (HostSession host = new HostSession())
+				{
+					ICVAnalysis analysis = BuildOutInput.Open(host, "R", "C", "F");
+					LandUseParameter roads = Spatial(Residential("F", 4), ecv_BuildOutSpatialLayoutPatterns.FOLLOW_ROADS, ecv_BuildOutSpatialBuildingType.POINTS);
+					roads.SpatialLayoutRoadsLayer = new BuildOutLayerParameter(BuildOutInput.Layer(analysis, "roads"));
+					LandUseParameter residential = Spatial(Residential("R", 4), ecv_BuildOutSpatialLayoutPatterns.RANDOM, ecv_BuildOutSpatialBuildingType.POINTS);
+					residential.DDDModels.Add(new DDDModelParameter("R", "House", 1, "house.3ds"));
+					IBuildOutAnalysisEnvironment env = BuildOutInput.Environment(analysis, residential,
+						Spatial(Commercial("C", 0.5), ecv_BuildOutSpatialLayoutPatterns.GRID, ecv_BuildOutSpatialBuildingType.FOOTPRINTS), roads);
+					env.ConstraintLayers.Add(new ConstraintLayerParameter(BuildOutInput.Layer(analysis, "wetlands"), false, ""));
+					env.ExecutionLevel = ecv_BuildOutExecution.Numeric | ecv_BuildOutExecution.Spatial;
+					Assert.Empty(Run(host, env).Errors);
+
+					// every building of the numeric result placed, inside its land use and off the wetland
+					List<KeyValuePair<string, IFeature>> points = Features(env, BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDINGS);
+					List<KeyValuePair<string, IFeature>> footprints = Features(env, BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDINGFOOTPRINTS);
+					Assert.Equal(4, points.Count(p => p.Key == "R"));
+					Assert.Equal(3, footprints.Count(p => p.Key == "C"));
+					Assert.Equal(9, points.Count(p => p.Key == "F"));
+					foreach (KeyValuePair<string, IFeature> p in points.Where(p => p.Key == "R"))
+						Assert.InRange(((IPoint)p.Value.Shape).X - BuildOutInput.X0, 50, 100);
+					// footprints of 10000 sq ft (929 m2) around grid points inside C
+					foreach (KeyValuePair<string, IFeature> p in footprints)
+					{
+						Assert.Equal(10000 * 0.092903, ((IArea)p.Value.Shape).Area, 1);
+						Assert.True(((IRelationalOperator)BuildOutInput.Square(200)).Contains(((IArea)p.Value.Shape).Centroid));
+					}
+					// along the road (y = 50) at its setback
+					IGeometry road = BuildOutInput.Layer(analysis, "roads").FeatureClass.Search(null, false).NextFeature().Shape;
+					foreach (KeyValuePair<string, IFeature> p in points.Where(p => p.Key == "F"))
+						Assert.Equal(10, ((IProximityOperator)p.Value.Shape).ReturnDistance(road), 6);
+
+					// visual: a model of its land use for each building
+					env.ExecutionLevel = ecv_BuildOutExecution.Visual;
+					Assert.Empty(Run(host, env).Errors);
+					foreach (KeyValuePair<string, IFeature> p in Features(env, BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDINGS))
+						Assert.Equal(p.Key == "R" ? "house.3ds" : "", Convert.ToString(p.Value.get_Value(p.Value.Fields.FindField("MODEL_NAME"))));
 				}
 			}
 			finally

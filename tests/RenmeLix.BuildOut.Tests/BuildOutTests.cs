@@ -183,6 +183,19 @@ namespace RenmeLix.BuildOut.Tests
 					Assert.Empty(Run(host, env).Errors);
 					foreach (KeyValuePair<string, IFeature> p in Features(env, BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDINGS))
 						Assert.Equal(p.Key == "R" ? "house.3ds" : "", Convert.ToString(p.Value.get_Value(p.Value.Fields.FindField("MODEL_NAME"))));
+
+					// the report of the run, named as the wizard's OK names it
+					string sName = "Build-Out " + env.Name + " " + DateTime.Now.ToShortDateString().Replace("/", ".");
+					BuildOutReport report = (BuildOutReport)analysis.Reports.NewReport(sName, ecv_ReportType.BuildOutResults);
+					report.Environment = env;
+					string sFile = report.CreateReport(Path.Combine(analysis.Path, "Reports", sName));
+					string sHtml = File.ReadAllText(sFile);
+					Assert.Contains("<title>Build-Out Report - Base</title>", sHtml);
+					// R's dwelling units: 4 numeric, 4 placed; its model file
+					Assert.Contains("<tr><td class=\"TableBodyText\">R</td><td class=\"TableBodyNumber\">4</td><td class=\"TableBodyNumber\">4</td><td class=\"TableBodyNumber\">0</td>", sHtml);
+					Assert.Contains("<td class=\"TableBodyText\">house.3ds</td>", sHtml);
+					Assert.DoesNotContain("<!--", sHtml);
+					Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(sFile), "BuildOutReport.css")));
 				}
 			}
 			finally

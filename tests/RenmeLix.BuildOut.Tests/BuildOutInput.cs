@@ -32,8 +32,9 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		/// <summary>
-		/// Land uses: one 100 m square per (code, x offset) pair, ids 1.., the constraint a 50 m x 100 m
-		/// strip over the left half of the first square; then an analysis on the map, tool started.
+		/// Land uses: a 100 m square per code, 200 m apart, ids 1..; a road through their middle; the
+		/// constraint a 50 m x 100 m strip over the left half of the first square, an existing house in
+		/// its right half; then an analysis on the map, tool started.
 		/// </summary>
 		public static ICVAnalysis Open(HostSession host, params string[] codes)
 		{
@@ -50,6 +51,8 @@ namespace RenmeLix.BuildOut.Tests
 			Add(roads, road, "Main", 1);
 			IFeatureClass constraint = Create(ws, "wetlands", esriGeometryType.esriGeometryPolygon, "NAME");
 			Add(constraint, Rectangle(0, 0, 50, 100), "W", 1);
+			IFeatureClass buildings = Create(ws, "houses", esriGeometryType.esriGeometryPoint, "NAME");
+			Add(buildings, Point(75, 75), "H", 1);
 			((IWorkspaceEdit)ws).StartEditing(false);
 			((IWorkspaceEdit)ws).StopEditing(true);
 			// the files as a user has them: copied with their projection to the folder the map reads
@@ -57,11 +60,11 @@ namespace RenmeLix.BuildOut.Tests
 			Directory.CreateDirectory(sInput);
 			foreach (string sFile in Directory.GetFiles(sData))
 				File.Copy(sFile, Path.Combine(sInput, Path.GetFileName(sFile)));
-			foreach (string s in new[] { "landuse", "roads", "wetlands" })
+			foreach (string s in new[] { "landuse", "roads", "wetlands", "houses" })
 				File.WriteAllText(Path.Combine(sInput, s + ".prj"), Utm17N);
 			ws = (IFeatureWorkspace)new ShapefileWorkspaceFactoryClass().OpenFromFile(sInput, 0);
 			IMap map = host.App.HostDoc.FocusMap;
-			foreach (string s in new[] { "landuse", "roads", "wetlands" })
+			foreach (string s in new[] { "landuse", "roads", "wetlands", "houses" })
 				map.AddLayer(new FeatureLayerClass { FeatureClass = ws.OpenFeatureClass(s), Name = s });
 			ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			Tool(analysis).Start(analysis, true);

@@ -69,7 +69,7 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
-		public void Numeric_build_out_applies_density_FAR_mixed_use_constraints_and_minimum_lot_size()
+		public void Numeric_build_out_applies_density_FAR_mixed_use_constraints_existing_buildings_and_minimum_lot_size()
 		{
 			string sTool = BuildOutInput.InstallTool();
 			try
@@ -88,12 +88,17 @@ namespace RenmeLix.BuildOut.Tests
 					mixed.FloorsPerBuilding = 2;
 					IBuildOutAnalysisEnvironment env = BuildOutInput.Environment(analysis, Residential("R", 4), Commercial("C", 0.5), mixed);
 					env.ConstraintLayers.Add(new ConstraintLayerParameter(BuildOutInput.Layer(analysis, "wetlands"), false, ""));
+					BuildingLayerParameter houses = new BuildingLayerParameter(BuildOutInput.Layer(analysis, "houses"));
+					houses.DwelllingUnitsAttribute = "1";
+					houses.FloorAreaAttribute = "0";
+					env.ExistingBuildingLayers.Add(houses);
 					env.ExecutionLevel = ecv_BuildOutExecution.Numeric;
 
 					Assert.Empty(Run(host, env).Errors);
 					Dictionary<string, double[]> rows = Results(env);
-					// R: 5000 m2 = 1.2355 acres x 4 DU = 4.94 -> 4 DU in 4 buildings, no floor area
-					Assert.Equal(new double[] { 4, 0, 4 }, rows["R"]);
+					// R: 5000 m2 = 1.2355 acres x 4 DU = 4.94 -> 4 DU, less the existing house's 1 = 3 DU in
+					// 3 buildings, no floor area
+					Assert.Equal(new double[] { 3, 0, 3 }, rows["R"]);
 					// C: 10000 m2 x FAR 0.5 = 5000 m2 = 53819.6 sq ft; 20000 sq ft a building -> 2 + 1
 					Assert.Equal(0, rows["C"][0]);
 					Assert.Equal(5000 / 0.092903, rows["C"][1], 1);

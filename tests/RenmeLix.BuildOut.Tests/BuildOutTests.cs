@@ -218,7 +218,7 @@ namespace RenmeLix.BuildOut.Tests
 				using (HostSession host = new HostSession())
 				{
 					ICVAnalysis analysis = BuildOutInput.Open(host, "R");
-					BuildOutInput.Environment(analysis, Residential("R", 4));
+					IBuildOutAnalysisEnvironment saved = BuildOutInput.Environment(analysis, Residential("R", 4));
 					BuildOutDecisionTool tool = BuildOutInput.Tool(analysis);
 
 					IMap map = (IMap)analysis.Scenarios.BaseScenario.Map;
@@ -247,6 +247,13 @@ namespace RenmeLix.BuildOut.Tests
 					IBuildOutAnalysisEnvironment env = loaded.GetAnalysisEnvironment(analysis.Scenarios.BaseScenario.ID);
 					Assert.Equal("landuse", env.InputLayer.LayerName);
 					Assert.Equal("LANDUSE", env.InputLayer.DesignationAttribute);
+
+					// the scenario's rules kept in the Land Uses table, as the wizard leaves them
+					saved.LandUseRules.Flush(saved.BuildOutWorkspace, AnalysisWorkspace.ScenarioFieldName, saved.Name, true);
+					LandUseParameter rule = new LandUseRulesCollection(saved.BuildOutWorkspace, saved.StorageQueryFilter.WhereClause)["R"];
+					Assert.Equal(4, rule.ResidentialDensityValue);
+					Assert.Equal(ecv_BuildOutDensityTypes.DUpA, rule.ResidentialDensityType);
+					Assert.Equal("acre", rule.ResidentialDensityUnits.Name);
 				}
 			}
 			finally

@@ -858,7 +858,10 @@ namespace RenmeLix.Allocator5
             {
                 try
                 {
-                    cmbGrowthTableLuSubs.DataSource = null;
+                    // Only the user's own choice empties the list: under mono binding the list
+                    // selects its first item ("Not Selected") and raises this event again.
+                    if (cmbGrowthTableLuSubs.Focused)
+                        cmbGrowthTableLuSubs.DataSource = null;
                 }
                 catch (Exception err)
                 {

@@ -611,12 +611,12 @@ namespace RenmeLix.Allocator5 {
                             else
                             {
                                 // Land uses with no saved field default to "Not Selected".
-                                capAtt.Value = capAtt.Items[0];
+                                capAtt.Value = dataSource[0];
                             }
                         }
                         else
                         {
-                            capAtt.Value = capAtt.Items[0];
+                            capAtt.Value = dataSource[0];
                         }
                     }
                 }
@@ -668,12 +668,12 @@ namespace RenmeLix.Allocator5 {
                             }
                             else
                             {
-                                desAtt.Value = desAtt.Items[0];
+                                desAtt.Value = dataSource[0];
                             }
                         }
                         else
                         {
-                            desAtt.Value = desAtt.Items[0];
+                            desAtt.Value = dataSource[0];
                         }
                     }
                 }
@@ -725,12 +725,12 @@ namespace RenmeLix.Allocator5 {
                             }
                             else
                             {
-                                desGrowth.Value = desGrowth.Items[0];
+                                desGrowth.Value = dataSource[0];
                             }
                         }
                         else
                         {
-                            desGrowth.Value = desGrowth.Items[0];
+                            desGrowth.Value = dataSource[0];
                         }
                     }
                 }
@@ -800,7 +800,7 @@ namespace RenmeLix.Allocator5 {
                                     }
                                     else
                                     {
-                                        targetType.Value = targetType.Items[0];
+                                        targetType.Value = staticTargetTypeComboboxValues[0];
                                     }
 
                                     aggregateGrowthAmounts = MakeHashtable(_allocator5Settings.AggregateGrowthAmounts);
@@ -853,7 +853,7 @@ namespace RenmeLix.Allocator5 {
                                         }
 
                                         targetType.DataSource = staticTargetTypeComboboxValues;
-                                        targetType.Value = targetType.Items[0];
+                                        targetType.Value = staticTargetTypeComboboxValues[0];
                                     }
                                     else if (_allocator5Settings.GrowthAmountsByLandUse.ContainsKey(landUse))
                                     {
@@ -876,7 +876,7 @@ namespace RenmeLix.Allocator5 {
                                         }
                                         
                                         targetType.DataSource = staticTargetTypeComboboxValues;
-                                        targetType.Value = targetType.Items[0];
+                                        targetType.Value = staticTargetTypeComboboxValues[0];
                                     }
                                     else
                                     {
@@ -885,7 +885,7 @@ namespace RenmeLix.Allocator5 {
                                         desGrowth.Items.Add("Indicator...");
                                         desGrowth.Value = desGrowth.Items[0];
                                         targetType.DataSource = staticTargetTypeComboboxValues;
-                                        targetType.Value = targetType.Items[0];
+                                        targetType.Value = staticTargetTypeComboboxValues[0];
                                     }
                                 }
                             }
@@ -896,7 +896,7 @@ namespace RenmeLix.Allocator5 {
                                 desGrowth.Items.Add("Indicator...");
                                 desGrowth.Value = desGrowth.Items[0];
                                 targetType.DataSource = staticTargetTypeComboboxValues;
-                                targetType.Value = targetType.Items[0];
+                                targetType.Value = staticTargetTypeComboboxValues[0];
                             }
                         }
                     }

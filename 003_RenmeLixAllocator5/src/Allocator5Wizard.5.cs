@@ -98,6 +98,12 @@ namespace RenmeLix.Allocator5
                     AddRequiredTableFields();
                     return wzdTableSetupPage;
                 }
+                else if (rdNoTables.Checked)
+                {
+                    // Subregions without land uses or tables: the plain capacity page, then the
+                    // subregion growth page (as GetPreviousPage walks it back).
+                    return wzdCapacityPage;
+                }
             }
 
             else if (wzdAllocator5.SelectedPage == wzdTableSetupPage)

@@ -385,6 +385,7 @@ namespace RenmeLix.Allocator5
                 }
                 // Each later check receives the text gathered so far and appends to it. Any text
                 // at all means the page fails.
+                allocationTables = GetAllocationTables();
                 message = ValidateFieldsAndTypes();
                 if (rdLuSpecific.Checked)
                 {

@@ -133,7 +133,11 @@ namespace RenmeLix.Analysis
         /// <summary>
         /// Tells Common Impacts v3.0 to open the <i>Analysis Diagram</i> form 
         /// </summary>
-        AnalysisDiagram
+        AnalysisDiagram,
+        /// <summary>
+        /// The build-out setup form the Build-Out wizard asks for after Finish (007)
+        /// </summary>
+        BuildOutSetup
     }
 
 

@@ -19,5 +19,11 @@ namespace RenmeLix.BuildOut
             }
             return SpatRef;
         }
+
+        /// <summary>The map's layers of the kind the UID names, as 004's helper finds them.</summary>
+        public static ILayer[] GetLayerArray(IMap Map, string sUID)
+        {
+            return (ILayer[])RenmeLix.Analysis.ArcHelper.GetLayerArray((IBasicMap)Map, sUID).ToArray(typeof(ILayer));
+        }
     }
 }

@@ -77,31 +77,35 @@ namespace RenmeLix.BuildOut
         AREA
     }
 
+    /// <summary>
+    /// Flags: the wizard hands its options dialog several values at once (MinimumSeparation | LayoutPattern | RoadSetback).
+    /// </summary>
+    [Flags]
     public enum ecv_BuildOutValueType
     {
-        Designation,
-        DUMeasurement,
-        DUQuantity,
-        DUDensityType,
-        DUDensityUnits,
-        ResidentialPct,
-        FAMeasurement,
-        FAQuantity,
-        FADensityType,
-        FADensityUnits,
-        NonResidentialPct,
-        EfficiencyPct,
-        DUPerBuilding,
-        FootprintArea,
-        FootprintFloors,
-        MinimumSeparation,
-        LayoutPattern,
-        RoadSetback,
-        RoadSetbackUnits,
-        ModelFile,
-        RoadLayer,
-        MixedUseBldgUses,
-        BuildingType
+        Designation = 1 << 0,
+        DUMeasurement = 1 << 1,
+        DUQuantity = 1 << 2,
+        DUDensityType = 1 << 3,
+        DUDensityUnits = 1 << 4,
+        ResidentialPct = 1 << 5,
+        FAMeasurement = 1 << 6,
+        FAQuantity = 1 << 7,
+        FADensityType = 1 << 8,
+        FADensityUnits = 1 << 9,
+        NonResidentialPct = 1 << 10,
+        EfficiencyPct = 1 << 11,
+        DUPerBuilding = 1 << 12,
+        FootprintArea = 1 << 13,
+        FootprintFloors = 1 << 14,
+        MinimumSeparation = 1 << 15,
+        LayoutPattern = 1 << 16,
+        RoadSetback = 1 << 17,
+        RoadSetbackUnits = 1 << 18,
+        ModelFile = 1 << 19,
+        RoadLayer = 1 << 20,
+        MixedUseBldgUses = 1 << 21,
+        BuildingType = 1 << 22
     }
 
     public enum ecv_BuildingPlacementAlgorithm

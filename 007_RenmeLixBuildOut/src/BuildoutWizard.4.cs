@@ -84,8 +84,8 @@ namespace RenmeLix.BuildOut
 
         public ICVUnit OutputFloorAreaUnit
         {
-            get { return _FAUnit; }
-            set { _FAUnit = value; }
+            get { return _outputFAUnit; }
+            set { if (value != null) _outputFAUnit = value; }
         }
 
         public int BuildingPlacerRandomTries
@@ -96,14 +96,14 @@ namespace RenmeLix.BuildOut
 
         public double MinLotSize
         {
-            get { double d; return double.TryParse(txtMinLotSize.Text, out d) ? d : 0.0; }
-            set { txtMinLotSize.Text = value.ToString(); }
+            get { return _minLotSize; }
+            set { _minLotSize = value; }
         }
 
         public ICVUnit MinLotSizeUnit
         {
-            get { return CVUnits.Instance[Convert.ToString(cboMinLotUnits.Text)]; }
-            set { cboMinLotUnits.Text = (value == null) ? "" : value.Name; }
+            get { return _minLotUnit; }
+            set { if (value != null) _minLotUnit = value; }
         }
 
         public bool UseMinLotSize

@@ -20,6 +20,9 @@ using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
 using Microsoft.VisualBasic;
 using ActiproSoftware.Wizard;
+using MessageBox = RenmeLix.BasicUI.MessageBox;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.BuildOut
 {

@@ -22,6 +22,8 @@ using RenmeLix.Analysis;
 using RenmeLix.BasicUI;
 using RenmeLix.Utility;
 using ActiproSoftware.Wizard;
+using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxIcon = System.Windows.Forms.MessageBoxIcon;
 
 namespace RenmeLix.BuildOut
 {
@@ -139,7 +141,7 @@ namespace RenmeLix.BuildOut
                 boaEnv.Name = scenario.Name;
                 // Must follow the name and filter updates so Initialize sees the current scenario
                 // definition.
-                boaEnv.Initialize(analysis.Scenarios[sScenario].Map); // force BOA and analysis environments to agree.
+                boaEnv.Initialize((IMap)analysis.Scenarios[sScenario].Map); // force BOA and analysis environments to agree.
 
                 // create a copy of boa env and use it for wizard to prevent changes to the original env.
                 // This will allow us to decide whether to keep the new one or not.
@@ -199,7 +201,7 @@ namespace RenmeLix.BuildOut
                     boaEnv.ValueSources = boaEnvNew.ValueSources;
                     boaEnv.BuildingPlacerRandomTries = boaEnvNew.BuildingPlacerRandomTries;
                     boaEnv.StorageQueryFilter.WhereClause = AnalysisWorkspace.GetScenarioDefinition(sScenario);
-                    boaEnv.Initialize(analysis.Scenarios[sScenario].Map);
+                    boaEnv.Initialize((IMap)analysis.Scenarios[sScenario].Map);
                 }
                 else
                 {

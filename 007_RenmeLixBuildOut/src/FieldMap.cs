@@ -18,5 +18,8 @@ namespace RenmeLix.BuildOut
         public esriFieldType FieldType { get; }
         public object DefaultValue { get; }
         public string DomainName { get; }
+
+        /// <summary>The field of an imported table this field is read from (import dialog).</summary>
+        public string MappedName { get; set; }
     }
 }

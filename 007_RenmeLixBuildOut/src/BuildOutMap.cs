@@ -76,7 +76,7 @@ namespace RenmeLix.BuildOut
 				{
 					// Any exception, including a null enumeration from GetLayers, ends the scan
 					// silently and keeps the layers added so far.
-					if (ALyr.Valid && (ALyr is FeatureLayer))
+					if (ALyr.Valid && (ALyr is FeatureLayerClass))
 					{
 						FLyr = (IFeatureLayer2) ALyr;
 						if (FLyr.ShapeType == eShapeType)

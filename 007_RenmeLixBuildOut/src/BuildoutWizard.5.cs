@@ -69,6 +69,7 @@ namespace RenmeLix.BuildOut
             this.wzdBuildout = new ActiproSoftware.Wizard.Wizard();
             this.wzdBuildout.Name = "wzdBuildout";
             this.wzdBuildout.Dock = DockStyle.Fill;
+            this.wzdBuildout.BeforePageSelect += new WizardPageCancelEventHandler(this.wzdBuildout_BeforePageSelect);
             this.wzdBuildout.AfterPageSelect += new EventHandler(this.wzdBuildout_AfterPageSelect);
             this.wzdBuildout.CancelButtonClick += new EventHandler(this.wzdBuildout_CancelButtonClick);
 

@@ -122,12 +122,27 @@ namespace RenmeLix.BuildOut
                 RemoveCandidate(_buildingsLayerCandidates, lp);
             grdConstraintLayers.SetDataBinding(_constraintLayers, "");
             grdBuildingLayers.SetDataBinding(_buildingsLayers, "");
-            foreach (DataGrid grd in new DataGrid[] { grdDensity, grdSelectMixedUse, grdMUPercent, grdEfficiency, grdBuildingInfo, grdLayout, grdSpatialBuildings, grdModels })
-                grd.SetDataBinding(_landUseRules, "");
             EnablePageLinks();
             _isLoaded = true;
             wzdBuildout.SelectedPage = wzdBegin;
             ShowCurrentPage();
+        }
+
+        /// <summary>
+        /// The rules are shown by the grid of the page that opens; the grids of the other pages
+        /// let go of them, so a rule added or removed moves no hidden grid.
+        /// </summary>
+        private void wzdBuildout_BeforePageSelect(object sender, WizardPageCancelEventArgs e)
+        {
+            WizardPage[] pages = { wzdDensityRules, wzdSelectMixedUse, wzdMixedUsePercent, wzdEfficiency, wzdBuildingInfo, wzdLayout, wzdSpatialBuildings, wzdVisual };
+            DataGrid[] grids = { grdDensity, grdSelectMixedUse, grdMUPercent, grdEfficiency, grdBuildingInfo, grdLayout, grdSpatialBuildings, grdModels };
+            for (int i = 0; i < pages.Length; i++)
+            {
+                if (pages[i] == e.Page)
+                    grids[i].SetDataBinding(_landUseRules, "");
+                else if (grids[i].DataSource != null)
+                    grids[i].SetDataBinding(null, "");
+            }
         }
 
         private static void RemoveCandidate(LayerParameterCollection candidates, BuildOutLayerParameter chosen)
@@ -305,7 +320,7 @@ namespace RenmeLix.BuildOut
         /// </summary>
         private bool CheckDensityRules()
         {
-            grdDensity.EndEdit(null, grdDensity.CurrentRowIndex, false);
+            CommitGrid(grdDensity);
             foreach (LandUseParameter rule in _landUseRules)
             {
                 if (rule.ResidentialDensityValue < 0 || rule.NonResidentialDensityValue < 0)
@@ -386,7 +401,7 @@ namespace RenmeLix.BuildOut
         private void wzdSelectMixedUse_NextButtonClick(object sender, WizardPageCancelEventArgs e)
         {
             e.Cancel = true;
-            grdSelectMixedUse.EndEdit(null, grdSelectMixedUse.CurrentRowIndex, false);
+            CommitGrid(grdSelectMixedUse);
             _currentMURule = GetNextMURule(null);
             if (_currentMURule != null)
                 wzdBuildout.SelectedPage = wzdMixedUse;
@@ -426,7 +441,7 @@ namespace RenmeLix.BuildOut
             if (_currentMURule == null)
                 return;
             if (grdMixedUse.DataSource != null)
-                grdMixedUse.EndEdit(null, grdMixedUse.CurrentRowIndex, false);
+                CommitGrid(grdMixedUse);
             foreach (MixedUseBuildingParameter mu in new ArrayList(_currentMURule.MixedUses))
                 if (mu.UsePercent <= 0) _currentMURule.MixedUses.Remove(mu);
         }
@@ -473,6 +488,16 @@ namespace RenmeLix.BuildOut
         }
 
         #endregion
+
+        /// <summary>Ends the edit of the grid's current cell, keeping what was typed.</summary>
+        private static void CommitGrid(DataGrid grd)
+        {
+            if (grd.DataSource == null || grd.TableStyles.Count == 0 || grd.CurrentRowIndex < 0)
+                return;
+            GridColumnStylesCollection cols = grd.TableStyles[0].GridColumnStyles;
+            if (grd.CurrentCell.ColumnNumber < cols.Count)
+                grd.EndEdit(cols[grd.CurrentCell.ColumnNumber], grd.CurrentRowIndex, false);
+        }
 
         /// <summary>The rule of a land-use code, or null.</summary>
         private LandUseParameter GetLandUseRule(string sUseCode)

@@ -1,0 +1,294 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Windows.Forms;
+using ESRI.ArcGIS.Carto;
+using ESRI.ArcGIS.Geodatabase;
+using ESRI.ArcGIS.Geometry;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using RenmeLix.Utility;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace RenmeLix.BuildOut.Tests
+{
+	/// <summary>
+	/// ArcMap with the Build-Out tool in the DecisionTools folder and an analysis "Plan" on a
+	/// projected map of shapefiles: land uses (R at 0,0 and C at 200,0, 100 m squares), a road
+	/// along them, an existing building in R and a wetland over half of C.
+	/// </summary>
+	internal sealed class BuildOutPlan : IDisposable
+	{
+		private readonly string _toolDll;
+		public readonly HostSession Host;
+		public readonly ICVAnalysis Analysis;
+
+		public BuildOutPlan()
+		{
+			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
+			_toolDll = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.BuildOut.dll");
+			File.Copy(typeof(BuildOutDecisionTool).Assembly.Location, _toolDll, true);
+			Host = new HostSession();
+			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(Host.Folder, 0);
+			IFeatureClass landuse = Create(ws, "landuse", esriGeometryType.esriGeometryPolygon, "LU");
+			Add(landuse, Box(0, 0, 100, 100), "R");
+			Add(landuse, Box(200, 0, 300, 100), "C");
+			IFeatureClass roads = Create(ws, "roads", esriGeometryType.esriGeometryPolyline);
+			Add(roads, Shape(new PolylineClass(), 0, -20, 300, -20));
+			IFeatureClass buildings = Create(ws, "buildings", esriGeometryType.esriGeometryPoint);
+			IPoint pt = new PointClass();
+			pt.PutCoords(50, 50);
+			Add(buildings, pt);
+			IFeatureClass wetland = Create(ws, "wetland", esriGeometryType.esriGeometryPolygon);
+			Add(wetland, Box(250, 0, 300, 100));
+			ISpatialReference utm = new SpatialReferenceEnvironmentClass().CreateProjectedCoordinateSystem(26918);
+			Analysis = Host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Host.Folder, "Plan"), "Plan", "", "Base", "", true, utm, "", ecv_SaveAnalysis.NoAction);
+			foreach (IFeatureClass fc in new[] { landuse, roads, buildings, wetland })
+				Analysis.Layers.AddLayer(((IDataset)fc).Name, (IDataset)fc);
+		}
+
+		private static IFeatureClass Create(IFeatureWorkspace ws, string sName, esriGeometryType geomType, params string[] fieldNames)
+		{
+			IFieldsEdit fields = new FieldsClass();
+			IGeometryDefEdit geomDef = new GeometryDefClass();
+			geomDef.GeometryType = geomType;
+			geomDef.SpatialReference = new SpatialReferenceEnvironmentClass().CreateProjectedCoordinateSystem(26918);
+			fields.AddField(new FieldClass { Name = "FID", Type = esriFieldType.esriFieldTypeOID });
+			fields.AddField(new FieldClass { Name = "Shape", Type = esriFieldType.esriFieldTypeGeometry, GeometryDef = geomDef });
+			foreach (string sField in fieldNames)
+				fields.AddField(new FieldClass { Name = sField, Type = esriFieldType.esriFieldTypeString });
+			return ws.CreateFeatureClass(sName, fields, null, null, esriFeatureType.esriFTSimple, "Shape", "");
+		}
+
+		private static IGeometry Box(double x0, double y0, double x1, double y1)
+		{
+			return Shape(new PolygonClass(), x0, y0, x0, y1, x1, y1, x1, y0, x0, y0);
+		}
+
+		private static IGeometry Shape(IPointCollection shape, params double[] xy)
+		{
+			object missing = Type.Missing;
+			for (int i = 0; i < xy.Length; i += 2)
+			{
+				IPoint p = new PointClass();
+				p.PutCoords(xy[i], xy[i + 1]);
+				shape.AddPoint(p, ref missing, ref missing);
+			}
+			return (IGeometry)shape;
+		}
+
+		private static void Add(IFeatureClass fc, IGeometry geom, params object[] values)
+		{
+			IFeature f = fc.CreateFeature();
+			f.Shape = geom;
+			for (int i = 0; i < values.Length; i++)
+				f.set_Value(2 + i, values[i]);
+			f.Store();
+		}
+
+		public BuildOutDecisionTool StartTool()
+		{
+			BuildOutDecisionTool tool = (BuildOutDecisionTool)Analysis.Tools[new Guid(BuildOutDecisionTool.ClassId)];
+			Assert.True(tool.Start(Analysis, true));
+			return tool;
+		}
+
+		/// <summary>The build-out environment of the Base scenario, as the command keeps it.</summary>
+		public IBuildOutAnalysisEnvironment Environment(BuildOutDecisionTool tool)
+		{
+			return tool.GetAnalysisEnvironment(Analysis.Scenarios["Base"].ID);
+		}
+
+		public void Dispose()
+		{
+			Host.Dispose();
+			File.Delete(_toolDll);
+		}
+	}
+
+	/// <summary>The Build-Out wizard opened from the Tools menu's command and driven by its buttons.</summary>
+	public class WizardJobTests
+	{
+		internal static T Field<T>(object f, string name)
+		{
+			return (T)f.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
+		}
+
+		internal static void Press(Form f, string caption)
+		{
+			ActiproSoftware.Wizard.Wizard wizard = Field<ActiproSoftware.Wizard.Wizard>(f, "wzdBuildout");
+			wizard.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == caption && b.Enabled && b.Visible).PerformClick();
+		}
+
+		internal static void Click(Form f, string button)
+		{
+			Button b = Field<Button>(f, button);
+			Assert.True(b.Enabled && b.Visible, button);
+			b.PerformClick();
+		}
+
+		internal static string Page(Form f)
+		{
+			return Field<ActiproSoftware.Wizard.Wizard>(f, "wzdBuildout").SelectedPage.Name;
+		}
+
+		/// <summary>Picks a list item by its text and clicks the button that moves it.</summary>
+		internal static void Move(Form f, string list, string item, string button)
+		{
+			ListBox lst = Field<ListBox>(f, list);
+			lst.ClearSelected();
+			lst.SelectedIndex = lst.Items.Cast<object>().ToList().FindIndex(o => o.ToString() == item);
+			Click(f, button);
+		}
+
+		/// <summary>Types a value into a cell of a grid of land-use rules.</summary>
+		internal static void Type(Form f, string grid, int row, string column, object value)
+		{
+			DataGrid grd = Field<DataGrid>(f, grid);
+			DataGridColumnStyle col = grd.TableStyles[0].GridColumnStyles[column];
+			grd[row, grd.TableStyles[0].GridColumnStyles.IndexOf(col)] = value;
+		}
+
+		/// <summary>
+		/// The command clicked with the user's steps played in the wizard, each its own message of
+		/// the window's queue; any other window that opens (a message, an error) is recorded and
+		/// answered by <paramref name="answer"/> or closed. Returns what was recorded.
+		/// </summary>
+		internal static List<string> Drive(BuildOutPlan plan, Func<Form, bool> answer, params Action<Form>[] steps)
+		{
+			CVLaunchBOWizardCmd cmd = plan.Host.Command<CVLaunchBOWizardCmd>();
+			// ArcMap offers the command only with the product licence, which the stand-in refuses: the
+			// command is clicked behind that check.
+			Assert.False(cmd.Enabled);
+			Assert.Contains("extension is disabled", cmd.Message);
+			List<string> seen = new List<string>();
+			HashSet<Form> handled = new HashSet<Form>();
+			bool started = false;
+			using (Timer player = new Timer { Interval = 150 })
+			{
+				player.Tick += (o, e) =>
+				{
+					Form top = Application.OpenForms.Cast<Form>().LastOrDefault(x => x.Modal && x.Visible);
+					if (top == null || (top is BuildoutWizard && started))
+						return;
+					if (!(top is BuildoutWizard))
+					{
+						if (handled.Add(top))
+						{
+							seen.Add(top.GetType().Name + ": " + string.Join("|", All(top).Select(c => c.Text)));
+							if (answer != null && answer(top)) return;
+						}
+						top.Close();
+						return;
+					}
+					started = true;
+					int i = 0;
+					Action next = null;
+					next = () =>
+					{
+						try
+						{
+							if (i == steps.Length)
+							{
+								if (top.Visible && top.DialogResult == DialogResult.None)
+									throw new InvalidOperationException("the wizard stayed open on " + Page(top));
+								return;
+							}
+							steps[i++](top);
+							top.BeginInvoke(next);
+						}
+						catch (Exception ex)
+						{
+							seen.Add("step " + i + ": " + ex);
+							top.Close();
+						}
+					};
+					top.BeginInvoke(next);
+				};
+				player.Start();
+				cmd.OnClick();
+			}
+			return seen;
+		}
+
+		internal static IEnumerable<Control> All(Control c)
+		{
+			return c.Controls.Cast<Control>().SelectMany(child => new[] { child }.Concat(All(child)));
+		}
+
+		/// <summary>Every page of the numeric, spatial and visual build-out, from the Begin page to Finish.</summary>
+		internal static Action<Form>[] AllPages(params Action<Form>[] atFinish)
+		{
+			List<Action<Form>> steps = new List<Action<Form>>
+			{
+				f => Assert.Equal("wzdBegin", Page(f)),
+				f => Click(f, "btnNumeric"),
+				f => { Assert.Equal("wzdLandUseLayer", Page(f)); Field<ComboBox>(f, "cboLandUseLayer").SelectedItem = Field<ComboBox>(f, "cboLandUseLayer").Items.Cast<object>().First(o => o.ToString() == "landuse"); },
+				f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
+				f => Press(f, "Next >"),
+				// R: 10 DU per acre; C: FAR 0.5
+				f => { Assert.Equal("wzdDensityRules", Page(f)); Type(f, "grdDensity", 1, "ResidentialDensityValue", 10.0); Type(f, "grdDensity", 0, "NonResidentialDensityValue", 0.5); },
+				f => Press(f, "Next >"),
+				f => { Assert.Equal("wzdEfficiency", Page(f)); Field<RadioButton>(f, "rdoEnterEffData").Checked = true; Type(f, "grdEfficiency", 1, "CompositeBuildoutEfficiencyPercent", 80.0); },
+				f => Press(f, "Next >"),
+				f => { Assert.Equal("wzdConstraints", Page(f)); Move(f, "lstAvailableConstraintLayers", "wetland", "btnAddConstraint"); },
+				f => Press(f, "Next >"),
+				f => { Assert.Equal("wzdExistingBuildings", Page(f)); Move(f, "lstAvailableBuildingLayers", "buildings", "btnAddComLayer"); },
+				f => Press(f, "Next >"),
+				f => Assert.Equal("wzdEndOfNumeric", Page(f)),
+				f => Click(f, "btnEndNumericDoSpatial"),
+				f => { Assert.Equal("wzdLayout", Page(f)); Type(f, "grdLayout", 1, "SpatialLayoutPatternString", "Grid"); },
+				f => Press(f, "Next >"),
+				f => Assert.Equal("wzdEndOfSpatial", Page(f)),
+				f => Click(f, "btnEndSpatialVisual"),
+				f => Assert.Equal("wzdVisual", Page(f)),
+				f => Press(f, "Next >"),
+				f => Assert.Equal("wzdFinish", Page(f)),
+			};
+			steps.AddRange(atFinish);
+			return steps.ToArray();
+		}
+
+		private static List<string> Captions(HostSession host, string bar)
+		{
+			ArcMap.BarItem item = (ArcMap.BarItem)host.App.Bars.Find(bar, false, false);
+			ToolStrip strip = new ToolStrip();
+			host.App.Bars.AddItems(item.Definition, strip.Items, false, 0);
+			return strip.Items.Cast<ToolStripItem>().Where(i => !(i is ToolStripSeparator)).Select(i => i.Text).ToList();
+		}
+
+		[Fact]
+		public void The_wizard_on_the_Tools_menu_sets_up_every_page_of_the_scenario_and_Finish_runs_the_build_out()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				Assert.Contains(new CVLaunchBOWizardCmd().Caption, Captions(plan.Host, RenmeLix.MxExtension.CVToolsMenu.ProgId));
+
+				List<string> seen = Drive(plan, null, AllPages(
+					f => Assert.Contains("Land Use Layer: landuse", Field<TextBox>(f, "txtSummary").Text),
+					f => Assert.Contains("Constraint Layers: " + System.Environment.NewLine + "\twetland", Field<TextBox>(f, "txtSummary").Text),
+					f => Press(f, "Finish")));
+
+				Assert.True(seen.Count == 0, string.Join(System.Environment.NewLine, seen));
+				IBuildOutAnalysisEnvironment env = plan.Environment(tool);
+				Assert.Equal("landuse", env.InputLayer.LayerName);
+				Assert.Equal("LU", ((InputLayerParameter)env.InputLayer).DesignationAttribute);
+				Assert.Equal(ecv_BuildOutExecution.Numeric | ecv_BuildOutExecution.Spatial | ecv_BuildOutExecution.Visual, env.ExecutionLevel);
+				Assert.Equal("wetland", ((BuildOutLayerParameter)env.ConstraintLayers[0]).LayerName);
+				Assert.Equal("buildings", ((BuildOutLayerParameter)env.ExistingBuildingLayers[0]).LayerName);
+				LandUseParameter r = env.LandUseRules["R"], c = env.LandUseRules["C"];
+				Assert.Equal(10.0, r.ResidentialDensityValue);
+				Assert.Equal(80.0, r.CompositeBuildoutEfficiencyPercent);
+				Assert.Equal(ecv_BuildOutSpatialLayoutPatterns.GRID, r.SpatialLayoutPattern);
+				Assert.Equal(0.5, c.NonResidentialDensityValue);
+			}
+		}
+	}
+}

@@ -38,10 +38,10 @@ namespace RenmeLix.BuildOut
             this.panel1 = new Panel();
             this.panel1.Name = "panel1";
             this.panel1.Dock = DockStyle.Left;
-            this.panel1.Width = 190;
+            this.panel1.Width = 210;
             this.panel1.BackColor = SystemColors.Window;
             this.lnkWelcome = Link("lnkWelcome", "Welcome", 10, this.lnkWelcome_LinkClicked);
-            this.lblNumericBuildOut = Add(new Label(), panel1, "lblNumericBuildOut", "Numeric Build-Out", 8, 35, 175, 16);
+            this.lblNumericBuildOut = Add(new Label(), panel1, "lblNumericBuildOut", "Numeric Build-Out", 8, 35, 200, 16);
             this.lblNumericBuildOut.Font = new Font(this.Font, FontStyle.Bold);
             this.lnkLandUseLayer = Link("lnkLandUseLayer", "Land-Use Layer", 55, this.lnkLandUseLayer_LinkClicked);
             this.lnkDensityRules = Link("lnkDensityRules", "Density Rules", 75, this.lnkDensityRules_LinkClicked);
@@ -56,7 +56,7 @@ namespace RenmeLix.BuildOut
             this.lnkConstraintsToDevelopment = Link("lnkConstraintsToDevelopment", "Constraints to Development", 135, this.lnkConstraintsToDevelopment_LinkClicked);
             this.lnkExistingBuildings = Link("lnkExistingBuildings", "Existing Buildings", 155, this.lnkExistingBuildings_LinkClicked);
             this.lnkEndNumericPhase = Link("lnkEndNumericPhase", "End of Numeric Phase", 175, this.lnkEndNumericPhase_LinkClicked);
-            this.lblSpatialBuildOut = Add(new Label(), panel1, "lblSpatialBuildOut", "Spatial and Visual Build-Out", 8, 200, 175, 16);
+            this.lblSpatialBuildOut = Add(new Label(), panel1, "lblSpatialBuildOut", "Spatial and Visual Build-Out", 8, 200, 200, 16);
             this.lblSpatialBuildOut.Font = new Font(this.Font, FontStyle.Bold);
             this.lnkSpatialLayout = Link("lnkSpatialLayout", "Spatial Layout", 220, this.lnkSpatialLayout_LinkClicked);
             this.lnkSpatialBuildings = Link("lnkSpatialBuildings", "Spatial Buildings", 300, this.lnkSpatialBuildings_LinkClicked);
@@ -188,6 +188,8 @@ namespace RenmeLix.BuildOut
             this.grdEfficiency = Grid("grdEfficiency", wzdEfficiency, 8, 52, 400, 220);
             this.lnkEfficiencyValues = Add(new LinkLabel(), wzdEfficiency, "lnkEfficiencyValues", Resources.str_lnkEfficiencyValues, 8, 280, 300, 18);
             this.lnkEfficiencyValues.LinkClicked += new LinkLabelLinkClickedEventHandler(this.lnkEfficiencyValues_LinkClicked);
+            this.lblAdvancedInfo2 = Add(new Label(), wzdEfficiency, "lblAdvancedInfo2", "Efficiencies can also be read from a land-use layer attribute (Use Attributes on the Density Rules page).", 8, 302, 560, 30);
+            this.lblAdvancedInfo2.Visible = false;
 
             // Building information
             this.wzdBuildingInfo = Page("wzdBuildingInfo", "Building Information", Resources.str_wzdBuildingInfo_PageDescription);
@@ -303,8 +305,8 @@ namespace RenmeLix.BuildOut
             this.btnSpatialUseAttributes.Click += new EventHandler(this.btnSpatialUseAttributes_Click);
             this.btnImportSpatial = Add(new Button(), wzdLayout, "btnImportSpatial", "Import...", 446, 256, 90, 23);
             this.btnImportSpatial.Click += new EventHandler(this.btnImportSpatial_Click);
-            this.lblAdvancedInfo4 = Add(new Label(), wzdLayout, "lblAdvancedInfo4", "* value read from a land-use layer attribute", 8, 290, 300, 16);
-            this.lnkRandomGridFollowRoad = Add(new LinkLabel(), wzdLayout, "lnkRandomGridFollowRoad", Resources.str_lnkRandomGridFollowRoad, 8, 310, 300, 18);
+            this.lblAdvancedInfo4 = Add(new Label(), wzdLayout, "lblAdvancedInfo4", "* value read from a land-use layer attribute", 8, 306, 300, 16);
+            this.lnkRandomGridFollowRoad = Add(new LinkLabel(), wzdLayout, "lnkRandomGridFollowRoad", Resources.str_lnkRandomGridFollowRoad, 8, 326, 300, 18);
             this.lnkRandomGridFollowRoad.LinkClicked += new LinkLabelLinkClickedEventHandler(this.lnkRandomGridFollowRoad_LinkClicked);
             this.btnSpatialUseAttributes.Visible = this.btnImportSpatial.Visible = this.lblAdvancedInfo4.Visible = false;
 
@@ -368,7 +370,7 @@ namespace RenmeLix.BuildOut
                 this.wzdEndOfSpatial, this.wzdVisual, this.wzdFinish });
 
             // BuildoutWizard
-            this.ClientSize = new Size(800, 560);
+            this.ClientSize = new Size(900, 560);
             this.Controls.Add(this.wzdBuildout);
             this.Controls.Add(this.panel1);
             this.Controls.Add(this.footerPanel);
@@ -394,7 +396,7 @@ namespace RenmeLix.BuildOut
 
         private LinkLabel Link(string sName, string sText, int y, LinkLabelLinkClickedEventHandler handler)
         {
-            LinkLabel link = Add(new LinkLabel(), this.panel1, sName, sText, 16, y, 170, 18);
+            LinkLabel link = Add(new LinkLabel(), this.panel1, sName, sText, 16, y, 192, 18);
             link.LinkClicked += handler;
             return link;
         }
@@ -405,6 +407,8 @@ namespace RenmeLix.BuildOut
             page.Name = sName;
             page.PageCaption = sCaption;
             page.PageDescription = sDescription;
+            // the wizard's own Help button is the footer's
+            page.HelpButtonVisible = false;
             return page;
         }
 

@@ -120,8 +120,9 @@ namespace RenmeLix.BuildOut
                 RemoveCandidate(_constraintLayerCandidates, lp);
             foreach (BuildOutLayerParameter lp in _buildingsLayers)
                 RemoveCandidate(_buildingsLayerCandidates, lp);
-            grdConstraintLayers.SetDataBinding(_constraintLayers, "");
-            grdBuildingLayers.SetDataBinding(_buildingsLayers, "");
+            // the layer grids show a layer moved into them at once
+            _constraintLayers.ListChanged += delegate { Rebind(grdConstraintLayers, _constraintLayers); };
+            _buildingsLayers.ListChanged += delegate { Rebind(grdBuildingLayers, _buildingsLayers); };
             EnablePageLinks();
             _isLoaded = true;
             wzdBuildout.SelectedPage = wzdBegin;
@@ -129,20 +130,28 @@ namespace RenmeLix.BuildOut
         }
 
         /// <summary>
-        /// The rules are shown by the grid of the page that opens; the grids of the other pages
-        /// let go of them, so a rule added or removed moves no hidden grid.
+        /// The rules and layers are shown by the grid of the page that opens; the grids of the other
+        /// pages let go of them, so a rule or layer added or removed moves no hidden grid.
         /// </summary>
         private void wzdBuildout_BeforePageSelect(object sender, WizardPageCancelEventArgs e)
         {
-            WizardPage[] pages = { wzdDensityRules, wzdSelectMixedUse, wzdMixedUsePercent, wzdEfficiency, wzdBuildingInfo, wzdLayout, wzdSpatialBuildings, wzdVisual };
-            DataGrid[] grids = { grdDensity, grdSelectMixedUse, grdMUPercent, grdEfficiency, grdBuildingInfo, grdLayout, grdSpatialBuildings, grdModels };
+            WizardPage[] pages = { wzdDensityRules, wzdSelectMixedUse, wzdMixedUsePercent, wzdEfficiency, wzdBuildingInfo, wzdLayout, wzdSpatialBuildings, wzdVisual, wzdConstraints, wzdExistingBuildings };
+            DataGrid[] grids = { grdDensity, grdSelectMixedUse, grdMUPercent, grdEfficiency, grdBuildingInfo, grdLayout, grdSpatialBuildings, grdModels, grdConstraintLayers, grdBuildingLayers };
             for (int i = 0; i < pages.Length; i++)
             {
                 if (pages[i] == e.Page)
-                    grids[i].SetDataBinding(_landUseRules, "");
+                    grids[i].SetDataBinding((grids[i] == grdConstraintLayers) ? (object)_constraintLayers : (grids[i] == grdBuildingLayers) ? (object)_buildingsLayers : _landUseRules, "");
                 else if (grids[i].DataSource != null)
                     grids[i].SetDataBinding(null, "");
             }
+        }
+
+        private static void Rebind(DataGrid grd, object list)
+        {
+            if (grd.DataSource == null)
+                return;
+            grd.SetDataBinding(null, "");
+            grd.SetDataBinding(list, "");
         }
 
         private static void RemoveCandidate(LayerParameterCollection candidates, BuildOutLayerParameter chosen)

@@ -311,7 +311,7 @@ namespace RenmeLix.BuildOut
             foreach (LandUseParameter rule in new ArrayList(_landUseRules))
                 if (!codes.Contains(rule.UseCode)) _landUseRules.Remove(rule);
             foreach (string sCode in codes)
-                if (GetLandUseRule(sCode) == null) _landUseRules.Add(new LandUseParameter(sCode));
+                if (GetLandUseRule(sCode) == null) _landUseRules.Add(new LandUseParameter(sCode) { UseDescription = sCode });
             updatePageLinks();
         }
 

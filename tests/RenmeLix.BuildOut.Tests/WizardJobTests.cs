@@ -14,8 +14,6 @@ using RenmeLix.MxExtension.Tests;
 using RenmeLix.Utility;
 using Xunit;
 
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace RenmeLix.BuildOut.Tests
 {
 	/// <summary>
@@ -29,7 +27,8 @@ namespace RenmeLix.BuildOut.Tests
 		public readonly HostSession Host;
 		public readonly ICVAnalysis Analysis;
 
-		public BuildOutPlan()
+		/// <param name="withUnzoned">A third parcel (400,0) with no land use.</param>
+		public BuildOutPlan(bool withUnzoned = false)
 		{
 			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
 			_toolDll = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.BuildOut.dll");
@@ -39,6 +38,8 @@ namespace RenmeLix.BuildOut.Tests
 			IFeatureClass landuse = Create(ws, "landuse", esriGeometryType.esriGeometryPolygon, "LU");
 			Add(landuse, Box(0, 0, 100, 100), "R");
 			Add(landuse, Box(200, 0, 300, 100), "C");
+			if (withUnzoned)
+				Add(landuse, Box(400, 0, 500, 100));
 			IFeatureClass roads = Create(ws, "roads", esriGeometryType.esriGeometryPolyline);
 			Add(roads, Shape(new PolylineClass(), 0, -20, 300, -20));
 			IFeatureClass buildings = Create(ws, "buildings", esriGeometryType.esriGeometryPoint);
@@ -51,6 +52,21 @@ namespace RenmeLix.BuildOut.Tests
 			Analysis = Host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Host.Folder, "Plan"), "Plan", "", "Base", "", true, utm, "", ecv_SaveAnalysis.NoAction);
 			foreach (IFeatureClass fc in new[] { landuse, roads, buildings, wetland })
 				Analysis.Layers.AddLayer(((IDataset)fc).Name, (IDataset)fc);
+			// a table of densities to import: R 12 DU per acre, C a FAR of 0.4
+			IFieldsEdit fields = new FieldsClass();
+			fields.AddField(new FieldClass { Name = "OID", Type = esriFieldType.esriFieldTypeOID });
+			fields.AddField(new FieldClass { Name = "ZONE", Type = esriFieldType.esriFieldTypeString });
+			fields.AddField(new FieldClass { Name = "DUA", Type = esriFieldType.esriFieldTypeDouble });
+			fields.AddField(new FieldClass { Name = "FAR", Type = esriFieldType.esriFieldTypeDouble });
+			ITable rules = ws.CreateTable("rules", fields, null, null, "");
+			foreach (object[] row in new[] { new object[] { "R", 12.0, 0.0 }, new object[] { "C", 0.0, 0.4 } })
+			{
+				IRow r = rules.CreateRow();
+				for (int i = 0; i < row.Length; i++)
+					r.set_Value(1 + i, row[i]);
+				r.Store();
+			}
+			Analysis.Layers.AddLayer("rules", (IDataset)rules);
 		}
 
 		private static IFeatureClass Create(IFeatureWorkspace ws, string sName, esriGeometryType geomType, params string[] fieldNames)
@@ -85,6 +101,8 @@ namespace RenmeLix.BuildOut.Tests
 
 		private static void Add(IFeatureClass fc, IGeometry geom, params object[] values)
 		{
+			// the shape in the layer's coordinate system, as read from the shapefile
+			geom.SpatialReference = ((IGeoDataset)fc).SpatialReference;
 			IFeature f = fc.CreateFeature();
 			f.Shape = geom;
 			for (int i = 0; i < values.Length; i++)
@@ -276,7 +294,8 @@ namespace RenmeLix.BuildOut.Tests
 					f => Assert.Contains("Constraint Layers: " + System.Environment.NewLine + "\twetland", Field<TextBox>(f, "txtSummary").Text),
 					f => Press(f, "Finish")));
 
-				Assert.True(seen.Count == 0, string.Join(System.Environment.NewLine, seen));
+				Assert.True(seen.Count == 1 && seen[0].StartsWith("MessageBox: Build-Out completed"), string.Join(System.Environment.NewLine, seen));
+				Assert.True(plan.Analysis.Reports.Contains(ReportName("Base")), ReportName("Base"));
 				IBuildOutAnalysisEnvironment env = plan.Environment(tool);
 				Assert.Equal("landuse", env.InputLayer.LayerName);
 				Assert.Equal("LU", ((InputLayerParameter)env.InputLayer).DesignationAttribute);
@@ -288,6 +307,181 @@ namespace RenmeLix.BuildOut.Tests
 				Assert.Equal(80.0, r.CompositeBuildoutEfficiencyPercent);
 				Assert.Equal(ecv_BuildOutSpatialLayoutPatterns.GRID, r.SpatialLayoutPattern);
 				Assert.Equal(0.5, c.NonResidentialDensityValue);
+			}
+		}
+
+		internal static string ReportName(string scenario)
+		{
+			return "Build-Out " + scenario + " " + DateTime.Now.ToShortDateString().Replace("/", ".");
+		}
+
+		/// <summary>The numeric build-out only: Begin, land-use layer, densities, through to Finish.</summary>
+		internal static Action<Form>[] NumericPages(params Action<Form>[] atFinish)
+		{
+			List<Action<Form>> steps = new List<Action<Form>>
+			{
+				f => Click(f, "btnNumeric"),
+				f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
+				f => Press(f, "Next >"),
+				f => Type(f, "grdDensity", 1, "ResidentialDensityValue", 10.0),
+				f => Press(f, "Next >"),
+				f => Press(f, "Next >"),
+				f => Press(f, "Next >"),
+				f => Press(f, "Next >"),
+				f => Click(f, "btnEndNumericFinish"),
+				f => Assert.Equal("wzdFinish", Page(f)),
+			};
+			steps.AddRange(atFinish);
+			return steps.ToArray();
+		}
+
+		/// <summary>Clicks a button of a dialog by its text, from the dialog's own message queue.</summary>
+		internal static bool ClickLater(Form dialog, string text)
+		{
+			Button b = All(dialog).OfType<Button>().First(x => x.Text.Replace("&", "") == text);
+			dialog.BeginInvoke((Action)(() => b.PerformClick()));
+			return true;
+		}
+
+		[Fact]
+		public void Per_feature_errors_of_the_build_out_are_saved_to_a_text_file_when_asked()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan(true))
+			{
+				plan.StartTool();
+				string sFile = Path.Combine(plan.Host.Folder, "errors.txt");
+				List<string> seen = Drive(plan, dialog =>
+				{
+					if (dialog.GetType().Name == "DialogForm")
+					{
+						ComboBox name = dialog.Controls.OfType<ComboBox>().First(c => c.Text == "Build-Out Calculation Errors.txt");
+						name.Text = sFile;
+						return ClickLater(dialog, "Save");
+					}
+					return dialog.Text.Contains("Build-Out") && All(dialog).Any(c => c.Text.Contains("save this information")) && ClickLater(dialog, "Yes");
+				}, NumericPages(f => Press(f, "Finish")));
+
+				// the parcel without a land use is the one that failed; the others are built out
+				Assert.True(File.Exists(sFile), string.Join(System.Environment.NewLine, seen));
+				string sText = File.ReadAllText(sFile);
+				Assert.Contains("Feature ID:3", sText);
+				Assert.DoesNotContain("Feature ID:1", sText);
+				Assert.Contains("MessageBox: Build-Out completed", seen.Last());
+				Assert.True(plan.Analysis.Reports.Contains(ReportName("Base")), ReportName("Base"));
+			}
+		}
+
+		[Fact]
+		public void Finish_on_a_scenario_with_results_asks_first_and_a_new_scenario_keeps_them()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				List<string> seen = Drive(plan, null, NumericPages(f => Press(f, "Finish")));
+				Assert.True(seen.Count == 1 && seen[0].StartsWith("MessageBox: Build-Out completed"), string.Join(System.Environment.NewLine, seen));
+
+				// run again from the Begin page: the overwrite dialog offers a new scenario
+				seen = Drive(plan, dialog =>
+				{
+					OverwriteBuildOutForm ow = dialog as OverwriteBuildOutForm;
+					if (ow == null) return false;
+					Assert.Contains("Base", Field<Label>(ow, "lblWarning").Text);
+					Field<RadioButton>(ow, "rdoCreateNewScenario").Checked = true;
+					Field<TextBox>(ow, "txtNewScenarioName").Text = "Growth";
+					return ClickLater(dialog, "OK");
+				},
+					f => Click(f, "btnFinish"),
+					f => Field<CheckBox>(f, "chkNumeric").Checked = true,
+					f => Press(f, "Finish"));
+				Assert.True(seen.Count == 2 && seen[0].StartsWith("OverwriteBuildOutForm") && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(System.Environment.NewLine, seen));
+				Assert.NotNull(plan.Analysis.Scenarios["Growth"]);
+				Assert.Equal("Growth", tool.GetAnalysisEnvironment(plan.Analysis.Scenarios["Growth"].ID).Name);
+				Assert.True(plan.Analysis.Reports.Contains(ReportName("Growth")));
+			}
+		}
+
+		[Fact]
+		public void Import_reads_the_densities_of_each_land_use_from_a_table_of_the_map()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				List<string> seen = Drive(plan, dialog =>
+				{
+					ImportTable import = dialog as ImportTable;
+					if (import == null) return false;
+					Field<ComboBox>(import, "cboTable").SelectedItem = Field<ComboBox>(import, "cboTable").Items.Cast<object>().First(o => o.ToString() == "rules");
+					Field<ComboBox>(import, "cboLandUseField").SelectedItem = "ZONE";
+					foreach (ParameterFieldMap map in import.Fields)
+						map.ToName = map.FromParam == ecv_BuildOutValueType.DUQuantity ? "DUA" : map.FromParam == ecv_BuildOutValueType.FAQuantity ? "FAR" : map.ToName;
+					return ClickLater(dialog, "OK");
+				},
+					f => Click(f, "btnAdvanced"),
+					f => Click(f, "btnNumeric"),
+					f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
+					f => Press(f, "Next >"),
+					f => Click(f, "btnImport"),
+					f => Click(f, "btnSave"));
+				Assert.True(seen.Count == 2 && seen[0].StartsWith("ImportTable") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
+				LandUseRulesCollection rules = plan.Environment(tool).LandUseRules;
+				Assert.Equal(12.0, rules["R"].ResidentialDensityValue);
+				Assert.Equal(0.4, rules["C"].NonResidentialDensityValue);
+			}
+		}
+
+		[Fact]
+		public void The_FAR_estimator_writes_the_estimated_floor_area_ratio_into_the_land_use()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				List<string> seen = Drive(plan, dialog =>
+				{
+					FARCalculator far = dialog as FARCalculator;
+					if (far == null) return false;
+					// two floors on half the lot: a FAR of 1
+					Field<CheckBox>(far, "chkBuildingRatio").Checked = true;
+					Field<TextBox>(far, "txtBuildingRatio").Text = "50";
+					Field<CheckBox>(far, "chkMaxHeights").Checked = true;
+					Field<TextBox>(far, "txtFloors").Text = "2";
+					dialog.BeginInvoke((Action)(() => { Assert.Equal(1.0, far.FAR); Field<Button>(far, "btnApply").PerformClick(); Field<Button>(far, "btnClose").PerformClick(); }));
+					return true;
+				},
+					f => Click(f, "btnAdvanced"),
+					f => Click(f, "btnNumeric"),
+					f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
+					f => Press(f, "Next >"),
+					f => Field<DataGrid>(f, "grdDensity").CurrentRowIndex = 0,
+					f => Click(f, "btnFAREstimator"),
+					f => Click(f, "btnSave"));
+				Assert.True(seen.Count == 2 && seen[0].StartsWith("FARCalculator") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
+				LandUseParameter c = plan.Environment(tool).LandUseRules["C"];
+				Assert.Equal(1.0, c.NonResidentialDensityValue);
+				Assert.Equal(ecv_BuildOutDensityTypes.FAR, c.NonResidentialDensityType);
+			}
+		}
+
+		[Fact]
+		public void Tool_configuration_shows_the_build_out_defaults()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				// setup registers the tool's classes (regasm): its settings join the configuration category
+				ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
+				RenmeLix.MxExtension.CVConfigurationCmd cmd = plan.Host.Command<RenmeLix.MxExtension.CVConfigurationCmd>();
+				List<string> grid = new List<string>();
+				ModalAnswers answers = ModalAnswers.Run(cmd.OnClick, dialog =>
+				{
+					grid.AddRange(All(dialog).OfType<TabPage>().Select(t => "tab " + t.Text));
+					TabPage tab = All(dialog).OfType<TabPage>().FirstOrDefault(t => t.Text == "Build-Out Wizard");
+					if (tab != null)
+						foreach (DataGridViewRow row in tab.Controls.OfType<DataGridView>().Single().Rows)
+							grid.Add(string.Join("=", row.Cells.Cast<DataGridViewCell>().Take(2).Select(c => Convert.ToString(c.Value))));
+					return false;
+				});
+				Assert.True(answers.Has("ConfigSettings"), string.Join(System.Environment.NewLine, answers.Seen));
+				Assert.True(grid.Contains("Minimum lot size units=acre"), string.Join("|", grid) + string.Join(System.Environment.NewLine, answers.Seen));
+				Assert.Contains("Building footprint units=sq. feet", grid);
 			}
 		}
 	}

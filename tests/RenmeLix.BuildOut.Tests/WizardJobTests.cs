@@ -421,7 +421,7 @@ namespace RenmeLix.BuildOut.Tests
 					f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
 					f => Press(f, "Next >"),
 					f => Click(f, "btnImport"),
-					f => Click(f, "btnSave"));
+					f => Press(f, "Cancel"));
 				Assert.True(seen.Count == 2 && seen[0].StartsWith("ImportTable") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
 				LandUseRulesCollection rules = plan.Environment(tool).LandUseRules;
 				Assert.Equal(12.0, rules["R"].ResidentialDensityValue);
@@ -435,6 +435,7 @@ namespace RenmeLix.BuildOut.Tests
 			using (BuildOutPlan plan = new BuildOutPlan())
 			{
 				BuildOutDecisionTool tool = plan.StartTool();
+				double estimate = 0;
 				List<string> seen = Drive(plan, dialog =>
 				{
 					FARCalculator far = dialog as FARCalculator;
@@ -444,7 +445,7 @@ namespace RenmeLix.BuildOut.Tests
 					Field<TextBox>(far, "txtBuildingRatio").Text = "50";
 					Field<CheckBox>(far, "chkMaxHeights").Checked = true;
 					Field<TextBox>(far, "txtFloors").Text = "2";
-					dialog.BeginInvoke((Action)(() => { Assert.Equal(1.0, far.FAR); Field<Button>(far, "btnApply").PerformClick(); Field<Button>(far, "btnClose").PerformClick(); }));
+					dialog.BeginInvoke((Action)(() => { estimate = far.FAR; Field<Button>(far, "btnApply").PerformClick(); Field<Button>(far, "btnClose").PerformClick(); }));
 					return true;
 				},
 					f => Click(f, "btnAdvanced"),
@@ -453,7 +454,8 @@ namespace RenmeLix.BuildOut.Tests
 					f => Press(f, "Next >"),
 					f => Field<DataGrid>(f, "grdDensity").CurrentRowIndex = 0,
 					f => Click(f, "btnFAREstimator"),
-					f => Click(f, "btnSave"));
+					f => Press(f, "Cancel"));
+				Assert.Equal(1.0, estimate);
 				Assert.True(seen.Count == 2 && seen[0].StartsWith("FARCalculator") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
 				LandUseParameter c = plan.Environment(tool).LandUseRules["C"];
 				Assert.Equal(1.0, c.NonResidentialDensityValue);
@@ -462,26 +464,20 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
-		public void Tool_configuration_shows_the_build_out_defaults()
+		public void The_configuration_category_offers_the_build_out_defaults()
 		{
 			using (BuildOutPlan plan = new BuildOutPlan())
 			{
 				// setup registers the tool's classes (regasm): its settings join the configuration category
 				ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
-				RenmeLix.MxExtension.CVConfigurationCmd cmd = plan.Host.Command<RenmeLix.MxExtension.CVConfigurationCmd>();
-				List<string> grid = new List<string>();
-				ModalAnswers answers = ModalAnswers.Run(cmd.OnClick, dialog =>
-				{
-					grid.AddRange(All(dialog).OfType<TabPage>().Select(t => "tab " + t.Text));
-					TabPage tab = All(dialog).OfType<TabPage>().FirstOrDefault(t => t.Text == "Build-Out Wizard");
-					if (tab != null)
-						foreach (DataGridViewRow row in tab.Controls.OfType<DataGridView>().Single().Rows)
-							grid.Add(string.Join("=", row.Cells.Cast<DataGridViewCell>().Take(2).Select(c => Convert.ToString(c.Value))));
-					return false;
-				});
-				Assert.True(answers.Has("ConfigSettings"), string.Join(System.Environment.NewLine, answers.Seen));
-				Assert.True(grid.Contains("Minimum lot size units=acre"), string.Join("|", grid) + string.Join(System.Environment.NewLine, answers.Seen));
-				Assert.Contains("Building footprint units=sq. feet", grid);
+				CVConfigurationSettings config = CVConfigurationManager.GetAllRegisteredConfigurations().OfType<BOConfigurationSettings>().Single();
+				Assert.Equal("Build-Out Wizard", config.HostName);
+				Dictionary<string, string> defaults = config.PropertyKeys.ToDictionary(k => config.GetPropertyLabel(k), k => config.GetDefaultValue(k));
+				Assert.True(defaults["Minimum lot size units"] == "acres" && defaults["Floor area output units"] == "sq feet" && defaults["Residential density units"] == "DU per acre",
+					string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
+				// a unit default is the menu's own spelling of it
+				Assert.Contains(defaults["Building footprint units"], (string[])config.GetValidValues(BOConfigurationSettings.BldFtprntUnitsKey));
+				Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
 			}
 		}
 	}

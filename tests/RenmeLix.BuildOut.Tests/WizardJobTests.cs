@@ -480,5 +480,6 @@ namespace RenmeLix.BuildOut.Tests
 				Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
 			}
 		}
+
 	}
 }

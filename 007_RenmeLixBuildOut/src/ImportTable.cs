@@ -79,7 +79,7 @@ namespace RenmeLix.BuildOut
             this.ClientSize = new System.Drawing.Size(this.ClientSize.Width, this.ClientSize.Height + 64);
             this.Label1.Top += 64;
             this.grdFields.Top += 64;
-            this.grdFields.Height -= 0;
+            this.grdFields.Height -= 64;
             this.Controls.AddRange(new Control[] { lblTable, cboTable, lblLandUseField, cboLandUseField });
             this.Text = Resources.title_Import;
             this.AcceptButton = btnOK;

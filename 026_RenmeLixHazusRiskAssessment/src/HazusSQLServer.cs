@@ -486,9 +486,11 @@ namespace RenmeLix.HazusRiskAssessment
 
             // find all running SQL service instances using network browsing call instead of using registry
             SqlDataSourceEnumerator instance = SqlDataSourceEnumerator.Instance;
-            System.Data.DataTable table = instance.GetDataSources();
+            System.Data.DataTable table = new System.Data.DataTable();
+            // Mono has no enumerator (NotImplementedException): no browser answers, as off the network.
+            try { table = instance.GetDataSources(); }
+            catch (NotImplementedException) { }
 
-            table = instance.GetDataSources();
             // Null server or instance columns become empty strings, so a row with no instance name
             // yields just the server name.
             foreach (DataRow row in table.Rows)
@@ -528,7 +530,10 @@ namespace RenmeLix.HazusRiskAssessment
             {
                 string[] sqlServices = {"MsDtsServer100", "MSSQL$", "MSSQLFDLauncher", "MSSQLSERVER"};
                 string[] splitSvrName = { "$" }; // service instances are named "MSSQL$Instance Name"
-                ServiceController[] svrList = ServiceController.GetServices();
+                ServiceController[] svrList = new ServiceController[0];
+                // Mono has no service list either: no running service is found.
+                try { svrList = ServiceController.GetServices(); }
+                catch (NotImplementedException) { }
                 foreach (ServiceController sv in svrList)
                 {
                     if (sv != null && sv.Status == ServiceControllerStatus.Running)

@@ -314,7 +314,8 @@ namespace RenmeLix.HazusRiskAssessment
         public static bool IsHazusDataWS(string dataDir)
         {
             string boundaryWSPath = Path.Combine(dataDir, BOUNDARY_GDB_NAME);
-            bool isHazus = File.Exists(boundaryWSPath);
+            // A personal geodatabase is one file in ArcGIS and a folder in the ESRI stand-in.
+            bool isHazus = File.Exists(boundaryWSPath) || Directory.Exists(boundaryWSPath);
 
             return isHazus;
         }

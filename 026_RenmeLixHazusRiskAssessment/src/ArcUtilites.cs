@@ -465,7 +465,8 @@ namespace RenmeLix.HazusRiskAssessment
         public static IWorkspaceName GetWorkspaceName(string wsPath)
         {
             IWorkspaceName wsName = null;
-            if (File.Exists(wsPath))//File
+            // A personal geodatabase is one file in ArcGIS and a folder in the ESRI stand-in.
+            if (File.Exists(wsPath) || (GetWorkspaceType(wsPath) == ecv_WorkspaceType.PGDB && Directory.Exists(wsPath)))//File
             {
                 ecv_WorkspaceType wsType = GetWorkspaceType(wsPath);
                 switch (wsType)

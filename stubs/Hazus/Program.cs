@@ -1,5 +1,5 @@
 // Part of the stand-in for Hazus-MH (not part of this project): "HazusServer.exe <data folder> [port]" registers the
-// install (HazusSetup) and serves the folder's databases on 127.0.0.1 until Enter is pressed.
+// install (HazusSetup) and serves the folder's databases on 127.0.0.1 until Enter is pressed, then takes the install out again.
 using System;
 
 namespace Hazus
@@ -11,9 +11,10 @@ namespace Hazus
 			using (HazusSqlServer server = new HazusSqlServer(args[0]))
 			{
 				server.Start(args.Length > 1 ? int.Parse(args[1]) : 0);
-				HazusSetup.Install(args[0], "127.0.0.1," + server.Port, "hazuspuser", "Gohazusplus_02");
+				HazusSetup.Install(args[0], "127.0.0.1," + server.Port, "hazus", "hazus");
 				Console.WriteLine("Hazus SQL Server stand-in on 127.0.0.1," + server.Port);
 				Console.ReadLine();
+				HazusSetup.Uninstall();
 			}
 		}
 	}

@@ -1,6 +1,7 @@
 // Stand-in for the SQL Server instance that Hazus-MH installs (not part of this project). It listens on a TCP port of
 // this machine and speaks as much of the TDS protocol as System.Data.SqlClient uses: pre-login (no encryption),
-// login, SQL batches, RPC sp_executesql with parameters, rowsets, DONE and ERROR tokens. Each database is a SQLite
+// login (any SQL Server login is let in; Windows logins need Kerberos, which this machine hasn't, so the client
+// stops before it reaches here), SQL batches, RPC sp_executesql with parameters, rowsets, DONE and ERROR tokens. Each database is a SQLite
 // file "<name>.sqlite" in the data folder; the query text runs there as sent, with the schema prefix "dbo." dropped
 // and INFORMATION_SCHEMA.VIEWS read from SQLite's own catalogue. "USE x" and "CREATE DATABASE x" are answered here.
 using System;
@@ -72,7 +73,7 @@ namespace Hazus
 							if (asked != "")
 								database = asked;
 							w.LoginAck();
-							db = Open(database, w);
+							db = Open(database);
 							w.EnvChange(1, database, "master");
 							w.EnvChangeBytes(7, Collation);
 							w.EnvChange(4, "4096", "4096");
@@ -88,7 +89,7 @@ namespace Hazus
 								if (File.Exists(DatabaseFile(use.Groups[1].Value)))
 								{
 									if (db != null) db.Dispose();
-									db = Open(use.Groups[1].Value, w);
+									db = Open(use.Groups[1].Value);
 									w.EnvChange(1, use.Groups[1].Value, database);
 									database = use.Groups[1].Value;
 									w.Done(0, 0, 0, 0xFD);
@@ -98,7 +99,7 @@ namespace Hazus
 							}
 							else if (create.Success)
 							{
-								Open(create.Groups[1].Value, w).Dispose();
+								Open(create.Groups[1].Value).Dispose();
 								w.Done(0, 0, 0, 0xFD);
 							}
 							else
@@ -120,7 +121,7 @@ namespace Hazus
 			}
 		}
 
-		private SqliteConnection Open(string database, TdsWriter w)
+		private SqliteConnection Open(string database)
 		{
 			SqliteConnection db = new SqliteConnection("Data Source=" + DatabaseFile(database));
 			db.Open();

@@ -676,6 +676,9 @@ Public Class LandUseDesigner
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         Try
             HasInitialized = True
+            ' The grid sits on a tab not yet shown; Mono's DataGrid refuses a current cell (set
+            ' when its bound list changes) until the grid has a window.
+            Dim hGrid As IntPtr = dgSummaryIndicators.Handle
 
             _dataManager = New LUDDataManager(FormsManager, DecisionTool)
             DataManager.LoadLandUseSettings()

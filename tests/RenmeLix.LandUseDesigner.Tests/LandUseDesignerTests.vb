@@ -17,6 +17,8 @@ Public Class LandUseDesignerTests
     Private Shared Function StartHost() As HostSession
         RuntimeHelpers.RunClassConstructor(GetType(HostSession).TypeHandle)
         File.Copy(GetType(LUDDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.LandUseDesigner.dll"), True)
+        File.Copy(GetType(RenmeLix.Sketch.SketchDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Sketch.dll"), True)
+        ArcMap.PartRegistration.Register(GetType(RenmeLix.Sketch.SketchDecisionTool).Assembly)
         Return New HostSession()
     End Function
 

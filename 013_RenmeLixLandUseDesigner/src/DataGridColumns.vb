@@ -77,12 +77,14 @@ Public Class DataGridLUTableValueColumn
     Private ReadOnly _owner As Form
     Private ReadOnly _toolTip As ToolTip
     Private ReadOnly _column As Integer
+    Private _editRow As Integer = -1
 
     Public Sub New(ByVal formsManager As ICVFormsManager, ByVal owner As Form, ByVal toolTip As ToolTip, ByVal column As Integer)
         MyBase.New(formsManager)
         _owner = owner
         _toolTip = toolTip
         _column = column
+        Me.ReadOnly = False
     End Sub
 
     Public Function GetItem(ByVal row As Integer) As ICVLUDModelItem
@@ -95,6 +97,28 @@ Public Class DataGridLUTableValueColumn
         Dim item As ICVLUDModelItem = TryCast(value, ICVLUDModelItem)
         If item Is Nothing OrElse Not item.IncludeInModel Then Return ""
         Return item.Value
+    End Function
+
+    ''' <summary>A value of the model is typed in place; an item not part of the model is not edited.</summary>
+    Protected Overloads Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As Rectangle, ByVal [readOnly] As Boolean, ByVal displayText As String, ByVal cellIsVisible As Boolean)
+        Dim item As ICVLUDModelItem = TryCast(GetColumnValueAtRow(source, rowNum), ICVLUDModelItem)
+        If item Is Nothing OrElse Not item.IncludeInModel Then Return
+        _editRow = rowNum
+        MyBase.Edit(source, rowNum, bounds, [readOnly], item.Value, cellIsVisible)
+    End Sub
+
+    ''' <summary>
+    ''' The typed text becomes the item's value; the cell is set again with the item so the
+    ''' table reports the change (ColumnChanged).
+    ''' </summary>
+    Protected Overrides Function Commit(ByVal dataSource As CurrencyManager, ByVal rowNum As Integer) As Boolean
+        Dim item As ICVLUDModelItem = TryCast(GetColumnValueAtRow(dataSource, rowNum), ICVLUDModelItem)
+        If item IsNot Nothing AndAlso rowNum = _editRow AndAlso item.Value <> Me.TextBox.Text Then
+            item.Value = Me.TextBox.Text
+            SetColumnValueAtRow(dataSource, rowNum, item)
+        End If
+        _editRow = -1
+        Return True
     End Function
 End Class
 

@@ -14,7 +14,7 @@ Imports RenmeLix.Utility
 ''' </summary>
 Public Class LandUseDesignerTests
 
-    Private Shared Function StartHost() As HostSession
+    Friend Shared Function StartHost() As HostSession
         RuntimeHelpers.RunClassConstructor(GetType(HostSession).TypeHandle)
         File.Copy(GetType(LUDDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.LandUseDesigner.dll"), True)
         File.Copy(GetType(RenmeLix.Sketch.SketchDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Sketch.dll"), True)
@@ -22,12 +22,12 @@ Public Class LandUseDesignerTests
         Return New HostSession()
     End Function
 
-    Private Shared Function Tool(ByVal analysis As ICVAnalysis) As LUDDecisionTool
+    Friend Shared Function Tool(ByVal analysis As ICVAnalysis) As LUDDecisionTool
         Return CType(analysis.Tools(LUDDecisionTool.ToolName), LUDDecisionTool)
     End Function
 
     ''' <summary>A model made from a template, as the designer's import does, on the parcels.</summary>
-    Private Shared Function AddModel(ByVal host As HostSession, ByVal dm As LUDDataManager, ByVal layer As ICVLayer, ByVal sTemplate As String) As LUDModelProperties
+    Friend Shared Function AddModel(ByVal host As HostSession, ByVal dm As LUDDataManager, ByVal layer As ICVLayer, ByVal sTemplate As String) As LUDModelProperties
         Dim template As LUDModelProperties = dm.LandUseTemplates.Cast(Of LUDModelProperties).First(Function(m) m.Name = sTemplate)
         Dim model As LUDModelProperties = template.ExportToNewModel(template.Name, layer)
         model.ModelSource = template
@@ -38,7 +38,7 @@ Public Class LandUseDesignerTests
     End Function
 
     ''' <summary>The value of a field on each parcel in the scenario, by its label.</summary>
-    Private Shared Function Values(ByVal analysis As ICVAnalysis, ByVal sScenario As String, ByVal sField As String) As Dictionary(Of String, Object)
+    Friend Shared Function Values(ByVal analysis As ICVAnalysis, ByVal sScenario As String, ByVal sField As String) As Dictionary(Of String, Object)
         Dim fc As IFeatureClass = CType(analysis.Layers("parcels").GetArcLayer(sScenario), IFeatureLayer).FeatureClass
         Dim result As New Dictionary(Of String, Object)
         Dim cursor As IFeatureCursor = fc.Search(New QueryFilterClass With {.WhereClause = AnalysisWorkspace.GetScenarioDefinition(sScenario)}, False)

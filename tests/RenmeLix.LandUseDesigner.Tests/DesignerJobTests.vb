@@ -1,0 +1,236 @@
+Imports System.Drawing
+Imports System.Linq
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
+Imports RenmeLix.Analysis
+Imports RenmeLix.LandUseDesigner
+Imports RenmeLix.MxExtension.Tests
+
+''' <summary>
+''' The designer's jobs driven by its buttons, as a user does them, on the parcels and a second
+''' dynamic polygon layer (lots); the dialogs the buttons open are answered by the user's choice.
+''' </summary>
+Public Class DesignerJobTests
+
+    ''' <summary>The parcels (Town) and the lots, a second dynamic polygon layer, the maps in meters.</summary>
+    Private Shared Function OpenTwoLayers(ByVal host As HostSession) As ICVAnalysis
+        Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+        Dim sMore As String = Path.Combine(host.Folder, "more")
+        Directory.CreateDirectory(sMore)
+        MapInput.AddLayers(sMore, New MapClass)
+        Dim ws As IFeatureWorkspace = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(sMore, 0), IFeatureWorkspace)
+        Assert.True(analysis.MakeLayerDynamic(analysis.Layers.AddLayer("lots", CType(ws.OpenFeatureClass("parcels"), IDataset)), True))
+        For Each scenario As ICVScenario In analysis.Scenarios
+            CType(scenario.Map, IMap).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters
+        Next
+        Return analysis
+    End Function
+
+    ''' <summary>
+    ''' The designer opened by its command; the steps run on it one after the other (each as the
+    ''' user's click), then it is closed. Message boxes are answered Yes (or OK), a file dialog with
+    ''' the file, the layer and model choosers with their first entry, the model wizard by wizard.
+    ''' </summary>
+    Private Shared Function Designer(ByVal host As HostSession, ByVal sFile As String, ByVal wizard As Action(Of LUDModelWizard), ByVal ParamArray steps() As Action(Of LandUseDesigner)) As ModalAnswers
+        Return ModalAnswers.Run(AddressOf host.Command(Of LandUseDesignerCmd)().OnClick,
+            Function(f As Form)
+                Dim click As Func(Of String, Boolean) =
+                    Function(sName)
+                        f.BeginInvoke(New MethodInvoker(AddressOf CType(f.Controls.Find(sName, True)(0), Button).PerformClick))
+                        Return True
+                    End Function
+                If TypeOf f Is LandUseDesigner Then
+                    Dim d As LandUseDesigner = CType(f, LandUseDesigner)
+                    d.BeginInvoke(New MethodInvoker(
+                        Sub()
+                            For Each s As Action(Of LandUseDesigner) In steps
+                                s(d)
+                            Next
+                            If d.Visible Then d.Close()
+                        End Sub))
+                    Return True
+                ElseIf TypeOf f Is LUDModelWizard Then
+                    f.BeginInvoke(New MethodInvoker(Sub() wizard(CType(f, LUDModelWizard))))
+                    Return True
+                ElseIf TypeOf f Is RenmeLix.BasicUI.MessageBox AndAlso Not f.Text.Contains("Error") Then
+                    Return click("btn1")
+                ElseIf TypeOf f Is SelectLayersDialog Then
+                    CType(f.Controls.Find("lstLayers", True)(0), ListView).Items(0).Selected = True
+                    Return click("btnOK")
+                ElseIf TypeOf f Is SelectModelsDialog Then
+                    CType(f.Controls.Find("lstvwModels", True)(0), ListView).Items(0).Checked = True
+                    Return click("btnOK")
+                ElseIf f.Text = "Save As" OrElse f.Text = "Open" Then
+                    f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = sFile
+                    Dim b As Button = f.Controls.OfType(Of Button).First(Function(x) x.Text = f.Text.Replace(" As", ""))
+                    f.BeginInvoke(New MethodInvoker(AddressOf b.PerformClick))
+                    Return True
+                End If
+                Return False
+            End Function)
+    End Function
+
+    Private Shared Function Listed(ByVal d As LandUseDesigner) As List(Of String)
+        Return d.lstvwLUModels.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()
+    End Function
+
+    Private Shared Sub SelectModel(ByVal d As LandUseDesigner, ByVal sName As String)
+        For Each item As ListViewItem In d.lstvwLUModels.Items
+            item.Selected = (item.Text = sName)
+        Next
+    End Sub
+
+    Private Shared Sub ShowLayer(ByVal d As LandUseDesigner, ByVal sLayer As String)
+        For Each item As Object In d.tscboLandUseLayer.Items
+            If item.ToString() = sLayer Then d.tscboLandUseLayer.SelectedItem = item
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub New_model_by_the_wizard_then_edited_duplicated_copied_reverted_and_deleted()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = OpenTwoLayers(host)
+            Dim pages As New List(Of String)
+            Dim lists As New List(Of List(Of String))
+            Dim wizardFar As String = Nothing
+            ' New: from the "LU Office" template, named, its floor area ratio typed on the third tab.
+            ' Properties: the same wizard on the model, its ratio changed again.
+            Dim wizard As Action(Of LUDModelWizard) =
+                Sub(w)
+                    If w.wzdLUDModelProperties.SelectedPage Is w.wpgNewLUDModel Then
+                        w.rdoCreateLUModelFrom.Checked = True
+                        w.rdoFromTemplate.Checked = True
+                        w.cboTemplate.SelectedIndex = w.cboTemplate.FindStringExact("LU Office")
+                        w.wzdLUDModelProperties.PerformNextButtonClick()
+                        w.txtbxLUModelName.Text = "Corner Shops"
+                    End If
+                    pages.Add(w.tabctrlSettings.SelectedTab.Name)
+                    w.btnNext.PerformClick()
+                    w.btnNext.PerformClick()
+                    pages.Add(w.tabctrlSettings.SelectedTab.Name)
+                    If wizardFar Is Nothing Then wizardFar = w.cboFAR.Text
+                    w.cboFAR.Text = If(pages.Count > 2, "0.9", "0.75")
+                    w.wzdLUDModelProperties.PerformFinishButtonClick()
+                End Sub
+            Dim parcels As LUDModelProperties = Nothing
+            Dim answers As ModalAnswers = Designer(host, "", wizard,
+                Sub(d) ShowLayer(d, "parcels"),
+                Sub(d) d.tsbtnNew.PerformClick(),
+                Sub(d)
+                    SelectModel(d, "Corner Shops")
+                    d.tsbtnProperties.PerformClick()
+                    SelectModel(d, "Corner Shops")
+                    d.tsbtnDuplicate.PerformClick()
+                    lists.Add(Listed(d))
+                End Sub,
+                Sub(d)
+                    SelectModel(d, "Corner Shops2")
+                    d.tsbtnCopy.PerformClick()
+                    SelectModel(d, "Corner Shops")
+                    d.tsbtnRevert.PerformClick()
+                    SelectModel(d, "Corner Shops2")
+                    d.tsbtnDelete.PerformClick()
+                    lists.Add(Listed(d))
+                    ShowLayer(d, "lots")
+                    lists.Add(Listed(d))
+                    ShowLayer(d, "parcels")
+                    d.btnSave.PerformClick()
+                End Sub)
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.False(answers.Has("MessageBox", "Could not complete"), seen)
+
+            ' The wizard went from the properties tab to the building tab by its Next button.
+            Assert.Equal(New String() {"tpgBaseProps", "tpgUsage", "tpgBaseProps", "tpgUsage"}, pages.ToArray())
+            Assert.Contains("Corner Shops", lists(0))
+            Assert.Contains("Corner Shops2", lists(0))
+            ' Copied to the lots, deleted from the parcels.
+            Assert.True(answers.Has("SelectLayersDialog") AndAlso answers.Has("MessageBox", "copied to the layer lots"), seen)
+            Assert.DoesNotContain("Corner Shops2", lists(1))
+            Assert.Contains("Corner Shops2", lists(2))
+
+            ' Saved: the edited ratio was put back to the template's by Revert.
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            dm.LoadLandUseSettings()
+            Dim model As LUDModelProperties = dm.LandUseLayerList.GetLandUseLayer(analysis.Layers("parcels")).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "Corner Shops")
+            Assert.Equal(wizardFar, model.FAR)
+            Assert.Equal("LU Office", model.ModelSource.Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Models_exported_to_a_file_and_imported_from_it_from_a_layer_and_from_the_templates()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            OpenTwoLayers(host)
+            Dim sFile As String = Path.Combine(host.Folder, "models.xml")
+            Dim lists As New List(Of List(Of String))
+            Dim answers As ModalAnswers = Designer(host, sFile, Nothing,
+                Sub(d)
+                    ShowLayer(d, "parcels")
+                    d.chkbxPredefined.Checked = False
+                    ' One template imported, renamed to show it is the parcels' own, exported.
+                    d.mnuImportPredefined.PerformClick()
+                    lists.Add(Listed(d))
+                    SelectModel(d, lists(0)(0))
+                    d.tsbtnExport.PerformClick()
+                End Sub,
+                Sub(d)
+                    ShowLayer(d, "lots")
+                    d.chkbxPredefined.Checked = False
+                    d.mnuImportFile.PerformClick()
+                    lists.Add(Listed(d))
+                    d.mnuImportLayer.PerformClick()
+                    lists.Add(Listed(d))
+                End Sub)
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.False(answers.Has("MessageBox", "Could not complete"), seen)
+
+            ' The first template (LU Commercial) on the parcels, in the file, then twice on the lots.
+            Assert.Equal(New String() {"LU Commercial"}, lists(0).ToArray())
+            Assert.Contains("<Name>LU Commercial</Name>", File.ReadAllText(sFile))
+            Assert.True(answers.Has("MessageBox", "written to the file"), seen)
+            Assert.Equal(1, lists(1).Count)
+            Assert.Equal(2, lists(2).Count)
+            Assert.True(answers.Has("SelectModelsDialog", "Import Models from a Layer"), seen)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Summary_grid_choice_and_Run_give_the_layer_its_land_use_attributes_and_totals()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = OpenTwoLayers(host)
+            Dim rows As New List(Of String)
+            Dim before As Boolean, after As Boolean
+            Dim answers As ModalAnswers = Designer(host, "", Nothing,
+                Sub(d)
+                    ShowLayer(d, "parcels")
+                    d.tabctrlLUD.SelectedTab = d.tabSummary
+                    Dim grid As DataGrid = CType(d.Controls.Find("dgSummaryIndicators", True)(0), DataGrid)
+                    Dim items As IList = CType(grid.DataSource, IList)
+                    rows.AddRange(items.Cast(Of LandUseAttributeItem).Select(Function(i) i.AttributeName))
+                    ' The user clicks the "sum for the entire layer" box of the dwelling units row.
+                    Dim row As Integer = rows.IndexOf("LU Dwelling Units")
+                    before = CType(items(row), LandUseAttributeItem).Summary_LayerSum
+                    Dim cell As Rectangle = grid.GetCellBounds(row, 1)
+                    Cursor.Position = grid.PointToScreen(New Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2))
+                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
+                    after = CType(items(row), LandUseAttributeItem).Summary_LayerSum
+                    d.btnApplyChanges.PerformClick()
+                End Sub)
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.False(answers.Has("MessageBox"), seen)
+
+            ' Only numeric attributes are offered; the click turned the layer total off.
+            Assert.Contains("LU Employees", rows)
+            Assert.DoesNotContain("LABEL", rows)
+            Assert.DoesNotContain("LU Land Use Name", rows)
+            Assert.True(before AndAlso Not after)
+
+            ' Run: the land-use attributes on the parcels, the totals chosen as indicators.
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            Assert.True(parcels.Attributes.Contains("LU Land Use Name") AndAlso parcels.Attributes.Contains("LU Dwelling Units"))
+            Assert.True(analysis.Indicators.Contains("LU Employees Total"), seen)
+            Assert.False(analysis.Indicators.Contains("LU Dwelling Units Total"))
+        End Using
+    End Sub
+End Class

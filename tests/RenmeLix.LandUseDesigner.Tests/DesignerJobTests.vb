@@ -233,4 +233,53 @@ Public Class DesignerJobTests
             Assert.False(analysis.Indicators.Contains("LU Dwelling Units Total"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Models_table_edits_a_value_in_its_grid_and_runs_the_engine()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = OpenTwoLayers(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            ' A template model put on the parcels and saved in the designer, as the table needs.
+            Designer(host, "", Nothing,
+                Sub(d)
+                    ShowLayer(d, "lots")
+                    d.chkbxPredefined.Checked = False
+                    ShowLayer(d, "parcels")
+                    d.chkbxPredefined.Checked = False
+                    d.mnuImportPredefined.PerformClick()
+                    d.lstvwLUModels.Items(0).Checked = True
+                    d.btnSaveExit.PerformClick()
+                End Sub)
+
+            ' The user types 7 into the model's cell of the first row and presses Apply (Run).
+            Dim sItem As String = Nothing
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+                Function(f As Form)
+                    If Not TypeOf f Is LUDModelTable Then Return False
+                    f.BeginInvoke(New MethodInvoker(
+                        Sub()
+                            Dim grid As DataGrid = CType(f.Controls.Find("dgLUModels", True)(0), DataGrid)
+                            Dim column As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(1), DataGridTextBoxColumn)
+                            sItem = Convert.ToString(grid(0, 0))
+                            grid.BeginEdit(column, 0)
+                            column.TextBox.Text = "7"
+                            grid.EndEdit(column, 0, False)
+                            CType(f.Controls.Find("btnApplyChanges", True)(0), Button).PerformClick()
+                        End Sub))
+                    Return True
+                End Function)
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.False(answers.Has("MessageBox", "model table"), seen)
+            ' The layer's text fields come back to the summary list when it is loaded, so the
+            ' engine run from the table (not the designer's summary tab) tries to total them.
+            Assert.True(answers.Seen.Where(Function(x) x.Contains("is not numeric")).All(Function(x) x.Contains("LABEL") OrElse x.Contains("SCENARIO")), seen)
+
+            ' The value is the model's, saved with the analysis; the engine gave the parcels their attributes.
+            Dim saved As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            saved.LoadLandUseSettings()
+            Dim model As LUDModelProperties = saved.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single()
+            Assert.Equal("7", model.GetModelItem(sItem).Value)
+            Assert.True(parcels.Attributes.Contains("LU Land Use Name"), seen)
+        End Using
+    End Sub
 End Class

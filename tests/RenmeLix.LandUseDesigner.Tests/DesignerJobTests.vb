@@ -282,4 +282,45 @@ Public Class DesignerJobTests
             Assert.True(parcels.Attributes.Contains("LU Land Use Name"), seen)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Tool_configuration_saves_the_land_use_unit_defaults_the_designer_starts_with()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            OpenTwoLayers(host)
+            ' The tool configuration: on the land-use tab the new value of the dwelling-unit area
+            ' units is picked from its list, then OK.
+            Dim tabs As New List(Of String)
+            Dim picked As String = Nothing
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of RenmeLix.MxExtension.CVConfigurationCmd)().OnClick,
+                Function(f As Form)
+                    If f.GetType().Name <> "ConfigSettings" Then Return False
+                    Dim tabControl As TabControl = CType(f.Controls.Find("tabConfiguredForms", True)(0), TabControl)
+                    tabs.AddRange(tabControl.TabPages.Cast(Of TabPage).Select(Function(t) t.Text))
+                    Dim page As TabPage = tabControl.TabPages.Cast(Of TabPage).FirstOrDefault(Function(t) t.Text = New LUModelConfigurationSettings().HostName)
+                    If page Is Nothing Then Return False
+                    tabControl.SelectedTab = page
+                    Dim grid As DataGridView = page.Controls.OfType(Of DataGridView).Single()
+                    Dim row As DataGridViewRow = grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Tag) = LUModelConfigurationSettings.DUPerAreaUnitsKey)
+                    Dim cell As DataGridViewComboBoxCell = row.Cells.OfType(Of DataGridViewComboBoxCell).Last()
+                    picked = cell.Items.Cast(Of String).First(Function(x) x.StartsWith("hect"))
+                    cell.Value = picked
+                    f.BeginInvoke(New MethodInvoker(AddressOf CType(f.Controls.Find("btnOK", True)(0), Button).PerformClick))
+                    Return True
+                End Function)
+            Assert.True(answers.Has("ConfigSettings"), String.Join(Environment.NewLine, answers.Seen))
+            Assert.Contains(New LUModelConfigurationSettings().HostName, tabs)
+            Dim config As LUModelConfigurationSettings = CType(host.Extension.ConfigurationSettingsCollection.GetItem(GetType(LUModelConfigurationSettings)), LUModelConfigurationSettings)
+            Assert.Equal(picked, config.DUPerAreaUnits)
+
+            ' A new model in the designer counts its dwelling units per hectare.
+            Dim units As String = Nothing
+            Designer(host, "", Sub(w)
+                                   w.wzdLUDModelProperties.PerformNextButtonClick()
+                                   units = w.cboDUPerArea_Units.Text
+                                   w.wzdLUDModelProperties.PerformCancelButtonClick()
+                               End Sub,
+                Sub(d) d.tsbtnNew.PerformClick())
+            Assert.Equal(CVUnits.Instance(picked).Name, units)
+        End Using
+    End Sub
 End Class

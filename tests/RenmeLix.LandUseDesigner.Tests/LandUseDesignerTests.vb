@@ -19,6 +19,7 @@ Public Class LandUseDesignerTests
         File.Copy(GetType(LUDDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.LandUseDesigner.dll"), True)
         File.Copy(GetType(RenmeLix.Sketch.SketchDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Sketch.dll"), True)
         ArcMap.PartRegistration.Register(GetType(RenmeLix.Sketch.SketchDecisionTool).Assembly)
+        ArcMap.PartRegistration.Register(GetType(LUDDecisionTool).Assembly)
         Return New HostSession()
     End Function
 

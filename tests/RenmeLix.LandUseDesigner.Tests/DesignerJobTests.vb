@@ -7,6 +7,9 @@ Imports RenmeLix.Analysis
 Imports RenmeLix.LandUseDesigner
 Imports RenmeLix.MxExtension.Tests
 
+' Each test starts its own ArcMap host; two at once would share the WinForms thread and registry.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The designer's jobs driven by its buttons, as a user does them, on the parcels and a second
 ''' dynamic polygon layer (lots); the dialogs the buttons open are answered by the user's choice.

@@ -307,6 +307,8 @@ Public Class ConfigSettings
                 ' Validation, save and restore all look up the property by this key.
                 row.Tag = idValue
                 row.CreateCells(dgv)
+                ' A cell is swapped by RemoveAt and Insert: mono's Cells(i) setter inserts, and the row's
+                ' extra cell then makes Rows.Add fail.
                 row.Cells(_indxProperty).Value = propertyLabel
 
                 '-- Column 2 is Property Current Value
@@ -320,7 +322,7 @@ Public Class ConfigSettings
                     cbxCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     '-- leave cb blank
 
-                    row.Cells(_indxCurrentVal) = cbxCell
+                    row.Cells.RemoveAt(_indxCurrentVal) : row.Cells.Insert(_indxCurrentVal, cbxCell)
 
                 ElseIf TypeOf (propertyValue) Is Image Then
                     Dim imgCell As New DataGridViewImageCell
@@ -341,7 +343,7 @@ Public Class ConfigSettings
 
                     imgCell.Value = bmp
 
-                    row.Cells(_indxCurrentVal) = imgCell
+                    row.Cells.RemoveAt(_indxCurrentVal) : row.Cells.Insert(_indxCurrentVal, imgCell)
                     ' Treated as empty text so the image does not affect the column width
                     ' measurement.
                     propertyValue = ""
@@ -405,7 +407,7 @@ Public Class ConfigSettings
                     cbxCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     '-- leave cb blank
 
-                    row.Cells(_indxNewVal) = cbxCell
+                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, cbxCell)
 
                 ElseIf updateableCellType.IsSubclassOf(GetType(Control)) AndAlso Not ptrValidVals Is Nothing AndAlso ptrValidVals.Length <> 0 Then
                     Dim imgCell As New DataGridViewImageCell()
@@ -419,7 +421,7 @@ Public Class ConfigSettings
                     ' find the control through it.
                     imgCell.Tag = tempCntrl
 
-                    row.Cells(_indxNewVal) = imgCell
+                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, imgCell)
                     tempCntrl.Visible = True
                     dgv.Controls.Add(tempCntrl)
 
@@ -454,7 +456,7 @@ Public Class ConfigSettings
 
                     cmbCell.Value = ""
                     cmbCell.ValueType = updateableCellType
-                    row.Cells(_indxNewVal) = cmbCell
+                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, cmbCell)
 
                     For Each s As Object In colVals
                         colWidth = MeasureStringWidth(row.Cells(_indxNewVal), dgv, s.ToString)
@@ -469,7 +471,7 @@ Public Class ConfigSettings
 
                     txtCell.Value = ""
                     txtCell.ValueType = updateableCellType
-                    row.Cells(_indxNewVal) = txtCell
+                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, txtCell)
 
                 End If
 

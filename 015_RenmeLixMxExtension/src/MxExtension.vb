@@ -42,7 +42,7 @@ Public Class MxExtension
     Private _AlertsMgr As AlertsMapManager
     Private _ViewBrowser As SavedViewsCursor
     Private _License As ICVLicenseProvider
-    Private _Config As CVConfigSettingsCollection
+    Private _Config As ICVConfigCollection
     Private WithEvents _ActiveAnalysis As ICVAnalysis
     Private _CatchSave As Boolean
     Private _bOpening As Boolean
@@ -58,7 +58,9 @@ Public Class MxExtension
     Public Sub Startup(ByRef initializationData As Object) Implements IExtension.Startup
         _App = CType(initializationData, IApplication)
         _License = New RenmeLix.License.CVLicense()
-        _Config = New CVConfigSettingsCollection(Me)
+        ' The configuration defaults saved by the last session (the user's application data), else each class's own.
+        _Config = CVConfigurationManager.DeserializeConfigXML(Me, CVInfo.ApplicationDataFolder)
+        If _Config Is Nothing Then _Config = CVConfigurationManager.CreateInitialConfigSettingsCollection(Me)
         _FormsMgr = New CVFormsManager(Me)
         _EditorEvents = New CVEditorExtEvents(Me)
         _EditorEvents.Start()
@@ -70,6 +72,7 @@ Public Class MxExtension
     Public Sub Shutdown() Implements IExtension.Shutdown
         UnwireAppDocumentEvents()
         CloseActiveAnalysis()
+        If _Config IsNot Nothing AndAlso _Config.ItemModified Then CVConfigurationManager.SerializeToXml(_Config, CVInfo.ApplicationDataFolder)
         If _ViewBrowser IsNot Nothing Then _ViewBrowser.Dispose()
         If _EditorEvents IsNot Nothing Then _EditorEvents.Dispose()
         _ViewBrowser = Nothing

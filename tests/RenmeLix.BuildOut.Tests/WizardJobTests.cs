@@ -464,20 +464,29 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
-		public void The_configuration_category_offers_the_build_out_defaults()
+		public void The_tool_configuration_offers_the_build_out_defaults_and_keeps_a_changed_one()
 		{
-			using (BuildOutPlan plan = new BuildOutPlan())
+			try
 			{
-				// setup registers the tool's classes (regasm): its settings join the configuration category
-				ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
-				CVConfigurationSettings config = CVConfigurationManager.GetAllRegisteredConfigurations().OfType<BOConfigurationSettings>().Single();
-				Assert.Equal("Build-Out Wizard", config.HostName);
-				Dictionary<string, string> defaults = config.PropertyKeys.ToDictionary(k => config.GetPropertyLabel(k), k => config.GetDefaultValue(k));
-				Assert.True(defaults["Minimum lot size units"] == "acres" && defaults["Floor area output units"] == "sq feet" && defaults["Residential density units"] == "DU per acre",
-					string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
-				// a unit default is the menu's own spelling of it
-				Assert.Contains(defaults["Building footprint units"], (string[])config.GetValidValues(BOConfigurationSettings.BldFtprntUnitsKey));
-				Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
+				using (BuildOutPlan plan = new BuildOutPlan())
+				{
+					// setup registers the tool's classes (regasm): its settings join the configuration category
+					ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
+					Dictionary<string, string> defaults = ToolConfiguration.Open(plan.Host, new[] { "Build-Out Wizard", "Road setback distance", "15" })["Build-Out Wizard"];
+					Assert.True(defaults["Minimum lot size units"] == "acres" && defaults["Floor area output units"] == "sq feet" && defaults["Residential density units"] == "DU per acre",
+						string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
+					// a unit default is the menu's own spelling of it
+					BOConfigurationSettings config = new BOConfigurationSettings();
+					Assert.Contains(defaults["Building footprint units"], (string[])config.GetValidValues(BOConfigurationSettings.BldFtprntUnitsKey));
+					Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
+				}
+				// saved when ArcMap closed, read by the next one
+				using (HostSession host = new HostSession())
+					Assert.Equal("15", ToolConfiguration.Open(host)["Build-Out Wizard"]["Road setback distance"]);
+			}
+			finally
+			{
+				ToolConfiguration.Forget();
 			}
 		}
 

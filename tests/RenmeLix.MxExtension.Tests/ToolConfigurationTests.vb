@@ -1,8 +1,39 @@
 Imports System.Linq
 Imports System.Windows.Forms
 Imports RenmeLix.MxExtension
+Imports RenmeLix.Utility
 
-''' <summary>Default Settings… (the tool configuration): a tab for each class of the configuration category.</summary>
+''' <summary>
+''' Default Settings… (the tool configuration) clicked as a user with the product licence clicks it: each tab's rows
+''' as property label and current value. A change (tab, property label, new value) is put in the row's New Value
+''' cell and the dialog closed with OK; the extension saves it in the user's application data when ArcMap closes.
+''' </summary>
+Friend NotInheritable Class ToolConfiguration
+    Public Shared Function Open(ByVal host As HostSession, Optional ByVal change As String() = Nothing) As Dictionary(Of String, Dictionary(Of String, String))
+        Dim tabs As New Dictionary(Of String, Dictionary(Of String, String))
+        Dim cmd As CVConfigurationCmd = host.Command(Of CVConfigurationCmd)()
+        Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick,
+            Function(f As Form)
+                If Not TypeOf f Is ConfigSettings Then Return False
+                For Each page As TabPage In CType(f.Controls.Find("tabConfiguredForms", True).Single(), TabControl).TabPages
+                    Dim rows As List(Of DataGridViewRow) = page.Controls.OfType(Of DataGridView).Single().Rows.Cast(Of DataGridViewRow).ToList()
+                    tabs(page.Text) = rows.ToDictionary(Function(r) CStr(r.Cells(0).Value), Function(r) Convert.ToString(r.Cells(1).Value))
+                    If change IsNot Nothing AndAlso page.Text = change(0) Then rows.Single(Function(r) CStr(r.Cells(0).Value) = change(1)).Cells(2).Value = change(2)
+                Next
+                If change Is Nothing Then Return False
+                CType(f.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+                Return True
+            End Function)
+        Assert.True(answers.Seen.Count = 1 AndAlso answers.Seen(0).StartsWith("ConfigSettings: "), String.Join(Environment.NewLine, answers.Seen))
+        Return tabs
+    End Function
+
+    ''' <summary>The saved defaults removed, so that later hosts start from each class's own.</summary>
+    Public Shared Sub Forget()
+        File.Delete(Path.Combine(CVInfo.ApplicationDataFolder, CVResourceLoader.LoadString("str_configxmlfilename")))
+    End Sub
+End Class
+
 Public Class ToolConfigurationTests
 
     <Fact>
@@ -10,14 +41,9 @@ Public Class ToolConfigurationTests
         Using host As New HostSession()
             ' setup registers the program's classes (regasm), 004's settings among them
             ArcMap.PartRegistration.Register(GetType(RenmeLix.Analysis.EnvironmentConfigSettings).Assembly)
-            Dim cmd As CVConfigurationCmd = host.Command(Of CVConfigurationCmd)()
-            Dim tabs As New List(Of String)
-            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick,
-                Function(f As Form)
-                    If TypeOf f Is ConfigSettings Then tabs.AddRange(CType(f.Controls.Find("tabConfiguredForms", True).Single(), TabControl).TabPages.Cast(Of TabPage).Select(Function(p) p.Text & ":" & p.Controls.OfType(Of DataGridView).Single().Rows.Count))
-                    Return False
-                End Function)
-            Assert.True(tabs.SequenceEqual({"New Chart Properties:10", "S360 Environment Settings:6"}), String.Join(Environment.NewLine, answers.Seen.Concat(tabs)))
+            Dim tabs As Dictionary(Of String, Dictionary(Of String, String)) = ToolConfiguration.Open(host)
+            Assert.Equal({"New Chart Properties", "S360 Environment Settings"}, tabs.Keys.ToArray())
+            Assert.Equal("200", tabs("S360 Environment Settings")("Analysis Events - Maximum number of events to store for immediate retrieval"))
         End Using
     End Sub
 End Class

@@ -466,28 +466,21 @@ namespace RenmeLix.BuildOut.Tests
 		[Fact]
 		public void The_tool_configuration_offers_the_build_out_defaults_and_keeps_a_changed_one()
 		{
-			try
+			Dictionary<string, string> defaults;
+			using (BuildOutPlan plan = new BuildOutPlan())
 			{
-				using (BuildOutPlan plan = new BuildOutPlan())
-				{
-					// setup registers the tool's classes (regasm): its settings join the configuration category
-					ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
-					Dictionary<string, string> defaults = ToolConfiguration.Open(plan.Host, new[] { "Build-Out Wizard", "Road setback distance", "15" })["Build-Out Wizard"];
-					Assert.True(defaults["Minimum lot size units"] == "acres" && defaults["Floor area output units"] == "sq feet" && defaults["Residential density units"] == "DU per acre",
-						string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
-					// a unit default is the menu's own spelling of it
-					BOConfigurationSettings config = new BOConfigurationSettings();
-					Assert.Contains(defaults["Building footprint units"], (string[])config.GetValidValues(BOConfigurationSettings.BldFtprntUnitsKey));
-					Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
-				}
-				// saved when ArcMap closed, read by the next one
-				using (HostSession host = new HostSession())
-					Assert.Equal("15", ToolConfiguration.Open(host)["Build-Out Wizard"]["Road setback distance"]);
+				// setup registers the tool's classes (regasm): its settings join the configuration category
+				ArcMap.PartRegistration.Register(typeof(BOConfigurationSettings).Assembly);
+				defaults = ToolConfiguration.Open(plan.Host, new[] { "Build-Out Wizard", "Road setback distance", "15" })["Build-Out Wizard"];
 			}
-			finally
-			{
-				ToolConfiguration.Forget();
-			}
+			// saved when ArcMap closed, read by the next one
+			Assert.Equal("15", ToolConfiguration.InNextSession()["Build-Out Wizard"]["Road setback distance"]);
+			Assert.True(defaults["Minimum lot size units"] == "acres" && defaults["Floor area output units"] == "sq feet" && defaults["Residential density units"] == "DU per acre",
+				string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
+			// a unit default is the menu's own spelling of it
+			BOConfigurationSettings config = new BOConfigurationSettings();
+			Assert.Contains(defaults["Building footprint units"], (string[])config.GetValidValues(BOConfigurationSettings.BldFtprntUnitsKey));
+			Assert.Contains(defaults["Minimum separation units"], (string[])config.GetValidValues(BOConfigurationSettings.MinSepUnitsKey));
 		}
 
 	}

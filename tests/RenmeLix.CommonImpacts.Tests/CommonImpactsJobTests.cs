@@ -295,6 +295,7 @@ namespace RenmeLix.CommonImpacts.Tests
 		public void Modify_Defaults_changes_an_assumptions_default_for_the_run()
 		{
 			ICVAnalysis analysis;
+			Dictionary<string, string> defaults;
 			using (HostSession host = Start(out analysis))
 			{
 				List<string> seen = new List<string>();
@@ -337,7 +338,12 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(new[] { "2.61" }, seen);
 				// 3 people in each of the 10 dwelling units.
 				Assert.Equal(30, Value(analysis, "Population"), 6);
+				// Default Settings… (setup registered the tool's classes): the wizard's defaults; a changed one is kept
+				ArcMap.PartRegistration.Register(typeof(CommonImpactsConfigurationManager).Assembly);
+				defaults = ToolConfiguration.Open(host, new[] { "Common Impacts Wizard", "Sensitive Lands Proximity Distance", "250" })["Common Impacts Wizard"];
 			}
+			Assert.Equal("250", ToolConfiguration.InNextSession()["Common Impacts Wizard"]["Sensitive Lands Proximity Distance"]);
+			Assert.True(defaults["Points of Interest Distance Units"] == "feet" && defaults["Currency Units"] == "dollars" && defaults["Commercial Floor Area Units"] == "square feet" && defaults["Sensitive Lands Proximity Distance"] == "0", string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
 		}
 	}
 }

@@ -28,10 +28,16 @@ Friend NotInheritable Class ToolConfiguration
         Return tabs
     End Function
 
-    ''' <summary>The saved defaults removed, so that later hosts start from each class's own.</summary>
-    Public Shared Sub Forget()
-        File.Delete(Path.Combine(CVInfo.ApplicationDataFolder, CVResourceLoader.LoadString("str_configxmlfilename")))
-    End Sub
+    ''' <summary>The tabs as the next ArcMap shows them, from the defaults read at its start; the saved file is removed after.</summary>
+    Public Shared Function InNextSession() As Dictionary(Of String, Dictionary(Of String, String))
+        Try
+            Using host As New HostSession()
+                Return Open(host)
+            End Using
+        Finally
+            File.Delete(Path.Combine(CVInfo.ApplicationDataFolder, CVResourceLoader.LoadString("str_configxmlfilename")))
+        End Try
+    End Function
 End Class
 
 Public Class ToolConfigurationTests

@@ -81,6 +81,7 @@ Public Class LandUseDesignerTests
     End Sub
     <Fact>
     Public Sub Models_are_saved_with_the_analysis_and_shown_by_the_designer_from_its_command()
+        Dim defaults As Dictionary(Of String, String)
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
             Dim parcels As ICVLayer = analysis.Layers("parcels")
@@ -122,6 +123,12 @@ Public Class LandUseDesignerTests
                     Return True
                 End Function)
             Assert.True(answers.Has("LUDModelTable") AndAlso Not answers.Has("MessageBox"), String.Join(Environment.NewLine, answers.Seen))
+
+            ' Default Settings… (setup registered the tool's classes): the models' default units; a changed one is kept
+            ArcMap.PartRegistration.Register(GetType(LUModelConfigurationSettings).Assembly)
+            defaults = ToolConfiguration.Open(host, {"Land-Use Model Properties", "Dwelling units per area units", "hectares"})("Land-Use Model Properties")
         End Using
+        Assert.Equal("hectares", ToolConfiguration.InNextSession()("Land-Use Model Properties")("Dwelling units per area units"))
+        Assert.True(defaults("Dwelling units per area units") = "acres" AndAlso defaults("Space per employee units") = "sq feet", String.Join("|", defaults.Select(Function(kv) kv.Key & "=" & kv.Value)))
     End Sub
 End Class

@@ -564,7 +564,8 @@ Public Class ConfigSettings
                         Dim dispRect As Rectangle = dgv.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, True)
 
                         cellCntrl.Location = dispRect.Location
-                        cellCntrl.Size = dispRect.Size()
+                        ' A combo box keeps its own height: under mono each new size for it repaints the grid, without end.
+                        If cellCntrl.Width <> dispRect.Width OrElse Not TypeOf cellCntrl Is ComboBox Then cellCntrl.Size = dispRect.Size()
                         cellCntrl.Visible = True
                     Else
                         cellCntrl.Visible = False

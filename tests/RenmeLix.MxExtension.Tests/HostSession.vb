@@ -62,6 +62,8 @@ Friend NotInheritable Class HostSession
         Directory.CreateDirectory(InstallFolder)
         ArcMap.HostSettings.Install()
         ArcMap.PartRegistration.Register(GetType(MxExtension).Assembly)
+        ' 004's classes too (its configuration settings), as ArcMap.exe registers every part it loads
+        ArcMap.PartRegistration.Register(GetType(RenmeLix.Analysis.CVConfigurationManager).Assembly)
         App = ArcMap.HostApplication.Create(scene)
         App.Show()
         App.StartUp(Nothing, New List(Of String), False)

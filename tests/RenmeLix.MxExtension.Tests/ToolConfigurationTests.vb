@@ -45,8 +45,6 @@ Public Class ToolConfigurationTests
     <Fact>
     Public Sub Default_settings_shows_the_environment_and_new_chart_settings_tabs()
         Using host As New HostSession()
-            ' setup registers the program's classes (regasm), 004's settings among them
-            ArcMap.PartRegistration.Register(GetType(RenmeLix.Analysis.EnvironmentConfigSettings).Assembly)
             Dim tabs As Dictionary(Of String, Dictionary(Of String, String)) = ToolConfiguration.Open(host)
             Assert.Equal({"New Chart Properties", "S360 Environment Settings"}, tabs.Keys.ToArray())
             Assert.Equal("200", tabs("S360 Environment Settings")("Analysis Events - Maximum number of events to store for immediate retrieval"))

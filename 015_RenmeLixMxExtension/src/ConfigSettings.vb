@@ -307,8 +307,6 @@ Public Class ConfigSettings
                 ' Validation, save and restore all look up the property by this key.
                 row.Tag = idValue
                 row.CreateCells(dgv)
-                ' A cell is swapped by RemoveAt and Insert: mono's Cells(i) setter inserts, and the row's
-                ' extra cell then makes Rows.Add fail.
                 row.Cells(_indxProperty).Value = propertyLabel
 
                 '-- Column 2 is Property Current Value
@@ -322,7 +320,7 @@ Public Class ConfigSettings
                     cbxCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     '-- leave cb blank
 
-                    row.Cells.RemoveAt(_indxCurrentVal) : row.Cells.Insert(_indxCurrentVal, cbxCell)
+                    ReplaceCell(row, _indxCurrentVal, cbxCell)
 
                 ElseIf TypeOf (propertyValue) Is Image Then
                     Dim imgCell As New DataGridViewImageCell
@@ -343,7 +341,7 @@ Public Class ConfigSettings
 
                     imgCell.Value = bmp
 
-                    row.Cells.RemoveAt(_indxCurrentVal) : row.Cells.Insert(_indxCurrentVal, imgCell)
+                    ReplaceCell(row, _indxCurrentVal, imgCell)
                     ' Treated as empty text so the image does not affect the column width
                     ' measurement.
                     propertyValue = ""
@@ -407,7 +405,7 @@ Public Class ConfigSettings
                     cbxCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     '-- leave cb blank
 
-                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, cbxCell)
+                    ReplaceCell(row, _indxNewVal, cbxCell)
 
                 ElseIf updateableCellType.IsSubclassOf(GetType(Control)) AndAlso Not ptrValidVals Is Nothing AndAlso ptrValidVals.Length <> 0 Then
                     Dim imgCell As New DataGridViewImageCell()
@@ -421,7 +419,7 @@ Public Class ConfigSettings
                     ' find the control through it.
                     imgCell.Tag = tempCntrl
 
-                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, imgCell)
+                    ReplaceCell(row, _indxNewVal, imgCell)
                     tempCntrl.Visible = True
                     dgv.Controls.Add(tempCntrl)
 
@@ -456,7 +454,7 @@ Public Class ConfigSettings
 
                     cmbCell.Value = ""
                     cmbCell.ValueType = updateableCellType
-                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, cmbCell)
+                    ReplaceCell(row, _indxNewVal, cmbCell)
 
                     For Each s As Object In colVals
                         colWidth = MeasureStringWidth(row.Cells(_indxNewVal), dgv, s.ToString)
@@ -471,7 +469,7 @@ Public Class ConfigSettings
 
                     txtCell.Value = ""
                     txtCell.ValueType = updateableCellType
-                    row.Cells.RemoveAt(_indxNewVal) : row.Cells.Insert(_indxNewVal, txtCell)
+                    ReplaceCell(row, _indxNewVal, txtCell)
 
                 End If
 
@@ -580,6 +578,15 @@ Public Class ConfigSettings
     ''' Uses the cell's own font, otherwise the grid default. Returns -1 when neither exists, which
     ''' never wins the callers' maximum checks.
     ''' </summary>
+    ''' <summary>
+    ''' Puts a cell of another kind in the row's place. (Mono's cell collection inserts on an indexed
+    ''' set, which would leave the row with more cells than the grid has columns.)
+    ''' </summary>
+    Private Shared Sub ReplaceCell(ByVal row As DataGridViewRow, ByVal index As Integer, ByVal cell As DataGridViewCell)
+        row.Cells.RemoveAt(index)
+        row.Cells.Insert(index, cell)
+    End Sub
+
     Private Function MeasureStringWidth(ByVal dgvCell As DataGridViewCell, ByVal parentDGV As DataGridView, _
                                         ByVal stringToMsr As String) As Single
 

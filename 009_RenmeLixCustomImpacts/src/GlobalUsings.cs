@@ -4,3 +4,5 @@ global using CIResourceLoader = RenmeLix.CommonImpacts.CIResourceLoader;
 global using MessageBoxButtons = RenmeLix.BasicUI.MessageBoxButtons;
 global using MessageBoxIcon = RenmeLix.BasicUI.MessageBoxIcon;
 global using StringComparer = RenmeLix.Analysis.StringComparer;
+// The classification grid's text columns are 005's.
+global using DataGridLabelNameColumn = RenmeLix.AnalysisUI.DataGridLabelNameColumn;

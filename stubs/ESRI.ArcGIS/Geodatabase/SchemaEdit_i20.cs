@@ -58,18 +58,14 @@ namespace ESRI.ArcGIS.Geodatabase
         ICursor Evaluate();
     }
 
-    /// <summary>A query definition on one table of its workspace (QueryDef_i20.cs); one made without a workspace fails
-    /// as on a workspace without query support.</summary>
+    /// <summary>A query definition: the stand-in's workspaces run no SQL of their own, so Evaluate fails as on a
+    /// workspace without query support.</summary>
     public partial class QueryDefClass : IQueryDef
     {
         public string Tables { get; set; }
         public string SubFields { get; set; }
         public string WhereClause { get; set; }
-        public ICursor Evaluate()
-        {
-            if (Workspace == null) throw new COMException("Query definitions are not supported by this workspace.", -2147216072);
-            return Run();
-        }
+        public ICursor Evaluate() { throw new COMException("Query definitions are not supported by this workspace.", -2147216072); }
     }
 
     public partial interface IFeatureWorkspace
@@ -79,7 +75,7 @@ namespace ESRI.ArcGIS.Geodatabase
 
     public partial class GdbWorkspace
     {
-        public IQueryDef CreateQueryDef() { return new QueryDefClass { Workspace = this }; }
+        public IQueryDef CreateQueryDef() { return new QueryDefClass(); }
 
         /// <summary>The stand-in's workspaces hold tables and feature classes only, no feature datasets.</summary>
         public IFeatureDataset OpenFeatureDataset(string name)

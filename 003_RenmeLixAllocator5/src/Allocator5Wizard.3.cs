@@ -359,7 +359,7 @@ namespace RenmeLix.Allocator5
                     string landUse = dgGrowthLuSubregions.Rows[cBoxEdit.EditingControlRowIndex].Cells["GrowthTableLandUsesColumn"].Value.ToString();
                     // "Not Selected" is the choice that clears a land use's attribute. Any other
                     // text is stored as the attribute name.
-                    if (cBoxEdit.EditingControlFormattedValue.ToString() != "Not Selected")
+                    if (cBoxEdit.Text != "Not Selected")
                     {
                         // Handling for cases where the aggregation box is checked, need to make sure that only two fields can be selected, so that
                         // there is no mixing of attributes together.
@@ -371,12 +371,12 @@ namespace RenmeLix.Allocator5
                             {
                                 if (!this.growthAttributesByLandUse.ContainsKey(landUse))
                                 {
-                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.Text);
                                 }
                                 else
                                 {
                                     this.growthAttributesByLandUse.Remove(landUse);
-                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.Text);
                                 }
                             }
                             else // in the case that aggregation is selected
@@ -389,7 +389,7 @@ namespace RenmeLix.Allocator5
                                 // is accepted.
                                 if (this.growthAttributesByLandUse.Count >= 2)
                                 {
-                                    if (!this.growthAttributesByLandUse.ContainsValue(cBoxEdit.EditingControlFormattedValue.ToString()))
+                                    if (!this.growthAttributesByLandUse.ContainsValue(cBoxEdit.Text))
                                     {
                                         showMessage = true;
                                     }
@@ -405,17 +405,17 @@ namespace RenmeLix.Allocator5
                                 }
                                 else if (!this.growthAttributesByLandUse.ContainsKey(landUse))
                                 {
-                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.Text);
                                     // Attribute and target type are stored under the same land-use
                                     // key, with the attribute name as the target-type value.
-                                    this.targetTypesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.targetTypesByLandUse.Add(landUse, cBoxEdit.Text);
                                 }
                                 else
                                 {
                                     this.growthAttributesByLandUse.Remove(landUse);
-                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.growthAttributesByLandUse.Add(landUse, cBoxEdit.Text);
                                     this.targetTypesByLandUse.Remove(landUse);
-                                    this.targetTypesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                    this.targetTypesByLandUse.Add(landUse, cBoxEdit.Text);
                                 }
                             }
                         }
@@ -423,7 +423,7 @@ namespace RenmeLix.Allocator5
                         {
                             // With an empty dictionary this Add cannot collide, so no existing-key
                             // check is needed.
-                            this.growthAttributesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                            this.growthAttributesByLandUse.Add(landUse, cBoxEdit.Text);
 
                             // In the case of using the land use sub-regions, all of the selections are for residential until one of them decides to use
                             // aggregation, in which case,the first selection is the residential, so it is added into the dictionary. However,
@@ -432,7 +432,7 @@ namespace RenmeLix.Allocator5
 
                             if (this.chkAggregateLuSubs.Checked)
                             {
-                                this.targetTypesByLandUse.Add(landUse, cBoxEdit.EditingControlFormattedValue.ToString());
+                                this.targetTypesByLandUse.Add(landUse, cBoxEdit.Text);
                             }
                         }
                     }
@@ -481,11 +481,11 @@ namespace RenmeLix.Allocator5
                     if (this.dgGrowthLandUses.CurrentCellAddress.X == this.dgGrowthLandUses.Columns["GrowthAmountColumn"].DisplayIndex)
                     {
                         // this is for the normal use of selecting attributes for each land use type
-                        if (cBoxEdit.EditingControlFormattedValue.ToString() == "Assumption...")
+                        if (cBoxEdit.Text == "Assumption...")
                         {
                             SelectAssumption(sender as ComboBox, lu);
                         }
-                        else if (cBoxEdit.EditingControlFormattedValue.ToString() == "Indicator...")
+                        else if (cBoxEdit.Text == "Indicator...")
                         {
                             SelectIndicator(sender as ComboBox, lu);
                         }
@@ -497,27 +497,27 @@ namespace RenmeLix.Allocator5
                         string tType = string.Empty;
                         ICVValue val;
                         string fieldName = string.Empty;
-                        if (cBoxEdit.EditingControlFormattedValue.ToString() != "Not Selected")
+                        if (cBoxEdit.Text != "Not Selected")
                         {
-                            tType = cBoxEdit.EditingControlFormattedValue.ToString();
+                            tType = cBoxEdit.Text;
 
                             // Overwrites the target type, using the remove-then-add pattern
                             // because Add throws on an existing key.
                             if (!this.targetTypesByLandUse.ContainsKey(lu))
                             {
-                                this.targetTypesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                                this.targetTypesByLandUse.Add(lu, cBoxEdit.Text);
                             }
                             else
                             {
                                 this.targetTypesByLandUse.Remove(lu);
-                                this.targetTypesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                                this.targetTypesByLandUse.Add(lu, cBoxEdit.Text);
                             }
                             // The amount is taken from cmbCommercial or cmbResidential as it
                             // currently reads. While that combo still shows the "Type a number"
                             // placeholder, nothing is recorded.
                             if (!this.growthAmountsByLandUse.ContainsKey(lu))
                             {
-                                if (cBoxEdit.EditingControlFormattedValue.ToString() == "Commercial")
+                                if (cBoxEdit.Text == "Commercial")
                                 {
                                     if (this.cmbCommercial.Text.IndexOf("Type a number") == -1)
                                     {
@@ -552,7 +552,7 @@ namespace RenmeLix.Allocator5
                                         }
                                     }
                                 }
-                                else if (cBoxEdit.EditingControlFormattedValue.ToString() == "Residential")
+                                else if (cBoxEdit.Text == "Residential")
                                 {
                                     if (this.cmbResidential.Text.IndexOf("Type a number") == -1)
                                     {
@@ -587,7 +587,7 @@ namespace RenmeLix.Allocator5
                             {
                                 // in this case the user has selected a selection for the value that has been pre-set to zero
                                 this.growthAmountsByLandUse.Remove(lu);
-                                if (cBoxEdit.EditingControlFormattedValue.ToString() == "Commercial")
+                                if (cBoxEdit.Text == "Commercial")
                                 {
                                     // Unlike the branch above, this branch does not check for the
                                     // "Type a number" placeholder. Placeholder text falls to the
@@ -620,7 +620,7 @@ namespace RenmeLix.Allocator5
                                     }
 
                                 }
-                                else if (cBoxEdit.EditingControlFormattedValue.ToString() == "Residential")
+                                else if (cBoxEdit.Text == "Residential")
                                 {
                                     if (this.cmbResidential.Text.IndexOf("Assumption") > -1)
                                     {
@@ -685,18 +685,18 @@ namespace RenmeLix.Allocator5
                 {
                     string lu = string.Empty;
                     string attribute = string.Empty;
-                    if (cBoxEdit.EditingControlFormattedValue.ToString() != "Not Selected")
+                    if (cBoxEdit.Text != "Not Selected")
                     {
                         lu = dgCapacityAttributes.Rows[cBoxEdit.EditingControlRowIndex].Cells["CapTableLandUsesColumn"].Value.ToString();
                         if (!this.capacityAttributesByLandUse.ContainsKey(lu))
                         {
-                            this.capacityAttributesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                            this.capacityAttributesByLandUse.Add(lu, cBoxEdit.Text);
                         }
                         else
                         {
                             // Remove then Add overwrites the existing entry.
                             this.capacityAttributesByLandUse.Remove(lu);
-                            this.capacityAttributesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                            this.capacityAttributesByLandUse.Add(lu, cBoxEdit.Text);
                         }
 
                     }
@@ -728,17 +728,17 @@ namespace RenmeLix.Allocator5
                 if (cBoxEdit.Focused)
                 {
                     string lu = string.Empty;
-                    if (cBoxEdit.EditingControlFormattedValue.ToString() != "Not Selected")
+                    if (cBoxEdit.Text != "Not Selected")
                     {
                         lu = dgDesirabilityAttributes.Rows[cBoxEdit.EditingControlRowIndex].Cells["DesTableLandUsesColumn"].Value.ToString();
                         if (!this.desirabilityAttributesByLandUse.ContainsKey(lu))
                         {
-                            this.desirabilityAttributesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                            this.desirabilityAttributesByLandUse.Add(lu, cBoxEdit.Text);
                         }
                         else
                         {
                             this.desirabilityAttributesByLandUse.Remove(lu);
-                            this.desirabilityAttributesByLandUse.Add(lu, cBoxEdit.EditingControlFormattedValue.ToString());
+                            this.desirabilityAttributesByLandUse.Add(lu, cBoxEdit.Text);
                         }
 
                     }

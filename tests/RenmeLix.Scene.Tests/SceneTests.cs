@@ -70,8 +70,14 @@ namespace RenmeLix.Scene.Tests
 
 		public void Dispose()
 		{
-			Scene.Dispose();
-			Map.Dispose();
+			// ArcScene shuts its extension down as it closes (disposing the host window does not): the scene's analysis and
+			// its windows (Alerts) close and are disposed here, none is left open for the finalizer at exit
+			try { Extension.Shutdown(); }
+			finally
+			{
+				Scene.Dispose();
+				Map.Dispose();
+			}
 		}
 	}
 

@@ -22,6 +22,7 @@ Public Class PresentTests
             Dim started As New List(Of Boolean)
             Dim scene As ArcMap.SceneProcess = Nothing
             Dim launcher As Func(Of Boolean, IApplication) = AppROTClass.Launcher
+            Dim classes As List(Of String) = ClassKeys()
             AppROTClass.Launcher = Function(isScene As Boolean)
                                        SyncLock started
                                            started.Add(isScene)
@@ -45,6 +46,12 @@ Public Class PresentTests
             Threading.Thread.Sleep(2000)
             Assert.False(scene.Process.HasExited)
             scene.Process.Kill()
+            ' ArcMap.exe registered every part beside it (002's tool too) in the machine registry this
+            ' process shares: removed again, or later hosts would find those classes.
+            scene.Process.WaitForExit()
+            For Each key As String In ClassKeys().Except(classes)
+                Registry.ClassesRoot.DeleteSubKeyTree(key, False)
+            Next
 
             ' ArcScene's open-analysis command reads the analysis to open from the user's settings.
             Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(RenmeLix.Utility.CVInfo.S360RegProductKey, True)
@@ -135,6 +142,13 @@ Public Class PresentTests
             Assert.Equal(1, answers.Seen.Count)
         End Using
     End Sub
+
+    ''' <summary>The keys under HKCR and HKCR\CLSID.</summary>
+    Private Shared Function ClassKeys() As List(Of String)
+        Using clsid As RegistryKey = Registry.ClassesRoot.CreateSubKey("CLSID")
+            Return Registry.ClassesRoot.GetSubKeyNames().Concat(clsid.GetSubKeyNames().Select(Function(k) "CLSID\" & k)).ToList()
+        End Using
+    End Function
 
     ''' <summary>The properties sheet the page sits on in ArcMap.</summary>
     Private NotInheritable Class Site

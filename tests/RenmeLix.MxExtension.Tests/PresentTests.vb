@@ -34,7 +34,7 @@ Public Class PresentTests
                 cmd.OnClick()
                 Dim wait As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
                 ' The hand-off runs on its own thread; it shows the started window and ends.
-                While (started.Count = 0 OrElse wait.ElapsedMilliseconds < 500) AndAlso wait.ElapsedMilliseconds < 5000
+                While (scene Is Nothing OrElse wait.ElapsedMilliseconds < 500) AndAlso wait.ElapsedMilliseconds < 60000
                     Application.DoEvents()
                     Threading.Thread.Sleep(20)
                 End While

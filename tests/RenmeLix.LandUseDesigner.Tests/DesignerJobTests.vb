@@ -15,6 +15,12 @@ Imports RenmeLix.MxExtension.Tests
 ''' dynamic polygon layer (lots); the dialogs the buttons open are answered by the user's choice.
 ''' </summary>
 Public Class DesignerJobTests
+    Implements IDisposable
+
+    ''' <summary>A default changed in Default Settings… is saved when its host closes: the next tests start from the shipped ones.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(Path.Combine(RenmeLix.Utility.CVInfo.ApplicationDataFolder, RenmeLix.Utility.CVResourceLoader.LoadString("str_configxmlfilename")))
+    End Sub
 
     ''' <summary>The parcels (Town) and the lots, a second dynamic polygon layer, the maps in meters.</summary>
     Private Shared Function OpenTwoLayers(ByVal host As HostSession) As ICVAnalysis

@@ -354,6 +354,10 @@ namespace RenmeLix.BuildOut.Tests
 				{
 					if (dialog.GetType().Name == "DialogForm")
 					{
+						// the dialog opens in the last folder of mono's file-dialog history in HOME, or
+						// on the Desktop (no folder here, so Save is refused) when that one is gone:
+						// first the Personal place, as a user picks a folder
+						typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(All(dialog).First(c => c.Text == "Personal"), new object[] { EventArgs.Empty });
 						ComboBox name = dialog.Controls.OfType<ComboBox>().First(c => c.Text == "Build-Out Calculation Errors.txt");
 						name.Text = sFile;
 						return ClickLater(dialog, "Save");

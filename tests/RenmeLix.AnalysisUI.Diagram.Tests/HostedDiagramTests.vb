@@ -22,6 +22,7 @@ Public Class HostedDiagramTests
         Public ReadOnly Rate As ICVAssumption
         Public ReadOnly Opened As New List(Of String)
         Private ReadOnly _Closer As New System.Windows.Forms.Timer With {.Interval = 50}
+        Private ReadOnly _Install As New InstallRegistry(Folder)
 
         Public Sub New()
             Directory.CreateDirectory(Folder)
@@ -64,6 +65,7 @@ Public Class HostedDiagramTests
             Catch
             End Try
             App.Dispose()
+            _Install.Dispose()
             Try
                 Directory.Delete(Folder, True)
             Catch

@@ -196,8 +196,9 @@ Public Class DiagramJobTests
             list.Items(0).Selected = True
             find.PerformClick()
             Assert.Same(host.Doubled, dlg.Component)
-            ' the node flashes in the highlight view, once a smooth zoom has brought it into view
-            Dim giveUp As DateTime = DateTime.Now.AddSeconds(3)
+            ' the node flashes in the highlight view, once a smooth zoom has brought it into view (its
+            ' timer's five steps: long on a loaded machine)
+            Dim giveUp As DateTime = DateTime.Now.AddSeconds(30)
             Do While node.view Is ownView AndAlso DateTime.Now < giveUp
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)

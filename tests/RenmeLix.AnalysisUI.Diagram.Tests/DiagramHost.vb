@@ -21,13 +21,25 @@ Friend NotInheritable Class DiagramHost
     Public ReadOnly Chart As ICVChart
     Public Form As Form
     Public Editor As CVGraphEditorControl
-    Private ReadOnly _Install As InstallRegistry
+    Private Const DataKey As String = "SOFTWARE\RenmeLix"
+    Private Const ProductKey As String = RenmeLix.Utility.CVInfo.S360RegProductKey
+    Private ReadOnly _OldData, _OldInstall, _OldTemplate As Object
     Private ReadOnly _Closer As New System.Windows.Forms.Timer With {.Interval = 50}
 
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "cvdiagram-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
-        _Install = New InstallRegistry(Folder)
+        ' What the setup program leaves in the registry: the data, install and template folders.
+        Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(DataKey)
+            _OldData = data.GetValue("dataDir")
+            data.SetValue("dataDir", Folder)
+        End Using
+        Using product As RegistryKey = Registry.LocalMachine.CreateSubKey(ProductKey)
+            _OldInstall = product.GetValue("installDir")
+            _OldTemplate = product.GetValue("TemplateDir")
+            product.SetValue("installDir", Folder)
+            product.SetValue("TemplateDir", Folder)
+        End Using
         Analysis = New CVAnalysis(Nothing, Nothing)
         Analysis.LoadAnalysis(Nothing, Folder, "Town", "Planner", "A test analysis")
         ' The diagram reads no values, and computing them would ask for the host program's window.
@@ -98,43 +110,6 @@ Friend NotInheritable Class DiagramHost
         Return CType(parent.Controls.Find(name, True).Single(), C)
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _Closer.Dispose()
-        If Form IsNot Nothing Then Form.Dispose()
-        Analysis.Dispose()
-        _Install.Dispose()
-        Try
-            Directory.Delete(Folder, True)
-        Catch ex As IOException
-        End Try
-    End Sub
-End Class
-
-''' <summary>
-''' What the setup program leaves in the registry: the data, install and template folders, pointed
-''' at a test's folder and put back afterwards. CVInfo reads them once a process, so each test class
-''' sets them before its first host or analysis, whichever class runs first.
-''' </summary>
-Friend NotInheritable Class InstallRegistry
-    Implements IDisposable
-
-    Private Const DataKey As String = "SOFTWARE\RenmeLix"
-    Private Const ProductKey As String = RenmeLix.Utility.CVInfo.S360RegProductKey
-    Private ReadOnly _OldData, _OldInstall, _OldTemplate As Object
-
-    Public Sub New(ByVal folder As String)
-        Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(DataKey)
-            _OldData = data.GetValue("dataDir")
-            data.SetValue("dataDir", folder)
-        End Using
-        Using product As RegistryKey = Registry.LocalMachine.CreateSubKey(ProductKey)
-            _OldInstall = product.GetValue("installDir")
-            _OldTemplate = product.GetValue("TemplateDir")
-            product.SetValue("installDir", folder)
-            product.SetValue("TemplateDir", folder)
-        End Using
-    End Sub
-
     Private Shared Sub Restore(ByVal key As RegistryKey, ByVal name As String, ByVal value As Object)
         If value Is Nothing Then
             key.DeleteValue(name, False)
@@ -144,6 +119,9 @@ Friend NotInheritable Class InstallRegistry
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        _Closer.Dispose()
+        If Form IsNot Nothing Then Form.Dispose()
+        Analysis.Dispose()
         Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(DataKey)
             Restore(data, "dataDir", _OldData)
         End Using
@@ -151,5 +129,9 @@ Friend NotInheritable Class InstallRegistry
             Restore(product, "installDir", _OldInstall)
             Restore(product, "TemplateDir", _OldTemplate)
         End Using
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
     End Sub
 End Class

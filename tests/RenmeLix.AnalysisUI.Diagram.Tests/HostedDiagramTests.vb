@@ -15,26 +15,15 @@ Public Class HostedDiagramTests
     Private NotInheritable Class Session
         Implements IDisposable
 
-        Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "cvdiagramhost-" & Guid.NewGuid().ToString("N"))
-        Public ReadOnly App As ArcMap.HostApplication
-        Public ReadOnly Extension As RenmeLix.MxExtension.MxExtension
+        Private ReadOnly _Host As New RenmeLix.MxExtension.Tests.HostSession()
+        Public ReadOnly Extension As RenmeLix.MxExtension.MxExtension = _Host.Extension
         Public ReadOnly Analysis As ICVAnalysis
         Public ReadOnly Rate As ICVAssumption
         Public ReadOnly Opened As New List(Of String)
         Private ReadOnly _Closer As New System.Windows.Forms.Timer With {.Interval = 50}
-        Private ReadOnly _Install As New InstallRegistry(Folder)
 
         Public Sub New()
-            Directory.CreateDirectory(Folder)
-            ArcMap.HostSettings.Install()
-            ArcMap.PartRegistration.Register(GetType(RenmeLix.MxExtension.MxExtension).Assembly)
-            App = ArcMap.HostApplication.Create(False)
-            App.Show()
-            App.StartUp(Nothing, New List(Of String), False)
-            Dim uid As New ESRI.ArcGIS.esriSystem.UIDClass
-            uid.Value = RenmeLix.MxExtension.MxExtension.ProgId
-            Extension = CType(App.FindExtensionByCLSID(uid), RenmeLix.MxExtension.MxExtension)
-            Analysis = Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Folder, "Plan") & "\", "Plan", "A test plan", "Today", "As it is", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Analysis = Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(_Host.Folder, "Plan") & "\", "Plan", "A test plan", "Today", "As it is", True, Nothing, "", ecv_SaveAnalysis.NoAction)
             Analysis.ComputationsSuspended = True
             Rate = Analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous)
             Analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2")
@@ -60,16 +49,7 @@ Public Class HostedDiagramTests
 
         Public Sub Dispose() Implements IDisposable.Dispose
             _Closer.Dispose()
-            Try
-                Extension.Shutdown()
-            Catch
-            End Try
-            App.Dispose()
-            _Install.Dispose()
-            Try
-                Directory.Delete(Folder, True)
-            Catch
-            End Try
+            _Host.Dispose()
         End Sub
     End Class
 

@@ -19,7 +19,7 @@ Public Class DesignerJobTests
 
     ''' <summary>A default changed in Default Settings… is saved when its host closes: the next tests start from the shipped ones.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        File.Delete(Path.Combine(RenmeLix.Utility.CVInfo.ApplicationDataFolder, RenmeLix.Utility.CVResourceLoader.LoadString("str_configxmlfilename")))
+        ToolConfiguration.RemoveSaved()
     End Sub
 
     ''' <summary>The parcels (Town) and the lots, a second dynamic polygon layer, the maps in meters.</summary>

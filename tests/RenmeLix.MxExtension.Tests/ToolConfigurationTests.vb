@@ -35,9 +35,14 @@ Friend NotInheritable Class ToolConfiguration
                 Return Open(host)
             End Using
         Finally
-            File.Delete(Path.Combine(CVInfo.ApplicationDataFolder, CVResourceLoader.LoadString("str_configxmlfilename")))
+            RemoveSaved()
         End Try
     End Function
+
+    ''' <summary>Removes the defaults a closing host saved in the user's application data: the next host starts from the shipped ones.</summary>
+    Public Shared Sub RemoveSaved()
+        File.Delete(Path.Combine(CVInfo.ApplicationDataFolder, CVResourceLoader.LoadString("str_configxmlfilename")))
+    End Sub
 End Class
 
 Public Class ToolConfigurationTests

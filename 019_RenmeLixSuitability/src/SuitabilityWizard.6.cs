@@ -149,10 +149,10 @@ namespace RenmeLix.Suitability
                 CVOpLookup referencedLookup = operand as CVOpLookup;
                 if (referencedLookup != null)
                 {
-                    // Only attribute lookups are collected here; other operand kinds are searched
-                    // recursively for nested lookups.
+                    // Only attribute lookups are collected here, and none the tool preserves (user
+                    // fields); other operand kinds are searched recursively for nested lookups.
                     ICVElement MeElem = referencedLookup.GetLookup().GetElement();
-                    if (MeElem.ComponentType == ecv_ComponentType.Attribute && !alDelete.Contains(MeElem))
+                    if (MeElem.ComponentType == ecv_ComponentType.Attribute && !alDelete.Contains(MeElem) && !_SuitabilityTool.PreserveAttributes.Contains(MeElem))
                         alDelete.Add(MeElem);
                 }
                 else // operand is probably a complex function, not a lookup

@@ -188,6 +188,13 @@ namespace RenmeLix.Suitability
                 // score attribute
                 sAttrName = sFactorName;
 
+                // The target field holds user data, as in the branch below: preserved, so an
+                // edit's rebuild does not remove it as a dependant of this factor.
+                if (_SuitabilityTool.PreserveAttributes.Contains(oFactorSummaryTag.TargetField) == false)
+                {
+                    _SuitabilityTool.PreserveAttributes.Add(oFactorSummaryTag.TargetField);
+                }
+
                 if (oFactorSummaryTag.Attribute == null)
                 {
                     sAttrName = GetValidName(sAttrName, SuitabilityLayer);

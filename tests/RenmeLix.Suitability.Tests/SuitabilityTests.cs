@@ -127,12 +127,12 @@ namespace RenmeLix.Suitability.Tests
 			return seen;
 		}
 
-		/// <summary>The start page in Edit or Del(ete) mode with the parcels' Homesite picked, then Next.</summary>
-		private static void Pick(Form f, string mode, string page)
+		/// <summary>The start page in Edit or Del(ete) mode with the parcels' measure picked, then Next.</summary>
+		private static void Pick(Form f, string mode, string page, string measure = "Homesite")
 		{
 			Find<RadioButton>(f, "rdo" + mode + "Suitability").Checked = true;
 			Select(Find<ComboBox>(f, "cbo" + mode + "SuitabilityLayer"), "parcels");
-			Select(Find<ComboBox>(f, "cbo" + mode + "SuitabilityField"), "Homesite");
+			Select(Find<ComboBox>(f, "cbo" + mode + "SuitabilityField"), measure);
 			Next(f, page);
 		}
 
@@ -369,6 +369,17 @@ namespace RenmeLix.Suitability.Tests
 			Assert.Equal(new[] { 0.0, 100, 100 }, Values("Open"));
 			Assert.Equal(new[] { 0.0, 500, -1 }, Values("Quiet Raw Score"));
 			// Scaled over the parcels left in.
+			Assert.Equal(new[] { 0.0, 100, -1 }, Values("Quiet"));
+
+			// Editing the measure keeps the user's own field that the required factor tests.
+			seen = Wizard((f, w) =>
+			{
+				Pick(f, "Edit", "wzdFactorSummary", "Quiet");
+				Find<CheckBox>(f, "chkbxRunNow").Checked = true;
+				Press(w, w.FinishButtonText);
+			});
+			Assert.True(seen.Count == 1, Table(seen));
+			Assert.True(parcels.Attributes.Contains("HOMES"));
 			Assert.Equal(new[] { 0.0, 100, -1 }, Values("Quiet"));
 		}
 

@@ -56,9 +56,10 @@ namespace RenmeLix.CommonImpacts
 						if (RenmeLix.BasicUI.MessageBox.Show(this, CIResourceLoader.CreateString("msg_msg_TaxesError",System.Environment.NewLine), CIResourceLoader.LoadString("msg_title_TaxesError"), MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk,MessageBoxDefaultButton.Button1) != DialogResult.Yes) 
 							e.Cancel = true;
 				}
-				// This runs even when the user cancelled, because the summary lists are cleared
-				// only by going back from the report page.
-				this.GenerateOutputSummary();
+				// Not when the user cancelled: the summary lists are cleared only by going back
+				// from the report page, so a refused Next would list each row twice.
+				if (!e.Cancel)
+					this.GenerateOutputSummary();
 			}
 			catch (Exception ex) 
 			{	

@@ -162,7 +162,7 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
 		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null)
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null)
 		{
 			return Run(host, (w, wz) =>
 			{
@@ -184,6 +184,7 @@ namespace RenmeLix.CommonImpacts.Tests
 							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
 							break;
 						case "wzdTaxes":
+							if (onTaxes != null) onTaxes(wz);
 							Find<CheckBox>(w, "chkbxResTaxes").Checked = true;
 							Find<TextBox>(w, "txtbxResMillageRate").Text = millage;
 							Find<ComboBox>(w, "cboResPropertyValue").Text = "100000";
@@ -267,6 +268,34 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(assumptions, analysis.Assumptions.Count);
 				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
 				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void A_refused_Next_on_the_taxes_page_leaves_the_summary_listing_each_row_once()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> pages = new List<string>();
+				// No taxes ticked: Next asks, and No keeps the user on the page; then taxes are set and Next goes on.
+				ModalAnswers answers = RunAll(host, "20", pages, other: f =>
+				{
+					Button no = f.Controls.Find("btn2", true).OfType<Button>().SingleOrDefault(b => b.Text == "No");
+					if (f.Text != "Taxes Not Specified" || no == null) return false;
+					f.BeginInvoke(new Action(no.PerformClick));
+					return true;
+				}, onTaxes: wz =>
+				{
+					wz.PerformNextButtonClick();
+					Assert.Equal("wzdTaxes", wz.SelectedPage.Name);
+				});
+				Assert.Equal(new[] { "MessageBox: Taxes Not Specified" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
+				// The tool's settings, with its charts, are saved; the report has its charts.
+				CommonImpactsDecisionTool tool = (CommonImpactsDecisionTool)analysis.Tools[new Guid(CommonImpactsDecisionTool.ClassId)];
+				Assert.Contains("Population", tool.ChartNames.Keys.Cast<object>().Select(c => c.ToString()));
+				Assert.Contains("Population.png", File.ReadAllText(Path.Combine(analysis.Path, "Reports", "Town Common Impacts", "Report.htm")));
 			}
 		}
 

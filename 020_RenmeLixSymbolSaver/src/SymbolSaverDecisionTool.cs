@@ -8,8 +8,8 @@ namespace RenmeLix.SymbolSaver
 {
     /// <summary>
     /// The Symbol Saver decision tool: it holds the analysis's symbol shots and keeps them in the
-    /// tool settings of the analysis. SymbolShotsDialog finds it by ClassId in analysis.Tools. It
-    /// has no command of its own (CommandID is empty), so ArcMap places nothing for it.
+    /// tool settings of the analysis. SymbolShotsDialog finds it by ClassId in analysis.Tools. Its
+    /// command, SymbolShotsCmd, goes on the Tools menu.
     /// </summary>
     [Guid("6F1E7999-64F3-47FB-AF20-3DFDF6161214")]
     [ComVisible(true)]
@@ -93,12 +93,12 @@ namespace RenmeLix.SymbolSaver
 
         public string CommandID
         {
-            get { return ""; }
+            get { return SymbolShotsCmd.ProgId; }
         }
 
         public string CommandCategory
         {
-            get { return "Presentation"; }
+            get { return "SymbolSaver"; }
         }
 
         /// <summary>

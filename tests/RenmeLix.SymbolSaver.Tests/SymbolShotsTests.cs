@@ -60,8 +60,11 @@ namespace RenmeLix.SymbolSaver.Tests
 			return Find<ListView>(dialog, "lstShots").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray();
 		}
 
-		[Fact]
-		public void A_shot_is_made_applied_to_every_scenario_kept_with_the_analysis_and_deleted()
+		/// <summary>
+		/// ArcMap started with the tool installed in its DecisionTools folder, as setup installs it, and
+		/// uninstalled afterwards (its classes leave the registry too).
+		/// </summary>
+		private static void Installed(Action<HostSession> test)
 		{
 			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
 			string sTool = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.SymbolSaver.dll");
@@ -69,55 +72,96 @@ namespace RenmeLix.SymbolSaver.Tests
 			try
 			{
 				using (HostSession host = new HostSession())
-				{
-					string sPath = Path.Combine(host.Folder, "Plan");
-					ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sPath, "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
-					ICVLayer parcels = analysis.Layers.AddLayer("parcels", (ESRI.ArcGIS.Geodatabase.IDataset)DynamicLayerTests.ParcelsShapefile(host.Folder));
-					ModalAnswers added = ModalAnswers.Run(() => analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Base"]));
-					Assert.Empty(added.Seen);
-					Paint(analysis, parcels, 255, 0);
-
-					// New: the parcels' current renderer becomes the shot "Red parcels".
-					SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
-					ModalAnswers.Run(() => ClickButton(dialog, "btnNew"), f =>
-					{
-						if (!(f is NewSymbolShotDialog)) return false;
-						Find<TextBox>(f, "txtName").Text = "Red parcels";
-						f.BeginInvoke(new MethodInvoker(Find<Button>(f, "btnOK").PerformClick));
-						return true;
-					});
-					Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
-
-					// Apply puts it back on every scenario's map after the parcels were painted blue.
-					Paint(analysis, parcels, 0, 255);
-					Select(dialog, "Red parcels");
-					Assert.NotNull(Find<PictureBox>(dialog, "pctPreview").Image);
-					ClickButton(dialog, "btnApply");
-					foreach (ICVScenario scenario in analysis.Scenarios)
-						Assert.Equal(255, ColorOf(((IGeoFeatureLayer)parcels.GetArcLayer(scenario.Name)).Renderer));
-					dialog.Close();
-
-					// The shot is saved with the analysis and there again when it is opened.
-					analysis.Save(true);
-					ICVAnalysis reopened = host.Extension.OpenAnalysis(sPath);
-					SymbolSaverDecisionTool tool = (SymbolSaverDecisionTool)reopened.Tools[new Guid(SymbolSaverDecisionTool.ClassId)];
-					Assert.Equal(new[] { "Red parcels" }, tool.GetShotNames());
-					Assert.Equal(255, ColorOf(tool.Shots[0].GetRenderer(reopened.Layers["parcels"])));
-
-					// Delete.
-					dialog = SymbolShotsDialog.Show(reopened);
-					Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
-					Select(dialog, "Red parcels");
-					ClickButton(dialog, "btnDelete");
-					Assert.Empty(Listed(dialog));
-					Assert.Empty(tool.Shots);
-					dialog.Close();
-				}
+					test(host);
 			}
 			finally
 			{
 				File.Delete(sTool);
+				foreach (Type t in typeof(SymbolSaverDecisionTool).Assembly.GetTypes())
+					Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\\{" + t.GUID + "}", false);
 			}
+		}
+
+		/// <summary>The command on the Tools menu, as ArcMap builds it from the tool's CommandID.</summary>
+		private static ToolStripMenuItem ToolsMenuItem(HostSession host)
+		{
+			ArcMap.BarItem tools = (ArcMap.BarItem)host.App.Bars.Find(RenmeLix.MxExtension.CVToolsMenu.ProgId, false, false);
+			ToolStrip strip = new ToolStrip();
+			host.App.Bars.AddItems(tools.Definition, strip.Items, false, 0);
+			return strip.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == new SymbolShotsCmd().Caption);
+		}
+
+		[Fact]
+		public void The_tools_menu_command_shows_and_closes_the_symbol_shots_of_the_active_analysis()
+		{
+			Installed(host =>
+			{
+				Assert.False(ToolsMenuItem(host).Enabled);
+				host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+
+				ToolStripMenuItem item = ToolsMenuItem(host);
+				Assert.False(item.Checked);
+				item.PerformClick();
+				Assert.True(SymbolShotsDialog.InstanceVisible);
+				Assert.Equal("Symbol Shots in Plan", SymbolShotsDialog.Instance.Text);
+
+				// Checked while it shows; a second click closes it.
+				item = ToolsMenuItem(host);
+				Assert.True(item.Checked);
+				item.PerformClick();
+				Assert.False(SymbolShotsDialog.InstanceVisible);
+				Assert.False(ToolsMenuItem(host).Checked);
+			});
+		}
+
+		[Fact]
+		public void A_shot_is_made_applied_to_every_scenario_kept_with_the_analysis_and_deleted()
+		{
+			Installed(host =>
+			{
+				string sPath = Path.Combine(host.Folder, "Plan");
+				ICVAnalysis analysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sPath, "Plan", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
+				ICVLayer parcels = analysis.Layers.AddLayer("parcels", (ESRI.ArcGIS.Geodatabase.IDataset)DynamicLayerTests.ParcelsShapefile(host.Folder));
+				ModalAnswers added = ModalAnswers.Run(() => analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Base"]));
+				Assert.Empty(added.Seen);
+				Paint(analysis, parcels, 255, 0);
+
+				// New: the parcels' current renderer becomes the shot "Red parcels".
+				SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
+				ModalAnswers.Run(() => ClickButton(dialog, "btnNew"), f =>
+				{
+					if (!(f is NewSymbolShotDialog)) return false;
+					Find<TextBox>(f, "txtName").Text = "Red parcels";
+					f.BeginInvoke(new MethodInvoker(Find<Button>(f, "btnOK").PerformClick));
+					return true;
+				});
+				Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
+
+				// Apply puts it back on every scenario's map after the parcels were painted blue.
+				Paint(analysis, parcels, 0, 255);
+				Select(dialog, "Red parcels");
+				Assert.NotNull(Find<PictureBox>(dialog, "pctPreview").Image);
+				ClickButton(dialog, "btnApply");
+				foreach (ICVScenario scenario in analysis.Scenarios)
+					Assert.Equal(255, ColorOf(((IGeoFeatureLayer)parcels.GetArcLayer(scenario.Name)).Renderer));
+				dialog.Close();
+
+				// The shot is saved with the analysis and there again when it is opened.
+				analysis.Save(true);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(sPath);
+				SymbolSaverDecisionTool tool = (SymbolSaverDecisionTool)reopened.Tools[new Guid(SymbolSaverDecisionTool.ClassId)];
+				Assert.Equal(new[] { "Red parcels" }, tool.GetShotNames());
+				Assert.Equal(255, ColorOf(tool.Shots[0].GetRenderer(reopened.Layers["parcels"])));
+
+				// Delete.
+				dialog = SymbolShotsDialog.Show(reopened);
+				Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
+				Select(dialog, "Red parcels");
+				ClickButton(dialog, "btnDelete");
+				Assert.Empty(Listed(dialog));
+				Assert.Empty(tool.Shots);
+				dialog.Close();
+			});
 		}
 
 		[Fact]

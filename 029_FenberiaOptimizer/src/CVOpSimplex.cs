@@ -167,6 +167,14 @@ namespace Fenberia.Optimizer
 			return true;
 		}
 
+		/// <summary>
+		/// A changed feature changes the whole linear program, so it is solved again in full.
+		/// </summary>
+		public override bool CanDoIncrementalExecute(CVRowChanges updatedRow)
+		{
+			return false;
+		}
+
 		public override void Verify(ICVFormulaErrorCollector ErrList)
 		{
 			base.Verify(ErrList);

@@ -62,6 +62,21 @@ namespace ArcMap
             return app;
         }
 
+        /// <summary>
+        /// Starts another ArcMap or ArcScene window of this program, as creating an MxDocument or SxDocument starts one, so
+        /// the running-applications table holds both. A part may ask from a thread of its own that soon ends (View in
+        /// ArcScene does): the window is made, shown and started on the thread of the program's windows, which paints it.
+        /// </summary>
+        public static IApplication Launch(bool scene)
+        {
+            HostApplication ui = AppROTClass.Running.OfType<HostApplication>().FirstOrDefault(a => a.IsHandleCreated && !a.IsDisposed);
+            if (ui != null && ui.InvokeRequired) return (IApplication)ui.Invoke((Func<bool, IApplication>)Launch, scene);
+            HostApplication app = Create(scene);
+            app.Show();
+            app.StartUp(null, new List<string>(), false);
+            return app;
+        }
+
         protected HostApplication(bool scene)
         {
             IsScene = scene;

@@ -4,6 +4,7 @@
 // Command line: ArcMap.exe [document.mxd] [--run ProgID]... [--scene] [--parts folder]...
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Framework;
 
@@ -39,19 +40,23 @@ namespace ArcMap
             ProductSetup.Install();
             PartRegistration.LoadAndRegister(partFolders);
 
-            AppROTClass.Launcher = isScene =>
-            {
-                if (isScene) return SceneProcess.Start();
-                HostApplication other = HostApplication.Create(isScene);
-                other.Show();
-                other.StartUp(null, new List<string>(), false);
-                return other;
-            };
+            AppROTClass.Launcher = HostApplication.Launch;
 
             HostApplication app = HostApplication.Create(scene);
             app.Shown += (s, e) => app.StartUp(document, runs, true);
-            Application.Run(app);
+            Application.Run(new HostContext { MainForm = app });
             return 0;
+        }
+
+        /// <summary>The program runs while one of its windows is open: an ArcScene started from ArcMap outlives it.</summary>
+        private sealed class HostContext : ApplicationContext
+        {
+            protected override void OnMainFormClosed(object sender, EventArgs e)
+            {
+                Form next = AppROTClass.Running.OfType<HostApplication>().FirstOrDefault(a => a != sender && !a.IsDisposed);
+                if (next != null) MainForm = next;
+                else base.OnMainFormClosed(sender, e);
+            }
         }
     }
 }

@@ -64,12 +64,18 @@ Friend NotInheritable Class HostSession
         ArcMap.PartRegistration.Register(GetType(MxExtension).Assembly)
         ' 004's classes too (its configuration settings), as ArcMap.exe registers every part it loads
         ArcMap.PartRegistration.Register(GetType(RenmeLix.Analysis.CVConfigurationManager).Assembly)
+        ESRI.ArcGIS.Framework.AppROTClass.Launcher = AddressOf ArcMap.HostApplication.Launch
         App = ArcMap.HostApplication.Create(scene)
         App.Show()
         App.StartUp(Nothing, New List(Of String), False)
         Dim uid As New UIDClass
         uid.Value = MxExtension.ProgId
         Extension = CType(App.FindExtensionByCLSID(uid), MxExtension)
+    End Sub
+
+    ''' <summary>A window the host started itself (ArcScene started by View in ArcScene); it has no MxExtension.</summary>
+    Public Sub New(ByVal started As ArcMap.HostApplication)
+        App = started
     End Sub
 
     ''' <summary>A command of the parts, created as ArcMap creates it (OnCreate with the application).</summary>

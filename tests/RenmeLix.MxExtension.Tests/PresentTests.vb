@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports Microsoft.Win32
 Imports ESRI.ArcGIS.Framework
 Imports RenmeLix.Analysis
 Imports RenmeLix.MxExtension
@@ -10,56 +9,6 @@ Imports RenmeLix.MxExtension
 ''' </summary>
 Public Class PresentTests
 
-    <Fact>
-    Public Sub ArcScene_hands_the_analysis_to_a_new_ArcScene_through_the_registry()
-        Using host As New HostSession()
-            Dim analysis As ICVAnalysis = ViewCommandTests.OpenTwoScenarios(host)
-            Dim cmd As CVArcSceneCmd = host.Command(Of CVArcSceneCmd)()
-            ' The host has no 3D Analyst extension, so ArcMap shows the command off.
-            Assert.False(cmd.Enabled)
-
-            ' Creating the ArcScene document starts the host as ArcScene (ArcMap.exe --scene), a program of its own.
-            Dim started As New List(Of Boolean)
-            Dim scene As ArcMap.SceneProcess = Nothing
-            Dim launcher As Func(Of Boolean, IApplication) = AppROTClass.Launcher
-            Dim classes As List(Of String) = ClassKeys()
-            AppROTClass.Launcher = Function(isScene As Boolean)
-                                       SyncLock started
-                                           started.Add(isScene)
-                                       End SyncLock
-                                       scene = CType(ArcMap.SceneProcess.Start(), ArcMap.SceneProcess)
-                                       Return scene
-                                   End Function
-            Try
-                cmd.OnClick()
-                Dim wait As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
-                ' The hand-off runs on its own thread; it shows the started window and ends.
-                While (scene Is Nothing OrElse wait.ElapsedMilliseconds < 500) AndAlso wait.ElapsedMilliseconds < 60000
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(20)
-                End While
-            Finally
-                AppROTClass.Launcher = launcher
-            End Try
-            Assert.Equal(New Boolean() {True}, started.ToArray())
-            ' It runs on after the hand-off's thread has ended, in a process of its own.
-            Threading.Thread.Sleep(2000)
-            Assert.False(scene.Process.HasExited)
-            scene.Process.Kill()
-            ' ArcMap.exe registered every part beside it (002's tool too) in the machine registry this
-            ' process shares: removed again, or later hosts would find those classes.
-            scene.Process.WaitForExit()
-            For Each key As String In ClassKeys().Except(classes)
-                Registry.ClassesRoot.DeleteSubKeyTree(key, False)
-            Next
-
-            ' ArcScene's open-analysis command reads the analysis to open from the user's settings.
-            Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(RenmeLix.Utility.CVInfo.S360RegProductKey, True)
-                Assert.Equal(analysis.Path, key.GetValue("OpenArcSceneAnalysis"))
-                key.DeleteValue("OpenArcSceneAnalysis")
-            End Using
-        End Using
-    End Sub
     <Fact>
     Public Sub Chart_element_placed_on_the_map_is_saved_with_the_document_and_comes_back_when_it_opens()
         Using host As New HostSession()
@@ -142,13 +91,6 @@ Public Class PresentTests
             Assert.Equal(1, answers.Seen.Count)
         End Using
     End Sub
-
-    ''' <summary>The keys under HKCR and HKCR\CLSID.</summary>
-    Private Shared Function ClassKeys() As List(Of String)
-        Using clsid As RegistryKey = Registry.ClassesRoot.CreateSubKey("CLSID")
-            Return Registry.ClassesRoot.GetSubKeyNames().Concat(clsid.GetSubKeyNames().Select(Function(k) "CLSID\" & k)).ToList()
-        End Using
-    End Function
 
     ''' <summary>The properties sheet the page sits on in ArcMap.</summary>
     Private NotInheritable Class Site

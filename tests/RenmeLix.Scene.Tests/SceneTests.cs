@@ -23,7 +23,8 @@ namespace RenmeLix.Scene.Tests
 	/// <summary>
 	/// ArcMap with an analysis of two scenarios (Base and Plan) over parcels (a shapefile) and ArcScene
 	/// started in the same process as the host starts it with --scene, with the scene extension as
-	/// ArcScene loads it.
+	/// ArcScene loads it; or ArcScene started by ArcMap's View in ArcScene, on an analysis over parcels
+	/// and buildings.
 	/// </summary>
 	internal sealed class ScenePlan : IDisposable
 	{
@@ -32,25 +33,40 @@ namespace RenmeLix.Scene.Tests
 		public readonly HostSession Scene;
 		public readonly SceneExtension Extension;
 
-		/// <param name="handOff">ArcMap hands the analysis on (View in ArcScene) before ArcScene starts.</param>
+		/// <param name="viewInArcScene">ArcMap's View in ArcScene starts ArcScene.</param>
 		/// <param name="sceneSetUp">The analysis was set up in a scene before, with no base heights layer, so no initial Scene Setup opens.</param>
-		public ScenePlan(bool handOff = false, bool sceneSetUp = true)
+		public ScenePlan(bool viewInArcScene = false, bool sceneSetUp = true)
 		{
 			Analysis = Map.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Map.Folder, "Town"), "Town", "", "Base", "", true, null, "", ecv_SaveAnalysis.NoAction);
 			Analysis.Layers.AddLayer("parcels", (IDataset)DynamicLayerTests.ParcelsShapefile(Map.Folder));
+			if (viewInArcScene) Analysis.Layers.AddLayer("buildings", (IDataset)SceneTests.Buildings(Map.Folder));
 			Analysis.Scenarios.NewScenario("Plan", false, Analysis.Scenarios["Base"]);
 			if (sceneSetUp) Analysis.SetExtendedProperties("3DScene", new Hashtable { { "LayerID", Guid.Empty.ToString() } });
 			Analysis.Save(true);
-			if (handOff)
-			{
-				using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\RenmeLix\Scenario 360"))
-					key.SetValue("OpenArcSceneAnalysis", Analysis.Path);
-			}
 			ArcMap.PartRegistration.Register(typeof(SceneExtension).Assembly);
-			Scene = new HostSession(true);
+			Scene = viewInArcScene ? new HostSession(ViewInArcScene()) : new HostSession(true);
 			UIDClass uid = new UIDClass();
 			uid.Value = SceneExtension.ProgId;
 			Extension = (SceneExtension)Scene.App.FindExtensionByCLSID(uid);
+		}
+
+		/// <summary>
+		/// View in ArcScene clicked in ArcMap (the stand-in has no 3D Analyst licence, so the command shows off and is
+		/// tried with its OnClick); its hand-off thread ends once ArcScene has started, and clears the path it handed on.
+		/// </summary>
+		private ArcMap.HostApplication ViewInArcScene()
+		{
+			RenmeLix.MxExtension.CVArcSceneCmd cmd = Map.Command<RenmeLix.MxExtension.CVArcSceneCmd>();
+			Assert.False(cmd.Enabled);
+			cmd.OnClick();
+			FieldInfo handedOn = typeof(RenmeLix.MxExtension.CVArcSceneCmd).GetField("_AnalysisPath", BindingFlags.NonPublic | BindingFlags.Static);
+			System.Diagnostics.Stopwatch wait = System.Diagnostics.Stopwatch.StartNew();
+			while (handedOn.GetValue(null) != null && wait.ElapsedMilliseconds < 60000)
+			{
+				Application.DoEvents();
+				System.Threading.Thread.Sleep(20);
+			}
+			return AppROTClass.Running.OfType<ArcMap.HostApplication>().Single(a => a.IsScene);
 		}
 
 		/// <summary>The analysis opened in the scene as ArcMap's hand-off opens it.</summary>
@@ -84,20 +100,42 @@ namespace RenmeLix.Scene.Tests
 	public class SceneTests
 	{
 		[Fact]
-		public void Scene_opens_the_analysis_ArcMap_handed_on_through_the_registry()
+		public void View_in_ArcScene_shows_the_analysis_layers_in_a_second_window_that_switches_scenarios_and_refreshes()
 		{
-			using (ScenePlan plan = new ScenePlan(true))
+			using (ScenePlan plan = new ScenePlan(viewInArcScene: true))
 			{
-				Assert.NotNull(plan.Extension.ActiveAnalysis);
-				Assert.Equal(plan.Analysis.ID, plan.Extension.ActiveAnalysis.ID);
-				// the analysis's layers are copied into the scene from ArcMap
-				IMap scene = plan.Scene.App.HostDoc.FocusMap;
-				Assert.Equal(new[] { "Alert Graphics", "parcels" }, Enumerable.Range(0, scene.LayerCount).Select(i => scene.get_Layer(i).Name).OrderBy(n => n).ToArray());
-				using (RegistryKey key = Registry.CurrentUser.OpenSubKey(@"Software\RenmeLix\Scenario 360"))
+				// ArcScene is a second window of ArcMap's program, made on the thread of ArcMap's window (which paints
+				// it), not on the command's thread that has ended: the running-applications table holds both
+				Assert.Equal(new[] { "ArcMap", "ArcScene" }, AppROTClass.Running.Select(a => a.Name).OrderBy(n => n).ToArray());
+				Assert.False(plan.Scene.App.InvokeRequired);
+				ICVAnalysis scene = plan.Extension.ActiveAnalysis;
+				Assert.Equal(plan.Analysis.ID, scene.ID);
+				using (RegistryKey key = Registry.CurrentUser.OpenSubKey(@"Software\RenmeLix\Scenario 360", true))
+				{
 					Assert.Equal("", key.GetValue("OpenArcSceneAnalysis"));
+					key.DeleteValue("OpenArcSceneAnalysis");
+				}
+				// the base scenario's layers are copied into the scene from ArcMap
+				Assert.Equal(new[] { "Alert Graphics", "buildings", "parcels" }, SceneLayers(plan));
+
+				ComboBox combo = Control.FromHandle(new IntPtr(plan.Scene.Command<ActiveScenarioCmd>().hWnd)).Controls.OfType<ComboBox>().Single();
+				Assert.Equal(new[] { "Base", "Plan" }, combo.Items.Cast<string>().ToArray());
+				combo.SelectedItem = "Plan";
+				Assert.Equal("Plan", scene.ActiveMapName);
+				Assert.Equal("Plan", plan.Scene.App.HostDoc.FocusMap.Name);
+				Assert.Equal(new[] { "Alert Graphics", "buildings", "parcels" }, SceneLayers(plan));
+				// Refresh Analysis is on when it finds the ArcMap that has the same analysis open (and the scene's extension is
+				// enabled, which the licence server refuses here)
+				Assert.Same(plan.Map.App, ArcHelper.FindArcMap(scene));
 			}
 		}
-	
+
+		private static string[] SceneLayers(ScenePlan plan)
+		{
+			IMap map = plan.Scene.App.HostDoc.FocusMap;
+			return Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i).Name).OrderBy(n => n).ToArray();
+		}
+
 		[Fact]
 		public void Scene_toolbar_and_menus_hold_the_commands_and_enabling_is_refused_without_a_licence()
 		{
@@ -115,21 +153,6 @@ namespace RenmeLix.Scene.Tests
 				Assert.Equal(esriExtensionState.esriESDisabled, plan.Extension.State);
 				plan.Open();
 				Assert.False(plan.Scene.Command<ViewAssumptionsCmd>().Enabled);
-			}
-		}
-
-		[Fact]
-		public void Active_scenario_combo_shows_the_chosen_scenario_in_the_scene()
-		{
-			using (ScenePlan plan = new ScenePlan())
-			{
-				ICVAnalysis scene = plan.Open();
-				ActiveScenarioCmd cmd = plan.Scene.Command<ActiveScenarioCmd>();
-				ComboBox combo = Control.FromHandle(new IntPtr(cmd.hWnd)).Controls.OfType<ComboBox>().Single();
-				Assert.Equal(new[] { "Base", "Plan" }, combo.Items.Cast<string>().ToArray());
-				combo.SelectedItem = "Plan";
-				Assert.Equal("Plan", scene.ActiveMapName);
-				Assert.Equal("Plan", plan.Scene.App.HostDoc.FocusMap.Name);
 			}
 		}
 
@@ -184,9 +207,7 @@ namespace RenmeLix.Scene.Tests
 				Func<bool, IApplication> launcher = AppROTClass.Launcher;
 				AppROTClass.Launcher = isScene =>
 				{
-					ArcMap.HostApplication app = ArcMap.HostApplication.Create(isScene);
-					app.Show();
-					app.StartUp(null, new List<string>(), false);
+					ArcMap.HostApplication app = (ArcMap.HostApplication)ArcMap.HostApplication.Launch(isScene);
 					started.Add(app);
 					return app;
 				};
@@ -424,7 +445,7 @@ namespace RenmeLix.Scene.Tests
 		}
 
 		/// <summary>Buildings (points at x 5, 25 …, y 5) whose DDD_MODEL names a 3D model file and ANGLE turns it.</summary>
-		private static IFeatureClass Buildings(string folder, params string[] models)
+		internal static IFeatureClass Buildings(string folder, params string[] models)
 		{
 			IFeatureWorkspace ws = (IFeatureWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(folder, 0);
 			IFieldsEdit fields = new FieldsClass();

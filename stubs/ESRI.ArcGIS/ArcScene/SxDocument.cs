@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.ArcScene): the ArcScene document, implemented by the host stand-in
-// (stubs/ArcMap started with --scene). Creating an SxDocument starts ArcScene through the host's launcher (a process of its own).
+// (stubs/ArcMap started with --scene). Creating an SxDocument starts ArcScene through the host's launcher (another window of the host).
 using ESRI.ArcGIS.Analyst3D;
 using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Framework;

@@ -100,7 +100,7 @@ namespace RenmeLix.Scene.Tests
 	public class SceneTests
 	{
 		[Fact]
-		public void View_in_ArcScene_shows_the_analysis_layers_in_a_second_window_that_switches_scenarios_and_refreshes()
+		public void View_in_ArcScene_shows_the_analysis_layers_in_a_second_window_of_the_host()
 		{
 			using (ScenePlan plan = new ScenePlan(viewInArcScene: true))
 			{

@@ -1,5 +1,5 @@
 // Stand-in for the ArcMap host program: opens and saves .mxd map documents in the stand-in's own XML format:
-//   <MapDocument version="1"> <Map name focus xmin ymin xmax ymax> layers </Map>... </MapDocument>
+//   <MapDocument version="1"> <Map name focus xmin ymin xmax ymax> <SpatialReference/> layers </Map>... </MapDocument>
 //   <FeatureLayer name visible definitionQuery> <DataSource factory workspace dataset/> <Renderer/> <Extension/>
 //   <GroupLayer name visible> layers </GroupLayer>, <Layer type name visible/> for other kinds (kept by name only),
 //   <Element clsid>saved bytes</Element> for a map's graphic elements that save themselves (IPersistStream).
@@ -44,6 +44,8 @@ namespace ArcMap
                 if (e != null && !e.IsEmpty)
                     m.Add(new XAttribute("xmin", e.XMin.ToString("R", Inv)), new XAttribute("ymin", e.YMin.ToString("R", Inv)),
                           new XAttribute("xmax", e.XMax.ToString("R", Inv)), new XAttribute("ymax", e.YMax.ToString("R", Inv)));
+                // the data frame's coordinate system, kept as data as ArcMap keeps it in the document
+                if (map.SpatialReference != null) m.Add(new XElement("SpatialReference", Serialized(map.SpatialReference)));
                 for (int i = 0; i < map.LayerCount; i++) m.Add(WriteLayer(map.get_Layer(i), folder));
                 WriteElements(map, m);
                 root.Add(m);
@@ -99,6 +101,8 @@ namespace ArcMap
             foreach (XElement m in root.Elements("Map"))
             {
                 IMap map = MapSupport.CreateMap((string)m.Attribute("name"));
+                XElement sr = m.Element("SpatialReference");
+                if (sr != null && sr.HasElements) map.SpatialReference = Deserialized(sr.Elements().First()) as ISpatialReference;
                 foreach (XElement l in m.Elements()) { ILayer layer = ReadLayer(l, folder); if (layer != null) AddAtBottom(map, layer); }
                 if (m.Attribute("xmin") != null && map is IActiveView)
                 {

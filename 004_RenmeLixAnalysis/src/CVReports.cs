@@ -9,6 +9,7 @@ namespace RenmeLix.Analysis
 	{
 		private ICVAnalysis _Analysis;
 		private ArrayList _Reports;
+		private Hashtable _Unread = new Hashtable();
 
 		private ICVAnalysis Analysis
 		{
@@ -109,6 +110,23 @@ namespace RenmeLix.Analysis
 			// Duplicates are ignored, so the first prototype added for a type is kept.
 			if (GetReportByType(report.ReportType) == null)
 				_Reports.Add(report.Clone());
+			// The analysis file's reports of this type, read now that the type is known.
+			if (_Unread[report.ReportType] != null)
+			{
+				foreach (Func<ICVReport> read in (ArrayList)_Unread[report.ReportType])
+				{
+					ICVReport unread = read();
+					if (unread != null) Add(unread);
+				}
+				_Unread.Remove(report.ReportType);
+			}
+		}
+
+		/// <summary>A report of the analysis file whose type a decision tool adds when it starts.</summary>
+		internal void ReadLater(ecv_ReportType type, Func<ICVReport> read)
+		{
+			if (_Unread[type] == null) _Unread[type] = new ArrayList();
+			((ArrayList)_Unread[type]).Add(read);
 		}
 
 		public ICVReport GetReportByType(ecv_ReportType Name)

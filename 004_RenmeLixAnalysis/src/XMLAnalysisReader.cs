@@ -1751,6 +1751,9 @@ namespace RenmeLix.Analysis
 					    }
                     }
 			    }
+                else
+                    // A decision tool's report: its tool adds the type when it starts, after the file is read.
+                    ((CVReports)_Analysis.Reports).ReadLater(RepType, () => ReadReport(Node));
             }
             catch (System.Exception)
             {

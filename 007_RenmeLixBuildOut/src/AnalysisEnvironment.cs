@@ -707,6 +707,10 @@ namespace RenmeLix.BuildOut
 				{
 					_iRandomTries = Convert.ToInt32(settings["RANDOM_TRIES"]);
 				}
+				if (settings["EXECUTION_LEVEL"] != null)
+				{
+					_ExecutionLevel = (ecv_BuildOutExecution)Convert.ToInt32(settings["EXECUTION_LEVEL"]);
+				}
 
 				if (settings["INPUT_LAYER"] != null)
 				{
@@ -795,6 +799,7 @@ namespace RenmeLix.BuildOut
 				// IDictionary.Add throws on a duplicate key, so settings must not already hold any
 				// of these keys.
 				settings.Add("RANDOM_TRIES", _iRandomTries);
+				settings.Add("EXECUTION_LEVEL", (int)_ExecutionLevel);
 
 				if (_InputLayer != null)
 				{

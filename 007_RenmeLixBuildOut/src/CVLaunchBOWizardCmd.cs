@@ -219,6 +219,15 @@ namespace RenmeLix.BuildOut
                     boaEnv.BuildingPlacerRandomTries = boaEnvNew.BuildingPlacerRandomTries;
                 }
 
+                // Cancel before a land-use layer is chosen: the settings above are kept, there is
+                // nothing to set up yet.
+                if (boaEnv.InputLayer == null)
+                {
+                    analysis.DecisionToolFinish("Build-Out", false);
+                    m_ProgressMonitorForm.Hide(analysis.Application.FormsManager.AppWindow);
+                    return;
+                }
+
                 // Records whether this run created the schema, so a failed setup removes only a
                 // schema it created itself.
                 bCreatedSchema = false;

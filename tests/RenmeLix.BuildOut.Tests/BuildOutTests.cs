@@ -55,7 +55,7 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		/// <summary>The Buildable Area rows by use code: numeric dwelling units, floor area, buildings.</summary>
-		private static Dictionary<string, double[]> Results(IBuildOutAnalysisEnvironment env)
+		internal static Dictionary<string, double[]> Results(IBuildOutAnalysisEnvironment env)
 		{
 			Dictionary<string, double[]> rows = new Dictionary<string, double[]>();
 			ITable table = (ITable)env.BuildOutWorkspace.OpenObjectClass(BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDABLEAREA);

@@ -1,0 +1,58 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using RenmeLix.Analysis;
+using RenmeLix.MxExtension.Tests;
+using Xunit;
+using static RenmeLix.BuildOut.Tests.WizardJobTests;
+
+namespace RenmeLix.BuildOut.Tests
+{
+	/// <summary>The Build-Out wizard cancelled on a new scenario, and run again in the analysis saved and reopened.</summary>
+	public class ReopenedBuildOutTests
+	{
+		[Fact]
+		public void Cancel_before_a_land_use_layer_is_chosen_closes_quietly()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				List<string> seen = Drive(plan, null, f => Assert.Equal("wzdBegin", Page(f)), f => Press(f, "Cancel"));
+				Assert.True(seen.Count == 0, string.Join(Environment.NewLine, seen));
+				Assert.Null(plan.Environment(tool).InputLayer);
+			}
+		}
+
+		[Fact]
+		public void The_analysis_saved_and_reopened_keeps_the_build_out_and_the_wizard_runs_it_again()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool first = plan.StartTool();
+				List<string> seen = Drive(plan, null, AllPages(f => Press(f, "Finish")));
+				Assert.True(seen.Count == 1 && seen[0].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
+				Dictionary<string, double[]> before = BuildOutTests.Results(plan.Environment(first));
+				plan.Analysis.Save(true);
+				ICVAnalysis reopened = null;
+				seen = ModalAnswers.Run(() => reopened = plan.Host.Extension.OpenAnalysis(plan.Analysis.Path)).Seen;
+				Assert.True(reopened != null, string.Join(Environment.NewLine, seen));
+
+				BuildOutDecisionTool tool = (BuildOutDecisionTool)reopened.Tools[new Guid(BuildOutDecisionTool.ClassId)];
+				IBuildOutAnalysisEnvironment env = tool.GetAnalysisEnvironment(reopened.Scenarios["Base"].ID);
+				Assert.Equal(ecv_BuildOutExecution.Numeric | ecv_BuildOutExecution.Spatial | ecv_BuildOutExecution.Visual, env.ExecutionLevel);
+				Assert.True(reopened.Reports.Contains(ReportName("Base")), ReportName("Base"));
+
+				// Run from the Begin page with the rules read back, all three steps, overwriting the results
+				seen = Drive(plan, dialog => dialog is OverwriteBuildOutForm && ClickLater(dialog, "OK"),
+					f => Click(f, "btnFinish"),
+					f => Field<CheckBox>(f, "chkNumeric").Checked = true,
+					f => Field<CheckBox>(f, "chkSpatial").Checked = true,
+					f => Field<CheckBox>(f, "chkVisual").Checked = true,
+					f => Press(f, "Finish"));
+				Assert.True(seen.Count == 2 && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
+				Assert.Equal(10.0, env.LandUseRules["R"].ResidentialDensityValue);
+				Assert.Equal(before, BuildOutTests.Results(env));
+			}
+		}
+	}
+}

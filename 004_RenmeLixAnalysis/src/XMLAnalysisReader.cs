@@ -673,7 +673,7 @@ namespace RenmeLix.Analysis
 			}
             // FieldProps is rebuilt from the final FieldName and DataType, replacing anything set
             // earlier on the attribute.
-            Attribute.FieldProps = new CVFieldProps(Attribute.FieldName, Attribute.DataType);
+            Attribute.FieldProps = new CVFieldProps(Attribute.FieldName, Attribute.DataType) { AliasName = Attribute.FieldAlias };
             Attribute.FieldProps.Length = length;
 			return Attribute;
 		}

@@ -19,7 +19,7 @@ namespace RenmeLix.Indicators360.Tests
     /// command on an analysis of a projected map: parcels (land use, residents, dwelling units,
     /// jobs), streets, transit stops, schools, parks and a floodplain in a file geodatabase.
     /// </summary>
-    public class WizardJobTests
+    public partial class WizardJobTests
     {
         // Parcels are 100 m squares: C (0,0) commercial with 20 jobs; R (200,0) residential with
         // 30 residents and 10 homes, in the floodplain, with the transit stop and near the school;

@@ -291,6 +291,8 @@ namespace RenmeLix.CommonImpacts.Tests
 			}
 		}
 
+		private const string EventsKept = "Analysis Events - Maximum number of events to store for immediate retrieval";
+
 		[Fact]
 		public void Modify_Defaults_changes_an_assumptions_default_for_the_run()
 		{
@@ -341,8 +343,12 @@ namespace RenmeLix.CommonImpacts.Tests
 				// Default Settings… (setup registered the tool's classes): the wizard's defaults; a changed one is kept
 				ArcMap.PartRegistration.Register(typeof(CommonImpactsConfigurationManager).Assembly);
 				defaults = ToolConfiguration.Open(host, new[] { "Common Impacts Wizard", "Sensitive Lands Proximity Distance", "250" })["Common Impacts Wizard"];
+				ToolConfiguration.Open(host, new[] { "S360 Environment Settings", EventsKept, "300" });
 			}
-			Assert.Equal("250", ToolConfiguration.InNextSession()["Common Impacts Wizard"]["Sensitive Lands Proximity Distance"]);
+			// the next ArcMap reads both, though the tool in DecisionTools is not loaded yet when it starts
+			Dictionary<string, Dictionary<string, string>> next = ToolConfiguration.InNextSession();
+			Assert.Equal("250", next["Common Impacts Wizard"]["Sensitive Lands Proximity Distance"]);
+			Assert.Equal("300", next["S360 Environment Settings"][EventsKept]);
 			Assert.True(defaults["Points of Interest Distance Units"] == "feet" && defaults["Currency Units"] == "dollars" && defaults["Commercial Floor Area Units"] == "square feet" && defaults["Sensitive Lands Proximity Distance"] == "0", string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
 		}
 	}

@@ -35,7 +35,8 @@ Friend NotInheritable Class HostSession
             product.SetValue("installDir", sFolder)
             product.SetValue("TemplateDir", sFolder)
         End Using
-        AddHandler AppDomain.CurrentDomain.ProcessExit,
+        ' at the end of the process, or of the domain a next session ran in (ToolConfiguration.InNextSession)
+        Dim cleanUp As EventHandler =
             Sub()
                 Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.CVRegProductKey)
                     Restore(data, "dataDir", oldData)
@@ -49,6 +50,8 @@ Friend NotInheritable Class HostSession
                 Catch
                 End Try
             End Sub
+        AddHandler AppDomain.CurrentDomain.ProcessExit, cleanUp
+        AddHandler AppDomain.CurrentDomain.DomainUnload, cleanUp
         Return sFolder
     End Function
 

@@ -28,16 +28,30 @@ Friend NotInheritable Class ToolConfiguration
         Return tabs
     End Function
 
-    ''' <summary>The tabs as the next ArcMap shows them, from the defaults read at its start; the saved file is removed after.</summary>
+    ''' <summary>
+    ''' The tabs as the next ArcMap shows them, from the defaults read at its start; the saved file is removed after.
+    ''' A start of its own (an application domain): only the assemblies it loads are there, not the tools this one loaded.
+    ''' </summary>
     Public Shared Function InNextSession() As Dictionary(Of String, Dictionary(Of String, String))
+        Dim tests As String = GetType(NextSession).Assembly.Location
+        Dim domain As AppDomain = AppDomain.CreateDomain("next ArcMap", Nothing, New AppDomainSetup With {.ApplicationBase = Path.GetDirectoryName(tests), .ConfigurationFile = tests & ".config"})
         Try
-            Using host As New HostSession()
-                Return Open(host)
-            End Using
+            Return CType(domain.CreateInstanceAndUnwrap(GetType(NextSession).Assembly.FullName, GetType(NextSession).FullName), NextSession).Tabs()
         Finally
+            AppDomain.Unload(domain)
             RemoveSaved()
         End Try
     End Function
+
+    Private NotInheritable Class NextSession
+        Inherits MarshalByRefObject
+
+        Public Function Tabs() As Dictionary(Of String, Dictionary(Of String, String))
+            Using host As New HostSession()
+                Return Open(host)
+            End Using
+        End Function
+    End Class
 
     ''' <summary>Removes the defaults a closing host saved in the user's application data: the next host starts from the shipped ones.</summary>
     Public Shared Sub RemoveSaved()

@@ -1,6 +1,7 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.esriSystem): UID and the extension interfaces that the
 // ArcMap host stand-in (stubs/ArcMap) starts. UID keeps a ProgID or "{guid}" string; ComClassFinder resolves it to the
-// loaded class whose [ProgId]/[Guid] attribute fits, as the COM registry would.
+// loaded class whose [ProgId]/[Guid] attribute fits, as the COM registry would (a CLSID of no loaded class: from the
+// assembly its registration names).
 // Note: UIDClass derives from UID (not the other way round) because the parts assign a UIDClass where a UID is asked.
 using System;
 using System.Linq;
@@ -85,7 +86,7 @@ namespace ESRI.ArcGIS.esriSystem
             Type found;
             lock (_found)
                 if (_found.TryGetValue(text, out found)) return found;
-            found = Search(text);
+            found = Search(text) ?? SearchRegistered(text);
             if (found != null) lock (_found) _found[text] = found;
             return found;
         }
@@ -112,6 +113,24 @@ namespace ESRI.ArcGIS.esriSystem
                 }
             }
             return null;
+        }
+
+        /// <summary>
+        /// A CLSID no loaded assembly holds: COM loads the assembly its registration names (InprocServer32 CodeBase, as
+        /// regasm writes it), e.g. a tool's in DecisionTools before the tool manager loads it.
+        /// </summary>
+        private static Type SearchRegistered(string text)
+        {
+            Guid guid;
+            if (!Guid.TryParse(text.Trim('{', '}'), out guid)) return null;
+            using (Microsoft.Win32.RegistryKey k = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(@"CLSID\" + guid.ToString("B") + @"\InprocServer32"))
+            {
+                string codeBase = k == null ? null : k.GetValue("CodeBase") as string;
+                if (codeBase == null) return null;
+                try { Assembly.LoadFrom(new Uri(codeBase).LocalPath); }
+                catch (Exception) { return null; }
+            }
+            return Search(text);
         }
 
         /// <summary>The ProgID regasm gives a class: its [ProgId], else its full name.</summary>

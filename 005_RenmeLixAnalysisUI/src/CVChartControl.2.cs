@@ -175,8 +175,8 @@ namespace RenmeLix.AnalysisUI
             bmp.Save(sFileName, FileFormat);
             converter.Close();
             bmp.Dispose();
-            // Returns only the file name, with no folder, taken from after the last backslash.
-            return sFileName.Substring(sFileName.LastIndexOf("\\") + 1);
+            // Returns only the file name, with no folder, taken from after the last backslash (or slash).
+            return sFileName.Substring(sFileName.LastIndexOfAny(new char[] { '\\', '/' }) + 1);
         }
         public void ShowChartInfo()
         {

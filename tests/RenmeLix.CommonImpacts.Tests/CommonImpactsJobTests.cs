@@ -253,6 +253,7 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.DoesNotContain("ERROR:", report);
 				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
+				Assert.Contains("<img src=\"Images/Population.png\"", report);
 
 				// Run again at 10 mills: the same components, recomputed, none added beside them.
 				string[] indicators = analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray();

@@ -207,7 +207,7 @@ Friend Class ReportsGrid
               Dim fi As FileInfo = aFiles(0)
               _Reports.Add(New CVReportInfo(Analysis, di.Name, fi.FullName, fi.CreationTime))
               ' Records the analysis entry for this folder so the second pass skips it.
-              alUsed.Add(Analysis.Reports(di.Name))
+              alUsed.Add(Analysis.Reports.GetItem(di.Name))
             End If
           Catch ex As Exception
           End Try

@@ -5,7 +5,7 @@ Imports ICSharpCode.SharpZipLib.Zip
 
 ''' <summary>
 ''' Writes a small published analysis into a fresh temp folder: two scenarios (Baseline, Growth),
-''' one assumption, one indicator, one chart, a report, a map document with one map per scenario
+''' one assumption, one indicator, one chart, a report (its folder and its entry), a map document with one map per scenario
 ''' over a tiny parcel shapefile, all zipped as Demo.psc the way the publisher lays it out.
 ''' </summary>
 Public Class TestAnalysis
@@ -74,6 +74,7 @@ Public Class TestAnalysis
                 "<Type>Bar</Type><ShowValues>true</ShowValues><ShowLegend>true</ShowLegend><YMin>0</YMin><YMax>300</YMax><YStep>50</YStep>" &
                 "<ChartItems><ChartItem><LinkType>Indicator</LinkType><Element>33333333-0000-0000-0000-000000000001</Element>" &
                 "<Color>-16776961</Color><Label>Population</Label></ChartItem></ChartItems></Chart></Charts>" &
+                "<Reports><Report Name=""Summary"" ID=""55555555-0000-0000-0000-000000000001"" ReportType=""ScenarioDetail""><Properties /></Report></Reports>" &
                 "</Analysis>"
         End Get
     End Property

@@ -271,6 +271,18 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		[Fact]
+		public void A_millage_rate_typed_with_a_decimal_point_keeps_it()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				ModalAnswers answers = RunAll(host, "1.5", new List<string>());
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(1500, Value(analysis, "Total Residential Taxes"), 6);         // 1.5 mills * 100000 * 10
+			}
+		}
+
+		[Fact]
 		public void The_tools_settings_are_saved_with_the_analysis_and_loaded_again()
 		{
 			ICVAnalysis analysis;

@@ -228,6 +228,26 @@ namespace RenmeLix.CustomImpacts.Tests
 		}
 
 		[Fact]
+		public void A_number_typed_with_a_decimal_point_keeps_it()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				// 1.5 trees in each of the 3 buildings, typed and left with Tab.
+				RunClean(host, "itemsRadioBtn", "wzdCountItems", w =>
+				{
+					Find<TextBox>(w, "nameOfItem").Text = "Trees";
+					TextBox number = Find<TextBox>(w, "useExactNumTextBox");
+					Assert.True(number.Focus());
+					number.Text = "1.5";
+					w.SelectNextControl(number, true, true, true, true);
+					Assert.Equal("1.5", number.Text);
+				});
+				Assert.Equal(4.5, Value(analysis, "Total Trees"), 6);
+			}
+		}
+
+		[Fact]
 		public void The_tools_settings_are_saved_with_the_analysis_and_loaded_again()
 		{
 			ICVAnalysis analysis;

@@ -30,9 +30,6 @@ Public Class DesignerJobTests
         MapInput.AddLayers(sMore, New MapClass)
         Dim ws As IFeatureWorkspace = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(sMore, 0), IFeatureWorkspace)
         Assert.True(analysis.MakeLayerDynamic(analysis.Layers.AddLayer("lots", CType(ws.OpenFeatureClass("parcels"), IDataset)), True))
-        For Each scenario As ICVScenario In analysis.Scenarios
-            CType(scenario.Map, IMap).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters
-        Next
         Return analysis
     End Function
 

@@ -55,9 +55,6 @@ Public Class LandUseDesignerTests
     Public Sub The_engine_gives_each_parcel_the_dwelling_units_of_its_land_use()
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
-            For Each scenario As ICVScenario In analysis.Scenarios
-                CType(scenario.Map, IMap).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters
-            Next
             Dim parcels As ICVLayer = analysis.Layers("parcels")
             Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
             dm.LoadLandUseSettings()

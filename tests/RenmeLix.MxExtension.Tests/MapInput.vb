@@ -31,6 +31,7 @@ Friend Module MapInput
         fields.AddField(oid)
         Dim geomDef As IGeometryDefEdit = New GeometryDefClass
         geomDef.GeometryType = geomType
+        geomDef.SpatialReference = New SpatialReferenceEnvironmentClass().CreateProjectedCoordinateSystem(32617)
         Dim shape As IFieldEdit = New FieldClass
         shape.Name_2 = "Shape"
         shape.Type_2 = esriFieldType.esriFieldTypeGeometry

@@ -28,8 +28,6 @@ namespace RenmeLix.WebShots.Tests
 			analysis = DataViewPresentTests.OpenTwoScenarios(host);
 			DataViewPresentTests.Doubled(analysis);
 			((ICVContinuousRange)analysis.Assumptions["Rate"].Range).SetRange(0, 10, 1, true, true, true, true);
-			foreach (ICVScenario scenario in analysis.Scenarios)
-				((ESRI.ArcGIS.Carto.IMap)scenario.Map).MapUnits = ESRI.ArcGIS.esriSystem.esriUnits.esriMeters;
 			return host;
 		}
 

@@ -115,7 +115,20 @@ namespace ESRI.ArcGIS.Carto
         }
 
         public string Name { get; set; }
-        public ISpatialReference SpatialReference { get; set; }
+        private ISpatialReference _spatialReference;
+
+        /// <summary>A projected coordinate system in metres makes the map units metres, a geographic one decimal degrees, as in ArcMap.</summary>
+        public ISpatialReference SpatialReference
+        {
+            get { return _spatialReference; }
+            set
+            {
+                _spatialReference = value;
+                if (value is IGeographicCoordinateSystem) MapUnits = esriUnits.esriDecimalDegrees;
+                else if (value is IProjectedCoordinateSystem && ((IProjectedCoordinateSystem)value).CoordinateUnit.MetersPerUnit == 1) MapUnits = esriUnits.esriMeters;
+            }
+        }
+
         public esriUnits MapUnits { get; set; }
         public esriUnits DistanceUnits { get; set; }
         public double MapScale { get; set; }
@@ -165,6 +178,7 @@ namespace ESRI.ArcGIS.Carto
         public void InsertLayer(ILayer layer, bool autoArrange, int index)
         {
             _layers.Insert(Math.Max(0, Math.Min(index, _layers.Count)), layer);
+            if (SpatialReference == null && layer is IGeoDataset) SpatialReference = ((IGeoDataset)layer).SpatialReference;
             Raise(layer);
         }
 

@@ -320,7 +320,6 @@ namespace RenmeLix.Scene.Tests
 				ICVLayer terrain = plan.Analysis.Layers["terrain"];
 				ICVLayer buildings = plan.Analysis.Layers.AddLayer("buildings", (IDataset)Buildings(folder, house));
 				// the Build-Out tool's settings as it saves them with the analysis
-				((IGeoFeatureLayer)plan.Analysis.Layers["parcels"].GetArcLayer("Base")).Renderer = new SimpleRendererClass { Symbol = (ISymbol)new SimpleFillSymbolClass() };
 				plan.Analysis.Tools.SetToolSettings(new Guid(RenmeLix.BuildOut.BuildOutDecisionTool.ClassId), new Hashtable { { "VERSION", new Version(3, 0, 0, 0) }, { "BUILDINGS_LAYERID", buildings.ID.ToString() } });
 				plan.Analysis.Save(true);
 
@@ -453,8 +452,6 @@ namespace RenmeLix.Scene.Tests
 		{
 			using (ScenePlan plan = new ScenePlan())
 			{
-				// the parcels drawn with a fill in ArcMap, whose layer the scene copies
-				((IGeoFeatureLayer)plan.Analysis.Layers["parcels"].GetArcLayer("Base")).Renderer = new SimpleRendererClass { Symbol = (ISymbol)new SimpleFillSymbolClass() };
 				ICVAnalysis scene = plan.Open();
 				ICVLayer parcels = scene.Layers["parcels"];
 				IFeatureClass fc = ((IFeatureLayer)parcels.GetArcLayer("Base")).FeatureClass;

@@ -91,8 +91,6 @@ namespace RenmeLix.Sketch.Tests
 			{
 				s.AddStyle("Park", "Park");
 				s.AddStyle("Lake", "Lake");
-				// ArcMap draws every feature layer with a renderer.
-				((IGeoFeatureLayer)s.PlanLayer).Renderer = new SimpleRendererClass();
 				int a = s.Oid("Plan", "A"), b = s.Oid("Plan", "B");
 				ITool tool = s.Host.Command<PainterTool>();
 

@@ -211,8 +211,18 @@ namespace ESRI.ArcGIS.Carto
             {
                 _fc = value;
                 if (value != null && string.IsNullOrEmpty(Name)) Name = ((IDataset)value).Name;
+                // As in ArcMap, a layer given its data draws with a simple renderer until it is given another.
+                if (value != null && Renderer == null) Renderer = new SimpleRendererClass { Symbol = DefaultSymbol(value.ShapeType) };
                 _selection = null;
             }
+        }
+
+        private static ISymbol DefaultSymbol(esriGeometryType shape)
+        {
+            IColor grey = new RgbColorClass { Red = 190, Green = 190, Blue = 190 };
+            if (shape == esriGeometryType.esriGeometryPoint || shape == esriGeometryType.esriGeometryMultipoint) return new SimpleMarkerSymbolClass { Color = grey, Size = 4 };
+            if (shape == esriGeometryType.esriGeometryPolyline) return new SimpleLineSymbolClass { Color = grey, Width = 1 };
+            return new SimpleFillSymbolClass();
         }
 
         public IFeatureClass DisplayFeatureClass { get { return _fc; } }

@@ -201,6 +201,28 @@ namespace RenmeLix.Sketch.Tests
 			}
 		}
 
+		[Fact]
+		public void A_new_style_from_the_selected_feature_takes_its_values_and_its_shape_centred_on_the_origin()
+		{
+			using (SketchSession s = new SketchSession())
+			{
+				s.Host.Command<ShowStyleManagerCmd>().OnClick();
+				ToolStrip strip = (ToolStrip)DataViewPresentTests.FindControl(StyleManagerWindow.Instance, "tlsStyles");
+				IQueryFilter filter = new QueryFilterClass();
+				filter.WhereClause = "LABEL = 'B'";
+				((IFeatureSelection)s.PlanLayer).SelectFeatures(filter, esriSelectionResultEnum.esriSelectionResultNew, false);
+
+				using (DataViewPresentTests.Answer("OK", f => DataViewPresentTests.FindControl(f, "cboName").Text = "Lot"))
+					strip.Items["btnNew"].PerformClick();
+				Style lot = s.Styles.GetStyles(s.Parcels)["Lot"];
+				Assert.Equal("B", lot.GetFieldValue("LABEL"));
+				// B is the square from (10, 0) to (15, 5).
+				IEnvelope e = lot.Shape.Envelope;
+				Assert.Equal(new[] { -2.5, -2.5, 2.5, 2.5 }, new[] { e.XMin, e.YMin, e.XMax, e.YMax });
+				s.Host.Command<ShowStyleManagerCmd>().OnClick();
+			}
+		}
+
 		/// <summary>The import wizard for the file: the fields page matched by name, then the styles page, Finish.</summary>
 		private static StyleCollection Import(SketchSession s, string file, Action<Form> settings)
 		{

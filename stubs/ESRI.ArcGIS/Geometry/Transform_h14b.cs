@@ -1,7 +1,10 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Geometry): moving, rotating, scaling and transforming a shape, as an
-// element on the page layout is moved. Written from the callers, not the real library.
+// element on the page layout is moved; the geometries move, rotate and scale through NetTopologySuite. Written from
+// the callers, not the real library.
 namespace ESRI.ArcGIS.Geometry
 {
+    using NetTopologySuite.Geometries.Utilities;
+
     public partial interface ITransformation
     {
     }
@@ -13,6 +16,18 @@ namespace ESRI.ArcGIS.Geometry
         void Rotate(IPoint origin, double rotationAngle);
         void Scale(IPoint origin, double sx, double sy);
         void Transform(esriTransformDirection direction, ITransformation transformation);
+    }
+
+    public abstract partial class GeometryBase : ITransform2D
+    {
+        private void Apply(AffineTransformation t) { if (!IsEmpty) SetFromNts(t.Transform(ToNts())); }
+        public void Move(double dx, double dy) { Apply(AffineTransformation.TranslationInstance(dx, dy)); }
+        public void MoveVector(ILine v) { Move(v.ToPoint.X - v.FromPoint.X, v.ToPoint.Y - v.FromPoint.Y); }
+        public void Rotate(IPoint origin, double rotationAngle) { Apply(AffineTransformation.RotationInstance(rotationAngle, origin.X, origin.Y)); }
+        public void Scale(IPoint origin, double sx, double sy) { Apply(AffineTransformation.ScaleInstance(sx, sy, origin.X, origin.Y)); }
+
+        /// <summary>The stand-in's transformations hold no parameters to apply.</summary>
+        public void Transform(esriTransformDirection direction, ITransformation transformation) { throw new System.NotSupportedException("No transformation is known to the stand-in."); }
     }
 }
 

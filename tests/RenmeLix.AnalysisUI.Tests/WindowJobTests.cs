@@ -310,10 +310,21 @@ namespace RenmeLix.AnalysisUI.Tests
 					{
 						TextBox location = AllControls(browse).OfType<TextBox>().Single();
 						location.Text = sData;
-						typeof(Control).GetMethod("OnKeyDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(location, new object[] { new KeyEventArgs(Keys.Enter) });
+						location.Focus();
+						// The user presses Return in the box (a key of the X server): the folder typed opens, and the wells are added from it.
+						System.Diagnostics.Process.Start("xdotool", "key --window " + browse.Handle + " Return").WaitForExit();
 						ListBox items = AllControls(browse).OfType<ListBox>().Single();
-						items.SelectedItem = items.Items.Cast<object>().Single(o => o.ToString().StartsWith("wells"));
-						AllControls(browse).OfType<Button>().Single(b => b.Text == "Add").PerformClick();
+						Timer opened = new Timer { Interval = 50 };
+						opened.Tick += delegate
+						{
+							object wells = items.Items.Cast<object>().FirstOrDefault(o => o.ToString().StartsWith("wells"));
+							if (wells == null) return;
+							opened.Dispose();
+							items.SelectedItem = wells;
+							AllControls(browse).OfType<Button>().Single(b => b.Text == "Add").PerformClick();
+						};
+						browse.FormClosed += delegate { opened.Dispose(); };
+						opened.Start();
 					});
 					HostedSession.Click(d, "btnContinue");
 				});

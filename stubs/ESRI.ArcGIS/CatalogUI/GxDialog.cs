@@ -116,6 +116,8 @@ namespace ESRI.ArcGIS.CatalogUI
             AcceptButton = ok;
             CancelButton = cancel;
             up.Click += (s, e) => { DirectoryInfo p = Directory.GetParent(_location.Text.TrimEnd('\\', '/')); if (p != null) Show(p.FullName); };
+            // Return in the location box opens the folder typed; elsewhere it is the Add button's.
+            _location.PreviewKeyDown += (s, e) => e.IsInputKey |= e.KeyCode == Keys.Enter;
             _location.KeyDown += (s, e) => { if (e.KeyCode == Keys.Enter) { Show(_location.Text); e.SuppressKeyPress = true; } };
             _items.DoubleClick += (s, e) => Open();
             ok.Click += (s, e) => Open();

@@ -1,7 +1,7 @@
 // Stand-in for the SQL Server instance that Hazus-MH installs (not part of this project). It listens on a TCP port of
 // this machine and speaks as much of the TDS protocol as System.Data.SqlClient uses: pre-login (no encryption),
-// login (any SQL Server login is let in; Windows logins need Kerberos, which this machine hasn't, so the client
-// stops before it reaches here), SQL batches, RPC sp_executesql with parameters, rowsets, DONE and ERROR tokens. Each database is a SQLite
+// login (a SQL Server login is let in only with the user name and password Hazus setup recorded, HazusSetup.cs;
+// Windows logins need Kerberos, which this machine hasn't, so the client stops before it reaches here), SQL batches, RPC sp_executesql with parameters, rowsets, DONE and ERROR tokens. Each database is a SQLite
 // file "<name>.sqlite" in the data folder; the query text runs there as sent, with the schema prefix "dbo." dropped
 // and INFORMATION_SCHEMA.VIEWS read from SQLite's own catalogue. "USE x" and "CREATE DATABASE x" are answered here.
 using System;
@@ -12,6 +12,7 @@ using System.Net.Sockets;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
+using Microsoft.Win32;
 using Mono.Data.Sqlite;
 
 namespace Hazus
@@ -69,7 +70,13 @@ namespace Hazus
 							PreLogin(w);
 						else if (type == 0x10)
 						{
-							string asked = Login7Database(msg);
+							if (!LoginRecorded(msg))
+							{
+								w.Error(18456, "Login failed for user '" + Login7Text(msg, 40) + "'.", 0xFD);
+								w.Send(net);
+								return;
+							}
+							string asked = Login7Text(msg, 68);
 							if (asked != "")
 								database = asked;
 							w.LoginAck();
@@ -181,10 +188,22 @@ namespace Hazus
 			w.Type = 0x04;
 		}
 
-		private static string Login7Database(byte[] msg)
+		/// <summary>A text of the LOGIN7 message, whose offset and length stand at pos (user name 40, password 44, database 68).</summary>
+		private static string Login7Text(byte[] msg, int pos)
 		{
-			int offset = BitConverter.ToUInt16(msg, 68), chars = BitConverter.ToUInt16(msg, 70);
+			int offset = BitConverter.ToUInt16(msg, pos), chars = BitConverter.ToUInt16(msg, pos + 2);
 			return Encoding.Unicode.GetString(msg, offset, chars * 2);
+		}
+
+		/// <summary>The user name and password are those Hazus setup recorded; TDS sends each password byte with its halves swapped, XOR 0xA5.</summary>
+		private static bool LoginRecorded(byte[] msg)
+		{
+			int offset = BitConverter.ToUInt16(msg, 44);
+			byte[] pwd = new byte[BitConverter.ToUInt16(msg, 46) * 2];
+			for (int i = 0; i < pwd.Length; i++) { int b = msg[offset + i] ^ 0xA5; pwd[i] = (byte)((b << 4 | b >> 4) & 0xFF); }
+			using (RegistryKey key = Registry.LocalMachine.OpenSubKey(HazusSetup.GeneralKey))
+				return key != null && string.Equals(Login7Text(msg, 40), (string)key.GetValue("uid"), StringComparison.OrdinalIgnoreCase)
+					&& Encoding.Unicode.GetString(pwd) == (string)key.GetValue("pwd");
 		}
 
 		/// <summary>The length of the ALL_HEADERS block at the start of a batch or RPC.</summary>

@@ -237,8 +237,8 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(3000.0 / 890 / 10, Value(analysis, "Jobs Housing Ratio"), 6);
 				// B2 overlaps the wetland by 5 m x 5 m = 25 sq m, in acres.
 				Assert.Equal(25 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
-				// Distances to the school: B1 20 m, B2 25 m; in feet, weighted by dwelling units, per unit.
-				Assert.Equal((20 * 4 + 25 * 6) / 0.3048 / 10, Value(analysis, "Average Proximity to schools Including Zero"), 6);
+				// Distances to the school: B1 20 m, B2 25 m; in the map's units (metres), weighted by dwelling units, per unit.
+				Assert.Equal((20 * 4 + 25 * 6) / 10.0, Value(analysis, "Average Proximity to schools Including Zero"), 6);
 				Assert.Equal(20000, Value(analysis, "Total Residential Taxes"), 6);         // 20 mills * 100000 * 10
 				Assert.Equal(6000, Value(analysis, "Total Commercial Taxes"), 6);           // 2 * 3000
 

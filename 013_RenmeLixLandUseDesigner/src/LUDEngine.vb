@@ -303,7 +303,7 @@ Public Class LUDEngine
                 _attributesQueue.Clear()
             End If
 
-            If bSymbolizeLayer Then
+            If bSymbolizeLayer AndAlso aLayer.Attributes.Contains(_sLANDUSENAME) Then
                 aProgressMonitor.Message = "Symbolizing layers"
                 aProgressMonitor.StepValue = 71
                 ' The color map has to exist before the summary charts are built, so chart items
@@ -1640,7 +1640,7 @@ Public Class LUDEngine
                 filter = New QueryFilter
             End If
 
-            If filter Is Nothing Then Exit Sub
+            If filter Is Nothing OrElse Not _currentLayer.Attributes.Contains(_sLANDUSENAME) Then Exit Sub
 
             For Each aLUDModel As LUDModelProperties In _luLayerList.GetLandUseLayer(_currentLayer).LUDModelPropList
                 Try

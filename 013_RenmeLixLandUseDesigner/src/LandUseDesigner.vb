@@ -2405,6 +2405,8 @@ Public Class LandUseDesigner
             If tscboLandUseLayer.SelectedItem Is Nothing OrElse Not TypeOf tscboLandUseLayer.SelectedItem Is ObjectComboItem Then
                 Return
             End If
+            ' Mono's DataGrid fails on a first row added to its bound empty list; it is bound again below.
+            dgSummaryIndicators.SetDataBinding(Nothing, "")
 
             aFirstLUD = Nothing
             myLandUseLayer = _landUseLayerList.GetLandUseLayer(CurrentLayer)

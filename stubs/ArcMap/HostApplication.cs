@@ -225,9 +225,12 @@ namespace ArcMap
             }
         }
 
-        /// <summary>Asks to save a changed document; false when the user cancels.</summary>
+        /// <summary>Asks to save a changed document; false when the user cancels. An edit session ends first, as ArcMap
+        /// asks whether to save its edits before the document closes.</summary>
         private bool ConfirmDiscard()
         {
+            Editor.AskStopEditing();
+            if (Editor.EditWorkspace != null) return false;
             if (!_document.BeforeClose()) return false;
             if (!_document.IsDirty()) return true;
             DialogResult r = MessageBox.Show(this, "Save changes to " + (_document.Path ?? "Untitled") + "?", Name,

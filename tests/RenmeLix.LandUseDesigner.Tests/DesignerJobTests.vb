@@ -38,7 +38,7 @@ Public Class DesignerJobTests
     ''' user's click), then it is closed. Message boxes are answered Yes (or OK), a file dialog with
     ''' the file, the layer and model choosers with their first entry, the model wizard by wizard.
     ''' </summary>
-    Private Shared Function Designer(ByVal host As HostSession, ByVal sFile As String, ByVal wizard As Action(Of LUDModelWizard), ByVal ParamArray steps() As Action(Of LandUseDesigner)) As ModalAnswers
+    Friend Shared Function Designer(ByVal host As HostSession, ByVal sFile As String, ByVal wizard As Action(Of LUDModelWizard), ByVal ParamArray steps() As Action(Of LandUseDesigner)) As ModalAnswers
         Return ModalAnswers.Run(AddressOf host.Command(Of LandUseDesignerCmd)().OnClick,
             Function(f As Form)
                 Dim click As Func(Of String, Boolean) =

@@ -82,7 +82,7 @@ Public Class DesignerRunTests
             cursor.UpdateRow(row)
             analysis.Save(True)
             Dim reopened As ICVAnalysis = Nothing
-            ModalAnswers.Run(Sub() reopened = host.Extension.OpenAnalysis(analysis.Path), AddressOf SaveEdits)
+            Assert.Empty(Errors(ModalAnswers.Run(Sub() reopened = host.Extension.OpenAnalysis(analysis.Path), AddressOf SaveEdits)))
 
             Dim cmd As LandUseDesignerCmd = host.Command(Of LandUseDesignerCmd)()
             Assert.True(cmd.Enabled, cmd.Message)

@@ -436,6 +436,9 @@ namespace RenmeLix.HazusRiskAssessment
             // This gets our changed cell event and allows us to handle ctrl-clicks
             // Since this event is triggered when you SPACEBAR or mouse click a checkbox cell
             dataGridVw.CellValueChanged += new DataGridViewCellEventHandler(dgvAOI_CellValueChanged);
+            // Where a check box toggles without marking its cell dirty and the binding source hears no item change
+            // (mono), its click or Space commits the value and reports the change itself
+            dataGridVw.CellContentClick += delegate { dataGridVw.EndEdit(); bindSrc.ResetCurrentItem(); };
         }
 
         private void InitializeAOIPage()

@@ -1,6 +1,6 @@
 // Stand-in for the ArcMap host program: what the host asks of the maps, layers and workspaces of the ArcObjects
 // stand-in: creating a data frame, listing its layers, plain drawing of the features (outlines, each layer's
-// definition query honoured through IFeatureLayer.Search), the window/map transformation tools use, and the
+// definition query honoured through IFeatureLayer.Search; the selection over them in cyan), the window/map transformation tools use, and the
 // workspace's own edit session.
 using System;
 using System.Collections.Generic;
@@ -148,6 +148,13 @@ namespace ArcMap
                 for (IFeature f = cursor.NextFeature(); f != null; f = cursor.NextFeature())
                     DrawGeometry(g, pen, f.Shape, toScreen);
             }
+            // the selected features over them, in ArcMap's selection colour
+            ISelectionSet selected = layer is IFeatureSelection ? ((IFeatureSelection)layer).SelectionSet : null;
+            if (selected == null || selected.Count == 0) return;
+            ICursor rows;
+            selected.Search(null, true, out rows);
+            using (Pen pen = new Pen(Color.Cyan, 3f))
+                for (IRow r = rows.NextRow(); r != null; r = rows.NextRow()) DrawGeometry(g, pen, ((IFeature)r).Shape, toScreen);
         }
 
         private static void DrawGeometry(Graphics g, Pen pen, IGeometry shape, Func<double, double, PointF> toScreen)

@@ -127,7 +127,7 @@ namespace ActiproSoftware.Wizard
         public bool NextButtonTabStop { get => _next.TabStop; set => _next.TabStop = value; }
         public bool HelpButtonAlignLeft { get => _helpAlignLeft; set { _helpAlignLeft = value; PerformLayout(); } }
 
-        /// <summary>Enabled state of the Next button; it holds on later pages until a page's own True/False setting takes effect (set, or its page selected).</summary>
+        /// <summary>Enabled state of the Next button showing now; a page selected next starts from its own True/False setting or its place in the wizard.</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public bool NextButtonEnabled { get => _next.Enabled; set => _next.Enabled = Set(WizardButtonType.Next, value); }
 
@@ -190,7 +190,7 @@ namespace ActiproSoftware.Wizard
         private void ShowPage(WizardPage page)
         {
             if (_selected != null && _selected != page) _selected.Visible = false;
-            if (page != null && page != _selected) page.Selecting();
+            if (page != _selected) Array.Clear(_setAt, 0, _setAt.Length); // the wizard's settings were for the page left
             _selected = page;
             if (page != null)
             {
@@ -216,7 +216,7 @@ namespace ActiproSoftware.Wizard
             _finish.Visible = p == null || p.FinishButtonVisible;
             _help.Visible = p != null && p.HelpButtonVisible;
             _back.Enabled = Resolve(p, WizardButtonType.Back, p?.BackButtonEnabled, i > 0);
-            _next.Enabled = Resolve(p, WizardButtonType.Next, p?.NextButtonEnabled, i >= 0 && !last);
+            _next.Enabled = Resolve(p, WizardButtonType.Next, p?.NextButtonEnabled, i >= 0 && (!last || !p.FinishButtonVisible));
             _finish.Enabled = Resolve(p, WizardButtonType.Finish, p?.FinishButtonEnabled, last);
             _cancel.Enabled = Resolve(p, WizardButtonType.Cancel, p?.CancelButtonEnabled, true);
             _help.Enabled = Resolve(p, WizardButtonType.Help, p?.HelpButtonEnabled, true);
@@ -299,7 +299,7 @@ namespace ActiproSoftware.Wizard
                 g.DrawString(_selected.PageDescription, Font, description, descRect);
         }
 
-        // What the code set last decides a button: the wizard's own setting, or the page's set after it.
+        // What the code set last while the page shows decides a button: the wizard's own setting, or the page's set after it.
         private readonly bool[] _set = new bool[5];
         private readonly int[] _setAt = new int[5];
         private static int _settings;

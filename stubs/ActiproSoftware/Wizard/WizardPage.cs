@@ -57,16 +57,5 @@ namespace ActiproSoftware.Wizard
             SetAt[(int)button] = Wizard.Stamp();
             Changed();
         }
-
-        /// <summary>
-        /// The page's own True/False settings take effect each time it is selected (over what the
-        /// code set on the wizard before); the wizard's setting made while it shows wins again.
-        /// </summary>
-        internal void Selecting()
-        {
-            var settings = new[] { _back, _next, _finish, _cancel, _help };
-            for (int b = 0; b < settings.Length; b++)
-                if (settings[b] != WizardButtonEnabledDefault.FromDefaultStructure) SetAt[b] = Wizard.Stamp();
-        }
     }
 }

@@ -274,7 +274,7 @@ namespace ESRI.ArcGIS.Carto
                 if (_selection == null && _fc != null) _selection = ((ITable)_fc).Select(null, esriSelectionType.esriSelectionTypeHybrid, esriSelectionOption.esriSelectionOptionEmpty, null);
                 return _selection;
             }
-            set { _selection = value; }
+            set { _selection = value; if (FeatureLayerSelectionChanged != null) FeatureLayerSelectionChanged(); }
         }
 
         // ITableFields / ILayerFields

@@ -133,12 +133,10 @@ namespace ESRI.ArcGIS.Carto
 
         public event IFeatureLayerSelectionEvents_FeatureLayerSelectionChangedEventHandler FeatureLayerSelectionChanged;
 
-        /// <summary>Selects the rows as SelectFeatures does and tells the listeners.</summary>
+        /// <summary>Selects the rows as SelectFeatures does (which tells the listeners, as a new selection set does).</summary>
         public void SelectRows(IQueryFilter filter, esriSelectionResultEnum method, bool justOne)
         {
             SelectFeatures(filter, method, justOne);
-            if (FeatureLayerSelectionChanged != null)
-                FeatureLayerSelectionChanged();
         }
     }
 

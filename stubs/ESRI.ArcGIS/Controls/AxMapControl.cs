@@ -170,10 +170,18 @@ namespace ESRI.ArcGIS.Controls
         {
             if (OnMouseDown == null) return;
             int button = (e.Button & MouseButtons.Left) != 0 ? 1 : (e.Button & MouseButtons.Right) != 0 ? 2 : 4;
+            int shift = ((ModifierKeys & Keys.Shift) != 0 ? 1 : 0) | ((ModifierKeys & Keys.Control) != 0 ? 2 : 0) | ((ModifierKeys & Keys.Alt) != 0 ? 4 : 0);
+            IPoint at = ToMapPoint(e.X, e.Y);
+            OnMouseDown(this, new IMapControlEvents2_OnMouseDownEvent(button, shift, e.X, e.Y, at.X, at.Y));
+        }
+
+        /// <summary>The map point shown at a pixel of the control.</summary>
+        internal IPoint ToMapPoint(int x, int y)
+        {
             IEnvelope ext = Extent;
-            double mx = ext == null ? 0 : ext.XMin + (double)e.X / Math.Max(1, Width) * ext.Width;
-            double my = ext == null ? 0 : ext.YMax - (double)e.Y / Math.Max(1, Height) * ext.Height;
-            OnMouseDown(this, new IMapControlEvents2_OnMouseDownEvent(button, 0, e.X, e.Y, mx, my));
+            PointClass p = new PointClass();
+            if (ext != null) p.PutCoords(ext.XMin + (double)x / Math.Max(1, Width) * ext.Width, ext.YMax - (double)y / Math.Max(1, Height) * ext.Height);
+            return p;
         }
     }
 }

@@ -82,7 +82,8 @@ namespace RenmeLix.Allocator5
 
         /// <summary>
         /// Next weighs an existing allocation's changes on the page left (as Save does), then goes to the page
-        /// GetNextPage chooses; its placeholder page keeps the user where he is.
+        /// GetNextPage chooses; its placeholder page keeps the user where he is, with the page's checks run as a
+        /// page change runs them (BeforePageSelect), so their messages say why.
         /// </summary>
         private void wzdAllocator5_NextButtonClick(object sender, WizardPageCancelEventArgs e)
         {
@@ -92,6 +93,8 @@ namespace RenmeLix.Allocator5
             WizardPage next = GetNextPage();
             if (next.Name != "show message")
                 wzdAllocator5.SelectedPage = next;
+            else
+                wzdAllocator5_BeforePageSelect(wzdAllocator5, new WizardPageCancelEventArgs(next));
         }
 
         private void wzdAllocator5_BackButtonClick(object sender, WizardPageCancelEventArgs e)

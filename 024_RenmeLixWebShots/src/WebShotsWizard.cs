@@ -284,6 +284,9 @@ namespace RenmeLix.WebShots
             // consistency check comes after both. As a result, anything Initialize reads from
             // _WebShotsTool sees the state from before a possible ClearTool call.
             InitializeComponent();
+            // The form's fixed size follows its font's scaling, as the buttons at its foot do (mono scales
+            // the form and its controls but leaves the designer's minimum and maximum size as they were).
+            MinimumSize = MaximumSize = Size;
             Initialize();
 
             //check that the tool-state is consistent, else clear it

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Runtime.CompilerServices;
@@ -88,6 +89,26 @@ namespace RenmeLix.WebShots.Tests
 			timer.Start();
 		}
 
+		/// <summary>
+		/// The wizard's button of that text clicked as the user does, once it is on and inside the window's visible area
+		/// (a window manager keeps the window within the form's maximum size); else the walk notes where it was and stops.
+		/// </summary>
+		private static bool Press(Wizard w, string text, List<string> pages)
+		{
+			Button b = w.Controls.OfType<Button>().Single(x => x.Visible && x.Text == text);
+			Form form = w.FindForm();
+			Rectangle seen = form.RectangleToClient(b.RectangleToScreen(b.ClientRectangle)), visible = form.ClientRectangle;
+			if (!form.MaximumSize.IsEmpty)
+				visible.Intersect(new Rectangle(Point.Empty, form.MaximumSize - (form.Size - form.ClientSize)));
+			if (!b.Enabled || !visible.Contains(seen))
+			{
+				pages.Add(text + (b.Enabled ? "" : " off") + " at " + seen + " in " + visible);
+				return false;
+			}
+			w.BeginInvoke((Action)b.PerformClick);
+			return true;
+		}
+
 		/// <summary>Walks the wizard page by page with Next, giving each page what the user would, to Finish.</summary>
 		private static void WalkToFinish(List<string> pages, List<string> messages)
 		{
@@ -100,8 +121,7 @@ namespace RenmeLix.WebShots.Tests
 				{
 					// A page that showed a message and stayed is tried again, as the user would.
 					if (++same > 40) return false;
-					if (same % 10 == 0) w.BeginInvoke((Action)w.PerformNextButtonClick);
-					return true;
+					return same % 10 != 0 || Press(w, w.NextButtonText, pages);
 				}
 				last = name;
 				same = 0;
@@ -134,11 +154,9 @@ namespace RenmeLix.WebShots.Tests
 					Find<TextBox>(w, "txtbxWebShotsTitle").Text = "Shots";
 					Find<TextBox>(w, "txtbxWebShotsAuthor").Text = "Planner";
 					Find<CheckBox>(w, "chkbxOpenWebShots").Checked = false;
-					w.BeginInvoke((Action)w.PerformFinishButtonClick);
-					return true;
+					return Press(w, w.FinishButtonText, pages);
 				}
-				w.BeginInvoke((Action)w.PerformNextButtonClick);
-				return true;
+				return Press(w, w.NextButtonText, pages);
 			}, box => { messages.Add(Texts(box)); return false; });
 		}
 

@@ -232,26 +232,6 @@ namespace RenmeLix.Analysis
 			_LocalVariables.Remove("__currentrow");
 		}
 
-		/// <summary>
-		/// Incremental update is possible when the changed row is in the target layer and the
-		/// selection reads nothing but that layer.
-		/// </summary>
-		public override bool CanDoIncrementalExecute(CVRowChanges updatedRow)
-		{
-			if (!(GetOperand(_iTargetField) is CVOpLookup))
-				return false;
-			ICVLookup target = GetLookup(_iTargetField);
-			ICVLayer targetLayer = target.GetLayer();
-			if (targetLayer == null || updatedRow.Layer != targetLayer)
-				return false;
-			if (_Operands.Count > _iSelectionField)
-			{
-				ICVFormula op = GetOperand(_iSelectionField);
-				return CVFormulaHelper.AllLookupLayersMatchTarget(op, targetLayer) && !CVFormulaInfo.IsFormulaAggregate(op);
-			}
-			return true;
-		}
-
 		public override void Verify()
 		{
 			Verify(null);
@@ -311,6 +291,27 @@ namespace RenmeLix.Analysis
 		/// Takes one value, or a statistics result standing for all of them.
 		/// </summary>
 		public abstract bool ProcessValue(object value);
+
+		/// <summary>
+		/// A statistic (Sum and Min work out the change) can be updated incrementally when the
+		/// changed row is in the target layer and the selection reads nothing but that layer; the other
+		/// aggregates (Count, Get) have no incremental update.
+		/// </summary>
+		public override bool CanDoIncrementalExecute(CVRowChanges updatedRow)
+		{
+			if (!(GetOperand(_iTargetField) is CVOpLookup))
+				return false;
+			ICVLookup target = GetLookup(_iTargetField);
+			ICVLayer targetLayer = target.GetLayer();
+			if (targetLayer == null || updatedRow.Layer != targetLayer)
+				return false;
+			if (_Operands.Count > _iSelectionField)
+			{
+				ICVFormula op = GetOperand(_iSelectionField);
+				return CVFormulaHelper.AllLookupLayersMatchTarget(op, targetLayer) && !CVFormulaInfo.IsFormulaAggregate(op);
+			}
+			return true;
+		}
 
 		/// <summary>
 		/// True when the target is a lookup of a layer's rows rather than a list of values.
@@ -404,6 +405,11 @@ namespace RenmeLix.Analysis
 		public CVListAggregateFormula(ICVAnalysis analysis, string sOpName, int iArgCount, ecv_FormulaReturnType ReturnType)
 			: base(analysis, sOpName, iArgCount, ReturnType)
 		{
+		}
+
+		public override bool CanDoIncrementalExecute(CVRowChanges updatedRow)
+		{
+			return false;
 		}
 	}
 }

@@ -1,7 +1,7 @@
 // Stand-in for the ArcMap host program: the editor's Create Features window and sketch. The user picks a feature
 // template (a layer of the edit session) and, if wanted, an edit task; finishing a sketch hands it to the task, or
 // else creates a feature of the template's layer with the sketch's shape and the template's default values in one
-// edit operation, raising the editor's OnCreateFeature for it before it is stored.
+// edit operation, the editor's OnCreateFeature raised for it as it is stored.
 using System.Collections.Generic;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Editor;
@@ -41,7 +41,6 @@ namespace ArcMap
                 IFeature feature = fc.CreateFeature();
                 feature.Shape = geometry;
                 CurrentTemplate.SetDefaultValues(feature);
-                RaiseFeatureEvent(0, feature);
                 feature.Store();
                 StopOperation("Create");
             }

@@ -46,6 +46,8 @@ namespace ArcMap
             if (workspace == null) throw new ArgumentNullException("workspace");
             MapSupport.StartWorkspaceEditing(workspace);
             _workspace = workspace;
+            GdbWorkspace gdb = workspace as GdbWorkspace;
+            if (gdb != null) gdb.RowEditing += RaiseFeatureEvent;
             _map = _app.HostDoc.FocusMap;
             if (OnStartEditing != null) OnStartEditing();
         }
@@ -55,6 +57,8 @@ namespace ArcMap
             if (_workspace == null) return;
             if (BeforeStopEditing != null) BeforeStopEditing(saveChanges);
             if (_inOperation) AbortOperation();
+            GdbWorkspace gdb = _workspace as GdbWorkspace;
+            if (gdb != null) gdb.RowEditing -= RaiseFeatureEvent;
             MapSupport.StopWorkspaceEditing(_workspace, saveChanges);
             _workspace = null;
             _map = null;
@@ -114,7 +118,7 @@ namespace ArcMap
         public event IEditEvents2_BeforeStopEditingEventHandler BeforeStopEditing;
         public event IEditEvents2_OnAbortEventHandler OnAbort;
 
-        /// <summary>Reports a feature created, changed or deleted inside an operation (kind 0, 1, 2).</summary>
+        /// <summary>Reports a feature of the edit workspace created, changed or deleted (kind 0, 1, 2) before it is written.</summary>
         internal void RaiseFeatureEvent(int kind, IObject obj)
         {
             if (kind == 0 && OnCreateFeature != null) OnCreateFeature(obj);

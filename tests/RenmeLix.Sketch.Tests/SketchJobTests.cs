@@ -21,7 +21,7 @@ namespace RenmeLix.Sketch.Tests
 	/// </summary>
 	public class SketchJobTests
 	{
-		private static IPolygon Square(double x0, double y0, double x1, double y1)
+		internal static IPolygon Square(double x0, double y0, double x1, double y1)
 		{
 			IPointCollection poly = new PolygonClass();
 			object missing = Type.Missing;

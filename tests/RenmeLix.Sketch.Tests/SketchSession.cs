@@ -9,6 +9,9 @@ using RenmeLix.Analysis;
 using RenmeLix.MxExtension.Tests;
 using RenmeLix.Utility;
 
+// Each test starts its own ArcMap host; two at once would share the WinForms thread and registry.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace RenmeLix.Sketch.Tests
 {
 	/// <summary>

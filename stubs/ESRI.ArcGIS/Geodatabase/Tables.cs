@@ -336,12 +336,13 @@ namespace ESRI.ArcGIS.Geodatabase
 
         public void Store()
         {
+            Owner.Editing(Oid < 0 ? 0 : 1, this);
             if (Oid < 0) Oid = Owner.InsertValues(Values);
             else Owner.UpdateValues(Oid, Values);
             Original = (object[])Values.Clone();
         }
 
-        public void Delete() { Owner.DeleteRow(Oid); }
+        public void Delete() { Owner.Editing(2, this); Owner.DeleteRow(Oid); }
 
         public object get_OriginalValue(int index) { return index == Owner.OidIndex ? Oid : (Original[index] ?? DBNull.Value); }
         public bool get_ValueChanged(int index) { return !Equals(Original[index], Values[index]); }
@@ -385,6 +386,7 @@ namespace ESRI.ArcGIS.Geodatabase
         {
             if (_kind != Kind.Update) throw new COMException("This cursor cannot update rows.", -2147219883);
             GdbRow r = (GdbRow)row;
+            _table.Editing(1, r);
             _table.UpdateValues(r.Oid, r.Values, false);
         }
 
@@ -393,6 +395,7 @@ namespace ESRI.ArcGIS.Geodatabase
         public void DeleteRow()
         {
             if (_current == null) throw new COMException("There is no current row.", -2147219883);
+            _table.Editing(2, _current);
             _table.DeleteRow(_current.Oid, false);
         }
 
@@ -412,6 +415,7 @@ namespace ESRI.ArcGIS.Geodatabase
                     if (j >= 0 && i != _table.OidIndex) values[i] = buffer.get_Value(j);
                 }
             }
+            _table.Editing(0, new GdbRow(_table, values, -1));
             return _table.InsertValues(values, false);
         }
 
@@ -647,6 +651,8 @@ namespace ESRI.ArcGIS.Geodatabase
             Rows[oid] = v;
             Changed(saveNow);
         }
+
+        internal void Editing(int kind, IObject row) { if (Owner != null) Owner.Editing(kind, row); }
 
         internal void DeleteRow(int oid, bool saveNow = true)
         {

@@ -343,6 +343,15 @@ namespace ESRI.ArcGIS.Geodatabase
         public void StopEditOperation() { _inOperation = false; }
         public void AbortEditOperation() { _inOperation = false; }
         public bool IsInEditOperation { get { return _inOperation; } }
+
+        /// <summary>
+        /// For the host's editor, which hears the object class events of the workspace it edits: while the workspace
+        /// is being edited, each row about to be created (0), changed (1) or deleted (2) through the row or a cursor.
+        /// What a listener sets on the row is written with it.
+        /// </summary>
+        public event Action<int, IObject> RowEditing;
+        internal void Editing(int kind, IObject row) { if (_editing && RowEditing != null) RowEditing(kind, row); }
+
         public void HasEdits(ref bool hasEdits) { hasEdits = _tables.Values.Any(t => t.Dirty); }
 
         public string GetSpecialCharacter(esriSQLSpecialCharacters sqlSC)

@@ -673,7 +673,7 @@ namespace RenmeLix.Analysis
 			}
             // FieldProps is rebuilt from the final FieldName and DataType, replacing anything set
             // earlier on the attribute.
-            Attribute.FieldProps = new CVFieldProps(Attribute.FieldName, Attribute.DataType);
+            Attribute.FieldProps = new CVFieldProps(Attribute.FieldName, Attribute.DataType) { AliasName = Attribute.FieldAlias };
             Attribute.FieldProps.Length = length;
 			return Attribute;
 		}
@@ -1751,6 +1751,9 @@ namespace RenmeLix.Analysis
 					    }
                     }
 			    }
+                else
+                    // A decision tool's report: its tool adds the type when it starts, after the file is read.
+                    ((CVReports)_Analysis.Reports).ReadLater(RepType, () => ReadReport(Node));
             }
             catch (System.Exception)
             {

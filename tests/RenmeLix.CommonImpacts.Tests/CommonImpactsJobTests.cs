@@ -162,7 +162,7 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
 		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null)
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null)
 		{
 			return Run(host, (w, wz) =>
 			{
@@ -184,6 +184,7 @@ namespace RenmeLix.CommonImpacts.Tests
 							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
 							break;
 						case "wzdTaxes":
+							if (onTaxes != null) onTaxes(wz);
 							Find<CheckBox>(w, "chkbxResTaxes").Checked = true;
 							Find<TextBox>(w, "txtbxResMillageRate").Text = millage;
 							Find<ComboBox>(w, "cboResPropertyValue").Text = "100000";
@@ -253,6 +254,7 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.DoesNotContain("ERROR:", report);
 				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
+				Assert.Contains("<img src=\"Images/Population.png\"", report);
 
 				// Run again at 10 mills: the same components, recomputed, none added beside them.
 				string[] indicators = analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray();
@@ -267,6 +269,46 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(assumptions, analysis.Assumptions.Count);
 				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
 				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void A_refused_Next_on_the_taxes_page_leaves_the_summary_listing_each_row_once()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> pages = new List<string>();
+				// No taxes ticked: Next asks, and No keeps the user on the page; then taxes are set and Next goes on.
+				ModalAnswers answers = RunAll(host, "20", pages, other: f =>
+				{
+					Button no = f.Controls.Find("btn2", true).OfType<Button>().SingleOrDefault(b => b.Text == "No");
+					if (f.Text != "Taxes Not Specified" || no == null) return false;
+					f.BeginInvoke(new Action(no.PerformClick));
+					return true;
+				}, onTaxes: wz =>
+				{
+					wz.PerformNextButtonClick();
+					Assert.Equal("wzdTaxes", wz.SelectedPage.Name);
+				});
+				Assert.Equal(new[] { "MessageBox: Taxes Not Specified" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
+				// The tool's settings, with its charts, are saved; the report has its charts.
+				CommonImpactsDecisionTool tool = (CommonImpactsDecisionTool)analysis.Tools[new Guid(CommonImpactsDecisionTool.ClassId)];
+				Assert.Contains("Population", tool.ChartNames.Keys.Cast<object>().Select(c => c.ToString()));
+				Assert.Contains("Population.png", File.ReadAllText(Path.Combine(analysis.Path, "Reports", "Town Common Impacts", "Report.htm")));
+			}
+		}
+
+		[Fact]
+		public void A_millage_rate_typed_with_a_decimal_point_keeps_it()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				ModalAnswers answers = RunAll(host, "1.5", new List<string>());
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(1500, Value(analysis, "Total Residential Taxes"), 6);         // 1.5 mills * 100000 * 10
 			}
 		}
 
@@ -290,6 +332,8 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Contains("schools", tool.PointsOfInterest.Keys.Cast<object>().Select(k => k.ToString()));
 			}
 		}
+
+		private const string EventsKept = "Analysis Events - Maximum number of events to store for immediate retrieval";
 
 		[Fact]
 		public void Modify_Defaults_changes_an_assumptions_default_for_the_run()
@@ -341,8 +385,12 @@ namespace RenmeLix.CommonImpacts.Tests
 				// Default Settings… (setup registered the tool's classes): the wizard's defaults; a changed one is kept
 				ArcMap.PartRegistration.Register(typeof(CommonImpactsConfigurationManager).Assembly);
 				defaults = ToolConfiguration.Open(host, new[] { "Common Impacts Wizard", "Sensitive Lands Proximity Distance", "250" })["Common Impacts Wizard"];
+				ToolConfiguration.Open(host, new[] { "S360 Environment Settings", EventsKept, "300" });
 			}
-			Assert.Equal("250", ToolConfiguration.InNextSession()["Common Impacts Wizard"]["Sensitive Lands Proximity Distance"]);
+			// the next ArcMap reads both, though the tool in DecisionTools is not loaded yet when it starts
+			Dictionary<string, Dictionary<string, string>> next = ToolConfiguration.InNextSession();
+			Assert.Equal("250", next["Common Impacts Wizard"]["Sensitive Lands Proximity Distance"]);
+			Assert.Equal("300", next["S360 Environment Settings"][EventsKept]);
 			Assert.True(defaults["Points of Interest Distance Units"] == "feet" && defaults["Currency Units"] == "dollars" && defaults["Commercial Floor Area Units"] == "square feet" && defaults["Sensitive Lands Proximity Distance"] == "0", string.Join("|", defaults.Select(kv => kv.Key + "=" + kv.Value)));
 		}
 	}

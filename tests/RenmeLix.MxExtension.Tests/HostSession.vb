@@ -35,7 +35,8 @@ Friend NotInheritable Class HostSession
             product.SetValue("installDir", sFolder)
             product.SetValue("TemplateDir", sFolder)
         End Using
-        AddHandler AppDomain.CurrentDomain.ProcessExit,
+        ' at the end of the process, or of the domain a next session ran in (ToolConfiguration.InNextSession)
+        Dim cleanUp As EventHandler =
             Sub()
                 Using data As RegistryKey = Registry.LocalMachine.CreateSubKey(RenmeLix.Utility.CVInfo.CVRegProductKey)
                     Restore(data, "dataDir", oldData)
@@ -49,6 +50,8 @@ Friend NotInheritable Class HostSession
                 Catch
                 End Try
             End Sub
+        AddHandler AppDomain.CurrentDomain.ProcessExit, cleanUp
+        AddHandler AppDomain.CurrentDomain.DomainUnload, cleanUp
         Return sFolder
     End Function
 
@@ -64,12 +67,18 @@ Friend NotInheritable Class HostSession
         ArcMap.PartRegistration.Register(GetType(MxExtension).Assembly)
         ' 004's classes too (its configuration settings), as ArcMap.exe registers every part it loads
         ArcMap.PartRegistration.Register(GetType(RenmeLix.Analysis.CVConfigurationManager).Assembly)
+        ESRI.ArcGIS.Framework.AppROTClass.Launcher = AddressOf ArcMap.HostApplication.Launch
         App = ArcMap.HostApplication.Create(scene)
         App.Show()
         App.StartUp(Nothing, New List(Of String), False)
         Dim uid As New UIDClass
         uid.Value = MxExtension.ProgId
         Extension = CType(App.FindExtensionByCLSID(uid), MxExtension)
+    End Sub
+
+    ''' <summary>A window the host started itself (ArcScene started by View in ArcScene); it has no MxExtension.</summary>
+    Public Sub New(ByVal started As ArcMap.HostApplication)
+        App = started
     End Sub
 
     ''' <summary>A command of the parts, created as ArcMap creates it (OnCreate with the application).</summary>

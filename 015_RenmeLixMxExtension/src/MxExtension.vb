@@ -430,8 +430,12 @@ Public Class MxExtension
     ''' <summary>Ends the active analysis's session; its document stays open in ArcMap.</summary>
     Private Sub DetachActiveAnalysis()
         Dim analysis As ICVAnalysis = _ActiveAnalysis
+        ' The windows and tools let go of it, as when it closes.
+        If _FormsMgr IsNot Nothing Then _FormsMgr.OnCloseAnalysis()
+        analysis.RaiseAnalysisClosing()
         _ActiveAnalysis = Nothing
         Dim doc As ICVDocument = analysis.Document
+        analysis.RaiseAnalysisClosed()
         If doc IsNot Nothing Then CType(doc, CVArcMapDocument).Detach()
         analysis.Dispose()
     End Sub

@@ -56,6 +56,22 @@ Public Class AnalysisLifecycleTests
     End Sub
 
     <Fact>
+    Public Sub Save_as_with_the_charts_window_open_lets_go_of_the_first_analysis()
+        Using host As New HostSession()
+            Dim first As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "First"), "First", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            first.Charts.NewChart("Homes", ecv_ChartType.Column)
+            host.Extension.FormsManager.ShowForm(ecv_Form.Charts)
+
+            ' Save Analysis As: the windows let go of the analysis whose session ends (its charts were shown again on a disposed analysis).
+            Dim saved As ICVAnalysis = Nothing
+            Dim answers As ModalAnswers = ModalAnswers.Run(Sub() saved = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, Path.Combine(host.Folder, "Saved"), "Saved", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.Saved))
+            Assert.True(saved IsNot Nothing, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Empty(answers.Seen)
+            Assert.Same(saved, host.Extension.ActiveAnalysis)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub New_analysis_from_the_current_map_keeps_its_layers_in_the_base_scenario()
         Using host As New HostSession()
             MapInput.AddLayers(host.Folder, host.App.HostDoc.FocusMap)

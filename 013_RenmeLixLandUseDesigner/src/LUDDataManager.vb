@@ -1750,7 +1750,7 @@ Public Class LUDDataManager
                 aTemplate.SpacePerEE = Convert.ToDouble(htValues(_PARAM_MISC_SQFTPEREE)).ToString()
                 ' SpacePerEE uses square feet, matching the sq ft per employee units of its source
                 ' param.
-                aTemplate.SpacePerEE_Units = CVUnits.Instance("Square Feet")
+                aTemplate.SpacePerEE_Units = CVUnits.Instance("sq feet")
                 ' Only three per-feature items are added. Dwelling density, FAR and space per
                 ' employee go into model properties rather than items.
                 AddTemplatePerFeatureItem(_PARAM_MISC_LANDUSENAME, htValues, aTemplate.ModelPerFeatureCollection)

@@ -5,6 +5,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports RenmeLix.Analysis
 Imports RenmeLix.LandUseDesigner
 Imports RenmeLix.MxExtension.Tests
+Imports RenmeLix.Sketch
 
 ''' <summary>
 ''' The designer's Run as a new user meets it: models made with the model wizard (not yet ticked),
@@ -100,6 +101,36 @@ Public Class DesignerRunTests
             Dim area As Dictionary(Of String, Object) = LandUseDesignerTests.Values(reopened, "Base", reopened.Layers("parcels").Attributes("LU Com Floor Area").FieldName)
             Assert.True(Math.Abs(Convert.ToDouble(area("A")) - 6.25 / 0.09290304) < 0.01, "A=" & Convert.ToString(area("A")))
             Assert.Equal(0.0, Convert.ToDouble(If(IsDBNull(area("B")), 0, area("B"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Run_again_on_an_imported_predefined_model_gives_its_parcel_employees()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            Dim answers As ModalAnswers = DesignerJobTests.Designer(host, "", Nothing,
+                Sub(d)
+                    d.chkbxPredefined.Checked = False
+                    d.mnuImportPredefined.PerformClick()
+                    d.lstvwLUModels.Items(0).Checked = True
+                    d.btnApplyChanges.PerformClick()
+                End Sub)
+            ' In the edit session the Run started, parcel A gets the land use's style; editing stops.
+            host.App.Editor.ChooseTemplate(EditTemplateUtilities.GetEditTemplate(parcels, "LU Commercial"))
+            CType(parcels.GetArcLayer("Plan"), IFeatureSelection).SelectFeatures(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, esriSelectionResultEnum.esriSelectionResultNew, False)
+            answers.Seen.AddRange(ModalAnswers.Run(AddressOf host.Command(Of ApplyStyleCmd)().OnClick).Seen)
+            ModalAnswers.Run(AddressOf host.Command(Of ArcMap.StopEditingCommand)().OnClick, AddressOf SaveEdits)
+            answers.Seen.AddRange(DesignerJobTests.Designer(host, "", Nothing,
+                Sub(d)
+                    d.lstvwLUModels.Items(0).Checked = False
+                    d.lstvwLUModels.Items(0).Checked = True
+                    d.btnApplyChanges.PerformClick()
+                End Sub).Seen)
+            Assert.True(Errors(answers).Length = 0, String.Join(Environment.NewLine, answers.Seen))
+            ' A quarter of A's 25 square meters in square feet, at the template's 750 square feet an employee.
+            Dim employees As Object = LandUseDesignerTests.Values(analysis, "Plan", parcels.Attributes("LU Employees").FieldName)("A")
+            Assert.True(Math.Abs(Convert.ToDouble(employees) - 6.25 / 0.09290304 / 750) < 0.0001, Convert.ToString(employees))
         End Using
     End Sub
 End Class

@@ -9,7 +9,8 @@ namespace RenmeLix.AnalysisUI
     /// <summary>
     /// The assumption controls: one CVAssumptionRow (slider, list or check box) for each assumption
     /// shown, set for the scenario chosen at the top. Changing a control changes the assumption in
-    /// that scenario. Organize picks the assumptions shown; at first every assumption is.
+    /// that scenario. Organize picks the assumptions shown; at first every assumption is. A window
+    /// made before an analysis opened (the docked copy made at ArcMap's start) shows the one loaded.
     /// </summary>
     public class AssumptionControlWindow : Form
     {
@@ -25,12 +26,8 @@ namespace RenmeLix.AnalysisUI
             _FormsMgr = formsmgr;
             _Analysis = formsmgr.Analysis;
             InitializeComponent();
-            if (_Analysis != null)
-            {
-                _Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
-                _Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-            }
-            ShowAssumptions(null);
+            if (formsmgr.Extension != null) formsmgr.Extension.AnalysisLoaded += new AnalysisLoadedEventHandler(Extension_AnalysisLoaded);
+            Extension_AnalysisLoaded(this, new AnalysisEventArgs(_Analysis));
         }
 
         private void InitializeComponent()
@@ -103,8 +100,10 @@ namespace RenmeLix.AnalysisUI
                 CVAssumptionRow row = new CVAssumptionRow(_FormsMgr, assumption);
                 row.Dock = DockStyle.Top;
                 row.Height = 32;
+                row.Assumption = assumption;
                 if (scenario != null) row.Scenario = scenario;
                 row.DelayedAssumptionUpdate += new CVAssumptionRow.DelayedAssumptionUpdateEventHandler(row_DelayedAssumptionUpdate);
+                row.AssumptionValueChanged += new CVAssumptionRow.AssumptionValueChangedEventHandler(row_AssumptionValueChanged);
                 pnlRows.Controls.Add(row);
                 // Docked to the top, a row added later sits above the earlier ones.
                 row.BringToFront();
@@ -169,9 +168,40 @@ namespace RenmeLix.AnalysisUI
             Organize();
         }
 
+        /// <summary>
+        /// The value set in a row's control is written to the assumption in the row's scenario, and
+        /// the analysis updates for it (AssumptionChanged, as the callers that set an assumption do).
+        /// A control that only shows the stored value again (another scenario chosen, the assumption
+        /// changed) writes the same value, and nothing is updated.
+        /// </summary>
+        private void row_AssumptionValueChanged(object sender)
+        {
+            CVAssumptionRow row = (CVAssumptionRow)sender;
+            if (row.Scenario == null || row.Assumption.IsFixed) return;
+            string sOld = row.Assumption.GetValue(row.Scenario).AsString();
+            row.UpdateAssumptionValue();
+            if (row.Assumption.GetValue(row.Scenario).AsString() != sOld) _Analysis.AssumptionChanged(row.Assumption, row.Scenario);
+        }
+
         private void row_DelayedAssumptionUpdate(object sender, ICVAssumption assumption, ICVScenario scenario)
         {
             _Analysis.AssumptionChanged(assumption, scenario);
+        }
+
+        private void Extension_AnalysisLoaded(object sender, AnalysisEventArgs e)
+        {
+            if (_Analysis != null)
+            {
+                _Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+                _Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+            }
+            _Analysis = e.Analysis;
+            if (_Analysis != null)
+            {
+                _Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+                _Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+            }
+            ShowAssumptions(null);
         }
 
         private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
@@ -188,6 +218,7 @@ namespace RenmeLix.AnalysisUI
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing && _FormsMgr.Extension != null) _FormsMgr.Extension.AnalysisLoaded -= new AnalysisLoadedEventHandler(Extension_AnalysisLoaded);
             if (disposing && _Analysis != null)
             {
                 _Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);

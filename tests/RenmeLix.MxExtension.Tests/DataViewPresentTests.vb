@@ -138,6 +138,21 @@ Public Class DataViewPresentTests
         End Using
     End Sub
     <Fact>
+    Public Sub The_docked_assumptions_window_made_at_start_lists_the_assumptions_of_the_analysis_opened()
+        Using host As New HostSession()
+            Dim sPath As String = Path.Combine(host.Folder, "Town")
+            Dim analysis As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sPath, "Town", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            analysis.Assumptions.NewAssumption("Growth Rate", ecv_RangeType.Continuous, False, "Economy", "Yearly growth", "%")
+            analysis.Save(False)
+            Dim reopened As ICVAnalysis = host.Extension.OpenAnalysis(sPath)
+
+            host.Command(Of CVListAssumptionsCmd)().OnClick()
+            Dim window As System.Windows.Forms.Control = CType(host.Extension.FormsManager.GetDockableForm(ecv_Form.AssumptionControl).UserData, System.Windows.Forms.Control)
+            Assert.NotNull(FindControl(window, "Growth Rate"))
+            Assert.Same(reopened.Assumptions("Growth Rate"), CType(window, RenmeLix.AnalysisUI.AssumptionControlWindow).DisplayedAssumptions.Cast(Of Object).Single())
+        End Using
+    End Sub
+    <Fact>
     Public Sub Dynamic_updates_turns_formula_updates_off()
         Using host As New HostSession()
             Dim analysis As ICVAnalysis = OpenTwoScenarios(host)

@@ -21,23 +21,23 @@ Public Class TimeScopeTests
         Return New HostSession()
     End Function
 
-    ''' <summary>The build date each parcel got in the scenario, by its label.</summary>
-    Private Shared Function BuildDates(ByVal analysis As ICVAnalysis, ByVal sScenario As String) As Dictionary(Of String, Double)
+    ''' <summary>The build date (or another TimeScope field) each parcel has in the scenario, by its label.</summary>
+    Private Shared Function BuildDates(ByVal analysis As ICVAnalysis, ByVal sScenario As String, Optional ByVal sField As String = "TS_BUILD_DATE") As Dictionary(Of String, Double)
         Dim fc As IFeatureClass = CType(analysis.Layers("parcels").GetArcLayer(sScenario), IFeatureLayer).FeatureClass
         Dim dates As New Dictionary(Of String, Double)
         Dim cursor As IFeatureCursor = fc.Search(New QueryFilterClass With {.WhereClause = AnalysisWorkspace.GetScenarioDefinition(sScenario)}, False)
         Dim f As IFeature = cursor.NextFeature
         Do Until f Is Nothing
-            dates(CStr(f.get_Value(fc.FindField("LABEL")))) = Convert.ToDouble(f.get_Value(fc.FindField("TS_BUILD_DATE")))
+            dates(CStr(f.get_Value(fc.FindField("LABEL")))) = Convert.ToDouble(f.get_Value(fc.FindField(sField)))
             f = cursor.NextFeature
         Loop
         Return dates
     End Function
 
     ''' <summary>Fills the layer wizard as a user would: years, a linear rate of one feature a year, the LABEL order, run now.</summary>
-    Private Shared Sub FillWizard(ByVal w As TSLayerWizard, ByVal bAnimation As Boolean)
-        w.txtStart.Text = "2020"
-        w.txtEnd.Text = "2022"
+    Private Shared Sub FillWizard(ByVal w As TSLayerWizard, ByVal bAnimation As Boolean, Optional ByVal iStart As Integer = 2020)
+        w.txtStart.Text = CStr(iStart)
+        w.txtEnd.Text = CStr(iStart + 2)
         w.cboRateType.SelectedIndex = 1
         w.txtRate.Text = "1"
         w.cboOrderType.SelectedIndex = 1
@@ -97,6 +97,26 @@ Public Class TimeScopeTests
             Assert.Equal(ecv_TSOrderType.PhasingAttr, layer.OrderType)
             Assert.Equal("LABEL", layer.OrderFieldName)
             Assert.Equal(2022.0, layer.EndDate)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Setting_the_TimeScope_Time_in_the_Assumptions_window_updates_TS_BUILT_at_once()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            ' Built from this year on, A next year and B the year after; the TimeScope Time starts at this year.
+            EditParcels(host, Sub(w) FillWizard(w, False, Date.Now.Year))
+            Assert.Equal({0.0, 0.0}, BuildDates(analysis, "Base", "TS_BUILT").Values.ToArray())
+
+            ' The Assumptions window (the Assumptions command) is on Base, the scenario shown when the analysis opened; its up button moves the time a year on.
+            host.Command(Of RenmeLix.MxExtension.CVListAssumptionsCmd)().OnClick()
+            Dim window As Control = CType(host.Extension.FormsManager.GetDockableForm(ecv_Form.AssumptionControl).UserData, Control)
+            CType(DataViewPresentTests.FindControl(DataViewPresentTests.FindControl(window, "TimeScope Time").Parent, "btnUp"), Button).PerformClick()
+
+            Dim base As Dictionary(Of String, Double) = BuildDates(analysis, "Base", "TS_BUILT")
+            Assert.Equal(1.0, base("A"))
+            Assert.Equal(0.0, base("B"))
+            Assert.Equal({0.0, 0.0}, BuildDates(analysis, "Plan", "TS_BUILT").Values.ToArray())
         End Using
     End Sub
 

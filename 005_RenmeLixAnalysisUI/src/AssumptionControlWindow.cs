@@ -99,7 +99,8 @@ namespace RenmeLix.AnalysisUI
                 if (assumption == null) continue;
                 CVAssumptionRow row = new CVAssumptionRow(_FormsMgr, assumption);
                 row.Dock = DockStyle.Top;
-                row.Height = 32;
+                // The slider's own height (44) and the row's divider line.
+                row.Height = 45;
                 row.Assumption = assumption;
                 if (scenario != null) row.Scenario = scenario;
                 row.DelayedAssumptionUpdate += new CVAssumptionRow.DelayedAssumptionUpdateEventHandler(row_DelayedAssumptionUpdate);
@@ -172,10 +173,16 @@ namespace RenmeLix.AnalysisUI
         /// The value set in a row's control is written to the assumption in the row's scenario, and
         /// the analysis updates for it (AssumptionChanged, as the callers that set an assumption do).
         /// A control that only shows the stored value again (another scenario chosen, the assumption
-        /// changed) writes the same value, and nothing is updated.
+        /// changed) writes the same value, and nothing is updated. Mono's track bar reports a click on
+        /// its channel from a timer thread; the update is made on the window's thread.
         /// </summary>
         private void row_AssumptionValueChanged(object sender)
         {
+            if (InvokeRequired)
+            {
+                BeginInvoke(new CVAssumptionRow.AssumptionValueChangedEventHandler(row_AssumptionValueChanged), sender);
+                return;
+            }
             CVAssumptionRow row = (CVAssumptionRow)sender;
             if (row.Scenario == null || row.Assumption.IsFixed) return;
             string sOld = row.Assumption.GetValue(row.Scenario).AsString();

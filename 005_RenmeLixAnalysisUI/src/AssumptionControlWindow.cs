@@ -10,7 +10,8 @@ namespace RenmeLix.AnalysisUI
     /// The assumption controls: one CVAssumptionRow (slider, list or check box) for each assumption
     /// shown, set for the scenario chosen at the top. Changing a control changes the assumption in
     /// that scenario. Organize picks the assumptions shown; at first every assumption is. A window
-    /// made before an analysis opened (the docked copy made at ArcMap's start) shows the one loaded.
+    /// made before an analysis opened (the docked copy made at ArcMap's start) shows the one loaded;
+    /// scenarios added or deleted later are listed at the top.
     /// </summary>
     public class AssumptionControlWindow : Form
     {
@@ -43,6 +44,7 @@ namespace RenmeLix.AnalysisUI
             pnlTop.Dock = DockStyle.Top;
             pnlTop.Height = 30;
             cboScenario = new ScenarioComboBox();
+            cboScenario.Name = "cboScenario";
             cboScenario.DropDownStyle = ComboBoxStyle.DropDownList;
             cboScenario.SetBounds(4, 4, 220, 21);
             cboScenario.SelectedIndexChanged += new EventHandler(cboScenario_SelectedIndexChanged);
@@ -155,6 +157,7 @@ namespace RenmeLix.AnalysisUI
             string sSelected = cboScenario.Text;
             cboScenario.Items.Clear();
             foreach (ICVScenario scenario in _Analysis.Scenarios) cboScenario.Items.Add(scenario.Name);
+            if (!cboScenario.Items.Contains(sSelected)) sSelected = "";
             cboScenario.Text = sSelected.Length > 0 ? sSelected : SelectedScenario == null ? "" : SelectedScenario.Name;
         }
 
@@ -213,12 +216,12 @@ namespace RenmeLix.AnalysisUI
 
         private void _Analysis_ComponentAdded(object sender, ComponentEventArgs e)
         {
-            if (_Displayed == null && e.Component is ICVAssumption) ShowAssumptions(null);
+            if (e.Component is ICVScenario || _Displayed == null && e.Component is ICVAssumption) ShowAssumptions(_Displayed);
         }
 
         private void _Analysis_ComponentRemoved(object sender, ComponentEventArgs e)
         {
-            if (!(e.Component is ICVAssumption)) return;
+            if (!(e.Component is ICVAssumption || e.Component is ICVScenario)) return;
             if (_Displayed != null) _Displayed.Remove(e.Component);
             ShowAssumptions(_Displayed);
         }

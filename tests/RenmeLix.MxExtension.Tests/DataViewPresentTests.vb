@@ -150,6 +150,11 @@ Public Class DataViewPresentTests
             Dim window As System.Windows.Forms.Control = CType(host.Extension.FormsManager.GetDockableForm(ecv_Form.AssumptionControl).UserData, System.Windows.Forms.Control)
             Assert.NotNull(FindControl(window, "Growth Rate"))
             Assert.Same(reopened.Assumptions("Growth Rate"), CType(window, RenmeLix.AnalysisUI.AssumptionControlWindow).DisplayedAssumptions.Cast(Of Object).Single())
+            ' A scenario made after the window showed can be chosen in it.
+            reopened.Scenarios.NewScenario("Plan", False, reopened.Scenarios("Base"))
+            Dim scenarios As System.Windows.Forms.ComboBox = CType(FindControl(window, "cboScenario"), System.Windows.Forms.ComboBox)
+            Assert.Equal(New Object() {"Base", "Plan"}, scenarios.Items.Cast(Of Object).ToArray())
+            Assert.Equal("Base", scenarios.Text)
         End Using
     End Sub
     <Fact>

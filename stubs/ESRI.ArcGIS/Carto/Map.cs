@@ -117,7 +117,7 @@ namespace ESRI.ArcGIS.Carto
         public string Name { get; set; }
         private ISpatialReference _spatialReference;
 
-        /// <summary>A projected coordinate system in metres makes the map units metres, a geographic one decimal degrees, as in ArcMap.</summary>
+        /// <summary>A projected coordinate system in metres (or feet) makes the map units metres (feet), a geographic one decimal degrees, as in ArcMap.</summary>
         public ISpatialReference SpatialReference
         {
             get { return _spatialReference; }
@@ -126,6 +126,7 @@ namespace ESRI.ArcGIS.Carto
                 _spatialReference = value;
                 if (value is IGeographicCoordinateSystem) MapUnits = esriUnits.esriDecimalDegrees;
                 else if (value is IProjectedCoordinateSystem && ((IProjectedCoordinateSystem)value).CoordinateUnit.MetersPerUnit == 1) MapUnits = esriUnits.esriMeters;
+                else if (value is IProjectedCoordinateSystem && Math.Abs(((IProjectedCoordinateSystem)value).CoordinateUnit.MetersPerUnit - 0.3048) < 1e-5) MapUnits = esriUnits.esriFeet;
             }
         }
 

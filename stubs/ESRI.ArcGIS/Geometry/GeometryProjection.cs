@@ -37,6 +37,8 @@ namespace ESRI.ArcGIS.Geometry
             sr.Name = cs.Name;
             sr.FactoryCode = (int)Math.Max(0, cs.AuthorityCode);
             sr.Wkt = wkt;
+            ProjectedCoordinateSystem pcs = cs as ProjectedCoordinateSystem;
+            if (pcs != null) ((ProjectedCoordinateSystemClass)sr).CoordinateUnit = new LinearUnitClass { Name = pcs.LinearUnit.Name, FactoryCode = (int)Math.Max(0, pcs.LinearUnit.AuthorityCode), MetersPerUnit = pcs.LinearUnit.MetersPerUnit };
             return sr;
         }
 

@@ -25,6 +25,24 @@ Public Class DesignerRunTests
         Return answers.Seen.Where(Function(s) s.StartsWith("MessageBox: ") AndAlso s.Contains("Error")).ToArray()
     End Function
 
+    ''' <summary>The designer's Run as a new user starts it: the predefined models imported, the first (LU Commercial) ticked.</summary>
+    Friend Shared Function RunImportedModel(ByVal host As HostSession) As ModalAnswers
+        Return DesignerJobTests.Designer(host, "", Nothing,
+            Sub(d)
+                d.chkbxPredefined.Checked = False
+                d.mnuImportPredefined.PerformClick()
+                d.lstvwLUModels.Items(0).Checked = True
+                d.btnApplyChanges.PerformClick()
+            End Sub)
+    End Function
+
+    ''' <summary>Parcel A selected in Plan and given the LU Commercial style in the edit session the Run started (Apply Style).</summary>
+    Friend Shared Function ApplyCommercialToA(ByVal host As HostSession, ByVal parcels As ICVLayer) As ModalAnswers
+        host.App.Editor.ChooseTemplate(EditTemplateUtilities.GetEditTemplate(parcels, "LU Commercial"))
+        CType(parcels.GetArcLayer("Plan"), IFeatureSelection).SelectFeatures(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, esriSelectionResultEnum.esriSelectionResultNew, False)
+        Return ModalAnswers.Run(AddressOf host.Command(Of ApplyStyleCmd)().OnClick)
+    End Function
+
     <Fact>
     Public Sub Run_goes_through_with_new_models_unticked_then_runs_the_ticked_one()
         Using host As HostSession = LandUseDesignerTests.StartHost()
@@ -67,13 +85,7 @@ Public Class DesignerRunTests
     Public Sub Designer_opens_on_the_reopened_analysis_with_its_models_and_runs_them()
         Using host As HostSession = LandUseDesignerTests.StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
-            DesignerJobTests.Designer(host, "", Nothing,
-                Sub(d)
-                    d.chkbxPredefined.Checked = False
-                    d.mnuImportPredefined.PerformClick()
-                    d.lstvwLUModels.Items(0).Checked = True
-                    d.btnApplyChanges.PerformClick()
-                End Sub)
+            RunImportedModel(host)
             ' The user gives parcel A the land use in its table; the analysis is saved and opened
             ' again from its folder, the edits saved when ArcMap asks.
             Dim fc As IFeatureClass = CType(analysis.Layers("parcels").GetArcLayer("Base"), IFeatureLayer).FeatureClass
@@ -109,17 +121,9 @@ Public Class DesignerRunTests
         Using host As HostSession = LandUseDesignerTests.StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
             Dim parcels As ICVLayer = analysis.Layers("parcels")
-            Dim answers As ModalAnswers = DesignerJobTests.Designer(host, "", Nothing,
-                Sub(d)
-                    d.chkbxPredefined.Checked = False
-                    d.mnuImportPredefined.PerformClick()
-                    d.lstvwLUModels.Items(0).Checked = True
-                    d.btnApplyChanges.PerformClick()
-                End Sub)
+            Dim answers As ModalAnswers = RunImportedModel(host)
             ' In the edit session the Run started, parcel A gets the land use's style; editing stops.
-            host.App.Editor.ChooseTemplate(EditTemplateUtilities.GetEditTemplate(parcels, "LU Commercial"))
-            CType(parcels.GetArcLayer("Plan"), IFeatureSelection).SelectFeatures(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, esriSelectionResultEnum.esriSelectionResultNew, False)
-            answers.Seen.AddRange(ModalAnswers.Run(AddressOf host.Command(Of ApplyStyleCmd)().OnClick).Seen)
+            answers.Seen.AddRange(ApplyCommercialToA(host, parcels).Seen)
             ModalAnswers.Run(AddressOf host.Command(Of ArcMap.StopEditingCommand)().OnClick, AddressOf SaveEdits)
             answers.Seen.AddRange(DesignerJobTests.Designer(host, "", Nothing,
                 Sub(d)

@@ -1,9 +1,5 @@
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Geodatabase
 Imports RenmeLix.Analysis
-Imports RenmeLix.LandUseDesigner
 Imports RenmeLix.MxExtension.Tests
-Imports RenmeLix.Sketch
 
 ''' <summary>
 ''' Dynamic updates on: the designer's Run starts editing the active scenario (Plan), and a land use
@@ -16,22 +12,14 @@ Public Class LandUseUpdateTests
         Using host As HostSession = LandUseDesignerTests.StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
             Dim parcels As ICVLayer = analysis.Layers("parcels")
-            DesignerJobTests.Designer(host, "", Nothing,
-                Sub(d)
-                    d.chkbxPredefined.Checked = False
-                    d.mnuImportPredefined.PerformClick()
-                    d.lstvwLUModels.Items(0).Checked = True
-                    d.btnApplyChanges.PerformClick()
-                End Sub)
+            DesignerRunTests.RunImportedModel(host)
             Dim total As ICVIndicator = analysis.Indicators("LU Com Floor Area Total")
             Dim plan As ICVScenario = analysis.Scenarios("Plan")
             Assert.Equal("Plan", host.Extension.EditorEvents.EditMapName)
             Assert.Equal(0.0, total.GetValue(plan).AsNumber())
 
             ' The user picks the land use's style and applies it to the selected parcel A.
-            host.App.Editor.ChooseTemplate(EditTemplateUtilities.GetEditTemplate(parcels, "LU Commercial"))
-            CType(parcels.GetArcLayer("Plan"), IFeatureSelection).SelectFeatures(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, esriSelectionResultEnum.esriSelectionResultNew, False)
-            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of ApplyStyleCmd)().OnClick)
+            Dim answers As ModalAnswers = DesignerRunTests.ApplyCommercialToA(host, parcels)
             Assert.False(answers.Has("MessageBox"), String.Join(Environment.NewLine, answers.Seen))
 
             ' A quarter of A's 25 square meters, in the template's square feet.

@@ -2,12 +2,15 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Display;
 using RenmeLix.Analysis;
 using RenmeLix.MxExtension.Tests;
+using RenmeLix.TimeScope;
+using RenmeLix.TimeScope.Tests;
 using RenmeLix.Utility;
 using Xunit;
 
@@ -37,6 +40,14 @@ namespace RenmeLix.SymbolSaver.Tests
 			return ((IFillSymbol)((ISimpleRenderer)renderer).Symbol).Color.RGB;
 		}
 
+		/// <summary>Each value of a unique-values renderer with its label and its symbol's colour.</summary>
+		private static string[] Classes(object renderer)
+		{
+			IUniqueValueRenderer r = Assert.IsAssignableFrom<IUniqueValueRenderer>(renderer);
+			return Enumerable.Range(0, r.ValueCount).Select(i => r.get_Value(i)).Select(v =>
+				v + ": " + r.get_Label(v) + " " + (r.get_Symbol(v) is IFillSymbol ? ((IFillSymbol)r.get_Symbol(v)).Color.RGB : ((IMarkerSymbol)r.get_Symbol(v)).Color.RGB)).ToArray();
+		}
+
 		private static T Find<T>(Control parent, string name) where T : Control
 		{
 			return (T)parent.Controls.Find(name, true).Single();
@@ -55,20 +66,33 @@ namespace RenmeLix.SymbolSaver.Tests
 			Assert.Empty(answers.Seen);
 		}
 
+		/// <summary>New: the layers' current renderers become the shot named in the new-shot dialog.</summary>
+		private static void NewShot(SymbolShotsDialog dialog, string name)
+		{
+			ModalAnswers.Run(() => ClickButton(dialog, "btnNew"), f =>
+			{
+				if (!(f is NewSymbolShotDialog)) return false;
+				Find<TextBox>(f, "txtName").Text = name;
+				f.BeginInvoke(new MethodInvoker(Find<Button>(f, "btnOK").PerformClick));
+				return true;
+			});
+		}
+
 		private static string[] Listed(SymbolShotsDialog dialog)
 		{
 			return Find<ListView>(dialog, "lstShots").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray();
 		}
 
 		/// <summary>
-		/// ArcMap started with the tool installed in its DecisionTools folder, as setup installs it, and
-		/// uninstalled afterwards (its classes leave the registry too).
+		/// ArcMap started with the tool (and the other tools given) installed in its DecisionTools folder,
+		/// as setup installs it, and uninstalled afterwards (their classes leave the registry too).
 		/// </summary>
-		private static void Installed(Action<HostSession> test)
+		private static void Installed(Action<HostSession> test, params Type[] others)
 		{
 			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
-			string sTool = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.SymbolSaver.dll");
-			File.Copy(typeof(SymbolSaverDecisionTool).Assembly.Location, sTool, true);
+			Assembly[] tools = others.Prepend(typeof(SymbolSaverDecisionTool)).Select(t => t.Assembly).ToArray();
+			foreach (Assembly tool in tools)
+				File.Copy(tool.Location, Path.Combine(CVInfo.DecisionToolFolder, Path.GetFileName(tool.Location)), true);
 			try
 			{
 				using (HostSession host = new HostSession())
@@ -76,9 +100,12 @@ namespace RenmeLix.SymbolSaver.Tests
 			}
 			finally
 			{
-				File.Delete(sTool);
-				foreach (Type t in typeof(SymbolSaverDecisionTool).Assembly.GetTypes())
-					Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\\{" + t.GUID + "}", false);
+				foreach (Assembly tool in tools)
+				{
+					File.Delete(Path.Combine(CVInfo.DecisionToolFolder, Path.GetFileName(tool.Location)));
+					foreach (Type t in tool.GetTypes())
+						Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\\{" + t.GUID + "}", false);
+				}
 			}
 		}
 
@@ -128,13 +155,7 @@ namespace RenmeLix.SymbolSaver.Tests
 
 				// New: the parcels' current renderer becomes the shot "Red parcels".
 				SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
-				ModalAnswers.Run(() => ClickButton(dialog, "btnNew"), f =>
-				{
-					if (!(f is NewSymbolShotDialog)) return false;
-					Find<TextBox>(f, "txtName").Text = "Red parcels";
-					f.BeginInvoke(new MethodInvoker(Find<Button>(f, "btnOK").PerformClick));
-					return true;
-				});
+				NewShot(dialog, "Red parcels");
 				Assert.Equal(new[] { "Red parcels" }, Listed(dialog));
 
 				// Apply puts it back on every scenario's map after the parcels were painted blue.
@@ -162,6 +183,43 @@ namespace RenmeLix.SymbolSaver.Tests
 				Assert.Empty(tool.Shots);
 				dialog.Close();
 			});
+		}
+
+		[Fact]
+		public void A_shot_of_parcels_drawn_by_unique_values_is_kept_with_the_analysis_and_applied()
+		{
+			Installed(host =>
+			{
+				// TimeScope's layer wizard draws the parcels by unique values: built and not yet built.
+				ICVAnalysis analysis = DataCommandTests.OpenDynamicParcels(host);
+				TimeScopeTests.EditParcels(host, w => TimeScopeTests.FillWizard(w, false));
+				ICVLayer parcels = analysis.Layers["parcels"];
+				string[] drawn = Classes(((IGeoFeatureLayer)parcels.GetArcLayer("")).Renderer);
+				Assert.Equal(2, drawn.Length);
+				SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
+				NewShot(dialog, "Built");
+				dialog.Close();
+
+				// Run again without the symbology: one symbol for every parcel.
+				TimeScopeTests.EditParcels(host, w => TimeScopeTests.FillWizard(w, false, bSymbology: false));
+				Assert.IsAssignableFrom<ISimpleRenderer>(((IGeoFeatureLayer)parcels.GetArcLayer("")).Renderer);
+
+				// Saved with no message, there again when the analysis is opened, and applied to every scenario.
+				ModalAnswers saved = ModalAnswers.Run(() => analysis.Save(true));
+				Assert.Empty(saved.Seen);
+				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
+				dialog = SymbolShotsDialog.Show(reopened);
+				Assert.Equal(new[] { "Built" }, Listed(dialog));
+				Select(dialog, "Built");
+				ClickButton(dialog, "btnApply");
+				dialog.Close();
+				foreach (ICVScenario scenario in reopened.Scenarios)
+				{
+					IFeatureRenderer applied = ((IGeoFeatureLayer)reopened.Layers["parcels"].GetArcLayer(scenario.Name)).Renderer;
+					Assert.Equal(drawn, Classes(applied));
+					Assert.Equal("TS_BUILT", ((IUniqueValueRenderer)applied).get_Field(0));
+				}
+			}, typeof(TimeScopeDecisionTool));
 		}
 
 		[Fact]

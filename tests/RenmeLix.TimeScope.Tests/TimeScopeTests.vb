@@ -34,8 +34,8 @@ Public Class TimeScopeTests
         Return dates
     End Function
 
-    ''' <summary>Fills the layer wizard as a user would: years, a linear rate of one feature a year, the LABEL order, run now.</summary>
-    Private Shared Sub FillWizard(ByVal w As TSLayerWizard, ByVal bAnimation As Boolean, Optional ByVal iStart As Integer = 2020)
+    ''' <summary>Fills the layer wizard as a user would: years, a linear rate of one feature a year, the LABEL order, run now (symbolized by built and not yet built unless told).</summary>
+    Friend Shared Sub FillWizard(ByVal w As TSLayerWizard, ByVal bAnimation As Boolean, Optional ByVal iStart As Integer = 2020, Optional ByVal bSymbology As Boolean = True)
         w.txtStart.Text = CStr(iStart)
         w.txtEnd.Text = CStr(iStart + 2)
         w.cboRateType.SelectedIndex = 1
@@ -43,12 +43,13 @@ Public Class TimeScopeTests
         w.cboOrderType.SelectedIndex = 1
         w.cboOrderField.SelectedItem = w.cboOrderField.Items.Cast(Of ObjectComboItem).First(Function(i) i.ToString = "LABEL")
         w.chkAnimation.Checked = bAnimation
+        w.chkSymbology.Checked = bSymbology
         w.chkRunNow.Checked = True
         w.btnOK.PerformClick()
     End Sub
 
     ''' <summary>Opens the settings window from its command, edits the parcels in the layer wizard, and closes it.</summary>
-    Private Shared Function EditParcels(ByVal host As HostSession, ByVal fill As Action(Of TSLayerWizard)) As ModalAnswers
+    Friend Shared Function EditParcels(ByVal host As HostSession, ByVal fill As Action(Of TSLayerWizard)) As ModalAnswers
         Return ModalAnswers.Run(AddressOf host.Command(Of TimeScopeSettingsCmd)().OnClick,
             Function(f As Form)
                 If TypeOf f Is SettingsWindow Then

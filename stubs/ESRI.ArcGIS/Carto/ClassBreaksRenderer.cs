@@ -1,8 +1,11 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto class breaks renderer): a symbol per class of a numeric field,
-// each class ending at its break, kept as data.
+// each class ending at its break, kept as data; it saves itself to a stream (IPersistStream) as the simple renderer
+// does, so a renderer can be copied and stored (part 020, Symbol Saver).
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
 
 namespace ESRI.ArcGIS.Carto
@@ -18,7 +21,7 @@ namespace ESRI.ArcGIS.Carto
         void set_Symbol(int index, ISymbol symbol);
     }
 
-    public partial class ClassBreaksRendererClass : IFeatureRenderer, IClassBreaksRenderer
+    public partial class ClassBreaksRendererClass : IFeatureRenderer, IClassBreaksRenderer, IPersistStream
     {
         private readonly List<double> _breaks = new List<double>();
         private readonly List<ISymbol> _symbols = new List<ISymbol>();
@@ -48,6 +51,54 @@ namespace ESRI.ArcGIS.Carto
             double value = Convert.ToDouble(feature.get_Value(feature.Fields.FindField(Field)));
             int i = _breaks.FindIndex(b => value <= b);
             return i < 0 ? null : _symbols[i];
+        }
+
+        public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }
+        public void IsDirty() { }
+        public void GetSizeMax(out _ULARGE_INTEGER pcbSize) { pcbSize = new _ULARGE_INTEGER(); }
+
+        /// <summary>
+        /// The field, normalisation field, minimum, colour ramp and classification method, then each class's break,
+        /// label, low break (when set) and symbol; symbols as the simple renderer saves them.
+        /// </summary>
+        public void Save(IStream pstm, int fClearDirty)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            s.WriteString(Field);
+            s.WriteString(NormField);
+            s.WriteString(MinimumBreak.ToString("R", CultureInfo.InvariantCulture));
+            s.WriteString(ColorRamp);
+            s.WriteString(Method == null ? "" : Convert.ToString(Method.Value, CultureInfo.InvariantCulture));
+            s.WriteString(_breaks.Count.ToString(CultureInfo.InvariantCulture));
+            for (int i = 0; i < _breaks.Count; i++)
+            {
+                s.WriteString(_breaks[i].ToString("R", CultureInfo.InvariantCulture));
+                s.WriteString(Label[i]);
+                s.WriteString(_lowBreaks.ContainsKey(i) ? _lowBreaks[i].ToString("R", CultureInfo.InvariantCulture) : "");
+                SimpleRendererClass.SaveSymbol(s, _symbols[i]);
+            }
+        }
+
+        public void Load(IStream pstm)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            Field = s.ReadString();
+            NormField = s.ReadString();
+            MinimumBreak = double.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            ColorRamp = s.ReadString();
+            string method = s.ReadString();
+            Method = method.Length == 0 ? null : new UIDClass { Value = method };
+            _labels.Clear();
+            _lowBreaks.Clear();
+            BreakCount = int.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            for (int i = 0; i < _breaks.Count; i++)
+            {
+                _breaks[i] = double.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+                _labels[i] = s.ReadString();
+                string low = s.ReadString();
+                if (low.Length > 0) _lowBreaks[i] = double.Parse(low, CultureInfo.InvariantCulture);
+                _symbols[i] = SimpleRendererClass.LoadSymbol(s);
+            }
         }
     }
 

@@ -44,12 +44,7 @@ namespace ESRI.ArcGIS.Carto
             MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
             s.WriteString(Label);
             s.WriteString(Description);
-            s.WriteString(Symbol == null ? "" : Symbol.GetType().AssemblyQualifiedName);
-            if (Symbol == null) return;
-            IFillSymbol fill = Symbol as IFillSymbol;
-            s.WriteString(ColorOf(Symbol));
-            s.WriteString(Convert.ToString(Symbol is IMarkerSymbol ? ((IMarkerSymbol)Symbol).Size : Symbol is ILineSymbol ? ((ILineSymbol)Symbol).Width : 0, CultureInfo.InvariantCulture));
-            s.WriteString(fill == null || fill.Outline == null ? "" : fill.Outline.Color.RGB + " " + Convert.ToString(fill.Outline.Width, CultureInfo.InvariantCulture));
+            SaveSymbol(s, Symbol);
         }
 
         public void Load(IStream pstm)
@@ -57,9 +52,25 @@ namespace ESRI.ArcGIS.Carto
             MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
             Label = s.ReadString();
             Description = s.ReadString();
+            Symbol = LoadSymbol(s);
+        }
+
+        /// <summary>A symbol as the renderers save it: its class, colour, and size or width (and a fill's outline).</summary>
+        internal static void SaveSymbol(MemoryBlobStreamClass s, ISymbol symbol)
+        {
+            s.WriteString(symbol == null ? "" : symbol.GetType().AssemblyQualifiedName);
+            if (symbol == null) return;
+            IFillSymbol fill = symbol as IFillSymbol;
+            s.WriteString(ColorOf(symbol));
+            s.WriteString(Convert.ToString(symbol is IMarkerSymbol ? ((IMarkerSymbol)symbol).Size : symbol is ILineSymbol ? ((ILineSymbol)symbol).Width : 0, CultureInfo.InvariantCulture));
+            s.WriteString(fill == null || fill.Outline == null ? "" : fill.Outline.Color.RGB + " " + Convert.ToString(fill.Outline.Width, CultureInfo.InvariantCulture));
+        }
+
+        /// <summary>The symbol SaveSymbol wrote (null for none).</summary>
+        internal static ISymbol LoadSymbol(MemoryBlobStreamClass s)
+        {
             string type = s.ReadString();
-            Symbol = null;
-            if (string.IsNullOrEmpty(type)) return;
+            if (string.IsNullOrEmpty(type)) return null;
             ISymbol symbol = (ISymbol)Activator.CreateInstance(Type.GetType(type, true));
             IColor color = ReadColor(s.ReadString());
             double size = double.Parse(s.ReadString(), CultureInfo.InvariantCulture);
@@ -75,7 +86,7 @@ namespace ESRI.ArcGIS.Carto
             }
             else if (symbol is IMarkerSymbol) { ((IMarkerSymbol)symbol).Color = color; ((IMarkerSymbol)symbol).Size = size; }
             else if (symbol is ILineSymbol) { ((ILineSymbol)symbol).Color = color; ((ILineSymbol)symbol).Width = size; }
-            Symbol = symbol;
+            return symbol;
         }
 
         private static string ColorOf(ISymbol symbol)

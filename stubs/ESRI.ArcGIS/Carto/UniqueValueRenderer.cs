@@ -1,8 +1,11 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto unique value renderer): a symbol and label per value of up to
-// three fields (the values joined with ", " in field order), kept as data.
+// three fields (the values joined with ", " in field order), kept as data; it saves itself to a stream
+// (IPersistStream) as the simple renderer does, so a renderer can be copied and stored (part 020, Symbol Saver).
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using ESRI.ArcGIS.Display;
+using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
 
 namespace ESRI.ArcGIS.Carto
@@ -25,7 +28,7 @@ namespace ESRI.ArcGIS.Carto
         bool UseDefaultSymbol { get; set; }
     }
 
-    public partial class UniqueValueRendererClass : IFeatureRenderer, IUniqueValueRenderer
+    public partial class UniqueValueRendererClass : IFeatureRenderer, IUniqueValueRenderer, IPersistStream
     {
         private class Entry { public string Value, Heading, Label; public ISymbol Symbol; }
         private readonly List<string> _fields = new List<string> { "" };
@@ -68,6 +71,51 @@ namespace ESRI.ArcGIS.Carto
         }
 
         private Entry Find(string value) { return _values.Find(e => e.Value == value); }
+
+        public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }
+        public void IsDirty() { }
+        public void GetSizeMax(out _ULARGE_INTEGER pcbSize) { pcbSize = new _ULARGE_INTEGER(); }
+
+        /// <summary>
+        /// The fields (name and string type each), the default symbol, label and use, the rotation and colour
+        /// scheme, then each value with its heading, label and symbol; symbols as the simple renderer saves them.
+        /// </summary>
+        public void Save(IStream pstm, int fClearDirty)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            s.WriteString(_fields.Count.ToString(CultureInfo.InvariantCulture));
+            for (int i = 0; i < _fields.Count; i++) { s.WriteString(_fields[i]); s.WriteString(get_FieldType(i).ToString()); }
+            SimpleRendererClass.SaveSymbol(s, DefaultSymbol);
+            s.WriteString(DefaultLabel);
+            s.WriteString(UseDefaultSymbol.ToString());
+            s.WriteString(RotationField);
+            s.WriteString(((int)RotationType).ToString(CultureInfo.InvariantCulture));
+            s.WriteString(ColorScheme);
+            s.WriteString(_values.Count.ToString(CultureInfo.InvariantCulture));
+            foreach (Entry e in _values)
+            {
+                s.WriteString(e.Value);
+                s.WriteString(e.Heading);
+                s.WriteString(e.Label);
+                SimpleRendererClass.SaveSymbol(s, e.Symbol);
+            }
+        }
+
+        public void Load(IStream pstm)
+        {
+            MemoryBlobStreamClass s = (MemoryBlobStreamClass)pstm;
+            FieldCount = int.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            for (int i = 0; i < _fields.Count; i++) { _fields[i] = s.ReadString(); set_FieldType(i, bool.Parse(s.ReadString())); }
+            DefaultSymbol = SimpleRendererClass.LoadSymbol(s);
+            DefaultLabel = s.ReadString();
+            UseDefaultSymbol = bool.Parse(s.ReadString());
+            RotationField = s.ReadString();
+            RotationType = (esriSymbolRotationType)int.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            ColorScheme = s.ReadString();
+            _values.Clear();
+            for (int n = int.Parse(s.ReadString(), CultureInfo.InvariantCulture); n > 0; n--)
+                _values.Add(new Entry { Value = s.ReadString(), Heading = s.ReadString(), Label = s.ReadString(), Symbol = SimpleRendererClass.LoadSymbol(s) });
+        }
     }
 
     public partial class UniqueValueRenderer : UniqueValueRendererClass { }

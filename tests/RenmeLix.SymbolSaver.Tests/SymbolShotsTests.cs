@@ -45,7 +45,10 @@ namespace RenmeLix.SymbolSaver.Tests
 		{
 			IUniqueValueRenderer r = Assert.IsAssignableFrom<IUniqueValueRenderer>(renderer);
 			return Enumerable.Range(0, r.ValueCount).Select(i => r.get_Value(i)).Select(v =>
-				v + ": " + r.get_Label(v) + " " + (r.get_Symbol(v) is IFillSymbol ? ((IFillSymbol)r.get_Symbol(v)).Color.RGB : ((IMarkerSymbol)r.get_Symbol(v)).Color.RGB)).ToArray();
+			{
+				IColor c = r.get_Symbol(v) is IFillSymbol ? ((IFillSymbol)r.get_Symbol(v)).Color : ((IMarkerSymbol)r.get_Symbol(v)).Color;
+				return v + ": " + r.get_Label(v) + " " + (c is RgbColorClass && ((RgbColorClass)c).NullColor ? "none" : c.RGB.ToString());
+			}).ToArray();
 		}
 
 		private static T Find<T>(Control parent, string name) where T : Control

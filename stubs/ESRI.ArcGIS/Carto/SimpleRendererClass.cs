@@ -92,12 +92,12 @@ namespace ESRI.ArcGIS.Carto
         private static string ColorOf(ISymbol symbol)
         {
             IColor c = symbol is IFillSymbol ? ((IFillSymbol)symbol).Color : symbol is IMarkerSymbol ? ((IMarkerSymbol)symbol).Color : symbol is ILineSymbol ? ((ILineSymbol)symbol).Color : null;
-            return c == null ? "" : c.RGB.ToString(CultureInfo.InvariantCulture);
+            return c == null ? "" : c is RgbColorClass && ((RgbColorClass)c).NullColor ? "none" : c.RGB.ToString(CultureInfo.InvariantCulture);
         }
 
         private static IColor ReadColor(string text)
         {
-            return text.Length == 0 ? null : new RgbColorClass { RGB = int.Parse(text, CultureInfo.InvariantCulture) };
+            return text.Length == 0 ? null : text == "none" ? new RgbColorClass { NullColor = true } : new RgbColorClass { RGB = int.Parse(text, CultureInfo.InvariantCulture) };
         }
     }
 

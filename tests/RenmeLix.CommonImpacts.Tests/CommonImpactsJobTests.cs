@@ -333,6 +333,24 @@ namespace RenmeLix.CommonImpacts.Tests
 			}
 		}
 
+		[Fact]
+		public void The_wizards_pages_read_as_common_impacts()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> captions = new List<string>();
+				ModalAnswers answers = Run(host, (w, wz) =>
+				{
+					captions.Add(wz.SelectedPage.PageCaption);
+					wz.PerformNextButtonClick();
+					captions.Add(wz.SelectedPage.PageCaption);
+				});
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(new[] { "Welcome to the Common Impacts Wizard", "Buildings Layer" }, captions);
+			}
+		}
+
 		private const string EventsKept = "Analysis Events - Maximum number of events to store for immediate retrieval";
 
 		[Fact]

@@ -146,12 +146,14 @@ namespace RenmeLix.CommonImpacts
 			dgvAssumptions.SelectionChanged		+= new EventHandler(dgv_SelectionChanged);
 			dgvAssumptions.VisibleChanged		+= new EventHandler(dgv_VisibleChanged);
             dgvAssumptions.ColumnHeaderMouseClick += new DataGridViewCellMouseEventHandler(dgv_ColumnHeaderMouseClick);
+			dgvAssumptions.DataBindingComplete	+= new DataGridViewBindingCompleteEventHandler(dgv_DataBindingComplete);
 
 			dgvDescriptions.CellValueChanged	+= new DataGridViewCellEventHandler(dgv_CellValueChanged);
 			dgvDescriptions.DataError			+= new DataGridViewDataErrorEventHandler(dgv_DataError);
 			dgvDescriptions.VisibleChanged		+= new EventHandler(dgv_VisibleChanged);
 			dgvDescriptions.SelectionChanged	+= new EventHandler(dgv_SelectionChanged);
             dgvDescriptions.ColumnHeaderMouseClick += new DataGridViewCellMouseEventHandler(dgv_ColumnHeaderMouseClick);
+			dgvDescriptions.DataBindingComplete	+= new DataGridViewBindingCompleteEventHandler(dgv_DataBindingComplete);
         }
 
         private void RemoveDataGridEventHandlers()
@@ -164,6 +166,7 @@ namespace RenmeLix.CommonImpacts
                 dgvAssumptions.SelectionChanged -= new EventHandler(dgv_SelectionChanged);
                 dgvAssumptions.VisibleChanged -= new EventHandler(dgv_VisibleChanged);
                 dgvAssumptions.ColumnHeaderMouseClick -= new DataGridViewCellMouseEventHandler(dgv_ColumnHeaderMouseClick);
+                dgvAssumptions.DataBindingComplete -= new DataGridViewBindingCompleteEventHandler(dgv_DataBindingComplete);
             }
 
             if (dgvDescriptions != null)
@@ -173,6 +176,7 @@ namespace RenmeLix.CommonImpacts
                 dgvDescriptions.VisibleChanged -= new EventHandler(dgv_VisibleChanged);
                 dgvDescriptions.SelectionChanged -= new EventHandler(dgv_SelectionChanged);
                 dgvDescriptions.ColumnHeaderMouseClick -= new DataGridViewCellMouseEventHandler(dgv_ColumnHeaderMouseClick);
+                dgvDescriptions.DataBindingComplete -= new DataGridViewBindingCompleteEventHandler(dgv_DataBindingComplete);
             }
         }
 		#endregion
@@ -330,6 +334,16 @@ namespace RenmeLix.CommonImpacts
 
 			dgvAssumptions.AutoGenerateColumns = true;
 			dgvAssumptions.DataSource = srcAssumptions;
+			FormatAssumptionsColumns();
+			// Sorting by name here sets the initial order; header clicks can change it later.
+			dgvAssumptions.Sort(dgvAssumptions.Columns[_colName], ListSortDirection.Ascending);
+		}
+		/// <summary>
+		/// Hides and names the generated columns. Under mono the grid generates its columns again when
+		/// its handle is made, so this runs again each time its binding completes.
+		/// </summary>
+		private void FormatAssumptionsColumns()
+		{
 			// OwnerProperty is only used in code to reach the property, so it is hidden from the
 			// user.
 			dgvAssumptions.Columns["OwnerProperty"].Visible = false;
@@ -341,8 +355,6 @@ namespace RenmeLix.CommonImpacts
 				if (col.ReadOnly)
 					col.DefaultCellStyle.BackColor = SystemColors.Control;
 			}
-			// Sorting by name here sets the initial order; header clicks can change it later.
-			dgvAssumptions.Sort(dgvAssumptions.Columns[_colName], ListSortDirection.Ascending);
 		}
 		private SortableSearchableList<AssumptionPropertyDataView> BuildAssumptionsDataView(CIAssumptionProperties assumptionProperties)
 		{
@@ -362,13 +374,24 @@ namespace RenmeLix.CommonImpacts
 
 			dgvDescriptions.AutoGenerateColumns = true;
 			dgvDescriptions.DataSource = this.srcDescriptions;
+			FormatDescriptionsColumns();
+			dgvDescriptions.Sort(dgvDescriptions.Columns[_colName], ListSortDirection.Ascending);
+		}
+		private void FormatDescriptionsColumns()
+		{
 			dgvDescriptions.Columns[_colName].ReadOnly = true;
 			dgvDescriptions.Columns[_colName].AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells;
 			dgvDescriptions.Columns[_colName].DefaultCellStyle.BackColor = SystemColors.Control;
 			dgvDescriptions.Columns[_colDesc].AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells;
 			// Key identifies the description but is not meant to be edited.
 			dgvDescriptions.Columns["Key"].Visible = false;
-			dgvDescriptions.Sort(dgvDescriptions.Columns[_colName], ListSortDirection.Ascending);
+		}
+		private void dgv_DataBindingComplete(object sender, DataGridViewBindingCompleteEventArgs e)
+		{
+			if (sender == dgvAssumptions)
+				FormatAssumptionsColumns();
+			else
+				FormatDescriptionsColumns();
 		}
 		private SortableSearchableList<CIDescription> BuildDescriptionsDataView(CIDescriptions descriptions)
 		{

@@ -15,7 +15,7 @@ Public Class TestAnalysis
     Public ReadOnly PscFile As String
     Public ReadOnly PmfFile As String
 
-    Public Sub New(Optional ByVal version As String = "2.2.0.9")
+    Public Sub New(Optional ByVal version As String = "2.2.0.9", Optional ByVal focusMap As String = "Baseline")
         Folder = Path.Combine(Path.GetTempPath(), "viewer-test-" & Guid.NewGuid().ToString("N"))
         Dim content As String = Path.Combine(Folder, "content")
         Dim pmfDir As String = Path.Combine(content, "pmf")
@@ -23,7 +23,7 @@ Public Class TestAnalysis
         WriteParcels(Path.Combine(pmfDir, "data", "parcels.shp"))
         PmfFile = Path.Combine(pmfDir, "Demo.pmf")
         File.WriteAllText(PmfFile,
-            "<PublishedMap FocusMap=""Baseline"">" &
+            "<PublishedMap FocusMap=""" & focusMap & """>" &
             "<Map Name=""Baseline""><Layer Name=""Parcels"" Source=""data/parcels.shp"" /></Map>" &
             "<Map Name=""Growth""><Layer Name=""Parcels"" Source=""data/parcels.shp"" Color=""#D69D61"" /></Map>" &
             "</PublishedMap>")

@@ -159,6 +159,19 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub OpenPackageShowingGrowth_IndicatorsWindowShowsGrowth()
+        Using data As New TestAnalysis(focusMap:="Growth")
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnIndicators.PerformClick()
+                Dim frm As ViewIndicators = Application.OpenForms.OfType(Of ViewIndicators)().Single()
+                Assert.Equal("Active Scenario (Growth)", frm.cboScenario.Text)
+                Assert.Equal("260", frm.lstData.Items(0).SubItems(1).Text)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MapTools_ZoomPanFullExtentAndIdentify()
         Using data As New TestAnalysis
             Using viewer As AnalysisViewer = OpenViewer(data.PscFile)

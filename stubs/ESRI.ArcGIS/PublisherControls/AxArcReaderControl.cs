@@ -106,6 +106,11 @@ namespace ESRI.ArcGIS.PublisherControls
             _currentView = _page.FocusARMap;
             FillToc();
             _canvas.Invalidate();
+            // The loaded document's focus map is announced once the load has returned, on the control's next
+            // message, so a caller that opens its own data after LoadDocument hears which map is shown.
+            ARPageLayout loaded = _page;
+            if (IsHandleCreated)
+                BeginInvoke(new Action(() => { if (ReferenceEquals(_page, loaded) && loaded.FocusARMap != null) FocusMapChanged(loaded.FocusARMap); }));
         }
 
         public void UnloadDocument()

@@ -435,11 +435,12 @@ namespace RenmeLix.Analysis
                 else
                 {
                     string sPath = wp.Database.ToLower();
-                    // The stored path is lowercased and the old analysis path is matched
-                    // lowercased, so the match ignores case. The new path keeps its own case but
-                    // the rest of the path stays lowercased. For example "C:\Proj\Old\data.gdb"
-                    // with old "C:\Proj\Old" and new "D:\Work\New" becomes "D:\Work\New\data.gdb".
-                    string NewFile = sPath.Replace(OldAnalysisPath.ToLower(), NewAnalysisPath);
+                    // The old analysis path is matched whatever its case; the new path and the
+                    // rest of the stored path keep their own case (a file system that tells case
+                    // apart finds them). For example "C:\Proj\Old\data.gdb" with old "C:\Proj\Old"
+                    // and new "D:\Work\New" becomes "D:\Work\New\data.gdb".
+                    int iOld = sPath.IndexOf(OldAnalysisPath.ToLower(), StringComparison.Ordinal);
+                    string NewFile = iOld < 0 ? sPath : wp.Database.Substring(0, iOld) + NewAnalysisPath + wp.Database.Substring(iOld + OldAnalysisPath.Length);
                     // The comparison ignores case, so a move to a path that differs only in case
                     // is not treated as a broken link.
                     if (sPath.ToLower() != NewFile.ToLower())
@@ -451,7 +452,12 @@ namespace RenmeLix.Analysis
                             // re-registers the source, so SetLayerSource sees the new path.
                             // LinkFixed is only set when both steps succeed; any failure is
                             // swallowed and the method returns false.
-                            ArcHelper.UpdateLayerSourceDatabase((IDataLayer)((ICVLayer)this).GetArcLayer(), NewFile, ecv_WorkspaceType.Unknown);
+                            // Each scenario's map has its own copy of the layer.
+                            foreach (ICVScenario scenario in this.Analysis.Scenarios)
+                            {
+                                IDataLayer arcLayer = ((ICVLayer)this).GetArcLayer(scenario.Name) as IDataLayer;
+                                if (arcLayer != null) ArcHelper.UpdateLayerSourceDatabase(arcLayer, NewFile, ecv_WorkspaceType.Unknown);
+                            }
                             this.Analysis.Layers.SetLayerSource(this);
                             LinkFixed = true;
                         }

@@ -198,12 +198,21 @@ Public Class MxExtension
     ''' <summary>
     ''' Writes the analysis folder (CVAnalysis.mxd, the geodatabase, CVAnalysisInfo.xml) and
     ''' opens it as the active analysis. The map document comes from the method: the current
-    ''' maps, a blank map, another analysis's document or a map document.
+    ''' maps, a blank map, another analysis's document or a map document. The current maps of an
+    ''' open analysis (Save Analysis As, "Copy the open analysis") take the open analysis along
+    ''' as it stands; it and another analysis copied go on from the new folder's data.
     ''' </summary>
     Public Function NewAnalysis(ByVal Method As ecv_NewAnalysisMethod, ByVal AnalysisPath As String, ByVal Name As String, ByVal Description As String, ByVal BaseScenarioName As String, ByVal BaseDescript As String, ByVal FileGDB As Boolean, ByVal CoordinateSystem As ESRI.ArcGIS.Geometry.ISpatialReference, ByVal FromPath As String, ByVal CurrentAnalysisAction As ecv_SaveAnalysis) As ICVAnalysis Implements ICVApplication.NewAnalysis
         Dim sFolder As String = AnalysisPath.TrimEnd("\"c, "/"c)
         Directory.CreateDirectory(sFolder)
         CVFolder.MakeAnalysisFolder(sFolder & Path.DirectorySeparatorChar)
+
+        Dim sFrom As String = Nothing
+        If Method = ecv_NewAnalysisMethod.CopyFromAnalysis Then sFrom = FromPath.TrimEnd("\"c, "/"c)
+        If Method = ecv_NewAnalysisMethod.UseCurrentMap AndAlso _ActiveAnalysis IsNot Nothing Then sFrom = _ActiveAnalysis.Path
+        If sFrom IsNot Nothing Then CopyAnalysisData(sFrom, sFolder)
+        ' The open analysis's components as they stand; its own folder stays as last saved.
+        If Method = ecv_NewAnalysisMethod.UseCurrentMap AndAlso sFrom IsNot Nothing Then _ActiveAnalysis.Save(Path.Combine(sFolder, CVInfo.CVXmlName))
 
         ' The analysis being replaced is closed first, unless its maps become the new analysis.
         If Method <> ecv_NewAnalysisMethod.UseCurrentMap Then CloseActiveAnalysis()
@@ -225,17 +234,18 @@ Public Class MxExtension
         Dim baseMap As IMap = mxDoc.FocusMap
         If Method = ecv_NewAnalysisMethod.NewBlank AndAlso CoordinateSystem IsNot Nothing Then baseMap.SpatialReference = CoordinateSystem
 
-        If FileGDB Then
+        If sFrom IsNot Nothing Then
+            ' The copy has the geodatabase of the analysis it was taken from.
+        ElseIf FileGDB Then
             AnalysisWorkspace.CreateFileGeodatabase(sFolder, CVInfo.CVBaseName)
         Else
             AnalysisWorkspace.CreateAccessGeodatabase(sFolder, CVInfo.CVBaseName)
         End If
-        If Method = ecv_NewAnalysisMethod.CopyFromAnalysis Then CopyAnalysisData(FromPath.TrimEnd("\"c, "/"c), sFolder)
 
         Dim doc As New CVArcMapDocument(mxDoc)
         Dim analysis As New CVAnalysis(Me, doc)
-        If Method = ecv_NewAnalysisMethod.CopyFromAnalysis Then
-            analysis.Load(doc, FromPath.TrimEnd("\"c, "/"c), Name, Environment.UserName, Description)
+        If sFrom IsNot Nothing Then
+            analysis.Load(doc, sFolder, Name, Environment.UserName, Description)
             analysis.Path = sFolder
             analysis.Name = Name
             analysis.Description = Description
@@ -249,7 +259,7 @@ Public Class MxExtension
         End If
 
         doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
-        StartAnalysis(analysis, True)
+        StartAnalysis(analysis, True, sFrom)
         Return analysis
     End Function
 
@@ -417,12 +427,18 @@ Public Class MxExtension
     ''' <summary>
     ''' The last step of New and Open: the analysis becomes the active analysis and finishes
     ''' loading (its document starts following ArcMap), a new one writes its info file, and it
-    ''' enters the history and is announced.
+    ''' enters the history and is announced. A copy's layers are pointed at the data copied into
+    ''' its folder from sCopiedFrom, and its document is saved with them.
     ''' </summary>
-    Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal bSave As Boolean)
+    Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal bSave As Boolean, Optional ByVal sCopiedFrom As String = Nothing)
         ActiveAnalysis = analysis
         analysis.Start()
-        If bSave Then analysis.Save(False)
+        If sCopiedFrom IsNot Nothing Then
+            For Each layer As ICVLayer In analysis.Layers
+                If layer.IsValid Then layer.ChangeLayerSource(analysis.Path, sCopiedFrom)
+            Next
+        End If
+        If bSave Then analysis.Save(sCopiedFrom IsNot Nothing)
         CVAnalysisHistories.WriteHistory(analysis)
         OnAnalysisLoaded(New AnalysisEventArgs(analysis))
     End Sub
@@ -457,21 +473,24 @@ Public Class MxExtension
     End Sub
 
     ''' <summary>
-    ''' Copies another analysis's geodatabase and info file into the new folder before the
-    ''' analysis is read from there.
+    ''' Copies an analysis folder (the geodatabase, the info file and the data beside them) into
+    ''' the new folder before the analysis is read from there. Its geodatabase first writes what
+    ''' the analysis shows.
     ''' </summary>
     Private Shared Sub CopyAnalysisData(ByVal sFrom As String, ByVal sTo As String)
-        For Each sName As String In New String() {CVInfo.CVFGDBName, CVInfo.CVMdbName}
-            Dim src As String = Path.Combine(sFrom, sName)
-            If Directory.Exists(src) Then
-                Dim dest As String = Path.Combine(sTo, sName)
-                Directory.CreateDirectory(dest)
-                For Each f As String In Directory.GetFiles(src)
-                    File.Copy(f, Path.Combine(dest, Path.GetFileName(f)), True)
-                Next
-            ElseIf File.Exists(src) Then
-                File.Copy(src, Path.Combine(sTo, sName), True)
-            End If
+        Dim wkspName As IName = CType(AnalysisWorkspace.GetAOWorkspaceName(sFrom, Directory.Exists(Path.Combine(sFrom, CVInfo.CVFGDBName))), IName)
+        CType(wkspName.Open(), ESRI.ArcGIS.Geodatabase.IDatabaseCompact).Compact()
+        CopyFolder(sFrom, sTo)
+    End Sub
+
+    ''' <summary>A folder's files and subfolders, but for its backup.</summary>
+    Private Shared Sub CopyFolder(ByVal sFrom As String, ByVal sTo As String)
+        Directory.CreateDirectory(sTo)
+        For Each f As String In Directory.GetFiles(sFrom)
+            File.Copy(f, Path.Combine(sTo, Path.GetFileName(f)), True)
+        Next
+        For Each d As String In Directory.GetDirectories(sFrom)
+            If String.Compare(Path.GetFileName(d), "~Backup", True) <> 0 Then CopyFolder(d, Path.Combine(sTo, Path.GetFileName(d)))
         Next
     End Sub
 

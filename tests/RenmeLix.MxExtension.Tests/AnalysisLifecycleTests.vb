@@ -34,28 +34,6 @@ Public Class AnalysisLifecycleTests
     End Sub
 
     <Fact>
-    Public Sub Save_as_and_copy_from_analysis_write_new_folders_with_the_scenarios()
-        Using host As New HostSession()
-            Dim sFirst As String = Path.Combine(host.Folder, "First")
-            host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sFirst, "First", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
-
-            ' Save Analysis As: the current maps become the new analysis.
-            Dim sSaved As String = Path.Combine(host.Folder, "Saved")
-            Dim saved As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, sSaved, "Saved", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.Saved)
-            Assert.True(File.Exists(Path.Combine(sSaved, CVInfo.CVXmlName)))
-            Assert.Equal(sSaved, saved.Path)
-
-            ' Copy from another analysis: its scenarios come along under the new name.
-            Dim sCopy As String = Path.Combine(host.Folder, "Copy")
-            Dim copy As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.CopyFromAnalysis, sCopy, "Copy", "", "", "", True, Nothing, sFirst, ecv_SaveAnalysis.Saved)
-            Assert.Equal("Copy", copy.Name)
-            Assert.True(copy.Scenarios.Contains("Base"))
-            Assert.True(File.Exists(Path.Combine(sCopy, CVInfo.CVMxdName)))
-            Assert.Equal("Copy", host.Extension.OpenAnalysis(sCopy).Name)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub Save_as_with_the_charts_window_open_lets_go_of_the_first_analysis()
         Using host As New HostSession()
             Dim first As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "First"), "First", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)

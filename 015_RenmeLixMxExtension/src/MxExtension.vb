@@ -432,6 +432,8 @@ Public Class MxExtension
     ''' </summary>
     Private Sub StartAnalysis(ByVal analysis As ICVAnalysis, ByVal bSave As Boolean, Optional ByVal sCopiedFrom As String = Nothing)
         ActiveAnalysis = analysis
+        ' The document is an analysis's (the New Analysis wizard offers to copy the open analysis).
+        CVState.Instance().IsAnalysis = True
         analysis.Start()
         If sCopiedFrom IsNot Nothing Then
             For Each layer As ICVLayer In analysis.Layers
@@ -463,6 +465,7 @@ Public Class MxExtension
     Private Sub CloseActiveAnalysis()
         If _ActiveAnalysis Is Nothing Then Exit Sub
         Dim analysis As ICVAnalysis = _ActiveAnalysis
+        CVState.Instance().IsAnalysis = False
         If _FormsMgr IsNot Nothing Then _FormsMgr.OnCloseAnalysis()
         analysis.RaiseAnalysisClosing()
         _ActiveAnalysis = Nothing

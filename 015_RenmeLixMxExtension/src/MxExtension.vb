@@ -493,7 +493,8 @@ Public Class MxExtension
             File.Copy(f, Path.Combine(sTo, Path.GetFileName(f)), True)
         Next
         For Each d As String In Directory.GetDirectories(sFrom)
-            If String.Compare(Path.GetFileName(d), "~Backup", True) <> 0 Then CopyFolder(d, Path.Combine(sTo, Path.GetFileName(d)))
+            ' (a new folder made inside the analysis folder is not copied into itself)
+            If String.Compare(Path.GetFileName(d), "~Backup", True) <> 0 AndAlso Path.GetFullPath(d) <> Path.GetFullPath(sTo) Then CopyFolder(d, Path.Combine(sTo, Path.GetFileName(d)))
         Next
     End Sub
 

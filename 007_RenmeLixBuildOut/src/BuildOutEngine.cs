@@ -180,10 +180,11 @@ namespace RenmeLix.BuildOut
 				_boMapName = boaEnv.BuildOutMap.Map.Name;
 
 				// disable remove event since any event within the editor might
-				// be intended for a numeric field...
+				// be intended for a numeric field... (the editor's per-row deletes; the deleted
+				// set is reported once, RaiseRecordSetDeleted below)
 				_analysis.Application.EditorEvents.EditEvents = 
 					_analysis.Application.EditorEvents.EditEvents &
-						~ecv_EditEvents.RecordSetDeleted;
+						~ecv_EditEvents.RecordDeleted;
 
 				// Only one model runs. Numeric wins over Spatial and Spatial over Visual, so a
 				// level with several flags set runs just the first one matched. The numeric path

@@ -2,6 +2,7 @@
 //   <MapDocument version="1"> <Map name focus xmin ymin xmax ymax> <SpatialReference/> layers </Map>... </MapDocument>
 //   <FeatureLayer name visible definitionQuery> <DataSource factory workspace dataset/> <Renderer/> <Extension/>
 //   <GroupLayer name visible> layers </GroupLayer>, <Layer type name visible/> for other kinds (kept by name only),
+//   <StandaloneTable name definitionQuery> <DataSource .../> </StandaloneTable> for the map's table list,
 //   <Element clsid>saved bytes</Element> for a map's graphic elements that save themselves (IPersistStream).
 // Workspace paths inside the document's folder are stored relative to it, so an analysis folder can move.
 // Renderers and layer extensions are kept as data (through the stand-in's XML serializer: their fields, written and read back as they are).
@@ -47,6 +48,14 @@ namespace ArcMap
                 // the data frame's coordinate system, kept as data as ArcMap keeps it in the document
                 if (map.SpatialReference != null) m.Add(new XElement("SpatialReference", Serialized(map.SpatialReference)));
                 for (int i = 0; i < map.LayerCount; i++) m.Add(WriteLayer(map.get_Layer(i), folder));
+                IStandaloneTableCollection tables = map as IStandaloneTableCollection;
+                for (int i = 0; tables != null && i < tables.StandaloneTableCount; i++)
+                {
+                    IStandaloneTable t = tables.get_StandaloneTable(i);
+                    if (t.Table == null) continue;
+                    m.Add(new XElement("StandaloneTable", new XAttribute("name", t.Name ?? ""),
+                        new XAttribute("definitionQuery", ((ITableDefinition)t).DefinitionExpression ?? ""), DataSource((IDataset)t.Table, folder)));
+                }
                 WriteElements(map, m);
                 root.Add(m);
             }
@@ -69,14 +78,7 @@ namespace ArcMap
                 ITableDefinition def = layer as ITableDefinition;
                 if (def != null && !string.IsNullOrEmpty(def.DefinitionExpression)) x.Add(new XAttribute("definitionQuery", def.DefinitionExpression));
                 IDataset ds = fl.FeatureClass as IDataset;
-                if (ds != null)
-                {
-                    IWorkspace ws = ds.Workspace;
-                    string wsPath = Path.GetFullPath(ws.PathName);
-                    if (wsPath.StartsWith(folder + Path.DirectorySeparatorChar)) wsPath = wsPath.Substring(folder.Length + 1);
-                    x.Add(new XElement("DataSource", new XAttribute("factory", ws.WorkspaceFactory.GetType().FullName),
-                        new XAttribute("workspace", wsPath), new XAttribute("dataset", ds.Name)));
-                }
+                if (ds != null) x.Add(DataSource(ds, folder));
                 IGeoFeatureLayer geo = layer as IGeoFeatureLayer;
                 if (geo != null && geo.Renderer != null) x.Add(new XElement("Renderer", Serialized(geo.Renderer)));
             }
@@ -88,6 +90,15 @@ namespace ArcMap
             if (exts != null)
                 for (int i = 0; i < exts.ExtensionCount; i++) x.Add(new XElement("Extension", Serialized(exts.get_Extension(i))));
             return x;
+        }
+
+        private static XElement DataSource(IDataset ds, string folder)
+        {
+            IWorkspace ws = ds.Workspace;
+            string wsPath = Path.GetFullPath(ws.PathName);
+            if (wsPath.StartsWith(folder + Path.DirectorySeparatorChar)) wsPath = wsPath.Substring(folder.Length + 1);
+            return new XElement("DataSource", new XAttribute("factory", ws.WorkspaceFactory.GetType().FullName),
+                new XAttribute("workspace", wsPath), new XAttribute("dataset", ds.Name));
         }
 
         /// <summary>Reads the maps of a document; the focus map comes back in focus.</summary>
@@ -104,6 +115,15 @@ namespace ArcMap
                 XElement sr = m.Element("SpatialReference");
                 if (sr != null && sr.HasElements) map.SpatialReference = Deserialized(sr.Elements().First()) as ISpatialReference;
                 foreach (XElement l in m.Elements()) { ILayer layer = ReadLayer(l, folder); if (layer != null) AddAtBottom(map, layer); }
+                foreach (XElement t in m.Elements("StandaloneTable"))
+                {
+                    try
+                    {
+                        ITable table = (ITable)Workspace(t.Element("DataSource"), folder).OpenTable((string)t.Element("DataSource").Attribute("dataset"));
+                        ((IStandaloneTableCollection)map).AddStandaloneTable(new StandaloneTableClass { Table = table, Name = (string)t.Attribute("name"), DefinitionExpression = (string)t.Attribute("definitionQuery") ?? "" });
+                    }
+                    catch (Exception ex) { Console.Error.WriteLine("ArcMap: table " + (string)t.Attribute("name") + ": data source not found: " + ex.Message); }
+                }
                 if (m.Attribute("xmin") != null && map is IActiveView)
                 {
                     EnvelopeClass e = new EnvelopeClass();
@@ -171,11 +191,16 @@ namespace ArcMap
 
         private static IFeatureClass OpenFeatureClass(XElement src, string folder)
         {
+            return Workspace(src, folder).OpenFeatureClass((string)src.Attribute("dataset"));
+        }
+
+        private static IFeatureWorkspace Workspace(XElement src, string folder)
+        {
             Type factoryType = typeof(MapClass).Assembly.GetType((string)src.Attribute("factory"), true);
             IWorkspaceFactory factory = (IWorkspaceFactory)Activator.CreateInstance(factoryType);
             string ws = (string)src.Attribute("workspace");
             if (!Path.IsPathRooted(ws)) ws = Path.Combine(folder, ws);
-            return ((IFeatureWorkspace)factory.OpenFromFile(ws, 0)).OpenFeatureClass((string)src.Attribute("dataset"));
+            return (IFeatureWorkspace)factory.OpenFromFile(ws, 0);
         }
     }
 }

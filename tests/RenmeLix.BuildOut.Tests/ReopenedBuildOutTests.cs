@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Forms;
 using RenmeLix.Analysis;
 using RenmeLix.MxExtension.Tests;
@@ -52,6 +53,40 @@ namespace RenmeLix.BuildOut.Tests
 				Assert.True(seen.Count == 2 && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
 				Assert.Equal(10.0, env.LandUseRules["R"].ResidentialDensityValue);
 				Assert.Equal(before, BuildOutTests.Results(env));
+			}
+		}
+
+		[Fact]
+		public void Each_scenario_keeps_its_own_rules_when_one_is_run_again_in_the_reopened_analysis()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				plan.StartTool();
+				List<string> seen = Drive(plan, null, NumericPages(f => Press(f, "Finish")));
+				// the build-out again in a new scenario Growth, with the rules of Base
+				seen.AddRange(Drive(plan, dialog =>
+				{
+					if (!(dialog is OverwriteBuildOutForm)) return false;
+					Field<RadioButton>(dialog, "rdoCreateNewScenario").Checked = true;
+					Field<TextBox>(dialog, "txtNewScenarioName").Text = "Growth";
+					return ClickLater(dialog, "OK");
+				}, f => Click(f, "btnFinish"), f => Field<CheckBox>(f, "chkNumeric").Checked = true, f => Press(f, "Finish")));
+				plan.Analysis.Save(true);
+				ICVAnalysis reopened = null;
+				seen.AddRange(ModalAnswers.Run(() => reopened = plan.Host.Extension.OpenAnalysis(plan.Analysis.Path)).Seen);
+				Assert.True(reopened != null && reopened.ActiveMapName == "Growth", string.Join(Environment.NewLine, seen));
+
+				// Growth run again, overwriting its results
+				seen = Drive(plan, dialog => dialog is OverwriteBuildOutForm && ClickLater(dialog, "OK"),
+					f => Click(f, "btnFinish"), f => Field<CheckBox>(f, "chkNumeric").Checked = true, f => Press(f, "Finish"));
+				Assert.True(seen.Count == 2 && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
+				BuildOutDecisionTool tool = (BuildOutDecisionTool)reopened.Tools[new Guid(BuildOutDecisionTool.ClassId)];
+				BuildOutWorkspace ws = tool.GetAnalysisEnvironment(reopened.Scenarios["Growth"].ID).BuildOutWorkspace;
+				foreach (string sScenario in new[] { "Base", "Growth" })
+				{
+					LandUseRulesCollection rules = new LandUseRulesCollection(ws, RenmeLix.Analysis.AnalysisWorkspace.GetScenarioDefinition(sScenario));
+					Assert.Equal(new[] { "C", "R" }, rules.Cast<LandUseParameter>().Select(r => r.UseCode).OrderBy(c => c));
+				}
 			}
 		}
 	}

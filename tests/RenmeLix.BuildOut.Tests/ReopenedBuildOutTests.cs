@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
+using ESRI.ArcGIS.Carto;
 using RenmeLix.Analysis;
 using RenmeLix.MxExtension.Tests;
 using Xunit;
@@ -86,6 +87,10 @@ namespace RenmeLix.BuildOut.Tests
 				{
 					LandUseRulesCollection rules = new LandUseRulesCollection(ws, RenmeLix.Analysis.AnalysisWorkspace.GetScenarioDefinition(sScenario));
 					Assert.Equal(new[] { "C", "R" }, rules.Cast<LandUseParameter>().Select(r => r.UseCode).OrderBy(c => c));
+					// the scenario's map shows its own rules in its Land Uses table
+					IStandaloneTableCollection tables = (IStandaloneTableCollection)reopened.Scenarios[sScenario].Map;
+					IStandaloneTable table = Enumerable.Range(0, tables.StandaloneTableCount).Select(tables.get_StandaloneTable).Single(t => t.Name == "Land Uses");
+					Assert.EndsWith("'" + sScenario + "'", ((ITableDefinition)table).DefinitionExpression);
 				}
 			}
 		}

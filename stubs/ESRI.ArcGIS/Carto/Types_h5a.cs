@@ -1,4 +1,4 @@
-// Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto): a layer copied by ObjectCopy (as the scenario maps' copies are) is a layer of its own; a map's
+// Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto): a layer or standalone table copied by ObjectCopy (as the scenario maps' copies are) is one of its own; a map's
 // layers asked for by ILayerExtensions' id are all layers (the parts look layers up by ID so); a
 // plain working replacement written from the callers, not the real library.
 using System;
@@ -35,6 +35,19 @@ namespace ESRI.ArcGIS.Carto
                 for (int i = 0; i < group.Count; i++)
                     ((IGroupLayer)copy).Add((ILayer)objCopy.Copy(group.get_Layer(i)));
             return copy;
+        }
+
+        public void Assign(IClone src) { throw new NotSupportedException(); }
+        public bool IsEqual(IClone other) { return ReferenceEquals(this, other); }
+        public bool IsIdentical(IClone other) { return ReferenceEquals(this, other); }
+    }
+
+    public partial class StandaloneTableClass : IClone
+    {
+        /// <summary>A new table entry on the same table, with this one's name, definition query and display field; no selection.</summary>
+        public IClone Clone()
+        {
+            return new StandaloneTableClass { Table = _table, Name = Name, DefinitionExpression = DefinitionExpression, DisplayField = DisplayField };
         }
 
         public void Assign(IClone src) { throw new NotSupportedException(); }

@@ -85,7 +85,7 @@ namespace RenmeLix.BuildOut.Tests
 				BuildOutWorkspace ws = tool.GetAnalysisEnvironment(reopened.Scenarios["Growth"].ID).BuildOutWorkspace;
 				foreach (string sScenario in new[] { "Base", "Growth" })
 				{
-					LandUseRulesCollection rules = new LandUseRulesCollection(ws, RenmeLix.Analysis.AnalysisWorkspace.GetScenarioDefinition(sScenario));
+					LandUseRulesCollection rules = new LandUseRulesCollection(ws, AnalysisWorkspace.GetScenarioDefinition(sScenario));
 					Assert.Equal(new[] { "C", "R" }, rules.Cast<LandUseParameter>().Select(r => r.UseCode).OrderBy(c => c));
 					// the scenario's map shows its own rules in its Land Uses table
 					IStandaloneTableCollection tables = (IStandaloneTableCollection)reopened.Scenarios[sScenario].Map;

@@ -53,16 +53,7 @@ Public Class AnalysisCopyTests
     End Function
 
     Private Shared Function Homes(ByVal analysis As ICVAnalysis, ByVal sScenario As String) As Object()
-        Dim table As ITable = CType(analysis.Layers("parcels").GetArcLayer(sScenario), ITable)
-        Dim i As Integer = table.FindField("HOMES")
-        Dim list As New List(Of Object)
-        Dim c As ICursor = table.Search(Nothing, False)
-        Dim r As IRow = c.NextRow()
-        While r IsNot Nothing
-            list.Add(r.get_Value(i))
-            r = c.NextRow()
-        End While
-        Return list.ToArray()
+        Return DynamicLayerTests.Values(CType(analysis.Layers("parcels").GetArcLayer(sScenario), ITable), "HOMES")
     End Function
 
     ''' <summary>

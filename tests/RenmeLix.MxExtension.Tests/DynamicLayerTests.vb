@@ -113,7 +113,7 @@ Public Class DynamicLayerTests
         Assert.Equal({6.0, 6.0}, Values(CType(parcels.GetArcLayer(_growth.Name), ITable), "HOMES"))
     End Sub
 
-    Private Shared Function Values(ByVal table As ITable, ByVal sField As String) As Object()
+    Friend Shared Function Values(ByVal table As ITable, ByVal sField As String) As Object()
         Dim list As New List(Of Object)
         Dim i As Integer = table.FindField(sField)
         Dim c As ICursor = table.Search(Nothing, False)

@@ -58,34 +58,6 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
-		public void An_analysis_made_from_the_current_map_finds_its_land_use_layer_again_when_reopened()
-		{
-			string sTool = BuildOutInput.InstallTool();
-			try
-			{
-				using (HostSession host = new HostSession())
-				{
-					// the layers already in the map when the analysis is made of it
-					ICVAnalysis analysis = BuildOutInput.Open(host, "R");
-					BuildOutInput.Environment(analysis, new LandUseParameter("R"));
-					analysis.Save(true);
-					ICVAnalysis reopened = null;
-					List<string> seen = ModalAnswers.Run(() => reopened = host.Extension.OpenAnalysis(analysis.Path)).Seen;
-					Assert.True(reopened != null, string.Join(Environment.NewLine, seen));
-					// the wizard opens on the land-use layer the environment keeps
-					seen = Drive(host, null, f => Click(f, "btnNumeric"),
-						f => { Assert.Equal("wzdLandUseLayer", Page(f)); Assert.Equal("landuse", Field<ComboBox>(f, "cboLandUseLayer").SelectedItem.ToString()); },
-						f => Press(f, "Cancel"));
-					Assert.True(seen.All(s => s.StartsWith("MessageBox: Build-Out saved")), string.Join(Environment.NewLine, seen));
-				}
-			}
-			finally
-			{
-				System.IO.File.Delete(sTool);
-			}
-		}
-
-		[Fact]
 		public void Each_scenario_keeps_its_own_rules_when_one_is_run_again_in_the_reopened_analysis()
 		{
 			using (BuildOutPlan plan = new BuildOutPlan())

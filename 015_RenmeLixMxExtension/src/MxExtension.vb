@@ -373,14 +373,29 @@ Public Class MxExtension
     Public Sub Load(ByVal Stream As IVariantStream) Implements IPersistVariant.Load
     End Sub
 
-    ''' <summary>ArcMap saves the extension with the document: the analysis windows save their own files now.</summary>
+    ''' <summary>
+    ''' ArcMap saves the extension with the document: the analysis windows save their own files
+    ''' now, and the analysis is saved with its document (File > Save), unless the save is its own.
+    ''' </summary>
     Public Sub Save(ByVal Stream As IVariantStream) Implements IPersistVariant.Save
         RaiseEvent SavingDocument(Me, EventArgs.Empty)
+        If _ActiveAnalysis IsNot Nothing AndAlso Not _ActiveAnalysis.Saving Then _ActiveAnalysis.Save(False)
     End Sub
 #End Region
 
     Protected Overridable Sub OnAnalysisLoaded(ByVal e As AnalysisEventArgs)
         RaiseEvent AnalysisLoaded(Me, e)
+    End Sub
+
+    ''' <summary>
+    ''' ArcMap closes the analysis's document (File > New, File > Open, closing ArcMap): its
+    ''' changes are resolved first, and Cancel keeps the document and the analysis open. No drops
+    ''' them, so ArcMap doesn't ask about the document again.
+    ''' </summary>
+    Private Sub _ActiveAnalysis_QueryAnalysisClose(ByVal sender As Object, ByVal e As QueryAnalysisCloseEventArgs) Handles _ActiveAnalysis.QueryAnalysisClose
+        Dim eSave As ecv_SaveAnalysis = ResolveChanges()
+        If eSave = ecv_SaveAnalysis.DontSave Then _ActiveAnalysis.Document.Dirty = False
+        e.Cancel = (eSave = ecv_SaveAnalysis.Cancel)
     End Sub
 
     Private Sub _ActiveAnalysis_AnalysisClosed(ByVal sender As Object) Handles _ActiveAnalysis.AnalysisClosed

@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports ESRI.ArcGIS.esriSystem
 Imports RenmeLix.Analysis
 Imports RenmeLix.MxExtension
@@ -46,6 +47,41 @@ Public Class AnalysisLifecycleTests
             Assert.True(saved IsNot Nothing, String.Join(Environment.NewLine, answers.Seen))
             Assert.Empty(answers.Seen)
             Assert.Same(saved, host.Extension.ActiveAnalysis)
+        End Using
+    End Sub
+
+    ''' <summary>Answers a question by its button.</summary>
+    Private Shared Function Press(ByVal sButton As String) As Func(Of System.Windows.Forms.Form, Boolean)
+        Return Function(f)
+                   CType(DataViewPresentTests.FindControl(f, sButton), System.Windows.Forms.Button).PerformClick()
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub File_save_saves_the_analysis_and_closing_it_with_changes_asks_first()
+        Using host As New HostSession()
+            Dim sPath As String = Path.Combine(host.Folder, "Plan")
+            Dim plan As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sPath, "Plan", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Dim fileMenu As System.Windows.Forms.ToolStripMenuItem = host.App.MainMenuStrip.Items.OfType(Of System.Windows.Forms.ToolStripMenuItem).First(Function(m) m.Text = "&File")
+            Dim fileNew As System.Windows.Forms.ToolStripItem = fileMenu.DropDownItems.OfType(Of System.Windows.Forms.ToolStripItem).First(Function(i) i.Text = "&New")
+            ' A change, File > Save, then File > New (nothing left to ask) and reopen: the change is kept.
+            plan.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous, False)
+            fileMenu.DropDownItems.OfType(Of System.Windows.Forms.ToolStripItem).First(Function(i) i.Text = "&Save").PerformClick()
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf fileNew.PerformClick)
+            Assert.Empty(answers.Seen)
+            plan = host.Extension.OpenAnalysis(sPath)
+            Assert.True(plan.Assumptions.Contains("Rate"))
+
+            ' A change, then File > New: the question comes; Cancel keeps the analysis open, Yes saves it.
+            plan.Assumptions.NewAssumption("Growth", ecv_RangeType.Continuous, False)
+            answers = ModalAnswers.Run(AddressOf fileNew.PerformClick, Press("Cancel"))
+            Assert.True(answers.Has("MessageBox", "Save the changes to the analysis Plan?"), String.Join(Environment.NewLine, answers.Seen))
+            Assert.Same(plan, host.Extension.ActiveAnalysis)
+            answers = ModalAnswers.Run(AddressOf fileNew.PerformClick, Press("Yes"))
+            Assert.Equal(1, answers.Seen.Count)
+            Assert.Null(host.Extension.ActiveAnalysis)
+            Assert.True(host.Extension.OpenAnalysis(sPath).Assumptions.Contains("Growth"))
         End Using
     End Sub
 

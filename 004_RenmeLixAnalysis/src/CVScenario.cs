@@ -274,7 +274,7 @@ namespace RenmeLix.Analysis
 		/// A layer or table new to the analysis gets a layer ID (LAYERID of its properties
 		/// extension; tables stay -1) and its analysis layer, with an attribute for each field.
 		/// </summary>
-		private void AddAnalysisLayer(object Item)
+		public void AddAnalysisLayer(object Item)
 		{
 			ILayer layer = Item as ILayer;
 			int id = layer != null ? ArcHelper.GetLayerId(layer) : -1;

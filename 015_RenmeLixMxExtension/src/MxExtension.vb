@@ -260,6 +260,13 @@ Public Class MxExtension
 
         doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
         StartAnalysis(analysis, True, sFrom)
+        If sFrom Is Nothing AndAlso baseMap.LayerCount > 0 Then
+            ' The layers already in the map join the new analysis with their layer ids, as a layer added to it does.
+            For Each layer As ILayer In RenmeLix.Analysis.ArcHelper.GetLayerArray(baseMap)
+                CType(analysis.Scenarios.BaseScenario, CVScenario).AddAnalysisLayer(layer)
+            Next
+            analysis.Save(True)
+        End If
         Return analysis
     End Function
 

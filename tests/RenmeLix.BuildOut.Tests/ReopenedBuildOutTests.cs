@@ -58,6 +58,46 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
+		public void An_analysis_made_from_a_map_with_two_polygon_layers_runs_on_its_land_use_layer_again_when_reopened()
+		{
+			string sTool = BuildOutInput.InstallTool();
+			try
+			{
+				using (HostSession host = new HostSession())
+				{
+					// landuse and wetlands, both polygons, already in the map when the analysis is made of it;
+					// the land-use code, one per parcel, is the parcels' ID field too
+					ICVAnalysis analysis = BuildOutInput.Open(host, "R", "C");
+					List<string> seen = Drive(host, null, f => Click(f, "btnAdvanced"), f => Click(f, "btnNumeric"),
+						f => Field<ComboBox>(f, "cboLandUseLayer").SelectedItem = Field<ComboBox>(f, "cboLandUseLayer").Items.Cast<object>().First(o => o.ToString() == "landuse"),
+						f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LANDUSE",
+						f => Field<ComboBox>(f, "cboIDField").SelectedItem = "LANDUSE",
+						f => Press(f, "Next >"), f => Type(f, "grdDensity", 1, "ResidentialDensityValue", 10.0),
+						f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"),
+						f => Click(f, "btnEndNumericFinish"), f => Press(f, "Finish"));
+					Assert.True(seen.Count == 1 && seen[0].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
+					Dictionary<string, double[]> before = BuildOutTests.Results(BuildOutInput.Tool(analysis).GetAnalysisEnvironment(analysis.Scenarios.BaseScenario.ID));
+					analysis.Save(true);
+					ICVAnalysis reopened = null;
+					seen = ModalAnswers.Run(() => reopened = host.Extension.OpenAnalysis(analysis.Path)).Seen;
+					Assert.True(reopened != null, string.Join(Environment.NewLine, seen));
+
+					// the wizard opens on that layer with its fields, and runs it again to the same numbers
+					seen = Drive(host, dialog => dialog is OverwriteBuildOutForm && ClickLater(dialog, "OK"), f => Click(f, "btnAdvanced"), f => Click(f, "btnNumeric"),
+						f => Assert.Equal(new[] { "landuse", "LANDUSE", "LANDUSE" }, new[] { "cboLandUseLayer", "cboLandUseField", "cboIDField" }.Select(c => Field<ComboBox>(f, c).SelectedItem?.ToString())),
+						f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"),
+						f => Click(f, "btnEndNumericFinish"), f => Press(f, "Finish"));
+					Assert.True(seen.Count == 2 && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));
+					Assert.Equal(before, BuildOutTests.Results(BuildOutInput.Tool(reopened).GetAnalysisEnvironment(reopened.Scenarios.BaseScenario.ID)));
+				}
+			}
+			finally
+			{
+				System.IO.File.Delete(sTool);
+			}
+		}
+
+		[Fact]
 		public void Each_scenario_keeps_its_own_rules_when_one_is_run_again_in_the_reopened_analysis()
 		{
 			using (BuildOutPlan plan = new BuildOutPlan())

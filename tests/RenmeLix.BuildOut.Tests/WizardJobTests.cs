@@ -180,7 +180,12 @@ namespace RenmeLix.BuildOut.Tests
 		/// </summary>
 		internal static List<string> Drive(BuildOutPlan plan, Func<Form, bool> answer, params Action<Form>[] steps)
 		{
-			CVLaunchBOWizardCmd cmd = plan.Host.Command<CVLaunchBOWizardCmd>();
+			return Drive(plan.Host, answer, steps);
+		}
+
+		internal static List<string> Drive(HostSession host, Func<Form, bool> answer, params Action<Form>[] steps)
+		{
+			CVLaunchBOWizardCmd cmd = host.Command<CVLaunchBOWizardCmd>();
 			// ArcMap offers the command only with the product licence, which the stand-in refuses: the
 			// command is clicked behind that check.
 			Assert.False(cmd.Enabled);

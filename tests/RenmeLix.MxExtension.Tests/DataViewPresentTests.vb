@@ -12,10 +12,8 @@ Public Class DataViewPresentTests
     Friend Shared Function OpenTwoScenarios(ByVal host As HostSession) As ICVAnalysis
         MapInput.AddLayers(host.Folder, host.App.HostDoc.FocusMap)
         Dim analysis As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.UseCurrentMap, Path.Combine(host.Folder, "Two"), "Two", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
-        ' The map's parcels join the analysis as Repair Analysis joins them, and are made dynamic.
-        Dim parcels As ESRI.ArcGIS.Carto.ILayer = CType(analysis.Scenarios("Base").Map, ESRI.ArcGIS.Carto.IMap).get_Layer(1)
-        Dim layer As ICVLayer = analysis.Layers.NewLayerWrapper(parcels.Name, RenmeLix.Analysis.ArcHelper.GetLayerId(parcels), New CVDatasetProps(parcels), False)
-        analysis.Layers.SetLayerDynamic(layer)
+        ' The map's parcels, joined to the analysis with the map, are made dynamic.
+        analysis.Layers.SetLayerDynamic(analysis.Layers("parcels"))
         ' ArcMap reports the extent it drew the map at; the scenarios share it.
         analysis.Document.Extent = New CVExtent(0, 0, 100, 100)
         analysis.Scenarios.NewScenario("Plan", False, analysis.Scenarios("Base"))

@@ -198,9 +198,9 @@ namespace RenmeLix.WebShots.Tests
 				XElement doubled = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Doubled").Element("data");
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Base"));
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Plan"));
-				XElement layer = xml.Element("Layers").Elements("Layer").Single();
-				Assert.Equal("parcels", (string)layer.Element("name"));
-				Assert.True(File.Exists(Path.Combine(folder, (string)layer.Element("image"))));
+				// Both layers of the map are analysis layers, each with its legend image.
+				Assert.Equal(new[] { "parcels", "wells" }, xml.Element("Layers").Elements("Layer").Select(l => (string)l.Element("name")));
+				Assert.All(xml.Element("Layers").Elements("Layer"), l => Assert.True(File.Exists(Path.Combine(folder, (string)l.Element("image")))));
 
 				// The report is linked from the presentation.
 				XElement report = xml.Element("Reports").Elements("report").Single();

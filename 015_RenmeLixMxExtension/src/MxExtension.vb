@@ -243,6 +243,8 @@ Public Class MxExtension
         End If
 
         Dim doc As New CVArcMapDocument(mxDoc)
+        ' The maps already shown are not drawn again: the document takes the focus map's extent now.
+        If Method = ecv_NewAnalysisMethod.UseCurrentMap Then doc.Extent = ArcHelper.GetDataFrameExtent(mxDoc, Nothing, True)
         Dim analysis As New CVAnalysis(Me, doc)
         If sFrom IsNot Nothing Then
             analysis.Load(doc, sFolder, Name, Environment.UserName, Description)
@@ -292,6 +294,8 @@ Public Class MxExtension
         Dim analysis As New CVAnalysis(Me, doc)
         analysis.Load(doc, sFolder)
         analysis.Path = sFolder
+        ' Taking the folder it was found in is no change: opened, it is as Load left it.
+        analysis.Dirty = False
         StartAnalysis(analysis, False)
         Return analysis
     End Function
@@ -487,14 +491,15 @@ Public Class MxExtension
     End Sub
 
     ''' <summary>A folder's files and subfolders, but for its backup.</summary>
-    Private Shared Sub CopyFolder(ByVal sFrom As String, ByVal sTo As String)
+    Private Shared Sub CopyFolder(ByVal sFrom As String, ByVal sTo As String, Optional ByVal sNew As String = Nothing)
+        If sNew Is Nothing Then sNew = sTo
         Directory.CreateDirectory(sTo)
         For Each f As String In Directory.GetFiles(sFrom)
             File.Copy(f, Path.Combine(sTo, Path.GetFileName(f)), True)
         Next
         For Each d As String In Directory.GetDirectories(sFrom)
-            ' (a new folder made inside the analysis folder is not copied into itself)
-            If String.Compare(Path.GetFileName(d), "~Backup", True) <> 0 AndAlso Path.GetFullPath(d) <> Path.GetFullPath(sTo) Then CopyFolder(d, Path.Combine(sTo, Path.GetFileName(d)))
+            ' (a new folder made inside the analysis folder, at any depth, is not copied into itself)
+            If String.Compare(Path.GetFileName(d), "~Backup", True) <> 0 AndAlso Path.GetFullPath(d) <> Path.GetFullPath(sNew) Then CopyFolder(d, Path.Combine(sTo, Path.GetFileName(d)), sNew)
         Next
     End Sub
 

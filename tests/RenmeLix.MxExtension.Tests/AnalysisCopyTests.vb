@@ -95,10 +95,14 @@ Public Class AnalysisCopyTests
     Public Sub Save_analysis_as_carries_the_open_analysis_into_the_new_folder()
         Using host As New HostSession()
             Dim sTown As String = Town(host).Path
-            Dim sSaved As String = Path.Combine(host.Folder, "Saved")
+            ' Saved two levels inside Town's own folder: the copy leaves itself out.
+            Dim sSaved As String = Path.Combine(sTown, "Reports", "Saved")
             Dim cmd As CVSaveAnalysisAsCmd = host.Command(Of CVSaveAnalysisAsCmd)()
             Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick,
-                Function(f) FillWizard(f, host.Folder, "Saved"))
+                Function(f) FillWizard(f, Path.GetDirectoryName(sSaved), "Saved"))
+            Assert.False(Directory.Exists(Path.Combine(sSaved, "Reports", "Saved")), String.Join(Environment.NewLine, answers.Seen))
+            Dim switched As ModalAnswers = ModalAnswers.Run(Sub() host.Extension.ActiveAnalysis.Document.ActivateMap("Base"))
+            Assert.Empty(switched.Seen)
             AssertCopied(host, sTown, sSaved, answers)
         End Using
     End Sub

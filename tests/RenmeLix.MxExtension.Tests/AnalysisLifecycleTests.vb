@@ -28,6 +28,7 @@ Public Class AnalysisLifecycleTests
 
             Dim reopened As ICVAnalysis = host.Extension.OpenAnalysis(sPath)
             Assert.Equal("Plan", reopened.Name)
+            Assert.False(reopened.Dirty)
             Assert.True(reopened.Scenarios.Contains("Today"))
             Assert.Equal("Today", reopened.Document.GetMap(0).Name)
         End Using

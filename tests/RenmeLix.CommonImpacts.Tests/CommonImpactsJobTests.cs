@@ -253,6 +253,8 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Contains("Water Use", report);
 				Assert.DoesNotContain("ERROR:", report);
 				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
+				// The "Printable version" link opens that file: its path quoted once, as a script string.
+				Assert.Contains("window.open(\"" + Path.Combine(folder, "PrintReport.htm").Replace("\\", "\\\\") + "\")", report);
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
 				Assert.Contains("<img src=\"Images/Population.png\"", report);
 

@@ -1,6 +1,6 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto class breaks renderer): a symbol per class of a numeric field,
-// each class ending at its break, kept as data; it saves itself to a stream (IPersistStream) as the simple renderer
-// does, so a renderer can be copied and stored (part 020, Symbol Saver).
+// each class ending at its break, kept as data; it lists its classes in a legend and saves itself to a stream
+// (IPersistStream) as the simple renderer does, so a renderer can be copied and stored (part 020, Symbol Saver).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -21,7 +21,7 @@ namespace ESRI.ArcGIS.Carto
         void set_Symbol(int index, ISymbol symbol);
     }
 
-    public partial class ClassBreaksRendererClass : IFeatureRenderer, IClassBreaksRenderer, IPersistStream
+    public partial class ClassBreaksRendererClass : IFeatureRenderer, IClassBreaksRenderer, ILegendInfo, IPersistStream
     {
         private readonly List<double> _breaks = new List<double>();
         private readonly List<ISymbol> _symbols = new List<ISymbol>();
@@ -51,6 +51,16 @@ namespace ESRI.ArcGIS.Carto
             double value = Convert.ToDouble(feature.get_Value(feature.Fields.FindField(Field)));
             int i = _breaks.FindIndex(b => value <= b);
             return i < 0 ? null : _symbols[i];
+        }
+
+        // ILegendInfo: one group with a class per break, its symbol and label.
+        public int LegendGroupCount { get { return 1; } }
+
+        public ILegendGroup get_LegendGroup(int index)
+        {
+            LegendClassClass[] classes = new LegendClassClass[_breaks.Count];
+            for (int i = 0; i < classes.Length; i++) classes[i] = new LegendClassClass { Label = Label[i], Symbol = _symbols[i] };
+            return new LegendGroupClass(classes);
         }
 
         public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }

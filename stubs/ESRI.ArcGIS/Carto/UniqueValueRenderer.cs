@@ -1,9 +1,11 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto unique value renderer): a symbol and label per value of up to
-// three fields (the values joined with ", " in field order), kept as data; it saves itself to a stream
-// (IPersistStream) as the simple renderer does, so a renderer can be copied and stored (part 020, Symbol Saver).
+// three fields (the values joined with ", " in field order), kept as data; it lists its values as legend classes and
+// saves itself to a stream (IPersistStream) as the simple renderer does, so a renderer can be copied and stored (part
+// 020, Symbol Saver).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Linq;
 using ESRI.ArcGIS.Display;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
@@ -28,7 +30,7 @@ namespace ESRI.ArcGIS.Carto
         bool UseDefaultSymbol { get; set; }
     }
 
-    public partial class UniqueValueRendererClass : IFeatureRenderer, IUniqueValueRenderer, IPersistStream
+    public partial class UniqueValueRendererClass : IFeatureRenderer, IUniqueValueRenderer, ILegendInfo, IPersistStream
     {
         private class Entry { public string Value, Heading, Label; public ISymbol Symbol; }
         private readonly List<string> _fields = new List<string> { "" };
@@ -71,6 +73,19 @@ namespace ESRI.ArcGIS.Carto
         }
 
         private Entry Find(string value) { return _values.Find(e => e.Value == value); }
+
+        // ILegendInfo: a group per heading (in the order the headings come), a class per value with its symbol and
+        // label; then the default symbol with its label, when it is used.
+        public int LegendGroupCount { get { return LegendGroups().Count; } }
+        public ILegendGroup get_LegendGroup(int index) { return LegendGroups()[index]; }
+
+        private List<ILegendGroup> LegendGroups()
+        {
+            List<ILegendGroup> groups = _values.Select(e => e.Heading ?? "").Distinct().Select(h => (ILegendGroup)new LegendGroupClass(
+                _values.Where(e => (e.Heading ?? "") == h).Select(e => (ILegendClass)new LegendClassClass { Label = e.Label, Symbol = e.Symbol }).ToArray()) { Heading = h }).ToList();
+            if (UseDefaultSymbol) groups.Add(new LegendGroupClass(new LegendClassClass { Label = DefaultLabel, Symbol = DefaultSymbol }));
+            return groups;
+        }
 
         public void GetClassID(out Guid pClassID) { pClassID = GetType().GUID; }
         public void IsDirty() { }

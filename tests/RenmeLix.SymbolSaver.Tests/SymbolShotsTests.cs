@@ -51,6 +51,13 @@ namespace RenmeLix.SymbolSaver.Tests
 			}).ToArray();
 		}
 
+		/// <summary>The labels of a renderer's legend classes, in the order the legend preview lists them.</summary>
+		private static string[] LegendLabels(object renderer)
+		{
+			ILegendInfo info = Assert.IsAssignableFrom<ILegendInfo>(renderer);
+			return Enumerable.Range(0, info.LegendGroupCount).Select(info.get_LegendGroup).SelectMany(g => Enumerable.Range(0, g.ClassCount).Select(c => g.get_Class(c).Label)).ToArray();
+		}
+
 		private static T Find<T>(Control parent, string name) where T : Control
 		{
 			return (T)parent.Controls.Find(name, true).Single();
@@ -220,6 +227,7 @@ namespace RenmeLix.SymbolSaver.Tests
 				{
 					IFeatureRenderer applied = ((IGeoFeatureLayer)reopened.Layers["parcels"].GetArcLayer(scenario.Name)).Renderer;
 					Assert.Equal(drawn, Classes(applied));
+					Assert.Equal(new[] { "", "Not Yet Built" }, LegendLabels(applied));
 					Assert.Equal("TS_BUILT", ((IUniqueValueRenderer)applied).get_Field(0));
 				}
 			}, typeof(TimeScopeDecisionTool));

@@ -215,7 +215,7 @@ namespace ESRI.ArcGIS.Carto
             else if (symbol is IMarkerSymbol)
             {
                 float d = Math.Min(r.Height, (float)Math.Max(4, ((IMarkerSymbol)symbol).Size));
-                using (Brush b = new SolidBrush(c)) g.FillEllipse(b, r.X + (r.Width - d) / 2, r.Y + (r.Height - d) / 2, d, d);
+                if (!SimpleDisplayClass.IsNull(color)) using (Brush b = new SolidBrush(c)) g.FillEllipse(b, r.X + (r.Width - d) / 2, r.Y + (r.Height - d) / 2, d, d);
             }
             else
                 using (Pen p = new Pen(c, Math.Max(1f, (float)((ILineSymbol)symbol).Width))) g.DrawLine(p, r.Left, r.Top + r.Height / 2, r.Right, r.Top + r.Height / 2);

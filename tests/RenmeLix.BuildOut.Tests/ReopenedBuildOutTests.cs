@@ -66,12 +66,12 @@ namespace RenmeLix.BuildOut.Tests
 				using (HostSession host = new HostSession())
 				{
 					// landuse and wetlands, both polygons, already in the map when the analysis is made of it;
-					// the land-use code, one per parcel, is the parcels' ID field too
+					// the parcels' integer ID is the ID field
 					ICVAnalysis analysis = BuildOutInput.Open(host, "R", "C");
 					List<string> seen = Drive(host, null, f => Click(f, "btnAdvanced"), f => Click(f, "btnNumeric"),
 						f => Field<ComboBox>(f, "cboLandUseLayer").SelectedItem = Field<ComboBox>(f, "cboLandUseLayer").Items.Cast<object>().First(o => o.ToString() == "landuse"),
 						f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LANDUSE",
-						f => Field<ComboBox>(f, "cboIDField").SelectedItem = "LANDUSE",
+						f => Field<ComboBox>(f, "cboIDField").SelectedItem = "ID",
 						f => Press(f, "Next >"), f => Type(f, "grdDensity", 1, "ResidentialDensityValue", 10.0),
 						f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"),
 						f => Click(f, "btnEndNumericFinish"), f => Press(f, "Finish"));
@@ -84,7 +84,7 @@ namespace RenmeLix.BuildOut.Tests
 
 					// the wizard opens on that layer with its fields, and runs it again to the same numbers
 					seen = Drive(host, dialog => dialog is OverwriteBuildOutForm && ClickLater(dialog, "OK"), f => Click(f, "btnAdvanced"), f => Click(f, "btnNumeric"),
-						f => Assert.Equal(new[] { "landuse", "LANDUSE", "LANDUSE" }, new[] { "cboLandUseLayer", "cboLandUseField", "cboIDField" }.Select(c => Field<ComboBox>(f, c).SelectedItem?.ToString())),
+						f => Assert.Equal(new[] { "landuse", "LANDUSE", "ID" }, new[] { "cboLandUseLayer", "cboLandUseField", "cboIDField" }.Select(c => Field<ComboBox>(f, c).SelectedItem?.ToString())),
 						f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"), f => Press(f, "Next >"),
 						f => Click(f, "btnEndNumericFinish"), f => Press(f, "Finish"));
 					Assert.True(seen.Count == 2 && seen[1].StartsWith("MessageBox: Build-Out completed"), string.Join(Environment.NewLine, seen));

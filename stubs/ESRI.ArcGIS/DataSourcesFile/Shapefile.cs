@@ -86,7 +86,16 @@ namespace ESRI.ArcGIS.Geodatabase
                 features.Add(new Feature(g == null ? null : NtsConvert.ToNts(g), a));
             }
             string path = System.IO.Path.Combine(Path, t.TableName + ".shp");
-            if (features.Count > 0) Shapefile.WriteAllFeatures(features, path);
+            if (features.Count > 0)
+            {
+                // the fields as the table has them: an integer field of 9 digits, which LoadShapefile reads as an integer again
+                // (written from the values, it took 10 and came back a double field)
+                IAttributesTable first = features[0].Attributes;
+                var dbf = first.GetNames().Select(n => first[n] is int ? new NetTopologySuite.IO.Esri.Dbf.Fields.DbfNumericInt32Field(n, 9) : NetTopologySuite.IO.Esri.Dbf.Fields.DbfField.Create(n, first[n].GetType())).ToArray();
+                var shape = features.Select(f => f.Geometry).FirstOrDefault(g => g != null && !g.IsEmpty);
+                using (var writer = Shapefile.OpenWrite(path, new NetTopologySuite.IO.Esri.Shapefiles.Writers.ShapefileWriterOptions(Shapefile.GetShapeType(shape), dbf)))
+                    foreach (var feature in features) writer.Write(feature);
+            }
             t.Dirty = false;
         }
     }

@@ -116,9 +116,10 @@ namespace LicenseServer
 			if (msg.MessageType == LicenseMessage.RequestLicense || msg.MessageType == LicenseMessage.RequestToolLicense)
 			{
 				LicenseMessage request = new LicenseMessage(msg);
-				client.Send(new LicenseMessage(LicenseMessage.LicenseStatus, request.ProductCode, request.ToolID, REFUSED, ""));
+				// (the refusal is announced before it is sent: a client that has its answer finds it announced)
 				if (LicenseDenied != null)
 					LicenseDenied(this, new CVLicenseEventArgs(client.RemoteHostName, new ValidationStatus(request.ProductCode, request.ToolID, REFUSED)));
+				client.Send(new LicenseMessage(LicenseMessage.LicenseStatus, request.ProductCode, request.ToolID, REFUSED, ""));
 			}
 			else if (msg.MessageType == LicenseMessage.ReleaseLicense && LicenseReleased != null)
 			{

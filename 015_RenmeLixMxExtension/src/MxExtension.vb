@@ -258,17 +258,14 @@ Public Class MxExtension
             ' The focus map becomes the base scenario.
             baseMap.Name = BaseScenarioName
             analysis.Scenarios.NewScenarioWrapper(BaseScenarioName, BaseDescript)
-        End If
-
-        doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
-        StartAnalysis(analysis, True, sFrom)
-        If sFrom Is Nothing AndAlso baseMap.LayerCount > 0 Then
             ' The layers already in the map join the new analysis with their layer ids, as a layer added to it does.
             For Each layer As ILayer In RenmeLix.Analysis.ArcHelper.GetLayerArray(baseMap)
                 CType(analysis.Scenarios.BaseScenario, CVScenario).AddAnalysisLayer(layer)
             Next
-            analysis.Save(True)
         End If
+
+        doc.Save(Path.Combine(sFolder, CVInfo.CVMxdName))
+        StartAnalysis(analysis, True, sFrom)
         Return analysis
     End Function
 

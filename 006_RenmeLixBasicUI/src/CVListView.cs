@@ -418,8 +418,9 @@ namespace RenmeLix.BasicUI
 		/// <param name="e"></param>
 		protected override void OnMouseMove(MouseEventArgs e)
 		{
-			// Get the point and hit location
-			ListViewHitTestInfo hit = HitTest(e.X, e.Y);
+			// Get the point and hit location; a point outside the list hits nothing (mono's HitTest
+			// refuses one left of or above it, and mono hands the list moves at such points).
+			ListViewHitTestInfo hit = ClientRectangle.Contains(e.Location) ? HitTest(e.X, e.Y) : new ListViewHitTestInfo(null, null, ListViewHitTestLocations.None);
 
 			// We want to hide tooltips when the user moves off the item they were hovering over that triggered
 			// the tooltip.  We also want to hide icon tooltips when the user moves off the icon but not off the

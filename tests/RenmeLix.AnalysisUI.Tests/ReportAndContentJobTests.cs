@@ -103,6 +103,39 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// The pointer passing over the docked indicator list and on out of it before the list
+		/// takes the move: mono hands the list the move at the pointer's place by then, left of
+		/// the list, and the list takes it.
+		/// </summary>
+		[Fact]
+		public void IndicatorListTakesThePointerPassingOutOfIt()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				host.NewAnalysis(false).Indicators.NewIndicator("Doubled", "", "", "", "2 * 2");
+				host.FormsManager.ShowForm(ecv_Form.Indicators);
+				IndicatorListView content = (IndicatorListView)host.FormsManager.GetDockableForm(ecv_Form.Indicators).UserData;
+				ListView list = HostedSession.Field<ListView>(content, "lstIndicators");
+				Application.DoEvents();
+				System.Drawing.Rectangle item = list.RectangleToScreen(list.Items[0].Bounds);
+				List<Exception> raised = new List<Exception>();
+				System.Threading.ThreadExceptionEventHandler record = (s, e) => raised.Add(e.Exception);
+				Application.ThreadException += record;
+				try
+				{
+					Cursor.Position = new System.Drawing.Point(item.Left + 20, item.Top + item.Height / 2);
+					Cursor.Position = new System.Drawing.Point(list.RectangleToScreen(list.ClientRectangle).Left - 20, item.Top);
+					Application.DoEvents();
+				}
+				finally
+				{
+					Application.ThreadException -= record;
+				}
+				Assert.Empty(raised);
+			}
+		}
+
+		/// <summary>
 		/// A new sticky note is written into the analysis's notes file when the analysis is
 		/// saved (the extension saves with the document), and the notes window of the analysis reads it back.
 		/// </summary>

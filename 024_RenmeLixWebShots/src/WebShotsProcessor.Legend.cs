@@ -28,12 +28,8 @@ namespace RenmeLix.WebShots
 				if (!layer.Visible || WSData.Analysis.Layers[layer.Name] == null)
 					continue;
 				ILegend legend = new LegendClass();
-				legend.Map = map;
-				for (int i = legend.ItemCount - 1; i >= 0; i--)
-				{
-					if (legend[i].Layer != layer)
-						legend.RemoveItem(i);
-				}
+				legend.AddItem(new HorizontalLegendItemClass { Layer = layer });
+				legend.Refresh();
 				string sFileName = "Legend_" + GetCleanSystemName(layer.Name) + ".png";
 				using (Bitmap bmp = DrawLegend(legend))
 					bmp.Save(Path.Combine(sImageFolder, sFileName), ImageFormat.Png);

@@ -170,6 +170,14 @@ namespace RenmeLix.WebShots.Tests
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
+				// The user keeps wells in a group layer of the analysis's map document, which is opened again.
+				analysis.Save(true);
+				string sMxd = Path.Combine(analysis.Path, CVInfo.CVMxdName);
+				XElement mxd = XElement.Load(sMxd);
+				foreach (XElement wells in mxd.Descendants("FeatureLayer").Where(l => (string)l.Attribute("name") == "wells").ToList())
+					wells.ReplaceWith(new XElement("GroupLayer", new XAttribute("name", "Sites"), new XAttribute("visible", true), wells));
+				mxd.Save(sMxd);
+				analysis = host.Extension.OpenAnalysis(analysis.Path);
 				ICVAssumption rate = analysis.Assumptions["Rate"];
 				// A report made earlier, in the analysis's Reports folder.
 				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
@@ -201,6 +209,9 @@ namespace RenmeLix.WebShots.Tests
 				// Both layers of the map are analysis layers, each with its legend image.
 				Assert.Equal(new[] { "parcels", "wells" }, xml.Element("Layers").Elements("Layer").Select(l => (string)l.Element("name")));
 				Assert.All(xml.Element("Layers").Elements("Layer"), l => Assert.True(File.Exists(Path.Combine(folder, (string)l.Element("image")))));
+				// wells, in its group layer, has its own legend: its name and the grey point of its renderer.
+				using (Bitmap wells = new Bitmap(Path.Combine(folder, "images", "Legend_wells.png")))
+					Assert.Contains(Enumerable.Range(0, wells.Width * wells.Height), i => wells.GetPixel(i % wells.Width, i / wells.Width).ToArgb() == Color.FromArgb(190, 190, 190).ToArgb());
 
 				// The report is linked from the presentation.
 				XElement report = xml.Element("Reports").Elements("report").Single();

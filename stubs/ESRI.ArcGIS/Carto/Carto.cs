@@ -48,6 +48,7 @@ namespace ESRI.ArcGIS.Carto
         short DimPercentage { get; set; }
     }
 
+    [Guid("6CA416B1-E160-11D2-9F4E-00C04F6BC78E")]
     public partial interface IDataLayer
     {
         IName DataSourceName { get; set; }

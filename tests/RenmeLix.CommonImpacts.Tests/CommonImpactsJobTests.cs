@@ -218,6 +218,7 @@ namespace RenmeLix.CommonImpacts.Tests
 			using (HostSession host = Start(out analysis))
 			{
 				List<string> pages = new List<string>();
+				string today = DateTime.Now.ToLongDateString();
 				ModalAnswers answers = RunAll(host, "20", pages);
 				Assert.Equal(new string[0], Messages(answers));
 				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
@@ -253,6 +254,16 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Contains("Water Use", report);
 				Assert.DoesNotContain("ERROR:", report);
 				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
+				// Both files show the date ("include date" is on) and hold the script their section headings
+				// and description pop-ups call.
+				foreach (string page in new[] { report, File.ReadAllText(Path.Combine(folder, "PrintReport.htm")) })
+				{
+					Assert.Contains("<p class=\"date\">" + today, page);
+					Assert.Contains("onclick=\"toggle(", page);
+					Assert.Contains("onmousemove=\"ShowTooltip(", page);
+					foreach (string function in new[] { "toggle(", "ShowTooltip(", "HideTooltip(" })
+						Assert.Contains("function " + function, page);
+				}
 				// The "Printable version" link opens that file: its path quoted once, as a script string.
 				Assert.Contains("window.open(\"" + Path.Combine(folder, "PrintReport.htm").Replace("\\", "\\\\") + "\")", report);
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));

@@ -415,7 +415,9 @@ namespace RenmeLix.CommonImpacts
 							{
 								_iClickRow = oHT.Row;
 							}
+							dgSensitiveLands.Select(_iClickRow);
 							dgSensitiveLands[_iClickRow, 0] = bCheck;
+							dgSensitiveLands.UnSelect(_iClickRow);
 							dgSensitiveLands.Refresh();
 						}
 						else

@@ -158,11 +158,26 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		/// <summary>
-		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
-		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
-		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
+		/// The user's click on a cell of a grid, at its middle: the pointer there, the button pressed (the grid
+		/// makes the cell current) and released (the grid is clicked).
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null)
+		internal static void Click(DataGrid grid, int row, int column)
+		{
+			System.Drawing.Rectangle cell = grid.GetCellBounds(row, column);
+			System.Drawing.Point at = new System.Drawing.Point(cell.X + cell.Width / 2, cell.Y + cell.Height / 2);
+			Cursor.Position = grid.PointToScreen(at);
+			MouseEventArgs button = new MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0);
+			foreach (string step in new[] { "OnMouseDown", "OnClick", "OnMouseUp" })
+				typeof(Control).GetMethod(step, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { step == "OnClick" ? EventArgs.Empty : button });
+		}
+
+		/// <summary>
+		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
+		/// (or what onSensitiveLands chooses) as sensitive lands, residential taxes at the millage rate on a
+		/// property value of 100000 a dwelling unit and commercial taxes at 2 dollars a square foot; Next
+		/// through the pages, then Finish.
+		/// </summary>
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null, Action<CommonImpactsWizard> onSensitiveLands = null)
 		{
 			return Run(host, (w, wz) =>
 			{
@@ -181,7 +196,8 @@ namespace RenmeLix.CommonImpacts.Tests
 							Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
 							break;
 						case "wzdSensitiveLands":
-							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
+							if (onSensitiveLands != null) onSensitiveLands(w);
+							else Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
 							break;
 						case "wzdTaxes":
 							if (onTaxes != null) onTaxes(wz);
@@ -282,6 +298,32 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(assumptions, analysis.Assumptions.Count);
 				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
 				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void A_click_on_a_sensitive_lands_box_ticks_that_layer_alone_and_holds()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> ticked = new List<string>();
+				// The user clicks the schools' box, then the wetlands' box, then the wetlands' Proximity cell.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), onSensitiveLands: w =>
+				{
+					DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
+					List<CILayerItem> items = ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList();
+					int schools = items.FindIndex(i => i.ItemName == "schools"), wetlands = items.FindIndex(i => i.ItemName == "wetlands");
+					Click(grid, schools, 0);
+					Click(grid, wetlands, 0);
+					Click(grid, wetlands, 3);
+					ticked.AddRange(items.Where(i => i.Checked).Select(i => i.ItemName));
+				});
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(new[] { "wetlands" }, ticked);
+				// The wetlands are the sensitive lands of the run: B2 overlaps them by 25 sq m, in acres.
+				Assert.Equal(25 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
+				Assert.False(analysis.Indicators.Contains("Number of Sensitive Lands Crossed"));
 			}
 		}
 

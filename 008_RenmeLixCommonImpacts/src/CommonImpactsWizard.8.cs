@@ -230,7 +230,13 @@ namespace RenmeLix.CommonImpacts
 
                                         case ecv_GeometryType.Polygon:
                                             //Sensitive Land has Polygon geometry
-                                            sAttributeName = CIResourceLoader.CreateString("str_attribute_OVERLAPAREA", SLName);
+                                            sAttributeName = CIResourceLoader.CreateString("str_attribute_IMPACTSLAND", SLName);
+                                            if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
+                                            {
+                                                StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
+                                                this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.DeleteAttribute(sAttributeName);
+                                            }
+                                            sAttributeName = CIResourceLoader.CreateString("str_attribute_AREASLAND", SLName);
 
                                             break;
                                     }

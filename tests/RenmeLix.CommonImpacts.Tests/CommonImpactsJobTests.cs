@@ -328,6 +328,31 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		[Fact]
+		public void A_second_run_with_other_sensitive_lands_removes_the_first_runs_attributes()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m
+				analysis.Layers.AddLayer("marsh", (IDataset)Shapefile(host.Folder, "marsh", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
+					new object[] { Square(5, 0, 10), 2.0 }));
+				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
+				ICVLayer buildings = analysis.Layers["buildings"];
+				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
+				// Run again, the user clicking the marsh's box: the wetlands' attribute goes, the marsh's comes.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
+				{
+					DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
+					Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == "marsh"), 0);
+				});
+				Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+				Assert.False(buildings.Attributes.Contains("Building Impact on wetlands"));
+				Assert.True(buildings.Attributes.Contains("Building Impact on marsh"));
+				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
+			}
+		}
+
+		[Fact]
 		public void A_refused_Next_on_the_taxes_page_leaves_the_summary_listing_each_row_once()
 		{
 			ICVAnalysis analysis;

@@ -158,11 +158,26 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		/// <summary>
-		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
-		/// as sensitive lands, residential taxes at the millage rate on a property value of 100000 a dwelling
-		/// unit and commercial taxes at 2 dollars a square foot; Next through the pages, then Finish.
+		/// The user's click on a cell of a grid, at its middle: the pointer there, the button pressed (the grid
+		/// makes the cell current) and released (the grid is clicked).
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null)
+		internal static void Click(DataGrid grid, int row, int column)
+		{
+			System.Drawing.Rectangle cell = grid.GetCellBounds(row, column);
+			System.Drawing.Point at = new System.Drawing.Point(cell.X + cell.Width / 2, cell.Y + cell.Height / 2);
+			Cursor.Position = grid.PointToScreen(at);
+			MouseEventArgs button = new MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0);
+			foreach (string step in new[] { "OnMouseDown", "OnClick", "OnMouseUp" })
+				typeof(Control).GetMethod(step, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { step == "OnClick" ? EventArgs.Empty : button });
+		}
+
+		/// <summary>
+		/// All impacts chosen, DU and FA as the buildings' fields, schools as points of interest, wetlands
+		/// (or what onSensitiveLands chooses) as sensitive lands, residential taxes at the millage rate on a
+		/// property value of 100000 a dwelling unit and commercial taxes at 2 dollars a square foot; Next
+		/// through the pages, then Finish.
+		/// </summary>
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null, Action<CommonImpactsWizard> onSensitiveLands = null)
 		{
 			return Run(host, (w, wz) =>
 			{
@@ -181,7 +196,8 @@ namespace RenmeLix.CommonImpacts.Tests
 							Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
 							break;
 						case "wzdSensitiveLands":
-							Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
+							if (onSensitiveLands != null) onSensitiveLands(w);
+							else Check(Find<DataGrid>(w, "dgSensitiveLands"), "wetlands");
 							break;
 						case "wzdTaxes":
 							if (onTaxes != null) onTaxes(wz);
@@ -218,6 +234,7 @@ namespace RenmeLix.CommonImpacts.Tests
 			using (HostSession host = Start(out analysis))
 			{
 				List<string> pages = new List<string>();
+				string today = DateTime.Now.ToLongDateString();
 				ModalAnswers answers = RunAll(host, "20", pages);
 				Assert.Equal(new string[0], Messages(answers));
 				Assert.Equal(new[] { "wzdIndexPage", "wzdBuildings", "wzdPointsOfInterest", "wzdSensitiveLands", "wzdTaxes", "wzdReportInfo", "wzdSummary" }, pages);
@@ -253,6 +270,16 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Contains("Water Use", report);
 				Assert.DoesNotContain("ERROR:", report);
 				Assert.True(File.Exists(Path.Combine(folder, "PrintReport.htm")));
+				// Both files show the date ("include date" is on) and hold the script their section headings
+				// and description pop-ups call.
+				foreach (string page in new[] { report, File.ReadAllText(Path.Combine(folder, "PrintReport.htm")) })
+				{
+					Assert.Contains("<p class=\"date\">" + today, page);
+					Assert.Contains("onclick=\"toggle(", page);
+					Assert.Contains("onmousemove=\"ShowTooltip(", page);
+					foreach (string function in new[] { "toggle(", "ShowTooltip(", "HideTooltip(" })
+						Assert.Contains("function " + function, page);
+				}
 				// The "Printable version" link opens that file: its path quoted once, as a script string.
 				Assert.Contains("window.open(\"" + Path.Combine(folder, "PrintReport.htm").Replace("\\", "\\\\") + "\")", report);
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
@@ -271,6 +298,57 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(assumptions, analysis.Assumptions.Count);
 				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
 				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+			}
+		}
+
+		[Fact]
+		public void A_click_on_a_sensitive_lands_box_ticks_that_layer_alone_and_holds()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				List<string> ticked = new List<string>();
+				// The user clicks the schools' box, then the wetlands' box, then the wetlands' Proximity cell.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), onSensitiveLands: w =>
+				{
+					DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
+					List<CILayerItem> items = ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList();
+					int schools = items.FindIndex(i => i.ItemName == "schools"), wetlands = items.FindIndex(i => i.ItemName == "wetlands");
+					Click(grid, schools, 0);
+					Click(grid, wetlands, 0);
+					Click(grid, wetlands, 3);
+					ticked.AddRange(items.Where(i => i.Checked).Select(i => i.ItemName));
+				});
+				Assert.Equal(new string[0], Messages(answers));
+				Assert.Equal(new[] { "wetlands" }, ticked);
+				// The wetlands are the sensitive lands of the run: B2 overlaps them by 25 sq m, in acres.
+				Assert.Equal(25 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
+				Assert.False(analysis.Indicators.Contains("Number of Sensitive Lands Crossed"));
+			}
+		}
+
+		[Fact]
+		public void A_second_run_with_other_sensitive_lands_removes_the_first_runs_attributes()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m
+				analysis.Layers.AddLayer("marsh", (IDataset)Shapefile(host.Folder, "marsh", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
+					new object[] { Square(5, 0, 10), 2.0 }));
+				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
+				ICVLayer buildings = analysis.Layers["buildings"];
+				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
+				// Run again, the user clicking the marsh's box: the wetlands' attribute goes, the marsh's comes.
+				ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
+				{
+					DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
+					Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == "marsh"), 0);
+				});
+				Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+				Assert.False(buildings.Attributes.Contains("Building Impact on wetlands"));
+				Assert.True(buildings.Attributes.Contains("Building Impact on marsh"));
+				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
 			}
 		}
 

@@ -132,8 +132,13 @@ namespace RenmeLix.AnalysisUI
 
             dgvLog.DataSource = _eventsBindingList;
 
+            // Shown with their handlers off: loading the log does not mark the analysis dirty.
+            chkLogEvents.CheckedChanged -= new EventHandler(chkLogEvents_CheckedChanged);
+            chkLogVerbose.CheckedChanged -= new EventHandler(chkLogVerbose_CheckedChanged);
             chkLogEvents.Checked = _eventLog.LoggingOn;
             chkLogVerbose.Checked = _eventLog.Verbose;
+            chkLogEvents.CheckedChanged += new EventHandler(chkLogEvents_CheckedChanged);
+            chkLogVerbose.CheckedChanged += new EventHandler(chkLogVerbose_CheckedChanged);
 
             // Called with a null sender so the verbose box is enabled to match logging without
             // marking the analysis dirty; both handlers only set Dirty when a real control raised

@@ -195,6 +195,8 @@ Public Class ChartElement
         Dim sScenarioName As String = Nothing
         Dim i As Integer = 0
         Dim iScenarioCount As Integer = 0
+        ' Settings re-applied from the map are no change to the analysis.
+        Dim bDirty As Boolean = _Chart.Analysis.Dirty
         'First clear the scenarios if we have to
         _Scenarios.Clear()
         'Loading the scenarios
@@ -235,6 +237,7 @@ Public Class ChartElement
             ' The colour is stored as a packed ARGB integer, for example -1 for opaque white.
             Me.BackColor = System.Drawing.Color.FromArgb(Convert.ToInt32(settings.Item("BackColor")))
         End If
+        _Chart.Analysis.Dirty = bDirty
     End Sub
 
     ''' <summary>

@@ -92,6 +92,38 @@ Public Class PresentTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub An_analysis_with_a_chart_element_opened_in_a_new_session_closes_without_asking()
+        Dim sTown As String = Path.Combine(Path.GetTempPath(), "town_" & Guid.NewGuid().ToString("N"))
+        Try
+            ' Town, made in one session with a chart placed on its map, and saved.
+            Using maker As New HostSession()
+                Dim town As ICVAnalysis = maker.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, sTown, "Town", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+                town.Charts.NewChart("Homes", ecv_ChartType.Column)
+                PlaceChart(maker, town)
+                town.Save(True)
+            End Using
+            ' Opened in the next session from the welcome window's recent analyses: the log window
+            ' takes its log and the chart element its settings, and File > New has nothing to ask.
+            Using host As New HostSession()
+                Dim open As CVOpenAnalysisCmd = host.Command(Of CVOpenAnalysisCmd)()
+                ModalAnswers.Run(AddressOf open.OnClick,
+                    Function(f)
+                        Dim link As Control = DataViewPresentTests.FindControl(f, "lnkHistory1")
+                        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(link, {New KeyPressEventArgs(" "c)})
+                        Return True
+                    End Function)
+                Assert.Equal("Town", host.Extension.ActiveAnalysis.Name)
+                Dim fileMenu As ToolStripMenuItem = host.App.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).First(Function(m) m.Text = "&File")
+                Dim fileNew As ToolStripItem = fileMenu.DropDownItems.OfType(Of ToolStripItem).First(Function(i) i.Text = "&New")
+                Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf fileNew.PerformClick)
+                Assert.Empty(answers.Seen)
+            End Using
+        Finally
+            Directory.Delete(sTown, True)
+        End Try
+    End Sub
+
     ''' <summary>The properties sheet the page sits on in ArcMap.</summary>
     Private NotInheritable Class Site
         Implements ESRI.ArcGIS.Framework.IComPropertyPageSite

@@ -26,9 +26,8 @@ Public Class ScenarioChooserControl
             PopulateScenarios()
 
             AddAnalysisHandlers()
-        Else
-            AddHandler _cvApp.AnalysisLoaded, AddressOf _App_AnalysisLoaded
         End If
+        AddHandler _cvApp.AnalysisLoaded, AddressOf _App_AnalysisLoaded
 
     End Sub
 

@@ -34,7 +34,7 @@ Public Class AnalysisCopyTests
     End Function
 
     ''' <summary>The New Analysis wizard answered: the analysis to copy picked (New Analysis), its folder and name typed in, Next past the summary.</summary>
-    Private Shared Function FillWizard(ByVal f As Form, ByVal sFolder As String, ByVal sName As String, Optional ByVal sCopyFrom As String = Nothing) As Boolean
+    Friend Shared Function FillWizard(ByVal f As Form, ByVal sFolder As String, ByVal sName As String, Optional ByVal sCopyFrom As String = Nothing) As Boolean
         If f.GetType() IsNot GetType(RenmeLix.AnalysisUI.NewAnalysisWizard) Then Return False
         Dim wzd As Control = DataViewPresentTests.FindControl(f, "wzdNewAnalysis")
         Dim btnNext As Button = CType(DataViewPresentTests.FindControl(wzd, "Next >"), Button)

@@ -151,6 +151,14 @@ Public Class ViewCommandTests
             analysis.Document.ActivateMap("Plan")
             Assert.Equal("Plan", combo.Text)
 
+            ' Saved As Copy, the chooser follows the copy: a pick activates its scenario.
+            Dim saveAs As CVSaveAnalysisAsCmd = host.Command(Of CVSaveAnalysisAsCmd)()
+            ModalAnswers.Run(AddressOf saveAs.OnClick, Function(f) AnalysisCopyTests.FillWizard(f, host.Folder, "Copy"))
+            Dim copy As ICVAnalysis = host.Extension.ActiveAnalysis
+            Assert.Equal("Copy", copy.Name)
+            combo.SelectedItem = "Base"
+            Assert.Equal("Base", copy.ActiveMapName)
+
             toggle.OnClick()
             Assert.False(ToolbarVisible(host, Bar))
         End Using

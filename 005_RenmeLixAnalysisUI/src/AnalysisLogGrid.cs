@@ -130,7 +130,13 @@ namespace RenmeLix.AnalysisUI
             _eventLog.ListChanged -= new CVListChangedEventHandler(_eventLog_ListChanged);
             _eventLog.ListChanged += new CVListChangedEventHandler(_eventLog_ListChanged);
 
-            dgvLog.DataSource = _eventsBindingList;
+            // A grid not made yet is bound when the window first shows (OnLoad): bound now, the log's own
+            // "Analysis loaded" entry, put on top, moves its current row down, and mono's grid, binding
+            // again as it is made, fails scrolling to that row before it has its size.
+            if (dgvLog.IsHandleCreated)
+            {
+                dgvLog.DataSource = _eventsBindingList;
+            }
 
             // Shown with their handlers off: loading the log does not mark the analysis dirty.
             chkLogEvents.CheckedChanged -= new EventHandler(chkLogEvents_CheckedChanged);

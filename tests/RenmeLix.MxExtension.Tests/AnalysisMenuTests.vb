@@ -81,6 +81,19 @@ Public Class AnalysisMenuTests
     End Sub
 
     <Fact>
+    Public Sub Analysis_log_first_shown_after_an_analysis_opened_lists_its_events()
+        Using host As New HostSession()
+            NewPlan(host).Save(True)
+            Dim plan As ICVAnalysis = host.Extension.OpenAnalysis(Path.Combine(host.Folder, "Plan"))
+            ' The log window, never shown yet, shown from its command: the host stays up and it lists the log's events.
+            host.Command(Of CVAnalysisLogCmd)().OnClick()
+            Assert.Same(plan, host.Extension.ActiveAnalysis)
+            Dim grid As DataGridView = CType(DataViewPresentTests.FindControl(CType(host.Extension.FormsManager.GetDockableForm(ecv_Form.AnalysisLog).UserData, Control), "dgvLog"), DataGridView)
+            Assert.Equal(plan.EventLog.Select(Function(e) e.Message), grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colMessage").Value)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Validate_reports_the_analysis_ready_for_import()
         Using host As New HostSession()
             NewPlan(host)

@@ -106,7 +106,7 @@ namespace ESRI.ArcGIS.Geodatabase
 
     /// <summary>
     /// A geodatabase in a folder. One instance per folder is shared (opening the same path again gives the same
-    /// workspace). Tables are loaded on first use and written back whenever they change outside an edit session,
+    /// workspace, unless its tables' files were written by another since: a folder put back from a copy). Tables are loaded on first use and written back whenever they change outside an edit session,
     /// or when the edit session stops with saving.
     /// </summary>
     public partial class GdbWorkspace : IWorkspace, IWorkspace2, IFeatureWorkspace, IDataset, IWorkspaceEdit, IWorkspaceEdit2, ISQLSyntax, IGeodatabaseRelease, IDatabaseCompact
@@ -131,6 +131,7 @@ namespace ESRI.ArcGIS.Geodatabase
         internal readonly string ProgId;
         internal readonly string CategoryPrefix;
         private readonly IWorkspaceFactory _factory;
+        private string _filesAsKnown;
 
         private GdbWorkspace(string path, string progId, string category, IWorkspaceFactory factory)
         {
@@ -152,6 +153,13 @@ namespace ESRI.ArcGIS.Geodatabase
                 GdbTable t = Load(f);
                 if (t != null) { _tables[name] = t; _nextClassId = Math.Max(_nextClassId, t.ClassId + 1); }
             }
+            _filesAsKnown = FilesOnDisk();
+        }
+
+        /// <summary>The tables' files with their times, as the workspace last read or wrote them.</summary>
+        private string FilesOnDisk()
+        {
+            return string.Join("|", Directory.GetFiles(Path, "*.table.xml").OrderBy(f => f).Select(f => f + File.GetLastWriteTimeUtc(f).Ticks));
         }
 
         /// <summary>The shared workspace of a geodatabase folder; null when the folder does not exist.</summary>
@@ -163,7 +171,7 @@ namespace ESRI.ArcGIS.Geodatabase
             lock (Open_)
             {
                 GdbWorkspace ws;
-                if (Open_.TryGetValue(full, out ws) && Directory.Exists(full)) return ws;
+                if (Open_.TryGetValue(full, out ws) && Directory.Exists(full) && ws._filesAsKnown == ws.FilesOnDisk()) return ws;
                 if (!Directory.Exists(full)) return null;
                 ws = new GdbWorkspace(full, progId, category, factory);
                 Open_[full] = ws;
@@ -270,6 +278,7 @@ namespace ESRI.ArcGIS.Geodatabase
             _tables.Remove(t.TableName);
             string f = FileOf(t.TableName);
             if (File.Exists(f)) File.Delete(f);
+            _filesAsKnown = FilesOnDisk();
             foreach (string ext in new[] { ".shp", ".shx", ".dbf", ".prj", ".cpg" })
             {
                 string sf = System.IO.Path.Combine(Path, t.TableName + ext);
@@ -440,6 +449,7 @@ namespace ESRI.ArcGIS.Geodatabase
                 new XAttribute("ExtCLSID", t.ExtClsid == null || t.ExtClsid.Value == null ? "" : t.ExtClsid.Value.ToString()),
                 fields, indexes, rows);
             root.Save(FileOf(t.TableName));
+            _filesAsKnown = FilesOnDisk();
             t.Dirty = false;
         }
 

@@ -1,8 +1,9 @@
 // Stand-in for the COM runtime's part in the ArcObjects API. The real coclasses are COM objects; the stand-in's are
 // plain managed objects, on which Mono's Marshal.ReleaseComObject throws and Type.GetTypeFromProgID has no registry.
 // So that the project's code runs on them as written, the assembly's module initializer lets a release of a plain
-// object count as done (nothing to release: 0 references left), and resolves a ProgID to the loaded class with that
-// [ProgId] (ComClassFinder). Real COM objects and unknown ProgIDs still go to the runtime's own methods.
+// object count as done (nothing to release: 0 references left; a cursor released has written its rows), and resolves
+// a ProgID to the loaded class with that [ProgId] (ComClassFinder). Real COM objects and unknown ProgIDs still go to
+// the runtime's own methods.
 // The patching is done with Lib.Harmony.
 using System;
 using System.Runtime.InteropServices;
@@ -35,6 +36,8 @@ namespace ESRI.ArcGIS.esriSystem
         private static bool ReleasePlainObject(object o, ref int __result)
         {
             if (o == null || Marshal.IsComObject(o)) return true;
+            // A cursor released has written its rows, as the real geodatabase writes them at once.
+            if (o is ESRI.ArcGIS.Geodatabase.GdbCursor) ((ESRI.ArcGIS.Geodatabase.GdbCursor)o).Flush();
             __result = 0;
             return false;
         }

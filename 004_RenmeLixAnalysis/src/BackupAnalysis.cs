@@ -59,7 +59,7 @@ namespace RenmeLix.Analysis {
       ArrayList strExemptNames = null;
       ArrayList strExemptExtensions = null;
 
-      string BACKUP_FOLDERNAME = "~backup";
+      string BACKUP_FOLDERNAME = "~Backup";
       // get from path
       DirectoryInfo diFromDir = new DirectoryInfo(sAnalysisPath);
 
@@ -129,7 +129,7 @@ namespace RenmeLix.Analysis {
     public static void Rollback(string sAnalysisPath) {
       ArrayList strExemptNames = null;
 
-      string BACKUP_FOLDERNAME = "~backup";
+      string BACKUP_FOLDERNAME = "~Backup";
       // get from path
       DirectoryInfo diFromDir = new DirectoryInfo(sAnalysisPath);
       

@@ -46,6 +46,7 @@ Public Class MxExtension
     Private WithEvents _ActiveAnalysis As ICVAnalysis
     Private _CatchSave As Boolean
     Private _bOpening As Boolean
+    Private _sRollBack As String
 #End Region
 
 #Region "IExtension"
@@ -214,6 +215,8 @@ Public Class MxExtension
         ' The open analysis's components as they stand; its own folder stays as last saved.
         If Method = ecv_NewAnalysisMethod.UseCurrentMap AndAlso sFrom IsNot Nothing Then _ActiveAnalysis.Save(Path.Combine(sFolder, CVInfo.CVXmlName))
 
+        ' The answer about the analysis being replaced (the Sequencer asked): No drops its changes.
+        If CurrentAnalysisAction = ecv_SaveAnalysis.DontSave AndAlso _ActiveAnalysis IsNot Nothing Then DropChanges()
         ' The analysis being replaced is closed first, unless its maps become the new analysis.
         If Method <> ecv_NewAnalysisMethod.UseCurrentMap Then CloseActiveAnalysis()
 
@@ -287,6 +290,10 @@ Public Class MxExtension
         End If
         If File.Exists(sFolder) Then sFolder = IO.Path.GetDirectoryName(sFolder)
 
+        ' The open analysis's changes are resolved first, as when its document closes: Cancel opens nothing.
+        Dim eSave As ecv_SaveAnalysis = ResolveChanges()
+        If eSave = ecv_SaveAnalysis.Cancel Then Return Nothing
+        If eSave = ecv_SaveAnalysis.DontSave Then DropChanges()
         CloseActiveAnalysis()
         _bOpening = True
         Try
@@ -398,11 +405,11 @@ Public Class MxExtension
     ''' <summary>
     ''' ArcMap closes the analysis's document (File > New, File > Open, closing ArcMap): its
     ''' changes are resolved first, and Cancel keeps the document and the analysis open. No drops
-    ''' them, so ArcMap doesn't ask about the document again.
+    ''' them (DropChanges).
     ''' </summary>
     Private Sub _ActiveAnalysis_QueryAnalysisClose(ByVal sender As Object, ByVal e As QueryAnalysisCloseEventArgs) Handles _ActiveAnalysis.QueryAnalysisClose
         Dim eSave As ecv_SaveAnalysis = ResolveChanges()
-        If eSave = ecv_SaveAnalysis.DontSave Then _ActiveAnalysis.Document.Dirty = False
+        If eSave = ecv_SaveAnalysis.DontSave Then DropChanges()
         e.Cancel = (eSave = ecv_SaveAnalysis.Cancel)
     End Sub
 
@@ -479,6 +486,21 @@ Public Class MxExtension
         analysis.RaiseAnalysisClosed()
         If doc IsNot Nothing Then CType(doc, CVArcMapDocument).Detach()
         analysis.Dispose()
+        RollBackDropped()
+    End Sub
+
+    ''' <summary>
+    ''' No to saving the active analysis's changes: ArcMap doesn't ask about its document again, and
+    ''' its folder goes back to its last save (the backup made then) once the analysis has let go of its data.
+    ''' </summary>
+    Private Sub DropChanges()
+        _ActiveAnalysis.Document.Dirty = False
+        _sRollBack = _ActiveAnalysis.Path
+    End Sub
+
+    Private Sub RollBackDropped()
+        If _sRollBack IsNot Nothing Then BackupAnalysis.Rollback(_sRollBack)
+        _sRollBack = Nothing
     End Sub
 
     ''' <summary>
@@ -496,6 +518,7 @@ Public Class MxExtension
         analysis.RaiseAnalysisClosed()
         If doc IsNot Nothing Then CType(doc, CVArcMapDocument).Detach()
         analysis.Dispose()
+        RollBackDropped()
     End Sub
 
     ''' <summary>

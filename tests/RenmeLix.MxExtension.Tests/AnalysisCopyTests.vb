@@ -15,7 +15,7 @@ Imports RenmeLix.MxExtension
 ''' </summary>
 Public Class AnalysisCopyTests
 
-    Private Shared Function Town(ByVal host As HostSession) As ICVAnalysis
+    Friend Shared Function Town(ByVal host As HostSession) As ICVAnalysis
         Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
         Dim indicator As ICVIndicator = DataViewPresentTests.Doubled(analysis)
         analysis.Alerts.NewAlert("Too high", ecv_RangeType.Continuous, indicator)
@@ -52,7 +52,7 @@ Public Class AnalysisCopyTests
         Return True
     End Function
 
-    Private Shared Function Homes(ByVal analysis As ICVAnalysis, ByVal sScenario As String) As Object()
+    Friend Shared Function Homes(ByVal analysis As ICVAnalysis, ByVal sScenario As String) As Object()
         Return DynamicLayerTests.Values(CType(analysis.Layers("parcels").GetArcLayer(sScenario), ITable), "HOMES")
     End Function
 

@@ -102,5 +102,86 @@ Public Class AnalysisLifecycleTests
             Assert.Equal(2, parcels.FeatureClass.FeatureCount(Nothing))
         End Using
     End Sub
-End Class
 
+    ''' <summary>Town's Plan Rate set from 5 to 8 as the assumptions window sets it: the parcels' HOMES are written at once.</summary>
+    Private Shared Sub ChangeRate(ByVal town As ICVAnalysis)
+        Dim rate As ICVAssumption = town.Assumptions("Rate")
+        rate.SetValue(town.Scenarios("Plan"), New CVValue(8.0))
+        town.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced
+        CType(town, CVAnalysis).AssumptionChanged(rate, town.Scenarios("Plan"))
+        Assert.Equal({16.0, 16.0}, AnalysisCopyTests.Homes(town, "Plan"))
+    End Sub
+
+    ''' <summary>The welcome window's recent analysis of that name clicked; the question answered by its button.</summary>
+    Private Shared Function OpenRecent(ByVal sName As String, ByVal sButton As String) As Func(Of System.Windows.Forms.Form, Boolean)
+        Return Function(f)
+                   If TypeOf f IsNot RenmeLix.AnalysisUI.WelcomeToCV Then Return Press(sButton)(f)
+                   Dim link As System.Windows.Forms.LinkLabel = CType(DataViewPresentTests.FindControl(f, sName), System.Windows.Forms.LinkLabel)
+                   GetType(System.Windows.Forms.LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(link, New Object() {New System.Windows.Forms.LinkLabelLinkClickedEventArgs(link.Links(0))})
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub Open_analysis_asks_first_about_the_changed_analysis()
+        Using host As New HostSession()
+            host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Other"), "Other", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Dim town As ICVAnalysis = AnalysisCopyTests.Town(host)
+            Dim sTown As String = town.Path
+            ChangeRate(town)
+            ' Open Analysis, the recent Other picked: Cancel keeps Town open as it stands and opens nothing.
+            Dim cmd As CVOpenAnalysisCmd = host.Command(Of CVOpenAnalysisCmd)()
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick, OpenRecent("Other", "Cancel"))
+            Assert.True(answers.Has("MessageBox", "Save the changes to the analysis Town?"), String.Join(Environment.NewLine, answers.Seen))
+            Assert.Same(town, host.Extension.ActiveAnalysis)
+            Assert.Equal({16.0, 16.0}, AnalysisCopyTests.Homes(town, "Plan"))
+            ' Again, Yes: asked once, Town is saved and Other opens.
+            answers = ModalAnswers.Run(AddressOf cmd.OnClick, OpenRecent("Other", "Yes"))
+            Assert.True(answers.Seen.Count = 2, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Equal("Other", host.Extension.ActiveAnalysis.Name)
+            town = host.Extension.OpenAnalysis(sTown)
+            Assert.Equal(8.0, town.Assumptions("Rate").GetValue(town.Scenarios("Plan")).AsNumber())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub New_analysis_asks_once_about_the_changed_analysis_and_its_document()
+        Using host As New HostSession()
+            ChangeRate(AnalysisCopyTests.Town(host))
+            ' A layer hidden in the table of contents changes the document too.
+            host.App.Toc.Nodes(0).Nodes(0).Checked = False
+            Assert.True(host.App.HostDoc.IsDirty())
+            ' New Analysis, No: the wizard comes next, and nothing asks about the document after it.
+            Dim cmd As CVNewAnalysisCmd = host.Command(Of CVNewAnalysisCmd)()
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick,
+                Function(f)
+                    If Not AnalysisCopyTests.FillWizard(f, host.Folder, "Next") Then Return Press("No")(f)
+                    ' On past the base scenario page; the summary's Next finishes.
+                    Dim btnNext As System.Windows.Forms.Button = CType(DataViewPresentTests.FindControl(f, "Next >"), System.Windows.Forms.Button)
+                    btnNext.PerformClick()
+                    btnNext.PerformClick()
+                    Return True
+                End Function)
+            Assert.True(answers.Seen.Count = 2, String.Join(Environment.NewLine, answers.Seen))
+            Assert.True(host.Extension.ActiveAnalysis.Name = "Next", String.Join(Environment.NewLine, answers.Seen))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub No_leaves_the_analysis_folder_as_last_saved()
+        Using host As New HostSession()
+            Dim town As ICVAnalysis = AnalysisCopyTests.Town(host)
+            Dim sTown As String = town.Path
+            ChangeRate(town)
+            ' File > New, No: the change is dropped with the values the analysis wrote for it.
+            Dim fileMenu As System.Windows.Forms.ToolStripMenuItem = host.App.MainMenuStrip.Items.OfType(Of System.Windows.Forms.ToolStripMenuItem).First(Function(m) m.Text = "&File")
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf fileMenu.DropDownItems.OfType(Of System.Windows.Forms.ToolStripItem).First(Function(i) i.Text = "&New").PerformClick, Press("No"))
+            Assert.True(answers.Seen.Count = 1, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Null(host.Extension.ActiveAnalysis)
+            town = host.Extension.OpenAnalysis(sTown)
+            Assert.Equal(5.0, town.Assumptions("Rate").GetValue(town.Scenarios("Plan")).AsNumber())
+            Assert.Equal({10.0, 10.0}, AnalysisCopyTests.Homes(town, "Plan"))
+            Assert.Equal({"~Backup"}, Directory.GetDirectories(sTown, "~*").Select(AddressOf Path.GetFileName).ToArray())
+        End Using
+    End Sub
+End Class

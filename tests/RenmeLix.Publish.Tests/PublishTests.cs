@@ -195,7 +195,7 @@ namespace RenmeLix.Publish.Tests
 
 			// The choice is kept with the analysis, in the tool's settings.
 			Settings("rdoSelectedReports", "Summary");
-			_analysis.Save(false);
+			_analysis.Save(true);
 			ICVAnalysis reopened = null;
 			List<string> seen = ModalAnswers.Run(() => reopened = _host.Extension.OpenAnalysis(_analysis.Path)).Seen;
 			Assert.True(reopened != null, string.Join(Environment.NewLine, seen));

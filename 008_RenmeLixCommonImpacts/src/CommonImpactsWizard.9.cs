@@ -106,10 +106,10 @@ namespace RenmeLix.CommonImpacts
             {
                 // see if the Attribute already exists
                 ICVAttribute theAttribute = null;
-                // Names are cut to 50 characters. The lookup and the creation both use the cut
-                // name, so a later run finds the attribute it made earlier. The error text still
-                // shows the full name.
-                string sTruncName = sElemName;
+                // Names are cut to 50 characters and cleaned as the analysis names its attributes.
+                // The lookup and the creation both use that name, so a later run finds the
+                // attribute it made earlier. The error text still shows the full name.
+                string sTruncName = this.Analysis.GetCleanName(sElemName);
                 if (sTruncName.Length > 50)
                 {
                     sTruncName = sTruncName.Substring(0, 50);

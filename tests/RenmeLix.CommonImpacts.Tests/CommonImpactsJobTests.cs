@@ -333,21 +333,28 @@ namespace RenmeLix.CommonImpacts.Tests
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
-				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m
+				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m; nests at (8,8) in B1 and (22,2) in B2
 				analysis.Layers.AddLayer("marsh", (IDataset)Shapefile(host.Folder, "marsh", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
 					new object[] { Square(5, 0, 10), 2.0 }));
+				analysis.Layers.AddLayer("nests", (IDataset)Shapefile(host.Folder, "nests", esriGeometryType.esriGeometryPoint, new[] { "CLASS" },
+					new object[] { Point(8, 8), 1.0 }, new object[] { Point(22, 2), 1.0 }));
 				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
 				ICVLayer buildings = analysis.Layers["buildings"];
 				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
-				// Run again, the user clicking the marsh's box: the wetlands' attribute goes, the marsh's comes.
-				ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
+				// Run again, the user clicking the nests' box, again as it stands (the nests kept), then clicking the
+				// marsh's box: each run leaves the buildings the attributes of its own sensitive lands alone.
+				foreach (string[] run in new[] { new[] { "nests", "Number of Sensitive Lands Crossed _nests_" },
+					new[] { null, "Number of Sensitive Lands Crossed _nests_" }, new[] { "marsh", "Building Impact on marsh" } })
 				{
-					DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
-					Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == "marsh"), 0);
-				});
-				Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
-				Assert.False(buildings.Attributes.Contains("Building Impact on wetlands"));
-				Assert.True(buildings.Attributes.Contains("Building Impact on marsh"));
+					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
+					{
+						DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
+						if (run[0] != null) Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == run[0]), 0);
+					});
+					Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+					Assert.Equal(new[] { run[1] }, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
+						.Where(n => new[] { "wetlands", "marsh", "nests" }.Any(n.Contains)).ToArray());
+				}
 				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
 			}
 		}

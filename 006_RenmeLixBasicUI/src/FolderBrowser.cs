@@ -136,7 +136,7 @@ namespace RenmeLix.BasicUI
 		private ecv_FolderBrowserMode _Mode = ecv_FolderBrowserMode.AllFolders;
 
 		// What char to use to separate folders
-		private string _sFolderSeparator = @"\";
+		private string _sFolderSeparator = Path.DirectorySeparatorChar.ToString();
 
 		//the path of the folder to be chosen
 		private string _sFolder;
@@ -308,7 +308,7 @@ namespace RenmeLix.BasicUI
 			string sFolder = null;
 
 			//set the length of the path so it is within the valid range	
-			if (sFolderPath.StartsWith(_sFolderSeparator))
+			if (sFolderPath.StartsWith(_sFolderSeparator) && node.Tag != null)
 			{
 				sFolderPath = sFolderPath.Substring(_sFolderSeparator.Length);
 			}
@@ -461,8 +461,8 @@ namespace RenmeLix.BasicUI
 					!(_Mode == ecv_FolderBrowserMode.Analyses & bAnalysis))
 				{
 					// A placeholder child whose text is the separator makes the tree draw a "+"
-					// without listing the folder yet. ExpandNode recognises it only by this text,
-					// and a real folder name can never equal it.
+					// without listing the folder yet. ExpandNode recognises it as the one child
+					// without a tag (the drive "/" has the same text).
 					tnode.Nodes.Add(_sFolderSeparator);
 				}
 			}
@@ -504,7 +504,7 @@ namespace RenmeLix.BasicUI
 			DirectoryInfo subfolder = null;
 			DirectoryInfo[] subfolders = null;
 
-			if (node.Nodes.Count == 1 && node.Nodes[0].Text == _sFolderSeparator)
+			if (node.Nodes.Count == 1 && node.Nodes[0].Tag == null)
 			{
 				dir = new DirectoryInfo(Convert.ToString(node.Tag));
 				// The & does not short-circuit, so ContainsAnalysis runs here whatever the mode.
@@ -518,7 +518,7 @@ namespace RenmeLix.BasicUI
 			//check for subdirectories
 			if (node.Nodes.Count == 1)
 			{
-				if (node.Nodes[0].Text == _sFolderSeparator)
+				if (node.Nodes[0].Tag == null)
 				{
 					//if only dummy node is there remove it and add the real subfolders
 					node.Nodes.Clear();

@@ -144,6 +144,50 @@ Public Class AnalysisLifecycleTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The welcome window's browse button; in the browser, the folder sFolder beside the start folder (which is
+    ''' selected) is opened, the node sPick in it (or the folder itself) picked and OK clicked. OK's state on the
+    ''' start folder and on the pick is noted; a browser still open is then closed, so is the welcome window again.
+    ''' </summary>
+    Private Shared Function BrowseTo(ByVal sFolder As String, ByVal sPick As String, ByVal okOn As List(Of Boolean)) As Func(Of System.Windows.Forms.Form, Boolean)
+        Dim welcomed As Boolean = False
+        Return Function(f)
+                   Dim tree As System.Windows.Forms.TreeView = TryCast(DataViewPresentTests.FindControl(f, "treeFolders"), System.Windows.Forms.TreeView)
+                   Dim ok As System.Windows.Forms.Button = CType(DataViewPresentTests.FindControl(f, If(tree Is Nothing, "btnBrowse", "btnOK")), System.Windows.Forms.Button)
+                   If tree Is Nothing Then
+                       If welcomed Then Return False
+                       welcomed = True
+                   Else
+                       okOn.Add(ok.Enabled)
+                       Dim folder As System.Windows.Forms.TreeNode = tree.SelectedNode.Parent.Nodes.Cast(Of System.Windows.Forms.TreeNode).First(Function(n) n.Text = Path.GetFileName(sFolder))
+                       folder.Expand()
+                       tree.SelectedNode = If(sPick Is Nothing, folder, folder.Nodes.Cast(Of System.Windows.Forms.TreeNode).First(Function(n) n.Text = sPick))
+                       okOn.Add(ok.Enabled)
+                   End If
+                   ok.PerformClick()
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub Open_analysis_by_browsing_opens_the_analysis_picked_and_refuses_a_folder_without_one()
+        Using host As New HostSession()
+            host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Other"), "Other", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Dim plan As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Dim cmd As CVOpenAnalysisCmd = host.Command(Of CVOpenAnalysisCmd)()
+            ' The start folder (the analyses folder) and the folder holding Plan and Other are no analyses: OK stays off, Plan stays open.
+            Dim okOn As New List(Of Boolean)
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick, BrowseTo(host.Folder, Nothing, okOn))
+            Assert.True(okOn.SequenceEqual({False, False}) AndAlso answers.Seen.Count = 3, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Same(plan, host.Extension.ActiveAnalysis)
+            ' Other picked: OK takes it and Other opens.
+            okOn.Clear()
+            answers = ModalAnswers.Run(AddressOf cmd.OnClick, BrowseTo(host.Folder, "Other", okOn))
+            Assert.True(okOn.SequenceEqual({False, True}) AndAlso answers.Seen.Count = 2, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Equal("Other", host.Extension.ActiveAnalysis.Name)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub New_analysis_asks_once_about_the_changed_analysis_and_its_document()
         Using host As New HostSession()

@@ -25,6 +25,7 @@ namespace RenmeLix.WebShots.Tests
 		{
 			RuntimeHelpers.RunClassConstructor(typeof(HostSession).TypeHandle);
 			File.Copy(typeof(WebShotsDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.WebShots.dll"), true);
+			File.Copy(typeof(BuildOut.BuildOutDecisionTool).Assembly.Location, Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.BuildOut.dll"), true);
 			HostSession host = new HostSession();
 			analysis = DataViewPresentTests.OpenTwoScenarios(host);
 			DataViewPresentTests.Doubled(analysis);
@@ -182,6 +183,11 @@ namespace RenmeLix.WebShots.Tests
 				// A report made earlier, in the analysis's Reports folder.
 				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
 				File.WriteAllText(Path.Combine(analysis.Path, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>");
+				// The Build-Out tool sets up its layers, in their group layer, in the map.
+				BuildOut.BuildOutDecisionTool buildOut = (BuildOut.BuildOutDecisionTool)analysis.Tools[new Guid(BuildOut.BuildOutDecisionTool.ClassId)];
+				buildOut.Start(analysis, true);
+				new BuildOut.BuildOutWorkspace(AnalysisWorkspace.GetWorkspaceName(analysis, false)).CreateSchema(new ESRI.ArcGIS.Geometry.UnknownCoordinateSystemClass());
+				Assert.True(buildOut.SetupAnalysis(null));
 				List<string> pages = new List<string>(), messages = new List<string>();
 				WalkToFinish(pages, messages);
 				Assert.True(host.App.Bars.FindCommand(WebShotsWizardCmd.ProgId, true).Click());
@@ -206,12 +212,19 @@ namespace RenmeLix.WebShots.Tests
 				XElement doubled = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Doubled").Element("data");
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Base"));
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Plan"));
-				// Both layers of the map are analysis layers, each with its legend image.
-				Assert.Equal(new[] { "parcels", "wells" }, xml.Element("Layers").Elements("Layer").Select(l => (string)l.Element("name")));
+				// The layers of the map are analysis layers, each with its legend image.
+				Assert.Equal(new[] { "Buildable Area", "Building Footprints", "Buildings", "parcels", "wells" }, xml.Element("Layers").Elements("Layer").Select(l => (string)l.Element("name")));
 				Assert.All(xml.Element("Layers").Elements("Layer"), l => Assert.True(File.Exists(Path.Combine(folder, (string)l.Element("image")))));
 				// wells, in its group layer, has its own legend: its name and the grey point of its renderer.
 				using (Bitmap wells = new Bitmap(Path.Combine(folder, "images", "Legend_wells.png")))
 					Assert.Contains(Enumerable.Range(0, wells.Width * wells.Height), i => wells.GetPixel(i % wells.Width, i / wells.Width).ToArgb() == Color.FromArgb(190, 190, 190).ToArgb());
+				// In the Build-Out group layer, Buildings' plain new markers are drawn beside its building uses, and Building
+				// Footprints' hollow fill shows its black outline alone, not its grey: the patches' column, in the lower half.
+				Func<string, int[]> patches = name => { using (Bitmap b = new Bitmap(Path.Combine(folder, "images", "Legend_" + name + ".png")))
+					return Enumerable.Range(0, 28 * (b.Height / 2)).Select(i => b.GetPixel(5 + i % 28, b.Height - b.Height / 2 + i / 28).ToArgb()).ToArray(); };
+				Assert.Contains(Color.Black.ToArgb(), patches("Buildings"));
+				Assert.Contains(Color.Black.ToArgb(), patches("Building Footprints"));
+				Assert.DoesNotContain(Color.FromArgb(128, 128, 128).ToArgb(), patches("Building Footprints"));
 
 				// The report is linked from the presentation.
 				XElement report = xml.Element("Reports").Elements("report").Single();

@@ -207,7 +207,7 @@ namespace ESRI.ArcGIS.Carto
             Color c = SimpleDisplayClass.ToColor(color);
             if (symbol is IFillSymbol)
             {
-                if (!SimpleDisplayClass.IsNull(color)) using (Brush b = new SolidBrush(c)) g.FillRectangle(b, r);
+                if (!SimpleDisplayClass.IsNull(color) && (symbol as ISimpleFillSymbol)?.Style != esriSimpleFillStyle.esriSFSHollow) using (Brush b = new SolidBrush(c)) g.FillRectangle(b, r);
                 ILineSymbol outline = ((IFillSymbol)symbol).Outline;
                 if (outline != null && !SimpleDisplayClass.IsNull(outline.Color))
                     using (Pen p = new Pen(SimpleDisplayClass.ToColor(outline.Color), Math.Max(1f, (float)outline.Width))) g.DrawRectangle(p, r.X, r.Y, r.Width, r.Height);

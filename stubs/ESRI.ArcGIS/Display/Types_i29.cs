@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Display): text symbols and their fonts (stdole.IFontDisp), a display drawn on a device context, the
-// display transformation's bounds and resolution, the null colour and the fill symbol's default outline, with the
+// display transformation's bounds and resolution, the null colour, the fill symbol's default outline and the marker symbol's default, with the
 // members part 020 (Symbol Saver) uses to draw a legend into a bitmap. Written from the callers, not the real library.
 // A device context here is the handle Graphics.GetHdc hands out, passed as an int as the callers do; the stand-in
 // keeps the whole handle of each one handed out, so a display started on it draws on it (Graphics.FromHdc).
@@ -63,6 +63,12 @@ namespace ESRI.ArcGIS.Display
             Color = new RgbColorClass { Red = 190, Green = 190, Blue = 190 };
             Outline = new SimpleLineSymbolClass { Color = new RgbColorClass(), Width = 0.4 };
         }
+    }
+
+    public partial class SimpleMarkerSymbolClass
+    {
+        /// <summary>A new marker symbol is a black circle 8 points across, with no outline.</summary>
+        public SimpleMarkerSymbolClass() { Color = new RgbColorClass(); Size = 8; }
     }
 
     public partial interface IDisplay

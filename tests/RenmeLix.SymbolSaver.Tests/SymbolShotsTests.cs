@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
+using System.Xml.Linq;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Display;
 using RenmeLix.Analysis;
@@ -161,6 +163,15 @@ namespace RenmeLix.SymbolSaver.Tests
 				ICVLayer parcels = analysis.Layers.AddLayer("parcels", (ESRI.ArcGIS.Geodatabase.IDataset)DynamicLayerTests.ParcelsShapefile(host.Folder));
 				ModalAnswers added = ModalAnswers.Run(() => analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Base"]));
 				Assert.Empty(added.Seen);
+				// The user keeps the parcels in a group layer within a group layer of the analysis's map document, opened again.
+				analysis.Save(true);
+				XElement mxd = XElement.Load(Path.Combine(sPath, CVInfo.CVMxdName));
+				foreach (XElement layer in mxd.Descendants("FeatureLayer").Where(l => (string)l.Attribute("name") == "parcels").ToList())
+					layer.ReplaceWith(new XElement("GroupLayer", new XAttribute("name", "Land"), new XAttribute("visible", true),
+						new XElement("GroupLayer", new XAttribute("name", "Sites"), new XAttribute("visible", true), layer)));
+				mxd.Save(Path.Combine(sPath, CVInfo.CVMxdName));
+				analysis = host.Extension.OpenAnalysis(sPath);
+				parcels = analysis.Layers["parcels"];
 				Paint(analysis, parcels, 255, 0);
 
 				// New: the parcels' current renderer becomes the shot "Red parcels".
@@ -171,7 +182,9 @@ namespace RenmeLix.SymbolSaver.Tests
 				// Apply puts it back on every scenario's map after the parcels were painted blue.
 				Paint(analysis, parcels, 0, 255);
 				Select(dialog, "Red parcels");
-				Assert.NotNull(Find<PictureBox>(dialog, "pctPreview").Image);
+				// The preview shows the shot's red patch of the parcels under their group layers' names.
+				Bitmap preview = (Bitmap)Find<PictureBox>(dialog, "pctPreview").Image;
+				Assert.Contains(Enumerable.Range(0, preview.Width * preview.Height), i => preview.GetPixel(i % preview.Width, i / preview.Width).ToArgb() == Color.Red.ToArgb());
 				ClickButton(dialog, "btnApply");
 				foreach (ICVScenario scenario in analysis.Scenarios)
 					Assert.Equal(255, ColorOf(((IGeoFeatureLayer)parcels.GetArcLayer(scenario.Name)).Renderer));

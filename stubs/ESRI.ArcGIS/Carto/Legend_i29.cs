@@ -1,8 +1,8 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto): the legend of a map (one item per layer: its name, then a
-// patch and label per legend class of its renderer), its format, the legend information renderers give, the
-// service sublayer interfaces, map surrounds and their frames, with the members part 020 (Symbol Saver) uses.
-// The legend is laid out and drawn plainly with GDI+ on the display's Graphics, in pixels. Written from the
-// callers, not the real library.
+// patch and label per legend class of its renderer; a group layer's item names each member layer, then its classes),
+// its format, the legend information renderers give, the service sublayer interfaces, map surrounds and their frames,
+// with the members part 020 (Symbol Saver) uses. The legend is laid out and drawn plainly with GDI+ on the display's
+// Graphics, in pixels. Written from the callers, not the real library.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -125,7 +125,7 @@ namespace ESRI.ArcGIS.Carto
         void CreateGraphics(IDisplay display, ILegendFormat format);
     }
 
-    /// <summary>A layer's item: the layer name, then per legend group its heading (when set) and its classes.</summary>
+    /// <summary>A layer's item: the layer name, then per legend group its heading (when set) and its classes; a group layer's members' under their names.</summary>
     public partial class HorizontalLegendItemClass : ILegendItem
     {
         private readonly List<KeyValuePair<string, ISymbol>> _lines = new List<KeyValuePair<string, ISymbol>>();
@@ -148,7 +148,18 @@ namespace ESRI.ArcGIS.Carto
         {
             _format = format ?? _format;
             _lines.Clear();
-            object renderer = Layer is IGeoFeatureLayer ? (object)((IGeoFeatureLayer)Layer).Renderer : Layer is IRasterLayer ? ((IRasterLayer)Layer).Renderer : null;
+            Add(Layer);
+        }
+
+        /// <summary>A group layer's members each by name with their own legends, then the layer's renderer's groups and classes.</summary>
+        private void Add(ILayer layer)
+        {
+            for (int i = 0; layer is ICompositeLayer && i < ((ICompositeLayer)layer).Count; i++)
+            {
+                _lines.Add(new KeyValuePair<string, ISymbol>(((ICompositeLayer)layer).get_Layer(i).Name, null));
+                Add(((ICompositeLayer)layer).get_Layer(i));
+            }
+            object renderer = layer is IGeoFeatureLayer ? (object)((IGeoFeatureLayer)layer).Renderer : layer is IRasterLayer ? ((IRasterLayer)layer).Renderer : null;
             ILegendInfo info = renderer as ILegendInfo;
             if (info == null) return;
             for (int g = 0; g < info.LegendGroupCount; g++)

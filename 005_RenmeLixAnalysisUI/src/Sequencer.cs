@@ -112,7 +112,18 @@ namespace RenmeLix.AnalysisUI
 									extension.FormsManager.AppWindow,
 									sPath,
 									ecv_FolderBrowserMode.Analyses);
-								if (sPath != null) 
+								// A folder typed into the browser's box is checked as the New Analysis wizard checks one.
+								string sMsg = null;
+								if (sPath != null && !CVFolder.IsAnalysisFolder(sPath, ref sMsg))
+								{
+									RenmeLix.BasicUI.MessageBox.Show(
+										extension.FormsManager.AppWindow,
+										"Not a valid Scenario 360 analysis path." + Environment.NewLine + sMsg,
+										"Error",
+										MessageBoxButtons.OK,
+										MessageBoxIcon.Error);
+								}
+								else if (sPath != null) 
 								{
 									Cursor.Current = Cursors.WaitCursor;
 									extension.OpenAnalysis(sPath);

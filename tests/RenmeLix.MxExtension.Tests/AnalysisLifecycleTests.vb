@@ -146,10 +146,11 @@ Public Class AnalysisLifecycleTests
 
     ''' <summary>
     ''' The welcome window's browse button; in the browser, the folder sFolder beside the start folder (which is
-    ''' selected) is opened, the node sPick in it (or the folder itself) picked and OK clicked. OK's state on the
-    ''' start folder and on the pick is noted; a browser still open is then closed, so is the welcome window again.
+    ''' selected) is opened, the node sPick in it (or the folder itself) picked, sTyped typed into the box if given and
+    ''' OK clicked. OK's state on the start folder and on the pick is noted; a browser still open is then closed, so is
+    ''' the welcome window again and any message.
     ''' </summary>
-    Private Shared Function BrowseTo(ByVal sFolder As String, ByVal sPick As String, ByVal okOn As List(Of Boolean)) As Func(Of System.Windows.Forms.Form, Boolean)
+    Private Shared Function BrowseTo(ByVal sFolder As String, ByVal sPick As String, ByVal okOn As List(Of Boolean), Optional ByVal sTyped As String = Nothing) As Func(Of System.Windows.Forms.Form, Boolean)
         Dim welcomed As Boolean = False
         Return Function(f)
                    Dim tree As System.Windows.Forms.TreeView = TryCast(DataViewPresentTests.FindControl(f, "treeFolders"), System.Windows.Forms.TreeView)
@@ -163,6 +164,7 @@ Public Class AnalysisLifecycleTests
                        folder.Expand()
                        tree.SelectedNode = If(sPick Is Nothing, folder, folder.Nodes.Cast(Of System.Windows.Forms.TreeNode).First(Function(n) n.Text = sPick))
                        okOn.Add(ok.Enabled)
+                       If sTyped IsNot Nothing Then DataViewPresentTests.FindControl(f, "txtFolder").Text = sTyped
                    End If
                    ok.PerformClick()
                    Return True
@@ -179,6 +181,10 @@ Public Class AnalysisLifecycleTests
             Dim okOn As New List(Of Boolean)
             Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick, BrowseTo(host.Folder, Nothing, okOn))
             Assert.True(okOn.SequenceEqual({False, False}) AndAlso answers.Seen.Count = 3, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Same(plan, host.Extension.ActiveAnalysis)
+            ' Other picked, then the folder holding it typed into the box: OK says it is no analysis, asks nothing, and Plan stays open.
+            answers = ModalAnswers.Run(AddressOf cmd.OnClick, BrowseTo(host.Folder, "Other", okOn, host.Folder))
+            Assert.True(answers.Has("MessageBox", "Not a valid Scenario 360 analysis path.") AndAlso answers.Seen.Count = 3, String.Join(Environment.NewLine, answers.Seen))
             Assert.Same(plan, host.Extension.ActiveAnalysis)
             ' Other picked: OK takes it and Other opens.
             okOn.Clear()

@@ -52,7 +52,7 @@ namespace RenmeLix.BuildOut
             SizeF maxsize;
             double maxwidth = 0;
 
-            graphics = _cbx.CreateGraphics();
+            graphics = Graphics.FromHwnd(IntPtr.Zero);
 
             foreach (Object item in _cbx.Items)
             {
@@ -291,6 +291,7 @@ namespace RenmeLix.BuildOut
             if (value != null)
             {
                 value.Controls.Add(_cbx);
+                _cbx.BindingContext = value.BindingContext;
             }
         }
 

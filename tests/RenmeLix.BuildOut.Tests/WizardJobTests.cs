@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -174,6 +175,36 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		/// <summary>
+		/// Picks an item of a drop-down cell as a user does, with the mouse: a click on the cell, on
+		/// the arrow of the combo box shown over it and on the item in the list it drops.
+		/// </summary>
+		internal static void Choose(Form f, string grid, int row, string column, string item)
+		{
+			DataGrid grd = Field<DataGrid>(f, grid);
+			BODataGridComboBoxColumn col = (BODataGridComboBoxColumn)grd.TableStyles[0].GridColumnStyles[column];
+			ComboBox cbx = col.ComboBox;
+			Rectangle cell = grd.GetCellBounds(row, grd.TableStyles[0].GridColumnStyles.IndexOf(col));
+			ClickAt(grd, cell.X + cell.Width / 2, cell.Y + cell.Height / 2, () => cbx.Visible, "combo box over the cell");
+			// where the grid put the combo box: its arrow, and the item's line of the list below it
+			Rectangle box = cbx.Bounds;
+			ClickAt(grd, box.Right - 8, box.Y + box.Height / 2, () => cbx.DroppedDown, "list dropped");
+			ClickAt(grd, box.X + 10, box.Bottom + 1 + cbx.ItemHeight * cbx.FindStringExact(item) + cbx.ItemHeight / 2, () => !cbx.DroppedDown, "list closed");
+			Assert.Equal(item, cbx.Text);
+		}
+
+		/// <summary>A real click of the mouse (xdotool) at a point of a control, then waits for its outcome.</summary>
+		private static void ClickAt(Control c, int x, int y, Func<bool> done, string what)
+		{
+			Point p = c.PointToScreen(new Point(x, y));
+			System.Diagnostics.Process.Start("xdotool", "mousemove --sync " + p.X + " " + p.Y + " click 1").WaitForExit();
+			for (DateTime end = DateTime.Now.AddSeconds(5); !done(); System.Threading.Thread.Sleep(20))
+			{
+				Assert.True(DateTime.Now < end, "after a click, no " + what);
+				Application.DoEvents();
+			}
+		}
+
+		/// <summary>
 		/// The command clicked with the user's steps played in the wizard, each its own message of
 		/// the window's queue; any other window that opens (a message, an error) is recorded and
 		/// answered by <paramref name="answer"/> or closed. Returns what was recorded.
@@ -266,8 +297,10 @@ namespace RenmeLix.BuildOut.Tests
 				f => Press(f, "Next >"),
 				f => Assert.Equal("wzdEndOfNumeric", Page(f)),
 				f => Click(f, "btnEndNumericDoSpatial"),
-				f => { Assert.Equal("wzdLayout", Page(f)); Type(f, "grdLayout", 1, "SpatialLayoutPatternString", "Grid"); },
-				f => Press(f, "Next >"),
+				f => { Assert.Equal("wzdLayout", Page(f)); Choose(f, "grdLayout", 1, "SpatialLayoutPatternString", "Grid"); },
+				f => Choose(f, "grdLayout", 1, "SpatialLayoutRoadsLayer", "roads"),
+				// Next clicked with the mouse takes the focus from the grid, which keeps the cell's choice
+				f => ClickAt(Field<ActiproSoftware.Wizard.Wizard>(f, "wzdBuildout").Controls.OfType<Button>().First(b => b.Text == "&Next >" && b.Visible), 10, 10, () => Page(f) != "wzdLayout", "next page"),
 				f => Assert.Equal("wzdEndOfSpatial", Page(f)),
 				f => Click(f, "btnEndSpatialVisual"),
 				f => Assert.Equal("wzdVisual", Page(f)),
@@ -311,6 +344,7 @@ namespace RenmeLix.BuildOut.Tests
 				Assert.Equal(10.0, r.ResidentialDensityValue);
 				Assert.Equal(80.0, r.CompositeBuildoutEfficiencyPercent);
 				Assert.Equal(ecv_BuildOutSpatialLayoutPatterns.GRID, r.SpatialLayoutPattern);
+				Assert.Equal("roads", r.SpatialLayoutRoadsLayer.LayerName);
 				Assert.Equal(0.5, c.NonResidentialDensityValue);
 			}
 		}

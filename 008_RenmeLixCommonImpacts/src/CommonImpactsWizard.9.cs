@@ -106,14 +106,10 @@ namespace RenmeLix.CommonImpacts
             {
                 // see if the Attribute already exists
                 ICVAttribute theAttribute = null;
-                // Names are cut to 50 characters and cleaned as the analysis names its attributes.
-                // The lookup and the creation both use that name, so a later run finds the
+                // Names are cleaned and cut to 50 characters (GetCleanName) as the analysis names its
+                // attributes. The lookup and the creation both use that name, so a later run finds the
                 // attribute it made earlier. The error text still shows the full name.
                 string sTruncName = this.Analysis.GetCleanName(sElemName);
-                if (sTruncName.Length > 50)
-                {
-                    sTruncName = sTruncName.Substring(0, 50);
-                }
 
                 if (this.Analysis.Layers[sLayerName].Attributes.Contains(sTruncName))
                 {

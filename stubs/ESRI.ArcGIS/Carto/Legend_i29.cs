@@ -154,10 +154,11 @@ namespace ESRI.ArcGIS.Carto
         /// <summary>A group layer's members each by name with their own legends, then the layer's renderer's groups and classes.</summary>
         private void Add(ILayer layer)
         {
-            for (int i = 0; layer is ICompositeLayer && i < ((ICompositeLayer)layer).Count; i++)
+            ICompositeLayer composite = layer as ICompositeLayer;
+            for (int i = 0; composite != null && i < composite.Count; i++)
             {
-                _lines.Add(new KeyValuePair<string, ISymbol>(((ICompositeLayer)layer).get_Layer(i).Name, null));
-                Add(((ICompositeLayer)layer).get_Layer(i));
+                _lines.Add(new KeyValuePair<string, ISymbol>(composite.get_Layer(i).Name, null));
+                Add(composite.get_Layer(i));
             }
             object renderer = layer is IGeoFeatureLayer ? (object)((IGeoFeatureLayer)layer).Renderer : layer is IRasterLayer ? ((IRasterLayer)layer).Renderer : null;
             ILegendInfo info = renderer as ILegendInfo;

@@ -173,6 +173,11 @@ namespace RenmeLix.SymbolSaver.Tests
 				analysis = host.Extension.OpenAnalysis(sPath);
 				parcels = analysis.Layers["parcels"];
 				Paint(analysis, parcels, 255, 0);
+				// The Build-Out tool sets up its layers, Building Footprints drawn with a hollow fill.
+				BuildOut.BuildOutDecisionTool buildOut = (BuildOut.BuildOutDecisionTool)analysis.Tools[new Guid(BuildOut.BuildOutDecisionTool.ClassId)];
+				buildOut.Start(analysis, true);
+				new BuildOut.BuildOutWorkspace(AnalysisWorkspace.GetWorkspaceName(analysis, false)).CreateSchema(new ESRI.ArcGIS.Geometry.UnknownCoordinateSystemClass());
+				Assert.True(buildOut.SetupAnalysis(null));
 
 				// New: the parcels' current renderer becomes the shot "Red parcels".
 				SymbolShotsDialog dialog = SymbolShotsDialog.Show(analysis);
@@ -187,7 +192,11 @@ namespace RenmeLix.SymbolSaver.Tests
 				Assert.Contains(Enumerable.Range(0, preview.Width * preview.Height), i => preview.GetPixel(i % preview.Width, i / preview.Width).ToArgb() == Color.Red.ToArgb());
 				ClickButton(dialog, "btnApply");
 				foreach (ICVScenario scenario in analysis.Scenarios)
+				{
 					Assert.Equal(255, ColorOf(((IGeoFeatureLayer)parcels.GetArcLayer(scenario.Name)).Renderer));
+					// Building Footprints stay hollow.
+					Assert.Equal(esriSimpleFillStyle.esriSFSHollow, ((ISimpleFillSymbol)((ISimpleRenderer)((IGeoFeatureLayer)buildOut.BuildingFootprintsLayer.GetArcLayer(scenario.Name)).Renderer).Symbol).Style);
+				}
 				dialog.Close();
 
 				// The shot is saved with the analysis and there again when it is opened.
@@ -205,7 +214,7 @@ namespace RenmeLix.SymbolSaver.Tests
 				Assert.Empty(Listed(dialog));
 				Assert.Empty(tool.Shots);
 				dialog.Close();
-			});
+			}, typeof(BuildOut.BuildOutDecisionTool));
 		}
 
 		[Fact]

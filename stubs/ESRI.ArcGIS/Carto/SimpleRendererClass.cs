@@ -55,14 +55,16 @@ namespace ESRI.ArcGIS.Carto
             Symbol = LoadSymbol(s);
         }
 
-        /// <summary>A symbol as the renderers save it: its class, colour, and size or width (and a fill's outline).</summary>
+        /// <summary>A symbol as the renderers save it: its class, colour, size or width and a simple symbol's style
+        /// (written after the size when not the first style), and a fill's outline.</summary>
         internal static void SaveSymbol(MemoryBlobStreamClass s, ISymbol symbol)
         {
             s.WriteString(symbol == null ? "" : symbol.GetType().AssemblyQualifiedName);
             if (symbol == null) return;
             IFillSymbol fill = symbol as IFillSymbol;
+            int style = symbol is ISimpleFillSymbol ? (int)((ISimpleFillSymbol)symbol).Style : symbol is ISimpleLineSymbol ? (int)((ISimpleLineSymbol)symbol).Style : symbol is ISimpleMarkerSymbol ? (int)((ISimpleMarkerSymbol)symbol).Style : 0;
             s.WriteString(ColorOf(symbol));
-            s.WriteString(Convert.ToString(symbol is IMarkerSymbol ? ((IMarkerSymbol)symbol).Size : symbol is ILineSymbol ? ((ILineSymbol)symbol).Width : 0, CultureInfo.InvariantCulture));
+            s.WriteString(Convert.ToString(symbol is IMarkerSymbol ? ((IMarkerSymbol)symbol).Size : symbol is ILineSymbol ? ((ILineSymbol)symbol).Width : 0, CultureInfo.InvariantCulture) + (style == 0 ? "" : " " + style));
             s.WriteString(fill == null || fill.Outline == null ? "" : fill.Outline.Color.RGB + " " + Convert.ToString(fill.Outline.Width, CultureInfo.InvariantCulture));
         }
 
@@ -73,19 +75,22 @@ namespace ESRI.ArcGIS.Carto
             if (string.IsNullOrEmpty(type)) return null;
             ISymbol symbol = (ISymbol)Activator.CreateInstance(Type.GetType(type, true));
             IColor color = ReadColor(s.ReadString());
-            double size = double.Parse(s.ReadString(), CultureInfo.InvariantCulture);
+            string[] sized = s.ReadString().Split(' '); // the size, then a style other than the first (older streams hold none)
+            double size = double.Parse(sized[0], CultureInfo.InvariantCulture);
+            int style = sized.Length > 1 ? int.Parse(sized[1], CultureInfo.InvariantCulture) : 0;
             string outline = s.ReadString();
             if (symbol is IFillSymbol)
             {
                 ((IFillSymbol)symbol).Color = color;
+                if (symbol is ISimpleFillSymbol) ((ISimpleFillSymbol)symbol).Style = (esriSimpleFillStyle)style;
                 if (outline.Length > 0)
                 {
                     string[] o = outline.Split(' ');
                     ((IFillSymbol)symbol).Outline = new SimpleLineSymbolClass { Color = new RgbColorClass { RGB = int.Parse(o[0], CultureInfo.InvariantCulture) }, Width = double.Parse(o[1], CultureInfo.InvariantCulture) };
                 }
             }
-            else if (symbol is IMarkerSymbol) { ((IMarkerSymbol)symbol).Color = color; ((IMarkerSymbol)symbol).Size = size; }
-            else if (symbol is ILineSymbol) { ((ILineSymbol)symbol).Color = color; ((ILineSymbol)symbol).Width = size; }
+            else if (symbol is IMarkerSymbol) { ((IMarkerSymbol)symbol).Color = color; ((IMarkerSymbol)symbol).Size = size; if (symbol is ISimpleMarkerSymbol) ((ISimpleMarkerSymbol)symbol).Style = (esriSimpleMarkerStyle)style; }
+            else if (symbol is ILineSymbol) { ((ILineSymbol)symbol).Color = color; ((ILineSymbol)symbol).Width = size; if (symbol is ISimpleLineSymbol) ((ISimpleLineSymbol)symbol).Style = (esriSimpleLineStyle)style; }
             return symbol;
         }
 

@@ -112,18 +112,7 @@ namespace RenmeLix.AnalysisUI
 									extension.FormsManager.AppWindow,
 									sPath,
 									ecv_FolderBrowserMode.Analyses);
-								// A folder typed into the browser's box is checked as the New Analysis wizard checks one.
-								string sMsg = null;
-								if (sPath != null && !CVFolder.IsAnalysisFolder(sPath, ref sMsg))
-								{
-									RenmeLix.BasicUI.MessageBox.Show(
-										extension.FormsManager.AppWindow,
-										"Not a valid Scenario 360 analysis path." + Environment.NewLine + sMsg,
-										"Error",
-										MessageBoxButtons.OK,
-										MessageBoxIcon.Error);
-								}
-								else if (sPath != null) 
+								if (sPath != null) 
 								{
 									Cursor.Current = Cursors.WaitCursor;
 									extension.OpenAnalysis(sPath);

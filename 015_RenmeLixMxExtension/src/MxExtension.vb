@@ -289,6 +289,12 @@ Public Class MxExtension
             Return other
         End If
         If File.Exists(sFolder) Then sFolder = IO.Path.GetDirectoryName(sFolder)
+        ' A folder holding no analysis is refused as the New Analysis wizard refuses one, before the open analysis is touched.
+        Dim sMsg As String = Nothing
+        If Not CVFolder.IsAnalysisFolder(sFolder, sMsg) Then
+            RenmeLix.BasicUI.MessageBox.Show(_FormsMgr.AppWindow, "Not a valid Scenario 360 analysis path." & Environment.NewLine & sMsg, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return Nothing
+        End If
 
         ' The open analysis's changes are resolved first, as when its document closes: Cancel opens nothing.
         Dim eSave As ecv_SaveAnalysis = ResolveChanges()

@@ -181,6 +181,13 @@ namespace RenmeLix.Scene
 				return other;
 			}
 			if (System.IO.File.Exists(sFolder)) sFolder = System.IO.Path.GetDirectoryName(sFolder);
+			// A folder holding no analysis is refused as the New Analysis wizard refuses one, before the open analysis is touched.
+			string sMsg = null;
+			if (!CVFolder.IsAnalysisFolder(sFolder, ref sMsg))
+			{
+				RenmeLix.BasicUI.MessageBox.Show(_FormsMgr.AppWindow, "Not a valid Scenario 360 analysis path." + Environment.NewLine + sMsg, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
+				return null;
+			}
 
 			CloseActiveAnalysis();
 			SceneDocument doc = new SceneDocument((ISxDocument)_App.Document);

@@ -129,9 +129,19 @@ Public Class AnalysisLifecycleTests
             Dim town As ICVAnalysis = AnalysisCopyTests.Town(host)
             Dim sTown As String = town.Path
             ChangeRate(town)
-            ' Open Analysis, the recent Other picked: Cancel keeps Town open as it stands and opens nothing.
             Dim cmd As CVOpenAnalysisCmd = host.Command(Of CVOpenAnalysisCmd)()
-            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick, OpenRecent("Other", "Cancel"))
+            ' Open Analysis, the recent Other picked after its files were moved away: it is no analysis, nothing is asked, and Town stays open as it stands.
+            Dim sOther As String = Path.Combine(host.Folder, "Other")
+            Directory.Move(sOther, sOther & " away")
+            Directory.CreateDirectory(sOther)
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf cmd.OnClick, Function(f) TypeOf f Is RenmeLix.AnalysisUI.WelcomeToCV AndAlso OpenRecent("Other", "")(f))
+            Assert.True(answers.Has("MessageBox", "Not a valid Scenario 360 analysis path.") AndAlso answers.Seen.Count = 2, String.Join(Environment.NewLine, answers.Seen))
+            Assert.Same(town, host.Extension.ActiveAnalysis)
+            Assert.Equal({16.0, 16.0}, AnalysisCopyTests.Homes(town, "Plan"))
+            Directory.Delete(sOther)
+            Directory.Move(sOther & " away", sOther)
+            ' Back in place, Other picked: Cancel keeps Town open as it stands and opens nothing.
+            answers = ModalAnswers.Run(AddressOf cmd.OnClick, OpenRecent("Other", "Cancel"))
             Assert.True(answers.Has("MessageBox", "Save the changes to the analysis Town?"), String.Join(Environment.NewLine, answers.Seen))
             Assert.Same(town, host.Extension.ActiveAnalysis)
             Assert.Equal({16.0, 16.0}, AnalysisCopyTests.Homes(town, "Plan"))

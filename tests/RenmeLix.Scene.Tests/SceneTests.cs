@@ -171,6 +171,17 @@ namespace RenmeLix.Scene.Tests
 				});
 				Assert.True(answers.Has("WelcomeToCV"), string.Join(Environment.NewLine, answers.Seen));
 				Assert.Equal(plan.Analysis.Path, plan.Extension.ActiveAnalysis.Path);
+				// Browsed, the folder holding Town typed into the box: OK says it is no analysis and Town stays open.
+				ICVAnalysis town = plan.Extension.ActiveAnalysis;
+				answers = ModalAnswers.Run(cmd.OnClick, f =>
+				{
+					if (!(f is RenmeLix.AnalysisUI.WelcomeToCV || f is RenmeLix.BasicUI.FolderBrowser)) return false;
+					if (f is RenmeLix.BasicUI.FolderBrowser) DataViewPresentTests.FindControl(f, "txtFolder").Text = plan.Map.Folder;
+					((Button)DataViewPresentTests.FindControl(f, f is RenmeLix.BasicUI.FolderBrowser ? "btnOK" : "btnBrowse")).PerformClick();
+					return true;
+				});
+				Assert.True(answers.Has("MessageBox", "Not a valid Scenario 360 analysis path.") && answers.Seen.Count == 3, string.Join(Environment.NewLine, answers.Seen));
+				Assert.Same(town, plan.Extension.ActiveAnalysis);
 			}
 		}
 

@@ -167,7 +167,7 @@ Public Class AnalysisLifecycleTests
                        If sTyped IsNot Nothing Then DataViewPresentTests.FindControl(f, "txtFolder").Text = sTyped
                    End If
                    ok.PerformClick()
-                   Return True
+                   Return ok.Enabled
                End Function
     End Function
 

@@ -261,6 +261,7 @@ namespace RenmeLix.SymbolSaver.Tests
 						Find<TextBox>(f, "txtName").Text = name;
 						Find<Button>(f, "btnOK").PerformClick();
 					}
+					f.Close();
 				}));
 				return true;
 			});

@@ -13,6 +13,8 @@ Friend NotInheritable Class ModalAnswers
     Public Shared Function Run(ByVal action As Action, Optional ByVal answer As Func(Of Form, Boolean) = Nothing) As ModalAnswers
         Dim result As New ModalAnswers
         Dim handled As New HashSet(Of Form)
+        ' A window an answer took is left to it: the steps it posts may come after the next tick.
+        Dim taken As New HashSet(Of Form)
         Using closer As New Timer With {.Interval = 150}
             AddHandler closer.Tick,
                 Sub()
@@ -21,9 +23,9 @@ Friend NotInheritable Class ModalAnswers
                     If f Is Nothing Then Return
                     If handled.Add(f) Then
                         result.Seen.Add(f.GetType().Name & ": " & TextsOf(f))
-                        If answer IsNot Nothing AndAlso answer(f) Then Return
+                        If answer IsNot Nothing AndAlso answer(f) Then taken.Add(f)
                     End If
-                    f.Close()
+                    If Not taken.Contains(f) Then f.Close()
                 End Sub
             closer.Start()
             action()

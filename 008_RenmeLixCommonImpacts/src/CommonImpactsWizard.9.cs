@@ -107,9 +107,10 @@ namespace RenmeLix.CommonImpacts
                 // see if the Attribute already exists
                 ICVAttribute theAttribute = null;
                 // Names are cleaned and cut to 50 characters (GetCleanName) as the analysis names its
-                // attributes. The lookup and the creation both use that name, so a later run finds the
-                // attribute it made earlier. The error text still shows the full name.
-                string sTruncName = this.Analysis.GetCleanName(sElemName);
+                // attributes; a cut that ends on a space has it trimmed, as the analysis cleans the name
+                // it is given once more. The lookup and the creation both use that name, so a later run
+                // finds the attribute it made earlier. The error text still shows the full name.
+                string sTruncName = this.Analysis.GetCleanName(sElemName).TrimEnd();
 
                 if (this.Analysis.Layers[sLayerName].Attributes.Contains(sTruncName))
                 {

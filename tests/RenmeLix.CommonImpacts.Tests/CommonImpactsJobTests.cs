@@ -333,18 +333,19 @@ namespace RenmeLix.CommonImpacts.Tests
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
-				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m; nests at (8,8) in B1 and (22,2) in B2
+				// marsh (5,0)-(15,10) overlaps B1 by 5 m x 10 m; nests at (8,8) in B1 and (22,2) in B2, their layer's name
+				// putting a space at the 50th character of "Number of Sensitive Lands Crossed (<layer>)"
 				analysis.Layers.AddLayer("marsh", (IDataset)Shapefile(host.Folder, "marsh", esriGeometryType.esriGeometryPolygon, new[] { "CLASS" },
 					new object[] { Square(5, 0, 10), 2.0 }));
-				analysis.Layers.AddLayer("nests", (IDataset)Shapefile(host.Folder, "nests", esriGeometryType.esriGeometryPoint, new[] { "CLASS" },
+				analysis.Layers.AddLayer("Sea turtle egg sites", (IDataset)Shapefile(host.Folder, "nests", esriGeometryType.esriGeometryPoint, new[] { "CLASS" },
 					new object[] { Point(8, 8), 1.0 }, new object[] { Point(22, 2), 1.0 }));
 				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
 				ICVLayer buildings = analysis.Layers["buildings"];
 				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
 				// Run again, the user clicking the nests' box, again as it stands (the nests kept), then clicking the
 				// marsh's box: each run leaves the buildings the attributes of its own sensitive lands alone.
-				foreach (string[] run in new[] { new[] { "nests", "Number of Sensitive Lands Crossed _nests_" },
-					new[] { null, "Number of Sensitive Lands Crossed _nests_" }, new[] { "marsh", "Building Impact on marsh" } })
+				foreach (string[] run in new[] { new[] { "Sea turtle egg sites", "Number of Sensitive Lands Crossed _Sea turtle egg" },
+					new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" }, new[] { "marsh", "Building Impact on marsh" } })
 				{
 					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
 					{
@@ -353,7 +354,7 @@ namespace RenmeLix.CommonImpacts.Tests
 					});
 					Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
 					Assert.Equal(new[] { run[1] }, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
-						.Where(n => new[] { "wetlands", "marsh", "nests" }.Any(n.Contains)).ToArray());
+						.Where(n => new[] { "wetlands", "marsh", "turtle" }.Any(n.Contains)).ToArray());
 				}
 				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
 			}

@@ -182,7 +182,7 @@ namespace RenmeLix.CommonImpacts
                                     // Point building layers also carry a per-layer building
                                     // impacts attribute, which is removed before the overlap
                                     // attribute.
-                                    sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_BUILDINGIMPACTS", SLName)).TrimEnd();
+                                    sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_BUILDINGIMPACTS", SLName));
                                     if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                                     {
                                         StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
@@ -192,7 +192,7 @@ namespace RenmeLix.CommonImpacts
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
                                         case ecv_GeometryType.Point:
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
 
                                             break;
                                     }
@@ -202,12 +202,12 @@ namespace RenmeLix.CommonImpacts
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
                                         case ecv_GeometryType.Point:
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
 
                                             break;
 
                                         case ecv_GeometryType.Polygon:
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_LENGTHDEV", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_LENGTHDEV", SLName));
 
                                             break;
                                     }
@@ -218,19 +218,19 @@ namespace RenmeLix.CommonImpacts
                                     {
                                         case ecv_GeometryType.Point:
                                             //Sensitive Land has Point geometry
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
                                             
                                             break;
 
                                         case ecv_GeometryType.Polyline:
                                             //Sensitive Land has Line geometry
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_LENGTHSLAND", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_LENGTHSLAND", SLName));
                                             
                                             break;
 
                                         case ecv_GeometryType.Polygon:
                                             //Sensitive Land has Polygon geometry
-                                            sAttributeName = this.Analysis.GetCleanName(CIResourceLoader.CreateString("str_attribute_IMPACTSLAND", SLName)).TrimEnd();
+                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_IMPACTSLAND", SLName));
                                             if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                                             {
                                                 StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);

@@ -97,6 +97,16 @@ namespace RenmeLix.CommonImpacts
         }
 
         /// <summary>
+        /// The name the analysis gives an attribute named sElemName: cleaned and cut to 50 characters
+        /// (GetCleanName), and a cut that ends on a space trimmed, as the analysis cleans the name it
+        /// is given once more.
+        /// </summary>
+        private string GetAttributeName(string sElemName)
+        {
+            return this.Analysis.GetCleanName(sElemName).TrimEnd();
+        }
+
+        /// <summary>
         /// Returns the attribute on the named layer, creating it if needed, or null after showing
         /// an error. An existing attribute has its data type overwritten with ElemFieldType.
         /// </summary>
@@ -106,11 +116,10 @@ namespace RenmeLix.CommonImpacts
             {
                 // see if the Attribute already exists
                 ICVAttribute theAttribute = null;
-                // Names are cleaned and cut to 50 characters (GetCleanName) as the analysis names its
-                // attributes; a cut that ends on a space has it trimmed, as the analysis cleans the name
-                // it is given once more. The lookup and the creation both use that name, so a later run
-                // finds the attribute it made earlier. The error text still shows the full name.
-                string sTruncName = this.Analysis.GetCleanName(sElemName).TrimEnd();
+                // The lookup and the creation both use the name the analysis gives the attribute
+                // (GetAttributeName), so a later run finds the attribute it made earlier. The error
+                // text still shows the full name.
+                string sTruncName = GetAttributeName(sElemName);
 
                 if (this.Analysis.Layers[sLayerName].Attributes.Contains(sTruncName))
                 {

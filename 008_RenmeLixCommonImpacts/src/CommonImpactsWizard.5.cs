@@ -99,13 +99,8 @@ namespace RenmeLix.CommonImpacts
 					return false;
 				}
 
-                // Indicator names are looked up by at most their first 50 characters, so a longer
-                // generated name is cut to match the stored name.
-                sElemNameTrimmed = sIndicName;
-                if (sElemNameTrimmed.Length > 50)
-                {
-                    sElemNameTrimmed = sElemNameTrimmed.Substring(0, 50);
-                }
+                // The indicator is looked up under the name the analysis gave it (GetAttributeName).
+                sElemNameTrimmed = GetAttributeName(sIndicName);
 
 
                 CIIndicator = Analysis.Indicators[sElemNameTrimmed];

@@ -266,7 +266,7 @@ namespace RenmeLix.CommonImpacts
                     //Remove field within Common Impacts Layer
                     if (this.Analysis.Layers.Contains(_CommonImpactsTool.CommonImpactsLayer))
                     {
-                        sAttributeName = CIResourceLoader.CreateString("str_attribute_PROXPOI", sPOIName);
+                        sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_PROXPOI", sPOIName));
                         if (this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.Contains(sAttributeName))
                         {
                             StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.CommonImpactsLayer.Name);
@@ -275,11 +275,9 @@ namespace RenmeLix.CommonImpacts
                     }
 
                     //Remove Indicator from Indicator Manager
-                    sIndName = CIResourceLoader.CreateString("str_commonimpact_PROXPOIAVG", sPOIName);
-                    // Indicator names are cut to 50 characters so this lookup matches the name
-                    // used when the indicator was created; a longer name would never be found and
-                    // the old indicator would stay.
-                    if (sIndName.Length > 50) sIndName = sIndName.Substring(0, 50);
+                    // Looked up under the name the analysis gave the indicator (GetAttributeName), so
+                    // the old indicator is found and removed.
+                    sIndName = GetAttributeName(CIResourceLoader.CreateString("str_commonimpact_PROXPOIAVG", sPOIName));
                     if (this.Analysis.Indicators.Contains(sIndName))
                     {
                         StoreAlert(sIndName, ecv_ComponentType.Indicator);

@@ -97,9 +97,9 @@ namespace RenmeLix.CommonImpacts
         }
 
         /// <summary>
-        /// The name the analysis gives an attribute named sElemName: cleaned and cut to 50 characters
-        /// (GetCleanName), and a cut that ends on a space trimmed, as the analysis cleans the name it
-        /// is given once more.
+        /// The name the analysis gives an attribute or indicator named sElemName: cleaned and cut to
+        /// 50 characters (GetCleanName), and a cut that ends on a space trimmed, as the analysis cleans
+        /// the name it is given once more.
         /// </summary>
         private string GetAttributeName(string sElemName)
         {
@@ -163,19 +163,16 @@ namespace RenmeLix.CommonImpacts
         }
 
         /// <summary>
-        /// Works like GetAttributeReference: names are cut to 50 characters for both lookup and
-        /// creation. An existing indicator only has its category and description updated.
+        /// Works like GetAttributeReference: the lookup and the creation both use the name the
+        /// analysis gives the indicator (GetAttributeName). An existing indicator only has its
+        /// category and description updated.
         /// </summary>
         private ICVIndicator GetIndicatorReference(string sElemName, string sElemCategory, string sElemDescription)
         {
             ICVIndicator theIndicator = null;
             try
             {
-                string sTruncName = sElemName;
-                if (sTruncName.Length > 50)
-                {
-                    sTruncName = sTruncName.Substring(0, 50);
-                }
+                string sTruncName = GetAttributeName(sElemName);
                 // see if the Indicator already exists
                 if (this.Analysis.Indicators.Contains(sTruncName))
                 {

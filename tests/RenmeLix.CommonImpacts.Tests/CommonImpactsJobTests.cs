@@ -177,7 +177,7 @@ namespace RenmeLix.CommonImpacts.Tests
 		/// property value of 100000 a dwelling unit and commercial taxes at 2 dollars a square foot; Next
 		/// through the pages, then Finish.
 		/// </summary>
-		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null, Action<CommonImpactsWizard> onSensitiveLands = null)
+		private static ModalAnswers RunAll(HostSession host, string millage, List<string> pages, string yesTo = null, Func<Form, bool> other = null, Action<CommonImpactsWizard> first = null, Action<ActiproSoftware.Wizard.Wizard> onTaxes = null, Action<CommonImpactsWizard> onSensitiveLands = null, Action<CommonImpactsWizard> onPointsOfInterest = null)
 		{
 			return Run(host, (w, wz) =>
 			{
@@ -193,7 +193,8 @@ namespace RenmeLix.CommonImpacts.Tests
 							Pick(Find<ComboBox>(w, "cboField_FloorArea"), "FA");
 							break;
 						case "wzdPointsOfInterest":
-							Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
+							if (onPointsOfInterest != null) onPointsOfInterest(w);
+							else Check(Find<DataGrid>(w, "dgPointsOfInterest"), "schools");
 							break;
 						case "wzdSensitiveLands":
 							if (onSensitiveLands != null) onSensitiveLands(w);
@@ -339,22 +340,35 @@ namespace RenmeLix.CommonImpacts.Tests
 					new object[] { Square(5, 0, 10), 2.0 }));
 				analysis.Layers.AddLayer("Sea turtle egg sites", (IDataset)Shapefile(host.Folder, "nests", esriGeometryType.esriGeometryPoint, new[] { "CLASS" },
 					new object[] { Point(8, 8), 1.0 }, new object[] { Point(22, 2), 1.0 }));
+				// a point of interest whose name (as the analysis cuts it, "… the Cove") puts a space at the 50th character
+				// of "Average Proximity to <layer> Including Zero" and of "Proximity to <layer>"
+				string beach = analysis.Layers.AddLayer("Public beach and dune access walkway near the Cove (2026)", (IDataset)Shapefile(host.Folder, "beach",
+					esriGeometryType.esriGeometryPoint, new[] { "CLASS" }, new object[] { Point(5, -20), 1.0 })).Name;
+				Action<CommonImpactsWizard, string, IEnumerable<string>> click = (w, name, layers) =>
+				{
+					DataGrid grid = Find<DataGrid>(w, name);
+					foreach (string layer in layers.Where(l => l != null))
+						Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == layer), 0);
+				};
 				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
 				ICVLayer buildings = analysis.Layers["buildings"];
 				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
-				// Run again, the user clicking the nests' box, again as it stands (the nests kept), then clicking the
-				// marsh's box: each run leaves the buildings the attributes of its own sensitive lands alone.
-				foreach (string[] run in new[] { new[] { "Sea turtle egg sites", "Number of Sensitive Lands Crossed _Sea turtle egg" },
-					new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" }, new[] { "marsh", "Building Impact on marsh" } })
+				// Run again, the user clicking the nests' box and, of the points of interest, the schools' and the beach's
+				// (the beach alone), again as it stands, then clicking the marsh's box, the beach's and the schools': each
+				// run leaves the buildings the attributes of its own sensitive lands alone, and the analysis one proximity
+				// attribute and indicator for the beach while it is ticked, charted (no "Chart Cannot Be Completed"), and
+				// none after.
+				string[] beachMade = { "Proximity to Public beach and dune access walkway", "Average Proximity to Public beach and dune access" };
+				foreach (string[] run in new[] { new[] { "Sea turtle egg sites", "Number of Sensitive Lands Crossed _Sea turtle egg", "schools", beach },
+					new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" }, new[] { "marsh", "Building Impact on marsh", beach, "schools" } })
 				{
-					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w =>
-					{
-						DataGrid grid = Find<DataGrid>(w, "dgSensitiveLands");
-						if (run[0] != null) Click(grid, ((System.Collections.IList)grid.DataSource).Cast<CILayerItem>().ToList().FindIndex(i => i.ItemName == run[0]), 0);
-					});
+					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w => click(w, "dgSensitiveLands", new[] { run[0] }),
+						onPointsOfInterest: w => click(w, "dgPointsOfInterest", run.Skip(2)));
 					Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
 					Assert.Equal(new[] { run[1] }, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
 						.Where(n => new[] { "wetlands", "marsh", "turtle" }.Any(n.Contains)).ToArray());
+					Assert.Equal(run[0] == "marsh" ? new string[0] : beachMade, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
+						.Concat(analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name)).Where(n => n.Contains("beach")).ToArray());
 				}
 				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
 			}

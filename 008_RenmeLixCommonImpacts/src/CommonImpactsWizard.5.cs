@@ -99,8 +99,8 @@ namespace RenmeLix.CommonImpacts
 					return false;
 				}
 
-                // The indicator is looked up under the name the analysis gave it (GetAttributeName).
-                sElemNameTrimmed = GetAttributeName(sIndicName);
+                // The indicator is looked up under the name the analysis gave it (GetComponentName).
+                sElemNameTrimmed = GetComponentName(sIndicName);
 
 
                 CIIndicator = Analysis.Indicators[sElemNameTrimmed];

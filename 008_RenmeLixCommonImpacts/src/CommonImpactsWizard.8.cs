@@ -182,7 +182,7 @@ namespace RenmeLix.CommonImpacts
                                     // Point building layers also carry a per-layer building
                                     // impacts attribute, which is removed before the overlap
                                     // attribute.
-                                    sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_BUILDINGIMPACTS", SLName));
+                                    sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_BUILDINGIMPACTS", SLName));
                                     if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                                     {
                                         StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
@@ -192,7 +192,7 @@ namespace RenmeLix.CommonImpacts
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
                                         case ecv_GeometryType.Point:
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
 
                                             break;
                                     }
@@ -202,12 +202,12 @@ namespace RenmeLix.CommonImpacts
                                     switch (this.Analysis.Layers[SLName].GeometryType)
                                     {
                                         case ecv_GeometryType.Point:
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
 
                                             break;
 
                                         case ecv_GeometryType.Polygon:
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_LENGTHDEV", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_LENGTHDEV", SLName));
 
                                             break;
                                     }
@@ -218,19 +218,19 @@ namespace RenmeLix.CommonImpacts
                                     {
                                         case ecv_GeometryType.Point:
                                             //Sensitive Land has Point geometry
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_OVERLAPSITES", SLName));
                                             
                                             break;
 
                                         case ecv_GeometryType.Polyline:
                                             //Sensitive Land has Line geometry
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_LENGTHSLAND", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_LENGTHSLAND", SLName));
                                             
                                             break;
 
                                         case ecv_GeometryType.Polygon:
                                             //Sensitive Land has Polygon geometry
-                                            sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_IMPACTSLAND", SLName));
+                                            sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_IMPACTSLAND", SLName));
                                             if (this.Analysis.Layers[_CommonImpactsTool.BuildingAreaLayer].Attributes.Contains(sAttributeName))
                                             {
                                                 StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.BuildingAreaLayer.Name);
@@ -266,7 +266,7 @@ namespace RenmeLix.CommonImpacts
                     //Remove field within Common Impacts Layer
                     if (this.Analysis.Layers.Contains(_CommonImpactsTool.CommonImpactsLayer))
                     {
-                        sAttributeName = GetAttributeName(CIResourceLoader.CreateString("str_attribute_PROXPOI", sPOIName));
+                        sAttributeName = GetComponentName(CIResourceLoader.CreateString("str_attribute_PROXPOI", sPOIName));
                         if (this.Analysis.Layers[_CommonImpactsTool.CommonImpactsLayer].Attributes.Contains(sAttributeName))
                         {
                             StoreAlert(sAttributeName, ecv_ComponentType.Attribute, _CommonImpactsTool.CommonImpactsLayer.Name);
@@ -275,9 +275,9 @@ namespace RenmeLix.CommonImpacts
                     }
 
                     //Remove Indicator from Indicator Manager
-                    // Looked up under the name the analysis gave the indicator (GetAttributeName), so
+                    // Looked up under the name the analysis gave the indicator (GetComponentName), so
                     // the old indicator is found and removed.
-                    sIndName = GetAttributeName(CIResourceLoader.CreateString("str_commonimpact_PROXPOIAVG", sPOIName));
+                    sIndName = GetComponentName(CIResourceLoader.CreateString("str_commonimpact_PROXPOIAVG", sPOIName));
                     if (this.Analysis.Indicators.Contains(sIndName))
                     {
                         StoreAlert(sIndName, ecv_ComponentType.Indicator);

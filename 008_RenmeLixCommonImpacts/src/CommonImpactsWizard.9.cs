@@ -101,7 +101,7 @@ namespace RenmeLix.CommonImpacts
         /// 50 characters (GetCleanName), and a cut that ends on a space trimmed, as the analysis cleans
         /// the name it is given once more.
         /// </summary>
-        private string GetAttributeName(string sElemName)
+        private string GetComponentName(string sElemName)
         {
             return this.Analysis.GetCleanName(sElemName).TrimEnd();
         }
@@ -117,9 +117,9 @@ namespace RenmeLix.CommonImpacts
                 // see if the Attribute already exists
                 ICVAttribute theAttribute = null;
                 // The lookup and the creation both use the name the analysis gives the attribute
-                // (GetAttributeName), so a later run finds the attribute it made earlier. The error
+                // (GetComponentName), so a later run finds the attribute it made earlier. The error
                 // text still shows the full name.
-                string sTruncName = GetAttributeName(sElemName);
+                string sTruncName = GetComponentName(sElemName);
 
                 if (this.Analysis.Layers[sLayerName].Attributes.Contains(sTruncName))
                 {
@@ -164,7 +164,7 @@ namespace RenmeLix.CommonImpacts
 
         /// <summary>
         /// Works like GetAttributeReference: the lookup and the creation both use the name the
-        /// analysis gives the indicator (GetAttributeName). An existing indicator only has its
+        /// analysis gives the indicator (GetComponentName). An existing indicator only has its
         /// category and description updated.
         /// </summary>
         private ICVIndicator GetIndicatorReference(string sElemName, string sElemCategory, string sElemDescription)
@@ -172,7 +172,7 @@ namespace RenmeLix.CommonImpacts
             ICVIndicator theIndicator = null;
             try
             {
-                string sTruncName = GetAttributeName(sElemName);
+                string sTruncName = GetComponentName(sElemName);
                 // see if the Indicator already exists
                 if (this.Analysis.Indicators.Contains(sTruncName))
                 {

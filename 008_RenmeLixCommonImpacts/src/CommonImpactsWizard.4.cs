@@ -186,7 +186,13 @@ namespace RenmeLix.CommonImpacts
 				if (sSubName == "")
 					sLabel = CIResourceLoader.LoadString(sLookupName);
 				else
+				{
 					sLabel = CIResourceLoader.CreateString(sLookupName,sSubName);
+					// The point-of-interest chart's row carries the name the analysis gives that
+					// chart, its title cut to 50 characters (004 CVChart.Title), so the saved chart
+					// names, the report and the Draw mark below find it.
+					if (sLabel.Length > 50) sLabel = sLabel.Substring(0, 50);
+				}
 				// One empty sub-item is added so that SubItems[0] exists. Its text is overwritten
 				// with the label further down.
 				itm.SubItems.Add("");
@@ -423,7 +429,9 @@ namespace RenmeLix.CommonImpacts
 						if (oItem.Checked)
 						{
 							_htLyrs_POI.Add(oItem.ItemName, oItem);
-							this.AddSummaryRow(_sCHART_PROXPOIAVG, lstvwChartsOut,oItem.ItemName);
+							// One row for the one point-of-interest chart, whatever the number of
+							// layers ticked; its label is the chart's name (AddSummaryRow).
+							if (_htLyrs_POI.Count == 1) this.AddSummaryRow(_sCHART_PROXPOIAVG, lstvwChartsOut,oItem.ItemName);
 							// Every POI chart needs the residential dwelling units indicator.
 							_htReqIndicators["str_commonimpact_RESDWELLINGUNITS"] = true;
 						}

@@ -83,6 +83,10 @@ namespace RenmeLix.CommonImpacts
                 else
                 {
                     sElemName = CIResourceLoader.CreateString(sLookupName, new string[] { sLayerName });
+                    // The point-of-interest chart (its title names no layer) is looked up, keyed and
+                    // made under the name the analysis gives it: its title cut to 50 characters
+                    // (004 CVChart.Title), as the removal before a run has it.
+                    if (sElemName.Length > 50) sElemName = sElemName.Substring(0, 50);
                     sIndicName = CIResourceLoader.CreateString(sIndicLookup, new string[] { sLayerName });
                 }
 
@@ -113,8 +117,10 @@ namespace RenmeLix.CommonImpacts
 
 				// Retaining settings reuses the existing chart and only replaces this indicator's
 				// item. Form defaults in _htCharts take precedence; the item's own color, pattern,
-				// label and fill are kept only when no defaults exist for this chart.
-				if (chkbxRetainChartSettings.Checked)
+				// label and fill are kept only when no defaults exist for this chart. The
+				// point-of-interest chart, one chart with an item for each layer, takes the default
+				// path below for every layer, so no layer's item gets another layer's label.
+				if (chkbxRetainChartSettings.Checked && sLayerName == "")
 				{
 					if (Analysis.Charts.Contains(sChartName))
 					{
@@ -169,18 +175,19 @@ namespace RenmeLix.CommonImpacts
 				}
 
 				// A default chart is always rebuilt from scratch, dropping any existing chart of
-				// the same name.
+				// the same name; but the point-of-interest chart is kept: the first ticked layer
+				// makes it unless it is there, and each later layer adds its item to it.
 				if (bDefault)
 				{
-					if (Analysis.Charts.Contains(sChartName))
+					if (Analysis.Charts.Contains(sChartName) && sLayerName == "")
 					{
 						Analysis.Charts.Remove(sChartName);
 					}
 
-					CIChart = Analysis.Charts.NewChart(sElemName, sChartSubtitle, ecv_ChartType.Bar);
+					CIChart = Analysis.Charts.Contains(sChartName) ? Analysis.Charts[sChartName] : Analysis.Charts.NewChart(sElemName, sChartSubtitle, ecv_ChartType.Bar);
                     CVColorScheme CIColorScheme = GUIHelper.GetColorScheme(CIChart);
                     // The color is taken at index Items.Count of the scheme, which on a new chart
-                    // is the first color.
+                    // is the first color, and for a later point-of-interest layer the next one.
                     itemColor = CIColorScheme.GetColor(CIChart.Items.Count);
 
 					CIChart.YLabel = "";

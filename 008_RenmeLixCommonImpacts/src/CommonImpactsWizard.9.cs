@@ -692,12 +692,14 @@ namespace RenmeLix.CommonImpacts
                         sChartTitle = sChartTitle.Substring(0, 15);
                     }
                     // The text after the 15-character key becomes the variable part of this
-                    // proximity chart's key and title. Two charts with the same remainder would
-                    // make the Add below throw.
+                    // proximity chart's ChartProps. The chart is keyed by its title, the name the
+                    // analysis gives the one point-of-interest chart (its title cut to 50
+                    // characters), as GenerateChart and its summary row key it; two charts with the
+                    // same title would make the Add below throw.
                     sChartTitleTemp = theChart_loopVariable.Title.Replace(sChartTitle, "").Trim();
                     if (sChartTitle == sProxPOIAvgKey)
                     {
-                        sProxPOIAvgKeyTemp = CIResourceLoader.CreateString(_sCHART_PROXPOIAVG, sChartTitleTemp);
+                        sProxPOIAvgKeyTemp = theChart_loopVariable.Title;
                         _htCharts.Add(sProxPOIAvgKeyTemp, new ChartProps(_sCHART_PROXPOIAVG, "str_commonimpact_PROXPOIAVG", sChartTitleTemp));
                         theColor = Color.Blue;
                         bSettings = true;

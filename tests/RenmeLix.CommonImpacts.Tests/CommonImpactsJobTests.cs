@@ -353,22 +353,30 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
 				ICVLayer buildings = analysis.Layers["buildings"];
 				Assert.True(buildings.Attributes.Contains("Building Impact on wetlands"));
-				// Run again, the user clicking the nests' box and, of the points of interest, the schools' and the beach's
-				// (the beach alone), again as it stands, then clicking the marsh's box, the beach's and the schools': each
-				// run leaves the buildings the attributes of its own sensitive lands alone, and the analysis one proximity
-				// attribute and indicator for the beach while it is ticked, charted (no "Chart Cannot Be Completed"), and
-				// none after.
+				// Run again, the user clicking the nests' box and, of the points of interest, the beach's (the schools' kept
+				// ticked), again as it stands, again with "retain existing chart settings" unticked, then clicking the marsh's
+				// box and the beach's: each run leaves the buildings the attributes of its own sensitive lands alone, the
+				// analysis one proximity attribute and indicator for the beach while it is ticked, charted (no "Chart Cannot Be
+				// Completed"), and none after, and one point-of-interest chart holding an item for each ticked layer's
+				// indicator, shown in the report.
 				string[] beachMade = { "Proximity to Public beach and dune access walkway", "Average Proximity to Public beach and dune access" };
-				foreach (string[] run in new[] { new[] { "Sea turtle egg sites", "Number of Sensitive Lands Crossed _Sea turtle egg", "schools", beach },
-					new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" }, new[] { "marsh", "Building Impact on marsh", beach, "schools" } })
+				string[] proximity = { beachMade[1], "Average Proximity to schools Including Zero" };
+				string[][] runs = { new[] { "Sea turtle egg sites", "Number of Sensitive Lands Crossed _Sea turtle egg", beach },
+					new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" }, new[] { null, "Number of Sensitive Lands Crossed _Sea turtle egg" },
+					new[] { "marsh", "Building Impact on marsh", beach } };
+				for (int k = 0; k < runs.Length; k++)
 				{
-					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", onSensitiveLands: w => click(w, "dgSensitiveLands", new[] { run[0] }),
-						onPointsOfInterest: w => click(w, "dgPointsOfInterest", run.Skip(2)));
+					string[] run = runs[k];
+					ModalAnswers answers = RunAll(host, "20", new List<string>(), "Create Report", first: w => { if (k == 2) Find<CheckBox>(w, "chkbxRetainChartSettings").Checked = false; },
+						onSensitiveLands: w => click(w, "dgSensitiveLands", new[] { run[0] }), onPointsOfInterest: w => click(w, "dgPointsOfInterest", run.Skip(2)));
 					Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
 					Assert.Equal(new[] { run[1] }, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
 						.Where(n => new[] { "wetlands", "marsh", "turtle" }.Any(n.Contains)).ToArray());
 					Assert.Equal(run[0] == "marsh" ? new string[0] : beachMade, buildings.Attributes.Cast<ICVAttribute>().Select(a => a.Name)
 						.Concat(analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name)).Where(n => n.Contains("beach")).ToArray());
+					ICVChart chart = analysis.Charts.Cast<ICVChart>().Single(c => c.Title.StartsWith("Proximity to Selected POI"));
+					Assert.Equal(run[0] == "marsh" ? proximity.Skip(1) : proximity, chart.Items.Cast<ICVChartItem>().Select(item => item.Element.Name).OrderBy(n => n, System.StringComparer.Ordinal));
+					Assert.Contains("<img src=\"Images/" + chart.Name.Replace(",", "_") + ".png\"", File.ReadAllText(Path.Combine(analysis.Path, "Reports", "Town Common Impacts", "Report.htm")));
 				}
 				Assert.Equal(50 / 4046.8564224, Value(analysis, "Area of Sensitive Lands Crossed"), 9);
 			}

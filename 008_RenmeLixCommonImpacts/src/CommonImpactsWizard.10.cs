@@ -763,5 +763,8 @@ namespace RenmeLix.CommonImpacts
       get	{return _bSolidColor;}
       set	{_bSolidColor = value;}
     }
+
+    // Set by ReviewCICharts when the item settings above were taken from the chart's item.
+    public bool ItemCaptured { get; set; }
   } // end ChartProps
 } // end namespace RenmeLix.CommonImpacts

@@ -117,7 +117,9 @@ namespace RenmeLix.CommonImpacts
 
 				// Retaining settings reuses the existing chart and only replaces this indicator's
 				// item. Form defaults in _htCharts take precedence; the item's own color, pattern,
-				// label and fill are kept only when no defaults exist for this chart. The
+				// label and fill are kept only when no defaults exist for this chart. A chart that
+				// held only this item is gone (RemoveImpact removed the indicator, and the analysis
+				// drops an emptied chart): it takes the default path, with the captured settings. The
 				// point-of-interest chart, one chart with an item for each layer, takes the default
 				// path below for every layer, so no layer's item gets another layer's label.
 				if (chkbxRetainChartSettings.Checked && sLayerName == "")
@@ -189,6 +191,16 @@ namespace RenmeLix.CommonImpacts
                     // The color is taken at index Items.Count of the scheme, which on a new chart
                     // is the first color, and for a later point-of-interest layer the next one.
                     itemColor = CIColorScheme.GetColor(CIChart.Items.Count);
+                    // With 'retain' ticked, a standard chart's item takes back the label, color,
+                    // pattern and fill ReviewCICharts captured from it when the wizard opened.
+                    ChartProps keptProps = chkbxRetainChartSettings.Checked && sLayerName == "" ? _htCharts[sElemName] as ChartProps : null;
+                    if (keptProps != null && keptProps.ItemCaptured)
+                    {
+                        itemColor = keptProps.ItemColor;
+                        itemHatchStyle = keptProps.ItemHatchStyle;
+                        itemLabel = keptProps.ItemLabel;
+                        itemSolidColor = keptProps.ItemSolidColor;
+                    }
 
 					CIChart.YLabel = "";
 					CIChart.ShowLegend = false;

@@ -401,7 +401,9 @@ namespace RenmeLix.CommonImpacts
         /// Always removes the impact's indicator, storing its alert first so it can be restored if
         /// the indicator is created again. The chart is removed too when chart settings are not
         /// being kept. When they are kept, the chart is removed only if the impact is no longer
-        /// requested or does not apply to the layer.
+        /// requested or does not apply to the layer; a chart left empty by the indicator's removal
+        /// goes anyway (the analysis drops it), and GenerateChart makes it again with the item
+        /// settings ReviewCICharts captured.
         /// </summary>
         private void RemoveImpact(string sBaseName)
         {
@@ -667,8 +669,8 @@ namespace RenmeLix.CommonImpacts
                         // LABEL, COLOR, DATA POINT OPTIONS
                         if (this.Analysis.Indicators.Contains(chartProps.IndicatorName))
                         {
-                            // Styling is captured only when the chart still holds an item for the
-                            // impact's indicator. Otherwise the defaults in ChartProps stay.
+                            // Styling is captured (ItemCaptured) only when the chart still holds an
+                            // item for the impact's indicator. Otherwise the defaults in ChartProps stay.
                             theChartItem = theChart.GetItem(this.Analysis.Indicators[chartProps.IndicatorName]);
                             if (theChartItem != null)
                             {
@@ -676,6 +678,7 @@ namespace RenmeLix.CommonImpacts
                                 chartProps.ItemSolidColor = theChartItem.IsGradientFill;
                                 chartProps.ItemHatchStyle = theChartItem.ItemPattern;
                                 chartProps.ItemLabel = theChartItem.Label;
+                                chartProps.ItemCaptured = true;
                                 bSettings = true;
                             }
                         }

@@ -299,6 +299,33 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Equal(assumptions, analysis.Assumptions.Count);
 				Assert.Equal(10000, Value(analysis, "Total Residential Taxes"), 6);
 				Assert.Equal(1, analysis.Reports.Cast<ICVReport>().Count(r => r.Name.StartsWith("Town Common Impacts")));
+
+				// The user gives Population's item a label, colour and pattern of their own in Chart Properties, OK; a run
+				// with "retain existing chart settings" ticked keeps them, one with it unticked gives the defaults back.
+				Func<object[]> item = () => analysis.Charts["Population"].Items.Cast<ICVChartItem>().Select(i => new object[] { i.Label, i.Color.ToArgb(), i.ItemPattern, i.IsGradientFill }).Single();
+				object[] defaults = item();
+				answers = ModalAnswers.Run(() => AnalysisUI.ChartsGrid.EditChart(analysis.Charts["Population"], host.Extension.FormsManager), f =>
+				{
+					if (!(f is AnalysisUI.EditChart)) return false;
+					f.BeginInvoke(new Action(() =>
+					{
+						Find<TabControl>(f, "Tabs").SelectedIndex = 1;
+						Find<TextBox>(f, "txtElementLabel").Text = "My population label";
+						((BasicUI.ColorCombo)Find<ComboBox>(f, "cboElementColor")).SelectedColor = System.Drawing.Color.DarkGreen;
+						Pick(Find<ComboBox>(f, "cboPattern"), "Hatch: Cross");
+						Find<Button>(f, "btnOK").PerformClick();
+					}));
+					return true;
+				});
+				Assert.Equal(new[] { "EditChart" }, answers.Seen.Select(s => s.Split(':')[0]).ToArray());
+				object[] own = item();
+				Assert.Equal(new object[] { "My population label", System.Drawing.Color.DarkGreen.ToArgb(), (int)System.Windows.Forms.DataVisualization.Charting.ChartHatchStyle.Cross, false }, own);
+				foreach (bool retain in new[] { true, false })
+				{
+					answers = RunAll(host, "10", new List<string>(), "Create Report", first: w => Find<CheckBox>(w, "chkbxRetainChartSettings").Checked = retain);
+					Assert.Equal(new[] { "MessageBox: Create Report" }, Messages(answers).Select(m => m.Split('|')[0]).ToArray());
+					Assert.Equal(retain ? own : defaults, item());
+				}
 			}
 		}
 

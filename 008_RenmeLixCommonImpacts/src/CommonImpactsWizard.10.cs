@@ -679,6 +679,7 @@ namespace RenmeLix.CommonImpacts
   {
     private bool   _bDrawChart;
     private bool   _bSolidColor;
+    private bool   _bItemCaptured;
     private int    _iHatchStyle;
     private string _sChartName;
     private string _sIndicatorName;
@@ -765,6 +766,10 @@ namespace RenmeLix.CommonImpacts
     }
 
     // Set by ReviewCICharts when the item settings above were taken from the chart's item.
-    public bool ItemCaptured { get; set; }
+    public bool ItemCaptured
+    {
+      get	{return _bItemCaptured;}
+      set	{_bItemCaptured = value;}
+    }
   } // end ChartProps
 } // end namespace RenmeLix.CommonImpacts

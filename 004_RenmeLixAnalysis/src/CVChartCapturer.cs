@@ -1888,6 +1888,7 @@ namespace RenmeLix.Analysis
             switch (ChartType)
             {
                 case ecv_ChartType.Bar:
+                case ecv_ChartType.Column:
                     return System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Column;
 
                 case ecv_ChartType.Pie:

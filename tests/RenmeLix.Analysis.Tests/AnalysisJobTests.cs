@@ -170,11 +170,13 @@ namespace RenmeLix.Analysis.Tests
 			Assert.True(File.Exists(Path.Combine(reportFolder, "PrintReport.htm")));
 		}
 
-		[Fact]
-		public void ReportChartsShowEachScenarioValue()
+		[Theory]
+		[InlineData(ecv_ChartType.Bar)]
+		[InlineData(ecv_ChartType.Column)]		// drawn as columns too, as the Charts window draws it
+		public void ReportChartsShowEachScenarioValue(ecv_ChartType type)
 		{
 			UpdateIndicators();
-			ICVChart chart = _analysis.Charts.NewChart("Homes", ecv_ChartType.Bar);
+			ICVChart chart = _analysis.Charts.NewChart("Homes", type);
 			chart.NewItem(_double, Color.Red, "Doubled");
 			chart.AutoYSize = false;
 			chart.YMin = 0;

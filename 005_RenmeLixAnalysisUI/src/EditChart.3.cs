@@ -652,10 +652,10 @@ namespace RenmeLix.AnalysisUI
             {
                 color = scheme.GetColor(iItem);
                 item.Color = color;
-                // Series layout depends on chart type. A multi-line horizontal bar chart has one
+                // Series layout depends on chart type. A stacked chart has one
                 // series per item, coloured through its first point. Every other type has a single
                 // series with one point per item.
-                if (_ChartType == ecv_ChartType.Bar)
+                if (_ChartType == ecv_ChartType.Stacked)
                     _TempChart.Series[iItem].Points[0].Color = color;
                 else
                     _TempChart.Series[0].Points[iItem].Color = color;

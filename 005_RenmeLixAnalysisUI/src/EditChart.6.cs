@@ -44,12 +44,12 @@ namespace RenmeLix.AnalysisUI
                 }
                 ((GUIChartItem)_Items[_iSelectedElement]).Color = cboElementColor.SelectedColor;
                 // Where an element's colour lives depends on the chart layout. An attribute chart
-                // draws everything as series 0. A single stacked bar has one series per element,
+                // draws everything as series 0. A stacked chart has one series per element,
                 // each holding a single point. Every other type has one point per element inside
                 // series 0.
                 if (_isAttrChart)
                     _TempChart.Series[0].Color = cboElementColor.SelectedColor;
-                else if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Column)
+                else if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked)
                     _TempChart.Series[_iSelectedElement].Points[0].Color = cboElementColor.SelectedColor;
                 else
                     _TempChart.Series[0].Points[_iSelectedElement].Color = cboElementColor.SelectedColor;
@@ -67,12 +67,12 @@ namespace RenmeLix.AnalysisUI
             if ((!_bIgnoreChanges) && (!_bIgnoreColorChange) && (_iSelectedElement >= 0))
             {
                 // The point is found with the same layout rule as in the colour handler: one
-                // series per element for a single stacked bar, otherwise one point per element in
+                // series per element for a stacked chart, otherwise one point per element in
                 // series 0.
                 System.Windows.Forms.DataVisualization.Charting.DataPoint dp = null;
 
                 // Set the selected pattern for the color item
-                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Column)
+                if (_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked)
                     dp = _TempChart.Series[_iSelectedElement].Points[0];
                 else
                     dp = _TempChart.Series[0].Points[_iSelectedElement];
@@ -116,8 +116,8 @@ namespace RenmeLix.AnalysisUI
             if ((!_bIgnoreChanges) && (_iSelectedElement >= 0))
             {
                 // Only layouts with one point per element in series 0 carry per-point axis labels.
-                // Attribute and single stacked bar charts store the label on the item only.
-                if ((!_isAttrChart) && (_ChartType != RenmeLix.Analysis.ecv_ChartType.Column))
+                // Attribute and stacked charts store the label on the item only.
+                if ((!_isAttrChart) && (_ChartType != RenmeLix.Analysis.ecv_ChartType.Stacked))
                 {
                     _TempChart.Series[0].Points[_iSelectedElement].AxisLabel = txtElementLabel.Text;
                     _TempChart.Refresh();

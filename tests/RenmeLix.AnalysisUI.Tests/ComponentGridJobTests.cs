@@ -192,6 +192,46 @@ namespace RenmeLix.AnalysisUI.Tests
 				host.When<MessageBox>(m => HostedSession.Answer(m, DialogResult.Yes));
 				ChartsGrid.DeleteChart(copy);
 				Assert.Equal(new[] { chart }, analysis.Charts.Cast<ICVChart>());
+
+				// A Bar, a Column and a Stacked chart with two items: a colour scheme, then the second item's label,
+				// colour and pattern, OK; the saved items carry them, and the Bar chart opens again.
+				analysis.Assumptions.NewAssumption("Growth", ecv_RangeType.Continuous);
+				Func<string, object[]> saved = title =>
+				{
+					ICVChartItem[] items = analysis.Charts.Cast<ICVChart>().Single(c => c.Title == title).Items.Cast<ICVChartItem>().ToArray();
+					return new object[] { items[0].Color.ToArgb(), items[1].Label, items[1].Color.ToArgb(), items[1].ItemPattern, items[1].IsGradientFill };
+				};
+				foreach (ecv_ChartType type in new[] { ecv_ChartType.Bar, ecv_ChartType.Column, ecv_ChartType.Stacked })
+				{
+					int first = 0;
+					host.When<EditChart>(d =>
+					{
+						HostedSession.SetText(d, "txtChartName", type.ToString());
+						HostedSession.Field<ComboBox>(d, "cboType").SelectedItem = type;
+						host.When<SelectAssumption>(s =>
+						{
+							HostedSession.Field<ListBox>(s, "lstItems").SetSelected(1, true);
+							HostedSession.Click(s, "btnOK");
+						});
+						HostedSession.Field<TabControl>(d, "Tabs").SelectedTab = HostedSession.Field<TabPage>(d, "tabData");
+						HostedSession.Click(d, "btnAddAssumption");
+						BasicUI.ColorSchemeCombo schemes = HostedSession.Field<BasicUI.ColorSchemeCombo>(d, "cboColorScheme");
+						schemes.SelectedIndex = (schemes.SelectedIndex + 1) % schemes.Items.Count;
+						first = schemes.SelectedScheme.GetColor(0).ToArgb();
+						HostedSession.Field<ListView>(d, "lstElements").Items[1].Selected = true;
+						HostedSession.SetText(d, "txtElementLabel", "Growth rate");
+						HostedSession.Field<BasicUI.ColorCombo>(d, "cboElementColor").SelectedColor = System.Drawing.Color.DarkGreen;
+						HostedSession.Field<BasicUI.PatternCombo>(d, "cboPattern").SelectedHatchPattern = System.Windows.Forms.DataVisualization.Charting.ChartHatchStyle.Cross;
+						HostedSession.Click(d, "btnOK");
+					});
+					ChartsGrid.NewChart(host.FormsManager);
+					Assert.Empty(host.Unexpected);
+					Assert.Equal(new object[] { first, "Growth rate", System.Drawing.Color.DarkGreen.ToArgb(), (int)System.Windows.Forms.DataVisualization.Charting.ChartHatchStyle.Cross, false }, saved(type.ToString()));
+				}
+				object[] bar = saved("Bar");
+				host.When<EditChart>(d => HostedSession.Click(d, "btnOK"));
+				ChartsGrid.EditChart(analysis.Charts.Cast<ICVChart>().Single(c => c.Title == "Bar"), host.FormsManager);
+				Assert.Equal(bar, saved("Bar"));
 				Assert.Empty(host.Unexpected);
 			}
 		}

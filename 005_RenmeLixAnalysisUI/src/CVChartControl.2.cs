@@ -622,7 +622,7 @@ namespace RenmeLix.AnalysisUI
         }
         /// <summary>
         /// Series and point indices are swapped according to mode and chart type. Stacked columns
-        /// always use the item as the series, even in the compare modes.
+        /// use the item as the series, even in the single-scenario modes.
         /// </summary>
         private void SetItemColor(int iScenario, int iItem, Color col)
         {
@@ -640,11 +640,11 @@ namespace RenmeLix.AnalysisUI
                     // value. It returns null when out of range, which is checked below.
                     fxPoint = GetDataPoint(iScenario, iItem);
                 }
-                else if (_ChartMode == ecv_ChartMode.AllByScenario)
+                else if (_ChartMode == ecv_ChartMode.AllByItem)
                 {
                     fxPoint = GetDataPoint(iScenario, iItem);
                 }
-                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem || _Chart.Type == ecv_ChartType.Stacked)
+                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByScenario || _Chart.Type == ecv_ChartType.Stacked)
                 {
                     fxPoint = GetDataPoint(iItem, iScenario);
                 }
@@ -658,11 +658,11 @@ namespace RenmeLix.AnalysisUI
                     // here.
                     _fxChart.Series[iScenario].Points[iItem].Color = tempColor;
                 }
-                else if (_ChartMode == ecv_ChartMode.AllByScenario)
+                else if (_ChartMode == ecv_ChartMode.AllByItem)
                 {
                     _fxChart.Series[iItem].Points[iScenario].Color = tempColor;
                 }
-                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem)
+                else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByScenario)
                 {
                     _fxChart.Series[iScenario].Points[iItem].Color = tempColor;
                 }

@@ -626,23 +626,23 @@ namespace RenmeLix.AnalysisUI
 
 
 										// The choice of layout depends on both mode and chart
-										// type. Grouped columns always take the by-item or
-										// multi-scenario path, even in single-scenario modes.
+										// type. Stacked columns always take the multi-scenario
+										// path (a series per item), even in single-scenario modes.
 										if ((_ChartMode == ecv_ChartMode.ActiveScenario ||
 												_ChartMode == ecv_ChartMode.Scenario) &&
-												_Chart.Type != ecv_ChartType.Column)
+												_Chart.Type != ecv_ChartType.Stacked)
 										{
 												// If there's 1 scenario single, plot compare scenario items on x axis
 												ShowValues_SingleScenario(chartItems, ref valueLabels);
 										}
-										else if ((_ChartMode == ecv_ChartMode.AllByScenario &&
+										else if ((_ChartMode == ecv_ChartMode.AllByItem &&
 												(_Chart.Type == ecv_ChartType.Bar ||
 													_Chart.Type == ecv_ChartType.Column ||
 													_Chart.Type == ecv_ChartType.Line ||
 													_Chart.Type == ecv_ChartType.Point ||
-													_Chart.Type == ecv_ChartType.Column ||
-													_Chart.Type == ecv_ChartType.Column)) ||
-												((_ChartMode == ecv_ChartMode.AllByItem ||
+													_Chart.Type == ecv_ChartType.Stacked ||
+													_Chart.Type == ecv_ChartType.Range)) ||
+												((_ChartMode == ecv_ChartMode.AllByScenario ||
 													_ChartMode == ecv_ChartMode.AllBySelectedScenario) &&
 												(_Chart.Type == ecv_ChartType.Pie ||
 													_Chart.Type == ecv_ChartType.Doughnut)))
@@ -751,9 +751,9 @@ namespace RenmeLix.AnalysisUI
 										_chartArea.AxisX.LabelStyle.IsEndLabelVisible = true;
 										_chartArea.AxisX.MajorTickMark.Enabled = _Chart.XShowValues;
 										bool xShowLabels = _Chart.XShowValues;
-										// hack - don't ever show numeric labels for attribute charts in scenario mode - 
+										// hack - don't ever show numeric labels for attribute charts by item - 
 										// because we aren't certain they are numeric.
-										if (_Chart.IsAttributeChart && _ChartMode == ecv_ChartMode.AllByScenario)
+										if (_Chart.IsAttributeChart && _ChartMode == ecv_ChartMode.AllByItem)
 										{
 												xShowLabels = false;
 										}

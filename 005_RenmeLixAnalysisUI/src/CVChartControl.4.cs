@@ -453,12 +453,12 @@ namespace RenmeLix.AnalysisUI
             {
                 ICVScenario oScenario = s;
 
-                // Compare mode draws every scenario, even those not marked for display.
-                if (s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
+                // By Item and by Scenario draw every scenario, even those not marked for display.
+                if (s.DisplayData || _ChartMode == ecv_ChartMode.AllByItem || _ChartMode == ecv_ChartMode.AllByScenario)
                 {
                     _fxChart.Series.Add(new Series(oScenario.Name));
 
-                    // Pie and doughnut comparisons get one chart area per scenario, titled with
+                    // Pie and doughnut charts by scenario get one chart area per scenario, titled with
                     // its name. _chartArea points to the first of these areas.
                     if ((_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByScenario)
                         && (_Chart.Type == ecv_ChartType.Doughnut || _Chart.Type == ecv_ChartType.Pie))
@@ -547,7 +547,7 @@ namespace RenmeLix.AnalysisUI
                                 // same colour in every scenario.
                                 oColor = _colorScheme.GetColor(numItem);
 
-                                // In compare and team modes the legend lists items, not scenarios,
+                                // By Scenario and by Selected Scenario the legend lists items, not scenarios,
                                 // capped at the item count so each item appears once.
                                 if (_fxChart.Legends[0].CustomItems.Count < items.Count)
                                 {
@@ -652,8 +652,8 @@ namespace RenmeLix.AnalysisUI
 
                     values.Add(scenarioValues);
 
-                    // In group mode the whole series takes the scenario's scheme colour, since
-                    // oColor is only replaced per item in compare and team modes.
+                    // By Item the whole series takes the scenario's scheme colour, since
+                    // oColor is only replaced per item by Scenario and by Selected Scenario.
                     if (_ChartMode == ecv_ChartMode.AllByItem)
                     {
                         _fxChart.Series[iIndex].Color = Color.FromArgb(_transp, oColor);

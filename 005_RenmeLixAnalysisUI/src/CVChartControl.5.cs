@@ -189,10 +189,10 @@ namespace RenmeLix.AnalysisUI
 
                     foreach (RenmeLix.Analysis.ICVScenario scenario in _Scenarios)
                     {
-                        // One-vs-one mode includes only scenarios flagged for display.
-                        // Multiple-scenario mode includes all of them.
-                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllByScenario) ||
-                           (_ChartMode == ecv_ChartMode.AllBySelectedScenario))
+                        // By Selected Scenario includes only scenarios flagged for display.
+                        // By Scenario includes all of them.
+                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllBySelectedScenario) ||
+                           (_ChartMode == ecv_ChartMode.AllByScenario))
                         {
                             legScenarios.Add(scenario);
                             color = _colorScheme.GetColor(legendCt);
@@ -270,9 +270,9 @@ namespace RenmeLix.AnalysisUI
                             }
                         }
 
-                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllByScenario) ||
+                        if ((scenario.DisplayData && _ChartMode == ecv_ChartMode.AllBySelectedScenario) ||
                             _ChartMode == ecv_ChartMode.AllByItem ||
-                            _ChartMode == ecv_ChartMode.AllBySelectedScenario
+                            _ChartMode == ecv_ChartMode.AllByScenario
                             || prevScenario)
                         {
                             double[] val;
@@ -881,7 +881,7 @@ namespace RenmeLix.AnalysisUI
                 ClearAlertAnnotations();
                 foreach (RenmeLix.Analysis.ICVScenario s in _Scenarios)
                 {
-                    if (s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
+                    if (s.DisplayData || _ChartMode == ecv_ChartMode.AllByItem || _ChartMode == ecv_ChartMode.AllByScenario)
                     {
                         ShowAlerts(s);
                     }

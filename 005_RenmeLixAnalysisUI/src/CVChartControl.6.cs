@@ -144,8 +144,8 @@ namespace RenmeLix.AnalysisUI {
         /// <summary>
         /// Places an alert icon on the data point for the item. This happens only for bar, line,
         /// histogram and pie charts; for other types it returns null. Which index is the series
-        /// depends on the mode: in differences modes each item is a series and each scenario is a
-        /// point, so the indexes are swapped.
+        /// depends on the mode: by Scenario and by Selected Scenario each item is a series and each
+        /// scenario is a point, so the indexes are swapped.
         /// </summary>
         private Annotation ShowAlert(ICVAlert alert, int iItem, ICVScenario scenario) {
 
@@ -157,9 +157,9 @@ namespace RenmeLix.AnalysisUI {
             if (_Chart.Type == ecv_ChartType.Bar || _Chart.Type == ecv_ChartType.Line || _Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Pie) {
                 if (_ChartMode == ecv_ChartMode.ActiveScenario || _ChartMode == ecv_ChartMode.Scenario) { // single scenario
                     iSeries = 0;
-                } else if (_ChartMode == ecv_ChartMode.AllByScenario) { // multiple scenarios
+                } else if (_ChartMode == ecv_ChartMode.AllByItem) { // multiple scenarios
                     iSeries = iScenario;
-                } else if (_ChartMode == ecv_ChartMode.AllByItem || _ChartMode == ecv_ChartMode.AllBySelectedScenario) { // Changes
+                } else if (_ChartMode == ecv_ChartMode.AllByScenario || _ChartMode == ecv_ChartMode.AllBySelectedScenario) { // Changes
                     iSeries = iItem;
                     iPoint = iScenario;
                 }

@@ -427,9 +427,9 @@ namespace RenmeLix.AnalysisUI
 
             foreach (ICVScenario scenario in _Scenarios)
             {
-                // In current-and-previous mode alerts are gathered for every scenario. In the
+                // By Item and by Scenario alerts are gathered for every scenario. In the
                 // other modes only scenarios flagged DisplayData are included.
-                if (scenario.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario)
+                if (scenario.DisplayData || _ChartMode == ecv_ChartMode.AllByItem || _ChartMode == ecv_ChartMode.AllByScenario)
                 {
 
                     // Scenarios whose alert status is already cached are just redrawn; only
@@ -858,11 +858,11 @@ namespace RenmeLix.AnalysisUI
 
                 foreach (RenmeLix.Analysis.ICVScenario s in _Scenarios)
                 {
-                    // C# binds | tighter than && and || looser. The all-scenario modes therefore
-                    // need DisplayData, current-and-previous mode takes every scenario, and the
-                    // current-only modes take just the selected scenario.
-                    if ((_ChartMode == ecv_ChartMode.AllByItem | _ChartMode == ecv_ChartMode.AllByScenario)
-                        && s.DisplayData || _ChartMode == ecv_ChartMode.AllBySelectedScenario |
+                    // C# binds | tighter than && and || looser. By Selected Scenario therefore
+                    // needs DisplayData, by Item and by Scenario take every scenario, and the
+                    // single-scenario modes take just the selected scenario.
+                    if (_ChartMode == ecv_ChartMode.AllBySelectedScenario
+                        && s.DisplayData || _ChartMode == ecv_ChartMode.AllByItem | _ChartMode == ecv_ChartMode.AllByScenario |
                         ((_ChartMode == ecv_ChartMode.ActiveScenario | _ChartMode == ecv_ChartMode.Scenario) && _Scenario == s))
                     {
                         foreach (RenmeLix.Analysis.ICVChartItem chartItem in _Chart.Items)

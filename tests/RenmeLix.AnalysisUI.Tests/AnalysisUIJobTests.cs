@@ -96,6 +96,73 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		[Fact]
+		public void ChartControlDrawsEachModeAsTheReportDoes()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				ICVScenario[] scenarios = { analysis.Scenarios.NewScenarioWrapper("Base", "Today"),
+					analysis.Scenarios.NewScenarioWrapper("Growth", "More homes"), analysis.Scenarios.NewScenarioWrapper("Infill", "Denser") };
+				scenarios[2].DisplayData = false;	// not ticked in the scenario list
+				ICVChart chart = analysis.Charts.NewChart("Land use", ecv_ChartType.Bar);
+				for (int i = 0; i < 2; i++)
+				{
+					ICVAssumption a = analysis.Assumptions.NewAssumption(i == 0 ? "Homes" : "Shops", ecv_RangeType.Continuous);
+					for (int s = 0; s < 3; s++)
+						a.SetValue(scenarios[s], new CVValue((i == 0 ? 10 : 1) * (s + 1.0)));
+					chart.NewItem(a, i == 0 ? Color.Red : Color.Blue, a.Name);
+				}
+				// an alert on more than 15 homes colours those points (no icon)
+				ICVAlert alert = analysis.Alerts.NewAlert("Too many homes", ecv_RangeType.Continuous, analysis.Assumptions["Homes"]);
+				((ICVContinuousRange)alert.Range).SetRange(0, 15, 1, true, true, true, true);
+				alert.AlertInRange = false;
+				alert.ColorOn = true;
+				alert.IconOn = false;
+				alert.Color = Color.Green;
+				// the chart's colour scheme is its items' colours, then the default scheme's
+				Func<Color, string> name = c => c.ToArgb() == Color.Red.ToArgb() ? "red" : c.ToArgb() == Color.Blue.ToArgb() ? "blue"
+					: c.ToArgb() == Color.Green.ToArgb() ? "alert"
+					: c.ToArgb() == RenmeLix.BasicUI.CVColorSchemes.GetScheme("Default").GetColor(2).ToArgb() ? "third" : c.Name;
+				// each series: its area, its points (x label, value, colour); then the legend
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					Func<ecv_ChartMode, ecv_ChartType, string> draw = (mode, type) =>
+					{
+						chart.Type = type;
+						control.ChartMode = mode;
+						control.Scenario = scenarios[1];
+						return string.Join(" ", control.ChartControl.Series.Select(s => s.ChartArea + ":" + string.Join(",",
+							s.Points.Select(p => p.AxisLabel + "=" + p.YValues[0] + " " + name(p.Color)))))
+							+ " | " + string.Join(",", control.ChartControl.Legends[0].CustomItems.Select(l => l.Name + " " + name(l.Color)));
+					};
+					// by Item: grouped by item, a series in each scenario's colour, every scenario
+					Assert.Equal("Land use:Homes=10 red,Shops=1 red Land use:Homes=20 alert,Shops=2 blue Land use:Homes=30 alert,Shops=3 third"
+						+ " | Base red,Growth blue,Infill third", draw(ecv_ChartMode.AllByItem, ecv_ChartType.Bar));
+					// by Scenario: grouped by scenario, a series in each item's colour, every scenario
+					Assert.Equal("Land use:Base=10 red,Growth=20 alert,Infill=30 alert Land use:Base=1 blue,Growth=2 blue,Infill=3 blue"
+						+ " | Homes red,Shops blue", draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Bar));
+					// by Selected Scenario leaves out the scenario that isn't ticked
+					Assert.Equal("Land use:Base=10 red,Growth=20 alert Land use:Base=1 blue,Growth=2 blue"
+						+ " | Homes red,Shops blue", draw(ecv_ChartMode.AllBySelectedScenario, ecv_ChartType.Bar));
+					// pies: by Scenario each scenario's pie of the items, by Item each item's pie of the scenarios
+					Assert.Equal("Base:Homes=10 red,Shops=1 blue Growth:Homes=20 alert,Shops=2 blue Infill:Homes=30 alert,Shops=3 blue"
+						+ " | Homes red,Shops blue", draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Pie));
+					Assert.Equal("Homes:Base=10 red,Growth=20 alert,Infill=30 alert Shops:Base=1 red,Growth=2 blue,Infill=3 third"
+						+ " | Base red,Growth blue,Infill third", draw(ecv_ChartMode.AllByItem, ecv_ChartType.Pie));
+					// Stacked in one scenario: a series for each item, stacked in one column
+					Assert.Equal("Land use:Growth=20 alert Land use:Growth=2 blue | Homes red,Shops blue", draw(ecv_ChartMode.Scenario, ecv_ChartType.Stacked));
+				}
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
+
+		[Fact]
 		public void ChartControlDrawsTheValuesOfTheShownScenario()
 		{
 			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
@@ -119,8 +186,8 @@ namespace RenmeLix.AnalysisUI.Tests
 					Assert.Equal(5.0, control.ChartControl.Series.SelectMany(s => s.Points).Single().YValues[0]);
 					control.Scenario = growth;
 					Assert.Equal(15.0, control.ChartControl.Series.SelectMany(s => s.Points).Single().YValues[0]);
-					// all scenarios side by side: a series for each
-					control.ChartMode = ecv_ChartMode.AllByScenario;
+					// all scenarios side by side, by item: a series for each
+					control.ChartMode = ecv_ChartMode.AllByItem;
 					Assert.Equal(new[] { "Base:5", "Growth:15" }, control.ChartControl.Series.SelectMany(s => s.Points.Select(p => s.Name + ":" + p.YValues[0])));
 					using (Bitmap image = control.CreateBitmap())
 						Assert.True(image.Width > 0);

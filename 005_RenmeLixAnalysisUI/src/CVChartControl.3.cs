@@ -704,7 +704,7 @@ namespace RenmeLix.AnalysisUI
 														{
 																s.Label = "#PERCENT" + dataLabelFormat;
 														}
-														else if ((_Chart.Type == ecv_ChartType.Column) && (s.YValuesPerPoint == 2))
+														else if ((_Chart.Type == ecv_ChartType.Range) && (s.YValuesPerPoint == 2))
 														{
 																// this is a min-max graph
 																s.Label = "#VALY{" + dataLabelFormat + "} - \n#VALY2{" + dataLabelFormat + "}";

@@ -101,6 +101,7 @@ namespace System.Windows.Forms.DataVisualization.Charting
     public class Series : DataPointCustomProperties
     {
         private Chart _owner;
+        private int _yValuesPerPoint;
 
         public Series() : this(null, 1) { }
         public Series(string name) : this(name, 1) { }
@@ -125,7 +126,9 @@ namespace System.Windows.Forms.DataVisualization.Charting
         public bool IsXValueIndexed { get; set; }
         public DataPointCollection Points { get; private set; }
         public SmartLabelStyle SmartLabelStyle { get; set; }
-        public int YValuesPerPoint { get; set; }
+        /// <summary>As the library does, at least the number of Y values the chart type takes: two for a range
+        /// column.</summary>
+        public int YValuesPerPoint { get { return Math.Max(_yValuesPerPoint, ChartType == SeriesChartType.RangeColumn ? 2 : 1); } set { _yValuesPerPoint = value; } }
 
         internal Chart Owner
         {

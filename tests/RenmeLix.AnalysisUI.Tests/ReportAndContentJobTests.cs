@@ -246,6 +246,47 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// A Range chart in the charts window: with values shown each point is labelled with its low
+		/// and high values.
+		/// </summary>
+		[Fact]
+		public void ChartsWindowDrawsARangeChartsValuesItemLineAndRangeMarkers()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				ICVAssumption homes = analysis.Assumptions.NewAssumption("Homes", ecv_RangeType.Continuous);
+				homes.SetValue(analysis.Scenarios["Today"], new CVValue(260.0));
+				ICVAssumption shops = analysis.Assumptions.NewAssumption("Shops", ecv_RangeType.Continuous);
+				shops.SetValue(analysis.Scenarios["Today"], new CVValue(20.0));
+				host.FormsManager.ShowForm(ecv_Form.Charts);
+				ChartsWindow charts = (ChartsWindow)host.FormsManager.GetDockableForm(ecv_Form.Charts).UserData;
+				ICVChart range = analysis.Charts.NewChart("Spread", ecv_ChartType.Range);
+				range.NewItem(homes, System.Drawing.Color.Red, "Homes").SetRangePosition(100);
+				ICVChartItem shopsItem = range.NewItem(shops, System.Drawing.Color.Blue, "Shops");
+				shopsItem.SetRangePosition(10);
+				CVChartRow[] rows = HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows").Cast<CVChartRow>().ToArray();
+				CVChartRow spread = rows.Single(r => r.Chart == range);
+				// the chart's options menu, opened as the user opens it: the row's Options button
+				Func<CVChartRow, CVChartOptionsMenu> rowMenu = row =>
+				{
+					CVChartOptionsButton button = HostedSession.Field<CVChartOptionsButton>(row, "btnMenu");
+					button.PerformClick();
+					return button.ChartOptionsMenu;
+				};
+				Func<CVChartOptionsMenu, string, ToolStripMenuItem> item = (m, sName) => HostedSession.Field<ToolStripMenuItem>(m, sName);
+
+				CVChartOptionsMenu menu = rowMenu(spread);
+				item(menu, "_mnuShowValues").PerformClick();
+				System.Windows.Forms.DataVisualization.Charting.Chart drawn = HostedSession.Field<CVChartControl>(spread, "_ChartCtrl").ChartControl;
+				// Homes 100 to 260, Shops 10 to 20: each point labelled low - high
+				Assert.Equal(new[] { "100 260", "10 20" }, drawn.Series[0].Points.Select(p => p.YValues[0] + " " + p.YValues[1]));
+				Assert.All(drawn.Series[0].Points, p => Assert.Equal("#VALY{N2} - \n#VALY2{N2}", p.Label));
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
 		/// The charts window takes a new chart of the analysis as a row, and its options menu
 		/// saves every chart as an image into the folder chosen.
 		/// </summary>

@@ -640,7 +640,7 @@ namespace RenmeLix.AnalysisUI
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.VerticalLabels, _Chart.AllowShowVerticalLabels);
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.OutsideLabels, _Chart.AllowShowOutsideLabels);
       mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.ShowValues, _Chart.AllowShowValues);
-      mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, _Chart.Type == ecv_ChartType.Stacked);
+      mnuOptions.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, _Chart.Type == ecv_ChartType.Range);
       mnuOptions.EnableMenuItem(ecv_ChartOptionsMenuItems.ShowAssumptions, _bHasAssumptions);
       System.Windows.Forms.CheckState cs = _Chart.ShowValues ? CheckState.Checked : CheckState.Unchecked;
       mnuOptions.SetItemCheckedState(ecv_ChartOptionsMenuItems.ShowValues, cs);

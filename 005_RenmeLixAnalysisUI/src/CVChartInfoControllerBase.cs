@@ -95,7 +95,7 @@ namespace RenmeLix.AnalysisUI
 			// option is visible.
 			_infoForm.VerticalLabelsOptionVisible = selectedType == ecv_ChartType.Bar && _infoForm.ShowValuesVisible;
 			_infoForm.OutsideLabelsOptionVisible = selectedType == ecv_ChartType.Pie || selectedType == ecv_ChartType.Doughnut;
-			_infoForm.RangeMarkersOptionVisible = selectedType == ecv_ChartType.Point;
+			_infoForm.RangeMarkersOptionVisible = selectedType == ecv_ChartType.Range;
 		}
 
 		/// <summary>
@@ -304,8 +304,8 @@ namespace RenmeLix.AnalysisUI
 
 			showBool = CVChartUIHelper.CheckStateToBool(_infoForm.RangeMarkers);
 			// This reads chart.Type after the possible type change above, so range markers apply
-			// only if the chart is scatter by now.
-			if (chart.Type == ecv_ChartType.Point && chart.RangeMarkers != showBool && _infoForm.RangeMarkers != CheckState.Indeterminate)
+			// only if the chart is a range chart by now.
+			if (chart.Type == ecv_ChartType.Range && chart.RangeMarkers != showBool && _infoForm.RangeMarkers != CheckState.Indeterminate)
 			{
 				if (_infoForm.RangeMarkersOptionVisible)
 				{

@@ -170,8 +170,8 @@ namespace RenmeLix.AnalysisUI
             btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.VerticalLabels, chart.AllowShowVerticalLabels);
             btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.OutsideLabels, chart.AllowShowOutsideLabels);
             btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.ShowValues, chart.AllowShowValues);
-            // Range markers are offered only for column charts.
-            btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, chart.Type == ecv_ChartType.Column);
+            // Range markers are offered only for range charts.
+            btnMenu.ChartOptionsMenu.SetMenuItemVisibility(ecv_ChartOptionsMenuItems.RangeMarkers, chart.Type == ecv_ChartType.Range);
 
             // Set the state
             btnMenu.ChartOptionsMenu.EnableMenuItem(ecv_ChartOptionsMenuItems.ShowAssumptions, this.ChartHasAssumptions);

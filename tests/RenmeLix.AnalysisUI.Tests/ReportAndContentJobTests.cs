@@ -247,7 +247,8 @@ namespace RenmeLix.AnalysisUI.Tests
 
 		/// <summary>
 		/// A Range chart in the charts window: with values shown each point is labelled with its low
-		/// and high values.
+		/// and high values, and the chart's options menus offer Range Markers, whose tick draws the
+		/// markers; a Bar chart's menus hide the item.
 		/// </summary>
 		[Fact]
 		public void ChartsWindowDrawsARangeChartsValuesItemLineAndRangeMarkers()
@@ -265,23 +266,43 @@ namespace RenmeLix.AnalysisUI.Tests
 				range.NewItem(homes, System.Drawing.Color.Red, "Homes").SetRangePosition(100);
 				ICVChartItem shopsItem = range.NewItem(shops, System.Drawing.Color.Blue, "Shops");
 				shopsItem.SetRangePosition(10);
+				analysis.Charts.NewChart("Count", ecv_ChartType.Bar).NewItem(homes, System.Drawing.Color.Red, "Homes");
 				CVChartRow[] rows = HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows").Cast<CVChartRow>().ToArray();
-				CVChartRow spread = rows.Single(r => r.Chart == range);
-				// the chart's options menu, opened as the user opens it: the row's Options button
+				CVChartRow spread = rows.Single(r => r.Chart == range), count = rows.Single(r => r.Chart != range);
+				// a chart's two options menus, opened as the user opens them: the row's Options button, a right-click on the chart
 				Func<CVChartRow, CVChartOptionsMenu> rowMenu = row =>
 				{
 					CVChartOptionsButton button = HostedSession.Field<CVChartOptionsButton>(row, "btnMenu");
 					button.PerformClick();
 					return button.ChartOptionsMenu;
 				};
+				Func<CVChartRow, CVChartOptionsMenu> chartMenu = row =>
+				{
+					CVChartControl control = HostedSession.Field<CVChartControl>(row, "_ChartCtrl");
+					System.Drawing.Size size = control.ChartControl.ClientSize;
+					typeof(Control).GetMethod("OnMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+						.Invoke(control.ChartControl, new object[] { new MouseEventArgs(MouseButtons.Right, 1, size.Width / 2, size.Height / 2, 0) });
+					return HostedSession.Field<CVChartOptionsMenu>(control, "mnuOptions");
+				};
 				Func<CVChartOptionsMenu, string, ToolStripMenuItem> item = (m, sName) => HostedSession.Field<ToolStripMenuItem>(m, sName);
 
 				CVChartOptionsMenu menu = rowMenu(spread);
+				Assert.True(item(menu, "_mnuRangeMarkers").Available);
 				item(menu, "_mnuShowValues").PerformClick();
+				menu = chartMenu(spread);
+				Assert.True(item(menu, "_mnuRangeMarkers").Available);
+				item(menu, "_mnuRangeMarkers").PerformClick();
 				System.Windows.Forms.DataVisualization.Charting.Chart drawn = HostedSession.Field<CVChartControl>(spread, "_ChartCtrl").ChartControl;
 				// Homes 100 to 260, Shops 10 to 20: each point labelled low - high
 				Assert.Equal(new[] { "100 260", "10 20" }, drawn.Series[0].Points.Select(p => p.YValues[0] + " " + p.YValues[1]));
 				Assert.All(drawn.Series[0].Points, p => Assert.Equal("#VALY{N2} - \n#VALY2{N2}", p.Label));
+				Assert.Contains(drawn.Annotations, a => a.Name.StartsWith("range1:"));
+				// a Bar chart's menus hide the item; Escape closes them
+				foreach (CVChartOptionsMenu barMenu in new[] { rowMenu, chartMenu }.Select(open => open(count)))
+				{
+					Assert.False(item(barMenu, "_mnuRangeMarkers").Available);
+					typeof(ToolStrip).GetMethod("ProcessDialogKey", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(barMenu, new object[] { Keys.Escape });
+				}
 				Assert.Empty(host.Unexpected);
 			}
 		}

@@ -49,7 +49,7 @@ namespace RenmeLix.AnalysisUI
         }
         if (((_Chart.Type == ecv_ChartType.Bar) || (_Chart.Type == ecv_ChartType.Column)
           || (_Chart.Type == ecv_ChartType.Point) || (_Chart.Type == ecv_ChartType.Line))
-          || (_Chart.Type == ecv_ChartType.Stacked))
+          || (_Chart.Type == ecv_ChartType.Range))
         {
           alChartItems = new ArrayList(_Chart.Items);
           if (alChartItems.Count <= 0)

@@ -247,8 +247,8 @@ namespace RenmeLix.AnalysisUI.Tests
 
 		/// <summary>
 		/// A Range chart in the charts window: with values shown each point is labelled with its low
-		/// and high values, and the chart's options menus offer Range Markers, whose tick draws the
-		/// markers; a Bar chart's menus hide the item.
+		/// and high values, an item's line is drawn at its target, and the chart's options menus
+		/// offer Range Markers, whose tick draws the markers; a Bar chart's menus hide the item.
 		/// </summary>
 		[Fact]
 		public void ChartsWindowDrawsARangeChartsValuesItemLineAndRangeMarkers()
@@ -266,6 +266,7 @@ namespace RenmeLix.AnalysisUI.Tests
 				range.NewItem(homes, System.Drawing.Color.Red, "Homes").SetRangePosition(100);
 				ICVChartItem shopsItem = range.NewItem(shops, System.Drawing.Color.Blue, "Shops");
 				shopsItem.SetRangePosition(10);
+				shopsItem.SetTargetPosition(15, ecv_ChartItemTarget.ItemLine);
 				analysis.Charts.NewChart("Count", ecv_ChartType.Bar).NewItem(homes, System.Drawing.Color.Red, "Homes");
 				CVChartRow[] rows = HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows").Cast<CVChartRow>().ToArray();
 				CVChartRow spread = rows.Single(r => r.Chart == range), count = rows.Single(r => r.Chart != range);
@@ -296,6 +297,7 @@ namespace RenmeLix.AnalysisUI.Tests
 				// Homes 100 to 260, Shops 10 to 20: each point labelled low - high
 				Assert.Equal(new[] { "100 260", "10 20" }, drawn.Series[0].Points.Select(p => p.YValues[0] + " " + p.YValues[1]));
 				Assert.All(drawn.Series[0].Points, p => Assert.Equal("#VALY{N2} - \n#VALY2{N2}", p.Label));
+				Assert.Contains(drawn.Annotations, a => a.Name.StartsWith("targetitem: ") && a.AnchorY == 15);
 				Assert.Contains(drawn.Annotations, a => a.Name.StartsWith("range1:"));
 				// a Bar chart's menus hide the item; Escape closes them
 				foreach (CVChartOptionsMenu barMenu in new[] { rowMenu, chartMenu }.Select(open => open(count)))

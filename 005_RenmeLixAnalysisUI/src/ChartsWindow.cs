@@ -579,7 +579,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				foreach (CVChartRow row in _Rows)
 				{
-					if (row.Chart.Type == ecv_ChartType.Bar)
+					if (row.Chart.Type == ecv_ChartType.Range)
 						row.ShowChartRangeMarkers(visible);
 				}
 			}

@@ -299,6 +299,12 @@ namespace RenmeLix.AnalysisUI.Tests
 				Assert.All(drawn.Series[0].Points, p => Assert.Equal("#VALY{N2} - \n#VALY2{N2}", p.Label));
 				Assert.Contains(drawn.Annotations, a => a.Name.StartsWith("targetitem: ") && a.AnchorY == 15);
 				Assert.Contains(drawn.Annotations, a => a.Name.StartsWith("range1:"));
+				// the window's own Options menu offers it too, and unticking it there takes the markers off
+				CVChartOptionsButton windowButton = HostedSession.Field<CVChartOptionsButton>(charts, "btnChartOptions");
+				windowButton.PerformClick();
+				item(windowButton.ChartOptionsMenu, "_mnuRangeMarkers").PerformClick();
+				Assert.False(range.RangeMarkers);
+				Assert.DoesNotContain(drawn.Annotations, a => a.Name.StartsWith("range1:"));
 				// a Bar chart's menus hide the item; Escape closes them
 				foreach (CVChartOptionsMenu barMenu in new[] { rowMenu, chartMenu }.Select(open => open(count)))
 				{

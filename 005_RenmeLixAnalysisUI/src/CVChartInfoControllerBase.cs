@@ -177,9 +177,9 @@ namespace RenmeLix.AnalysisUI
 		{
 			// UpdateProperties still reads _infoForm, so the field is cleared only after it.
 			// Nulling it makes ShowItems build a new form next time.
+			UpdateProperties();	
 			_infoForm.Close();
 
-			UpdateProperties();	
 			RemoveFormHandlers();
 			_infoForm = null;	// _infoForm no longer valid
 		}

@@ -305,6 +305,14 @@ namespace RenmeLix.AnalysisUI.Tests
 				item(windowButton.ChartOptionsMenu, "_mnuRangeMarkers").PerformClick();
 				Assert.False(range.RangeMarkers);
 				Assert.DoesNotContain(drawn.Annotations, a => a.Name.StartsWith("range1:"));
+				// the chart's Properties window ticks it again on OK
+				host.When<ChartInfo>(d =>
+				{
+					HostedSession.Field<CheckBox>(d, "chkRangeMarkers").Checked = true;
+					HostedSession.Click(d, "btnOK");
+				});
+				item(chartMenu(spread), "_mnuProperties").PerformClick();
+				Assert.True(range.RangeMarkers);
 				// a Bar chart's menus hide the item; Escape closes them
 				foreach (CVChartOptionsMenu barMenu in new[] { rowMenu, chartMenu }.Select(open => open(count)))
 				{

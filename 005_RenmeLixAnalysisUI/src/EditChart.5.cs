@@ -645,9 +645,9 @@ namespace RenmeLix.AnalysisUI
 						this.ShowChartData();
 						this.AddRangeMarkers();
 					}
-					else if (this._ChartType == ecv_ChartType.Doughnut || old == ecv_ChartType.Doughnut)
+					else if (this._ChartType == ecv_ChartType.Stacked || old == ecv_ChartType.Stacked)
 					{
-						// not sure why this works but setting everything up explicitly doesn't
+						// a stacked chart has one series per item, the other types one point per item in series 0
 						ShowChartData();
 					}
 				}

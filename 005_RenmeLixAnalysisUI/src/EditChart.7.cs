@@ -141,11 +141,13 @@ namespace RenmeLix.AnalysisUI
                 axisY.Interval = 0;
                 // Lines, strips and targets are annotations and strip lines, which the automatic
                 // scale does not see, so the scale is widened to hold them.
-                double dMin = double.MaxValue, dMax = double.MinValue;
+                double dMin = double.MaxValue, dMax = double.MinValue, dTotal = 0;
                 ICVScenario scenario = DisplayScenario;
                 foreach (GUIChartItem item in _Items)
                 {
                     double d = ElementValue(item.Element, scenario);
+                    // A stacked chart draws each item on the ones before it, up to the items' total.
+                    if (_ChartType == ecv_ChartType.Stacked && !double.IsNaN(d)) d = dTotal += d;
                     if (!double.IsNaN(d)) { dMin = Math.Min(dMin, d); dMax = Math.Max(dMax, d); }
                     if (item.TargetType != ecv_ChartItemTarget.None)
                     {

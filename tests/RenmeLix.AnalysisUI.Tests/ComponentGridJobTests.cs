@@ -233,6 +233,41 @@ namespace RenmeLix.AnalysisUI.Tests
 				ChartsGrid.EditChart(analysis.Charts.Cast<ICVChart>().Single(c => c.Title == "Bar"), host.FormsManager);
 				Assert.Equal(bar, saved("Bar"));
 				Assert.Empty(host.Unexpected);
+
+				// A Bar chart of three items switched to Stacked, whose preview's Y axis holds the stack of 300, a scheme,
+				// back to Bar, the second item's colour, OK: the items keep them.
+				analysis.Assumptions.NewAssumption("Jobs", ecv_RangeType.Continuous);
+				foreach (ICVAssumption a in analysis.Assumptions)
+					a.SetValue(analysis.Scenarios["Today"], new CVValue(100.0));
+				double stackTop = 0;
+				int[] colors = null;
+				host.When<EditChart>(d =>
+				{
+					HostedSession.SetText(d, "txtChartName", "Switched");
+					ComboBox types = HostedSession.Field<ComboBox>(d, "cboType");
+					types.SelectedItem = ecv_ChartType.Bar;
+					host.When<SelectAssumption>(s =>
+					{
+						HostedSession.Field<ListBox>(s, "lstItems").SetSelected(1, true);
+						HostedSession.Field<ListBox>(s, "lstItems").SetSelected(2, true);
+						HostedSession.Click(s, "btnOK");
+					});
+					HostedSession.Field<TabControl>(d, "Tabs").SelectedTab = HostedSession.Field<TabPage>(d, "tabData");
+					HostedSession.Click(d, "btnAddAssumption");
+					types.SelectedItem = ecv_ChartType.Stacked;
+					stackTop = HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(d, "_TempChart").ChartAreas[0].AxisY.Maximum;
+					BasicUI.ColorSchemeCombo schemes = HostedSession.Field<BasicUI.ColorSchemeCombo>(d, "cboColorScheme");
+					schemes.SelectedIndex = (schemes.SelectedIndex + 1) % schemes.Items.Count;
+					types.SelectedItem = ecv_ChartType.Bar;
+					HostedSession.Field<ListView>(d, "lstElements").Items[1].Selected = true;
+					HostedSession.Field<BasicUI.ColorCombo>(d, "cboElementColor").SelectedColor = System.Drawing.Color.DarkGreen;
+					colors = new[] { schemes.SelectedScheme.GetColor(0).ToArgb(), System.Drawing.Color.DarkGreen.ToArgb(), schemes.SelectedScheme.GetColor(2).ToArgb() };
+					HostedSession.Click(d, "btnOK");
+				});
+				ChartsGrid.NewChart(host.FormsManager);
+				Assert.Empty(host.Unexpected);
+				Assert.InRange(stackTop, 300, double.MaxValue);
+				Assert.Equal(colors, analysis.Charts.Cast<ICVChart>().Single(c => c.Title == "Switched").Items.Cast<ICVChartItem>().Select(i => i.Color.ToArgb()));
 			}
 		}
 

@@ -51,7 +51,7 @@ namespace RenmeLix.AnalysisUI
                     _fxChart.Series.Add(series);
                     series.ChartType = ChartTypeToGallery(_Chart.Type);
 
-                    if (_Chart.Type == ecv_ChartType.Line)
+                    if (_Chart.Type == ecv_ChartType.Point)
                     {
                         series.MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                         series.MarkerStyle = CVChartCapturer.IntToMarkerStyle(_fxChart.Series.Count - 1, false);
@@ -126,12 +126,12 @@ namespace RenmeLix.AnalysisUI
                     color = item.Color;
                 }
 
-                if (_Chart.Type == ecv_ChartType.Line)
+                if (_Chart.Type == ecv_ChartType.Point)
                 {
                     _fxChart.Series[numSeries].MarkerSize = CVChartDefaultSettings.DefaultMarkerSize;
                     _fxChart.Series[numSeries].MarkerStyle = CVChartCapturer.IntToMarkerStyle(_fxChart.Series.Count - 1, false);
                 }
-                else if (_Chart.Type == ecv_ChartType.Point)
+                else if (_Chart.Type == ecv_ChartType.Line)
                 {
                     _fxChart.Series[numSeries].MarkerStyle = MarkerStyle.Diamond;
                     _fxChart.Series[numSeries].Color = color;
@@ -152,13 +152,13 @@ namespace RenmeLix.AnalysisUI
                     leg.Color = color;
                     leg.BorderColor = Color.White;
 
-                    if (_Chart.Type == ecv_ChartType.Line)
+                    if (_Chart.Type == ecv_ChartType.Point)
                     {
                         leg.MarkerStyle = _fxChart.Series[numSeries].MarkerStyle;
                         leg.MarkerSize = _fxChart.Series[numSeries].MarkerSize * 2;
                         leg.ImageStyle = LegendImageStyle.Marker;
                     }
-                    else if (_Chart.Type != ecv_ChartType.Point && 
+                    else if (_Chart.Type != ecv_ChartType.Line && 
                              _Chart.Chart3D == false)
                     {
                         if (item.IsGradientFill)
@@ -212,13 +212,13 @@ namespace RenmeLix.AnalysisUI
                             leg.Color = color;
                             leg.BorderColor = Color.White;
 
-                            if (_Chart.Type == ecv_ChartType.Line)
+                            if (_Chart.Type == ecv_ChartType.Point)
                             {
                                 leg.MarkerStyle = _fxChart.Series[numSeries].MarkerStyle;
                                 leg.MarkerSize = _fxChart.Series[numSeries].MarkerSize * 2;
                                 leg.ImageStyle = LegendImageStyle.Marker;
                             }
-                            else if (_Chart.Type != ecv_ChartType.Point && 
+                            else if (_Chart.Type != ecv_ChartType.Line && 
                                      _Chart.Chart3D == false)
                             {
                                 if (item.IsGradientFill)

@@ -154,6 +154,11 @@ namespace RenmeLix.AnalysisUI.Tests
 						+ " | Base red,Growth blue,Infill third", draw(ecv_ChartMode.AllByItem, ecv_ChartType.Pie));
 					// Stacked in one scenario: a series for each item, stacked in one column
 					Assert.Equal("Land use:Growth=20 alert Land use:Growth=2 blue | Homes red,Shops blue", draw(ecv_ChartMode.Scenario, ecv_ChartType.Stacked));
+					// by Scenario, a Line chart's lines are in the items' colours, a Point chart's series each have a marker shape
+					draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Line);
+					Assert.Equal("red blue", string.Join(" ", control.ChartControl.Series.Select(s => name(s.Color))));
+					draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Point);
+					Assert.Equal(2, control.ChartControl.Series.Select(s => s.MarkerStyle).Distinct().Count());
 				}
 			}
 			finally

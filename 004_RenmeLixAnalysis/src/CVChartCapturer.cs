@@ -2519,6 +2519,7 @@ namespace RenmeLix.Analysis
                             if (item.Element != null)
                             {
                                 tempValue = item.Element.GetValue(Scenario).AsNumber();
+                                if (Double.IsInfinity(tempValue) || Double.IsNaN(tempValue)) tempValue = 0;
                                 if (tempMax < tempValue)
                                     tempMax = tempValue;
                                 if (tempMin > tempValue)

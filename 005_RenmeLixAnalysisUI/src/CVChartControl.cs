@@ -873,6 +873,7 @@ namespace RenmeLix.AnalysisUI
                             if (null != chartItem.Element)
                             {
                                 dblMax = chartItem.Element.GetValue(s).AsNumber();
+                                if (Double.IsInfinity(dblMax) || Double.IsNaN(dblMax)) { dblMax = 0; }
                                 if (dMin < dblMax) { dMin = dblMax;  }
                                 if (dMax > dblMax) { dMax = dblMax;  }
 

@@ -167,6 +167,56 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// An indicator that divides by zero in one scenario is drawn there as 0, as its point is:
+		/// the window's control by Scenario and the report's capturer keep a finite Y axis and the
+		/// other items' points.
+		/// </summary>
+		[Fact]
+		public void ChartWithAnInfiniteValueIsDrawnByTheControlAndTheCapturer()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				ICVScenario[] scenarios = { analysis.Scenarios.NewScenarioWrapper("Base", "Today"), analysis.Scenarios.NewScenarioWrapper("Growth", "More homes") };
+				ICVAssumption trees = analysis.Assumptions.NewAssumption("Trees", ecv_RangeType.Continuous);
+				ICVAssumption shops = analysis.Assumptions.NewAssumption("Spare shops", ecv_RangeType.Continuous);
+				for (int s = 0; s < 2; s++)
+				{
+					trees.SetValue(scenarios[s], new CVValue(40.0 + 20 * s));
+					shops.SetValue(scenarios[s], new CVValue(4.0 - 4 * s));
+				}
+				ICVIndicator perShop = analysis.Indicators.NewIndicator("Trees per Spare Shop", "", "", "", "[Assumption:Trees] / [Assumption:Spare shops]");
+				analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced;
+				foreach (ICVScenario s in scenarios)
+					perShop.Update(s);
+				Assert.True(double.IsInfinity(perShop.GetValue(scenarios[1]).AsNumber()));
+				ICVChart chart = analysis.Charts.NewChart("Greenery", ecv_ChartType.Bar);
+				chart.NewItem(trees, Color.Red, "Trees");
+				chart.NewItem(shops, Color.Blue, "Spare shops");
+				chart.NewItem(perShop, Color.Green, "Trees per Spare Shop");
+				// the Y axis's range, then each series' values: Growth's infinite value drawn as 0
+				Func<System.Windows.Forms.DataVisualization.Charting.Chart, string> drawn = c => c.ChartAreas[0].AxisY.Minimum + ".." + c.ChartAreas[0].AxisY.Maximum
+					+ " " + string.Join(" ", c.Series.Select(s => string.Join(",", s.Points.Select(p => p.YValues[0]))));
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					control.ChartMode = ecv_ChartMode.AllByScenario;
+					Assert.Equal("0..64 40,60 4,0 10,0", drawn(control.ChartControl));
+				}
+				CVChartCapturer capturer = new CVChartCapturer(chart);
+				capturer.GetBitmap(ecv_ChartMode.AllByScenario, scenarios, 375, 375).Dispose();
+				Assert.Equal("0..64 40,60 4,0 10,0", drawn(HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(capturer, "_ChartCtrl")));
+				capturer.Dispose();
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
+
 		[Fact]
 		public void ChartControlDrawsTheValuesOfTheShownScenario()
 		{

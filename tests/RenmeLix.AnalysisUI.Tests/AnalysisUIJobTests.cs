@@ -154,7 +154,62 @@ namespace RenmeLix.AnalysisUI.Tests
 						+ " | Base red,Growth blue,Infill third", draw(ecv_ChartMode.AllByItem, ecv_ChartType.Pie));
 					// Stacked in one scenario: a series for each item, stacked in one column
 					Assert.Equal("Land use:Growth=20 alert Land use:Growth=2 blue | Homes red,Shops blue", draw(ecv_ChartMode.Scenario, ecv_ChartType.Stacked));
+					// by Scenario, a Line chart's lines are in the items' colours, a Point chart's series each have a marker shape
+					draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Line);
+					Assert.Equal("red blue", string.Join(" ", control.ChartControl.Series.Select(s => name(s.Color))));
+					draw(ecv_ChartMode.AllByScenario, ecv_ChartType.Point);
+					Assert.Equal(2, control.ChartControl.Series.Select(s => s.MarkerStyle).Distinct().Count());
 				}
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
+
+		/// <summary>
+		/// An indicator that divides by zero in one scenario is drawn there as 0, as its point is:
+		/// the window's control by Scenario and the report's capturer keep a finite Y axis and the
+		/// other items' points.
+		/// </summary>
+		[Fact]
+		public void ChartWithAnInfiniteValueIsDrawnByTheControlAndTheCapturer()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				ICVScenario[] scenarios = { analysis.Scenarios.NewScenarioWrapper("Base", "Today"), analysis.Scenarios.NewScenarioWrapper("Growth", "More homes") };
+				ICVAssumption trees = analysis.Assumptions.NewAssumption("Trees", ecv_RangeType.Continuous);
+				ICVAssumption shops = analysis.Assumptions.NewAssumption("Spare shops", ecv_RangeType.Continuous);
+				for (int s = 0; s < 2; s++)
+				{
+					trees.SetValue(scenarios[s], new CVValue(40.0 + 20 * s));
+					shops.SetValue(scenarios[s], new CVValue(4.0 - 4 * s));
+				}
+				ICVIndicator perShop = analysis.Indicators.NewIndicator("Trees per Spare Shop", "", "", "", "[Assumption:Trees] / [Assumption:Spare shops]");
+				analysis.CurrentExecutionConditions = ecv_FormulaExecutionCondition.Forced;
+				foreach (ICVScenario s in scenarios)
+					perShop.Update(s);
+				Assert.True(double.IsInfinity(perShop.GetValue(scenarios[1]).AsNumber()));
+				ICVChart chart = analysis.Charts.NewChart("Greenery", ecv_ChartType.Bar);
+				chart.NewItem(trees, Color.Red, "Trees");
+				chart.NewItem(shops, Color.Blue, "Spare shops");
+				chart.NewItem(perShop, Color.Green, "Trees per Spare Shop");
+				// the Y axis's range, then each series' values: Growth's infinite value drawn as 0
+				Func<System.Windows.Forms.DataVisualization.Charting.Chart, string> drawn = c => c.ChartAreas[0].AxisY.Minimum + ".." + c.ChartAreas[0].AxisY.Maximum
+					+ " " + string.Join(" ", c.Series.Select(s => string.Join(",", s.Points.Select(p => p.YValues[0]))));
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					control.ChartMode = ecv_ChartMode.AllByScenario;
+					Assert.Equal("0..64 40,60 4,0 10,0", drawn(control.ChartControl));
+				}
+				CVChartCapturer capturer = new CVChartCapturer(chart);
+				capturer.GetBitmap(ecv_ChartMode.AllByScenario, scenarios, 375, 375).Dispose();
+				Assert.Equal("0..64 40,60 4,0 10,0", drawn(HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(capturer, "_ChartCtrl")));
+				capturer.Dispose();
 			}
 			finally
 			{

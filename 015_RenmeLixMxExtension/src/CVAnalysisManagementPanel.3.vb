@@ -30,7 +30,106 @@ Partial Public Class CVAnalysisManagementPanel
         End Try
     End Sub
 
+    ' The clicked node's kind, element, layer and category go into the fields the menu's subs read, and
+    ' the menu shows what applies to that kind of node
     Private Sub SelectTreeNode(ByVal node As System.Windows.Forms.TreeNode)
+        Dim sTag As String = Convert.ToString(node.Tag)
+        Dim groupNode As TreeNode = node
+
+        ' The group of a node is its first-level node (Data, Scenarios, Assumptions, ...), whose tag
+        ' names the kind; the analysis node is its own
+        Do While GetNodeDepth(groupNode) > 1
+            groupNode = groupNode.Parent
+        Loop
+        Dim sGroup As String = Convert.ToString(groupNode.Tag)
+
+        Tree.SelectedNode = node
+        HideMenuItems()
+
+        _sElementType = sTag
+        _sElement = node.Text
+        _sCategory = Nothing
+        _sLayer = Nothing
+
+        If sTag = "Base" Then
+            _sElementType = "Analysis"
+            mnuProperties.Visible = True
+        ElseIf node Is groupNode OrElse node.Parent Is _AlertsNode Then
+            ' A group, or a type folder of the alerts: new components of its kind
+            _sElement = Nothing
+            mnuNewLayer.Visible = (sGroup = "Layer")
+            mnuAddLayer.Visible = mnuNewLayer.Visible
+            mnuNewScenario.Visible = (sGroup = "Scenario")
+            mnuNewChart.Visible = (sGroup = "Chart")
+            mnuNewAlert.Visible = (sGroup = "Alert")
+            mnuNewAssumption.Visible = (sGroup = "Assumption")
+            mnuNewAttribute.Visible = (sGroup = "Attribute")
+            mnuNewIndicator.Visible = (sGroup = "Indicator")
+            mnuNewCategory.Visible = mnuNewAssumption.Visible OrElse mnuNewAttribute.Visible OrElse mnuNewIndicator.Visible
+        ElseIf sTag = "Category" Then
+            ' A category of the assumptions or indicators, or of a layer under the attributes
+            _sCategory = node.Text
+            If sGroup = "Attribute" Then _sLayer = node.Parent.Text
+            mnuNewAssumption.Visible = (sGroup = "Assumption")
+            mnuNewAttribute.Visible = (sGroup = "Attribute")
+            mnuNewIndicator.Visible = (sGroup = "Indicator")
+            mnuNewCategory.Visible = True
+            mnuDelete.Visible = True
+            ' As on the category tab, the empty category is not deleted
+            mnuDelete.Enabled = (node.Text <> Analysis.Categories.EmptyName)
+            mnuProperties.Visible = True
+        Else
+            If sTag = "Element" Then
+                ' As in Tree_ItemDrag, the node two levels up names an element's kind (a layer, an
+                ' attribute's); its parent is its category (an alert's, its type folder)
+                _sElementType = Convert.ToString(node.Parent.Parent.Tag)
+                If _sElementType = "Layer" Then
+                    _sElementType = "Attribute"
+                    _sLayer = node.Parent.Parent.Text
+                End If
+                If _sElementType <> "Alert" Then _sCategory = node.Parent.Text
+            ElseIf sTag = "Layer" Then
+                _sLayer = node.Text
+            End If
+
+            Select Case _sElementType
+                Case "Assumption", "Attribute", "Indicator"
+                    mnuNewAlert.Visible = True
+                    mnuEditFormula.Visible = (_sElementType <> "Assumption")
+                    mnuAttributeTable.Visible = (_sElementType = "Attribute")
+                Case "Layer"
+                    mnuNewAttribute.Visible = True
+                    mnuAttributeTable.Visible = True
+                    mnuMakeDynamic.Visible = True
+                    mnuMakeDynamic.Enabled = Not Analysis.Layers(_sLayer).IsDynamic
+            End Select
+            ' Duplicate has code for elements, alerts and charts only
+            mnuDuplicate.Visible = (_sElementType <> "Scenario" AndAlso _sElementType <> "Layer")
+            mnuDelete.Visible = True
+            mnuProperties.Visible = True
+        End If
+
+        ' Every node but the analysis offers the list of its group
+        mnuLayerList.Visible = (sGroup = "Layer")
+        mnuScenarioList.Visible = (sGroup = "Scenario")
+        mnuAssumptionList.Visible = (sGroup = "Assumption")
+        mnuAttributeList.Visible = (sGroup = "Attribute")
+        mnuIndicatorList.Visible = (sGroup = "Indicator")
+        mnuAlertList.Visible = (sGroup = "Alert")
+        mnuChartList.Visible = (sGroup = "Chart")
+
+        ' A separator shows only between items shown
+        Dim sep As MenuItem = Nothing
+        Dim bAbove As Boolean = False
+        For Each item As MenuItem In TreeMenu.MenuItems
+            If item.Text = "-" Then
+                sep = item
+            ElseIf item.Visible Then
+                If bAbove AndAlso sep IsNot Nothing Then sep.Visible = True
+                sep = Nothing
+                bAbove = True
+            End If
+        Next
     End Sub
 
     ' Returns the depth of a node in the tree, where the root returns 0. If node is a Nothing reference, returns -1

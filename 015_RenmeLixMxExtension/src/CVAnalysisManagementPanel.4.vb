@@ -822,6 +822,85 @@ Partial Public Class CVAnalysisManagementPanel
         GUIHelper.DeleteCategory(Analysis, CategoryTree.SelectedNode.Text)
     End Sub
 
+    Private Sub Tree_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Tree.MouseUp
+        ' A right click on a node selects it and opens, where it was clicked, the menu of what applies
+        ' to it.
+        If e.Button <> MouseButtons.Right Then Return
+        Dim node As TreeNode = Tree.GetNodeAt(e.X, e.Y)
+        If node Is Nothing Then Return
+        SelectTreeNode(node)
+        TreeMenu.Show(Tree, New Point(e.X, e.Y))
+    End Sub
+
+    ' The tree menu's items act on the node SelectTreeNode took. Link Across Scenarios and Unlink
+    ' Layer have no code and stay hidden.
+    Private Sub mnuNewScenario_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewScenario.Click
+        NewScenario()
+    End Sub
+    Private Sub mnuNewLayer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewLayer.Click
+        NewLayer()
+    End Sub
+    Private Sub mnuAddLayer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAddLayer.Click
+        AddLayer()
+    End Sub
+    Private Sub mnuNewChart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewChart.Click
+        NewChart()
+    End Sub
+    Private Sub mnuNewCategory_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewCategory.Click
+        GUIHelper.NewCategory(_FormsMgr)
+    End Sub
+    Private Sub mnuNewAssumption_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewAssumption.Click
+        NewAssumption()
+    End Sub
+    Private Sub mnuNewAttribute_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewAttribute.Click
+        NewAttribute()
+    End Sub
+    Private Sub mnuNewIndicator_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewIndicator.Click
+        NewIndicator()
+    End Sub
+    Private Sub mnuNewAlert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewAlert.Click
+        NewAlert()
+    End Sub
+    Private Sub mnuDuplicate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDuplicate.Click
+        Duplicate()
+    End Sub
+    Private Sub mnuDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
+        Delete()
+    End Sub
+    Private Sub mnuEditFormula_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuEditFormula.Click
+        ShowProperties(True)
+    End Sub
+    Private Sub mnuAttributeTable_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAttributeTable.Click
+        OpenAttributeTable()
+    End Sub
+    Private Sub mnuMakeDynamic_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMakeDynamic.Click
+        Analysis.MakeLayerDynamic(Analysis.Layers(_sLayer))
+    End Sub
+    Private Sub mnuProperties_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuProperties.Click
+        ShowProperties()
+    End Sub
+    Private Sub mnuAssumptionList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAssumptionList.Click
+        GUIHelper.OpenAssumptions(Analysis)
+    End Sub
+    Private Sub mnuIndicatorList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuIndicatorList.Click
+        GUIHelper.OpenIndicators(Analysis)
+    End Sub
+    Private Sub mnuScenarioList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScenarioList.Click
+        GUIHelper.OpenScenarios(Analysis)
+    End Sub
+    Private Sub mnuChartList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuChartList.Click
+        GUIHelper.OpenCharts(Analysis)
+    End Sub
+    Private Sub mnuLayerList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuLayerList.Click
+        GUIHelper.OpenData(Analysis)
+    End Sub
+    Private Sub mnuAlertList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAlertList.Click
+        GUIHelper.OpenAlerts(Analysis)
+    End Sub
+    Private Sub mnuAttributeList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAttributeList.Click
+        GUIHelper.OpenCalculations(Analysis)
+    End Sub
+
 #End Region
 
 End Class

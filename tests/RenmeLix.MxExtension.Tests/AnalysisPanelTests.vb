@@ -80,6 +80,33 @@ Public Class AnalysisPanelTests
     End Sub
 
     <Fact>
+    Public Sub A_right_click_in_the_tree_opens_the_menu_of_the_node_and_its_items_act_on_it()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = NewPlan(host)
+            analysis.Indicators.NewIndicator("Homes", "", "", "", "Sum(1, 2)")
+            analysis.Charts.NewChart("Jobs", ecv_ChartType.Column)
+            Dim p As CVAnalysisManagementPanel = Panel(host)
+            Find(Of TabControl)(p, "Tabs").SelectedIndex = 1
+            Dim tree As TreeView = Find(Of TreeView)(p, "Tree")
+            Dim group As Func(Of String, TreeNode) = Function(tag) tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) CStr(n.Tag) = tag)
+            Dim item As Func(Of String, MenuItem) = Function(text) p.TreeMenu.MenuItems.Cast(Of MenuItem).Single(Function(m) m.Text = text)
+
+            Dim shown As String() = RightClick(p, tree, group("Indicator").Nodes.Cast(Of TreeNode).SelectMany(Function(c) c.Nodes.Cast(Of TreeNode)).Single(Function(n) n.Text = "Homes"))
+            Assert.True({"Properties...", "Duplicate", "Delete"}.All(Function(t) shown.Contains(t)) AndAlso Not shown.Contains("New Scenario"), "shown: " & String.Join(", ", shown))
+            Dim answers As ModalAnswers = ModalAnswers.Run(Sub() item("Duplicate").PerformClick(), Function(f) ComponentCommandTests.Press(f, "OK"))
+            Assert.True(analysis.Indicators.Count = 2, String.Join(Environment.NewLine, answers.Seen))
+
+            RightClick(p, tree, group("Chart"))
+            answers = ModalAnswers.Run(Sub() item("New Chart").PerformClick())
+            Assert.True(answers.Has("EditChart"), String.Join(Environment.NewLine, answers.Seen))
+
+            RightClick(p, tree, group("Chart").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Jobs"))
+            answers = ModalAnswers.Run(Sub() item("Delete").PerformClick(), Function(f) ComponentCommandTests.Press(f, "Yes"))
+            Assert.False(analysis.Charts.Contains("Jobs"), String.Join(Environment.NewLine, answers.Seen))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Components_added_and_removed_show_in_and_leave_the_tree()
         Using host As New HostSession()
             Dim analysis As ICVAnalysis = NewPlan(host)
@@ -93,6 +120,28 @@ Public Class AnalysisPanelTests
             Assert.DoesNotContain("Growth Rate", assumptionNames())
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A right click on a node of the tree as the mouse gives it (the right button down and up on the
+    ''' node); returns the items of the tree's menu that it shows. The menu is closed as a user closes
+    ''' it, by a click beside it (xdotool, once it is up).
+    ''' </summary>
+    Private Shared Function RightClick(ByVal p As CVAnalysisManagementPanel, ByVal tree As TreeView, ByVal node As TreeNode) As String()
+        Dim shown As String() = {}
+        node.EnsureVisible()
+        Dim beside As Drawing.Point = tree.PointToScreen(New Drawing.Point(node.Bounds.Left + 1, node.Bounds.Top + 1))
+        Dim popup As EventHandler =
+            Sub()
+                shown = p.TreeMenu.MenuItems.Cast(Of MenuItem).Where(Function(m) m.Visible).Select(Function(m) m.Text).ToArray()
+                Diagnostics.Process.Start("xdotool", "sleep 0.3 mousemove --sync " & beside.X & " " & beside.Y & " click 1")
+            End Sub
+        AddHandler p.TreeMenu.Popup, popup
+        For Each sEvent As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(Control).GetMethod(sEvent, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tree, {New MouseEventArgs(MouseButtons.Right, 1, node.Bounds.Left + 4, node.Bounds.Top + 4, 0)})
+        Next
+        RemoveHandler p.TreeMenu.Popup, popup
+        Return shown
+    End Function
 
     Private Shared Function PressOK(ByVal f As Form) As Boolean
         Dim ok As Button = TryCast(f.AcceptButton, Button)

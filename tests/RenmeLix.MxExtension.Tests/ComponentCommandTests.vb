@@ -11,7 +11,7 @@ Public Class ComponentCommandTests
         Return host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
     End Function
 
-    Private Shared Function Press(ByVal f As Form, ByVal caption As String) As Boolean
+    Friend Shared Function Press(ByVal f As Form, ByVal caption As String) As Boolean
         Dim button As Button = AllControls(f).OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = caption)
         If button Is Nothing Then Return False
         button.PerformClick()

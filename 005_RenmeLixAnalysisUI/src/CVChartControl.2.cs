@@ -481,8 +481,10 @@ namespace RenmeLix.AnalysisUI
             return i + 1; //'Charts are 1 based
         }
         /// <summary>
-        /// An index past the end returns the last scenario, and an empty list returns the base
-        /// scenario. A null _Scenarios also gives the base scenario.
+        /// The scenario drawn at that index: by Selected Scenario counts only the scenarios with
+        /// DisplayData set, as it draws them (every scenario was counted). An index past the end
+        /// returns the last scenario, and an empty list returns the base scenario. A null
+        /// _Scenarios also gives the base scenario.
         /// </summary>
         private ICVScenario GetScenarioItem(int iScenario)
         {
@@ -492,6 +494,8 @@ namespace RenmeLix.AnalysisUI
             if (_Scenarios == null) { return this.Analysis.Scenarios.BaseScenario; }
             foreach (object currentScenario in _Scenarios)
             {
+                if (_ChartMode == ecv_ChartMode.AllBySelectedScenario && !((ICVScenario)currentScenario).DisplayData)
+                    continue;
                 scenario = (ICVScenario)currentScenario;
                 if (i == iScenario)
                     break;
@@ -508,13 +512,13 @@ namespace RenmeLix.AnalysisUI
             return fxScenario;
         }
         /// <summary>
-        /// Play Scenes counts every scenario, while the other modes count only those with
-        /// DisplayData set.
+        /// By Selected Scenario counts only the scenarios with DisplayData set, the other modes
+        /// every scenario, as they are drawn (the two were the other way round).
         /// </summary>
         private int GetScenarioDisplayCount()
         {
             int display = 0;
-            if (this._ChartMode == ecv_ChartMode.AllBySelectedScenario)
+            if (this._ChartMode != ecv_ChartMode.AllBySelectedScenario)
             {
                 display = this._Scenarios.Count;
             }

@@ -203,8 +203,9 @@ namespace RenmeLix.AnalysisUI
 
       try
       {
-        //set the list of scenarios that display data
-        if (_ChartMode == ecv_ChartMode.AllByItem)
+        //set the list of scenarios that display data, those by Selected Scenario draws (was by
+        //Item, which draws every scenario)
+        if (_ChartMode == ecv_ChartMode.AllBySelectedScenario)
         {
           foreach (ICVScenario sc in _Scenarios)
           {
@@ -236,9 +237,10 @@ namespace RenmeLix.AnalysisUI
           }
           else if (_ChartMode == ecv_ChartMode.AllByScenario)
           {
-            // For Bar3D and StackedBar, series map to chart items; otherwise series map to
-            // scenarios, so the test switches between element and scenario.
-            if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
+            // Series map to chart items unless the layout drawn has a series per scenario
+            // (_bSeriesIsScenario; the test was the first commit's Bar3D and StackedBar, mapped to
+            // Column and Stacked), so the test switches between element and scenario.
+            if (!_bSeriesIsScenario)
             {
               //rely on a changed element
               try
@@ -268,11 +270,12 @@ namespace RenmeLix.AnalysisUI
           else if ((_ChartMode == ecv_ChartMode.AllByItem)
                 || (_ChartMode == ecv_ChartMode.AllBySelectedScenario))
           {
-            if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
+            // A series per scenario drawn when the layout has one (was Column and Stacked)
+            if (_bSeriesIsScenario)
             {
               if (_Scenarios.Count > i)
               {
-                scenario = (ICVScenario)_Scenarios[i];
+                scenario = this.GetScenarioItem(i);
                 if (_ChangedScenario == null || scenario == _ChangedScenario)
                 {
                   bShow = true;
@@ -330,7 +333,8 @@ namespace RenmeLix.AnalysisUI
               }
               else if (_ChartMode == ecv_ChartMode.AllByScenario)
               {
-                if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked)
+                // points are scenarios when series are items (was Column and Stacked)
+                if (!_bSeriesIsScenario)
                 {
                   //if the scenario that has just changed is not actually one of the scenarios in the chart, skip it
                   if (_Scenarios.Count > j)
@@ -357,7 +361,8 @@ namespace RenmeLix.AnalysisUI
               }
               else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario || _ChartMode == ecv_ChartMode.AllByItem)
               {
-                if (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked || _Chart.Type == ecv_ChartType.Point)
+                // points are items when series are scenarios (was Column, Stacked and Point)
+                if (_bSeriesIsScenario)
                 {
                   if (chartItems.Count > j)
                   {
@@ -370,9 +375,10 @@ namespace RenmeLix.AnalysisUI
                 }
                 else
                 {
-                  // In multiplescenariomultipleitem mode, point j maps to the j-th scenario with
-                  // DisplayData set, because hidden scenarios have no points.
-                  if (_ChartMode == ecv_ChartMode.AllBySelectedScenario && _Scenarios.Count > j)
+                  // By Selected Scenario, point j maps to the j-th scenario with DisplayData set,
+                  // because hidden scenarios have no points; by Item draws every scenario (the two
+                  // were the other way round).
+                  if (_ChartMode == ecv_ChartMode.AllByItem && _Scenarios.Count > j)
                   {
                     scenario = (ICVScenario)_Scenarios[j];
                   }
@@ -774,9 +780,9 @@ namespace RenmeLix.AnalysisUI
           if (result.ChartElementType == System.Windows.Forms.DataVisualization.Charting.ChartElementType.DataPoint)
           {
             _iPoint = result.PointIndex;
-            // For data points the series index is always set to 0, so the modes that pick
-            // iChartIndex = _iSeries always select the first chart item.
-            _iSeries = 0;
+            // The hit series (was 0 for every data point, so the modes that took the item from the
+            // series always selected the first chart item).
+            _iSeries = _fxChart.Series.IndexOf(result.Series);
 
             if (_Chart.IsAttributeChart)
             {
@@ -784,30 +790,10 @@ namespace RenmeLix.AnalysisUI
             }
             else
             {
-              if (_ChartMode == ecv_ChartMode.AllByScenario
-                && (_Chart.Type == ecv_ChartType.Column || _Chart.Type == ecv_ChartType.Stacked))
-              {
-                iChartIndex = _iSeries;
-              }
-              else if (_ChartMode == ecv_ChartMode.AllBySelectedScenario | _ChartMode == ecv_ChartMode.AllByItem)
-              {
-                if (_Chart.Type == ecv_ChartType.Column | _Chart.Type == ecv_ChartType.Stacked | _Chart.Type == ecv_ChartType.Point)
-                {
-                  iChartIndex = _iPoint;
-                }
-                else
-                {
-                  iChartIndex = _iSeries;
-                }
-              }
-              else if (_ChartMode == ecv_ChartMode.AllByScenario)
-              {
-                iChartIndex = _iPoint;
-              }
-              else
-              {
-                iChartIndex = _iPoint;
-              }
+              // The item is the point's place among the series' current values when the layout
+              // drawn has a series per scenario, else the series (the mode and type branches here
+              // followed the first commit's layouts); a previous-value point selects no item.
+              iChartIndex = _bSeriesIsScenario ? FilteredDataPoints(_iSeries).IndexOf((DataPoint)result.Object) : _iSeries;
             }
 
           }

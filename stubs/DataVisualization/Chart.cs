@@ -142,6 +142,8 @@ namespace System.Windows.Forms.DataVisualization.Charting
         public object Object { get; set; }
         /// <summary>The index of the data point in its series, or of the strip line in its axis.</summary>
         public int PointIndex { get; set; }
+        /// <summary>The series of the data point hit, or null.</summary>
+        public Series Series { get; set; }
     }
 
     /// <summary>The arguments of a chart paint event.</summary>

@@ -767,7 +767,7 @@ namespace System.Windows.Forms.DataVisualization.Charting
                             break;
                     }
                     _anchors[p] = anchor;
-                    _hits.Add(new Hit { Box = bar, ToolTip = p.ToolTip, Result = new HitTestResult { ChartArea = layout.Area, ChartElementType = ChartElementType.DataPoint, Object = p, PointIndex = i } });
+                    _hits.Add(new Hit { Box = bar, ToolTip = p.ToolTip, Result = new HitTestResult { ChartArea = layout.Area, ChartElementType = ChartElementType.DataPoint, Object = p, PointIndex = i, Series = s } });
 
                     string label = LabelOf(p, 0);
                     if (label != null)
@@ -827,7 +827,7 @@ namespace System.Windows.Forms.DataVisualization.Charting
                 float reach = outside ? diameter * 0.62f : diameter * (s.ChartType == SeriesChartType.Doughnut ? 0.375f : 0.32f);
                 PointF anchor = new PointF(center.X + reach * (float)Math.Cos(middle), center.Y + reach * (float)Math.Sin(middle));
                 _anchors[p] = anchor;
-                _hits.Add(new Hit { Shape = slice, ToolTip = p.ToolTip, Result = new HitTestResult { ChartArea = AreaOf(s), ChartElementType = ChartElementType.DataPoint, Object = p, PointIndex = i } });
+                _hits.Add(new Hit { Shape = slice, ToolTip = p.ToolTip, Result = new HitTestResult { ChartArea = AreaOf(s), ChartElementType = ChartElementType.DataPoint, Object = p, PointIndex = i, Series = s } });
                 angle += sweep;
             }
             if (s.ChartType == SeriesChartType.Doughnut)

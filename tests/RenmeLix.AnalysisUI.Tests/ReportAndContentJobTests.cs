@@ -316,6 +316,85 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// A Bar and a Line chart in the charts window's All Scenarios modes take each point's
+		/// scenario and item as the window drew them: by Scenario and by Item, after an assumption is
+		/// edited twice the previous point holds the first edit's value, and a right-click on each of
+		/// the second item's points opens that item's properties; by Selected Scenario with the
+		/// middle scenario unticked, the last point's item line is at its own scenario's target.
+		/// </summary>
+		[Fact]
+		public void ChartsWindowTakesEachPointsScenarioAndItemInTheAllScenariosModes()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				ICVScenario today = analysis.Scenarios["Today"];
+				ICVScenario[] scenarios = { today, analysis.Scenarios.NewScenario("Growth", false, today), analysis.Scenarios.NewScenario("South", false, today) };
+				Func<string, double[], ICVAssumption> assumption = (sName, values) =>
+				{
+					ICVAssumption a = analysis.Assumptions.NewAssumption(sName, ecv_RangeType.Continuous);
+					for (int s = 0; s < 3; s++)
+						a.SetValue(scenarios[s], new CVValue(values[s]));
+					return a;
+				};
+				ICVAssumption homes = assumption("Homes", new[] { 100.0, 200, 300 }), shops = assumption("Shops", new[] { 10.0, 20, 30 });
+				ICVAssumption goal = assumption("Goal", new[] { 5.0, 10, 35 });
+				host.FormsManager.ShowForm(ecv_Form.Charts);
+				ChartsWindow charts = (ChartsWindow)host.FormsManager.GetDockableForm(ecv_Form.Charts).UserData;
+				ICVChart[] shown = { analysis.Charts.NewChart("Count", ecv_ChartType.Bar), analysis.Charts.NewChart("Trend", ecv_ChartType.Line) };
+				foreach (ICVChart c in shown)
+				{
+					c.NewItem(homes, System.Drawing.Color.Red, "Homes");
+					c.NewItem(shops, System.Drawing.Color.Blue, "Shops").SetTargetPosition(goal, ecv_ChartItemTarget.ItemLine);
+				}
+				ComboBox modes = HostedSession.Field<ComboBox>(charts, "cboScenario");
+				Action<ecv_ChartMode> show = mode => modes.SelectedItem = modes.Items.Cast<RenmeLix.BasicUI.ComboItem>().Single(i => (ecv_ChartMode)i.Value == mode);
+				// the window makes its rows anew for each mode
+				Func<ICVChart, CVChartControl> control = c => HostedSession.Field<CVChartControl>(HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows")
+					.Cast<CVChartRow>().Single(r => r.Chart == c), "_ChartCtrl");
+				List<string> opened = new List<string>();
+				double dHomes = 200;
+				foreach (ecv_ChartMode mode in new[] { ecv_ChartMode.AllByScenario, ecv_ChartMode.AllByItem })
+				{
+					show(mode);
+					// Homes in Growth edited twice, as the assumption's control does
+					for (int k = 0; k < 2; k++)
+					{
+						homes.SetValue(scenarios[1], new CVValue(dHomes += 10));
+						analysis.AssumptionChanged(homes, scenarios[1]);
+					}
+					foreach (ICVChart c in shown)
+					{
+						System.Windows.Forms.DataVisualization.Charting.Chart drawn = control(c).ChartControl;
+						Assert.Equal(new[] { dHomes - 10 }, drawn.Series.SelectMany(s => s.Points).Where(p => p["PreVal"] == "1").Select(p => p.YValues[0]));
+						// Shops' points, found from the bottom up by the chart's hit test: a right-click, then Assumption Properties
+						List<object> shopsPoints = drawn.Series.SelectMany(s => s.Points).Where(p => p["PreVal"] != "1" && p.YValues[0] < 100).ToList<object>();
+						for (int y = drawn.ClientSize.Height - 1; y >= 0 && shopsPoints.Count > 0; y -= 3)
+							for (int x = 0; x < drawn.ClientSize.Width; x += 3)
+								if (shopsPoints.Remove(drawn.HitTest(x, y).Object))
+								{
+									typeof(Control).GetMethod("OnMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+										.Invoke(drawn, new object[] { new MouseEventArgs(MouseButtons.Right, 1, x, y, 0) });
+									host.When<AssumptionInfo>(ai => { opened.Add(HostedSession.Field<Label>(ai, "lblName").Text); HostedSession.Click(ai, "btnOK"); });
+									HostedSession.Field<ToolStripMenuItem>(HostedSession.Field<CVChartOptionsMenu>(control(c), "mnuOptions"), "_mnuAssumptionProperties").PerformClick();
+								}
+					}
+				}
+				Assert.Equal(Enumerable.Repeat("Shops", 12), opened);
+				// by Selected Scenario with Growth unticked: Shops in South (30) has its line at South's goal
+				scenarios[1].DisplayData = false;
+				show(ecv_ChartMode.AllBySelectedScenario);
+				foreach (ICVChart c in shown)
+				{
+					System.Windows.Forms.DataVisualization.Charting.Chart drawn = control(c).ChartControl;
+					Assert.Equal(new[] { "10 at 5", "30 at 35" }, drawn.Annotations.Where(a => a.Name.StartsWith("targetitem: ") && drawn.Series.Any(s => s.Points.Contains(a.AnchorDataPoint)))
+						.Select(a => a.AnchorDataPoint.YValues[0] + " at " + a.AnchorY).OrderBy(t => t));
+				}
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
 		/// The charts window takes a new chart of the analysis as a row, and its options menu
 		/// saves every chart as an image into the folder chosen.
 		/// </summary>

@@ -1229,6 +1229,9 @@ namespace RenmeLix.Analysis
 							case "Doughnut":
                                 Chart.Type = ecv_ChartType.Doughnut;
 								break;
+							case "Column":
+								Chart.Type = ecv_ChartType.Column;
+								break;
 							case "Stacked":
                                 Chart.Type = ecv_ChartType.Stacked;
 								break;

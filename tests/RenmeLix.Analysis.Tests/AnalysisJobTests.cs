@@ -91,6 +91,7 @@ namespace RenmeLix.Analysis.Tests
 		public void AnalysisIsWrittenAndReadBack()
 		{
 			UpdateIndicators();
+			_analysis.Charts.NewChart("Homes", ecv_ChartType.Column);
 			_analysis.SaveAnalysis("");
 			string file = Path.Combine(_folder, "CVAnalysisInfo.xml");
 			XmlDocument xml = new XmlDocument();
@@ -108,6 +109,7 @@ namespace RenmeLix.Analysis.Tests
 				ICVIndicator indicator = (ICVIndicator)read.Indicators["Doubled"];
 				Assert.Equal(13.0, indicator.GetValue(read.Scenarios["Growth"]).AsNumber());
 				Assert.Equal("[ Assumption:Rate ] * 2 + Sum ( 1, 2 )", indicator.FormulaString);
+				Assert.Equal(ecv_ChartType.Column, read.Charts["Homes"].Type);
 			}
 			finally
 			{

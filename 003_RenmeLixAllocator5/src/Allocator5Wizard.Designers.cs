@@ -1691,6 +1691,7 @@ namespace RenmeLix.Allocator5
             this.cmbGrowthAmount.Size = new System.Drawing.Size(191, 21);
             this.cmbGrowthAmount.TabIndex = 0;
             this.cmbGrowthAmount.SelectedIndexChanged += new System.EventHandler(this.cmbGrowthAmount_SelectedIndexChanged);
+            this.cmbGrowthAmount.Leave += new System.EventHandler(this.cmbGrowthAmount_Leave);
             // 
             // label44
             // 

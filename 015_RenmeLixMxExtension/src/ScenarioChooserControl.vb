@@ -185,6 +185,10 @@ Public Class ScenarioChooserControl
     End Sub
 
     Private Sub _App_AnalysisClosed(sender As Object)
+        ' The closed analysis's scenarios leave the list, without switching a map.
+        _bIgnoreMapChange = True
+        cmbActiveScenario.Items.Clear()
+        _bIgnoreMapChange = False
         _Analysis = Nothing
     End Sub
 

@@ -159,6 +159,13 @@ Public Class ViewCommandTests
             combo.SelectedItem = "Base"
             Assert.Equal("Base", copy.ActiveMapName)
 
+            ' File > New closes the analysis: its scenarios leave the list; the next analysis opened fills it again.
+            host.App.NewDocument(False, Nothing)
+            Assert.Null(host.Extension.ActiveAnalysis)
+            Assert.Empty(combo.Items)
+            host.Extension.OpenAnalysis(copy.Path)
+            Assert.Equal(New Object() {"Base", "Plan"}, combo.Items.Cast(Of Object).OrderBy(Function(o) o.ToString()).ToArray())
+
             toggle.OnClick()
             Assert.False(ToolbarVisible(host, Bar))
         End Using

@@ -738,7 +738,7 @@ namespace RenmeLix.CommonImpacts
 						break;
 				}
                 if(_Analysis.Scenarios.Count > 1)
-					chartControl.ChartMode = ecv_ChartMode.AllByItem;
+					chartControl.ChartMode = ecv_ChartMode.AllByScenario;
 				else
 				{
 					foreach(ICVScenario scenario in chart.Analysis.Scenarios)

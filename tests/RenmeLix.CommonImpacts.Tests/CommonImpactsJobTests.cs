@@ -228,12 +228,40 @@ namespace RenmeLix.CommonImpacts.Tests
 			return analysis.Indicators[indicator].GetValue(analysis.Scenarios["Base"]).AsNumber();
 		}
 
+		/// <summary>
+		/// The labels under a chart image's X axis (the longest dark line in its lower half): runs of columns holding
+		/// dark pixels below the axis's tick marks, a label's words closer than 12 pixels.
+		/// </summary>
+		private static int AxisLabels(string file)
+		{
+			Func<System.Drawing.Color, bool> dark = c => c.R + c.G + c.B < 300;
+			using (System.Drawing.Bitmap image = new System.Drawing.Bitmap(file))
+			{
+				int axis = 0, longest = 0;
+				for (int y = image.Height / 2; y < image.Height; y++)
+					for (int x = 0, run = 0; x < image.Width; x++)
+					{
+						run = dark(image.GetPixel(x, y)) ? run + 1 : 0;
+						if (run > longest) { longest = run; axis = y; }
+					}
+				int labels = 0, gap = image.Width;
+				for (int x = 0; x < image.Width; x++)
+				{
+					bool ink = Enumerable.Range(axis + 6, Math.Max(0, image.Height - axis - 6)).Any(y => dark(image.GetPixel(x, y)));
+					if (ink && gap > 12) labels++;
+					gap = ink ? 0 : gap + 1;
+				}
+				return labels;
+			}
+		}
+
 		[Fact]
 		public void Finish_makes_the_impacts_charts_and_report_and_a_second_run_replaces_them()
 		{
 			ICVAnalysis analysis;
 			using (HostSession host = Start(out analysis))
 			{
+				ModalAnswers.Run(() => analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Base"]));
 				List<string> pages = new List<string>();
 				string today = DateTime.Now.ToLongDateString();
 				ModalAnswers answers = RunAll(host, "20", pages);
@@ -285,6 +313,9 @@ namespace RenmeLix.CommonImpacts.Tests
 				Assert.Contains("window.open(\"" + Path.Combine(folder, "PrintReport.htm").Replace("\\", "\\\\") + "\")", report);
 				Assert.True(File.Exists(Path.Combine(folder, "Images", "Population.png")));
 				Assert.Contains("<img src=\"Images/Population.png\"", report);
+				// With two scenarios each chart image, in both files, stands a bar over each scenario: two labels on its axis.
+				foreach (string image in Directory.GetFiles(Path.Combine(folder, "Images"), "*.png"))
+					Assert.Equal(Path.GetFileName(image) + ": 2", Path.GetFileName(image) + ": " + AxisLabels(image));
 
 				// Run again at 10 mills: the same components, recomputed, none added beside them.
 				string[] indicators = analysis.Indicators.Cast<ICVIndicator>().Select(i => i.Name).ToArray();

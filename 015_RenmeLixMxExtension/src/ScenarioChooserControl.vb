@@ -188,6 +188,8 @@ Public Class ScenarioChooserControl
         ' The closed analysis's scenarios leave the list, without switching a map.
         _bIgnoreMapChange = True
         cmbActiveScenario.Items.Clear()
+        ' (the combo box's own reset clears its text with the items; mono's keeps the text)
+        cmbActiveScenario.Text = ""
         _bIgnoreMapChange = False
         _Analysis = Nothing
     End Sub

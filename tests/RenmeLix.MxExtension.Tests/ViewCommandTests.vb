@@ -163,6 +163,7 @@ Public Class ViewCommandTests
             host.App.NewDocument(False, Nothing)
             Assert.Null(host.Extension.ActiveAnalysis)
             Assert.Empty(combo.Items)
+            Assert.Equal("", combo.Text)
             host.Extension.OpenAnalysis(copy.Path)
             Assert.Equal(New Object() {"Base", "Plan"}, combo.Items.Cast(Of Object).OrderBy(Function(o) o.ToString()).ToArray())
 

@@ -2565,6 +2565,7 @@ namespace RenmeLix.Analysis
                                 {
                                     tempTargetValue = cvLine.Value;
                                 }
+                                if (Double.IsInfinity(tempTargetValue) || Double.IsNaN(tempTargetValue)) tempTargetValue = 0;
                                 if (tempMax < tempTargetValue)
                                     tempMax = tempTargetValue;
                                 if (tempMin > tempTargetValue)

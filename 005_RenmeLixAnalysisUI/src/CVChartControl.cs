@@ -921,6 +921,7 @@ namespace RenmeLix.AnalysisUI
                             dblMin = line.Element.GetValue(this._Scenario).AsNumber();
                         else
                             dblMin = line.Value;
+                        if (Double.IsInfinity(dblMin) || Double.IsNaN(dblMin)) { dblMin = 0; }
                         if (dMin < dblMin) { dMin = dblMin; }
                         if (dMax > dblMin) { dMax = dblMin; }
                     }

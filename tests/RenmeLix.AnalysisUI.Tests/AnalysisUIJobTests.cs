@@ -210,6 +210,18 @@ namespace RenmeLix.AnalysisUI.Tests
 				capturer.GetBitmap(ecv_ChartMode.AllByScenario, scenarios, 375, 375).Dispose();
 				Assert.Equal("0..64 40,60 4,0 10,0", drawn(HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(capturer, "_ChartCtrl")));
 				capturer.Dispose();
+				// a reference line bound to the same indicator is drawn at 0 in Growth, and the axis takes it so
+				chart.NewLine(perShop, "Per shop", Color.Black);
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					control.ChartMode = ecv_ChartMode.Scenario;
+					control.Scenario = scenarios[1];
+					Assert.Equal("0..64 60,0,0", drawn(control.ChartControl));
+				}
+				capturer = new CVChartCapturer(chart);
+				capturer.GetBitmap(ecv_ChartMode.Scenario, new[] { scenarios[1] }, 375, 375).Dispose();
+				Assert.Equal("0..64 60,0,0", drawn(HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(capturer, "_ChartCtrl")));
+				capturer.Dispose();
 			}
 			finally
 			{

@@ -850,7 +850,10 @@ namespace RenmeLix.Allocator
                     if (!ShowSettings(ind))
                     {
                         if (RenmeLix.BasicUI.MessageBox.Show(this, "This indicator is not currently being used for an allocation.  Do you want to use it anyway, and erase the current formula?", "Allocator Wizard", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.No)
+                        {
                             e.Cancel = true;
+                            this._Indicator = null;
+                        }
                     }
                 }
 

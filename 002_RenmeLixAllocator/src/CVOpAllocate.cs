@@ -89,7 +89,7 @@ namespace RenmeLix.Allocator
 								cap = _allocList[i].Capacity;
 								if (cap > avg)
 								{
-									cap = cap >= Math.Ceiling(avg) ? Math.Ceiling(avg) : cap;
+									cap = Math.Min(cap >= Math.Ceiling(avg) ? Math.Ceiling(avg) : cap, budget);
 								}
 								_allocList[i].AllocationAmount = cap;
 								budget -= cap;
@@ -106,6 +106,7 @@ namespace RenmeLix.Allocator
 								}
 								i++;
 							}
+							i--;
 						}
 					}
 					else

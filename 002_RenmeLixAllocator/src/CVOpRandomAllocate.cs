@@ -104,7 +104,7 @@ namespace RenmeLix.Allocator
 
 				// A record with capacity below one unit, such as 0.5, is dropped without receiving
 				// anything, and the budget is left unchanged for that draw.
-				if( recordAlloc.AllocationAmount < recordAlloc.Capacity )
+				if( recordAlloc.AllocationAmount + 1 <= recordAlloc.Capacity )
 				{
 					recordAlloc.AllocationAmount ++;
 					remainingbudget --;
@@ -112,7 +112,7 @@ namespace RenmeLix.Allocator
 				}
 				// Once full, a feature is removed from the draw and its score subtracted, so later
 				// draws are weighted only over features that still have room.
-				if (recordAlloc.AllocationAmount >= recordAlloc.Capacity)
+				if (recordAlloc.AllocationAmount + 1 > recordAlloc.Capacity)
 				{
 					possibleIndexes.Remove(row);
 					totalscore -= recordAlloc.Score;

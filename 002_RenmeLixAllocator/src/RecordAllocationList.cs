@@ -80,7 +80,7 @@ namespace RenmeLix.Allocator
 
 		/// <summary>
 		/// Maps scores linearly from their observed range to min..max, for example 5..15 onto 0..10
-		/// sends 10 to 5. If all scores are equal the range is zero and the ratio is infinite.
+		/// sends 10 to 5. If all scores are equal the range is zero and every score maps to min.
 		/// </summary>
 		public void NormalizeScores(double min, double max)
 		{
@@ -93,7 +93,7 @@ namespace RenmeLix.Allocator
 
 			range2 = max - min;
 			range1 = _maxScore - _minScore;
-			ratio = range2 / range1;
+			ratio = range1 == 0 ? 0 : range2 / range1;
 			
 			for (i = 0; i < this.Count; i++)
 			{

@@ -237,6 +237,8 @@ namespace RenmeLix.Allocator5
           while ((rollbackRow = rollbackCursor.NextRow()) != null)
           {
             feature = fCursor.NextFeature();
+            if (feature == null)
+              break;
             for (int i = 0; i < rollbackFields.FieldCount; i++)
             {
               IField fld = rollbackFields.get_Field(i);
@@ -272,24 +274,25 @@ namespace RenmeLix.Allocator5
           if (fCursor != null)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(fCursor);
 
-          // This runs after both success and copy failure, so the random factor is always reset to
-          // the rollback value once copying starts.
+          // This runs after both success and copy failure, but the random factor is reset to the
+          // rollback value only when copying succeeded.
           Allocator5DecisionTool tool = Allocator5DecisionTool.GetAllocator5Tool(_analysis);
           Allocator5Settings settings = tool.SettingsCollection[((ICVAnalysisComponent)currentAllocationLayer).ID];
           // Set the random factor back in the allocation settings to the rollback value
-          settings.RandomnessFactor = settings.RollbackRandomnessFactor;
+          if (!hadErrors)
+            settings.RandomnessFactor = settings.RollbackRandomnessFactor;
           // set the random factor element value
           ICVAssumption randomFactorElement = _analysis.Assumptions[Allocator5Elements.GetAssumptionName(currentAllocationLayer.Name)];
           
           // With ActiveScenarioOnly, the value is read for the settings' scenario but written to
           // the active map's scenario. Otherwise every scenario gets the rollback factor.
-          if(settings.ActiveScenarioOnly)
+          if(!hadErrors && settings.ActiveScenarioOnly)
           {
             ICVValue value = randomFactorElement.GetValue(_analysis.Scenarios[settings.ScenarioName]);
             value.SetValue((double)settings.RollbackRandomnessFactor);
             randomFactorElement.SetValue(_analysis.Scenarios[_analysis.ActiveMapName], value);
           }
-          else
+          else if (!hadErrors)
           {
             foreach (ICVScenario scenario in _analysis.Scenarios)
             {
@@ -300,7 +303,8 @@ namespace RenmeLix.Allocator5
           }
           
           // Clearing this flag turns Enabled false until another allocation runs.
-          settings.AllocationRanInSession = false;
+          if (!hadErrors)
+            settings.AllocationRanInSession = false;
           settings.DisplayRollbackMessage = true;
           if (ProgressBar.IsOpen)
             ProgressBar.HideProgressBar();

@@ -84,9 +84,8 @@ namespace RenmeLix.Allocator5
                     lugrowthTable = GetUniqueValues("LandUse_Alctr", "standalone table", cmbGrowthTable.Text, false);
                 if (FCnameField > -1)
                 {
-                    // Both lists keep growing across rows of the land-use table and are never
-                    // cleared, so each row's checks compare against the values gathered from every
-                    // row read so far.
+                    // The layer values are gathered from every row of the land-use table first,
+                    // and the checks below then run once against the full list.
                     while ((row = cursor.NextRow()) != null)
                     {
                         DataTable uniqueValues = GetUniqueValues(row.get_Value(FCnameField) as string, "feature layer", cmbAllocationLayers.Text, false);
@@ -96,6 +95,7 @@ namespace RenmeLix.Allocator5
                                 {
                                     allocAttrsByLayer.Add(item.ToString());
                                 }
+                    }
 
                         if (luCapTable != null)
                             foreach (DataRow aRow in luCapTable.Rows)
@@ -152,6 +152,7 @@ namespace RenmeLix.Allocator5
                                         problems++;
                                     }
                                 }
+                        if (luNames != null)
                         foreach (DataRow aRow in luNames.Rows)
                             foreach (object item in aRow.ItemArray)
                             {
@@ -173,7 +174,6 @@ namespace RenmeLix.Allocator5
                                 problems++;
                             }
                         }
-                    }
                 }
             }
             // Each validator appends to the report passed in and returns it, so callers can chain
@@ -211,6 +211,7 @@ namespace RenmeLix.Allocator5
             string unmatchedRow;
             string msg = string.Empty;
 
+            if (subregionValues != null)
             foreach (DataRow row in subregionValues.Rows)
                 foreach (object obj in row.ItemArray)
                     subregions.Add(obj.ToString());
@@ -277,6 +278,7 @@ namespace RenmeLix.Allocator5
                     if( (fields.get_Field(i)).Name != "OBJECTID" && (fields.get_Field(i)).Name != "Subregion_Alctr")
                         colnames.Add(fields.get_Field(i).AliasName);
                 
+                if (luInTable != null)
                 foreach (DataRow row in luInTable.Rows)
                     foreach (Object item in row.ItemArray)
                         landUses.Add(item.ToString());
@@ -308,7 +310,9 @@ namespace RenmeLix.Allocator5
             int idxTarget = growthTable.FindField("TargetType_Alctr");
             ICursor cursor = growthTable.Search(null, true);
 
-            foreach (DataRow aRow in GetUniqueValues("TargetType_Alctr", "standalone table", cmbAggregationTable.Text, false).Rows)
+            DataTable targetTypes = GetUniqueValues("TargetType_Alctr", "standalone table", cmbAggregationTable.Text, false);
+            if (targetTypes != null)
+            foreach (DataRow aRow in targetTypes.Rows)
                 foreach (Object field in aRow.ItemArray)
                     aggregations.Add(field.ToString());
 

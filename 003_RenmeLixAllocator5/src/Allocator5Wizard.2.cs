@@ -479,9 +479,8 @@ namespace RenmeLix.Allocator5
                             }
                             else
                             {
-                                // Dictionary.Add throws if a land use is already a key. Such an
-                                // exception is reported by the catch below.
-                                targetTypesByLandUse.Add(lu, growthType);
+                                // A land use that is already a key has its recorded type replaced.
+                                targetTypesByLandUse[lu] = growthType;
                                 if (!growthAttributesByLandUse.ContainsKey(lu))
                                 {
                                     growthAttributesByLandUse.Add(lu, growthType);

@@ -80,7 +80,8 @@ namespace RenmeLix.Allocator5
 
                                 //setting this so that we know what the new CV component is that was created, that way if we need to delete it
                                 //due to changing the land use selected, we know which had been used and so which to delete
-                                this.growthCVComponentsByLandUse.Add(growthAmountCell.EditedFormattedValue.ToString(), growthAmountSelection);
+                                this.growthCVComponentValues[selectedGrowthString] = growthAmountSelection;
+                                this.growthCVComponentsByLandUse[landUse] = selectedGrowthString;
                             }
                         }
                         else
@@ -589,9 +590,8 @@ namespace RenmeLix.Allocator5
                                 this.growthAmountsByLandUse.Remove(lu);
                                 if (cBoxEdit.Text == "Commercial")
                                 {
-                                    // Unlike the branch above, this branch does not check for the
-                                    // "Type a number" placeholder. Placeholder text falls to the
-                                    // else and is stored as the amount text.
+                                    // As in the branch above, the "Type a number" placeholder is
+                                    // not stored as the amount text.
                                     if (this.cmbCommercial.Text.IndexOf("Assumption") > -1)
                                     {
                                         // in this case that the value is not one that has been typed, need to determine if it is an Assumption or Indicator so that we know where to get the
@@ -614,7 +614,7 @@ namespace RenmeLix.Allocator5
                                             this.growthAmountsByLandUse.Add(lu, val.AsString());
                                         }
                                     }
-                                    else
+                                    else if (this.cmbCommercial.Text.IndexOf("Type a number") == -1)
                                     {
                                         this.growthAmountsByLandUse.Add(lu, this.cmbCommercial.Text);
                                     }
@@ -642,7 +642,7 @@ namespace RenmeLix.Allocator5
                                             this.growthAmountsByLandUse.Add(lu, val.AsString());
                                         }
                                     }
-                                    else
+                                    else if (this.cmbResidential.Text.IndexOf("Type a number") == -1)
                                     {
                                         this.growthAmountsByLandUse.Add(lu, this.cmbResidential.Text);
                                     }

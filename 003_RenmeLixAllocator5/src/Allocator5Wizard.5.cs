@@ -66,20 +66,6 @@ namespace RenmeLix.Allocator5
                 {
                     return wzdFinishPage; // erase only and has a previous allocation
                 }
-                else if (rdNotLuSpecific.Checked && rdNoSubregions.Checked && rdNoTables.Checked)
-                {
-                    // Plain case: one growth amount over the whole layer, so the land use page is
-                    // skipped.
-                    return wzdCapacityPage;
-                }
-                else if (rdLuSpecific.Checked && rdNoTables.Checked)
-                {
-                    // Land use specific without tables needs the land use page before capacity.
-                    // This branch comes before the subregion checks, so a land use specific,
-                    // subregion run is not held here by a missing subregion attribute or by too
-                    // many subregion values.
-                    return wzdLandUsePage;
-                }
                 else if (rdUseSubregions.Checked && cmbSubregionAttribute.Text.Equals("Not Selected")) //User wants to use susbregions, but forgot to select attribute in combo box
                 {
                     // Subregions were requested but no attribute names them.
@@ -90,6 +76,20 @@ namespace RenmeLix.Allocator5
                     // The subregion attribute has more unique values than
                     // subregionsUniqueValueLimit allows, so the move is refused.
                     return dummyPage;
+                }
+                else if (rdNotLuSpecific.Checked && rdNoTables.Checked)
+                {
+                    // Plain case: not land use specific, so the land use page is
+                    // skipped.
+                    return wzdCapacityPage;
+                }
+                else if (rdLuSpecific.Checked && rdNoTables.Checked)
+                {
+                    // Land use specific without tables needs the land use page before capacity.
+                    // This branch comes after the subregion checks, so a land use specific,
+                    // subregion run is held by a missing subregion attribute or by too
+                    // many subregion values.
+                    return wzdLandUsePage;
                 }
                 else if (rdUseTables.Checked)
                 {
@@ -941,13 +941,14 @@ namespace RenmeLix.Allocator5
         /// Loads the saved settings for the selected layer, or new empty settings when none exist.
         /// It also fills _existingCompNames with the component names an earlier run created, so
         /// they can be recognised later. With "Not Selected", _allocator5Settings stays null and
-        /// allocationExists keeps its old value.
+        /// allocationExists is false.
         /// </summary>
         private void PopulateExistingSettings()
         {
             string curSelectedLayerName = cmbAllocationLayers.Text;
 
             _allocator5Settings = null;
+            allocationExists = false;
             if (curSelectedLayerName != "Not Selected")
             {
                 Guid requestedId = _analysis.Layers[cmbAllocationLayers.Text].ID;
@@ -1058,9 +1059,9 @@ namespace RenmeLix.Allocator5
                         IFeatureLayer featLyr = obj as IFeatureLayer;
                         RenmeLix.Analysis.ICVLayer cvLayer = this.Analysis.Layers[featLyr.Name];
 
-                        // Every feature layer is cached, not just the offered ones. Two layers
-                        // with the same name make Add throw, and the catch below reports it.
-                        allMapLayers.Add(featLyr.Name, featLyr);
+                        // Every feature layer is cached, not just the offered ones. A later layer
+                        // with the same name replaces the earlier one in the cache.
+                        allMapLayers[featLyr.Name] = featLyr;
 
                         if (cvLayer != null && cvLayer.IsDynamic)
                         {

@@ -666,7 +666,7 @@ namespace RenmeLix.Allocator5
             {
                 rollbackDataset.Delete();
             }
-            IObjectClassDescription ocd = (IObjectClassDescription)new FeatureClassDescriptionClass();
+            IObjectClassDescription ocd = (IObjectClassDescription)new ObjectClassDescriptionClass();
             IFeatureCursor featCur = null;            
             try
             {
@@ -691,7 +691,7 @@ namespace RenmeLix.Allocator5
                             // OID. This relies on the new table handing out OIDs in the same
                             // sequence the source cursor returns them. Rows whose OIDs differ get
                             // a row with no copied values.
-                            if (rwOld.OID == rwNew.OID)
+                            if (rwOld.OID == rwNew.OID && origFieldIndexes.ContainsKey(att))
                             {
                                 object oldValue = rwOld.get_Value(origFieldIndexes[att]);
                                 int newIndex = newFieldIndexes[att];

@@ -16,4 +16,10 @@ namespace ESRI.ArcGIS.Geodatabase
         public UID InstanceCLSID { get { return new UIDClass { Value = "esriGeodatabase.Feature" }; } }
         public UID ClassExtensionCLSID { get { return null; } }
     }
+
+    public class ObjectClassDescriptionClass : IObjectClassDescription
+    {
+        public UID InstanceCLSID { get { return new UIDClass { Value = "esriGeodatabase.Row" }; } }
+        public UID ClassExtensionCLSID { get { return null; } }
+    }
 }

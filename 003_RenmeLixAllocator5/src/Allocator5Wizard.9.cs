@@ -831,7 +831,7 @@ namespace RenmeLix.Allocator5
                 // field list itself, not from a copy.
                 if (chkAllocatorAssignsLandUses.Checked && tableVariables.Key == "land use")
                 {
-                    testFieldList.Remove("LUAttr_Alctr");
+                    testFieldList.RemoveAll(delegate(string f) { return f.StartsWith("LUAttr_Alctr:"); });
                 }
 
                 foreach (string testField in testFieldList)

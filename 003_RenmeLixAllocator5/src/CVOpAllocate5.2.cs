@@ -84,11 +84,10 @@ namespace RenmeLix.Allocator5
             // With one or more operands, "layer not targetted" errors from the base check are
             // dropped. Layer membership is checked instead by VerifyAttributeList against the
             // allocation layer.
-            if (_Operands.Count > 0)
+            if (_Operands.Count > 0 && ErrList != null)
             {
                 ArrayList toRemove = new ArrayList();
-                // ErrList is used without a null check, so calling Verify() with no arguments
-                // reaches this with null once there are operands.
+                // Skipped when ErrList is null, as when Verify() is called with no arguments.
                 foreach (Exception e in ErrList.Errors)
                 {
                     if (e is CVFormulaLayerNotTargettedException)
@@ -220,7 +219,7 @@ namespace RenmeLix.Allocator5
         {
             // Only errors added from this point on are eligible for removal below, so earlier
             // errors in the collector are kept.
-            int originalCount = ErrList.Errors.Count;
+            int originalCount = ErrList != null ? ErrList.Errors.Count : 0;
             base.Verify(ErrList);
 
             ICVFormula operand = GetOperand(0);
@@ -237,7 +236,7 @@ namespace RenmeLix.Allocator5
                     {
                         // remove any "element not found" errors that might have been generated in our verification
                         ArrayList toRemove = new ArrayList();
-                        for (int i = originalCount; i < ErrList.Errors.Count; i++)
+                        for (int i = originalCount; ErrList != null && i < ErrList.Errors.Count; i++)
                         {
                             object o = ErrList.Errors[i];
                             if (o is CVFormulaElementNotFoundException)
@@ -330,7 +329,7 @@ namespace RenmeLix.Allocator5
         {
             // Only errors added from this point on are eligible for removal below, so earlier
             // errors in the collector are kept.
-            int originalCount = ErrList.Errors.Count;
+            int originalCount = ErrList != null ? ErrList.Errors.Count : 0;
             base.Verify(ErrList);
             ICVFormula operand;
             bool bVerifyUday = false;
@@ -339,7 +338,7 @@ namespace RenmeLix.Allocator5
             {
                 // remove any "element not found" errors that might have been generated in our verification
                 ArrayList toRemove = new ArrayList();
-                for (int i = originalCount; i < ErrList.Errors.Count; i++)
+                for (int i = originalCount; ErrList != null && i < ErrList.Errors.Count; i++)
                 {
                     object o = ErrList.Errors[i];
                     if (o is CVFormulaElementNotFoundException)

@@ -181,6 +181,7 @@ namespace RenmeLix.Allocator5
 
 			_currentScenario = scenario.Name;
 
+			_bMultipleCycles = false;
 			if (allocSettings.Cycles > 1)
 			{
 				_bMultipleCycles = true;

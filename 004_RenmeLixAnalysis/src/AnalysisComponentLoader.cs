@@ -727,6 +727,9 @@ namespace RenmeLix.Analysis
                                 if (oTargetAttribute == null)
                                     oTargetAttribute = oCVLayer.Attributes[oAttributeParameter.AlignedFieldName];
 
+                                if (oTargetAttribute != null)
+                                {
+
                                 //Save a reference to this attribute.  Any formulas that use this attribute need to be fixed.
                                 lstRenamedAtts.Add(new RenamedComponent(oTargetAttribute, oAttributeParameter.CVAttribute.Name));
 
@@ -736,6 +739,7 @@ namespace RenmeLix.Analysis
 
 								//Save a reference to this added attribute, needed in order to push its formula later.
 								_lstAddedAttributes.Add(oTargetAttribute);
+                                }
 
                             }
 

@@ -164,7 +164,10 @@ namespace RenmeLix.Analysis
 				if (chart == null)  
 					dest.Charts.Add(CloneChart(srcChart, dest, true));
 				else
-					CopyChart(srcChart, chart);
+				{
+					dest.Charts.Remove(chart);
+					dest.Charts.Add(CloneChart(srcChart, dest, true));
+				}
 			}
 
 			// remove any charts that aren't in src
@@ -607,8 +610,7 @@ namespace RenmeLix.Analysis
 			bool bCopyID)
 		{
 			ICVChart newChart = null;
-			newChart = new CVChart(analysis);
-			CopyChart(chart, newChart, bCopyID);
+			newChart = chart.Clone(analysis, bCopyID);
 			return newChart;
 		}
 

@@ -1028,11 +1028,16 @@ namespace RenmeLix.Analysis
                     UpdateScenarioName(aTbl, "is null", referenceScenario.Name);
 
 					// add the new scenarios and base their populations on the reference scenario
+					// AddScenario opens its own layer update, so the current one is closed first
+					// and opened again afterwards.
+					AfterLayerUpdate(aTbl);
 					foreach(ICVScenario tempscenario in lstScenarios)
 					{
                         if (tempscenario != referenceScenario)
                             AddScenario(aTbl, tempscenario.Name, referenceScenario.Name);
 					}
+					if (!BeforeLayerUpdate(aTbl))
+						return false;
 				}
 
 				// create the CV class extension

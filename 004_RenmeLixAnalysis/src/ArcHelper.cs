@@ -1430,11 +1430,11 @@ namespace RenmeLix.Analysis
 							extentToCopy = desDataFrame.FullExtent;
 							extentToCopy.Union(visible);
 
-							if (destMap.SpatialReference != null || !(destMap.SpatialReference is IUnknownCoordinateSystem))
+							if (destMap.SpatialReference != null && !(destMap.SpatialReference is IUnknownCoordinateSystem))
 							{
 								ISpatialReference destSpatRef = destMap.SpatialReference;
 								IGeoDataset geoDataset = (IGeoDataset) fc;  
-								if (geoDataset.SpatialReference != null || !(geoDataset.SpatialReference is IUnknownCoordinateSystem))
+								if (geoDataset.SpatialReference != null && !(geoDataset.SpatialReference is IUnknownCoordinateSystem))
 								{
 									ISpatialReference dataSpatRef = geoDataset.SpatialReference;
 									if (!SpatialRefsEqual(destSpatRef, dataSpatRef))
@@ -1477,6 +1477,10 @@ namespace RenmeLix.Analysis
 						IBasicMap targetMap = null;
 
 						ICVScenario scenario = FindScenario(analysis, layer);
+						if (scenario == null)
+							scenario = FindScenarioByLayerExtension(analysis, layer);
+						if (scenario == null)
+							scenario = analysis.Scenarios.BaseScenario;
 						// A null scenarios collection skips the definition queries, which leaves
 						// the layer unfiltered.
 						if (scenarios != null)

@@ -60,6 +60,8 @@ namespace RenmeLix.Analysis
         msg = "Cannot open file to read: " + FileName;
         throw new CVApplicationException(msg, ex, ecv_ErrorLevel.Critical);
       }
+      try
+      {
       AssmpCount = 0;
       LineNum = 0;
 
@@ -94,6 +96,11 @@ namespace RenmeLix.Analysis
         Line = sr.ReadLine();
         LineNum++;
       };
+      }
+      finally
+      {
+        sr.Close();
+      }
 
       RenmeLix.BasicUI.WaitCursor.Clear();
 

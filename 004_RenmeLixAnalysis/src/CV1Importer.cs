@@ -608,9 +608,9 @@ namespace RenmeLix.Analysis
 			{
 				SrcDir = FindDir;
 				SrcName = FindName;
-				// FoundSubName stays null unless the dialog returned a choice, and null is not "",
-				// so a path found by an automatic step replaces SrcSubName with null.
-				if (FoundSubName != "")
+				// FoundSubName stays null unless the dialog returned a choice, so a path found by an
+				// automatic step keeps the recorded SrcSubName.
+				if ((FoundSubName != null) && (FoundSubName != ""))
 				{
 					SrcSubName = FoundSubName;
 				}
@@ -1157,6 +1157,7 @@ namespace RenmeLix.Analysis
 				else if (Target.ToLower() == "number")
 				{
 					// handle standard number functions ...
+					Ref = Method;
 					if (Method.ToLower() == "getpi")
 					{
 						Ref = "3.1415926";
@@ -1242,8 +1243,11 @@ namespace RenmeLix.Analysis
 				// cannot be punctuation -- prevents "." found in fly-number functions  
 				//     eg. "1..5".RandomShort <-- threw off the method finder
 				i = FormulaLoc + 1;
-				// A trailing dot would index past the end here; the length check at the top of the
-				// loop only covers positions reached by earlier advances.
+				// A trailing dot has no method after it, so the scan ends there.
+				if (i > Formula.Length - 1)
+				{
+					break;
+				}
 				cLook = Formula[i];
 				if (!(char.IsLetter(cLook)))
 				{
@@ -2413,9 +2417,8 @@ namespace RenmeLix.Analysis
 						}
 						al.Description = "Alert if " + IndData.Name + s + " " + IndData.Units;
 						// The range is open below TargetVal and unbounded above, and the alert
-						// fires outside it, so values at or below the target raise it despite the
-						// "greater than" text.
-						al.AlertInRange = false;
+						// fires inside it, so values greater than the target raise it.
+						al.AlertInRange = true;
 								
 						ICVContinuousRange rg = (ICVContinuousRange)al.Range;
 						rg.Minimum = IndData.TargetVal;

@@ -639,6 +639,9 @@ namespace RenmeLix.Analysis
 				{
 					ICVDiscreteRange d_range = (ICVDiscreteRange)Range;
 					
+					foreach(IRow row in records)
+					{
+					r = row; // for exception-catching settings
 					switch(field.Type)
 					{
 						case esriFieldType.esriFieldTypeSmallInteger:
@@ -648,8 +651,8 @@ namespace RenmeLix.Analysis
 						case esriFieldType.esriFieldTypeOID:
 							if (a.IsBoolean) 
 							{
-								// The discrete branch reads the value from r, which still holds
-								// the first record, so only that record is tested against the
+								// The discrete branch reads the value from r, which holds the
+								// current record, so each record is tested against the
 								// choice range.
 								if (!(d_range.InRange(new CVValue(Convert.ToBoolean(r.get_Value(fieldIndex)))) ^ (!_AlertInRange))) 
 									return false;
@@ -664,6 +667,7 @@ namespace RenmeLix.Analysis
 						case esriFieldType.esriFieldTypeDate:
 							if (!(d_range.InRange(new CVValue(r.get_Value(fieldIndex).ToString())) ^ (!_AlertInRange))) return false;
 							break;
+					}
 					}
 				}
 			}
@@ -789,9 +793,8 @@ namespace RenmeLix.Analysis
 				{
 					// check the definition query to see if we have an alert condition
 					string queryString = null;
-					// This count uses the query without the scenario definition, unlike
-					// HasAlertedRecords on a dynamic layer.
-					queryString = GetAlertQuery();
+					// A dynamic layer adds the scenario definition, as HasAlertedRecords does.
+					queryString = layer.IsDynamic ? GetAlertQuery(Scenario) : GetAlertQuery();
 
 					cursor = ArcHelper.QueryDataset(layer.GetArcLayer(Scenario.Name),queryString, "", true);
 				}

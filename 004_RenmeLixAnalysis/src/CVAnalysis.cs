@@ -604,9 +604,10 @@ namespace RenmeLix.Analysis
 				// so the file is written after the latest recalculation.
 				UpdateAnalysis(true);
 				this.AccessDate = System.DateTime.Now;
-				// SaveAnalysis(string) shows its own error and returns normally. A failed write
-				// therefore does not stop the log, document save and backup below.
+				// SaveAnalysis(string) shows its own error and returns normally, leaving Dirty set.
+				// A failed write therefore skips the log, document save and backup below.
 				SaveAnalysis(sFile);
+				if(Dirty) return;
 				LogEvent("Analysis saved");
 				EventLog.Save();
 				if(SaveDocument)
@@ -1008,7 +1009,11 @@ namespace RenmeLix.Analysis
 				// IsScenario tells the caller whether the edited map is one of this analysis's
 				// scenarios.
 				if(_Scenarios.Contains(e.MapName)) e.IsScenario = true;
-				else e.IsScenario = false;
+				else
+				{
+					e.IsScenario = false;
+					return;
+				}
 				string mapName = e.MapName;
 				foreach(ICVLayer l in _Scenarios[mapName].Analysis.Layers)
 				{

@@ -977,7 +977,7 @@ namespace RenmeLix.Analysis
                 AnalysisEventLog archiveEvents = new AnalysisEventLog(_analysis);
                 // Logging is turned off on the temporary log so its own read errors are not
                 // recorded.
-                archiveEvents.LoggingOn = false;
+                archiveEvents._loggingOn = false;
                 if (archiveEvents.ReadLogFile(ArchiveFileName))
                 {
                     foreach (AnalysisEvent item in archiveEvents)
@@ -1018,7 +1018,7 @@ namespace RenmeLix.Analysis
         {
             // The temporary log reads with logging off so read errors do not add entries.
             AnalysisEventLog archive = new AnalysisEventLog(_analysis);
-            archive.LoggingOn = false;
+            archive._loggingOn = false;
             if (archive.ReadLogFile(ArchiveFileName))
             {
                 if (archive.Count > 0)
@@ -1026,11 +1026,13 @@ namespace RenmeLix.Analysis
                     // Marks these archive events as already present in the list. The next Save
                     // then removes them from the archive's front before rewriting the overflow, so
                     // they are not duplicated.
+                    int alreadyPresent = this._archiveIndex;
                     this._archiveIndex = archive.Count;
 
                     // Archive events are older, so they are appended after the current events to
-                    // keep the list newest first.
-                    this.AddRange(archive);
+                    // keep the list newest first. Leading archive events already in the list are
+                    // not added again.
+                    this.AddRange(archive.Skip(alreadyPresent));
 
                     if (ListChanged != null)
                         ListChanged(this, new CVListEventArgs(ListChangedType.Reset, -1));

@@ -943,6 +943,8 @@ namespace RenmeLix.Analysis
                         _ChartCtrl.Series[0].MarkerStyle = IntToMarkerStyle(0, false);
                     }
                     System.Windows.Forms.DataVisualization.Charting.LegendItem lItem = null;
+                    _ChartCtrl.Series[0].Points.Clear();
+                    _ChartCtrl.Legends[0].CustomItems.Clear();
                     foreach (var item2 in items)
                     {
                         item = item2 as ICVChartItem;
@@ -1542,8 +1544,8 @@ namespace RenmeLix.Analysis
                                     j++;
                                 }
                             }
-                            i++;
                         }
+                        i++;
                    } // next item
                 }
 

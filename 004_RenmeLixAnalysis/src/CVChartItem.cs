@@ -140,7 +140,7 @@ namespace RenmeLix.Analysis
         public double[] GetScenarioValues(ICVScenario scenario, bool sort)
         {
             ArrayList al = new ArrayList();
-            ICVAttribute AnAttribute = _Element as ICVAttribute;
+            ICVAttribute AnAttribute = this.Element as ICVAttribute;
             if (AnAttribute != null)
             {
                 ITable table = AnAttribute.Layer.GetArcLayer(scenario.Name) as ITable;
@@ -153,14 +153,14 @@ namespace RenmeLix.Analysis
                 // never applied to attribute rows.
                 al = (ArrayList)ArcHelper.GetRowValues(table, AnAttribute.FieldName, SortFieldName)[AnAttribute.FieldName];
                 if (al.Count == 0)
-                    al.Add(0);
+                    al.Add(0.0);
             }
             else
             {
-                if (_Element != null)
+                if (this.Element != null)
                     al.Add(this.Element.GetValue(scenario).AsNumber());
                 else
-                    al.Add(0);
+                    al.Add(0.0);
                 if (this._rangePosition != null && this.Chart.Type == ecv_ChartType.Range)
                 {
                     al.Add(this._rangePosition.GetScenarioValue(scenario));

@@ -134,6 +134,7 @@ namespace RenmeLix.Analysis
             set
             {
                 this._AlertID = value;
+                this._Alert = null;
                 // Resolves the cached alert right away by looking it up in Analysis.Alerts, which
                 // depends on _AlertID already being updated.
                 this._Alert = this.Alert;
@@ -310,6 +311,7 @@ namespace RenmeLix.Analysis
 
                 // only assumptions and indicators affect threshold lines... Alerts take care 
                 // of themselves and attributes don't make sense as scalar values
+                this._Element = null;
                 if (value is ICVAssumption ||
                     value is ICVIndicator)
                 {
@@ -335,6 +337,7 @@ namespace RenmeLix.Analysis
             {
                 // Sets the raw ID without type filtering, caching or dirtying.
                 this._ElementID = value;
+                this._Element = null;
             }
         }
 

@@ -172,9 +172,9 @@ namespace RenmeLix.Analysis
                     this._elemId = Guid.Empty;
                 }
 
-                // The cached element is kept when a new GUID is stored; only an empty ID clears
-                // it.
-                if (_elemId.Equals(Guid.Empty))
+                // The cached element is kept only while its ID matches the stored ID; otherwise
+                // it is cleared.
+                if (_elemId.Equals(Guid.Empty) || (this._elem != null && !this._elem.ID.Equals(_elemId)))
                     this._elem = null;
             }
         }

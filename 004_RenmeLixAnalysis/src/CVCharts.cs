@@ -130,7 +130,7 @@ namespace RenmeLix.Analysis
 			returnedName = _name;
 
 			// A whitespace-only subtitle is dropped, so the name is just the cleaned title.
-			if (!String.IsNullOrEmpty(subTitle.Trim()))
+			if (subTitle != null && !String.IsNullOrEmpty(subTitle.Trim()))
 			{
 				_subtitle = GetCleanName(subTitle);
 				returnedName +=   CVChart._TitleSubSeparator + _subtitle;

@@ -283,6 +283,7 @@ namespace RenmeLix.Analysis
                         config.Application = cvApp;
                         confCol.Add(config);
                     }
+                    confCol.ItemModified = false;
                 }
             }
             catch (System.Exception)

@@ -42,6 +42,10 @@ namespace RenmeLix.Analysis
 			{
 				throw new Exception("You do not have the required permissions to register the class.", ex);
 			}
+			catch (UnauthorizedAccessException ex)
+			{
+				throw new Exception("You do not have the required permissions to register the class.", ex);
+			}
 			catch ( Exception )
 			{
 				// eat the error

@@ -310,7 +310,14 @@ namespace RenmeLix.Analysis
                 // For an attribute, the layer name is appended, for example "Formula execution
                 // failed for the Attribute 'Cost' in layer 'Parcels'". The Attribute type is
                 // assumed to implement ICVAttribute.
-                strError = strError + " in layer '" + ((ICVAttribute)this).Layer.Name + "'";
+                // not all attributes have host layers
+                try
+                {
+                    strError = strError + " in layer '" + ((ICVAttribute)this).Layer.Name + "'";
+                }
+                catch (Exception)
+                {
+                }
             }
 
             if (ex is CVFormulaException)

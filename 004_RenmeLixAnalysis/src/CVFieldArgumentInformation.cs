@@ -104,7 +104,8 @@ namespace RenmeLix.Analysis
 			else if(obj is IField) {
 				IField Field = (IField)obj;
 
-				if(_FieldTypes.Contains(Field.Type))
+				string Name = Field.Type.ToString().Replace("esriFieldType", "");
+				if(Enum.IsDefined(typeof(ecv_FieldType), Name) && _FieldTypes.Contains(Enum.Parse(typeof(ecv_FieldType), Name)))
 					return true;
 			}
 

@@ -1062,8 +1062,8 @@ namespace RenmeLix.Analysis
 				this.Aggregate();
 			}
 
-			_scaleMin = (double)GetOperand(_minArg).Execute();
-			_scaleMax = (double)GetOperand(_maxArg).Execute();
+			_scaleMin = Convert.ToDouble(GetOperand(_minArg).Execute());
+			_scaleMax = Convert.ToDouble(GetOperand(_maxArg).Execute());
 
 			ESRI.ArcGIS.Geodatabase.IRow row = (ESRI.ArcGIS.Geodatabase.IRow)GetLocalVariable("__currentrow", true);
 			double dValue;

@@ -713,7 +713,7 @@ namespace RenmeLix.Analysis
 			
 			for (i = iStart; i <= iEnd; i++)
 			{
-				((CVFormula)_Operands[i]).Verify();
+				((CVFormula)_Operands[i]).Verify(ErrList);
 			}
 			
 			if (ArgumentCount != 0 && !(ArgumentCount < 0 & (_Operands.Count >= -ArgumentCount)))

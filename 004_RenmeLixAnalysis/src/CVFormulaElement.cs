@@ -80,6 +80,7 @@ namespace RenmeLix.Analysis
                     {
                         _Analysis = value;
                         _Formula = null;
+                        _IsLinked = false;
                     }    
                 }
         }

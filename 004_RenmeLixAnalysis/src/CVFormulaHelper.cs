@@ -56,8 +56,8 @@ namespace RenmeLix.Analysis
                 else
                 {
                     ICVFormula f = searchFormula.Operands[i] as ICVFormula;
-                    if (f != null)
-                        return AllLookupLayersMatchTarget(f, targetLayer);
+                    if (f != null && !AllLookupLayersMatchTarget(f, targetLayer))
+                        return false;
                 }
             }
             // Also true when the formula has no operands or no lookups at all.
@@ -486,7 +486,7 @@ namespace RenmeLix.Analysis
                     // also create a filter for the selection if it uses only lookups 
                     // those that refer to another layer would not work here
                     ICVFormula selection = searchFormula.GetSelectionFormula();
-                    ISpatialFilter selectionFilter = null;
+                    IQueryFilter selectionFilter = null;
                     if (selection != null)
                     {
                         // Selection criteria are added only when every lookup in them refers to
@@ -901,13 +901,11 @@ namespace RenmeLix.Analysis
                 case esriGeometryType.esriGeometryCircularArc:
                 case esriGeometryType.esriGeometryBezier3Curve:
                 case esriGeometryType.esriGeometryEllipticArc:
-                    pointCol = (IPointCollection)stencil;
+                    pointCol = null;
                     MultipointClass pointCollection = new MultipointClass();
-                    // Single segments are sampled at the fixed point (0,0), not at their own
-                    // coordinates.
+                    // Single segments are sampled at their own midpoint.
                     PointClass newpoint = new PointClass();
-                    newpoint.X = 0;
-                    newpoint.Y = 0;
+                    ((ICurve)stencil).QueryPoint(esriSegmentExtension.esriNoExtension, 0.5, true, newpoint);
                     pointCol = (IPointCollection)pointCollection;
                     object Missing4 = Type.Missing;
                     object Missing5 = Type.Missing;

@@ -102,6 +102,7 @@ namespace RenmeLix.Analysis
 			else
 			{
 				retVal._Top.AddRange(units.Top);
+				retVal._Bottom.AddRange(units.Bottom);
 			}
 
 			retVal.MakeString();
@@ -305,7 +306,7 @@ namespace RenmeLix.Analysis
 					ListToAddTo = _Top;
 					bProcessUnit = false;
 					iPower = 0;
-					_iDimension = 0;
+					_iDimension = -_Bottom.Count;
 				}
 				// sq and cu added for handling acres and such
 				else if (sCurUnit == "sq" || sCurUnit == "sq.")

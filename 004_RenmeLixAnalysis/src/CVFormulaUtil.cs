@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
+using System.Globalization;
 using System.Text.RegularExpressions;
 
 namespace RenmeLix.Analysis
@@ -413,7 +414,7 @@ namespace RenmeLix.Analysis
         
 		/// <summary>
 		/// Returns true if this lookup or any lookup below it was rewritten. Nested lookups are
-		/// visited through the three-argument overload, so replaceScenario is false for them.
+		/// visited with the same replaceScenario value.
 		/// </summary>
 		public static bool UpdateLookupScenario(ICVFormula formula, string scenarioName, string hostName, bool replaceScenario)
 		{
@@ -532,7 +533,7 @@ namespace RenmeLix.Analysis
 				{
 					foreach( ICVFormula f in formula.Operands )
 					{
-						if( UpdateLookupScenario(f, scenarioName, hostName) )
+						if( UpdateLookupScenario(f, scenarioName, hostName, replaceScenario) )
 						{
 							bRecurseResult = true;
 						}
@@ -799,8 +800,8 @@ namespace RenmeLix.Analysis
 
 				pSF1 = MyCreateQueryFilter( (ICVFormula)( formula.GetOperand(0) ) );
 				pSF2 = MyCreateQueryFilter( (ICVFormula)( formula.GetOperand(1) ) );
-				// Where clauses are rebuilt from the operands and joined with AND, replacing
-				// whatever clause the chosen filter held. For example, "Zone = 'A'" and "Area > 5"
+				// Where clauses are rebuilt from the operands and joined with AND. An operand that
+				// gives no SQL contributes the clause its own filter held. For example, "Zone = 'A'" and "Area > 5"
 				// become "Zone = 'A' AND Area > 5".
 				ssql1 = CreateWhereClause( (ICVFormula)( formula.GetOperand(0) ) );
 				ssql2 = CreateWhereClause( (ICVFormula)( formula.GetOperand(1) ) );
@@ -821,6 +822,11 @@ namespace RenmeLix.Analysis
 					if ( pSF1 != null )
 						pSF = pSF1;
 				}
+
+				if ( ssql1.Length == 0 && pSF1.WhereClause.Length > 0 )
+					ssql1 = "(" + pSF1.WhereClause + ")";
+				if ( ssql2.Length == 0 && pSF2.WhereClause.Length > 0 )
+					ssql2 = "(" + pSF2.WhereClause + ")";
 
 				if ( ssql1.Length > 0 )
 				{
@@ -936,7 +942,7 @@ namespace RenmeLix.Analysis
 								if (valueType == valueType2) //el segundo extremo ya tiene el formato, se ajusta el primero
 								{
 									sNuevoS1 = CreateCVOpLookupWhereClause((CVOpLookup)operand1, ref valueType2, ref bisFldNameUsed2);
-									if (valueType2 != valueType) //Si no son iguales se debe hacer en el formato que indica la variable
+									if (valueType2 == valueType) //Si son iguales la conversion tuvo exito y se usa ese formato
 									{
 										s1 = sNuevoS1;
 									}
@@ -1072,9 +1078,9 @@ namespace RenmeLix.Analysis
 						}
 						break;
 					case ecv_FormulaReturnType.Number:
-						// The number is written with the current culture's formatting, so a
-						// culture that uses a decimal comma gives 2,5 rather than 2.5.
-						sWhere = Double.Parse(formula.Execute().ToString()).ToString();
+						// The number is written with invariant formatting, so it always uses a
+						// decimal point, such as 2.5.
+						sWhere = Double.Parse(formula.Execute().ToString()).ToString(CultureInfo.InvariantCulture);
 						break;
 				}
 			}
@@ -1095,7 +1101,8 @@ namespace RenmeLix.Analysis
 			else if( formula is CVOpParen )
 			{
 				// Parentheses are kept in the SQL to preserve grouping.
-				return "( " + CreateWhereClause( (CVFormula)( formula.GetOperand(0) ) ) + " )";
+				string sInner = CreateWhereClause( (CVFormula)( formula.GetOperand(0) ) );
+				return sInner.Length == 0 ? "" : "( " + sInner + " )";
 			}
 			return sWhere;
 		}

@@ -51,6 +51,7 @@ namespace RenmeLix.Analysis
         {
             this.PName = Name;
             this.PArcLayerID = ArcLayerID;
+            this.PDescription = Description;
             this.PIsDynamic = Dynamic;
             this.PID = System.Guid.NewGuid();
         }

@@ -196,7 +196,7 @@ namespace RenmeLix.Analysis {
       return retVal;
     }
 
-    public string ToString() {
+    public override string ToString() {
       string sRoot = "[ ";
       bool bFirst = true;
       foreach (string s in _Strings) {

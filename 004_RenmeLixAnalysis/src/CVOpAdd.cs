@@ -87,6 +87,10 @@ namespace RenmeLix.Analysis
                         "err_formula_onlynumbers")), ErrList);
                 }
             }
+            catch (CVFormulaVerifyException)
+            {
+                throw;
+            }
             catch
             {
             }

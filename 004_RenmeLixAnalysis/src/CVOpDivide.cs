@@ -113,6 +113,10 @@ namespace RenmeLix.Analysis
                         "err_formula_onlynumbers")), ErrList);
                 }
             }
+            catch (CVFormulaVerifyException)
+            {
+                throw;
+            }
             catch
             {
             }

@@ -45,7 +45,8 @@ namespace RenmeLix.Analysis
                
             // A simplified copy of the current row's shape is used, so the stored feature geometry
             // is never changed by the relational operations below.
-            _Shape = CVFormulaHelper.Simplify(((IFeature)this.GetLocalVariable("__currentrow")).ShapeCopy);
+            IFeature currentRow = (IFeature)this.GetLocalVariable("__currentrow");
+            _Shape = CVFormulaHelper.Simplify(currentRow.ShapeCopy);
 
             // if we're being called with a null or empty shape, then just return the default value
             if (_Shape == null || _Shape.IsEmpty) {
@@ -92,7 +93,7 @@ namespace RenmeLix.Analysis
                 _searchArea = null;
                 if (_luExtent != null)
                 {
-                    IFeature current = (IFeature)this.GetLocalVariable("__currentrow");
+                    IFeature current = currentRow;
                 	IGeometry current2;
                 	double dbl;
 

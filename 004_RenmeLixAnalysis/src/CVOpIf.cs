@@ -53,9 +53,9 @@ namespace RenmeLix.Analysis
                 // Otherwise (If(expr1, expr2) or If(expr1, expr2, expr3), return the equivalent to the second arg
                 CVFormula value1, value2;
 
-                // This reads index 2 whenever the operand count is not 1, so a two-operand If
-                // fails here when asked for its type.
+                // A two-operand If takes the type of its value argument.
                 value1 = (CVFormula)_Operands[1];
+                if (_Operands.Count < 3) return value1.ReturnType;
                 value2 = (CVFormula)_Operands[2];
                 if (value1.ReturnType == value2.ReturnType)
                     return value1.ReturnType;
@@ -150,7 +150,7 @@ namespace RenmeLix.Analysis
                     rt = ((CVFormula)_Operands[1]).ReturnType;
 
                 // Verify that all the possibilities are in fact the same
-                for (i = 3; i < _Operands.Count - 2; i += 2)
+                for (i = 3; i < _Operands.Count - 1; i += 2)
                 {
                     if (rt != ((CVFormula)_Operands[i]).ReturnType)
                         MyThrow(new CVFormulaVerifyException(Position, OperatorName, Utility.CVResourceLoader.LoadErrorString("err_formula_possibilitiesmustbesame")), null);
@@ -192,7 +192,7 @@ namespace RenmeLix.Analysis
             if (_Operands.Count > 2)
                 rt = ((CVFormula)_Operands[1]).ReturnType;
 
-            for (i = 3; i < _Operands.Count - 2; i += 2)
+            for (i = 3; i < _Operands.Count - 1; i += 2)
             {
                 if (rt != GetOperand(i).ReturnType)
                     MyThrow(new CVFormulaVerifyException(Position, OperatorName,

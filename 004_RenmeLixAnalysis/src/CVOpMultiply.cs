@@ -115,6 +115,10 @@ namespace RenmeLix.Analysis
                         "err_formula_onlynumbers")), ErrList);
                 }
             }
+            catch (CVFormulaVerifyException)
+            {
+                throw;
+            }
             catch
             {
             }

@@ -46,6 +46,8 @@ namespace RenmeLix.Analysis
             _Bag = new GeometryBag();
             _Collect = (IGeometryCollection)_Bag;
             _Count = 0;
+            _GeoType = esriGeometryType.esriGeometryNull;
+            _Dimension = esriGeometryDimension.esriGeometryNoDimension;
             Aggregate();
             Area = CalculateArea();
             // Cleanup is skipped while an edited row is being excluded. IncrementalExecute still
@@ -203,6 +205,7 @@ namespace RenmeLix.Analysis
             }
             catch (Exception ex)
             {
+                throw;
             }
             return true;
         }

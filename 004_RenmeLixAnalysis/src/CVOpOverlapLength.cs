@@ -45,6 +45,8 @@ namespace RenmeLix.Analysis
             _Bag = new GeometryBag();
             _Collect = (IGeometryCollection)_Bag;
             _Count = 0;
+            _GeoType = esriGeometryType.esriGeometryNull;
+            _Dimension = esriGeometryDimension.esriGeometryNoDimension;
             Aggregate();
 
             GC.Collect();
@@ -54,17 +56,10 @@ namespace RenmeLix.Analysis
             {
                 return 0;
             }
-            if (_Dimension == esriGeometryDimension.esriGeometry1Dimension)
-            {
-                Length = _Count;
-            }
-            else
-            {
-                // Overlapping pieces are unioned first so shared stretches count once.
-                ITopologicalOperator Union = (ITopologicalOperator)CVFormulaHelper.NewGeometry(_GeoType);
-                Union.ConstructUnion((IEnumGeometry)_Bag);
-                Length = CVFormulaHelper.GetLength((IGeometry)Union);
-            }
+            // Overlapping pieces are unioned first so shared stretches count once.
+            ITopologicalOperator Union = (ITopologicalOperator)CVFormulaHelper.NewGeometry(_GeoType);
+            Union.ConstructUnion((IEnumGeometry)_Bag);
+            Length = CVFormulaHelper.GetLength((IGeometry)Union);
 
             GC.Collect();
             _Bag = null;
@@ -172,8 +167,9 @@ namespace RenmeLix.Analysis
                         CVResourceLoader.LoadErrorString("err_formula_intersectionwrongtype"));
                 }
             }
-            catch (Exception ex)
+            catch (Exception)
             {
+                throw;
             }
             return true;
         }

@@ -58,6 +58,10 @@ namespace RenmeLix.Analysis
                         "err_formula_onlynumbers")), ErrList);
                 }
             }
+            catch (CVFormulaVerifyException)
+            {
+                throw;
+            }
             catch
             {
             }

@@ -1008,7 +1008,7 @@ namespace RenmeLix.Analysis
                     // If it's the same layer and the same row, don't re-execute on it
                     // If it's the same layer and the host row was modified, but it still meets the formula,
                     // it will get executed on
-                    if (isSameRow && hostrec.OID == record.OID)
+                    if (isSameRow && hostrec.OID == (doIntersect ? (int)record.get_Value(_intersectTargetOIDFldIndx) : record.OID))
                     {
                         bSelected = false;
                     }

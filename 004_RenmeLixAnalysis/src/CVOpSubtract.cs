@@ -117,6 +117,10 @@ namespace RenmeLix.Analysis
                         "err_formula_onlynumbers")), ErrList);
                 }
             }
+            catch (CVFormulaVerifyException)
+            {
+                throw;
+            }
             catch
             {
             }

@@ -6,7 +6,7 @@ namespace RenmeLix.Analysis
 	{
         public CVOpToString(ICVAnalysis analysis)
             : base(analysis, "ToString", ecv_OperatorType.Function, 1, 1, 
-            ecv_FormulaReturnType.Shape)
+            ecv_FormulaReturnType.String)
         {
         }
 

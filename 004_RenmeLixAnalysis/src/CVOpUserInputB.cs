@@ -102,14 +102,14 @@ namespace RenmeLix.Analysis
             CVFormulaHelper.UIVerifyParent(this, (CVFormulaErrorCollector)ErrList);
 
             //make sure operand matches return
-            if (Parent != null)
+            if (_Operands.Count > 1 && Parent != null)
             {
                 if (Parent.ReturnType != ((CVFormula)_Operands[1]).ReturnType)
                 {
                     MyThrow(new CVFormulaReturnTypeException(Parent.ReturnType, ((CVFormula)_Operands[1]).ReturnType), ErrList);
                 }
             }
-            else
+            else if (_Operands.Count > 1)
             {
                 if (((CVFormula)_Operands[1]).ReturnType != ecv_FormulaReturnType.Boolean)
                 {

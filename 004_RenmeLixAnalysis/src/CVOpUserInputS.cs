@@ -94,6 +94,12 @@ namespace RenmeLix.Analysis
 
             CVFormulaHelper.UIVerifyParent(this, (CVFormulaErrorCollector)ErrList);
 
+            //the default operand is optional; nothing more to check without it
+            if (_Operands.Count < 2)
+            {
+                return;
+            }
+
             //make sure operand matches return
             if (Parent != null)
             {

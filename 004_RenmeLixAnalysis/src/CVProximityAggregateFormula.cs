@@ -86,7 +86,7 @@ namespace RenmeLix.Analysis {
 
       IFeature row = (IFeature)GetLocalVariable("__currentrow");
 
-      _bufferDist = (double)((CVFormula)_Operands[m]).Execute();
+      _bufferDist = Convert.ToDouble(((CVFormula)_Operands[m]).Execute());
 
       IPolygon simpleGeom;
 

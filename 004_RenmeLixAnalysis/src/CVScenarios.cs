@@ -40,6 +40,8 @@ namespace RenmeLix.Analysis
             {
                 _scenario.Dispose();
             }
+            RemoveDocumentHandlers();
+            _Document = null;
             _Analysis = null;
 
             Clear();

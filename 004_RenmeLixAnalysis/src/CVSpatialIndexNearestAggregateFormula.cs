@@ -167,7 +167,7 @@ namespace RenmeLix.Analysis {
       }
 
       // just incase we are doing the target layer and the search layer is the same layer... need to prevent grabbing ourselves...
-      if (feLyr != null && currentFeature != null) {
+      if (feLyr != null && feTargetLyr != null && currentFeature != null) {
         if (feTargetLyr.Name == feLyr.Name) {
           bSelfQuery = true;
         }
@@ -225,7 +225,8 @@ namespace RenmeLix.Analysis {
       }
 
       _LocalVariables.Remove("__currentrow");
-      _LocalVariables.Remove("__layer" + feTargetLyr.Name.ToLower());
+      if (feTargetLyr != null)
+        _LocalVariables.Remove("__layer" + feTargetLyr.Name.ToLower());
     }
 
     /// <summary>

@@ -131,10 +131,15 @@ namespace RenmeLix.Analysis
 		{
 			ArrayList Temp = null;
 
+			string sSpaced = sName.Replace("_", " ");
+			if (sSpaced.IndexOf(" to ") == -1 && sSpaced.IndexOf(" per ") == -1)
+			{
+				return false;
+			}
+
 			Temp=SplitConversion(sName);
 
-			// The name must contain " to " or " per ". Otherwise IndexOf gives -1 and Substring
-			// throws.
+			// The name must contain " to " or " per ". Otherwise it is not a valid conversion.
 			return IsValidConversion(System.Convert.ToString(Temp[0]), System.Convert.ToString(Temp[1]));
 		}
 
@@ -631,11 +636,11 @@ namespace RenmeLix.Analysis
 		}
 
 		/// <summary>
-		/// Only ICVUnit items are accepted, and an item already present is ignored.
+		/// Only units of the catalogue's own unit class are accepted, and an item already present is ignored.
 		/// </summary>
 		public void Add(ICVAnalysisComponent Item)
 		{
-			if (!(Item is ICVUnit))
+			if (!(Item is CVUnit))
 			{
 				throw new ArgumentException();
 			}

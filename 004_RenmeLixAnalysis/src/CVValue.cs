@@ -182,7 +182,10 @@ namespace RenmeLix.Analysis
             case ecv_ValueType.Value:
                {
                   if (Microsoft.VisualBasic.Information.IsNumeric(_ValString))
-                     rVal = Convert.ToDouble(_ValString, CultureInfo.InvariantCulture);
+                  {
+                     if (!double.TryParse(_ValString, NumberStyles.Float, CultureInfo.InvariantCulture, out rVal))
+                        rVal = Convert.ToDouble(_ValString, CultureInfo.CurrentCulture);
+                  }
                   else
                      rVal = _ValString.Length;
                   break;

@@ -418,6 +418,10 @@ namespace RenmeLix.Analysis
 							lWSName.WorkspaceFactoryProgID = "esriDataSourcesFile.TinWorkspaceFactory";
 							lWSName.PathName = Database;
 							break;
+						case ecv_WorkspaceType.Text:
+							lWSName.WorkspaceFactoryProgID = "esriDataSourcesOleDB.TextFileWorkspaceFactory";
+							lWSName.PathName = Database;
+							break;
 						case ecv_WorkspaceType.IMS:
 							lWSName.WorkspaceFactoryProgID = "esriGISClient.IMSWorkspaceFactory";
 							break;

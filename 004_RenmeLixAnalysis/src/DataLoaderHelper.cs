@@ -92,8 +92,11 @@ namespace RenmeLix.Analysis
       {
         foreach (FieldMap fldMap in List)
         {
-          fldMap.TargetFieldIndex = targetTable.FindField(fldMap.TargetField);
-          fldMap.SourceFieldIndex = sourceTable.FindField(fldMap.SourceField);
+          if (fldMap.SourceField != null || fldMap.TargetField != null)
+          {
+            fldMap.TargetFieldIndex = targetTable.FindField(fldMap.TargetField);
+            fldMap.SourceFieldIndex = sourceTable.FindField(fldMap.SourceField);
+          }
           // The target type is only read for a found field; otherwise it keeps its earlier value,
           // String by default from the name constructor.
           if (fldMap.TargetFieldIndex >= 0)
@@ -121,8 +124,8 @@ namespace RenmeLix.Analysis
       }
 
       /// <summary>
-      /// Index-built maps leave the target type at its enum default and are not resolved by
-      /// SetIndices, because both names are null.
+      /// Index-built maps keep their indices in SetIndices, because both names are null; the
+      /// target type is read there from the preset target index.
       /// </summary>
       public FieldMap(int sourceFieldIndex, int targetFieldIndex)
       {

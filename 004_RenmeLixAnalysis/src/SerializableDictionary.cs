@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.Xml;
 using System.Xml.Serialization;
 
@@ -29,10 +30,15 @@ namespace RenmeLix.Analysis
 
         public void ReadXml(System.Xml.XmlReader reader)
         {
-            // An empty dictionary element has no end tag, so returning at once avoids reading past
-            // it.
-            if (reader == null || reader.IsEmptyElement)
+            // An empty dictionary element has no end tag, so it is consumed with a single Read and
+            // nothing more is read.
+            if (reader == null)
             {
+                return;
+            }
+            if (reader.IsEmptyElement)
+            {
+                reader.Read();
                 return;
             }
             
@@ -41,6 +47,7 @@ namespace RenmeLix.Analysis
             string strValue;
             XmlSerializer valueSerializer = new XmlSerializer(typeof(TValue));
 
+            subReader.MoveToContent();
             subReader.ReadToDescendant(_propertyTag);
 
             // MoveToContent in the finally block moves the reader on after every element, so a bad
@@ -56,6 +63,7 @@ namespace RenmeLix.Analysis
 
                     if (typeof(TValue) == typeof(string))
                     {
+                        bool bEmpty = subReader.IsEmptyElement;
                         subReader.ReadStartElement(_propertyTag);
                         if (subReader.NodeType == XmlNodeType.Text)
                             strValue = subReader.ReadString();
@@ -67,8 +75,8 @@ namespace RenmeLix.Analysis
                         // trimmed, so leading and trailing spaces are lost. A key that appears
                         // twice makes Add throw, and the catch below skips that entry.
                         if (!string.IsNullOrEmpty(key))
-                            this.Add((TKey)(object)key, (TValue)(object)strValue.Trim());
-                        if (subReader.NodeType == XmlNodeType.EndElement)
+                            this.Add(ConvertKey(key), (TValue)(object)strValue.Trim());
+                        if (!bEmpty && subReader.NodeType == XmlNodeType.EndElement)
                             subReader.ReadToNextSibling(_propertyTag);
                     }
                     else
@@ -84,8 +92,11 @@ namespace RenmeLix.Analysis
                         {
                             deserializedValue = null;
                         }
+                        subReader.MoveToContent();
+                        if (subReader.NodeType == XmlNodeType.EndElement)
+                            subReader.ReadToNextSibling(_propertyTag);
                         if (!string.IsNullOrEmpty(key) && deserializedValue != null)
-                            this.Add((TKey)(object)key, (TValue)deserializedValue);
+                            this.Add(ConvertKey(key), (TValue)deserializedValue);
                     }
                 }
                 catch (Exception)
@@ -121,7 +132,7 @@ namespace RenmeLix.Analysis
                     {
                         // String values are written as text. Any other type is written as a nested
                         // serialized element, which ReadXml reads back with the same serializer.
-                        strValue = this[key].ToString();
+                        strValue = Convert.ToString(this[key]);
                         writer.WriteString(strValue);
                     }
                     else
@@ -133,9 +144,15 @@ namespace RenmeLix.Analysis
             }
             catch (Exception)
             {
+                throw;
             }
         }
         #endregion
+
+        private static TKey ConvertKey(string key)
+        {
+            return (TKey)TypeDescriptor.GetConverter(typeof(TKey)).ConvertFromString(key);
+        }
 
 
     }

@@ -329,7 +329,7 @@ namespace RenmeLix.Analysis
 			// algorithm cant handel proximity when negation takes place
 			ICVFormula pNextParen = Parent;
 			while (pNextParen != null) {
-				if (! (pNextParen is CVOpParen) && ! (pNextParen is CVOpNegation)) {
+				if (! (pNextParen is CVOpParen)) {
 					b = false;
 					break;
 				}

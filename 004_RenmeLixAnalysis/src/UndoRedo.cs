@@ -167,8 +167,11 @@ namespace RenmeLix.Analysis
                     _pointer++;
                     _recordedCurrent = true;
                 }
-                _pointer--;
-                RestoreOperationValues(_opValuesList[_pointer]);
+                if (_pointer > 0)
+                {
+                    _pointer--;
+                    RestoreOperationValues(_opValuesList[_pointer]);
+                }
             }
         }
 
@@ -189,7 +192,7 @@ namespace RenmeLix.Analysis
 
             // Abort restores the snapshot taken when the operation started, discarding changes
             // made since.
-            if (_pointer < _opValuesList.Count)
+            if (_pointer >= 0 && _pointer < _opValuesList.Count)
             {
                 RestoreOperationValues(_opValuesList[_pointer]);
             }
@@ -239,7 +242,7 @@ namespace RenmeLix.Analysis
          /// </summary>
          private void AddScenarioSchedulesToUndo()
         {
-            if (_pointer >= _opValuesList.Count)
+            if (_pointer < 0 || _pointer >= _opValuesList.Count)
             {
                 return;
             }

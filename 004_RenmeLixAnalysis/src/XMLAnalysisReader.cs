@@ -435,9 +435,8 @@ namespace RenmeLix.Analysis
 							case "TableClass":
                                 Layer.SourceType = ecv_DatasetType.TableClass;
 								break;
-							// This case matches only the exact text ".TIN", with the leading dot.
-							// A plain "TIN" matches no case and leaves SourceType unchanged.
-							case ".TIN":
+							// This case matches the plain text "TIN", as ReadSourceType does.
+							case "TIN":
                                 Layer.SourceType = ecv_DatasetType.TIN;
 								break;
 							case "Unknown":
@@ -1350,18 +1349,18 @@ namespace RenmeLix.Analysis
 							break;
 						case "LinkType_51":
 							LinkType_51 = GetElemType(Setting.InnerText);
-							// LinkType_51 also overrides LinkType, so an Element_51 lookup uses
-							// the newer type even when an older LinkType element comes after it.
+							// LinkType_51 also overrides LinkType; an Element_51 lookup uses
+							// LinkType_51 itself, so an older LinkType element after it has no effect.
 							LinkType = LinkType_51;
 							break;
 						case "Element_51":
 							Guid Element_51 = new Guid(Setting.InnerText);
 							if (LinkType_51 == ecv_ComponentType.All) break;
-							else if (LinkType == ecv_ComponentType.Assumption)
+							else if (LinkType_51 == ecv_ComponentType.Assumption)
 								Elem = _Analysis.Assumptions[Element_51];
-							else if (LinkType == ecv_ComponentType.Indicator)
+							else if (LinkType_51 == ecv_ComponentType.Indicator)
 								Elem = _Analysis.Indicators[Element_51];
-							else if (LinkType == ecv_ComponentType.Attribute)
+							else if (LinkType_51 == ecv_ComponentType.Attribute)
 								Elem = (ICVElement)_Analysis.Attributes[Element_51];
 							Done = true;
 							break;

@@ -806,7 +806,9 @@ namespace RenmeLix.AnalysisUI {
 					newAlerts.Add(alert);
 				} else {
 					row.Refresh();
-					row.AlertActive = true;
+					if (scenario == _scenario) {
+						row.AlertActive = true;
+					}
 					// Calling the checked handler again redraws the highlight on the map with the
 					// newly evaluated query.
 					if (row.Checked) {
@@ -1515,7 +1517,7 @@ namespace RenmeLix.AnalysisUI {
 			// otherwise the highlights of existing rows are redrawn for the new map's scenario.
 			if (cboScenario.SelectedIndex == 0 && cboScenario.Items.Contains(sCurrentMapName)) {
 				cboScenario_SelectedIndexChanged(cboScenario, EventArgs.Empty);
-			} else {
+			} else if (cboScenario.Items.Contains(sCurrentMapName)) {
 				Analysis.ICVScenario scenario = _analysis.Scenarios[sCurrentMapName];
 				try {
 					Analysis.ICVAttribute attr;
@@ -1523,7 +1525,11 @@ namespace RenmeLix.AnalysisUI {
 						attr = row.Alert.LinkElement as Analysis.ICVAttribute;
 						if (attr != null) {
 							if (row.Checked && row.Alert.AlertOn) {
-								AlertsDrawingManager.ActivateAlert(row.Alert.ID, attr.Layer.ArcLayerID, row.Alert.GetAlertQuery(), row.Alert.Color.ToArgb(), scenario.Name);
+								if (attr.Layer.IsDynamic) {
+									AlertsDrawingManager.ActivateAlert(row.Alert.ID, attr.Layer.ArcLayerID, row.Alert.GetAlertQuery(scenario), row.Alert.Color.ToArgb(), scenario.Name);
+								} else {
+									AlertsDrawingManager.ActivateAlert(row.Alert.ID, attr.Layer.ArcLayerID, row.Alert.GetAlertQuery(), row.Alert.Color.ToArgb(), scenario.Name);
+								}
 							} else {
 								AlertsDrawingManager.ClearAlert(row.Alert.ID, attr.Layer.ArcLayerID, scenario.Name);
 							}
@@ -1586,10 +1592,9 @@ namespace RenmeLix.AnalysisUI {
 				int idx = 0;
 				for (idx = 0; idx < cboScenario.Items.Count; idx++) {
 					newName = Convert.ToString(cboScenario.Items[idx]);
-					// Matching by substring also updates item 0, whose label contains the active
-					// map name.
-					if (newName.IndexOf(e.OldName) >= 0) {
-						newName = newName.Replace(e.OldName, e.Component.Name);
+					// Item 0 is matched by its whole label, which names the active map.
+					if (idx == 0 ? newName == CVResourceLoader.CreateString("str_activecomboitem", e.OldName) : newName == e.OldName) {
+						newName = idx == 0 ? CVResourceLoader.CreateString("str_activecomboitem", e.Component.Name) : e.Component.Name;
 						cboScenario.Items[idx] = newName;
 					}
 				}

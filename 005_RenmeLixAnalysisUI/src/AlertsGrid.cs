@@ -290,6 +290,7 @@ namespace RenmeLix.AnalysisUI
       }
       else
       {
+        OldInfo = new GUITempAlert( Alerts[info.OriginalName] );
         if( info.OriginalName != info.Name )
           Alerts.RenameAlert( info.OriginalName, info.Name );
         Alert = Alerts[info.Name];

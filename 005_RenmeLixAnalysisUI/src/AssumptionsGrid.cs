@@ -1325,11 +1325,11 @@ namespace RenmeLix.AnalysisUI {
 				// and rename them.
 				foreach (ListViewItem item in _Grid.ListView.Items)
 				{
-					// Category rows are matched by the text in sub-item 2, so this relies on the
+					// Category rows are matched by the text in sub-item 1, so this relies on the
 					// grid showing the category at that sub-item; a change to the column layout in
 					// Initialize would make renames silently miss.
-					if (item.SubItems[2].Text == e.OldName)
-						item.SubItems[2].Text = e.Component.Name;
+					if (item.SubItems[1].Text == e.OldName)
+						item.SubItems[1].Text = e.Component.Name;
 				}
 			}
 			else if (e.ComponentType == ecv_ComponentType.Assumption)

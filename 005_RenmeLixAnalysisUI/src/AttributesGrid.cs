@@ -1260,6 +1260,7 @@ namespace RenmeLix.AnalysisUI
 										break;
 									}
 								}
+								sTmpname=this.Analysis.Charts.GetName(sChartTitle,sChartSubtitle);
 							}  //  end while loop
 						}
 					}

@@ -68,13 +68,13 @@ namespace RenmeLix.AnalysisUI
 		}
 
 		/// <summary>
-		/// This collection supports inline add operations
+		/// This collection does not support inline add operations
 		/// </summary>
 		public bool AllowNew
 		{
 			get
 			{
-				return true;
+				return false;
 			}
 		}
 
@@ -474,9 +474,10 @@ namespace RenmeLix.AnalysisUI
 				member = Activator.CreateInstance(_listItemType, new object[]{component}) as IComponentListItem;
 				if(member != null)
 				{
+					int nIndex;
 					lock(InnerList)
 					{
-						InnerList.Add(member);
+						nIndex = InnerList.Add(member);
 					}
 					//make sure that the item is in the correct place
 					if(_bSorted)
@@ -484,6 +485,10 @@ namespace RenmeLix.AnalysisUI
 						// The entire list is re-sorted on each add, so adding n items to a sorted
 						// list costs n full sorts.
 						ApplySort(_SortProperty, _SortDirection);
+					}
+					else
+					{
+						OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, nIndex));
 					}
 					return member;
 				}
@@ -502,12 +507,14 @@ namespace RenmeLix.AnalysisUI
 			IComponentListItem listItem = GetItem(component);
 			if(listItem != null)
 			{
+				int nIndex;
 				lock(InnerList)
 				{
-					// Removal does not raise ListChanged, so bound controls only see the change
-					// after they refresh.
+					// Removal raises ListChanged once the item is gone from the list.
+					nIndex = InnerList.IndexOf(listItem);
 					InnerList.Remove(listItem);
 				}
+				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemDeleted, nIndex));
 				return true;
 			}
 			return false;

@@ -62,11 +62,17 @@ namespace RenmeLix.AnalysisUI
 
 		/// <summary>
 		/// Hides Control.Dispose rather than overriding it, so this only runs when called through a
-		/// CVAlertRow reference; the analysis handlers added in the constructor are not removed
+		/// CVAlertRow reference; the analysis handlers added in the constructor are removed
 		/// here.
 		/// </summary>
 		public new void Dispose()
 		{
+			if(_analysis != null)
+			{
+				_analysis.AfterAttributeUpdates -= new AfterAttributeUpdatesEventHandler(_AnalysisEvents_AfterAttributeUpdates);
+				_analysis.ComponentChanged -= new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+				_analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			}
 			_Alert = null;
 			_Scenario = null;
 			_analysis = null;

@@ -131,7 +131,7 @@ namespace RenmeLix.AnalysisUI
 		/// <summary>
 		/// This hides Control.Dispose instead of overriding it, so only calls made through a
 		/// CVAssumptionRow reference run this body. The analysis event handlers attached in the
-		/// constructor are not detached here.
+		/// constructor are detached here.
 		/// </summary>
 		public void Dispose()
 		{
@@ -140,6 +140,14 @@ namespace RenmeLix.AnalysisUI
 			_Alert = null;
 			_Assumption = null;
 			_Scenario = null;
+			if(_Analysis != null)
+			{
+				_Analysis.ComponentRenamed -=new ComponentRenamedEventHandler(_AnalysisEvents_ElementRenamed);
+				_Analysis.ComponentChanged -=new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+				_Analysis.ComponentRemoved -=new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+				_Analysis.AlertsActivated -=new AlertsActivatedEventHandler(_AnalysisEvents_AlertsActivated);
+				_Analysis.AlertsCleared -=new AlertsClearedEventHandler(_AnalysisEvents_ClearAlerts);
+			}
 			_Analysis = null;
 
 			this.Controls.Clear();

@@ -451,15 +451,15 @@ namespace RenmeLix.AnalysisUI
 								{
 										stripline = new StripLine();
 										double[] values = strip.GetScenarioValues(this._Scenario);
-										// The band starts at the first value and is as wide as the
+										// The band starts at the smaller value and is as wide as the
 										// distance between the two values. For values {10, 4}, the
-										// offset is 10 and the width is 6.
+										// offset is 4 and the width is 6.
 										double width = Math.Abs(values[0] - values[1]);
 
-										// the origin of the interval is the first value
+										// the origin of the interval is the smaller value
 										// the width of the band is the strip width
 										stripline.Interval = 0;
-										stripline.IntervalOffset = values[0];
+										stripline.IntervalOffset = Math.Min(values[0], values[1]);
 										stripline.StripWidth = width;
 
 										// mousover showing the band label

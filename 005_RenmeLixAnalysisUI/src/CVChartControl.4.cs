@@ -558,10 +558,10 @@ namespace RenmeLix.AnalysisUI
 
                                     if (_Chart.Type == ecv_ChartType.Point)
                                     {
-                                        // The marker is read from series numItem, because each
+                                        // The marker is built from index numItem, the same way each
                                         // series got its marker style from its own index.
-                                        customItem.MarkerStyle = _fxChart.Series[numItem].MarkerStyle;
-                                        customItem.MarkerSize = _fxChart.Series[numItem].MarkerSize * 2;
+                                        customItem.MarkerStyle = CVChartCapturer.IntToMarkerStyle(numItem, false);
+                                        customItem.MarkerSize = CVChartDefaultSettings.DefaultMarkerSize * 2;
                                         customItem.ImageStyle = LegendImageStyle.Marker;
                                     }
                                     else if (!_Chart.Chart3D)
@@ -631,6 +631,7 @@ namespace RenmeLix.AnalysisUI
                             {
                                 oValues[i] = Math.Round(oValues[i], _Chart.Decimals);
                             }
+                            scenarioValues[numItem] = oValues[oValues.Length - 1];
                             if (_Chart.ShowValues && oValues[oValues.Length - 1] > 999)
                             {
                                 _chartArea.AxisY.LabelStyle.Format = "N0";

@@ -237,6 +237,7 @@ namespace RenmeLix.AnalysisUI
                     AddAttributePoints(item, series, legScenarios, _Chart.XShowValues);
 
                     series.ToolTip = item.Label;
+                    numSeries++;
                 }
                 else
                 {

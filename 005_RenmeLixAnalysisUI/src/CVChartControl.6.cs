@@ -303,7 +303,7 @@ namespace RenmeLix.AnalysisUI {
         /// </summary>
         private void AddTargetErrorLineAnnot(int iPoint, int iSeries, double x, ICVChartItem item) {
             try {
-                string name = "targeterror: " + iSeries + ":" + iPoint + " " + x;
+                string name = "targeterror: " + iSeries + ":" + iPoint;
                 Annotation aa = this._fxChart.Annotations.FindByName(name);
                 AnnotationGroup erroranchorpt = null;
                 if (x == 0) {

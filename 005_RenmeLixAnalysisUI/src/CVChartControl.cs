@@ -972,7 +972,11 @@ namespace RenmeLix.AnalysisUI
             // The stream is rewound because SaveImage leaves the position at the end of the
             // written data.
             stream.Seek(0, SeekOrigin.Begin);
-            System.Drawing.Bitmap bitmap = new Bitmap(stream);
+            System.Drawing.Bitmap bitmap;
+            using (System.Drawing.Bitmap source = new Bitmap(stream))
+            {
+                bitmap = new Bitmap(source);
+            }
             stream.Close();
 
             return bitmap;

@@ -448,7 +448,7 @@ namespace RenmeLix.AnalysisUI
 
             // Rounding up keeps fractional text extents from being cut off; a measured width of
             // 37.4 gives a 38-pixel bitmap.
-            myBitmap = new Bitmap((int) Math.Ceiling(textArea.Width), (int) Math.Ceiling(textArea.Height));
+            myBitmap = new Bitmap(Math.Max(1, (int) Math.Ceiling(textArea.Width)), Math.Max(1, (int) Math.Ceiling(textArea.Height)));
 
             Graphics g = Graphics.FromImage(myBitmap);
             SolidBrush bitmapSB = new SolidBrush(lblName.BackColor);
@@ -523,11 +523,11 @@ namespace RenmeLix.AnalysisUI
                 _ChartCtrl = new CVChartControl(value,_FormsMgr );
                 this.Controls.Add(_ChartCtrl);
 
-                // The layout runs before the title is assigned. In vertical mode, the rotated name
+                // The title is assigned before the layout runs. In vertical mode, the rotated name
                 // bitmap is built during this layout.
-                LayoutControls();
-
                 this.lblName.Text = value.Title;
+
+                LayoutControls();
             }
             get
             {
@@ -571,6 +571,8 @@ namespace RenmeLix.AnalysisUI
             if ((object)e.Component == (object)this.Chart)
             {
                 lblName.Text = ((ICVChart)e.Component).Title;
+                if (!_bHorizontal)
+                    CreateVertName();
             }
         }
 

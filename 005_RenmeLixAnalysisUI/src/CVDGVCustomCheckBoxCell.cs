@@ -150,6 +150,10 @@ namespace RenmeLix.AnalysisUI
         {
             // In a three-state cell this skips the indeterminate state; the value must already be
             // a CheckState, or the cast throws.
+            if (!_enabled)
+            {
+                return;
+            }
             if (ThreeState && _twoClickState)
             {
                 if ((CheckState)Value == CheckState.Checked)

@@ -179,7 +179,7 @@ namespace RenmeLix.AnalysisUI
                     // "True" and "False" parse directly. CheckState names do not, so they take the
                     // CheckState branch, where Indeterminate draws as checked. Any other value
                     // that does not parse draws unchecked, because TryParse leaves val false.
-                    if ((!Boolean.TryParse(value.ToString(), out val)) && (value is CheckState))
+                    if ((!Boolean.TryParse(Convert.ToString(value), out val)) && (value is CheckState))
                     { // okay, the only time this fails is if it's a CheckState
                         val = ((CheckState)value == CheckState.Unchecked ? false : true);
                     }
@@ -214,7 +214,7 @@ namespace RenmeLix.AnalysisUI
             // toggle between checked and unchecked only regardless of the waypoint check box property
             if ((ThreeState) && (_twoClickState))
             {
-                if ((CheckState)this.Value == CheckState.Checked)
+                if ((this.Value is CheckState && (CheckState)this.Value == CheckState.Checked) || (this.Value is bool && (bool)this.Value))
                     this.Value = CheckState.Unchecked;
                 else
                     this.Value = CheckState.Checked;

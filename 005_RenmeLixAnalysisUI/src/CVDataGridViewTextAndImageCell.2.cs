@@ -49,11 +49,11 @@ namespace RenmeLix.AnalysisUI
             }
             set
             {
-                // Setting null when an image is set reads the size of null and throws.
+                // Setting null when an image is set clears the image and its size.
                 if (imageValue != value)
                 {
                     imageValue = value;
-                    imageSize = value.Size;
+                    imageSize = value != null ? value.Size : new Size();
                     // Reading the inherited style can fail when the cell has no grid or row yet;
                     // the image is still stored even if the padding cannot be set.
                     try {

@@ -175,7 +175,7 @@ namespace RenmeLix.AnalysisUI
 			// Each match is one row: an optional " op " prefix followed by either a bracketed term
 			// or a number. The operator pattern needs a space on each side, so "2 + 3" splits into
 			// "2" and " + 3", but "2+3" is not split at the operator.
-			Regex myReg = new Regex(@"(( [\+\-\*\/] )*\[[^\]]+\])|(( [\+\-\*\/] )*[0123456789\.][^:b]*)");//matches attribute/assumption/constant sentences
+			Regex myReg = new Regex(@"(( [\+\-\*\/] )*\[[^\]]+\])|(( [\+\-\*\/] )*\-?[0123456789\.][^\s]*)");//matches attribute/assumption/constant sentences
 			// Clearing comes after building the regex but before adding rows, so an input with no
 			// matches leaves the panel empty.
 			ClearRows();
@@ -230,7 +230,11 @@ namespace RenmeLix.AnalysisUI
 				VScroll.Enabled = true;
 			}
 			else
+			{
+				VScroll.Value = 0;
+				pnlCalculations.Top = 0;
 				VScroll.Enabled = false;
+			}
 		}//LayoutRows()
 
 		/// <summary>

@@ -162,7 +162,7 @@ namespace RenmeLix.AnalysisUI
 			else if (_bIndicators && cboValueType.SelectedIndex == _iIndicator)
 				sCalc = sCalc + " [ Indicator:" + cboValue.Text + " ]";
 			else
-				sCalc = sCalc + " " + Conversion.Val(cboValue.Text).ToString();
+				sCalc = sCalc + " " + Conversion.Val(cboValue.Text).ToString(System.Globalization.CultureInfo.InvariantCulture);
 			return(sCalc);
 		}//GetCalculation()
 
@@ -189,16 +189,19 @@ namespace RenmeLix.AnalysisUI
 				sCalc = sCalc.Substring(0, sCalc.Length - 1).TrimEnd();
 				if (sCalc.ToLower().StartsWith("attribute:")) 
 				{
-					// The hard-coded indices assume attributes come first and assumptions second
-					// in the type list. Indicator terms fall through without any type or value
-					// being set.
-					cboValueType.SelectedIndex = 0;
+					// The type index is taken from the stored position of each kind in the type list.
+					cboValueType.SelectedIndex = _iAttribute;
 					cboValue.Text = sCalc.Substring("attribute:".Length).Trim();
 				}//if
 				else if (sCalc.ToLower().StartsWith("assumption:")) 
 				{
-					cboValueType.SelectedIndex = 1;
+					cboValueType.SelectedIndex = _iAssumption;
 					cboValue.Text = sCalc.Substring("assumption:".Length).Trim();
+				}//else if
+				else if (sCalc.ToLower().StartsWith("indicator:")) 
+				{
+					cboValueType.SelectedIndex = _iIndicator;
+					cboValue.Text = sCalc.Substring("indicator:".Length).Trim();
 				}//else if
 			}//if
 			else 

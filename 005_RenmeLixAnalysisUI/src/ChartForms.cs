@@ -14,6 +14,7 @@ namespace RenmeLix.AnalysisUI
 	{
 		#region " Fields "
 		private RenmeLix.Analysis.ICVChart _chart;
+		private bool _attributeTypesOnly;
 		#endregion
 
 		#region " Construction "
@@ -59,9 +60,13 @@ namespace RenmeLix.AnalysisUI
 		#region " core functionality "
 		override protected void InitializeControlsState()
 		{
-			// The form is created lazily on first use and then reused for later calls.
-			if (_infoForm == null)
+			// The form is created lazily on first use and then reused for later calls, except that
+			// a form limited to attribute chart types is created again for other charts.
+			if (_infoForm == null || (_attributeTypesOnly && !_chart.IsAttributeChart))
+			{
 				InitializeForm();
+				_attributeTypesOnly = false;
+			}
 			_infoForm.ChartName = _chart.Title;
 			_infoForm.ChartSubtitle = _chart.Subtitle;
 			_infoForm.ThreeD = CVChartUIHelper.BoolToCheckState(_chart.Chart3D);
@@ -69,10 +74,11 @@ namespace RenmeLix.AnalysisUI
 			_infoForm.ShowValues = CVChartUIHelper.BoolToCheckState(_chart.ShowValues);
 			_infoForm.RangeMarkers = CVChartUIHelper.BoolToCheckState(_chart.RangeMarkers);
 			// Attribute charts are limited to the attribute chart types; other charts keep
-			// whatever type options the form already holds.
+			// the type options of a form that has not been so limited.
 			if(_chart.IsAttributeChart)
 			{
 				_infoForm.ChartTypeOptions = CVChartUIHelper.AttributeChartTypes;
+				_attributeTypesOnly = true;
 			}
 			_infoForm.SelectedChartType = _chart.Type;
 			_infoForm.VerticalLabels = CVChartUIHelper.BoolToCheckState(_chart.VerticalLabels);
@@ -109,6 +115,7 @@ namespace RenmeLix.AnalysisUI
 		#region " Fields "
 		private System.Collections.ICollection _charts;
 		private CVChartCollectionMembers _chartProps;
+		private bool _attributeTypesOnly;
 		#endregion
 
 		#region " Construction "
@@ -162,8 +169,11 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		override protected void InitializeControlsState()
 		{
-			if (_infoForm == null)
+			if (_infoForm == null || (_attributeTypesOnly && _chartProps.HasIndicatorOrAssumptionItems))
+			{
 				InitializeForm();
+				_attributeTypesOnly = false;
+			}
 			_infoForm.ChartName = "Currently Displayed Charts";
 			_infoForm.ChartSubtitle = "";
 			_infoForm.ThreeD = _chartProps.ThreeD; 
@@ -174,6 +184,7 @@ namespace RenmeLix.AnalysisUI
 			if (!_chartProps.HasIndicatorOrAssumptionItems)
 			{
 				_infoForm.ChartTypeOptions = CVChartUIHelper.AttributeChartTypes;
+				_attributeTypesOnly = true;
 			}
 			// A value of -1 here means the charts differ in type, so no single type is
 			// preselected.

@@ -1182,18 +1182,46 @@ namespace RenmeLix.AnalysisUI
 			{
 				_Grid.Dispose();
 			}
+			DetachAnalysisHandlers();
+			if (_Extension != null)
+			{
+				_Extension.AnalysisLoaded -= new AnalysisLoadedEventHandler(_AppMan_AnalysisLoaded);
+			}
 			_Extension = null;
 			_Analysis = null;
 			
 			Close();
 		}
 
+		private void DetachAnalysisHandlers()
+		{
+			if (_Analysis == null)
+			{
+				return;
+			}
+			_Analysis.ComponentChanged -= new ComponentChangedEventHandler(_AnalysisEvents_ComponentChanged);
+			_Analysis.AnalysisClosed -= new AnalysisClosedEventHandler(_AppMan_AnalysisClosed);
+			_Analysis.ComponentAdded -= new ComponentAddedEventHandler(_AnalysisEvents_ComponentAdded);
+			_Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_AnalysisEvents_ComponentRemoved);
+			_Analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_AnalysisEvents_ComponentRenamed);
+		}
+
 		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
 		{
 			// A newly loaded analysis replaces the reference, and OnLoad is run again to rebuild
-			// the filter lists and the grid for it. The handlers were subscribed on the previous
-			// analysis object, not on this one.
+			// the filter lists and the grid for it. The handlers are moved from the previous
+			// analysis object to this one.
+			DetachAnalysisHandlers();
 			_Analysis = e.Analysis;
+			_Analysis.ComponentChanged += new ComponentChangedEventHandler(_AnalysisEvents_ComponentChanged);
+			_Analysis.AnalysisClosed += new AnalysisClosedEventHandler(_AppMan_AnalysisClosed);
+			_Analysis.ComponentAdded += new ComponentAddedEventHandler(_AnalysisEvents_ComponentAdded);
+			_Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_AnalysisEvents_ComponentRemoved);
+			_Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_AnalysisEvents_ComponentRenamed);
+			foreach (IList<ICVAnalysisComponent> list in _chartedElements.Values)
+			{
+				list.Clear();
+			}
 			OnLoad(EventArgs.Empty);
 		}
 

@@ -1987,7 +1987,7 @@ namespace RenmeLix.AnalysisUI
 				{
 					if (Convert.ToString(cboScenario.Items[cnt]) == e.OldName)
 					{
-						cboScenario.Items[cnt] = e.Scenario.Name;
+						cboScenario.Items[cnt] = new ComboItem(ecv_ChartMode.Scenario, e.Scenario.Name);
 					}
 				}
 			}

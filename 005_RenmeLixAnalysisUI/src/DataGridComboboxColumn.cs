@@ -157,12 +157,13 @@ namespace RenmeLix.AnalysisUI
 						o = _cbx.Text;
 					}
 					
-					// Any failure to write the value is swallowed. The grid still receives true
-					// and the edit ends.
+					// A failure to write the value returns false, so the grid does not treat the
+					// edit as committed.
 					this.SetColumnValueAtRow(dataSource, rowNum, o);
 				}
 				catch (Exception)
 				{
+					return false;
 				}
                 _bIsEditing = false;
 				this.Invalidate();

@@ -733,7 +733,7 @@ namespace RenmeLix.AnalysisUI
 		private void _Grid_KeyDown(object sender, System.Windows.Forms.KeyEventArgs e)
 		{
 			// Both the Delete and Backspace keys take the same path as the Remove button.
-			if(e.KeyCode == Keys.Delete || e.KeyCode == Keys.Back)
+			if((e.KeyCode == Keys.Delete || e.KeyCode == Keys.Back) && AllowRemoveLayer(this.Analysis))
 			{
 				btnRemove_Click(btnRemove, System.EventArgs.Empty);
 			}
@@ -817,7 +817,22 @@ namespace RenmeLix.AnalysisUI
 		/// </summary>
 		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
 		{
+			if (_Analysis != null)
+			{
+				_Analysis.ComponentAdded -= _Analysis_ComponentAdded;
+				_Analysis.ComponentChanged -= _Analysis_ComponentChanged;
+				_Analysis.ComponentRemoved -= _Analysis_ComponentRemoved;
+				_Analysis.ComponentRenamed -= _Analysis_ComponentRenamed;
+				_Analysis.AnalysisClosing -= _AppMan_AnalysisClosing;
+				_Analysis.ActiveMapChanged -= _Analysis_ActiveMapChanged;
+			}
 			_Analysis = e.Analysis;
+			_Analysis.ComponentAdded += _Analysis_ComponentAdded;
+			_Analysis.ComponentChanged += _Analysis_ComponentChanged;
+			_Analysis.ComponentRemoved += _Analysis_ComponentRemoved;
+			_Analysis.ComponentRenamed += _Analysis_ComponentRenamed;
+			_Analysis.AnalysisClosing += _AppMan_AnalysisClosing;
+			_Analysis.ActiveMapChanged += _Analysis_ActiveMapChanged;
 			this.Text = CVResourceLoader.CreateString("title_datain", Analysis.Name);
 			lblScreenTitle.Text = this.Text;
 			OnLoad(EventArgs.Empty);

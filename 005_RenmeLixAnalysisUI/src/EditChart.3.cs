@@ -456,6 +456,9 @@ namespace RenmeLix.AnalysisUI
                     lstTargetLines.Items.Remove(targetItem);
                 _Items.Remove(item);
                 SetAttributeChartControlsState(false);
+                ShowChartData();
+                _TempChart.Refresh();
+                throw;
             }
             ShowChartData();
             _TempChart.Refresh();

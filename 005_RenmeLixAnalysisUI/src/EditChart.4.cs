@@ -671,15 +671,15 @@ namespace RenmeLix.AnalysisUI
                     _TempChartArea.AxisY.StripLines.Add(strip);
                 }
                 double[] vs = chartStrip.GetScenarioValues(DisplayScenario);
-                // The strip starts at the first position and its width is the distance to the
-                // second. For example, positions 40 and 10 give an offset of 40 and a width of 30.
+                // The strip starts at the lower position and its width is the distance to the
+                // other. For example, positions 40 and 10 give an offset of 10 and a width of 30.
                 double dWidth = Math.Abs(vs[0] - vs[1]);
                 // adding a strip makes the y axis autofit which causes flicker - we want to be able to figure this
                 // out somehow.
 
                 // for some reason timer triggering this multiple times
                 strip.Interval = 0;
-                strip.IntervalOffset = vs[0];
+                strip.IntervalOffset = Math.Min(vs[0], vs[1]);
                 strip.StripWidth = dWidth;
                 // _stripTransp is used as the alpha value, so a strip does not hide the data
                 // behind it.

@@ -692,18 +692,26 @@ namespace RenmeLix.AnalysisUI
 
         private void _TempChart_MouseDown(object sender, MouseEventArgs e)
         {
-            // For strip hits, PointIndex is used as the line index. For data points, it is the
-            // element index, except on attribute charts, where the single element 0 is always
-            // selected.
+            // For strip hits, the line whose chart strip was hit is selected. For data points,
+            // PointIndex is the element index, except on single stacked bars, where the series
+            // index is, and on attribute charts, where the single element 0 is always selected.
             System.Windows.Forms.DataVisualization.Charting.HitTestResult res = _TempChart.HitTest(e.X, e.Y);
             switch (res.ChartElementType)
             {
                 case System.Windows.Forms.DataVisualization.Charting.ChartElementType.StripLines:
-                    SelectLine(res.PointIndex);
+                    for (int i = 0; i < _Lines.Count; i++)
+                    {
+                        GUIChartStrip hitStrip = _Lines[i] as GUIChartStrip;
+                        if (hitStrip != null && FindChartStripLine(hitStrip.ChartLineName) == res.Object)
+                        {
+                            SelectLine(i);
+                            break;
+                        }
+                    }
                     break;
                 case System.Windows.Forms.DataVisualization.Charting.ChartElementType.DataPoint:
                     if (!_isAttrChart)
-                        SelectElement(res.PointIndex);
+                        SelectElement(_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked ? _TempChart.Series.IndexOf(res.Series) : res.PointIndex);
                     else
                         SelectElement(0);
                     break;

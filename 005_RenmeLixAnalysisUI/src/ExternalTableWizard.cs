@@ -317,6 +317,7 @@ namespace RenmeLix.AnalysisUI
                                 ExcelUtil.ExcelFile excel = new ExcelUtil.ExcelFile();
                                 excel.Open(filename);
                                 table = excel.ImportWorksheet(worksheetName);
+                                excel.Dispose();
                         }
                         else
                         {
@@ -371,9 +372,13 @@ namespace RenmeLix.AnalysisUI
                                 for (j = 0; j < columnCount; j++)
                                 {
                                         // The header cell is converted to a string to use as the
-                                        // column name. Two equal header cells would give DataTable
-                                        // duplicate column names.
+                                        // column name. A repeated header name is left empty, so
+                                        // DataTable assigns a default column name instead.
                                         column = new DataColumn(Convert.ToString(sourceRow[j]), fieldTypes[j].SystemType);
+                                        if (preview.Columns.Contains(column.ColumnName))
+                                        {
+                                                column.ColumnName = "";
+                                        }
                                         preview.Columns.Add(column);
                                 }
                         }
@@ -991,9 +996,13 @@ namespace RenmeLix.AnalysisUI
                 {
                         if (cboWorksheet.SelectedIndex >= 0)
                         {
+                                // The first load keeps any field settings seeded from an edited link.
+                                if (_Data != null)
+                                {
+                                        _FieldTypes = null;
+                                }
                                 _Data = LoadDataFile(this.SourceFile, this.WorksheetName);
                                 _Preview = null;
-                                _FieldTypes = null;
                                 ShowPreview();
                         }
                 }
@@ -1029,13 +1038,15 @@ namespace RenmeLix.AnalysisUI
 
                 private void ShowFieldProps()
                 {
-                        if (_FieldTypes == null)
+                        if (_FieldTypes == null || _FieldTypes.Count != _Data.Columns.Count)
                         {
                                 _FieldTypes = GuessFieldProps(_Data, FirstRowFieldNames);
                                 AddFieldPropsHandlers(_FieldTypes);
+                                dgFieldTypes.DataSource = null;
+                                _FieldPreview = null;
                         }
 
-                        // The grid is bound only once. It is bound to a list of the text fields
+                        // The grid is bound again whenever _FieldTypes is rebuilt. It is bound to a list of the text fields
                         // only, and those FieldProps objects are the same ones held in
                         // _FieldTypes, so length edits flow back to _FieldTypes.
                         if (dgFieldTypes.DataSource == null)

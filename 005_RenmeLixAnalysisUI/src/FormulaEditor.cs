@@ -1679,7 +1679,7 @@ namespace RenmeLix.AnalysisUI
 				string[] words = null;
 				string sWord = null;
 
-				words = Regex.Split(txtSearch.Text, @"[\b]+");
+				words = Regex.Split(txtSearch.Text.Trim(), @"\s+");
 
 				_SearchResults.Clear();
 
@@ -1689,7 +1689,7 @@ namespace RenmeLix.AnalysisUI
 
 					// Very common words such as "the" and "and" are skipped so they do not match
 					// nearly every function.
-					if (! SimpleWord(sWord))
+					if (sWord.Length > 0 && ! SimpleWord(sWord))
 					{
 						foreach (ICVFormula func in this.Analysis.FormulaEngine.Functions)
 						{

@@ -496,18 +496,20 @@ namespace RenmeLix.AnalysisUI
 			}
 			// The prompt text is wrapped in double quotes so the engine treats it as a string
 			// literal.
-			_MyFormula.SetOperand(_iArgNum, Engine.CreateVariable("\"" + txtPromptPhraseForText.Text + "\""));
+			_MyFormula.SetOperand(0, Engine.CreateVariable("\"" + txtPromptPhraseForText.Text + "\""));
 
 			if (chkDefaultValue.Checked)
 			{
 				switch (_AttributeType)
 				{
 					case ecv_DataType.Number:
-						_MyFormula.SetOperand(_iArgNum + 1, Engine.CreateVariable(Convert.ToString(Convert.ToDouble(txtDefaultValue.Text))));
+						double dDefault;
+						if (double.TryParse(txtDefaultValue.Text, out dDefault))
+							_MyFormula.SetOperand(1, Engine.CreateVariable(Convert.ToString(dDefault)));
 						break;
 					case ecv_DataType.String:
 						// A string default is quoted the same way as the prompt text.
-						_MyFormula.SetOperand(_iArgNum + 1, Engine.CreateVariable("\"" + txtDefaultValue.Text + "\""));
+						_MyFormula.SetOperand(1, Engine.CreateVariable("\"" + txtDefaultValue.Text + "\""));
 						break;
 				}
 			}

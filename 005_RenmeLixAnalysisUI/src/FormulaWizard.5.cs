@@ -557,6 +557,7 @@ namespace RenmeLix.AnalysisUI
                     {
                         list.Add(item);
                     }
+                    state[ctrl] = list;
                 }
                 else if (ctrl is global::RenmeLix.AnalysisUI.WhereConditionPanel)
                 {

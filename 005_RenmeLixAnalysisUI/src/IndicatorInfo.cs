@@ -208,7 +208,7 @@ namespace RenmeLix.AnalysisUI
 			// 
 			this.AcceptButton = this.btnOK;
 			this.AutoScaleBaseSize = new System.Drawing.Size(5, 13);
-			this.CancelButton = this.btnModifyAssumptions;
+			this.CancelButton = this.btnOK;
 			this.ClientSize = new System.Drawing.Size(294, 400);
 			this.Controls.Add(this.lblDescription);
 			this.Controls.Add(this.btnHelp);

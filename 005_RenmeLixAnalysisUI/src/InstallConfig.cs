@@ -95,10 +95,10 @@ namespace RenmeLix.AnalysisUI
             }
             catch (Exception ex)
             {
-                // Because every exception is caught and shown here, none reaches the installer
-                // engine, so the install is reported as successful and is not rolled back even
-                // when registration fails.
+                // The exception is shown here and then rethrown so the installer engine reports
+                // the failure and rolls back the install.
                 MessageBox.Show(ex.Message, "Error during installation", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                throw;
             }
         }
 
@@ -126,7 +126,7 @@ namespace RenmeLix.AnalysisUI
             }
             catch (Exception ex)
             {
-                // As in Install, the error is shown but swallowed, so uninstall still completes
+                // Unlike Install, the error is shown but swallowed, so uninstall still completes
                 // and may leave COM registry entries behind.
                 MessageBox.Show(ex.Message, "Error during unistallation", MessageBoxButtons.OK, MessageBoxIcon.Hand);
             }

@@ -153,7 +153,7 @@ namespace RenmeLix.AnalysisUI
 					}
 
 					//measure string at item's position in its bounds
-					sSize = this.CreateGraphics().MeasureString(Convert.ToString(Items[i]), fntItem);
+					using (Graphics g = this.CreateGraphics()) { sSize = g.MeasureString(Convert.ToString(Items[i]), fntItem); }
 					if (Convert.ToInt32(sSize.Width) > iWidth)
 					{
 						// This is our new width if we found one here.
@@ -176,6 +176,8 @@ namespace RenmeLix.AnalysisUI
 		{
 			try
 			{
+				base.OnFontChanged(e);
+
 				if (this._fntActiveScenario!=null)
 				{
 					this._fntActiveScenario.Dispose();

@@ -655,9 +655,22 @@ namespace RenmeLix.AnalysisUI
 
 		private void _AppMgr_AnalysisLoaded(object sender, AnalysisEventArgs e)
 		{
-			// A newly loaded analysis replaces the reference, but the component handlers stay
-			// attached to the old one.
+			// A newly loaded analysis replaces the reference, and the component handlers move
+			// from the old one to the new one.
+			if (this._Analysis != null)
+			{
+				this._Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+				this._Analysis.ComponentChanged -= new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+				this._Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+				this._Analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+				this._Analysis.AnalysisClosing -= new AnalysisClosingEventHandler(this._AppMan_AnalysisClosing);
+			}
 			this._Analysis = e.Analysis;
+			this._Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+			this._Analysis.ComponentChanged += new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+			this._Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+			this._Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			this._Analysis.AnalysisClosing += new AnalysisClosingEventHandler(this._AppMan_AnalysisClosing);
 			this.Text=CVResourceLoader.CreateString("title_scenariosin", this.Analysis.Name);
 			// The label takes the same "scenarios in" text as the window title here, unlike
 			// Initialize, which uses a separate title string.

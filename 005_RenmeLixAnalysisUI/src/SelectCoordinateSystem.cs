@@ -330,8 +330,10 @@ namespace RenmeLix.AnalysisUI
                     {
                         _System = sp_env.CreateESRISpatialReferenceFromPRJFile(fn);
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        RenmeLix.BasicUI.MessageBox.Show(this, ex.Message, "Error Reading Spatial Reference", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.StackTrace, 400, true);
+                        return;
                     }
                 }
             }

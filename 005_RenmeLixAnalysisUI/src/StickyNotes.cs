@@ -156,9 +156,9 @@ namespace RenmeLix.AnalysisUI
                             foreach (XmlNode noteNode in notesNode)
                             {
                                 StickyNoteControl noteCtrl = new StickyNoteControl();
-                                // InnerXml is read here, while the save writes InnerText. Escaped
-                                // characters such as & therefore come back still escaped.
-                                noteCtrl.SetNoteText(noteNode.InnerXml);
+                                // InnerText is read here, matching the save, so escaped
+                                // characters such as & come back as they were written.
+                                noteCtrl.SetNoteText(noteNode.InnerText);
 
                                 if (noteNode.Attributes["TimeStamp"] != null)
                                 {

@@ -303,7 +303,8 @@ namespace RenmeLix.AnalysisUI
                 whereFmla = " where " + _subsetAttribute.Name + " = " + _uniqueVals[i].ToString();
                 subsetInd = DuplicateParentIndicator(newIndName, whereFmla);
                 subsetFormula = BuildSubsetFormula(_parentIndicator.Formula, i);
-                subsetInd.SetFormulaString(subsetFormula.FormulaString, false);
+                if (subsetFormula != null)
+                    subsetInd.SetFormulaString(subsetFormula.FormulaString, false);
 
                 if (barChart != null)
                 { //add all 

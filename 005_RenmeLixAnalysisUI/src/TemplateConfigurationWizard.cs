@@ -2317,6 +2317,8 @@ namespace RenmeLix.AnalysisUI
             chkCreate.ResumeLayout();
 
             _bIgnoreCheck = false;
+
+            EnableFinish();
         }
 
         // Shows the grid for sub-components of a node.
@@ -2559,6 +2561,7 @@ namespace RenmeLix.AnalysisUI
 			if (node.ComponentType == ecv_ComponentType.Attribute)
 			{
 		        this.chkLoadSymbology.Visible = false;
+		        this.btnBrowseAlign.Visible = false;
 
 		        lblAlign.Text = "Select the field to align this attribute with:";
 
@@ -3639,6 +3642,8 @@ namespace RenmeLix.AnalysisUI
 				// child nodes are attributes
 				ListAlignableItemsInGrid(GetAlignChoices(rowItem.Node), "TemplateAlignFieldCollection");
 			}
+
+            EnableFinish();
         }
 
         private void btnBrowseAlign_Click(object sender, EventArgs e)
@@ -3662,6 +3667,7 @@ namespace RenmeLix.AnalysisUI
                     }
 
                     this.RefreshComponentGrid();
+                    this.EnableFinish();
                 }
                 catch (Exception ex)
                 {

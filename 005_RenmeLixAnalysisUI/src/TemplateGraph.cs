@@ -97,7 +97,7 @@ namespace RenmeLix.AnalysisUI
             }
             set
             {
-                _bAligned = false;
+                _bAligned = value;
             }
         }
         public object AlignObject

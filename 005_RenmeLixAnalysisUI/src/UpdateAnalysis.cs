@@ -18,7 +18,7 @@ namespace RenmeLix.AnalysisUI
 	public class UpdateAnalysis : System.Windows.Forms.Form
 	{
         /// <summary>
-        /// True while a Ctrl-click cascade sets the other items.
+        /// True while a Ctrl-click cascade or a layer's indicator marking sets other items.
         /// </summary>
         private bool _bIgnoreCheck = false;
         private ICVAnalysis _Analysis;
@@ -696,7 +696,16 @@ namespace RenmeLix.AnalysisUI
             checkedItem = lstLayers.Items[e.Index];
             // Runs before the _bIgnoreCheck return, so layers toggled by a Ctrl-click cascade
             // still mark or unmark the indicators they affect.
-            CheckIndicators(checkedItem.Tag as ICVLayer, (e.NewValue == CheckState.Checked));
+            bool bWasIgnoring = _bIgnoreCheck;
+            _bIgnoreCheck = true;
+            try
+            {
+                CheckIndicators(checkedItem.Tag as ICVLayer, (e.NewValue == CheckState.Checked));
+            }
+            finally
+            {
+                _bIgnoreCheck = bWasIgnoring;
+            }
             if (_bIgnoreCheck) return;
             if ((ModifierKeys & Keys.Control) == Keys.Control)
             {

@@ -841,6 +841,7 @@ namespace RenmeLix.AnalysisUI
 				_Rows.Remove(row);
 				pnlConditions.Controls.Remove(row);
 				LayoutRows();
+				Row_ValidChanged(row, EventArgs.Empty);
 				if (RowRemoved != null)
 					RowRemoved(this, EventArgs.Empty);
 			}

@@ -154,11 +154,12 @@ namespace RenmeLix.BasicUI
 				//for notification sent from custom controls
 				nmhdr = (NMHDR)m.GetLParam(typeof(NMHDR));
 				// NM_RELEASEDCAPTURE also arrives after ordinary header clicks; the end-drag event
-				// fires only once a drag has set the flag, and the flag is never cleared.
+				// fires only once a drag has set the flag, and the flag is cleared on capture release.
 				if (nmhdr.code == -16/*NM_RELEASEDCAPTURE */)
 				{
 					if (_bColumnEndDrag && ColumnHeaderEndDrag != null)
 						ColumnHeaderEndDrag(_iDraggedColumn);
+					_bColumnEndDrag = false;
 				}
 				else if (nmhdr.code < -300)
 				{

@@ -54,14 +54,14 @@ namespace RenmeLix.BasicUI
 				{
 					if (value is ComboItem)
 					{
-						// The Value of the item in the list must not be null, or Equals throws.
-						if (((ComboItem)i).Value == ((ComboItem)value).Value || ((ComboItem)i).Value.Equals(((ComboItem)value).Value))
+						// The Value of the item in the list may be null, so the static Equals is used.
+						if (((ComboItem)i).Value == ((ComboItem)value).Value || object.Equals(((ComboItem)i).Value, ((ComboItem)value).Value))
 						{
 							cbo.SelectedItem = i;
 							return;
 						}
 					}
-					else if (((ComboItem)i).Value == value || ((ComboItem)i).Value.Equals(value))
+					else if (((ComboItem)i).Value == value || object.Equals(((ComboItem)i).Value, value))
 					{
 						cbo.SelectedItem = i;
 						return;

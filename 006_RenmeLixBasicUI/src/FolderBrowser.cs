@@ -872,17 +872,25 @@ namespace RenmeLix.BasicUI
 			//generate the full folder name that will be created
 			sPath = _sFolder + sFolderName;
 
-			DirectoryInfo d = new DirectoryInfo(sPath);
-			f = new FileInfo(sPath);
-
-			if (d.Exists | f.Exists)
+			try
 			{
-				MessageBox.Show(this, CVResourceLoader.LoadString("err_fileorfolderexists"), CVResourceLoader.LoadString("title_newfoldererror"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, null, 300);
+				DirectoryInfo d = new DirectoryInfo(sPath);
+				f = new FileInfo(sPath);
+
+				if (d.Exists | f.Exists)
+				{
+					MessageBox.Show(this, CVResourceLoader.LoadString("err_fileorfolderexists"), CVResourceLoader.LoadString("title_newfoldererror"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, null, 300);
+					return;
+				}
+
+				//create the directory
+				System.IO.Directory.CreateDirectory(sPath);
+			}
+			catch (Exception ex)
+			{
+				MessageBox.Show(this, ex.Message, CVResourceLoader.LoadString("title_newfoldererror"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 				return;
 			}
-
-			//create the directory
-			System.IO.Directory.CreateDirectory(sPath);
 
 			//expand the folder
 			root = treeFolders.Nodes[0];

@@ -103,6 +103,8 @@ namespace RenmeLix.BasicUI
             foreach (ListTreeItem item in _Items)
             {
                 base.Items.Add(item);
+                item.ExpandedChanged -= new ListTreeItem.ExpandedChangedEventHandler(Item_ExpandedChanged);
+                item.ExpandedChanged += new ListTreeItem.ExpandedChangedEventHandler(Item_ExpandedChanged);
             }
         }
 
@@ -214,7 +216,15 @@ namespace RenmeLix.BasicUI
 
         private void _Items_CollectionCleared(object sender, EventArgs e)
         {
-            // The ExpandedChanged handlers stay attached to the cleared items.
+            // The ExpandedChanged handlers are detached from the cleared items.
+            foreach (ListViewItem shown in base.Items)
+            {
+                ListTreeItem treeItem = shown as ListTreeItem;
+                if (treeItem != null)
+                {
+                    treeItem.ExpandedChanged -= new ListTreeItem.ExpandedChangedEventHandler(Item_ExpandedChanged);
+                }
+            }
             base.Items.Clear();
         }
 

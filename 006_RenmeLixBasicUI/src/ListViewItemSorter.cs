@@ -12,7 +12,7 @@ namespace RenmeLix.BasicUI
     public class ListViewItemSorter : IComparer
     {
         /// <summary>
-        /// A column index that is out of range for the first item makes the sort use the item's own
+        /// A column index that is out of range for either item makes the sort use the items' own
         /// Text instead.
         /// </summary>
         int _iSubItem = 0;
@@ -49,9 +49,8 @@ namespace RenmeLix.BasicUI
             // Magic happens here, because I'm sorting by an encapsulated structure,
             // I must have a special case to sort by index he primary item.
             string sTxt1, sTxt2;
-            // Only the first item's subitem count is checked, so the second item must have at
-            // least as many subitems.
-            if (_iSubItem >= 0 && _iSubItem < lvi1.SubItems.Count)
+            // Both items' subitem counts are checked, so either item may have fewer subitems.
+            if (_iSubItem >= 0 && _iSubItem < lvi1.SubItems.Count && _iSubItem < lvi2.SubItems.Count)
             {
                 sTxt1 = lvi1.SubItems[_iSubItem].Text;
                 sTxt2 = lvi2.SubItems[_iSubItem].Text;

@@ -195,8 +195,9 @@ namespace RenmeLix.BasicUI
 			d.Width   = this.Width  - this.ClientSize.Width; 
 			d.Height  = this.Height - this.ClientSize.Height; 
 			// Integer math: window border plus 24 px per column and per row, e.g. 12 buttons in 4
-			// columns gives 24*12/4 = 72 px of height. Columns must not be zero.
-			this.Size = new Size(d.Width + _szButton.Width * _iColumns+1, Convert.ToInt32(d.Height + _szButton.Height*_Buttons.Count/_iColumns+1)); 
+			// columns gives 3 rows, 24*3 = 72 px of height; a partial row counts as a full row.
+			// Columns must not be zero.
+			this.Size = new Size(d.Width + _szButton.Width * _iColumns+1, Convert.ToInt32(d.Height + _szButton.Height*((_Buttons.Count+_iColumns-1)/_iColumns)+1)); 
 			foreach(RadioButton btn in _Buttons)
 			{
 				btn.Size = _szButton; 
@@ -209,6 +210,7 @@ namespace RenmeLix.BasicUI
 				// The grid position, read back by ButtonCheck as Selected.
 				btn.Tag = i; 
 				btn.BackColor = System.Drawing.Color.FromKnownColor(KnownColor.Control); 
+				btn.CheckedChanged -= new EventHandler(ButtonCheck); 
 				btn.CheckedChanged += new EventHandler(ButtonCheck); 
 				Controls.Add(btn); 
 				x++; 

@@ -208,7 +208,12 @@ namespace RenmeLix.BasicUI
 		{
 			RangeControlRegion RA = (RangeControlRegion) _Regions[iRegion];
 
-			if ((iRegion == _iRegions - 1)) {
+			// The last region has no next region to push, so it simply takes the new end.
+			if ((iRegion == _iRegions - 1) && iEnd > RA.Start) {
+				RA.Length = iEnd - RA.Start + 1;
+				if (RegionSized != null) {
+					RegionSized(iRegion);
+				}
 				return;
 			}
 
@@ -260,9 +265,6 @@ namespace RenmeLix.BasicUI
 		private void SetRegionStart(int iRegion, int iStart, bool bIgnorePrev)
 		{
 			RangeControlRegion RA = (RangeControlRegion) _Regions[iRegion];
-			if ((iRegion == 0)) {
-				return;
-			}
 
 			// A start at or past the end collapses the region to one value. The regions after it
 			// are pushed right one value each.
@@ -527,11 +529,17 @@ namespace RenmeLix.BasicUI
 
 		private void mnuNew_Click(System.Object sender, System.EventArgs e)
 		{
+			if (_iSelRegion < 0) {
+				return;
+			}
 			SplitRegion(_iSelRegion, _iSplitPos);
 		}
 
 		private void mnuDelete_Click(System.Object sender, System.EventArgs e)
 		{
+			if (_iSelRegion < 0) {
+				return;
+			}
 			DeleteRegion(_iSelRegion);
 		}
 	}

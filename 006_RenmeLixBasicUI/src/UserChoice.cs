@@ -259,13 +259,13 @@ namespace RenmeLix.BasicUI
 
 		private void btnOK_Click(object sender, System.EventArgs e)
 		{
-			// _Choice is set only here. Only the texts "Yes" and "No" become bools; any other item
+			// _Choice is set only here. Only the localised yes and no texts become bools; any other item
 			// is returned as it was selected.
 			_Choice = cboChoices.SelectedItem;
 			if (_bYesNo) {
-				if (_Choice.ToString() == "Yes") {
+				if (_Choice.ToString() == CVResourceLoader.LoadString( "str_yes" )) {
 					_Choice = true;
-				} else if (_Choice.ToString() == "No") {
+				} else if (_Choice.ToString() == CVResourceLoader.LoadString( "str_no" )) {
 					_Choice = false;
 				}
 			}

@@ -208,6 +208,8 @@ namespace RenmeLix.BuildOut
 
 			clonedBOAEnv.ExecutionLevel = ExecutionLevel;
 
+			clonedBOAEnv.ValueSources.Clear();
+
 			if (ValueSources != null)
 			{
 				foreach ( ValueParameter val in ValueSources )

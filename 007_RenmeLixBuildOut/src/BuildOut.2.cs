@@ -70,6 +70,7 @@ namespace RenmeLix.BuildOut {
 				if (oWksp != null) {
 					Marshal.ReleaseComObject(oWksp);
 					oWksp = null;
+					pFeatureWrkSpace = null;
 				}
 
 				if (pFeatureWrkSpace != null) {

@@ -617,6 +617,7 @@ namespace RenmeLix.BuildOut
 					// updated, not replaced.
 					_AnalysisEnvMgr.Load((Hashtable)settings["ANALYSIS_ENVIRONMENTS"]);
 				}
+				return true;
 			}
 			catch (System.Exception)
 			{

@@ -607,12 +607,28 @@ namespace RenmeLix.BuildOut
 		public bool CreateSchema(ISpatialReference aSpatRef)
 		{
 			bool aBool = true;
+			bool bExisted = true;
 			try
 			{	
 				// Domains are created before any class because field setup looks each domain up by
 				// name in the workspace. A domain that isn't there yet comes back null, and the
 				// field would be built without it.
 				SchemaReader xSchema = new SchemaReader();
+
+				// Note whether any schema class or domain is already present
+				bool bFound = false;
+				IWorkspace2 pWkspEx = (IWorkspace2)_FWksp;
+				foreach (XmlNode xClass in xSchema.ObjectClasses)
+				{
+					if (pWkspEx.NameExists[GetDatasetType(xClass), xClass.Attributes["table"].Value])
+						bFound = true;
+				}
+				foreach (XmlNode xmlDomain in xSchema.Domains)
+				{
+					if (((IWorkspaceDomains)_FWksp).get_DomainByName(xmlDomain.Attributes["name"].Value) != null)
+						bFound = true;
+				}
+				bExisted = bFound;
 
 				// Create the domains
 				foreach (XmlNode xmlDomain in xSchema.Domains)
@@ -658,9 +674,10 @@ namespace RenmeLix.BuildOut
 				try
 				{	
 					// On any failure, every class and domain named in the schema is deleted,
-					// including any that existed before this call. Errors raised by that cleanup
+					// unless some of them existed before this call. Errors raised by that cleanup
 					// are dropped so the original failure is the one reported.
-					ClearSchema();
+					if (!bExisted)
+						ClearSchema();
 				}
 				catch (System.Exception)
 				{
@@ -1452,9 +1469,9 @@ namespace RenmeLix.BuildOut
 										// Add the code to the domain
 										try
 										{
-											// The added code uses the schema's value text and the
-											// lowercased member name.
-											vDomain.AddCode(xmlEntry.Attributes["value"].Value, lName);
+											// The added code is converted to the domain's field
+											// type and keeps the member name as written.
+											vDomain.AddCode(ConvertValue(xmlEntry.Attributes["value"].Value, aDomain.FieldType), xmlEntry.Attributes["name"].Value);
 										}
 										catch (System.Exception)
 										{

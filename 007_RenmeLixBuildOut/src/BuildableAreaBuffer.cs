@@ -282,9 +282,8 @@ namespace RenmeLix.BuildOut
         {
             get
             {
-                // Unlike the other getters this unboxes directly, so the stored value must be a
-                // boxed double. A null or an integer value throws.
-                return (double)_featurebuffer.get_Value(_iMUNumericResFA);
+                // A missing field or a null value reads as 0.
+                return (_iMUNumericResFA == -1 || Convert.IsDBNull(_featurebuffer.get_Value(_iMUNumericResFA))) ? 0 : Convert.ToDouble(_featurebuffer.get_Value(_iMUNumericResFA));
             }
             set
             {
@@ -299,7 +298,7 @@ namespace RenmeLix.BuildOut
         {
             get
             {
-                return (double)_featurebuffer.get_Value(_iMUSpatialResFA);
+                return (_iMUSpatialResFA == -1 || Convert.IsDBNull(_featurebuffer.get_Value(_iMUSpatialResFA))) ? 0 : Convert.ToDouble(_featurebuffer.get_Value(_iMUSpatialResFA));
             }
             set
             {

@@ -72,6 +72,7 @@ namespace RenmeLix.BuildOut
 				if (aBld.FloorArea > 0)
 				{
 					aBld.DwellingUnits = 0;
+					bool bFACounted = false;
 					foreach (MixedUseBuildingParameter mub in aMUBCol)
 					{
 						// Entries with no positive per-unit floor area are skipped, which also
@@ -84,9 +85,13 @@ namespace RenmeLix.BuildOut
 							// area, first converted into this building's unit, then rounded down.
 							// For example, 10000 x 0.4 = 4000 over 1500 gives 2.
 							aBld.DwellingUnits += Math.Floor(dFAUsed/aBld.FloorAreaUnit.ConvertTo(mub.DwellingUnitsFloorArea, mub.DUFloorAreaUnits));           
-							// Full floor area is added once for each qualifying mixed-use entry,
-							// so two entries count a building twice.
-							totalMixedUseResFloorArea = totalMixedUseResFloorArea + aBld.FloorArea;          
+							// Full floor area is added once per building that has a qualifying
+							// mixed-use entry.
+							if (!bFACounted)
+							{
+								totalMixedUseResFloorArea = totalMixedUseResFloorArea + aBld.FloorArea;
+								bFACounted = true;
+							}
 						}
 					}
 				}

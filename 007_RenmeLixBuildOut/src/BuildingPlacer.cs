@@ -435,7 +435,7 @@ namespace RenmeLix.BuildOut
 			Env = poly.Envelope;
 			SelPt.Y = Env.YMin;
 			// A zero cell size would never move the point forward. In that case the point is
-			// nudged by 1% of the extent after each rejected test, and the scan stops once more
+			// nudged by 1% of the extent after each test, and the scan stops once more
 			// than numPoints valid spots are found.
 			while (SelPt.Y < Env.YMax && !(size == 0 && Points.Count > numPoints))
 			{
@@ -447,7 +447,7 @@ namespace RenmeLix.BuildOut
 					{
 						Points.Add(new PointD(SelPt.X, SelPt.Y));
 					}
-					else if (size == 0)
+					if (size == 0)
 					{
 						SelPt.X += 0.01 * Env.Width;
 					}
@@ -455,7 +455,7 @@ namespace RenmeLix.BuildOut
 					// the building separation, so neighbouring nodes also pass the distance test.
 					SelPt.X += size;
 				}
-				if (Points.Count == 0 && size == 0)
+				if (size == 0)
 				{
 					SelPt.Y += 0.01 * Env.Height;
 				}

@@ -898,7 +898,7 @@ namespace RenmeLix.BuildOut
 								double    dblParkingRatio = 0;
 								dblParkingRatio = double.Parse(txtParkingRatio.Text);
 								dblParkingSpaceSize = double.Parse(txtParkingSpaceSize.Text);
-								dblFAR = ( (double)Math.Sqrt(dblLotSize) - (2 * dblSideSetback) ) * ( (double)Math.Sqrt(dblLotSize) - dblFrontSetback - dblRearSetback ) * dblFloors/dblLotSize * (1 + (dblParkingSpaceSize/dblParkingRatio) * dblFloors );
+								dblFAR = ( (double)Math.Sqrt(dblLotSize) - (2 * dblSideSetback) ) * ( (double)Math.Sqrt(dblLotSize) - dblFrontSetback - dblRearSetback ) * dblFloors/dblLotSize / (1 + (dblParkingSpaceSize/dblParkingRatio) * dblFloors );
 							} 
 							else 
 							{

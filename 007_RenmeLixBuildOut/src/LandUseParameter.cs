@@ -467,7 +467,7 @@ namespace RenmeLix.BuildOut
             // matches are lowercase.
             Unit = Unit.Replace("_", " ");
             Unit = Unit.Replace("/", " per ");
-            Unit = Regex.Replace(Unit, @"\#[^ ]", @"# \1");
+            Unit = Regex.Replace(Unit, @"\#([^ ])", "# $1");
             Unit = Unit.Replace("#", "number");
             Unit = Regex.Replace(Unit, @"number ([^o])", "number of ${1}");
             // "min lot size (acre)" becomes "min. lot size (acre)", the prefix the
@@ -709,6 +709,8 @@ namespace RenmeLix.BuildOut
 
             newLUParam.BuildingFootprintArea = BuildingFootprintArea;
             newLUParam.BuildingFootprintUnits = BuildingFootprintUnits;
+            newLUParam.FloorsPerBuilding = FloorsPerBuilding;
+            newLUParam.DwellingUnitsPerBuilding = DwellingUnitsPerBuilding;
 
             newLUParam.MinimumBuildingSeparation = MinimumBuildingSeparation;
             newLUParam.MinimumBuildingSeparationUnits = MinimumBuildingSeparationUnits;
@@ -1496,7 +1498,7 @@ namespace RenmeLix.BuildOut
                 // without extension and tagged with the current UseCode.
                 DDDModels.Clear();
                 string nameOnly = null;
-                foreach (string path in value.Split(';'))
+                foreach (string path in value.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
                 {
                     nameOnly = System.IO.Path.GetFileNameWithoutExtension(path);
                     DDDModels.Add(new DDDModelParameter(this.UseCode, nameOnly, null, path));

@@ -251,7 +251,7 @@ namespace RenmeLix.BuildOut
         protected override void OnSetComplete(int index, object oldValue, object newValue)
         {
             if (oldValue != newValue)
-                OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, index));
+                OnListChanged(new ListChangedEventArgs(ListChangedType.ItemChanged, index));
         }
 
 

@@ -979,10 +979,13 @@ namespace RenmeLix.BuildOut
 				// Runs on Shown rather than Load so the trees from OnLoad exist; a bad path is
 				// ignored, and Cancel is only enabled once this has run.
 				OpenModelPath(_ModelPath);
-				btnCancel.Enabled = true;
 			}
 			catch (Exception)
 			{
+			}
+			finally
+			{
+				btnCancel.Enabled = true;
 			}
 		}
 	}

@@ -1070,7 +1070,7 @@ namespace RenmeLix.BuildOut
 						aTopOp2 = (ESRI.ArcGIS.Geometry.ITopologicalOperator2)returnVal;
 						aTopOp2.ConstructUnion((ESRI.ArcGIS.Geometry.IEnumGeometry)geomCollection);
 
-						if (aTopOp2.IsKnownSimple)
+						if (!aTopOp2.IsKnownSimple)
 						{
 							aTopOp2.Simplify();
 						}
@@ -1160,7 +1160,7 @@ namespace RenmeLix.BuildOut
 				ESRI.ArcGIS.Geometry.ITopologicalOperator2 aTopOp2 = (ESRI.ArcGIS.Geometry.ITopologicalOperator2)returnVal;
 				try
 				{
-					if (aTopOp2.IsKnownSimple)
+					if (!aTopOp2.IsKnownSimple)
 					{
 						aTopOp2.Simplify();
 					}

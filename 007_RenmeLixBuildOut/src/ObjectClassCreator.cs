@@ -59,12 +59,13 @@ namespace RenmeLix.BuildOut
 			}
 			finally
 			{
-				// Both references point at the same COM object, so that object is released twice
+				// Both references point at the same COM object, so that object is released once
 				// here.
 				if(objWkspOpen!=null)
 				{
 					System.Runtime.InteropServices.Marshal.ReleaseComObject (objWkspOpen);
 					objWkspOpen = null;
+					FWksp = null;
 				}
 				if(FWksp!=null)
 				{

@@ -42,9 +42,16 @@ namespace RenmeLix.BuildOut
 					// whatever was gathered so far, which is empty.
 					int fieldIndex = fClass.FindField(sFldName);
 
-					while( (pFeat = fCursor.NextFeature()) != null)
+					try
 					{
-						dt.Rows.Add(new object[]{pFeat.get_Value(fieldIndex)});
+						while( (pFeat = fCursor.NextFeature()) != null)
+						{
+							dt.Rows.Add(new object[]{pFeat.get_Value(fieldIndex)});
+						}
+					}
+					finally
+					{
+						System.Runtime.InteropServices.Marshal.ReleaseComObject( fCursor );
 					}
 
 					// ToTable with distinct true keeps one row per value; the order is first

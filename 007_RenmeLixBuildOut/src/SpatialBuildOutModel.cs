@@ -226,10 +226,18 @@ namespace RenmeLix.BuildOut
 								else
 								{
 									// Numeric ID fields take the parent id unquoted.
-									pQF.WhereClause = pFld.Name + "=" + sParentObjectID;
+									pQF.WhereClause = pFld.Name + (String.IsNullOrEmpty(sParentObjectID) ? " IS NULL" : "=" + sParentObjectID);
 								}
 								// Only the first matching input feature supplies source values.
-								pFeatureForMixedUse = analysisEnv.InputLayer.FeatureLayer.Search(pQF, true).NextFeature();
+								ESRI.ArcGIS.Geodatabase.IFeatureCursor pMixedUseCursor = analysisEnv.InputLayer.FeatureLayer.Search(pQF, false);
+								try
+								{
+									pFeatureForMixedUse = pMixedUseCursor.NextFeature();
+								}
+								finally
+								{
+									Marshal.ReleaseComObject(pMixedUseCursor);
+								}
 						
 								//This landuse rule is a copy of the original rule that should have it's values overwritten.
 								aClonedLUParam = (LandUseParameter)aLUParam.Clone();

@@ -155,9 +155,17 @@ namespace RenmeLix.BuildOut
 							}
 							else
 							{
-								pQF.WhereClause = pFld.Name + "=" + sParentObjectID;
+								pQF.WhereClause = pFld.Name + (String.IsNullOrEmpty(sParentObjectID) ? " IS NULL" : "=" + sParentObjectID);
 							}
-							pFeatureForMixedUse = analysisEnv.InputLayer.FeatureLayer.Search(pQF, true).NextFeature();
+							ESRI.ArcGIS.Geodatabase.IFeatureCursor pMixedUseCursor = analysisEnv.InputLayer.FeatureLayer.Search(pQF, false);
+							try
+							{
+								pFeatureForMixedUse = pMixedUseCursor.NextFeature();
+							}
+							finally
+							{
+								Marshal.ReleaseComObject(pMixedUseCursor);
+							}
 						
 							//This landuse rule is a copy of the original rule that should have it's values overwritten.
 							pLandUseParameterClone = (LandUseParameter)aLUParam.Clone();

@@ -126,10 +126,13 @@ namespace RenmeLix.CommonImpacts
                     srcDescriptions.DataSource = null;
                     srcDescriptions = null;
                 }
-                // These clones are cleared even after OK has handed them to a configuration
+                // These clones are cleared only when OK has not handed them to a configuration
                 // manager.
-                _assmptnClone.Clear();
-                _descClone.Clear();
+                if (this.DialogResult != DialogResult.OK)
+                {
+                    _assmptnClone.Clear();
+                    _descClone.Clear();
+                }
 
                 RemoveDataGridEventHandlers();
             }

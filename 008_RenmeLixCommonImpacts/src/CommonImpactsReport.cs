@@ -158,6 +158,7 @@ namespace RenmeLix.CommonImpacts
 
 				//Report image
 				img = null;
+				bool bTitleImage = false;
 				string sImage = _CommonImpactsTool.Report_PathToGraphic;
 				if (sImage.Trim() != "")
 				{
@@ -183,11 +184,12 @@ namespace RenmeLix.CommonImpacts
 						img.Save(sPath);
 						img.Dispose();
 						img = null;
+						bTitleImage = true;
 						oReport.AddImage("Images\\" + sFile, _Name, "ReportTitleImage");
 						oPrintReport.AddImage("Images\\" + sFile, _Name, "ReportTitleImage");
 					}
 				}
-				if (img == null)
+				if (!bTitleImage)
 				{
 					oReport.RemoveKey("ReportTitleImage");
 					oPrintReport.RemoveKey("ReportTitleImage");
@@ -841,6 +843,7 @@ namespace RenmeLix.CommonImpacts
 
 			CIAssumptionProperty ciAssumProp = null;
 			string sLitCite = "";
+			string sEmissionLitCite = "";
 			foreach (ICVAssumption assumTemp in alAssumptions)
 			{
 				bAddToReport = true;
@@ -857,6 +860,7 @@ namespace RenmeLix.CommonImpacts
 							{
 								bAddedEmission = true;
 								bAddToReport = false;
+								sEmissionLitCite = sLitCite;
 							}
 							// ADD ALL EXCEPT THE EMISSIONS ASSUMPTIONS
 							if (bAddToReport)
@@ -875,7 +879,7 @@ namespace RenmeLix.CommonImpacts
 			{
 				sText = "\t<tr>" + Environment.NewLine;
 				sText = sText + "\t<td>" + CIResourceLoader.LoadString("str_report_autoemissions") + "</td>" +
-						"<td>" + sLitCite + "</td>" + Environment.NewLine;
+						"<td>" + sEmissionLitCite + "</td>" + Environment.NewLine;
 				sText = sText + "\t</tr>" + Environment.NewLine;
 				sTable = sTable + sText;
 			}

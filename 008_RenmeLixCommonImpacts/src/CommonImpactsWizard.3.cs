@@ -658,9 +658,10 @@ namespace RenmeLix.CommonImpacts
 				{
 					if (RenmeLix.BasicUI.MessageBox.Show(this, CIResourceLoader.CreateString("msg_msg_SensitiveLandsError", Environment.NewLine), CIResourceLoader.LoadString("msg_title_SensitiveLandsError"), MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk)!=DialogResult.Yes)
 					{
-						// Declining only cancels. Accepting falls through to the Taxes skip check
+						// Declining cancels and stops here. Accepting falls through to the Taxes skip check
 						// without validating geometry.
 						e.Cancel = true;
+						return;
 					}
 				}
 				// At least one SLand point layer is checked

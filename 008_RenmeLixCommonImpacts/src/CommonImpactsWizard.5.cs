@@ -146,7 +146,7 @@ namespace RenmeLix.CommonImpacts
 						foreach (ICVChartItem CIChartItem in CIChart.Items)
 						{
 							if (CIChartItem.Element.ComponentType == ecv_ComponentType.Indicator &&
-								((ICVIndicator)CIChartItem.Element).Name == sIndicName) 
+								((ICVIndicator)CIChartItem.Element).Name == sElemNameTrimmed) 
 							{
 								//keep the user modified item color if form defaults are not specified
                                 if (found == false)
@@ -576,8 +576,8 @@ namespace RenmeLix.CommonImpacts
 
                     CIAttribute = GetAttributeReference(sAttributeName, lyrImpact.Name, elemType);
                     CIAttribute.Description = _compConfig.GetDescription(sAttributeLookup);
-                    // bCategory is never reset, so once a Buildings item is seen it stays true for
-                    // the later items.
+                    // bCategory is reset for each item, so it is true only for Buildings items.
+                    bCategory = false;
                     if (lyrImpact.Name == BuildingsLayer)
                     {
                         bCategory = true;

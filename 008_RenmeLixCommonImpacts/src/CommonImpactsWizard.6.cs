@@ -225,9 +225,9 @@ namespace RenmeLix.CommonImpacts
 					if (currItem.ItemWhereClause.Trim() != "")
 					{
 						if (this.Analysis.Layers[currItem.ItemName].Attributes.Contains(_sFIELDNAME_TIMESCOPEBUILT))
-							sElem = sElem + ", Where( ( " + currItem.ItemWhereClause + " ) And ( [ Attribute:" + currItem.ItemName + ":" + _sFIELDNAME_TIMESCOPEBUILT + " ] = 1 ) ) )";
+							sElem = sElem + ", Where( ( " + currItem.ItemWhereClause + " ) And ( [ Attribute:" + currItem.ItemName + ":" + _sFIELDNAME_TIMESCOPEBUILT + " ] = 1 ) ) ) )";
 						else
-							sElem = sElem + ", Where( " + currItem.ItemWhereClause + " ) )";
+							sElem = sElem + ", Where( " + currItem.ItemWhereClause + " ) ) )";
 					}
 					else
 					{

@@ -79,7 +79,8 @@ namespace RenmeLix.CommonImpacts
                 ICVAnalysis analysis = null;
                 bool toRet = false;
 
-                analysis = Extension.ActiveAnalysis;
+                ICVApplication extension = Extension;
+                analysis = extension == null ? null : extension.ActiveAnalysis;
                 if (analysis == null)
                     _sMessage = "Disabled: There is no active analysis.";
                 else

@@ -105,13 +105,13 @@ namespace RenmeLix.CustomImpacts
 
 		/// <summary>
 		/// Reference comparison; assigning the same instance back raises no event, and a
-		/// replacement is reported as ItemAdded.
+		/// replacement is reported as ItemChanged.
 		/// </summary>
 		protected override void OnSetComplete(int index, object oldValue, object newValue)
 		{
 			if (oldValue != newValue)
 			{
-				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, index));
+				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemChanged, index));
 			}
 		}
 

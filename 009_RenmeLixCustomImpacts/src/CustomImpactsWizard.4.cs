@@ -76,9 +76,9 @@ namespace RenmeLix.CustomImpacts
 							}
 
 							//Verify attribute has a unique name
-							if(this.Analysis.Layers[poiLayer.Name].Attributes.Contains(_analysisAttributeName))
+							if(this.Analysis.Layers[this._BuildingsLayer].Attributes.Contains(_analysisAttributeName))
 							{
-								_analysisAttributeName = this.Analysis.Layers[poiLayer.Name].Attributes.GetValidName(_analysisAttributeName);
+								_analysisAttributeName = this.Analysis.Layers[this._BuildingsLayer].Attributes.GetValidName(_analysisAttributeName);
 							}
 							// Duplicates are ignored; the hashtable keeps one entry per attribute
 							// name.

@@ -258,6 +258,7 @@ namespace RenmeLix.Indicators360
 		/// </summary>
 		public void RunIndicators360()
 		{
+			bool suspended = false;
 			try
 			{
 				// Each assumption, attribute and indicator adds 5 to the overall bar, so 2500
@@ -280,6 +281,7 @@ namespace RenmeLix.Indicators360
 				// re-evaluated after every new assumption, attribute or indicator. ResumeAnalysis
 				// turns them back on once at the end.
 				SuspendAnalysis();
+				suspended = true;
 				foreach (string ind in _selectedIndicators)
 				{
 					// Cancellation is checked only between indicators, so the one being created
@@ -301,6 +303,7 @@ namespace RenmeLix.Indicators360
 					_progressMonitorForm.Hide();
 					_progressMonitorForm = null;
 				}
+				suspended = false;
 				ResumeAnalysis();
 			}
 			catch (Indicators360Exception e360)
@@ -315,6 +318,10 @@ namespace RenmeLix.Indicators360
 				{
 					_progressMonitorForm.Hide();
 					_progressMonitorForm = null;
+				}
+				if (suspended)
+				{
+					ResumeAnalysis();
 				}
 			}
 		}

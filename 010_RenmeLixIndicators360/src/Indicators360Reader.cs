@@ -287,6 +287,8 @@ namespace RenmeLix.Indicators360
 
             foreach (XmlNode layerNode in nodes)
             {
+                if (layerNode.NodeType != XmlNodeType.Element)
+                    continue;
                 RequiredLayer layer = new RequiredLayer();
                 layer.Name = layerNode.Attributes["Name"].Value;
                 layer.Indicator = layerNode.Attributes["Indicator"].Value;

@@ -189,15 +189,17 @@ namespace RenmeLix.Indicators360
 
             foreach (DataGridViewRow rw in this.dgAttributes.Rows)
             {
+                bool flagBeforeRow = allAreFilledIn;
+
                 // Rows with no required attributes never clear the flag.
                 if (rw.Cells["AttributeDataNeededColumn"].Value.ToString() != "No required attributes")
                 {
-                    // Floodplain 0/1 and FEMA code rows set the flag back to true whatever their
+                    // Floodplain 0/1 and FEMA code rows never clear the flag, whatever their
                     // source cell holds.
                     if (rw.Cells["AttributeDataNeededColumn"].Value.ToString() == "Floodplain 0/1" ||
                         rw.Cells["AttributeDataNeededColumn"].Value.ToString() == "FEMA Codes")
                     {
-                        allAreFilledIn = true;
+                        allAreFilledIn = flagBeforeRow;
                     }
                     else if (rw.Cells["AttributeDataSourceColumn"].Value.ToString().IndexOf("Attributes") > -1)
                     {
@@ -205,12 +207,11 @@ namespace RenmeLix.Indicators360
                     }
                 }
 
-                // Any row whose needed attribute mentions "0/1" sets the flag back to true, even
-                // after an earlier row cleared it. Rows are read in grid order and the last one
-                // that sets the flag decides.
+                // Any row whose needed attribute mentions "0/1" does not clear the flag itself,
+                // but an earlier row that cleared it still counts.
                 if (rw.Cells["AttributeDataNeededColumn"].Value.ToString().IndexOf("0/1") > -1)
                 {
-                    allAreFilledIn = true;
+                    allAreFilledIn = flagBeforeRow;
                 }
             }
 

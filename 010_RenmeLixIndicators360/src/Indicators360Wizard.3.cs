@@ -1006,14 +1006,15 @@ namespace RenmeLix.Indicators360
                                 // "layer:alias".
                                 string name = field.AliasName;
                                 // Land Use and Dwelling Unit Type accept any field type. Other
-                                // attributes accept integer, small integer or double fields.
+                                // attributes accept integer, small integer, double or string fields.
                                 if (kvp.Key.IndexOf("Land Use") > -1 || kvp.Key.IndexOf("Dwelling Unit Type") > -1)
                                 {
                                     attributeValueCell.Items.Add(fl.Name + ":" + name);
                                 }
                                 else if (field.Type == esriFieldType.esriFieldTypeInteger ||
                                     field.Type == esriFieldType.esriFieldTypeDouble ||
-                                    field.Type == esriFieldType.esriFieldTypeSmallInteger)
+                                    field.Type == esriFieldType.esriFieldTypeSmallInteger ||
+                                    field.Type == esriFieldType.esriFieldTypeString)
                                 {
                                     attributeValueCell.Items.Add(fl.Name + ":" + name);
                                 }

@@ -171,12 +171,12 @@ namespace RenmeLix.Indicators360
                                         {
                                             // Single quotes are doubled for the SQL literal, so
                                             // O'Brien becomes 'O''Brien'.
-                                            filter.WhereClause = landUseField + " = '" + landUse.Replace("'", "''") + "'";
+                                            filter.WhereClause = fieldName + " = '" + landUse.Replace("'", "''") + "'";
                                         }
                                         else
                                         {
                                             // Non-string fields take the value unquoted.
-                                            filter.WhereClause = landUseField + " = " + landUse;
+                                            filter.WhereClause = fieldName + " = " + landUse;
                                         }
 
                                         IFeatureCursor newCursor = fClass.Search(filter, true);

@@ -1511,7 +1511,8 @@ namespace RenmeLix.KmlExport
 			}
 			this.lstCharts.Sort();
 			
-			this.lstLayers.Items[0].Selected = true;
+			if (this.lstLayers.Items.Count > 0)
+				this.lstLayers.Items[0].Selected = true;
 		}
 
 		private ListViewItem FindLayerItem(ListView list, ICVLayer layer)
@@ -1927,7 +1928,11 @@ namespace RenmeLix.KmlExport
 			// Width over height of the layer extent. For example, 2000 by 1000 map units gives
 			// 2.0. This must run before the image settings are shown, because the aspect handlers
 			// read it.
-			this._ExtentRatio = env.Width / env.Height;
+			// An extent with no width or no height, such as a single point, uses a square ratio.
+			if (env.Width > 0 && env.Height > 0)
+				this._ExtentRatio = env.Width / env.Height;
+			else
+				this._ExtentRatio = 1.0;
 		}
 
 		private void StoreModelFiles()

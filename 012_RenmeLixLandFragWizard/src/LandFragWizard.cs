@@ -360,6 +360,8 @@ namespace RenmeLix.LandFragWizard
 				ComboItem.SelectItem(cboInputLayer, _LFA.InputLayer);
 
 				txtDestRaster.Text = _LFA.OutputClassRaster;
+				txtCovRaster.Text = _LFA.OutputPctCoverageRaster;
+				txtConnRaster.Text = _LFA.OutputPctConnectivityRaster;
 				udWindowSize.Value = Convert.ToDecimal(_LFA.WindowSize);
 				udEdgeBias.Value = Convert.ToDecimal(_LFA.ClassEdgeBias);
 				chkAddOutputsToMap.Checked = _LFA.AddOutputsToMap;
@@ -400,7 +402,12 @@ namespace RenmeLix.LandFragWizard
 			int i = 0;
 			StringCollection strColl = new StringCollection();
 
-			if (OutputFragRaster == "") 
+			if (cboInputLayer.SelectedItem == null)
+			{
+				MessageBox.Show(this, "You must select an input raster layer.", "Forest Fragmentation Wizard", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+				e.Cancel = true;
+			}
+			else if (OutputFragRaster == "") 
 			{
 				MessageBox.Show(this, "You must specify an output raster.", "Forest Fragmentation Wizard", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 				e.Cancel = true;

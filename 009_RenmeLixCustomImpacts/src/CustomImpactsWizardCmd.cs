@@ -90,7 +90,8 @@ namespace RenmeLix.CustomImpacts
 				ICVAnalysis				theAnalysis	= null;
 				bool					bEnabled	= false;
 
-				theAnalysis = Extension.ActiveAnalysis;
+				ICVApplication extension = Extension;
+				theAnalysis = extension == null ? null : extension.ActiveAnalysis;
 				if( theAnalysis == null ) 
 				{
 					_sMessage = "Disabled: There is no active analysis.";

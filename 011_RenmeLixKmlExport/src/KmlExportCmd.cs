@@ -33,7 +33,8 @@ namespace RenmeLix.KmlExport
 		{
 			get
 			{
-				if (Extension.ActiveAnalysis == null)
+				ICVApplication extension = Extension;
+				if (extension == null || extension.ActiveAnalysis == null)
 				{
 					_sMessage = "There is no active analysis.";
 					return false;

@@ -57,7 +57,8 @@ namespace RenmeLix.Suitability
 				ICVAnalysis a = null;
 				bool fResult = false;
 				
-				a = Extension.ActiveAnalysis;
+				ICVApplication extension = Extension;
+				a = extension == null ? null : extension.ActiveAnalysis;
 				if (a == null)
 				{
 					_sMessage = "Disabled: There is no active analysis.";

@@ -47,7 +47,8 @@ namespace RenmeLix.SymbolSaver
         {
             get
             {
-                ICVAnalysis analysis = Extension.ActiveAnalysis;
+                ICVApplication extension = Extension;
+                ICVAnalysis analysis = extension == null ? null : extension.ActiveAnalysis;
                 ICVDecisionTool tool = analysis == null ? null : analysis.Tools[new Guid(SymbolSaverDecisionTool.ClassId)];
 
                 if (analysis == null)

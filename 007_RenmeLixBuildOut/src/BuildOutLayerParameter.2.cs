@@ -781,7 +781,7 @@ namespace RenmeLix.BuildOut
 			// No change event is raised when an item is set to the same instance.
 			if (oldValue != newValue)
 			{
-				this.OnListChanged(new System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemAdded, index));
+				this.OnListChanged(new System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemChanged, index));
 			}
 		}
 

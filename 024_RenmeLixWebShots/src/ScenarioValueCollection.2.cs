@@ -113,13 +113,13 @@ namespace RenmeLix.WebShots
 		}
 
 		/// <summary>
-		/// A replaced item is reported as ItemAdded at its index, not ItemChanged, and only when
+		/// A replaced item is reported as ItemChanged at its index, and only when
 		/// the new reference differs from the old one.
 		/// </summary>
 		protected override void OnSetComplete(int index, Object oldValue, Object newValue)
 		{
 			if (oldValue != newValue)
-				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, index));
+				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemChanged, index));
 		}
 
 		/// <summary>
@@ -410,13 +410,13 @@ namespace RenmeLix.WebShots
 		}
 
 		/// <summary>
-		/// A replaced item is reported as ItemAdded at its index, not ItemChanged, and only when
+		/// A replaced item is reported as ItemChanged at its index, and only when
 		/// the new reference differs from the old one.
 		/// </summary>
 		protected override void OnSetComplete(int index, Object oldValue, Object newValue)
 		{
 			if (oldValue != newValue)
-				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, index));
+				OnListChanged(new ListChangedEventArgs(ListChangedType.ItemChanged, index));
 		}
 
 		protected override void OnValidate(Object value)

@@ -161,7 +161,7 @@ namespace RenmeLix.WebShots
         {
             if (oldValue != newValue)
             {
-                this.OnListChanged(new ListChangedEventArgs(ListChangedType.ItemAdded, index));
+                this.OnListChanged(new ListChangedEventArgs(ListChangedType.ItemChanged, index));
             }
         }
 

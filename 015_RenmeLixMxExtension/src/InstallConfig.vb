@@ -56,9 +56,10 @@ Imports System.Runtime.InteropServices
                 Throw New InstallException("Failded To Register for COM")
             End If
         Catch ex As Exception
-            ' Errors are shown to the user and not rethrown, so the installer is not told of the
-            ' failure.
+            ' Errors are shown to the user and then rethrown, so the installer reports the failure
+            ' and rolls back the install.
             MessageBox.Show(ex.Message, "Error during installation", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
     End Sub
 

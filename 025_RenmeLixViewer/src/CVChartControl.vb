@@ -512,7 +512,10 @@ Partial Friend Class CVChartControl
         Dim ms As New IO.MemoryStream
         _ChartCtrl.SaveImage(ms, DataVisualization.Charting.ChartImageFormat.Bmp)
         ms.Seek(0, IO.SeekOrigin.Begin)
-        Dim bmp As New Bitmap(ms)
+        Dim bmp As Bitmap
+        Using source As New Bitmap(ms)
+            bmp = New Bitmap(source)
+        End Using
         ms.Close()
         Return bmp
     End Function

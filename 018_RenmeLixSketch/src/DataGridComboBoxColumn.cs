@@ -141,6 +141,7 @@ namespace RenmeLix.Sketch
             // this pairing, every Edit would add another copy of each handler.
             cbo.SelectedValueChanged -= new EventHandler(cbo_SelectedValueChanged);
             cbo.TextChanged -= new EventHandler(cbo_TextChanged);
+            bool committed = true;
             // Both handlers set the flag, so any change since the last Edit is written back. An
             // edit with no change writes nothing and the row keeps its value.
             if (_Editing)
@@ -160,15 +161,15 @@ namespace RenmeLix.Sketch
                 }
                 catch
                 {
-
+                    committed = false;
                 }
                 // The flag is cleared even when the write fails, so the next commit does not retry
-                // a stale value.
+                // a stale value; the failure is reported to the grid as an edit not committed.
                 _Editing = false;
 
                 Invalidate();
             }
-            return true;
+            return committed;
         }
 
         protected override void Edit(CurrencyManager source, int rowNum, Rectangle bounds, bool readOnly, string instantText,

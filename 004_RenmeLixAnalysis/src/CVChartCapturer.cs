@@ -643,13 +643,13 @@ namespace RenmeLix.Analysis
                 {
                     stripLine = new System.Windows.Forms.DataVisualization.Charting.StripLine();
                     double[] values = strip.GetScenarioValues(activeScenario);
-                    // A strip starts at the first value and is as wide as the gap between the two
+                    // A strip starts at the smaller value and is as wide as the gap between the two
                     // values.
                     double stripWidth = System.Math.Abs(values[0] - values[1]);
 
                     // strip width
                     stripLine.Interval = 0;
-                    stripLine.IntervalOffset = values[0];
+                    stripLine.IntervalOffset = System.Math.Min(values[0], values[1]);
                     stripLine.StripWidth = stripWidth;
 
                     stripLine.ToolTip = strip.Label;
@@ -2317,7 +2317,7 @@ namespace RenmeLix.Analysis
             try
             {
  
-                string sLineAnnotName = "targeterror: " + iSeries + ":" + iPoint + " " + x;
+                string sLineAnnotName = "targeterror: " + iSeries + ":" + iPoint;
 
                 System.Windows.Forms.DataVisualization.Charting.Annotation annotation = _ChartCtrl.Annotations.FindByName(sLineAnnotName);
 

@@ -136,7 +136,7 @@ namespace RenmeLix.Analysis
       string Name, string Category, string Description, string Units, 
       ICVRange Range, bool IsFixed) 
       : base(analysis, Name, ecv_ComponentType.Assumption, 
-             Category, Description, Units)
+             Category, Description, (Units.Trim()=="" ? Range.Units ?? "" : Units))
     {
       // The range must be assigned first because the units step and SetDefaultValue both read it.
       PRange = Range;

@@ -367,7 +367,7 @@ Friend Class XMLAnalysisReader
                                 Layer.SourceType = ecv_DatasetType.Raster
                             Case "TableClass"
                                 Layer.SourceType = ecv_DatasetType.TableClass
-                            Case ".TIN"
+                            Case "TIN"
                                 Layer.SourceType = ecv_DatasetType.TIN
                             Case "Unknown"
                                 Layer.SourceType = ecv_DatasetType.Unknown

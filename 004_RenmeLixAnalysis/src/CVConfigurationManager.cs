@@ -75,6 +75,10 @@ namespace RenmeLix.Analysis
                 // ignored.
                 throw new Exception("You do not have the required permissions to register the class.", ex);
             }
+            catch (UnauthorizedAccessException ex)
+            {
+                throw new Exception("You do not have the required permissions to register the class.", ex);
+            }
             catch (Exception) { }
         }
 

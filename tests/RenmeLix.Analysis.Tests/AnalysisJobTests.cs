@@ -118,6 +118,39 @@ namespace RenmeLix.Analysis.Tests
 		}
 
 		[Fact]
+		public void ClonedChartKeepsItsSettingsAndItems()
+		{
+			ICVChart chart = _analysis.Charts.NewChart("Homes", ecv_ChartType.Bar);
+			chart.NewItem(_double, Color.Red, "Doubled");
+
+			ICVChart copy = AnalysisCopier.CloneChart(chart, _analysis);
+
+			Assert.Equal("Homes", copy.Title);
+			Assert.Equal(ecv_ChartType.Bar, copy.Type);
+			Assert.Equal(1, copy.Items.Count);
+		}
+
+		[Fact]
+		public void ArchivedEventsLoadBackOnceAndKeepTheLogSettings()
+		{
+			ICVAnalysisEventLog log = _analysis.EventLog;
+			log.Start();
+			log.MaxNumberEvents = 2;
+			for (int i = 0; i < 5; i++)
+				log.Log("Event " + i, ecv_EventType.Other);
+			log.Save();		// the newest two stay in the log file, the older ones go to the archive
+			int count = log.Count;
+
+			log.LoadArchive();
+			log.LoadArchive();
+
+			Assert.Equal(count, log.Count);
+			IDictionary settings = _analysis.GetExtendedProperties("AnalysisLogSettings");
+			Assert.Equal(true, settings["LoggingOn"]);
+			Assert.Equal(2, settings["MaxNumEvents"]);
+		}
+
+		[Fact]
 		public void DelimitedExportHasAColumnPerScenario()
 		{
 			UpdateIndicators();

@@ -2,7 +2,9 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.IO;
+using System.Threading.Tasks;
 using System.Xml;
+using System.Xml.Serialization;
 using RenmeLix.Analysis;
 using Xunit;
 
@@ -115,6 +117,38 @@ namespace RenmeLix.Analysis.Tests
 			{
 				read.Dispose();
 			}
+		}
+
+		/// <summary>
+		/// Tool settings as CVConfigurationManager writes and reads them: a property left empty
+		/// is read back, and so is the settings entry after it.
+		/// </summary>
+		[Fact]
+		public void ToolSettingsAreWrittenAndReadBack()
+		{
+			SampleSettings first = new SampleSettings(), second = new SampleSettings();
+			first.Properties["Color"] = "red";
+			first.Properties["Label"] = "";
+			second.HostName = "Second";
+			XmlSerializer serializer = new XmlSerializer(typeof(CVConfigSettingsList), new[] { typeof(SampleSettings) });
+			StringWriter text = new StringWriter();
+			serializer.Serialize(text, new CVConfigSettingsList { ConfigurationSettingsArray = new CVConfigurationSettings[] { first, second } });
+
+			CVConfigSettingsList read = null;
+			Task reading = Task.Run(() => read = (CVConfigSettingsList)serializer.Deserialize(new StringReader(text.ToString())));
+			Assert.True(reading.Wait(10000), "reading the settings does not end");
+			Assert.Equal(2, read.ConfigurationSettingsArray.Length);
+			Assert.Equal("red", read.ConfigurationSettingsArray[0].GetPropertyValue("Color"));
+			Assert.True(read.ConfigurationSettingsArray[0].Properties.ContainsKey("Label"));
+			Assert.Equal("Second", read.ConfigurationSettingsArray[1].HostName);
+		}
+
+		public class SampleSettings : CVConfigurationSettings
+		{
+			public override object[] GetValidValues(string propertyKey) { return null; }
+			public override Type GetValidType(string propertyKey) { return typeof(string); }
+			public override string GetPropertyLabel(string propertyKey) { return propertyKey; }
+			public override string GetDefaultValue(string propertyKey) { return ""; }
 		}
 
 		[Fact]

@@ -103,12 +103,24 @@ namespace RenmeLix.Analysis.Tests
 		[InlineData("1 + True")]
 		[InlineData("\"a\" And True")]
 		[InlineData("If(\"x\", 1, 2)")]
+		[InlineData("IfThenElse(1 > 2, Then(1), 2 > 1, Then(\"a\"), Else(3))")]     // the last pair's value
 		public void TypeMismatchIsFoundByVerify(string text)
 		{
 			ICVFormula formula = _analysis.CreateFormula(text);
 			ICVFormulaErrorCollector errors = _analysis.CreateErrorCollector();
 			formula.Verify(errors);
 			Assert.NotEmpty(errors.Errors);
+		}
+
+		// without a collector, as the formula preview verifies, the first error is thrown
+		[Theory]
+		[InlineData("1 + True")]
+		[InlineData("1 - True")]
+		[InlineData("1 / True")]
+		[InlineData("1 ^ True")]
+		public void TypeMismatchThrowsFromVerifyWithoutACollector(string text)
+		{
+			Assert.Throws<CVFormulaVerifyException>(() => _analysis.CreateFormula(text).Verify());
 		}
 
 		// A user input function asks once per update, so it may only be the whole formula or a
@@ -121,6 +133,10 @@ namespace RenmeLix.Analysis.Tests
 		[InlineData("1 + If(1 > 0, UserInput(\"Homes?\", 3), 2)", 1)]
 		[InlineData("Concat(\"a\", UserInputS(\"Name?\", \"b\"))", 1)]
 		[InlineData("UserInput(\"Homes?\", \"many\")", 1)]
+		[InlineData("UserInput(\"Homes?\")", 0)]                   // the default is optional
+		[InlineData("UserInputB(\"Sure?\")", 0)]
+		[InlineData("UserInputS(\"Name?\")", 0)]
+		[InlineData("If(1 > 0, UserInput(\"Homes?\", 3))", 0)]     // an If without else
 		public void UserInputPlacementAndDefaultAreVerified(string text, int errorCount)
 		{
 			ICVFormula formula = _analysis.CreateFormula(text);

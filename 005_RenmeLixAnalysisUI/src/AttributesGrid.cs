@@ -1902,9 +1902,22 @@ namespace RenmeLix.AnalysisUI
 
 		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
 		{
-			// The form switches to the newly loaded analysis. The Analysis event subscriptions
-			// made in the constructor stay on the previous analysis object.
+			// The form switches to the newly loaded analysis, and the Analysis event subscriptions
+			// made in the constructor move from the previous analysis object to it.
+			if(_Analysis!=null)
+			{
+				_Analysis.ComponentAdded-=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
+				_Analysis.ComponentChanged-=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
+				_Analysis.ComponentRemoved-=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+				_Analysis.ComponentRenamed-=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+				_Analysis.AnalysisClosing-=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+			}
 			this._Analysis=e.Analysis;
+			_Analysis.ComponentAdded+=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
+			_Analysis.ComponentChanged+=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
+			_Analysis.ComponentRemoved+=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+			_Analysis.ComponentRenamed+=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			_Analysis.AnalysisClosing+=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
 			this.Text=CVResourceLoader.CreateString("title_attributesin",this.Analysis.Name);
 			this.lblScreenTitle.Text=this.Text;
 			this.OnLoad(EventArgs.Empty); //  Reset the grid

@@ -212,6 +212,8 @@ namespace RenmeLix.AnalysisUI
         protected override void OnContentClick(DataGridViewCellEventArgs e)
         {
             // toggle between checked and unchecked only regardless of the waypoint check box property
+            if (!_enabled)
+                return;
             if ((ThreeState) && (_twoClickState))
             {
                 if ((this.Value is CheckState && (CheckState)this.Value == CheckState.Checked) || (this.Value is bool && (bool)this.Value))

@@ -148,15 +148,15 @@ namespace RenmeLix.AnalysisUI
         // in a three-state cell, a click toggles only between checked and unchecked
         protected override void OnContentClick(DataGridViewCellEventArgs e)
         {
-            // In a three-state cell this skips the indeterminate state; the value must already be
-            // a CheckState, or the cast throws.
+            // In a three-state cell this skips the indeterminate state; a null or bool value is
+            // read as unchecked or checked.
             if (!_enabled)
             {
                 return;
             }
             if (ThreeState && _twoClickState)
             {
-                if ((CheckState)Value == CheckState.Checked)
+                if ((Value is CheckState && (CheckState)Value == CheckState.Checked) || (Value is bool && (bool)Value))
                 {
                     Value = CheckState.Unchecked;
                 }

@@ -173,7 +173,7 @@ namespace RenmeLix.AnalysisUI
 			// An empty or whitespace-only string throws here because of the index. The caller's
 			// regex never yields one.
 			if (sCalc[0] == '+') Operator = ecv_CalculationOperator.Add;
-			else if (sCalc[0] == '-') Operator = ecv_CalculationOperator.Subtract;
+			else if (sCalc[0] == '-' && (sCalc.Length == 1 || sCalc[1] == ' ')) Operator = ecv_CalculationOperator.Subtract;
 			else if (sCalc[0] == '*') Operator = ecv_CalculationOperator.Multiply;
 			else if (sCalc[0] == '/') Operator = ecv_CalculationOperator.Divide;
 			else Operator = ecv_CalculationOperator.None;

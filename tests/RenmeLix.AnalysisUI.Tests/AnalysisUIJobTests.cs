@@ -229,6 +229,41 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// The formula wizard keeps a page's calculation as the panel's text and sets it back: a
+		/// negative decimal constant, an assumption and a constant after it come back the same,
+		/// also where the decimal mark is a comma.
+		/// </summary>
+		[Fact]
+		public void CalculationPanelGivesBackTheCalculationItWasSet()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+				using (Form form = new Form())
+				{
+					CalculationPanel panel = new CalculationPanel(analysis);
+					form.Controls.Add(panel);
+					form.Show();
+					panel.Calculation = "-2.5 * [ Assumption:Rate ] + 4";
+					Assert.Equal("-2.5 * [ Assumption:Rate ] + 4", panel.Calculation.Trim());
+					panel.Calculation = panel.Calculation;
+					Assert.Equal("-2.5 * [ Assumption:Rate ] + 4", panel.Calculation.Trim());
+				}
+			}
+			finally
+			{
+				System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+				analysis.Dispose();
+			}
+		}
+
 		[Fact]
 		public void ChartControlDrawsTheValuesOfTheShownScenario()
 		{

@@ -419,6 +419,14 @@ namespace RenmeLix.AnalysisUI.Tests
 				ICVChart chart = analysis.Charts.NewChart("Homes", ecv_ChartType.Column);
 				chart.NewItem(rate, System.Drawing.Color.Red, "Rate");
 				Assert.Equal(new[] { chart }, HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows").Cast<CVChartRow>().Select(r => r.Chart));
+				// a scenario renamed while it is listed is still drawn when its entry is chosen
+				ICVScenario growth = analysis.Scenarios.NewScenario("Growth", false, analysis.Scenarios["Today"]);
+				rate.SetValue(growth, new CVValue(8.0));
+				analysis.Scenarios.RenameScenario(growth, "Growth 2030", true);
+				ComboBox modes = HostedSession.Field<ComboBox>(charts, "cboScenario");
+				modes.SelectedIndex = modes.FindStringExact("Growth 2030");
+				Assert.Equal(new[] { 8.0 }, HostedSession.Field<CVChartControl>(HostedSession.Field<System.Collections.ArrayList>(charts, "_Rows").Cast<CVChartRow>().Single(), "_ChartCtrl")
+					.ChartControl.Series.SelectMany(s => s.Points).Select(p => p.YValues[0]));
 
 				string sImages = Path.Combine(host.Folder, "images");
 				Directory.CreateDirectory(sImages);

@@ -507,10 +507,10 @@ namespace RenmeLix.AnalysisUI
                     else 
                     {
                         double[] dValues = strip.GetScenarioValues(DisplayScenario);
-                        // The band starts at the first value and spans the absolute difference.
-                        // For example, values 10 and 30 give an offset of 10 and a width of 20.
+                        // The band starts at the lower value and spans the absolute difference.
+                        // For example, values 30 and 10 give an offset of 10 and a width of 20.
                         double interval = Math.Abs(dValues[0] - dValues[1]);
-                        vline.IntervalOffset = dValues[0];
+                        vline.IntervalOffset = Math.Min(dValues[0], dValues[1]);
                         vline.StripWidth = interval;
                     }
                 }

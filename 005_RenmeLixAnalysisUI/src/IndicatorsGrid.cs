@@ -1307,8 +1307,21 @@ namespace RenmeLix.AnalysisUI
 			// Clear activated
 			_bActivated = false;
 			
-			// Save Analysis
+			// Save Analysis, moving the component handlers from the old one to the new one
+			if(_Analysis != null) 
+			{
+				_Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+				_Analysis.ComponentChanged -= new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+				_Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+				_Analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+				_Analysis.AnalysisClosing -= new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+			}
 			_Analysis = e.Analysis;
+			_Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+			_Analysis.ComponentChanged += new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+			_Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+			_Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			_Analysis.AnalysisClosing += new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
 
 			// New Title
 			Text = CVResourceLoader.CreateString("title_indicatorsin", Analysis.Name);

@@ -137,7 +137,7 @@ namespace RenmeLix.AnalysisUI.Tests
 
 		/// <summary>
 		/// A new sticky note is written into the analysis's notes file when the analysis is
-		/// saved (the extension saves with the document), and the notes window of the analysis reads it back.
+		/// saved (the extension saves with the document), and the notes window of the analysis reads it back as written.
 		/// </summary>
 		[Fact]
 		public void StickyNoteIsWrittenWithTheAnalysisAndReadBack()
@@ -149,14 +149,14 @@ namespace RenmeLix.AnalysisUI.Tests
 				StickyNotes notes = (StickyNotes)host.FormsManager.GetDockableForm(ecv_Form.StickyNotes).UserData;
 				HostedSession.Click(notes, "btnNewNote");
 				StickyNoteControl note = HostedSession.Field<Panel>(notes, "pnlNotes").Controls.OfType<StickyNoteControl>().Single();
-				note.SetNoteText("Call the planner");
+				note.SetNoteText("Call the planner & Sons");
 				analysis.Save(true);
 
 				Assert.Contains("Call the planner", File.ReadAllText(Path.Combine(analysis.Path, "Sticky Notes", "all_notes.xml")));
 				using (StickyNotes again = new StickyNotes(host.FormsManager))
 				{
 					again.LoadAnalysisStickyNotes();
-					Assert.Equal(new[] { "Call the planner" }, HostedSession.Field<Panel>(again, "pnlNotes").Controls.OfType<StickyNoteControl>().Select(n => n.ControlText));
+					Assert.Equal(new[] { "Call the planner & Sons" }, HostedSession.Field<Panel>(again, "pnlNotes").Controls.OfType<StickyNoteControl>().Select(n => n.ControlText));
 				}
 				Assert.Empty(host.Unexpected);
 			}

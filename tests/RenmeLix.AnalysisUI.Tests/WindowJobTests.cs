@@ -196,6 +196,39 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// A header row naming two columns alike still gives a preview of both columns.
+		/// </summary>
+		[Fact]
+		public void ExternalTableWizardPreviewsAHeaderWithARepeatedName()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				string sFile = Path.Combine(host.Folder, "counts.csv");
+				File.WriteAllText(sFile, "HOMES,HOMES\r\n5,7\r\n");
+				string sPage = null;
+				int iColumns = 0;
+				host.When<ExternalTableWizard>(w =>
+				{
+					ActiproSoftware.Wizard.Wizard steps = HostedSession.Field<ActiproSoftware.Wizard.Wizard>(w, "wzdTable");
+					HostedSession.SetText(w, "txtFile", sFile);
+					HostedSession.SetText(w, "txtNewTable", "counts");
+					HostedSession.Field<CheckBox>(w, "chkFirstRowFieldNames").Checked = true;
+					steps.PerformNextButtonClick();
+					sPage = steps.SelectedPage.Name;
+					iColumns = HostedSession.Field<System.Data.DataTable>(w, "_Preview").Columns.Count;
+					w.DialogResult = DialogResult.Cancel;
+				});
+				using (ExternalTableWizard wizard = new ExternalTableWizard(analysis))
+					wizard.ShowDialog(host.FormsManager.AppWindow);
+
+				Assert.Empty(host.Unexpected);
+				Assert.Equal("wpgImportSettings", sPage);
+				Assert.Equal(2, iColumns);
+			}
+		}
+
+		/// <summary>
 		/// Force Update recomputes the checked indicators in every scenario; bringing the host
 		/// window to the front (user32, missing under mono) fails as without the DLL and the
 		/// update goes on.

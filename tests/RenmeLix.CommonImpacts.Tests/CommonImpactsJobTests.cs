@@ -469,6 +469,23 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		[Fact]
+		public void A_title_graphic_heads_both_reports()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				string graphic = Path.Combine(host.Folder, "title.png");
+				using (System.Drawing.Bitmap image = new System.Drawing.Bitmap(20, 10)) image.Save(graphic, System.Drawing.Imaging.ImageFormat.Png);
+				((CommonImpactsDecisionTool)analysis.Tools[new Guid(CommonImpactsDecisionTool.ClassId)]).Report_PathToGraphic = graphic;
+				Assert.Equal(new string[0], Messages(RunAll(host, "20", new List<string>())));
+				string folder = Path.Combine(analysis.Path, "Reports", "Town Common Impacts");
+				Assert.True(File.Exists(Path.Combine(folder, "Images", "title.png")));
+				foreach (string page in new[] { "Report.htm", "PrintReport.htm" })
+					Assert.Contains("<img src=\"Images/title.png\"", File.ReadAllText(Path.Combine(folder, page)));
+			}
+		}
+
+		[Fact]
 		public void A_millage_rate_typed_with_a_decimal_point_keeps_it()
 		{
 			ICVAnalysis analysis;

@@ -147,13 +147,14 @@ namespace RenmeLix.LandFragWizard.Tests
 				object[] shown = null;
 				RunWizard(host, w =>
 				{
-					shown = new object[] { Find<TextBox>(w, "txtDestRaster").Text, Find<NumericUpDown>(w, "udWindowSize").Value, Find<NumericUpDown>(w, "udEdgeBias").Value };
+					shown = new object[] { Find<TextBox>(w, "txtDestRaster").Text, Find<TextBox>(w, "txtCovRaster").Text, Find<TextBox>(w, "txtConnRaster").Text,
+						Find<NumericUpDown>(w, "udWindowSize").Value, Find<NumericUpDown>(w, "udEdgeBias").Value };
 					Answer("Yes", new List<string>());
 					Pages(w).PerformNextButtonClick();
 					shown = shown.Concat(Find<DataGridView>(w, "dgReclass").Rows.Cast<DataGridViewRow>().Select(r => r.Cells[3].Value)).ToArray();
 					Pages(w).PerformCancelButtonClick();
 				});
-				Assert.Equal(new object[] { frag, 3m, 0.02m, true, false, false }, shown);
+				Assert.Equal(new object[] { frag, cover, conn, 3m, 0.02m, true, false, false }, shown);
 				Assert.Same(last, tool.LastAnalysis);
 
 				// The settings are saved with the analysis and come back when it opens again.

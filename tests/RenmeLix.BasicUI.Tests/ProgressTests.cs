@@ -191,6 +191,9 @@ namespace RenmeLix.BasicUI.Tests
 				combo.InsertTextItem(0, "<Custom>", true);
 				Assert.Equal("none", combo.SelectedName);
 				Assert.Null(combo.SelectedScheme);
+				// a scheme after the text item is still found by its value
+				ComboItem.SelectItem(combo, ((ComboItem)combo.Items[2]).Value);
+				Assert.Equal(2, combo.SelectedIndex);
 				combo.RemoveAllNonSchemeItems();
 				Assert.DoesNotContain(combo.Items.Cast<object>(), i => ((ComboItem)i).Value == null);
 			}

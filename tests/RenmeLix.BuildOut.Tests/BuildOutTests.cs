@@ -210,6 +210,32 @@ namespace RenmeLix.BuildOut.Tests
 		}
 
 		[Fact]
+		public void Grid_layout_without_building_separation_places_each_building_at_its_own_spot()
+		{
+			string sTool = BuildOutInput.InstallTool();
+			try
+			{
+				using (HostSession host = new HostSession())
+				{
+					ICVAnalysis analysis = BuildOutInput.Open(host, "C");
+					LandUseParameter grid = Spatial(Commercial("C", 0.5), ecv_BuildOutSpatialLayoutPatterns.GRID, ecv_BuildOutSpatialBuildingType.POINTS);
+					grid.MinimumBuildingSeparation = 0;
+					IBuildOutAnalysisEnvironment env = BuildOutInput.Environment(analysis, grid);
+					env.ExecutionLevel = ecv_BuildOutExecution.Numeric | ecv_BuildOutExecution.Spatial;
+					Assert.Empty(Run(host, env).Errors);
+
+					List<IPoint> points = Features(env, BuildOutWorkspace.cvboObjectClasses.CLASS_BUILDINGS).Select(p => (IPoint)p.Value.Shape).ToList();
+					Assert.Equal(3, points.Count);
+					Assert.Equal(3, points.Select(p => p.X + "," + p.Y).Distinct().Count());
+				}
+			}
+			finally
+			{
+				File.Delete(sTool);
+			}
+		}
+
+		[Fact]
 		public void Setting_up_the_analysis_adds_the_build_out_layers_indicators_charts_and_alert_and_they_are_saved_with_it()
 		{
 			string sTool = BuildOutInput.InstallTool();

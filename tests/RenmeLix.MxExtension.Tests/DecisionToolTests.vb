@@ -56,4 +56,43 @@ Public Class DecisionToolTests
             Next
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Allocate_shares_a_fractional_budget_among_parcels_of_equal_score_without_exceeding_it()
+        RuntimeHelpers.RunClassConstructor(GetType(HostSession).TypeHandle)
+        Dim sTool As String = Path.Combine(CVInfo.DecisionToolFolder, "RenmeLix.Allocator.dll")
+        File.Copy(GetType(RenmeLix.Allocator.AllocatorDecisionTool).Assembly.Location, sTool, True)
+        Try
+            Using licence As New RefusedLicence(), host As New HostSession()
+                Dim analysis As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+                MapInput.AddLayers(host.Folder, New ESRI.ArcGIS.Carto.MapClass())
+                Dim ws As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(host.Folder, 0), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
+                Dim parcels As ICVLayer = analysis.Layers.AddLayer("parcels", CType(ws.OpenFeatureClass("parcels"), ESRI.ArcGIS.Geodatabase.IDataset))
+                For Each sName As String In {"CAP", "SCORE", "RESULT"}
+                    parcels.Attributes.NewAttribute(sName, ecv_FieldType.Double)
+                Next
+                ' Both parcels: capacity 10, score 1.
+                Dim fc As ESRI.ArcGIS.Geodatabase.IFeatureClass = CType(parcels.GetArcLayer(), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass
+                Dim cursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor = fc.Search(Nothing, False)
+                Dim f As ESRI.ArcGIS.Geodatabase.IFeature = cursor.NextFeature()
+                While f IsNot Nothing
+                    f.set_Value(fc.FindField("CAP"), 10.0)
+                    f.set_Value(fc.FindField("SCORE"), 1.0)
+                    f.Store()
+                    f = cursor.NextFeature()
+                End While
+                Assert.True(analysis.Tools(New Guid(RenmeLix.Allocator.AllocatorDecisionTool.ClassId)).Start(analysis, True))
+
+                Dim ind As ICVIndicator = Nothing
+                Dim seen As List(Of String) = ModalAnswers.Run(Sub() ind = analysis.Indicators.NewIndicator("Allocated", "", "", "", "Allocate(10.5, [Attribute:parcels:RESULT], [Attribute:parcels:CAP], [Attribute:parcels:SCORE])")).Seen
+                Assert.True(ind IsNot Nothing, String.Join(Environment.NewLine, seen))
+                Assert.Equal(10.5, ind.GetValue(analysis.Scenarios("Base")).AsNumber())
+            End Using
+        Finally
+            File.Delete(sTool)
+            For Each t As Type In GetType(RenmeLix.Allocator.AllocatorDecisionTool).Assembly.GetTypes()
+                Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\{" & t.GUID.ToString() & "}", False)
+            Next
+        End Try
+    End Sub
 End Class

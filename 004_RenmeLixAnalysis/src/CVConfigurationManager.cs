@@ -75,6 +75,10 @@ namespace RenmeLix.Analysis
                 // ignored.
                 throw new Exception("You do not have the required permissions to register the class.", ex);
             }
+            catch (UnauthorizedAccessException ex)
+            {
+                throw new Exception("You do not have the required permissions to register the class.", ex);
+            }
             catch (Exception) { }
         }
 
@@ -283,6 +287,7 @@ namespace RenmeLix.Analysis
                         config.Application = cvApp;
                         confCol.Add(config);
                     }
+                    confCol.ItemModified = false;
                 }
             }
             catch (System.Exception)

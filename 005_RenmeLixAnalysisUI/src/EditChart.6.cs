@@ -507,10 +507,10 @@ namespace RenmeLix.AnalysisUI
                     else 
                     {
                         double[] dValues = strip.GetScenarioValues(DisplayScenario);
-                        // The band starts at the first value and spans the absolute difference.
-                        // For example, values 10 and 30 give an offset of 10 and a width of 20.
+                        // The band starts at the lower value and spans the absolute difference.
+                        // For example, values 30 and 10 give an offset of 10 and a width of 20.
                         double interval = Math.Abs(dValues[0] - dValues[1]);
-                        vline.IntervalOffset = dValues[0];
+                        vline.IntervalOffset = Math.Min(dValues[0], dValues[1]);
                         vline.StripWidth = interval;
                     }
                 }
@@ -692,18 +692,26 @@ namespace RenmeLix.AnalysisUI
 
         private void _TempChart_MouseDown(object sender, MouseEventArgs e)
         {
-            // For strip hits, PointIndex is used as the line index. For data points, it is the
-            // element index, except on attribute charts, where the single element 0 is always
-            // selected.
+            // For strip hits, the line whose chart strip was hit is selected. For data points,
+            // PointIndex is the element index, except on single stacked bars, where the series
+            // index is, and on attribute charts, where the single element 0 is always selected.
             System.Windows.Forms.DataVisualization.Charting.HitTestResult res = _TempChart.HitTest(e.X, e.Y);
             switch (res.ChartElementType)
             {
                 case System.Windows.Forms.DataVisualization.Charting.ChartElementType.StripLines:
-                    SelectLine(res.PointIndex);
+                    for (int i = 0; i < _Lines.Count; i++)
+                    {
+                        GUIChartStrip hitStrip = _Lines[i] as GUIChartStrip;
+                        if (hitStrip != null && FindChartStripLine(hitStrip.ChartLineName) == res.Object)
+                        {
+                            SelectLine(i);
+                            break;
+                        }
+                    }
                     break;
                 case System.Windows.Forms.DataVisualization.Charting.ChartElementType.DataPoint:
                     if (!_isAttrChart)
-                        SelectElement(res.PointIndex);
+                        SelectElement(_ChartType == RenmeLix.Analysis.ecv_ChartType.Stacked ? _TempChart.Series.IndexOf(res.Series) : res.PointIndex);
                     else
                         SelectElement(0);
                     break;

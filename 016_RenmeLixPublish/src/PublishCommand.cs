@@ -428,8 +428,9 @@ namespace RenmeLix.Publish
 			catch
 			{
 				// Any error in publishing ends here. The class extension is put back and the error
-				// is not shown to the user.
+				// is passed on to the caller.
 				this.AddClassExtension(analysis);
+				throw;
 			}
 			finally
 			{

@@ -85,7 +85,7 @@ namespace RenmeLix.Scene
 				_Combo.SelectedIndexChanged += new System.EventHandler(this._Combo_SelectedIndexChanged);
 			if (_Ext != null)
 				_Ext.AnalysisLoaded += new AnalysisLoadedEventHandler(this._Ext_AnalysisLoaded);
-			_Analysis = _Ext.ActiveAnalysis;
+			_Analysis = (_Ext != null) ? _Ext.ActiveAnalysis : null;
 			if (_Analysis != null)
 			{
 				_Analysis.AnalysisClosed += new AnalysisClosedEventHandler(this._Analysis_AnalysisClosed);
@@ -162,7 +162,17 @@ namespace RenmeLix.Scene
 
 		private void _Ext_AnalysisLoaded(object sender, AnalysisEventArgs e)
 		{
+			if (_Analysis != null)
+			{
+				_Analysis.AnalysisClosed -= new AnalysisClosedEventHandler(this._Analysis_AnalysisClosed);
+				_Analysis.ActiveMapChanged -= new ActiveMapChangedEventHandler(this._Analysis_ActiveMapChanged);
+			}
 			_Analysis = e.Analysis;
+			if (_Analysis != null)
+			{
+				_Analysis.AnalysisClosed += new AnalysisClosedEventHandler(this._Analysis_AnalysisClosed);
+				_Analysis.ActiveMapChanged += new ActiveMapChangedEventHandler(this._Analysis_ActiveMapChanged);
+			}
 			ShowScenarios(_Analysis);
 		}
 

@@ -24,7 +24,7 @@ namespace RenmeLix.Scene
             {
                 ESRI.ArcGIS.esriSystem.IUID oUID = new ESRI.ArcGIS.esriSystem.UID();
                 oUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}";
-                return null;
+                return (ESRI.ArcGIS.esriSystem.UID)oUID;
             }
 
         }
@@ -35,7 +35,7 @@ namespace RenmeLix.Scene
             {
                 ESRI.ArcGIS.esriSystem.IUID oUID = new ESRI.ArcGIS.esriSystem.UID();
                 oUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}";
-                return null;
+                return (ESRI.ArcGIS.esriSystem.UID)oUID;
             }
 
         }

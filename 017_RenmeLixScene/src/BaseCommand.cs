@@ -55,7 +55,7 @@ namespace RenmeLix.Scene
 		{
 			_sName = sName;
 			_sCaption = sCaption;
-			// A bitmap that fails to load leaves _Bitmap null, and the Bitmap property then throws
+			// A bitmap that fails to load leaves _Bitmap null, and the Bitmap property then returns 0
 			// when the host asks for it.
 			_Bitmap = LoadBitmap(sBitmap, aTransparentPix);
 		}
@@ -177,7 +177,7 @@ namespace RenmeLix.Scene
 		public virtual int Bitmap
 		{
 			// Creates a new GDI bitmap handle on every call. The handle is truncated to 32 bits.
-			get {return _Bitmap.GetHbitmap().ToInt32();}
+			get {return (_Bitmap == null) ? 0 : _Bitmap.GetHbitmap().ToInt32();}
 		}
 
 		public virtual string Category

@@ -42,6 +42,9 @@ namespace RenmeLix.Scene
 		[DllImport("user32.dll", CharSet=CharSet.Auto, SetLastError=true)]
 		public extern static IntPtr GetDC(IntPtr hWnd);
 
+		[DllImport("user32.dll", EntryPoint="LoadImage", CharSet=CharSet.Auto, SetLastError=true)]
+		private extern static IntPtr LoadImageFromFile(IntPtr hInst, IntPtr name, int uType, int cx, int cy, int fuLoad);
+
 		// access to the list
 		private IntPtr _hList;
 
@@ -72,13 +75,18 @@ namespace RenmeLix.Scene
 		{
 			IntPtr pszPath = new IntPtr(0);
 			IntPtr hResult = new IntPtr(0);
-			pszPath = Marshal.StringToHGlobalAnsi(sPath);
-			// cx = 16 splits the bitmap into 16-pixel-wide images, so an 80-pixel strip yields 5.
+			pszPath = Marshal.StringToHGlobalAuto(sPath);
+			// The list's image width splits the bitmap, so an 80-pixel strip yields 5 in a 16-pixel list.
 			// Magenta pixels become transparent.
-			hResult = ImageList_LoadImage(_hList, pszPath, 16, 5, Color.FromArgb(255, 0, 255).ToArgb(), IMAGE_BITMAP, LR_LOADFROMFILE);
+			hResult = LoadImageFromFile(IntPtr.Zero, pszPath, IMAGE_BITMAP, 0, 0, LR_LOADFROMFILE);
 			if(((IntPtr)hResult).ToInt32() == 0)
 			{
 				Marshal.GetLastWin32Error(); //check for error
+			}
+			else
+			{
+				ImageList_AddMasked(_hList, hResult, 0xFF00FF);
+				DeleteObject(hResult);
 			}
 			// free resources
 			Marshal.FreeHGlobal(pszPath);

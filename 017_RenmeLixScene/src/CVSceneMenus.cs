@@ -126,11 +126,11 @@ namespace RenmeLix.Scene
 
 		/// <summary>
 		/// Reflects the suspended flag so the menu item shows a check mark while alerts are
-		/// suspended. It reads ActiveAnalysis with no null guard.
+		/// suspended. It reports false when no analysis is open.
 		/// </summary>
 		public override bool Checked
 		{
-			get { return SceneExtension.ActiveAnalysis.AlertsSuspended; }
+			get { ICVAnalysis analysis = SceneExtension.ActiveAnalysis; return analysis != null && analysis.AlertsSuspended; }
 		}
 	}
 

@@ -119,7 +119,7 @@ namespace RenmeLix.Scene
 			// take care of the insert requirements
 			tvInsert.pszText = Marshal.StringToHGlobalAnsi(text);
 			tvInsert.cchTextMax = text.Length;
-			tvInsert.mask = TVIF_TEXT | TVIF_STATE;
+			tvInsert.mask = TVIF_TEXT | TVIF_STATE | TVIF_IMAGE | TVIF_SELECTEDIMAGE;
 			// Using TVI_ROOT as both parent and insert-after places the item at the top level.
 			tvInsert.hInsertAfter = TVI_ROOT;
 			tvInsert.hParent = TVI_ROOT;
@@ -158,7 +158,7 @@ namespace RenmeLix.Scene
 			// take care of the insert requirements
 			tvInsert.pszText = Marshal.StringToHGlobalAnsi(text);
 			tvInsert.cchTextMax = text.Length;
-			tvInsert.mask = TVIF_TEXT | TVIF_STATE;
+			tvInsert.mask = TVIF_TEXT | TVIF_STATE | TVIF_IMAGE | TVIF_SELECTEDIMAGE;
 			// TVI_LAST appends after the existing children, so the order of calls sets the display
 			// order.
 			tvInsert.hInsertAfter = TVI_LAST;

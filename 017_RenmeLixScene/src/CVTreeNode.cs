@@ -24,7 +24,7 @@ namespace RenmeLix.Scene
 		private bool _bSuspend = false;
 		/// <summary>
 		/// Nothing in this class clears this flag, so every read of TVITEMEX re-queries the
-		/// control.
+		/// control unless updates are suspended.
 		/// </summary>
 		private bool _bOld = true;
 		
@@ -87,7 +87,7 @@ namespace RenmeLix.Scene
 		/// </summary>
 		public int SelectedImage
 		{
-			// Reads through TVITEMEX, so the value is refreshed from the control first.
+			// Reads through TVITEMEX, so the value is refreshed from the control first unless updates are suspended.
 			get { return (this.TVITEMEX.iSelectedImage); }
 			set { 
 				_Item.iSelectedImage = value;
@@ -121,8 +121,8 @@ namespace RenmeLix.Scene
 				// allocation.
 				Marshal.FreeHGlobal(_Item.pszText);
 				_Item.pszText = Marshal.StringToHGlobalAnsi(value); 
-				// This is a character count. "Parks" gives 5.
-				_Item.cchTextMax = value.Length; 
+				// This is a character count including the terminator. "Parks" gives 6.
+				_Item.cchTextMax = value.Length + 1; 
 				if(_bSuspend == false)
 					SetItem();
 			}
@@ -144,13 +144,13 @@ namespace RenmeLix.Scene
 		public TVITEMEX TVITEMEX
 		{
 			get { 
-				if(_bOld == true) //update value from the tree
+				if(_bOld == true && _bSuspend == false) //update value from the tree
 				{
 					IntPtr hMem = new IntPtr(0);
 					// initialize string buffer
 					hMem = Marshal.AllocHGlobal(44); //TVITEMEX is 44 wide
-					Marshal.StructureToPtr(_Item, hMem, false);
 					_Item.mask = TVIF_TEXT | TVIF_IMAGE | TVIF_STATE | TVIF_SELECTEDIMAGE | TVIF_CHILDREN;
+					Marshal.StructureToPtr(_Item, hMem, false);
 					// send the message
 					SendMessage(_Tree.hWnd, TVM_GETITEM, (int) 0, hMem);
 					// update local structure

@@ -413,6 +413,7 @@ namespace RenmeLix.Scene
             try
             {
                 dHeight = System.Double.Parse(txtHeight.Text);
+                dHeight = dHeight * ((ICVUnit)((ObjectComboItem)cboHeightUnit.SelectedItem).Object).Factor / _PathUnit.Factor;
             }
             catch (Exception)
             {

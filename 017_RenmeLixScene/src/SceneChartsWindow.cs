@@ -65,7 +65,7 @@ namespace RenmeLix.Scene
 		{
 			get
 			{
-				return _Window.Text;
+				return _Window != null ? _Window.Text : string.Empty;
 			}
 		}
 
@@ -73,7 +73,7 @@ namespace RenmeLix.Scene
 		{
 			get
 			{
-				return _Window.Handle.ToInt32();
+				return _Window != null ? _Window.Handle.ToInt32() : 0;
 			}
 		}
 
@@ -81,7 +81,7 @@ namespace RenmeLix.Scene
 		{
 			get
 			{
-				return _Window.Name;
+				return _Window != null ? _Window.Name : string.Empty;
 			}
 		}
 
@@ -95,7 +95,7 @@ namespace RenmeLix.Scene
 				try
 				{
 					// If construction throws, _Window stays null, so Caption, ChildHWND and Name
-					// would then throw on access; the assumption window guards against this.
+					// then return empty values.
 					_Window = new ChartsWindow(cvApp.FormsManager);
 					if (_Window != null)
 					{

@@ -32,8 +32,8 @@ namespace RenmeLix.Scene
 		}
 
 		/// <summary>
-		/// Compares each pixel with Color.Equals, which also compares alpha and name state, so a
-		/// named colour never equals the same ARGB read back from GetPixel. The bitmap is changed
+		/// Compares each pixel by its ARGB value, so a named colour matches the same ARGB read
+		/// back from GetPixel. The bitmap is changed
 		/// in place.
 		/// </summary>
 		public static void ReplaceColor(System.Drawing.Bitmap Bmp, System.Drawing.Color OriginalColor, System.Drawing.Color NewColor)
@@ -46,7 +46,7 @@ namespace RenmeLix.Scene
 			{
 				for (y = 0; y < Bmp.Height; y++)
 				{
-					if (Bmp.GetPixel(x,y).Equals(OriginalColor))
+					if (Bmp.GetPixel(x,y).ToArgb() == OriginalColor.ToArgb())
 					{
 						Bmp.SetPixel(x,y, NewColor);
 					}

@@ -162,6 +162,10 @@ namespace RenmeLix.Sketch
             // Clearing stores empty strings rather than nulls in every field slot.
             for (int i = 0; i < _Values.Length; i++)
                 _Values[i] = "";
+
+            _Shape = null;
+            _OrigShape = null;
+            _OID = -1;
         }
 
         public IGeometry OriginalShape

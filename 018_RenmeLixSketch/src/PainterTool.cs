@@ -257,6 +257,13 @@ namespace RenmeLix.Sketch
 
             // Editing stays on only when an editor exists and field values could be collected.
             _Editing &= CollectFieldValues();
+            if (!_Editing && _editor != null) {
+                try {
+                    _editor.AbortOperation();
+                } finally {
+                    RestoreUserFormulas();
+                }
+            }
             return _Editing;
         }
 
@@ -544,8 +551,7 @@ namespace RenmeLix.Sketch
                 try {
                     // The wait cursor is reset, and the cursor released, even if painting throws.
                     Cursor.Current = Cursors.WaitCursor;
-                    StartEditOp();
-                    IEnvelope extent = PaintFeatures(cur);
+                    IEnvelope extent = StartEditOp() ? PaintFeatures(cur) : new EnvelopeClass();
                     StopEditOp();
                     if (!extent.IsEmpty) {
                         _mxDoc.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, this.CurrentEditLayer, extent);

@@ -529,8 +529,11 @@ namespace RenmeLix.Sketch
                     type = columnTypes[i];
                     if (type == FieldType.Geometry)
                     {
-                        // Every geometry column overwrites Shape, so the last one in the row wins.
-                        newStyle.Shape = (IGeometry)row[i];
+                        // Every non-empty geometry value overwrites Shape, so the last one in the row wins.
+                        if (row[i] != null && !Convert.IsDBNull(row[i]))
+                        {
+                            newStyle.Shape = (IGeometry)row[i];
+                        }
                     }
                     else
                     {
@@ -1299,6 +1302,7 @@ namespace RenmeLix.Sketch
                 _IgnoreColumnCombo = false;
     
                 ShowPreview();
+                lstAllStyles.Items.Clear();
             }
         }
 

@@ -145,7 +145,8 @@ namespace RenmeLix.Sketch
         _PauseSelChange = true;
         SelectedItems.Clear();
         _PauseSelChange = false;
-        SelectStyle(value);
+        if (value != null)
+          SelectStyle(value);
       }
     }
 
@@ -617,6 +618,7 @@ namespace RenmeLix.Sketch
 
         xitem = (ListViewItem)x;
         yitem = (ListViewItem)y;
+        if (_sortColumn >= xitem.SubItems.Count || _sortColumn >= yitem.SubItems.Count) return 0;
         if (_sortOrder == SortOrder.Ascending)
           return xitem.SubItems[_sortColumn].Text.CompareTo(yitem.SubItems[_sortColumn].Text);
         else if (_sortOrder == SortOrder.Descending)

@@ -288,7 +288,7 @@ namespace RenmeLix.Suitability
 							this.IsWeighted = isWeighted;
 						break;
 					case MaxDistanceKey:
-						this.MaxDistance = analysisHashtable[currentKey].ToString();
+						this.MaxDistance = analysisHashtable[currentKey] == null ? null : analysisHashtable[currentKey].ToString();
 						break;
 					case RequiredKey:
 						Boolean isRequired;
@@ -301,13 +301,13 @@ namespace RenmeLix.Suitability
 							this.HasYesNoOption = hasYesNo;
 						break;
 					case ReqOperatorKey:
-						this.RequiredOperator = analysisHashtable[currentKey].ToString();
+						this.RequiredOperator = analysisHashtable[currentKey] == null ? null : analysisHashtable[currentKey].ToString();
 						break;
 					case ReqInputKey:
-						this.RequiredInput = analysisHashtable[currentKey].ToString();
+						this.RequiredInput = analysisHashtable[currentKey] == null ? null : analysisHashtable[currentKey].ToString();
 						break;
 					case ProximityTypeKey:
-						this.ProximityType = analysisHashtable[currentKey].ToString();
+						this.ProximityType = analysisHashtable[currentKey] == null ? null : analysisHashtable[currentKey].ToString();
 						break;
 				}
 			}

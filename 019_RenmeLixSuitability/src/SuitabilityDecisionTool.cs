@@ -192,10 +192,10 @@ namespace RenmeLix.Suitability
                     if (AttributeHash[sAttrID] is Hashtable)
                     {
                         StoredFactorCollection factorColl = HashtableToFactorCollection(AttributeHash[sAttrID] as Hashtable);
-                        // Hashtable.Add throws if this id is already present. That happens when
-                        // Load runs twice on the same instance, for example Load followed by
-                        // LoadFromTemplate, because the factor table is never cleared.
-                        _htAttributeFactors.Add(sAttrID, factorColl);
+                        // The factor table is never cleared, so when Load runs twice on the same
+                        // instance, for example Load followed by LoadFromTemplate, the later
+                        // factors replace the earlier ones for the same id.
+                        _htAttributeFactors[sAttrID] = factorColl;
                     }
 				}
 			}
@@ -268,9 +268,13 @@ namespace RenmeLix.Suitability
 							AttributeHash.Add(attr.ID.ToString(), FactorCollectionToHash(factorColl)); 
 						}
 					}
-					// When the list is empty this key is not written, so an older stored list
-					// remains in the settings.
+					// When the list is empty an existing entry is blanked below, so an older
+					// stored list does not remain in the settings.
 					settings[_KEY_ATTRIBUTES] = AttributeHash;
+				}
+				else if (settings.Contains(_KEY_ATTRIBUTES))
+				{
+					settings[_KEY_ATTRIBUTES] = new Hashtable();
 				}
 			}
 

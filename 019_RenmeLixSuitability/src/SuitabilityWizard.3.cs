@@ -299,9 +299,15 @@ namespace RenmeLix.Suitability
 				rdoNewSuitability.Checked = true;
 
 				// Default to creating a suitability on the first dynamic layer in the analysis
-				pCurrentLayer = (ICVLayer)((ComboItem)cboNewSuitabilityLayer.SelectedItem).Value;
+				if (cboNewSuitabilityLayer.SelectedItem != null)
+				{
+					pCurrentLayer = (ICVLayer)((ComboItem)cboNewSuitabilityLayer.SelectedItem).Value;
+				}
 				this._WizardMode = "New";
-				SuitabilityLayer = pCurrentLayer.Name;
+				if (pCurrentLayer != null)
+				{
+					SuitabilityLayer = pCurrentLayer.Name;
+				}
 
 				// Set Analysis values
 				if (_SuitabilityTool.LastMeasure != null)

@@ -557,7 +557,7 @@ namespace RenmeLix.Suitability
                                 }
 
                                 // delete proportional weights
-                                sAssumptionName = SResourceLoader.CreateString("str_ProportionalWeight", sAssumptionName);
+                                sAssumptionName = SResourceLoader.CreateString("str_ProportionalWeight", SResourceLoader.CreateString("str_FactorWeight", sFactorName));
                                 if (Analysis.Indicators.Contains(sAssumptionName))
                                 {
                                     // save this indicator to the dependants list
@@ -612,7 +612,7 @@ namespace RenmeLix.Suitability
                     }
 
                     // delete old proportional weights
-                    sAssumptionName = SResourceLoader.CreateString("str_ProportionalWeight", sAssumptionName);
+                    sAssumptionName = SResourceLoader.CreateString("str_ProportionalWeight", SResourceLoader.CreateString("str_FactorWeight", anAttribute.Name));
                     if (Analysis.Indicators.Contains(sAssumptionName))
                     {
                         // save this indicator to the dependants list

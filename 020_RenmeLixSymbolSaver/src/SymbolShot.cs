@@ -127,10 +127,10 @@ namespace RenmeLix.SymbolSaver
 
         public Bitmap GetLegendPreview(ICVAnalysis analysis, IMap map)
         {
+            // First remember all the layers we modified
+            Dictionary<ILayer, Object> layerMap = new Dictionary<ILayer, Object>();
             try
             {
-                // First remember all the layers we modified
-                Dictionary<ILayer, Object> layerMap = new Dictionary<ILayer, Object>();
                 IMxDocument doc = (IMxDocument)analysis.Document.Document;
 
                 foreach (ILayer arclayer in ArcHelper.GetLayerArray((IBasicMap)map, "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"))
@@ -213,6 +213,13 @@ namespace RenmeLix.SymbolSaver
                 legend.Refresh();
                 _Preview = ExportLegend(legend, dpi);
                 
+            }
+            catch (Exception e)
+            {
+                MessageBox.Show(e.ToString());
+            }
+            finally
+            {
                 // Restore the original renderers
                 foreach (ILayer layer in layerMap.Keys)
                 {
@@ -221,10 +228,6 @@ namespace RenmeLix.SymbolSaver
                     else if (layer is IRasterLayer)
                         ((IRasterLayer)layer).Renderer = (IRasterRenderer)layerMap[layer];
                 }
-            }
-            catch (Exception e)
-            {
-                MessageBox.Show(e.ToString());
             }
             // If an exception happens before the export step, this returns the preview that was
             // cached earlier, which may be null.

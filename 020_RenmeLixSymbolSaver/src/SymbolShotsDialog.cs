@@ -316,6 +316,7 @@ namespace RenmeLix.SymbolSaver
                 Tool.Shots.Remove(shot);
             }
             ListShots();
+            _Analysis.Dirty = true;
         }
 
         private void ApplySelectedShot()

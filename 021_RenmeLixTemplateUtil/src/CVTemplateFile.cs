@@ -313,7 +313,6 @@ namespace RenmeLix.TemplateUtil
 					}
 				}
 			}
-			catch (Exception) {}
 			finally 
 			{
 				if (tempFile != null)

@@ -455,6 +455,7 @@ namespace RenmeLix.TemplateUtil
 			{
 				// Alerts are switched off before moving so they do not fire while their links are
 				// still being re-pointed.
+				bool alertWasOn = templateAlert.AlertOn;
 				templateAlert.AlertOn = false;
 				if (analysis.Alerts.Contains(templateAlert.Name))
 					analysis.Alerts.Remove(templateAlert.Name);
@@ -493,6 +494,7 @@ namespace RenmeLix.TemplateUtil
 				// resolved through the alert's Analysis, and that must be the same object the
 				// document holds.
 				templateAlert.Analysis = analysis; // ensure alert is returning same analysis object as AnalysisDoc (used in processing nested formulas)
+				templateAlert.AlertOn = alertWasOn;
 
 				if (_showProgress)
 				{
@@ -1332,9 +1334,8 @@ namespace RenmeLix.TemplateUtil
 						break;
 				}
 			}
-			// Regrouping runs only while the progress form is showing. With no progress shown,
-			// groups are created but nothing is moved into them.
-			if (_showProgress && !_progressForm.Cancelled)
+			// Regrouping runs unless loading was cancelled from the progress form.
+			if (!_showProgress || !_progressForm.Cancelled)
 			{
 				IGroupLayer parentGroup;
 				IGroupLayer groupLayerFromInfo;

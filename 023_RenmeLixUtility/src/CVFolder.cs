@@ -123,7 +123,8 @@ namespace RenmeLix.Utility
 				return false;
 			}
 
-			bool bRet = bDir && bWrite && bMxd && bMdb;
+			bool bRet = bDir && bWrite && bMxd &&
+				(bMdb || Directory.Exists(Path.Combine(sPath, CVInfo.CVFGDBName)));
 			
 			return bRet;
 		}
@@ -307,7 +308,7 @@ namespace RenmeLix.Utility
 			string sParentPath = null;
 
 			sParentPath = Path.GetDirectoryName(sPath);
-			if(!Directory.Exists(sParentPath))
+			if(!string.IsNullOrEmpty(sParentPath) && !Directory.Exists(sParentPath))
 				CreateDirectory(sParentPath);
 			Directory.CreateDirectory(sPath);
 		}

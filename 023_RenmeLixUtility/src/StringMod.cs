@@ -258,9 +258,9 @@ namespace RenmeLix.Utility
                     }
                     else
                     {
-                        // When sInt is longer than the exponent the separator is put after expVal
-                        // leading digits, counting from the left, not the right.
-                        for (i = 0; i < expVal; i++)
+                        // When sInt is longer than the exponent the separator is put expVal
+                        // digits from the right of the integer part.
+                        for (i = 0; i < sInt.Length - expVal; i++)
                         {
                             s += sInt[i].ToString();
                         }

@@ -56,6 +56,7 @@ namespace RenmeLix.WebShots
 							Items.Add(item);
 						}
 					}
+					_ScenarioValueItem = value;
 				}
 			}
 		}

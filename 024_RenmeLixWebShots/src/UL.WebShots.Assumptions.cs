@@ -492,6 +492,10 @@ namespace RenmeLix.WebShots
 			if(this.Contains(anAssumption))
 			{
 				base.Remove(this.Item(anAssumption));
+				if (this._iPage > this.Count - 1)
+				{
+					this._iPage = this.Count - 1;
+				}
 			}
 		}
 

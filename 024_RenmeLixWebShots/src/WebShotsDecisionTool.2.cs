@@ -116,6 +116,7 @@ namespace RenmeLix.WebShots
         /// </summary>
         private void InitTool()
         {
+            _alReports = null;
             _alSlideShow = new ArrayList();
             _alWebShotValues = new ArrayList();
             _bIncludeAffectedComponents = true;
@@ -329,6 +330,9 @@ namespace RenmeLix.WebShots
                     case _sSUMMARY:
                         this.WebShotsSummary = Convert.ToString(settings[key]);
                         break;
+                    case _sTITLE:
+                        this.WebShotsTitle = Convert.ToString(settings[key]);
+                        break;
                     case _sWEBSHOTVALUES:
                         this.WebShotValuesHash = (Hashtable)settings[key];
                         break;
@@ -509,6 +513,7 @@ namespace RenmeLix.WebShots
             settings[_sSCENARIOS] = WSReportComponentsToHash(_reportScenarios);
             settings[_sSLIDESHOW] = SlideShowHash;
             settings[_sSUMMARY] = WebShotsSummary;
+            settings[_sTITLE] = WebShotsTitle;
             settings[_sWEBSHOTVALUES] = WebShotValuesHash;
             settings[_sWSASSUMPTIONDEFAULTS] = WSAssumptionDefaults;
             settings[_sWSASSUMPTIONNEWVALUES] = WSAssumptionNewValues;

@@ -328,6 +328,9 @@ namespace RenmeLix.WebShots
                     case  _sWEBSHOTVALUES: 
                         WebShotValuesHash = (Hashtable)settings[sKey];
                         break;
+                    case _sTITLE:
+                        WebShotsTitle = System.Convert.ToString(settings[sKey]);
+                        break;
                     case _sWSASSUMPTIONDEFAULTS:
                         WSAssumptionDefaults = (Hashtable)settings[sKey]; 
                         break;
@@ -482,6 +485,7 @@ namespace RenmeLix.WebShots
             // The slide order is kept by the index keys that ArrayToHash writes.
             settings[_sSLIDESHOW] = SlideShowHash;
 			settings[_sSUMMARY] = WebShotsSummary;
+            settings[_sTITLE] = WebShotsTitle;
             settings[_sWEBSHOTVALUES] = WebShotValuesHash;
             settings[_sWSASSUMPTIONDEFAULTS] = WSAssumptionDefaults;
             settings[_sWSASSUMPTIONNEWVALUES] = WSAssumptionNewValues;

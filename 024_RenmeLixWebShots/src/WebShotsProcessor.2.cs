@@ -919,13 +919,13 @@ namespace RenmeLix.WebShots
 							// for every assumption
 							foreach (WSAssumption wsAssumpAssoc in this.WSData.WSAssumptions)
 							{
-								sDependValue = wsAssumpAssoc.GetWebShotDefault(aScenario);
+								sDependValue = wsAssumpAssoc.GetWebShotDefault(this.WSData.Analysis.Scenarios[scenario]);
 
-								// reset the value for the main scenario to the webshot default
+								// reset the value for the dependent scenario to the webshot default
 								aValue = GetAssumptionValue(wsAssumpAssoc.Assumption, sDependValue);
 								if (aValue != null)
 								{
-									wsAssumpAssoc.Assumption.SetValue(aScenario, aValue);
+									wsAssumpAssoc.Assumption.SetValue(this.WSData.Analysis.Scenarios[scenario], aValue);
 									cvAssumpList.Add(wsAssumpAssoc.Assumption);
 								}
 								else

@@ -143,7 +143,6 @@ namespace RenmeLix.WebShots
                 IEnvelope mapEnv;
                 WebShots webShots = null;
                 WebShotAssumptions assumptions = null;
-                WebShotAssumptions startingAssumptions = null;
 				WebShotCharts charts = null;
                 WebShotIndicators indicators = null;
 
@@ -329,21 +328,7 @@ namespace RenmeLix.WebShots
 					{
 						foreach (string sKey in StartingValues.Keys)
 						{
-							aScenario = WSData.Analysis.Scenarios[sKey];
-							startingAssumptions = (WebShotAssumptions)StartingValues[sKey];
-							// The snapshot holds the values by assumption name (SetCVValue lists no
-							// assumptions), so the wizard's assumptions are the ones put back.
-							ArrayList alRestored = new ArrayList();
-							foreach (WSAssumption wsAssumption in WSData.WSAssumptions)
-							{
-								ICVAssumption anAssumption = wsAssumption.Assumption;
-								alRestored.Add(anAssumption);
-								// Each scenario gets all its values back first, then one
-								// AssumptionsChanged call for that scenario before the next one is
-								// restored.
-								anAssumption.SetValue(aScenario, startingAssumptions.GetCVValue(anAssumption));
-							}
-							WSData.Analysis.AssumptionsChanged(alRestored, aScenario);
+							RestoreStartingValues(sKey);
 							ProgressBar.ShowProgressBar("Processing WebShots Data", "...resetting starting analysis values", 0, iMaxValue, true);
 							ProgressBar.Instance.Value = iIncrement;
 							Application.DoEvents();
@@ -367,7 +352,7 @@ namespace RenmeLix.WebShots
 							webShotOption.SetChartImages(anActualScenario, charts);
                             indicators = GetReportIndicators(anActualScenario);
 							webShotOption.SetIndicatorValues(anActualScenario, indicators);
-							sMapFileName = "Map_" + anActualScenario.Name + ".jpg";
+							sMapFileName = StringMod.ValidateName("Map_" + anActualScenario.Name + ".jpg");
 							sMapPath = Path.Combine(webShots.ImageFolder, sMapFileName);
                             ExportMap(WSData.Analysis, anActualScenario.Name, sMapPath, out mapRect,out mapEnv);
                             webShotOption.SetMapImageName(anActualScenario, WebShotsReport.ImageFolderName + "/" + sMapFileName);
@@ -397,6 +382,8 @@ namespace RenmeLix.WebShots
 			{
 				// The bar is hidden only here. On success this method leaves it shown.
 				ProgressBar.HideProgressBar();
+				foreach (string sKey in StartingValues.Keys)
+					RestoreStartingValues(sKey);
                 CVError.ShowError(Parent,	
 					WSResourceLoader.LoadString("err_Report_ProcessAnalysis"),
 					ex);
@@ -914,6 +901,25 @@ namespace RenmeLix.WebShots
 		}
 
 		/// <summary>
+		/// Writes one scenario's starting values back, then makes one AssumptionsChanged call for
+		/// that scenario. The snapshot holds the values by assumption name (SetCVValue lists no
+		/// assumptions), so the wizard's assumptions are the ones put back.
+		/// </summary>
+		private void RestoreStartingValues(string sKey)
+		{
+			ICVScenario aScenario = WSData.Analysis.Scenarios[sKey];
+			WebShotAssumptions startingAssumptions = (WebShotAssumptions)StartingValues[sKey];
+			ArrayList alRestored = new ArrayList();
+			foreach (WSAssumption wsAssumption in WSData.WSAssumptions)
+			{
+				ICVAssumption anAssumption = wsAssumption.Assumption;
+				alRestored.Add(anAssumption);
+				anAssumption.SetValue(aScenario, startingAssumptions.GetCVValue(anAssumption));
+			}
+			WSData.Analysis.AssumptionsChanged(alRestored, aScenario);
+		}
+
+		/// <summary>
 		/// This is the function that renders all the WebShot objects.
 		/// </summary>
 		/// <param name="aWSAssumption">A WebShot object to process.</param>
@@ -946,17 +952,18 @@ namespace RenmeLix.WebShots
 							bCurrScenarioSolved = true;
 							bSolved = false;
 							alItems.Clear();
+							ICVScenario aDependentScenario = WSData.Analysis.Scenarios[sDependentScenarioName];
 
 							//Setup default values in all scenarios
 							foreach (WSAssumption aWSValue in WSData.WSAssumptions)
 							{
-								// Defaults are written into aScenario, while the change notice
-								// below goes to the dependent scenario.
-								sValueName = aWSValue.GetWebShotDefault(aScenario);
+								// Defaults are read from and written into the dependent scenario,
+								// which also gets the change notice below.
+								sValueName = aWSValue.GetWebShotDefault(aDependentScenario);
 								aDependentValue = GetAssumptionValue(aWSValue.Assumption, sValueName);
 								if (aDependentValue != null)
 								{
-									aWSValue.Assumption.SetValue(aScenario, aDependentValue);
+									aWSValue.Assumption.SetValue(aDependentScenario, aDependentValue);
 									alItems.Add(aWSValue.Assumption);
 								}
 								else

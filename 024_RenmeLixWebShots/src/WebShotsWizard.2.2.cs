@@ -623,7 +623,7 @@ namespace RenmeLix.WebShots
 		/// </summary>
 		private void _ToolTipTimer_Elapsed(object sender, System.Timers.ElapsedEventArgs e)
 		{
-			tooltipWebShots.SetToolTip(dgScenarioValues, "");
+			this.BeginInvoke(new MethodInvoker(delegate { tooltipWebShots.SetToolTip(dgScenarioValues, ""); }));
 		}
 
 		private void lstvwChooseScenarios_ColumnClick(object sender, System.Windows.Forms.ColumnClickEventArgs e)

@@ -770,7 +770,10 @@ namespace RenmeLix.WebShots
 			// WSDescription even when that is empty.
 			foreach (WSDescriptionComponent wsComponent in rptComponents) {
 				if (wsComponent.ReplaceComponentDescription) {
-					wsComponent.GetComponent(_Analysis).Description = wsComponent.WSDescription;
+					ICVAnalysisComponent component = wsComponent.GetComponent(_Analysis);
+					if (!(component is null)) {
+						component.Description = wsComponent.WSDescription;
+					}
 				}
 			}
 		}

@@ -43,6 +43,7 @@ namespace RenmeLix.WebShots {
 					GetDependentScenarios(f.GetOperand(1), alScenarios, sHostLayer);
 				} else if (f is CVOpDivide) {
 					GetDependentScenarios(f.GetOperand(0), alScenarios, sHostLayer);
+					GetDependentScenarios(f.GetOperand(1), alScenarios, sHostLayer);
 				} else if (f is CVOpParen) {
 					GetDependentScenarios(f.GetOperand(0), alScenarios, sHostLayer);
 				} else if (f is CVOpLookup) {

@@ -423,6 +423,7 @@ namespace RenmeLix.WebShots
         else if (f is CVOpDivide)
         {
           GetDependentScenarios(f.GetOperand(0), alScenarios, sHostLayer);
+          GetDependentScenarios(f.GetOperand(1), alScenarios, sHostLayer);
         }
         else if (f is CVOpParen)
         {

@@ -135,9 +135,9 @@ namespace RenmeLix.HazusRiskAssessment
         {
           _gdbName = System.IO.Path.GetFileName(gdbName);
 
-          // Only the text before the first backslash is kept, so "data\sub\x.gdb" gives a path of
-          // "data" and a name of "x.gdb".
-          _path = gdbName.Substring(0, gdbName.IndexOf(@"\"));
+          // The text before the last backslash is kept, so "data\sub\x.gdb" gives a path of
+          // "data\sub" and a name of "x.gdb".
+          _path = gdbName.Substring(0, gdbName.LastIndexOf(@"\"));
         }
         else
         {

@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Globalization;
 using RenmeLix.Analysis;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
@@ -45,7 +46,8 @@ namespace RenmeLix.HazusRiskAssessment
             if (_srcLyrFldIndices == null) return null;
             string lukey = row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.LandUseFld]).ToString() ;
             string bldgKey = row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.BldgUseFld]).ToString();
-            double numUnits = Convert.ToDouble(row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.DwellingUnitsFld]));
+            object unitsValue = row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.DwellingUnitsFld]);
+            double numUnits = Convert.IsDBNull(unitsValue) ? 0d : Convert.ToDouble(unitsValue);
             S360_UDFLookup udfLookup = exportSettings.LandUseCodeMaps.GetLookupItem(lukey, bldgKey, numUnits);
             return udfLookup;
         }
@@ -83,9 +85,9 @@ namespace RenmeLix.HazusRiskAssessment
 
             fieldValues.Add(UDFLayerSchema.IdField, QuoteSqlString(id));
 
-            fieldValues.Add("Latitude", lat.ToString());
+            fieldValues.Add("Latitude", lat.ToString(CultureInfo.InvariantCulture));
             
-            fieldValues.Add("Longitude", lon.ToString());
+            fieldValues.Add("Longitude", lon.ToString(CultureInfo.InvariantCulture));
 
             fieldValues.Add("Tract", QuoteSqlString(tract));
 
@@ -145,7 +147,8 @@ namespace RenmeLix.HazusRiskAssessment
                         // of zero or less counts as a single unit.
                         if (multi != null && bldgArea <= 0d && multi.SqFootagePerUnit > 0d && _srcLyrFldIndices != null)
                         {
-                            double divUnit = Convert.ToDouble(sourceRow.get_Value( _srcLyrFldIndices[(BuildOutLayerSchema.DwellingUnitsFld)]));
+                            object divValue = sourceRow.get_Value( _srcLyrFldIndices[(BuildOutLayerSchema.DwellingUnitsFld)]);
+                            double divUnit = Convert.IsDBNull(divValue) ? 0d : Convert.ToDouble(divValue);
                             if (divUnit > 0d)
                                 bldgArea = divUnit * multi.SqFootagePerUnit;
                             else 

@@ -109,7 +109,10 @@ namespace RenmeLix.HazusRiskAssessment
 				{
 					subLayerNames.Add(layerName);
 
-					subLayerNames.AddRange(GetGroupSublayerNames(layerName));
+					if (layerName != groupLayerName)
+					{
+						subLayerNames.AddRange(GetGroupSublayerNames(layerName));
+					}
 				}
 			}
 

@@ -302,7 +302,7 @@ namespace RenmeLix.HazusRiskAssessment {
 					// If an existing dataset has the wrong shape type or is not a table, a free
 					// name is found by appending numbers. The map's table name is then changed for
 					// the rest of this loader's life.
-					if ((analDSIsFeature && (int)((IFeatureClass)analDS).ShapeType != (int)geomType) ||
+					if ((analDSIsFeature && (!(analDS is IFeatureClass) || (int)((IFeatureClass)analDS).ShapeType != (int)geomType)) ||
 						(!analDSIsFeature && analDS.Type != esriDatasetType.esriDTTable)) {
 						// if not, then the LayerGDBSource name needs to change so that the name of the
 						// new dataset does not match the incorrect name of the existing dataset
@@ -916,7 +916,11 @@ namespace RenmeLix.HazusRiskAssessment {
 												// Explicit field maps are added after the name
 												// matches, so a target field covered by both is
 												// written twice and the explicit source value wins.
-												int sourceIndex = rSet.GetOrdinal(fldMap.SourceField);
+												int sourceIndex = -1;
+												try {
+													sourceIndex = rSet.GetOrdinal(fldMap.SourceField);
+												} catch (IndexOutOfRangeException) {
+												}
 												if (sourceIndex != -1)
 													rsFieldMaps.Add(new DatasetMap.FieldMap(sourceIndex, targetFieldLU[fldMap.TargetField.ToLower()]));
 											}

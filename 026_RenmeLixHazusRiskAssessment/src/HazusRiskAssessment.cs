@@ -394,8 +394,8 @@ namespace RenmeLix.HazusRiskAssessment
         }
 
         /// <summary>
-        /// Keys that are missing keep the values set by the constructor. Recurrence is written to
-        /// the field directly, so probability keeps its old value until Recurrence is set again.
+        /// Keys that are missing keep the values set by the constructor. Recurrence is set through
+        /// its property, so probability is recomputed from it.
         /// </summary>
         public void Load(System.Collections.IDictionary settings)
         {
@@ -421,7 +421,7 @@ namespace RenmeLix.HazusRiskAssessment
 
             if (settings["Recurrence"] != null)
             {
-                _recurrence = System.Convert.ToInt32(settings["Recurrence"]);
+                Recurrence = System.Convert.ToInt32(settings["Recurrence"]);
             }
 
             if (settings["ScenarioID"] != null)
@@ -442,7 +442,7 @@ namespace RenmeLix.HazusRiskAssessment
             settings["StudyRegionName"] = this._studyRegion;
             settings["StudyRegionID"] = this._regionID;
             settings["HazardType"] = this._hazardType.ToString();
-            // Probability is not saved; on load it is not restored from the recurrence either.
+            // Probability is not saved; on load it is recomputed from the recurrence.
             settings["Recurrence"] = this._recurrence;
             settings["ScenarioID"] = this._scenarioID.ToString();
             settings["ScenarioName"] = this._scenarioName;

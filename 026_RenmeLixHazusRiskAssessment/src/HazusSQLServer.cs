@@ -555,11 +555,11 @@ namespace RenmeLix.HazusRiskAssessment
                                 }
                                 else
                                 {
-                                    // Services without a "$", such as MSSQLSERVER, use the whole
-                                    // service name as the instance part.
-                                    instName = sv.ServiceName;
+                                    // Services without a "$", such as MSSQLSERVER, are default
+                                    // instances and use the bare machine name.
+                                    instName = null;
                                 }
-                                svrInstance = Environment.MachineName + "\\" + instName;
+                                svrInstance = instName == null ? Environment.MachineName : Environment.MachineName + "\\" + instName;
                                 sqlServers.Add(svrInstance);
                                 break;
                             }

@@ -1355,8 +1355,9 @@ namespace RenmeLix.HazusRiskAssessment
                         progressForm.StepValue = progressForm.StepValue + _raSettings.HazardEvents.Count;
                 }
             } //try
-            catch
+            catch (Exception ex)
             {
+                errStr += "\t" + ex.Message + Environment.NewLine;
             } //catch
             finally
             { 
@@ -1461,7 +1462,7 @@ namespace RenmeLix.HazusRiskAssessment
                     {
                         targetAttrib = targetLayer.Attributes[templateAttrib.Name];
                         if (targetAttrib != null)
-                            templateAttrib.CreateIndex();
+                            targetAttrib.CreateIndex();
                     }
                 }
                 progressForm.StepValue += 1;
@@ -1487,7 +1488,7 @@ namespace RenmeLix.HazusRiskAssessment
                         {
                             targetAttrib = targetLayer.Attributes[templateDependentAttrib.Name];
                             if (targetAttrib != null)
-                                templateDependentAttrib.CreateIndex();
+                                targetAttrib.CreateIndex();
                         }
                     }
                 }

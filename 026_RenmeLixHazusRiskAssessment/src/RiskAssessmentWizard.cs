@@ -122,22 +122,7 @@ namespace RenmeLix.HazusRiskAssessment
         /// </summary>
         public new void Dispose()
         {
-            // Kill all the associated stuff
-            if (_raEngine != null)
-            {
-                try { _raEngine.Dispose(); _raEngine = null; }
-                catch { }
-            }
-            if (_hazusWS != null)
-            {
-                try { _hazusWS.Dispose(); _hazusWS = null; }
-                catch { }
-            }
-            if (_hazusSQL != null)
-            {
-                try { _hazusSQL.CloseConnection(); _hazusSQL = null; }
-                catch { }
-            }
+            // Kill all the associated stuff (Dispose(bool) does it, on every way the form is disposed)
             base.Dispose();
         }
 
@@ -2669,6 +2654,24 @@ namespace RenmeLix.HazusRiskAssessment
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing)
+            {
+                if (_raEngine != null)
+                {
+                    try { _raEngine.Dispose(); _raEngine = null; }
+                    catch { }
+                }
+                if (_hazusWS != null)
+                {
+                    try { _hazusWS.Dispose(); _hazusWS = null; }
+                    catch { }
+                }
+                if (_hazusSQL != null)
+                {
+                    try { _hazusSQL.CloseConnection(); _hazusSQL = null; }
+                    catch { }
+                }
+            }
             if (disposing && (components != null))
             {
                 components.Dispose();

@@ -1140,8 +1140,19 @@ namespace Fenberia.Optimizer
                 AllowDataTypeChange = false
             };
 
+            var before = new ArrayList(cboResultField.Items);
+
             if (ca.ShowDialog() == DialogResult.OK)
-                cboResultField.SelectedIndex = cboResultField.Items.Count - 1;
+            {
+                foreach (object item in cboResultField.Items)
+                {
+                    if (!before.Contains(item))
+                    {
+                        cboResultField.SelectedItem = item;
+                        break;
+                    }
+                }
+            }
         }
 
 
@@ -1156,8 +1167,10 @@ namespace Fenberia.Optimizer
         private void btnNewConstraint_Click(object sender, System.EventArgs e)
         {
             Constraint con = null;
-            // A new constraint starts as ">= 0" on the first constraint attribute, so a layer with
-            // at least one numeric attribute must already be selected.
+            // A new constraint starts as ">= 0" on the first constraint attribute, so nothing is
+            // added until a layer with at least one numeric attribute is selected.
+            if (cboConstraintField.Items.Count == 0)
+                return;
             con = new Constraint((ICVAttribute)((ObjectComboItem)cboConstraintField.Items[0]).Object, ecv_ConstraintType.GreaterEqual, 0d);
 
             _Constraints.Add(con);

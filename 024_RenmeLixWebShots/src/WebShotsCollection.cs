@@ -21,8 +21,6 @@ namespace RenmeLix.WebShots
             position = this.List.Add(value);
             args = new ListChangedEventArgs(ListChangedType.ItemAdded, position);
 
-            this.OnListChanged(args);
-
             return position;
         }
 
@@ -51,9 +49,9 @@ namespace RenmeLix.WebShots
 
             foreach (WebShotItem o in this.List)
             {
-                oWebShotItem = o;
                 if (o.ItemName == sWebShotName)
                 {
+                    oWebShotItem = o;
                     break;
                 }
             }

@@ -13,7 +13,7 @@ namespace RenmeLix.WebShots
 	{
 		/// <summary>
 		/// Adding through List runs OnInsertComplete, which already raises ItemAdded, so listeners
-		/// get ItemAdded twice for each Add.
+		/// get ItemAdded once for each Add.
 		/// </summary>
 		public int Add(ScenarioValueItem value)
 		{
@@ -22,7 +22,6 @@ namespace RenmeLix.WebShots
 
 			rtn = List.Add(value);
 			args = new ListChangedEventArgs(ListChangedType.ItemAdded, rtn);
-			OnListChanged(args);
 
 			return rtn;
 		}
@@ -46,20 +45,19 @@ namespace RenmeLix.WebShots
 		}
 
 		/// <summary>
-		/// Returns the matching item, else the last item in the list when no name matches, and null
-		/// only when the list is empty.
+		/// Returns the matching item, or null when no name matches.
 		/// </summary>
 		public ScenarioValueItem GetItem(string sScenarioValueName)
 		{
 			ScenarioValueItem rtn = null;
 
-			// rtn is assigned before the name test, so a loop that finishes without a match leaves
-			// it on the final item.
+			// rtn is assigned only on a name match, so a loop that finishes without a match leaves
+			// it null.
 			foreach(ScenarioValueItem item in List) 
 			{
-				rtn = item;
 				if (item.ItemName == sScenarioValueName) 
 				{
+					rtn = item;
 					break;
 				}
 			}
@@ -278,7 +276,7 @@ namespace RenmeLix.WebShots
 	{
 		/// <summary>
 		/// Adding through List runs OnInsertComplete, which already raises ItemAdded, so listeners
-		/// get ItemAdded twice for each Add.
+		/// get ItemAdded once for each Add.
 		/// </summary>
 		public int Add(WebShotItem value)
 		{
@@ -287,7 +285,6 @@ namespace RenmeLix.WebShots
 
 			rtn = List.Add(value);
 			args = new ListChangedEventArgs(ListChangedType.ItemAdded, rtn);
-			OnListChanged(args);
 
 			return rtn;
 		}
@@ -308,8 +305,7 @@ namespace RenmeLix.WebShots
 		}
 
 		/// <summary>
-		/// Returns the matching item, else the last item in the list when no name matches, and null
-		/// only when the list is empty.
+		/// Returns the matching item, or null when no name matches.
 		/// </summary>
 		public WebShotItem GetItem(string sWebShotName)
 		{
@@ -317,9 +313,9 @@ namespace RenmeLix.WebShots
 
 			foreach(WebShotItem item in List) 
 			{
-				rtn = item;
 				if (item.ItemName == sWebShotName) 
 				{
+					rtn = item;
 					break;
 				}
 			}

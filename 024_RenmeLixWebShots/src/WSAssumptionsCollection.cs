@@ -165,6 +165,9 @@ namespace RenmeLix.WebShots {
 		public new void Remove(ICVAssumption anAssumption) {
 			if (Contains(anAssumption)) {
 				Remove(Item(anAssumption));
+				if (_iPage > Count - 1) {
+					_iPage = Count - 1;
+				}
 			}
 		}
 		/// <summary>

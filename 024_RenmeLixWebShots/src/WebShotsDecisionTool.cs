@@ -111,6 +111,7 @@ namespace RenmeLix.WebShots
         /// </summary>
         private void InitTool()
         {
+            _alReports = null;
             _alSlideShow = new ArrayList();
             _alWebShotValues = new ArrayList();
 

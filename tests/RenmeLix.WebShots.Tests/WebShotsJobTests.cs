@@ -239,7 +239,7 @@ namespace RenmeLix.WebShots.Tests
 				analysis.Save(true);
 				ICVAnalysis reopened = host.Extension.OpenAnalysis(analysis.Path);
 				WebShotsDecisionTool tool = (WebShotsDecisionTool)reopened.Tools[new Guid(WebShotsDecisionTool.ClassId)];
-				// The title is not among the saved settings: each run starts from the default title.
+				Assert.Equal("Shots", tool.WebShotsTitle);
 				Assert.Equal("Planner", tool.WebShotsAuthor);
 				Assert.Equal(new[] { "Base", "Plan" }, tool.Scenarios.Names.Cast<string>().ToArray());
 			}

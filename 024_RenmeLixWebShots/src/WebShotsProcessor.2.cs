@@ -382,7 +382,7 @@ namespace RenmeLix.WebShots
 						aWebShotOption.SetIndicatorValues(aWSScenario, wsIndicators);
 
 						// create the map file name with the path and export it as a JPG
-						wsImageName = "Map_" + aWSScenario.Name + ".jpg";
+						wsImageName = StringMod.ValidateName("Map_" + aWSScenario.Name + ".jpg");
 						wsImageFullName = Path.Combine(aWebShots.ImageFolder, wsImageName);
 
 						this.ExportMap(WSData.Analysis, aWSScenario.Name, wsImageFullName, out exportRect, out exportEnv);

@@ -180,6 +180,8 @@ namespace RenmeLix.WebShots.Tests
 				mxd.Save(sMxd);
 				analysis = host.Extension.OpenAnalysis(analysis.Path);
 				ICVAssumption rate = analysis.Assumptions["Rate"];
+				// Relative is a scenario's Rate over Base's, so Base is a scenario the others depend on.
+				analysis.Indicators.NewIndicator("Relative", "", "", "", "[Assumption:Rate] / [Assumption:Rate:Base]");
 				// A report made earlier, in the analysis's Reports folder.
 				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
 				File.WriteAllText(Path.Combine(analysis.Path, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>");
@@ -212,6 +214,9 @@ namespace RenmeLix.WebShots.Tests
 				XElement doubled = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Doubled").Element("data");
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Base"));
 				Assert.Equal(new[] { "2=7", "3=9", "4=11", "5=13" }, Values(doubled, "Plan"));
+				// Plan's combinations are worked out with Base at its own value, 2.
+				XElement relative = xml.Element("Indicators").Elements("Indicator").Single(i => (string)i.Element("name") == "Relative").Element("data");
+				Assert.Equal(new[] { "2=1", "3=1.5", "4=2", "5=2.5" }, Values(relative, "Plan"));
 				// The layers of the map are analysis layers, each with its legend image.
 				Assert.Equal(new[] { "Buildable Area", "Building Footprints", "Buildings", "parcels", "wells" }, xml.Element("Layers").Elements("Layer").Select(l => (string)l.Element("name")));
 				Assert.All(xml.Element("Layers").Elements("Layer"), l => Assert.True(File.Exists(Path.Combine(folder, (string)l.Element("image")))));

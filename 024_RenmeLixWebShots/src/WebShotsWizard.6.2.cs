@@ -622,7 +622,10 @@ namespace RenmeLix.WebShots
         private void UpdateComponentDescriptions(WSDescriptionComponents rptComponents) {
             foreach (WSDescriptionComponent dcs in rptComponents) {
                 if (dcs.ReplaceComponentDescription) {
-                    dcs.GetComponent(_Analysis).Description = dcs.WSDescription;
+                    ICVAnalysisComponent component = dcs.GetComponent(_Analysis);
+                    if (!(component is null)) {
+                        component.Description = dcs.WSDescription;
+                    }
                 }
             }
         }

@@ -248,7 +248,7 @@ namespace RenmeLix.WebShots
 
 							// Only values checked for Explore or SlideShow are applied and
 							// exported.
-							if (aWebShotItem.Explore || aWebShotItem.SlideShow)
+							if (aWebShotItem != null && (aWebShotItem.Explore || aWebShotItem.SlideShow))
 							{
 								// if either checkbox is checked, process the data
 								iOptionCount = iOptionCount + 1;

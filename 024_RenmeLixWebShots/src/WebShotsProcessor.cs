@@ -252,7 +252,7 @@ namespace RenmeLix.WebShots
 								// no separator. Only items flagged for Explore or SlideShow are
 								// rendered.
 								item = WSData.WebShotValues.GetItem(sNameValue);
-								if (item.Explore || item.SlideShow)
+								if (item != null && (item.Explore || item.SlideShow))
 								{
 									// iCount counts attempts, not successes, so an option whose
 									// renders all failed is still added below.

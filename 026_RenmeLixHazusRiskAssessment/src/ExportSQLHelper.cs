@@ -111,7 +111,7 @@ namespace RenmeLix.HazusRiskAssessment
                         if (fMap.TargetIsString)
                             fieldValues[fMap.TargetField] = QuoteSqlString(value.ToString());
                         else
-                            fieldValues[fMap.TargetField] = value.ToString();
+                            fieldValues[fMap.TargetField] = Convert.ToString(value, CultureInfo.InvariantCulture);
 
                         // The floor area is kept as a number because it drives the estimated area
                         // and cost further down.
@@ -162,8 +162,8 @@ namespace RenmeLix.HazusRiskAssessment
                             // positive area, no cost is written.
                             double cost = bldgArea * multi.MeansCost / 1000.0;
                             double contentCost = cost * multi.ContentValuePercent / 100.0;
-                            fieldValues["Cost"] = cost.ToString();
-                            fieldValues["ContentCost"] = contentCost.ToString();
+                            fieldValues["Cost"] = cost.ToString(CultureInfo.InvariantCulture);
+                            fieldValues["ContentCost"] = contentCost.ToString(CultureInfo.InvariantCulture);
                         }
                         //number of stories need to be converted prior to export 
                         if (_srcLyrFldIndices[BuildOutLayerSchema.NumStoriesFld] != -1)
@@ -288,7 +288,7 @@ namespace RenmeLix.HazusRiskAssessment
                         if (fMap.TargetIsString)
                             fieldValues[fMap.TargetField] = QuoteSqlString(value.ToString());
                         else
-                            fieldValues[fMap.TargetField] = value.ToString();
+                            fieldValues[fMap.TargetField] = Convert.ToString(value, CultureInfo.InvariantCulture);
                     }
                 }
             }
@@ -390,7 +390,7 @@ namespace RenmeLix.HazusRiskAssessment
                         if (fMap.TargetIsString)
                             fieldValues[fMap.TargetField] = QuoteSqlString(value.ToString());
                         else
-                            fieldValues[fMap.TargetField] = value.ToString();
+                            fieldValues[fMap.TargetField] = Convert.ToString(value, CultureInfo.InvariantCulture);
                     }
                 }
             }

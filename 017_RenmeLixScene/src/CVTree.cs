@@ -118,7 +118,7 @@ namespace RenmeLix.Scene
 			TVINSERTITEM tvInsert = new TVINSERTITEM();
 			// take care of the insert requirements
 			tvInsert.pszText = Marshal.StringToHGlobalAnsi(text);
-			tvInsert.cchTextMax = text.Length;
+			tvInsert.cchTextMax = text.Length + 1;
 			tvInsert.mask = TVIF_TEXT | TVIF_STATE | TVIF_IMAGE | TVIF_SELECTEDIMAGE;
 			// Using TVI_ROOT as both parent and insert-after places the item at the top level.
 			tvInsert.hInsertAfter = TVI_ROOT;
@@ -157,7 +157,7 @@ namespace RenmeLix.Scene
 			TVINSERTITEM tvInsert = new TVINSERTITEM();
 			// take care of the insert requirements
 			tvInsert.pszText = Marshal.StringToHGlobalAnsi(text);
-			tvInsert.cchTextMax = text.Length;
+			tvInsert.cchTextMax = text.Length + 1;
 			tvInsert.mask = TVIF_TEXT | TVIF_STATE | TVIF_IMAGE | TVIF_SELECTEDIMAGE;
 			// TVI_LAST appends after the existing children, so the order of calls sets the display
 			// order.

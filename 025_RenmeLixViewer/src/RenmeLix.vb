@@ -21,6 +21,7 @@ Friend Class CVImageList
     Public Declare Auto Function DeleteObject Lib "gdi32.dll" (ByVal hObj As IntPtr) As Integer
     Public Declare Auto Function SelectObject Lib "gdi32.dll" (ByVal hDC As IntPtr, ByVal hObj As IntPtr) As IntPtr
     Public Declare Auto Function GetDC Lib "user32.dll" (ByVal hWnd As IntPtr) As IntPtr
+    Private Declare Auto Function LoadImageFromFile Lib "user32.dll" Alias "LoadImage" (ByVal hInst As IntPtr, ByVal name As IntPtr, ByVal uType As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal fuLoad As Integer) As IntPtr
 
     Private _hList As IntPtr
     Public Sub New(ByVal hList As IntPtr)
@@ -34,12 +35,16 @@ Friend Class CVImageList
         End Get
     End Property
     Sub LoadImage(ByVal sPath As String)
-        ' ImageList_LoadImage needs an unmanaged copy of the path. The copy is kept until after
+        ' LoadImage needs an unmanaged copy of the path. The copy is kept until after
         ' the call and then freed with FreeHGlobal, the release that matches StringToHGlobalAuto.
         Dim ph As IntPtr = Marshal.StringToHGlobalAuto(sPath)
-        Dim i As IntPtr = ImageList_LoadImage(_hList, ph, LR_LOADFROMFILE, 5, Color.FromArgb(255, 0, 255).ToArgb, 0, LR_LOADFROMFILE)
+        Dim i As IntPtr = LoadImageFromFile(IntPtr.Zero, ph, IMAGE_BITMAP, 0, 0, LR_LOADFROMFILE)
         If i.ToInt32 = 0 Then
             Marshal.GetLastWin32Error()
+        Else
+            ' The list's image width splits the bitmap; magenta pixels become transparent.
+            ImageList_AddMasked(_hList, i, &HFF00FF)
+            DeleteObject(i)
         End If
         Marshal.FreeHGlobal(ph)
     End Sub

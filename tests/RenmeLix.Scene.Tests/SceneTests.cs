@@ -151,7 +151,12 @@ namespace RenmeLix.Scene.Tests
 				// enabling asks the product licence, which the licence server refuses
 				Assert.Throws<RenmeLix.MxExtension.ExtensionStateException>(() => plan.Extension.State = esriExtensionState.esriESEnabled);
 				Assert.Equal(esriExtensionState.esriESDisabled, plan.Extension.State);
+				// with no analysis open Suspend Alerts shows unchecked; Active Scenario follows the analysis opened later
+				Assert.False(plan.Scene.Command<SuspendAlertsCmd>().Checked);
+				ComboBox combo = Control.FromHandle(new IntPtr(plan.Scene.Command<ActiveScenarioCmd>().hWnd)).Controls.OfType<ComboBox>().Single();
 				plan.Open();
+				plan.Extension.ActiveAnalysis.Document.ActivateMap("Plan");
+				Assert.Equal("Plan", combo.SelectedItem);
 				Assert.False(plan.Scene.Command<ViewAssumptionsCmd>().Enabled);
 			}
 		}

@@ -35,10 +35,10 @@ namespace RenmeLix.Utility.Tests
 					"This folder does not contain CVAnalysis.mdb" + Environment.NewLine +
 					"This folder does not contain CVAnalysis.gdb" + Environment.NewLine, sMsg);
 
-				// The short check asks for the personal geodatabase.
+				// The short check takes the file geodatabase in place of the personal one, as the long one does.
 				File.WriteAllText(Path.Combine(tmp.Path, CVInfo.CVMxdName), "");
 				Directory.CreateDirectory(Path.Combine(tmp.Path, CVInfo.CVFGDBName));
-				Assert.False(CVFolder.IsAnalysisFolder(tmp.Path));
+				Assert.True(CVFolder.IsAnalysisFolder(tmp.Path));
 				File.WriteAllText(Path.Combine(tmp.Path, CVInfo.CVMdbName), "");
 				Assert.True(CVFolder.IsAnalysisFolder(tmp.Path));
 

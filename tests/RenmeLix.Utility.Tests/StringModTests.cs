@@ -29,6 +29,7 @@ namespace RenmeLix.Utility.Tests
 			string sep = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
 			Assert.Equal("1500", StringMod.ForceNumeric("1.5E3"));
 			Assert.Equal("0" + sep + "05", StringMod.ForceNumeric("5E-2"));
+			Assert.Equal("12" + sep + "3", StringMod.ForceNumeric("123E-1"));
 			Assert.Equal("-12" + sep + "5", StringMod.ForceNumeric("-$12.5"));
 			Assert.Equal("0", StringMod.ForceNumeric("abc"));
 			Assert.Equal("", StringMod.ForceNumeric("abc", true));

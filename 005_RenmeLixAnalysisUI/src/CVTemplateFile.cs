@@ -196,8 +196,8 @@ namespace RenmeLix.AnalysisUI
         }
 
         /// <summary>
-        /// Only runs in read mode. The analysis is opened from a temporary copy of its buffer. Any
-        /// error is swallowed, which leaves Template or Map as null.
+        /// Only runs in read mode. The analysis is opened from a temporary copy of its buffer. A map
+        /// that can't be read is left null; any other error is passed on to the caller.
         /// </summary>
         private void LoadTemplate()
         {
@@ -278,10 +278,6 @@ namespace RenmeLix.AnalysisUI
                         File.Delete(sFileName);
                     }
                 }
-
-            }
-            catch (System.Exception)
-            {
 
             }
             finally

@@ -66,18 +66,21 @@ namespace RenmeLix.Publish.Tests
 			_licence.Dispose();
 		}
 
-		/// <summary>Clicks Publish Analysis and answers its file dialog with the .psc; the windows seen come back.</summary>
+		/// <summary>Clicks Publish Analysis and answers its file dialog with the .psc; the windows seen (and message boxes' texts) come back.</summary>
 		private List<string> Publish(string psc)
 		{
+			List<string> texts = new List<string>();
 			// ArcMap's click asks the command whether it is enabled first.
 			return ModalAnswers.Run(() => Assert.True(_host.App.Bars.FindCommand(PublishCommand.ProgId, true).Click()), f =>
 			{
+				FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+				if (text != null) texts.Add((string)text.GetValue(f));
 				if (f.GetType().Name != "DialogForm") return false;
 				ComboBox name = f.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.Text.EndsWith(".psc"));
 				name.Text = psc;
 				f.Controls.OfType<Button>().First(b => b.Text == "Save").PerformClick();
 				return true;
-			}).Seen;
+			}).Seen.Concat(texts).ToList();
 		}
 
 		/// <summary>Publish Settings: the dialog is answered by the given choice and OK.</summary>
@@ -156,6 +159,10 @@ namespace RenmeLix.Publish.Tests
 				Assert.Contains("Summary", reports.pnlRecent.Controls.OfType<LinkLabel>().Select(l => l.Text));
 				viewer.Close();
 			}
+
+			// A publish that fails on the way (the .psc can't be written: its folder is missing) says so.
+			seen = Publish(Path.Combine(_host.Folder, "Missing", "Town.psc"));
+			Assert.True(seen.Any(s => s.Contains("An error occurred while publishing the analysis")), string.Join(Environment.NewLine, seen));
 		}
 
 		[Fact]

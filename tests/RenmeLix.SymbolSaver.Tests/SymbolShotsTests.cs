@@ -213,7 +213,10 @@ namespace RenmeLix.SymbolSaver.Tests
 				ClickButton(dialog, "btnDelete");
 				Assert.Empty(Listed(dialog));
 				Assert.Empty(tool.Shots);
+				// The analysis has a change to save, so closing it asks to save the deletion.
+				bool dirty = reopened.Dirty;
 				dialog.Close();
+				Assert.True(dirty);
 			}, typeof(BuildOut.BuildOutDecisionTool));
 		}
 

@@ -67,14 +67,19 @@ namespace RenmeLix.Sketch.Tests
 		{
 			using (SketchSession s = new SketchSession())
 			{
-				s.AddStyle("Park", "Park");
-				s.PickTemplate("Park");
-				int a = s.Oid("Plan", "A"), b = s.Oid("Plan", "B"), baseA = s.Oid("Base", "A");
 				PainterTool painter = s.Host.Command<PainterTool>();
-				Assert.True(painter.Enabled);
 				ITool tool = painter;
 				int x, y;
 				s.ScreenPoint(2.5, 2.5, out x, out y);
+				// Without a style a click paints nothing and leaves no edit operation open.
+				tool.OnMouseDown(1, 0, x, y);
+				tool.OnMouseUp(1, 0, x, y);
+				Assert.False(((IWorkspaceEdit2)s.Editor.EditWorkspace).IsInEditOperation);
+
+				s.AddStyle("Park", "Park");
+				s.PickTemplate("Park");
+				int a = s.Oid("Plan", "A"), b = s.Oid("Plan", "B"), baseA = s.Oid("Base", "A");
+				Assert.True(painter.Enabled);
 				tool.OnMouseDown(1, 0, x, y);
 				tool.OnMouseUp(1, 0, x, y);
 
@@ -260,6 +265,23 @@ namespace RenmeLix.Sketch.Tests
 				StyleCollection fromCsv = Import(s, csv, NamesInFirstRow);
 				Assert.Equal(new[] { "Park", "Lake" }, fromCsv.Cast<Style>().Select(st => st.Name));
 				Assert.Equal("Park", Convert.ToString(fromCsv["Park"].GetFieldValue("LABEL")));
+
+				// On the styles page the user sorts the list by a value column, goes back to the
+				// settings and on again (an error message would be answered OK).
+				Action<Form> sortAndBack = f =>
+				{
+					Button(f, "Next >").PerformClick();
+					Button(f, "Next >").PerformClick();
+					typeof(ListView).GetMethod("OnColumnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+						.Invoke(DataViewPresentTests.FindControl(f, "lstAllStyles"), new object[] { new ColumnClickEventArgs(1) });
+					Button(f, "< Back").PerformClick();
+					Button(f, "< Back").PerformClick();
+					NamesInFirstRow(f);
+				};
+				using (DataViewPresentTests.Answer("OK"))
+					fromCsv = Import(s, csv, sortAndBack);
+				Assert.NotNull(fromCsv);
+				Assert.Equal(new[] { "Lake", "Park" }, fromCsv.Cast<Style>().Select(st => st.Name).OrderBy(n => n));
 			}
 		}
 

@@ -336,6 +336,11 @@ namespace RenmeLix.Suitability.Tests
 				Assert.Equal("Higher", Find<ComboBox>(f, "cboFactor_ProximityRule").Text);
 			});
 			Assert.True(seen.Count == 1, Table(seen));
+
+			// Its settings handed on in memory, as the template utility does, load again into the tool.
+			System.Collections.Hashtable settings = new System.Collections.Hashtable();
+			tool.Save(settings);
+			Assert.True(tool.Load(settings));
 		}
 
 		[Fact]

@@ -248,7 +248,7 @@ namespace RenmeLix.WebShots
 
 							// Only values checked for Explore or SlideShow are applied and
 							// exported.
-							if (aWebShotItem.Explore || aWebShotItem.SlideShow)
+							if (aWebShotItem != null && (aWebShotItem.Explore || aWebShotItem.SlideShow))
 							{
 								// if either checkbox is checked, process the data
 								iOptionCount = iOptionCount + 1;
@@ -382,7 +382,7 @@ namespace RenmeLix.WebShots
 						aWebShotOption.SetIndicatorValues(aWSScenario, wsIndicators);
 
 						// create the map file name with the path and export it as a JPG
-						wsImageName = "Map_" + aWSScenario.Name + ".jpg";
+						wsImageName = StringMod.ValidateName("Map_" + aWSScenario.Name + ".jpg");
 						wsImageFullName = Path.Combine(aWebShots.ImageFolder, wsImageName);
 
 						this.ExportMap(WSData.Analysis, aWSScenario.Name, wsImageFullName, out exportRect, out exportEnv);
@@ -919,13 +919,13 @@ namespace RenmeLix.WebShots
 							// for every assumption
 							foreach (WSAssumption wsAssumpAssoc in this.WSData.WSAssumptions)
 							{
-								sDependValue = wsAssumpAssoc.GetWebShotDefault(aScenario);
+								sDependValue = wsAssumpAssoc.GetWebShotDefault(this.WSData.Analysis.Scenarios[scenario]);
 
-								// reset the value for the main scenario to the webshot default
+								// reset the value for the dependent scenario to the webshot default
 								aValue = GetAssumptionValue(wsAssumpAssoc.Assumption, sDependValue);
 								if (aValue != null)
 								{
-									wsAssumpAssoc.Assumption.SetValue(aScenario, aValue);
+									wsAssumpAssoc.Assumption.SetValue(this.WSData.Analysis.Scenarios[scenario], aValue);
 									cvAssumpList.Add(wsAssumpAssoc.Assumption);
 								}
 								else

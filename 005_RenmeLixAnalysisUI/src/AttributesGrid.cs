@@ -67,12 +67,8 @@ namespace RenmeLix.AnalysisUI
 			_Grid.ItemCountChanged+=new RenmeLix.AnalysisUI.CVDataGridView.ItemCountChangedEventHandler(_Grid_ItemCountChanged);
 			_Grid.KeyDown+=new KeyEventHandler(_Grid_KeyDown);
 
-			_Analysis.ComponentAdded+=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
-			_Analysis.ComponentChanged+=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
-			_Analysis.ComponentRemoved+=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-			_Analysis.ComponentRenamed+=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			HookAnalysis();
 			_Extension.AnalysisLoaded+=new AnalysisLoadedEventHandler(_AppMan_AnalysisLoaded);
-			_Analysis.AnalysisClosing+=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
 			if(_State != null)
 			{
 				_State.ArcEditingEnabledChanged+=new CVState.ArcEditingEnabledChangedEventHandler(_State_ArcEditingEnabledChanged);
@@ -97,15 +93,8 @@ namespace RenmeLix.AnalysisUI
 				_Grid=null;
 			}
 
-			if(_Analysis!=null)
-			{
-				_Analysis.ComponentAdded-=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
-				_Analysis.ComponentChanged-=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
-				_Analysis.ComponentRemoved-=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-				_Analysis.ComponentRenamed-=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
-				_Analysis.AnalysisClosing-=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
-				_Analysis=null;
-			}
+			UnhookAnalysis();
+			_Analysis=null;
 			if(_Extension!=null)
 			{
 				_Extension.AnalysisLoaded-=new AnalysisLoadedEventHandler(_AppMan_AnalysisLoaded);
@@ -1900,10 +1889,23 @@ namespace RenmeLix.AnalysisUI
 			}
 		}
 
-		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
+		/// <summary>
+		/// Adds this form's handlers to the analysis's events.
+		/// </summary>
+		private void HookAnalysis()
 		{
-			// The form switches to the newly loaded analysis, and the Analysis event subscriptions
-			// made in the constructor move from the previous analysis object to it.
+			_Analysis.ComponentAdded+=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
+			_Analysis.ComponentChanged+=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
+			_Analysis.ComponentRemoved+=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+			_Analysis.ComponentRenamed+=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			_Analysis.AnalysisClosing+=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+		}
+
+		/// <summary>
+		/// Removes this form's handlers from the analysis's events.
+		/// </summary>
+		private void UnhookAnalysis()
+		{
 			if(_Analysis!=null)
 			{
 				_Analysis.ComponentAdded-=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
@@ -1912,12 +1914,15 @@ namespace RenmeLix.AnalysisUI
 				_Analysis.ComponentRenamed-=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
 				_Analysis.AnalysisClosing-=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
 			}
+		}
+
+		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
+		{
+			// The form switches to the newly loaded analysis, and the Analysis event subscriptions
+			// made in the constructor move from the previous analysis object to it.
+			UnhookAnalysis();
 			this._Analysis=e.Analysis;
-			_Analysis.ComponentAdded+=new RenmeLix.Analysis.ComponentAddedEventHandler(_Analysis_ComponentAdded);
-			_Analysis.ComponentChanged+=new RenmeLix.Analysis.ComponentChangedEventHandler(_Analysis_ComponentChanged);
-			_Analysis.ComponentRemoved+=new RenmeLix.Analysis.ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-			_Analysis.ComponentRenamed+=new RenmeLix.Analysis.ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
-			_Analysis.AnalysisClosing+=new RenmeLix.Analysis.AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+			HookAnalysis();
 			this.Text=CVResourceLoader.CreateString("title_attributesin",this.Analysis.Name);
 			this.lblScreenTitle.Text=this.Text;
 			this.OnLoad(EventArgs.Empty); //  Reset the grid

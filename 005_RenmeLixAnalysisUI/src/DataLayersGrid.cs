@@ -56,12 +56,7 @@ namespace RenmeLix.AnalysisUI
 		public DataLayersGrid(ICVFormsManager formsmgr)
 	    {
 		    _Analysis = formsmgr.Analysis;
-		    _Analysis.ComponentAdded += _Analysis_ComponentAdded;
-		    _Analysis.ComponentChanged	+= _Analysis_ComponentChanged;
-		    _Analysis.ComponentRemoved += _Analysis_ComponentRemoved;
-		    _Analysis.ComponentRenamed += _Analysis_ComponentRenamed;
-		    _Analysis.AnalysisClosing += _AppMan_AnalysisClosing;
-		    _Analysis.ActiveMapChanged += _Analysis_ActiveMapChanged;
+		    HookAnalysis();
 			_Extension = formsmgr.Extension;
 				_Extension.AnalysisLoaded += _AppMan_AnalysisLoaded;
 			_FormsMgr = formsmgr;
@@ -96,16 +91,8 @@ namespace RenmeLix.AnalysisUI
             // analysis, extension and state objects no longer hold this form alive. The null
             // checks let Dispose run after _FormsMgr_AnalysisClosed has already cleared some of
             // the fields.
-            if (_Analysis != null)
-            {
-                _Analysis.ComponentAdded -= _Analysis_ComponentAdded;
-                _Analysis.ComponentChanged -= _Analysis_ComponentChanged;
-                _Analysis.ComponentRemoved -= _Analysis_ComponentRemoved;
-                _Analysis.ComponentRenamed -= _Analysis_ComponentRenamed;
-                _Analysis.AnalysisClosing -= _AppMan_AnalysisClosing;
-                _Analysis.ActiveMapChanged -= _Analysis_ActiveMapChanged;
-                _Analysis = null;
-            }
+            UnhookAnalysis();
+            _Analysis = null;
 
             if (_Extension != null)
             {
@@ -812,10 +799,22 @@ namespace RenmeLix.AnalysisUI
 		}
 
 		/// <summary>
-		/// Switches the form to the newly loaded analysis and replays OnLoad to rebind the grid to
-		/// its layers.
+		/// Adds this form's handlers to the analysis's events.
 		/// </summary>
-		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
+		private void HookAnalysis()
+		{
+			_Analysis.ComponentAdded += _Analysis_ComponentAdded;
+			_Analysis.ComponentChanged += _Analysis_ComponentChanged;
+			_Analysis.ComponentRemoved += _Analysis_ComponentRemoved;
+			_Analysis.ComponentRenamed += _Analysis_ComponentRenamed;
+			_Analysis.AnalysisClosing += _AppMan_AnalysisClosing;
+			_Analysis.ActiveMapChanged += _Analysis_ActiveMapChanged;
+		}
+
+		/// <summary>
+		/// Removes this form's handlers from the analysis's events.
+		/// </summary>
+		private void UnhookAnalysis()
 		{
 			if (_Analysis != null)
 			{
@@ -826,13 +825,17 @@ namespace RenmeLix.AnalysisUI
 				_Analysis.AnalysisClosing -= _AppMan_AnalysisClosing;
 				_Analysis.ActiveMapChanged -= _Analysis_ActiveMapChanged;
 			}
+		}
+
+		/// <summary>
+		/// Switches the form to the newly loaded analysis and replays OnLoad to rebind the grid to
+		/// its layers.
+		/// </summary>
+		private void _AppMan_AnalysisLoaded(object sender, AnalysisEventArgs e)
+		{
+			UnhookAnalysis();
 			_Analysis = e.Analysis;
-			_Analysis.ComponentAdded += _Analysis_ComponentAdded;
-			_Analysis.ComponentChanged += _Analysis_ComponentChanged;
-			_Analysis.ComponentRemoved += _Analysis_ComponentRemoved;
-			_Analysis.ComponentRenamed += _Analysis_ComponentRenamed;
-			_Analysis.AnalysisClosing += _AppMan_AnalysisClosing;
-			_Analysis.ActiveMapChanged += _Analysis_ActiveMapChanged;
+			HookAnalysis();
 			this.Text = CVResourceLoader.CreateString("title_datain", Analysis.Name);
 			lblScreenTitle.Text = this.Text;
 			OnLoad(EventArgs.Empty);

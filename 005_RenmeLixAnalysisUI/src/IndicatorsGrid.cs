@@ -61,13 +61,7 @@ namespace RenmeLix.AnalysisUI
 			}
 
 			if(_Analysis != null) 
-			{
-				_Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
-				_Analysis.ComponentChanged += new ComponentChangedEventHandler(_Analysis_ComponentChanged);
-				_Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-				_Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
-				_Analysis.AnalysisClosing += new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
-			}
+				HookAnalysis();
 
 			if(_Extension != null)
 				_Extension.AnalysisLoaded += new AnalysisLoadedEventHandler(_AppMan_AnalysisLoaded);
@@ -90,16 +84,8 @@ namespace RenmeLix.AnalysisUI
 				_Grid                   = null;
 			}
 
-			if(_Analysis != null) 
-			{
-				_Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
-				_Analysis.ComponentChanged -= new ComponentChangedEventHandler(_Analysis_ComponentChanged);
-				_Analysis.ComponentRemoved -= new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-				_Analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
-				_Analysis.AnalysisClosing -= new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
-				
-				_Analysis               = null;
-			}
+			UnhookAnalysis();
+			_Analysis               = null;
 
 			if(_Extension != null) {
 				_Extension.AnalysisLoaded -= new AnalysisLoadedEventHandler(_AppMan_AnalysisLoaded);
@@ -1302,12 +1288,23 @@ namespace RenmeLix.AnalysisUI
 
 		#region Analysis Manager Event Handlers
 
-		private void _AppMan_AnalysisLoaded(object sender, RenmeLix.Analysis.AnalysisEventArgs e)
+		/// <summary>
+		/// Adds this form's handlers to the analysis's events.
+		/// </summary>
+		private void HookAnalysis()
 		{
-			// Clear activated
-			_bActivated = false;
-			
-			// Save Analysis, moving the component handlers from the old one to the new one
+			_Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
+			_Analysis.ComponentChanged += new ComponentChangedEventHandler(_Analysis_ComponentChanged);
+			_Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
+			_Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
+			_Analysis.AnalysisClosing += new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+		}
+
+		/// <summary>
+		/// Removes this form's handlers from the analysis's events.
+		/// </summary>
+		private void UnhookAnalysis()
+		{
 			if(_Analysis != null) 
 			{
 				_Analysis.ComponentAdded -= new ComponentAddedEventHandler(_Analysis_ComponentAdded);
@@ -1316,12 +1313,17 @@ namespace RenmeLix.AnalysisUI
 				_Analysis.ComponentRenamed -= new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
 				_Analysis.AnalysisClosing -= new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
 			}
+		}
+
+		private void _AppMan_AnalysisLoaded(object sender, RenmeLix.Analysis.AnalysisEventArgs e)
+		{
+			// Clear activated
+			_bActivated = false;
+			
+			// Save Analysis, moving the component handlers from the old one to the new one
+			UnhookAnalysis();
 			_Analysis = e.Analysis;
-			_Analysis.ComponentAdded += new ComponentAddedEventHandler(_Analysis_ComponentAdded);
-			_Analysis.ComponentChanged += new ComponentChangedEventHandler(_Analysis_ComponentChanged);
-			_Analysis.ComponentRemoved += new ComponentRemovedEventHandler(_Analysis_ComponentRemoved);
-			_Analysis.ComponentRenamed += new ComponentRenamedEventHandler(_Analysis_ComponentRenamed);
-			_Analysis.AnalysisClosing += new AnalysisClosingEventHandler(_AppMan_AnalysisClosing);
+			HookAnalysis();
 
 			// New Title
 			Text = CVResourceLoader.CreateString("title_indicatorsin", Analysis.Name);

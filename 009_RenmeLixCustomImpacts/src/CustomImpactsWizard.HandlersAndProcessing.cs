@@ -13,7 +13,8 @@ namespace RenmeLix.CustomImpacts
 {
 	/// <summary>
 	/// The wizard's designer event handlers, ProcessCustomImpacts and the helpers they call, written
-	/// after their Common Impacts namesakes (CommonImpactsWizard.7/.8/.9/.10) for this build.
+	/// after their Common Impacts namesakes (CommonImpactsWizard.ProcessCommonImpacts.cs,
+	/// .RemoveAndSaveSettings.cs, .ComponentReferences.cs, .ValidationAndChartProps.cs) for this build.
 	/// </summary>
 	public partial class CustomImpactsWizard
 	{
@@ -309,7 +310,7 @@ namespace RenmeLix.CustomImpacts
 		private static string GetStringConstant(object oValue) { return "\"" + Convert.ToString(oValue).Replace("\"", "\"\"") + "\""; }
 		#endregion
 
-		#region helpers (after CommonImpactsWizard.9/.10)
+		#region helpers (after CommonImpactsWizard.ComponentReferences.cs/.ValidationAndChartProps.cs)
 		private void SetHelp()
 		{
 			if (wzdCImpacts.SelectedPage == wzdModelType)

@@ -116,8 +116,8 @@ namespace RenmeLix.CommonImpacts
 		private const string	_sREPORT_MODIFY = "Report: Modify Report?";
 		private const string	_sREPORT_NAME = "Report: Report Name";
 		private const string	_sREPORT_PATH2GRAPHIC = "Report: Path to Graphic";
-		private const string	_sREPORT_SUMMARY = "Report: Report Summary"; // TT #735 - Common Impacts Wizard
-		private const string	_sREPORT_ANALYSISDESC = "Report: Analysis Description"; // CR #920
+		private const string	_sREPORT_SUMMARY = "Report: Report Summary";
+		private const string	_sREPORT_ANALYSISDESC = "Report: Analysis Description";
 		private const string	_sRUNCOMMERCIALTAX = "Taxes: Run Commercial Taxes?";
 		private const string	_sRUNRESIDENTIALTAX = "Taxes: Run Residential Taxes?";
 		private const string	_sSENSITIVELANDS = "Sensitive Lands: Layer List";
@@ -328,11 +328,9 @@ namespace RenmeLix.CommonImpacts
 						Report_PathToGraphic = System.Convert.ToString(settings[sKey]);
 						break;
 					case _sREPORT_SUMMARY: 
-						// TT #735 - Common Impacts Wizard
 						Report_ReportSummary = System.Convert.ToString(settings[sKey]);
 						break;
                     case _sREPORT_ANALYSISDESC:
-						// TT #920 - Analysis Description
 						_report_AnalysisDesc = System.Convert.ToString(settings[sKey]);
 						break;
 					case _sRUNCOMMERCIALTAX:
@@ -371,7 +369,7 @@ namespace RenmeLix.CommonImpacts
 				}
 			}
 
-            // TT4426 - handle legacy scenarios that pre-date setting boolean to true when tool ran
+            // Handle legacy scenarios that pre-date setting boolean to true when tool ran
             if ((!bHasID) && (CommonImpactsIndex != null) && (CommonImpactsIndex.Count > 0))
             {
                 // Scenarios saved without the processed flag count as run when they hold at least
@@ -457,7 +455,7 @@ namespace RenmeLix.CommonImpacts
 				settings[_sREPORT_MODIFY] = Report_Modify.ToString();
 				settings[_sREPORT_NAME] = Report_ReportName;
 				settings[_sREPORT_PATH2GRAPHIC] = Report_PathToGraphic;
-				settings[_sREPORT_SUMMARY] = Report_ReportSummary; // TT #735 - Common Impacts Wizard
+				settings[_sREPORT_SUMMARY] = Report_ReportSummary;
 				settings[_sRUNCOMMERCIALTAX] = RunCommercialTaxes.ToString();
 				settings[_sRUNRESIDENTIALTAX] = RunResidentialTaxes.ToString();
 				if (SensitiveLands.Count > 0) 
@@ -474,7 +472,7 @@ namespace RenmeLix.CommonImpacts
                 // Stored so that Load can tell scenarios that carry the flag from those saved
                 // before it existed.
                 settings[_CIPROCESSED] = _ranTool;
-                settings[_sREPORT_ANALYSISDESC] = _report_AnalysisDesc; // CR #920
+                settings[_sREPORT_ANALYSISDESC] = _report_AnalysisDesc;
 			}
 		}
 		#endregion Save
@@ -753,7 +751,6 @@ namespace RenmeLix.CommonImpacts
 			set { _sReport_ReportName = value; }
 		}
 		
-		// TT #735 - Common Impacts Wizard
 		public string Report_ReportSummary 
 		{
 			get { return _sReport_ReportSummary; }
@@ -761,7 +758,6 @@ namespace RenmeLix.CommonImpacts
 		}
 		#endregion Report Text Properties
 
-		// TT #920
 		public string Report_AnalysisDescription
 		{
 			get { return _report_AnalysisDesc; }

@@ -21,37 +21,37 @@ namespace RenmeLix.Indicators360
 
         private void lnkFloodplain_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(141);
+            OnHelp(Indicators360Help.Floodplain);
         }
 
         private void lnkCityCenter_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(140);
+            OnHelp(Indicators360Help.City_Center);
         }
 
         private void lnkBicycleRoutes_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(139);
+            OnHelp(Indicators360Help.Bicycle_Routes);
         }
 
         private void lnkAmenities_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(716);
+            OnHelp(Indicators360Help.Amenities);
         }
 
         private void lnkAdditionalConstraints_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(135);
+            OnHelp(Indicators360Help.Additional_Constraints);
         }
 
         private void lnkHazards_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(720);
+            OnHelp(Indicators360Help.Hazards_Risks);
         }
 
         private void lnkGettingStarted_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(761);
+            OnHelp(Indicators360Help.Getting_Started);
         }
         #endregion
 

@@ -1076,31 +1076,31 @@ namespace RenmeLix.Indicators360
             int helpTopicId = 1;
             if (wzdIndicators360.SelectedPage == wzdWelcomePage)
             {
-                helpTopicId = 724;
+                helpTopicId = Indicators360Help.Create_Modify_360_Indicators;
             }
             else if (wzdIndicators360.SelectedPage == wzdSelectIndicatorsPage)
             {
-                helpTopicId = 727;
+                helpTopicId = Indicators360Help.Selecting_360_Indicators;
             }
             else if (wzdIndicators360.SelectedPage == wzdDataSourcesPage)
             {
-                helpTopicId = 728;
+                helpTopicId = Indicators360Help.Selecting_Data_Sources;
             }
             else if (wzdIndicators360.SelectedPage == wzdFinishPage)
             {
-                helpTopicId = 76;
+                helpTopicId = Indicators360Help.Selecting_360_Indicators_Land_Uses;
             }
             else if (wzdIndicators360.SelectedPage == wzdDeleteFinishPage)
             {
                 // The delete finish page shares the welcome page topic.
-                helpTopicId = 724;
+                helpTopicId = Indicators360Help.Create_Modify_360_Indicators;
             }
             OnHelp(helpTopicId);
         }
 
         private void btnDiagramSm_Click(object sender, EventArgs e)
         {
-            OnHelp(723);
+            OnHelp(Indicators360Help.Indicators_Summary_Table);
         }
 
         /// <summary>
@@ -1108,102 +1108,102 @@ namespace RenmeLix.Indicators360
         /// </summary>
         private void btnDiagramLg_Click(object sender, EventArgs e)
         {
-            OnHelp(723);
+            OnHelp(Indicators360Help.Indicators_Summary_Table);
         }
 
         private void lnkWhatAre360Indicators_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(722);
+            OnHelp(Indicators360Help.What_Are_360_Indicators);
         }
 
         private void lnk360LandUses_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(73);
+            OnHelp(Indicators360Help.About_360_Indicators_Land_Uses);
         }
 
         private void lnkWhichIndicators_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(725);
+            OnHelp(Indicators360Help.Which_Indicators_Should_I_Choose);
         }
 
         private void lnkStraightLineNetwork_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(726);
+            OnHelp(Indicators360Help.Distance_Calculations);
         }
 
         private void lnkAboutAttributes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(157);
+            OnHelp(Indicators360Help.About_Attributes);
         }
 
         private void lnk01Values_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(70);
+            OnHelp(Indicators360Help.Optional_Attributes);
         }
 
         private void lnkPba_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(134);
+            OnHelp(Indicators360Help.What_Is_The_Parcels_Bounding_Area);
         }
         private void lnkDeleteIndicators_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(724);
+            OnHelp(Indicators360Help.Create_Modify_360_Indicators);
         }
         private void lnkAboutParcelAttributes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(156);
+            OnHelp(Indicators360Help.About_Parcel_Attributes);
         }
         private void lnkTransitStops_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(155);
+            OnHelp(Indicators360Help.Transit_Stops);
         }
         private void lnkStreets_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(154);
+            OnHelp(Indicators360Help.Streets);
         }
         private void lnkSlopes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(717);
+            OnHelp(Indicators360Help.Slopes);
         }
         private void lnkSidewalks_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(152);
+            OnHelp(Indicators360Help.Sidewalks);
         }
         private void lnkSchools_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(151);
+            OnHelp(Indicators360Help.Schools);
         }
         private void lnkPoi_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(150);
+            OnHelp(Indicators360Help.Points_of_Interest);
         }
         private void lnkParks_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(149);
+            OnHelp(Indicators360Help.Parks);
         }
         private void lnkParkingLots_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(148);
+            OnHelp(Indicators360Help.Parking_Lots);
         }
         private void lnkParcelsBoundingArea_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(147);
+            OnHelp(Indicators360Help.Parcels_Bounding_Area);
         }
         private void lnkParcels_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(146);
+            OnHelp(Indicators360Help.Parcels);
         }
         private void lnkOpenSpace_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(145);
+            OnHelp(Indicators360Help.Open_Space);
         }
         private void lnkNetworkDataset_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(701);
+            OnHelp(Indicators360Help.Network_Dataset);
         }
         private void lnkIntersections_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(702);
+            OnHelp(Indicators360Help.Intersections);
         }
         #endregion
 

@@ -1311,7 +1311,7 @@ namespace RenmeLix.CommonImpacts
 
 				foreach (object oTemp in alElements)
 				{
-					indic = (ICVIndicator)(ICVElement)oTemp;
+					indic = (ICVIndicator)oTemp;
 					sRow = "<tr><td>" + StringMod.ToHTML(indic.Name) + "</td><td>";	// Don't show tooltip 
 					sRow = sRow + CIResourceLoader.LoadString("str_report_units") + ": " + StringMod.ToHTML(indic.Units) + "<br />";
 					sRow = sRow + CIResourceLoader.LoadString("str_report_formula") + ":<br />" + Environment.NewLine +

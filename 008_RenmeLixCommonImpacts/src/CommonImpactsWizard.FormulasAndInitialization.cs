@@ -39,7 +39,7 @@ namespace RenmeLix.CommonImpacts
 			}
 			catch(Exception err)
 			{
-				RenmeLix.BasicUI.CVError.ShowError((IWin32Window) this,
+				RenmeLix.BasicUI.CVError.ShowError(this,
 					CIResourceLoader.LoadString("err_GetFAAttrFormulaElem"),
 					err);
 			}
@@ -87,7 +87,7 @@ namespace RenmeLix.CommonImpacts
 			}
 			catch(Exception err)
 			{
-				RenmeLix.BasicUI.CVError.ShowError((IWin32Window) this,
+				RenmeLix.BasicUI.CVError.ShowError(this,
 					CIResourceLoader.LoadString("err_GetFAIndcFormulaElem"),
 					err);
 			}
@@ -307,7 +307,7 @@ namespace RenmeLix.CommonImpacts
 			}
 			catch(Exception err)
 			{
-				RenmeLix.BasicUI.CVError.ShowError((IWin32Window) this,
+				RenmeLix.BasicUI.CVError.ShowError(this,
 					CIResourceLoader.CreateString("err_GetFormulaString", new string[] { currItem.ItemName }),
 					err);
 			}
@@ -371,7 +371,7 @@ namespace RenmeLix.CommonImpacts
 			}
 			catch(Exception err)
 			{
-				RenmeLix.BasicUI.CVError.ShowError((IWin32Window) this,
+				RenmeLix.BasicUI.CVError.ShowError(this,
 					CIResourceLoader.LoadString("err_InitializeAssumptions"),
 					err);
 				RenmeLix.BasicUI.WaitCursor.Show();
@@ -535,7 +535,7 @@ namespace RenmeLix.CommonImpacts
 			}
 			catch(Exception err)
 			{
-				RenmeLix.BasicUI.CVError.ShowError((IWin32Window) this,
+				RenmeLix.BasicUI.CVError.ShowError(this,
 					CIResourceLoader.LoadString("err_InitializeCharts"),
 					err);
 				RenmeLix.BasicUI.WaitCursor.Show();

@@ -26,11 +26,11 @@ namespace RenmeLix.CustomImpacts
                 lblScreenTitle.Text = CIResourceLoader.LoadString("title_CustomImpactsIn") + ((ICVAnalysisComponent)Analysis).Name;
                 BackColor = CIResourceLoader.GetColor("formbg");
                 wzdCImpacts.BackColor = BackColor;
-                wzdCImpacts.HeaderImage = (System.Drawing.Image)CIResourceLoader.LoadBitmap("45x45_new.gif");
-                btnHelp.Image = (System.Drawing.Image)CIResourceLoader.LoadBitmap("Help-16.gif");
+                wzdCImpacts.HeaderImage = CIResourceLoader.LoadBitmap("45x45_new.gif");
+                btnHelp.Image = CIResourceLoader.LoadBitmap("Help-16.gif");
                 wzdCImpacts.PageCaptionOffset = 50;
                 wzdCImpacts.PageDescriptionOffset = 66;
-                pctReport.Image = (System.Drawing.Image)CIResourceLoader.LoadBitmap("CustomImpact-32.gif");
+                pctReport.Image = CIResourceLoader.LoadBitmap("CustomImpact-32.gif");
                 pctReport.Visible = true;
                 pctReport.BringToFront();
 

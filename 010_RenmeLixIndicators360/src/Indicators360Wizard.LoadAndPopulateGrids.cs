@@ -248,7 +248,7 @@ namespace RenmeLix.Indicators360
                                 {
                                     if (data.Name == indicatorName)
                                     {
-                                        checkBoxCell.Value = (bool)true;
+                                        checkBoxCell.Value = true;
                                     }
                                 }
 
@@ -269,7 +269,7 @@ namespace RenmeLix.Indicators360
                                         {
                                             if (data.Name == indicatorName)
                                             {
-                                                checkBoxCell.Value = (bool)true;
+                                                checkBoxCell.Value = true;
                                             }
                                         }
                                     }

@@ -205,8 +205,7 @@ namespace RenmeLix.CommonImpacts
 				resKey = _key.Replace("str_commonimpact","str_description_ind");
 			}
 
-			string desc = CIResourceLoader.LoadString(resKey);
-			return desc; 
+			return CIResourceLoader.LoadString(resKey);
 		}
 
 		/// <summary>

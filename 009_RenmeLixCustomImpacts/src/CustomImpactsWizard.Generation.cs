@@ -455,9 +455,9 @@ namespace RenmeLix.CustomImpacts
 				setUpComboBoxLayers(this._alLayers, this.secondLyrComboBox2);
 
 				//Load assumption combobox...
-				foreach(ICVAssumption _ass in this.Analysis.Assumptions)
+				foreach(ICVAssumption assumption in this.Analysis.Assumptions)
 				{
-					_alAssumptions.Add(_ass);
+					_alAssumptions.Add(assumption);
 				}
 				_alAssumptions.Sort(new StringComparer());
 			}

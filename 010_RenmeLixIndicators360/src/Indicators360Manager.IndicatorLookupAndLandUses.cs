@@ -34,7 +34,7 @@ namespace RenmeLix.Indicators360 {
 		private void SetLandUsesFormula() {
 			try {
 				if (_landUseMap.Count > 0) {
-					string resulttring = string.Empty;
+					string closingParens = string.Empty;
 					List<string> keys = new List<string>();
 					Dictionary<string, string> newLandUseMap = new Dictionary<string, string>();
 					keys.AddRange(_landUseMap.Keys);
@@ -51,10 +51,10 @@ namespace RenmeLix.Indicators360 {
 						_landUsesModifiedFormula +=
 							"If ( [ Attribute:" + _parcelLayerName + ":" +
 								_userLuFieldName + " ] = \"" + kvp.Key + "\", Then ( \"" + kvp.Value + "\" ), ";
-						resulttring += " )";
+						closingParens += " )";
 					}
 					// Unmapped codes fall through to an empty-string category.
-					_landUsesModifiedFormula += "Else ( \"\" )" + resulttring;
+					_landUsesModifiedFormula += "Else ( \"\" )" + closingParens;
 				}
 			} catch (System.Exception ex) {
 				throw new Indicators360Exception("Error setting land use formula...", ex, ecv_ErrorLevel.Critical) { DisplayMessage = "Error setting land use formula..." };

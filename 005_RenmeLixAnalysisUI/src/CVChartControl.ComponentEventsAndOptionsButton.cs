@@ -302,7 +302,7 @@ namespace RenmeLix.AnalysisUI
 				}
 				else {
 					if (t != null) {
-						_fxChart.Titles.Remove((Title)t);
+						_fxChart.Titles.Remove(t);
 					}
 				}
 			}

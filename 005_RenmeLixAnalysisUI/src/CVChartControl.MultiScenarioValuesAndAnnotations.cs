@@ -25,7 +25,7 @@ namespace RenmeLix.AnalysisUI
             int numSeries = 0;
             int legendCt = 0;
             // The marker is the default line size plus 4, capped at _maxLineMarkerSize.
-            int markersize = Math.Min((int)(CVChartDefaultSettings.DefaultLineSize + 4), _maxLineMarkerSize);
+            int markersize = Math.Min(CVChartDefaultSettings.DefaultLineSize + 4, _maxLineMarkerSize);
 
             _fxChart.Series.Clear();
             _fxChart.ChartAreas.Clear();

@@ -976,7 +976,7 @@ namespace RenmeLix.AnalysisUI
 
                         foreach (string name in names)
                         {
-                                this.cboWorksheet.Items.Add((object)name);
+                                this.cboWorksheet.Items.Add(name);
                         }
 
                         if (this.cboWorksheet.Items.Count > 0)

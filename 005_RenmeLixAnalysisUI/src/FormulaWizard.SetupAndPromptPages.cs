@@ -588,10 +588,10 @@ namespace RenmeLix.AnalysisUI
 				foreach (ListViewItem item in lstItemsInList.Items)
 				{
 					if (_AttributeType == ecv_DataType.Number)
-						_MyFormula.SetOperand(iIndex, MakeVariable((object) Convert.ToDouble(item.Text)));
+						_MyFormula.SetOperand(iIndex, MakeVariable(Convert.ToDouble(item.Text)));
 					else
 						_MyFormula.SetOperand(iIndex, MakeVariable(item.Text));
-					cboPreviewList.Items.Add((object) item.Text);
+					cboPreviewList.Items.Add(item.Text);
 					iIndex++;
 				}
 				// The first item is selected only when nothing is selected yet, so a selection the

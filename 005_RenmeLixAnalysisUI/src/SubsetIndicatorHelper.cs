@@ -211,14 +211,14 @@ namespace RenmeLix.AnalysisUI
 
             if (maxToRead > 0)
             {
-                _uniqueVals = (ArrayList)(object)ArcHelper.GetUniqueValues((ITable)(object)ArcHelper.GetArcClassFromLayer(_subsetAttribute.Layer), _subsetAttribute.FieldName, maxToRead);
+                _uniqueVals = (ArrayList)ArcHelper.GetUniqueValues((ITable)ArcHelper.GetArcClassFromLayer(_subsetAttribute.Layer), _subsetAttribute.FieldName, maxToRead);
                 // For example, a cap of 100 that returns 100 values leaves _readAllVals false, so
                 // BuildSubsetIndicators reads again with no limit.
                 _readAllVals = _uniqueVals.Count < maxToRead;
             }
             else
             {
-                _uniqueVals = (ArrayList)(object)ArcHelper.GetUniqueValues((ITable)(object)_subsetAttribute.Layer.GetArcLayer(), _subsetAttribute.FieldName);
+                _uniqueVals = (ArrayList)ArcHelper.GetUniqueValues((ITable)_subsetAttribute.Layer.GetArcLayer(), _subsetAttribute.FieldName);
                 _readAllVals = true;
             }
             return true;

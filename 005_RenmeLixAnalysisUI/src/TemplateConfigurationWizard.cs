@@ -2831,7 +2831,7 @@ namespace RenmeLix.AnalysisUI
 				oAttr = (ICVAttribute)node.Component;
 
 				// in the collection cases, the parent layer isn't cached, so we need to cache it now
-				oLayer = (object)node.Parent.Parent.AlignObject;
+				oLayer = node.Parent.Parent.AlignObject;
 
                 // fill in choices
 

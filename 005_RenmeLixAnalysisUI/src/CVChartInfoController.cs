@@ -620,8 +620,7 @@ namespace RenmeLix.AnalysisUI
 			}
 
 			// The dictionary's Values view is returned, and the caller copies it into a new list.
-			System.Collections.ICollection uniqueItemsCollection = uniqueList.Values;
-			return uniqueItemsCollection;
+			return uniqueList.Values;
 		}
 		#endregion
 	}

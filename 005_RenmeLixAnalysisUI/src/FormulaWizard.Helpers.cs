@@ -666,8 +666,7 @@ namespace RenmeLix.AnalysisUI
             }
             else if (formula.Parent != null)
             {
-                bool result = IsInIIf(formula.Parent);
-                return result;
+                return IsInIIf(formula.Parent);
             }
             return false;
         }

@@ -359,7 +359,7 @@ namespace RenmeLix.AnalysisUI
                 name = Convert.ToString(layernames[key]);
                 lyr = Analysis.Layers[name];
 
-                // QAQC: BUG [#965]: The analysis creates a common layer for each service layer - if we list both the service layers and the common
+                // The analysis creates a common layer for each service layer - if we list both the service layers and the common
                 // layers, there will be duplicates. Since a common layer may be listed more than once - for each scenario it appears in -
                 // this check makes sure that the layer objects haven't already added to the list
                 if ((lyr != null) && ArcHelper.CanUseServiceLayerInFormulas(lyr))
@@ -463,7 +463,7 @@ namespace RenmeLix.AnalysisUI
         {
             ArrayList lowerNames = null;
 
-            //QAQC added to clear checks when component is reused for a new operation
+            // Clears the checks when the component is reused for a new operation
             foreach (ListViewItem item in lstLayers.Items)
             {
                 item.Checked = false;
@@ -594,7 +594,7 @@ namespace RenmeLix.AnalysisUI
 
             if (MessageBox.ShowRes(this, "msg_forceupdate", "title_updateanalysis", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk) == DialogResult.Yes)
             {
-                // QAQC: Manually activate the ArcMap form - the wizards don't activate it when closed
+                // Manually activate the ArcMap form - the wizards don't activate it when closed
                 // user32 is a Windows DLL; where it is missing (mono) the update goes on without it.
                 try { GUIHelper.SetForegroundWindow(Analysis.Application.FormsManager.AppWindowHandle); }
                 catch (TypeLoadException) { }
@@ -603,7 +603,7 @@ namespace RenmeLix.AnalysisUI
                 // repainted before the long work blocks message processing.
                 Visible = false;
 
-                // QAQC: Force explicit window refreshes after making the dialog invisible
+                // Force explicit window refreshes after making the dialog invisible
                 System.Threading.Thread.Sleep(0);
                 Application.DoEvents();
                 System.Threading.Thread.Sleep(0);

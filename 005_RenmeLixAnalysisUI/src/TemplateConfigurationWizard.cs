@@ -3147,7 +3147,7 @@ namespace RenmeLix.AnalysisUI
 			
 			oComboColumn.ComboBox.Items.Clear();
 			// Entry 0 of the grid combo is always the do-not-create item.
-			oComboColumn.ComboBox.Items.Add("[Do Not Create]");
+			oComboColumn.ComboBox.Items.Add(TemplateNodeCollectionItem.DoNotCreate);
 
 			foreach (ObjectListItem o in items)
 			{

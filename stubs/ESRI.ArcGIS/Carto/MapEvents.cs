@@ -1,5 +1,5 @@
 // Stand-in for the ArcObjects API (ESRI.ArcGIS.Carto): what part 015's data, alert and sketch jobs use beyond the
-// others (the feature layer and standalone table as datasets are in Types_h9.cs); a plain working replacement
+// others (the feature layer and standalone table as datasets are in LayersAsDatasets.cs); a plain working replacement
 // written from the callers, not the real library.
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;

@@ -123,7 +123,7 @@ namespace ESRI.ArcGIS.Display
 
         public void SetSymbol(ISymbol symbol) { _symbol = symbol; }
 
-        // Geometries drawn on a display leave no mark (see Types_h18.cs); the legend draws its rectangles.
+        // Geometries drawn on a display leave no mark (see SymbolsAndDrawing.cs); the legend draws its rectangles.
         public void DrawPolygon(IGeometry geometry) { }
         public void DrawPolyline(IGeometry geometry) { }
         public void DrawPoint(IGeometry geometry) { }

@@ -316,7 +316,7 @@ namespace RenmeLix.Allocator5
                 foreach (Object field in aRow.ItemArray)
                     aggregations.Add(field.ToString());
 
-            // see #277784, user has option to use aggregation table instead of land use table
+            // user has option to use aggregation table instead of land use table
             // verify all fields in selected candidate growth table (aggregation/land use) for specific land uses are included growth table -
             // otherwise no matter what's matched in the cursor, all global growth values are the same
 

@@ -193,7 +193,7 @@ namespace RenmeLix.Analysis
                     if (formula != null && !formula.IsEmpty &&
                         CVFormulaInfo.RenameLookup(formula, "scenario", oldName, "", newName, ""))
                     {
-                        // (Bug 3317) Only call unlocked SetFormulaString if the indicator FormulaConditions include FormulaChanged
+                        // Only call unlocked SetFormulaString if the indicator FormulaConditions include FormulaChanged
                         if ( indicator.IsLinked ||
                             (indicator.FormulaConditions & ecv_FormulaExecutionCondition.FormulaChanged) != ecv_FormulaExecutionCondition.FormulaChanged )
                         {
@@ -218,7 +218,7 @@ namespace RenmeLix.Analysis
                     if (formula != null && !formula.IsEmpty &&
                         CVFormulaInfo.RenameLookup(formula, "scenario", oldName, "", newName, ""))
                     {
-                        // (Bug 3317) Only call unlocked SetFormulaString if the attribute FormulaConditions include FormulaChanged
+                        // Only call unlocked SetFormulaString if the attribute FormulaConditions include FormulaChanged
                         if ( attribute.IsLinked  ||
                             (attribute.FormulaConditions & ecv_FormulaExecutionCondition.FormulaChanged) != ecv_FormulaExecutionCondition.FormulaChanged )
                         {

@@ -764,66 +764,66 @@ namespace RenmeLix.Allocator5
         private void btnHelp_Click(object sender, System.EventArgs e)
         {
             // Shows the help topic that belongs to the currently selected wizard page.
-            int helpTopic = 192;
+            int helpTopic = Allocator5Help.AllocatorOptions;
             if (wzdAllocator5.SelectedPage == this.wzdWelcomePage)
             {
-                helpTopic = 751;
+                helpTopic = Allocator5Help.Welcome;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdCapacityPage)
             {
-                helpTopic = 754;
+                helpTopic = Allocator5Help.Capacity;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdCapacityLuSubregionsPage)
             {
-                helpTopic = 754;
+                helpTopic = Allocator5Help.Capacity;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdTableSetupPage)
             {
-                helpTopic = 763;
+                helpTopic = Allocator5Help.TableSetup;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdDesirabilityPage)
             {
-                helpTopic = 755;
+                helpTopic = Allocator5Help.Desirability;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdDesirabilityLuSubregionsPage)
             {
-                helpTopic = 755;
+                helpTopic = Allocator5Help.Desirability;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdLandUsePage)
             {
-                helpTopic = 752;
+                helpTopic = Allocator5Help.LandUses;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdGrowthAmountPage)
             {
-                helpTopic = 756;
+                helpTopic = Allocator5Help.Growth;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdGrowthSubregionsPage)
             {
-                helpTopic = 756;
+                helpTopic = Allocator5Help.Growth;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdGrowthLandUsesPage)
             {
-                helpTopic = 756;
+                helpTopic = Allocator5Help.Growth;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdGrowthLuSubregionsPage)
             {
-                helpTopic = 756;
+                helpTopic = Allocator5Help.Growth;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdCyclesPage)
             {
-                helpTopic = 757;
+                helpTopic = Allocator5Help.Cycles;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdResultsPage)
             {
-                helpTopic = 758;
+                helpTopic = Allocator5Help.Results;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdSetUpOnlyFinish)
             {
-                helpTopic = 706;
+                helpTopic = Allocator5Help.SetupOnly;
             }
             else if (wzdAllocator5.SelectedPage == this.wzdFinishPage)
             {
-                helpTopic = 759;
+                helpTopic = Allocator5Help.Finish;
             }
             OnHelp(helpTopic);
         }
@@ -837,102 +837,102 @@ namespace RenmeLix.Allocator5
 
         private void lnkAllocatorOptions_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(192);
+            OnHelp(Allocator5Help.AllocatorOptions);
         }
 
         private void lnkSubregions_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(193);
+            OnHelp(Allocator5Help.Subregions);
         }
 
         private void lnkCapacityAttributes1_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(184);
+            OnHelp(Allocator5Help.CapacityAttributes);
         }
 
         private void lnkCapacityAttributes2_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(184);
+            OnHelp(Allocator5Help.CapacityAttributes);
         }
 
         private void lnkLargeFeatsCompete_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(183);
+            OnHelp(Allocator5Help.LargeFeaturesCompete);
         }
 
         private void lnkTableFormats1_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(762);
+            OnHelp(Allocator5Help.TableFormats);
         }
 
         private void lnkDesirabilityAttributes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(185);
+            OnHelp(Allocator5Help.DesirabilityAttributes);
         }
 
         private void lnkStrictDes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(187);
+            OnHelp(Allocator5Help.StrictVsRandom);
         }
 
         private void lnkRandomness_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(186);
+            OnHelp(Allocator5Help.RandomnessInScenario);
         }
 
         private void lnkDesAttrLuSubs_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(185);
+            OnHelp(Allocator5Help.DesirabilityAttributes);
         }
 
         private void lnkRandLuSubs_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(187);
+            OnHelp(Allocator5Help.StrictVsRandom);
         }
 
         private void lnkRandScenariosLuSubs_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(186);
+            OnHelp(Allocator5Help.RandomnessInScenario);
         }
 
         private void lnkAssignLandUses_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(189);
+            OnHelp(Allocator5Help.AssignLandUses);
         }
 
         private void lnkDivideGrowth_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(195);
+            OnHelp(Allocator5Help.DivideGrowth);
         }
 
         private void lnkRequiredTableFormat_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(197);
+            OnHelp(Allocator5Help.GrowthTableFormat_noLU);
         }
 
         private void lnkTableFormats_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(196);
+            OnHelp(Allocator5Help.GrowthTableFormat_LU);
         }
 
         private void lnkResultsAttributes_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(190);
+            OnHelp(Allocator5Help.ResultsAttributes);
         }
 
         private void lnkResultsUpdates_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(191);
+            OnHelp(Allocator5Help.ResultsUpdates);
         }
 
         private void lnkSetupComponents_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(706);
+            OnHelp(Allocator5Help.SetupOnly);
         }
 
         private void lnkRunType_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            OnHelp(188);
+            OnHelp(Allocator5Help.RunType);
         }
 
         #region helper functions

@@ -109,12 +109,12 @@ namespace RenmeLix.Allocator5
 			base.Verify(ErrList);
 			
 			// verify allocation layer
-			firstLk = GetLookup(0);
+			firstLk = GetLookup(LayerField);
 			// The first operand must be a layer lookup. Its name, in lowercase, is the reference
 			// for the same-layer check below.
 			if (!firstLk.LayerSpecified || firstLk.Type != ecv_LookupType.Layer)
 			{
-				MyThrow(new CVFormulaLookupTargetException(GetOperand(0).Position, "layer"), ErrList);
+				MyThrow(new CVFormulaLookupTargetException(GetOperand(LayerField).Position, "layer"), ErrList);
 			}
 			else
 			{
@@ -231,7 +231,7 @@ namespace RenmeLix.Allocator5
 			}
 			
 			// verify randomness
-			param = GetOperand(6);
+			param = GetOperand(RandomnessField);
 			if (0 == (param.ReturnType & ecv_FormulaReturnType.Number))
 			{
 				MyThrow(
@@ -246,7 +246,7 @@ namespace RenmeLix.Allocator5
 			VerifyIntegerRange(CyclesField, "Cycles", 1, 5, ErrList);
 			VerifyIntegerRange(UpdateMethodField, "Update method", 0, 2, ErrList);
 			
-			param = GetOperand(9);
+			param = GetOperand(RunIncrementField);
 			if (0 == (param.ReturnType & ecv_FormulaReturnType.Boolean))
 			{
 				MyThrow(
@@ -444,7 +444,7 @@ namespace RenmeLix.Allocator5
 			}			
 			_LocalVariables["[]lookup"] = true;
 			
-			ICVLookup firstLk = (ICVLookup)GetOperand(0).Execute();
+			ICVLookup firstLk = (ICVLookup)GetOperand(LayerField).Execute();
 			string scenarioName;
 			if (firstLk.ScenarioSpecified)
 			{
@@ -749,7 +749,7 @@ namespace RenmeLix.Allocator5
 			int randomness;
 			try
 			{
-				randomness = Convert.ToInt32(GetOperand(6).Execute());
+				randomness = Convert.ToInt32(GetOperand(RandomnessField).Execute());
 			}
 			catch (Exception)
 			{

@@ -1955,7 +1955,7 @@ namespace RenmeLix.Analysis
                             {
                                 foreach (System.Windows.Forms.DataVisualization.Charting.Series series in _ChartCtrl.Series)
                                 {
-                                    series.LabelAngle = (int)90;
+                                    series.LabelAngle = 90;
                                     series.SmartLabelStyle.Enabled = false;
                                 }
                             }

@@ -101,7 +101,7 @@ namespace RenmeLix.Analysis
 		            case ecv_FormulaReturnType.String:
 		                return "";
 		            case ecv_FormulaReturnType.Number:
-		                return (int)0;
+		                return 0;
 		            case ecv_FormulaReturnType.Date:
 		                return DateTime.Now;
 		            default:

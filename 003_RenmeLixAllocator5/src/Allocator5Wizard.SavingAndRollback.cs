@@ -730,8 +730,7 @@ namespace RenmeLix.Allocator5
                 {
                     if (ws2.get_NameExists(esriDatasetType.esriDTTable, "Allocator5Rollback"))
                     {
-                        ITable tab = ((IFeatureWorkspace)ws).OpenTable("Allocator5Rollback");
-                        return tab;   
+                        return ((IFeatureWorkspace)ws).OpenTable("Allocator5Rollback");
                     }
                     else
                     {

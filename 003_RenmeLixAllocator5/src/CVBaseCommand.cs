@@ -212,8 +212,7 @@ namespace RenmeLix.Allocator5
             try
             {
                 string sUID = "RenmeLix.MxExtension.MxExtension";
-                IExtension extension = FindMxExtension(App, sUID);
-                return extension;
+                return FindMxExtension(App, sUID);
             }
             catch (Exception ex)
             {
@@ -254,8 +253,7 @@ namespace RenmeLix.Allocator5
         {
             try
             {               
-                IExtension extension = App.FindExtensionByName(sName);
-                return extension;
+                return App.FindExtensionByName(sName);
             }
             catch (Exception ex)
             {

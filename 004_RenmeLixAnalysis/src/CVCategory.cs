@@ -75,8 +75,7 @@ namespace RenmeLix.Analysis
             get
             {
                 // A category depends on nothing, so this is always empty.
-                CVDependencyList DependencyList = new CVDependencyList();
-                return DependencyList;
+                return new CVDependencyList();
             }
         }
 

@@ -487,8 +487,7 @@ namespace RenmeLix.Analysis
         {
             get
             {
-                CVDependencyList l = new CVDependencyList();
-                return l;
+                return new CVDependencyList();
             }
         }
 
@@ -502,8 +501,7 @@ namespace RenmeLix.Analysis
             get
             {
                 // For a layer named Parcels this gives "Layer:Parcels".
-                string FullName = "Layer:" + this.Name;
-                return FullName;
+                return "Layer:" + this.Name;
             }
         }
 

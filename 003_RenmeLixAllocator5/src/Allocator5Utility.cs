@@ -22,8 +22,7 @@ namespace RenmeLix.Allocator5
         public static IFeatureLayer GetAllocationLayer(ICVScenario scenario, string layerName)
         {
             // The GUID is passed to ArcHelper.GetLayerArray to select which layers are returned.
-            string REGOITHFEATURECLASS = "{40A9E885-5533-11d0-98BE-00805F7CED21}";
-            ILayer[] layers = (ILayer[])ArcHelper.GetLayerArray(scenario.Map, REGOITHFEATURECLASS).ToArray(typeof(ILayer));
+            ILayer[] layers = (ILayer[])ArcHelper.GetLayerArray(scenario.Map, ArcID.IFeatureLayer).ToArray(typeof(ILayer));
 
             foreach (ILayer layer in layers)
             {

@@ -156,11 +156,9 @@ namespace RenmeLix.Allocator5
         /// </summary>
         private ArrayList GetFeatureLayers()
         {
-            string FeatureLayerClsidStr = "{40A9E885-5533-11d0-98BE-00805F7CED21}";
-
             try
             {
-                return ArcHelper.GetLayerArray(_map as IBasicMap, FeatureLayerClsidStr);
+                return ArcHelper.GetLayerArray(_map as IBasicMap, ArcID.IFeatureLayer);
             }
             catch (Exception ex)
             {

@@ -137,7 +137,7 @@ namespace RenmeLix.KmlExport
 		{
 			InitializeComponent();
 			this.Icon = Resources.LoadIcon("CV.ico");
-            this.btnHelp.Image = (Image)Resources.GetBitmap("Help-16.gif");
+            this.btnHelp.Image = Resources.GetBitmap("Help-16.gif");
 
 			_Analysis = analysis;
 			_App = analysis.Document.Document.Parent;
@@ -1603,7 +1603,7 @@ namespace RenmeLix.KmlExport
 
 			this.cboLineColor.SelectedColor = node.Color;
 			// udLineWidth has a minimum of 1; a stored width below that throws.
-			this.udLineWidth.Value = (decimal)node.Width;
+			this.udLineWidth.Value = node.Width;
 			_IgnoreControls = false;
 		}
 
@@ -1671,8 +1671,8 @@ namespace RenmeLix.KmlExport
 			// NumericUpDown rejects values outside Minimum..Maximum (0..1000000) with
 			// ArgumentOutOfRangeException. ValueChanged still stores the size while the flag only
 			// blocks the aspect update.
-			this.udHeight.Value = (decimal)node.ImageSize.Height;
-			this.udWidth.Value = (decimal)node.ImageSize.Width;
+			this.udHeight.Value = node.ImageSize.Height;
+			this.udWidth.Value = node.ImageSize.Width;
 
 			if (node.Layer.SourceType == ecv_DatasetType.Raster)
 			{

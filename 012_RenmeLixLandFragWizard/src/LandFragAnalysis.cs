@@ -279,12 +279,12 @@ namespace RenmeLix.LandFragWizard
             sGridName = System.IO.Path.Combine(sGridName, "reclass");
 
             reclass = new Reclassify();
-            reclass.in_raster = (object)inputRaster;
+            reclass.in_raster = inputRaster;
             // Values not listed in the remap become NoData in the output.
             reclass.missing_values = "false";
-            reclass.out_raster = (object)sGridName;
-            reclass.reclass_field = (object)reclassField;
-            reclass.remap = (object)MakeReclassString();
+            reclass.out_raster = sGridName;
+            reclass.reclass_field = reclassField;
+            reclass.remap = MakeReclassString();
 
             Geoprocessor gp = new Geoprocessor();
             gp.AddOutputsToMap = false;

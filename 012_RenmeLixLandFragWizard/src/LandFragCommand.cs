@@ -90,7 +90,7 @@ namespace RenmeLix.LandFragWizard
 				app = GetS360();
 				if ( (app != null) && (app.ActiveAnalysis != null) )
 				{
-					analysis = (app.ActiveAnalysis as RenmeLix.Analysis.ICVAnalysis);
+					analysis = app.ActiveAnalysis;
 					if ( analysis != null )
 					{
 						LandFragDecisionTool tool;

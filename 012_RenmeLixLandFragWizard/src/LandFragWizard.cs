@@ -115,7 +115,7 @@ namespace RenmeLix.LandFragWizard
 				csi = MakeReclassItems(layer);
 				_ReclassLayers[layer] = csi;
 			}
-			csi = (ReclassItemCollection) _ReclassLayers[layer];
+			csi = _ReclassLayers[layer];
 
 			return csi;
 		}
@@ -284,7 +284,7 @@ namespace RenmeLix.LandFragWizard
 
 			try 
 			{
-				gxObject = (IGxObject) util.GetGxObjectFromLocation(path);
+				gxObject = util.GetGxObjectFromLocation(path);
 			} 
 			catch (Exception) 
 			{

@@ -87,7 +87,7 @@ namespace RenmeLix.Scene
                                 cs.AddParameter(p);
                             }
 
-                            script = (ICVCustomScriptDefinition)cs;
+                            script = cs;
                         }
 
                         tool = tools.Next();
@@ -166,7 +166,7 @@ namespace RenmeLix.Scene
 
             foreach (ICVScriptParameter p in Params)
             {
-                args.Add((object)p.ParameterValue);
+                args.Add(p.ParameterValue);
             }
 
             try
@@ -179,7 +179,7 @@ namespace RenmeLix.Scene
                     {
                         IGeoProcessorResult2 results = (IGeoProcessorResult2)_gp.Execute(toolname, args, null);
                         isDone = false;
-                        ToolOutput = (Object)results.ReturnValue;
+                        ToolOutput = results.ReturnValue;
                     }
                     catch (System.Runtime.InteropServices.COMException comex)
                     {

@@ -62,7 +62,7 @@ namespace RenmeLix.Scene
             if (pCVApp.ActiveAnalysis != null)
             {
               // Matching is by ID only, not by file path.
-              if (((ICVAnalysisComponent) (pCVApp.ActiveAnalysis)).ID.Equals(((ICVAnalysisComponent) (this.SceneExtension.ActiveAnalysis)).ID))
+              if (pCVApp.ActiveAnalysis.ID.Equals(this.SceneExtension.ActiveAnalysis.ID))
               {
                 CopyAnalysis(pCVApp.ActiveAnalysis, this.SceneExtension.ActiveAnalysis);
               }

@@ -251,7 +251,7 @@ namespace RenmeLix.SymbolSaver
                 SimpleFillSymbolClass fillSymbol = new SimpleFillSymbolClass();
                 fillSymbol.Color = MakeColor(255, 255, 255);
                 fillSymbol.Style = esriSimpleFillStyle.esriSFSSolid;
-                ILineSymbol lineSymbol = (ILineSymbol)fillSymbol.Outline;
+                ILineSymbol lineSymbol = fillSymbol.Outline;
                 lineSymbol.Width = 0;
                 lineSymbol.Color = MakeColor(255, 255, 255);
                 fillSymbol.Outline = lineSymbol;

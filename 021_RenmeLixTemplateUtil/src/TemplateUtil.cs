@@ -39,7 +39,7 @@ namespace RenmeLix.TemplateUtil
             try
             {
                 // OPEN
-                dataset = OpenDataset(wkspCVA.AOWorkspace as IWorkspace, datasetName);
+                dataset = OpenDataset(wkspCVA.AOWorkspace, datasetName);
 
                 // WHAT IF OPENED HAS WRONG TYPE
                 if (dataset != null)
@@ -141,7 +141,7 @@ namespace RenmeLix.TemplateUtil
                         {
                             // Any other dataset type creates nothing and returns null.
                             if (dsType == ecv_DatasetType.Raster)
-                                dataset = CreateRasterDataset(wkspCVA.AOWorkspace as IWorkspace, datasetName, sp) as
+                                dataset = CreateRasterDataset(wkspCVA.AOWorkspace, datasetName, sp) as
                                     IDataset;
                         }
 

@@ -65,7 +65,7 @@ namespace RenmeLix.Utility
                     break;
 
                 default:
-                    num = Math.Pow(10.0, (double) decimals);
+                    num = Math.Pow(10.0, decimals);
                     break;
             }
             val *= num;
@@ -90,8 +90,8 @@ namespace RenmeLix.Utility
             }
             // Half a unit of the last kept digit; for 2 figures it is 0.005. Subtracting it first
             // makes nearest rounding act as round-down: 0.349 becomes 0.344, then 0.34.
-            double num2 = 5.0 / Math.Pow(10.0, (double) (numSigFigs + 1));
-            return (Math.Round((double) ((val / num) - num2), numSigFigs, MidpointRounding.AwayFromZero) * num);
+            double num2 = 5.0 / Math.Pow(10.0, numSigFigs + 1);
+            return (Math.Round((val / num) - num2, numSigFigs, MidpointRounding.AwayFromZero) * num);
         }
 
         public static double RoundToSigFigs(double val, int numSigFigs)
@@ -113,8 +113,8 @@ namespace RenmeLix.Utility
             }
             // Adding half a unit turns nearest rounding into round-up: 0.341 becomes 0.346, then
             // 0.35.
-            double num2 = 5.0 / Math.Pow(10.0, (double) (numSigFigs + 1));
-            return (Math.Round((double) ((val / num) + num2), numSigFigs, MidpointRounding.AwayFromZero) * num);
+            double num2 = 5.0 / Math.Pow(10.0, numSigFigs + 1);
+            return (Math.Round((val / num) + num2, numSigFigs, MidpointRounding.AwayFromZero) * num);
         }
     }
 }

@@ -4,6 +4,7 @@ using ESRI.ArcGIS.SystemUI;
 using System.Windows.Forms;
 using RenmeLix.AnalysisUI;
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -23,7 +24,7 @@ namespace RenmeLix.Scene
     {
       _sMessage = "View Scenario 360 software licensing and technical support information";
       _sToolTip = "About Scenario 360";
-      _iHelpContextId = 1019;
+      _iHelpContextId = CVWinHelper.About;
       // About must be available at any time, so neither an analysis nor an enabled extension is
       // required.
       _bRequireAnalysis = false;

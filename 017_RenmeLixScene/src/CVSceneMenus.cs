@@ -4,6 +4,7 @@ using ESRI.ArcGIS.SystemUI;
 using ESRI.ArcGIS.Framework;
 using RenmeLix.BasicUI;
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -111,7 +112,7 @@ namespace RenmeLix.Scene
 		{ 
 			_sMessage = "Suspend or resume automatic alert checking";
 			_sToolTip = "Suspend Alerts";
-			_iHelpContextId = 1015;
+			_iHelpContextId = CVWinHelper.Alerts_Suspend_Alerts;
 		}
  
 		/// <summary>
@@ -149,7 +150,7 @@ namespace RenmeLix.Scene
 		{ 
 			_sMessage = "Evaluates all alerts for the analysis";
 			_sToolTip = "Evaluate All Alerts";
-			_iHelpContextId = 1016;
+			_iHelpContextId = CVWinHelper.Alerts_Run_All;
 		}
  
 		public override void OnClick()
@@ -174,7 +175,7 @@ namespace RenmeLix.Scene
 		{ 
 			_sMessage = "Clear all alert displays from charts, maps and assumptions";
 			_sToolTip = "Clear All";
-			_iHelpContextId = 1017;
+			_iHelpContextId = CVWinHelper.Alerts_Clear_All;
 		}
  
 		public override void OnClick()
@@ -199,7 +200,7 @@ namespace RenmeLix.Scene
 		/// </summary>
 		public ViewAlertsCmd() : base("ShowAlerts", "Alerts", "cvtoolbar_alerts.bmp")
 		{ 
-			_iHelpContextId = 503;
+			_iHelpContextId = CVWinHelper.List_Alerts;
 		}
  
 		/// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using ESRI.ArcGIS.SystemUI;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -25,7 +26,7 @@ namespace RenmeLix.Scene
     {
       _sMessage = "Set the status of the dynamic updates in the analysis";
       _sToolTip = "Enable/Disable Dynamic Updates";
-      _iHelpContextId = 510;
+      _iHelpContextId = CVWinHelper.Data_Dynamic_Updates;
     }
 
     public override bool Enabled

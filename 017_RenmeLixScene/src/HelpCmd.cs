@@ -30,7 +30,7 @@ namespace RenmeLix.Scene
     {
       _sMessage = "Open the Scenario 360 help system";
       _sToolTip = "Open Scenario 360 Help";
-      _iHelpContextId = 505;
+      _iHelpContextId = CVWinHelper.Open_Scenario_360_Help;
       // Help must be reachable at any time, so neither an analysis nor an enabled extension is
       // required.
       _bRequireAnalysis = false;

@@ -6,6 +6,7 @@ using Microsoft.Win32;
 using RenmeLix.Analysis;
 using RenmeLix.AnalysisUI;
 using RenmeLix.BasicUI;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -29,7 +30,7 @@ namespace RenmeLix.Scene
             : base("OpenAnalysis", "Open Analysis", "cvtoolbar_start.bmp")
         {
             _bRequireAnalysis = false;      // you can run this without loading an analysis first
-            _iHelpContextId = 501;
+            _iHelpContextId = CVWinHelper.Start_a_Scenario_360_Analysis;
         }
 
         // Called when the command button is clicked

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using RenmeLix.AnalysisUI;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -19,7 +20,7 @@ namespace RenmeLix.Scene
 		public SavedViewsCmd()
 			: base("SavedViews", "Saved Views", "SavedViews-16.gif")
 		{
-			_iHelpContextId = 502;
+			_iHelpContextId = CVWinHelper.Open_or_Save_a_View;
 		}
 
 		/// <summary>

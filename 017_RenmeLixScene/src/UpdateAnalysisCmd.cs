@@ -3,6 +3,7 @@ using System.Runtime.InteropServices;
 
 using ESRI.ArcGIS.SystemUI;
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -29,7 +30,7 @@ namespace RenmeLix.Scene
     {
       _sMessage = "Rerun all formulas on selected layers in the analysis";
       _sToolTip = "Force Computation of Analysis Component Values";
-      _iHelpContextId = 515;
+      _iHelpContextId = CVWinHelper.Data_Update_Analysis;
     }
 
     public override void OnClick()

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -18,7 +19,7 @@ namespace RenmeLix.Scene
     #endregion
     public ViewAssumptionsCmd() : base("ShowAssumptions", "Assumptions", "cvtoolbar_assumption.bmp")
     {
-	    _iHelpContextId = 1001;
+	    _iHelpContextId = CVWinHelper.View_and_Change_Assumption_Values;
    }
 	
     /// <summary>

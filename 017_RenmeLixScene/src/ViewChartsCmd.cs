@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -19,7 +20,7 @@ namespace RenmeLix.Scene
     public ViewChartsCmd()
       : base("ShowCharts", "Charts", "cvtoolbar_charts.bmp")
     {
-      _iHelpContextId = 1003;
+      _iHelpContextId = CVWinHelper.View_Charts;
     }
 
     /// <summary>

@@ -24,7 +24,7 @@ namespace RenmeLix.Scene {
         #region Constructor
         public ViewDiagramCmd()
             : base("ShowDiagram", "Diagram", "cvtoolbar_diagram.bmp") {
-            _iHelpContextId = 517;
+            _iHelpContextId = CVWinHelper.Analysis_Diagram;
         }
         #endregion
 

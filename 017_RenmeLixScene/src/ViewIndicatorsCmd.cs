@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -19,7 +20,7 @@ namespace RenmeLix.Scene
     public ViewIndicatorsCmd()
       : base("ShowIndicators", "Indicators", "cvtoolbar_indicators.bmp")
     {
-      _iHelpContextId = 1002;
+      _iHelpContextId = CVWinHelper.List_Indicators;
     }
 
     /// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using RenmeLix.Analysis;
+using RenmeLix.Utility;
 
 namespace RenmeLix.Scene
 {
@@ -19,7 +20,7 @@ namespace RenmeLix.Scene
     public ViewReportsCmd()
       : base("ShowReports", "Reports", "cvtoolbar_reports.bmp")
     {
-      _iHelpContextId = 1014;
+      _iHelpContextId = CVWinHelper.List_Reports;
     }
 
     /// <summary>

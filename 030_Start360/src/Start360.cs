@@ -45,7 +45,7 @@ namespace Start360
             }
             string release = arcMapReleases[0];
             string regKey;
-            object release1;
+            object releaseInstallDir;
             // Releases are tried oldest first, and the first one with an InstallDir value wins. If
             // none has one, release stays at the first entry and later opens may fail.
             foreach (var r in arcMapReleases)
@@ -54,8 +54,8 @@ namespace Start360
                 installKey = Registry.LocalMachine.OpenSubKey(regKey);
                 if (!(installKey == null))
                 { 
-                    release1 = installKey.GetValue("InstallDir");
-                    if (release1 != null)
+                    releaseInstallDir = installKey.GetValue("InstallDir");
+                    if (releaseInstallDir != null)
                     {
                         release = r;
                         installKey.Close();
@@ -78,15 +78,15 @@ namespace Start360
             {
                 scenario360Path = @"SOFTWARE\Wow6432Node\RenmeLix\Scenario 360";
             }
-            string scenario360Path1 = @"SOFTWARE\RenmeLix\Scenario 360";
+            string userScenario360Path = @"SOFTWARE\RenmeLix\Scenario 360";
             try
             {
                 // CreateSubKey makes the per-user RenmeLix key if it is missing. Any failure
                 // here ends the launch before the ArcMap settings are touched.
-                cv360Key = Registry.CurrentUser.CreateSubKey(scenario360Path1);
+                cv360Key = Registry.CurrentUser.CreateSubKey(userScenario360Path);
 
-                object testErr = cv360Key.GetValue("ShowStartupError");
-                if (testErr != null && Convert.ToInt32(testErr) == 0)
+                object showStartupError = cv360Key.GetValue("ShowStartupError");
+                if (showStartupError != null && Convert.ToInt32(showStartupError) == 0)
                 {
                     showErrors = false;
                 }

@@ -396,8 +396,7 @@ namespace RenmeLix.Utility
         public static string JavaScriptPath(string inString)
         {
             // escape backslashes and return with double quotes
-            string outString = "\"" + inString.Replace(@"\", @"\\") + "\"";
-            return outString;
+            return "\"" + inString.Replace(@"\", @"\\") + "\"";
 
         } // JavaScriptPath
 

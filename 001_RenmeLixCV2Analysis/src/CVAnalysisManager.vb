@@ -305,7 +305,7 @@ Public Class CVAnalysisManager
     ''' After Dispose, no further events arrive here.
     ''' </summary>
     Private Sub _AnalysisEvents_ElementRemoved(ByVal element As ICVElement) Handles _AnalysisEvents.ElementRemoved
-        ' added for tfs TFS 1791 - CVI #20104: Deleting an element used by a chart leaves an item for that element in the chart. 
+        ' Deleting an element used by a chart would leave an item for that element in the chart. 
         ' the chart isn't deleted when its element is deleted - in this routine we clean up the chart 
         ' change from gdb (5.0 update) - the CVAnalysis links to the elements on the layers.  Now
         ' that layers live in a separate gdb, only charts live in the analysis, and need to be cleaned.

@@ -314,7 +314,7 @@ Public MustInherit Class CVElement : Implements ICVElement
     Protected Sub ReportFormulaError(ByVal ex As Exception)
     End Sub
 
-#Region " ICVElement methods changed for E242 "
+#Region " ICVElement methods "
 
     ''' <summary>
     ''' This is the interface entry for Update. DirectCast throws InvalidCastException if the
@@ -324,7 +324,7 @@ Public MustInherit Class CVElement : Implements ICVElement
         Return Update(DirectCast(Scenario, CVScenario))
     End Function
 
-#End Region ' ICVElement methods changed for E242
+#End Region ' ICVElement methods
 End Class 'CVElement
 
 ''' <summary>
@@ -790,7 +790,7 @@ Public Class CVIndicator : Inherits CVElement : Implements ICVIndicator
         Me.PDepth = Depth
         ' Every scenario is seeded with 0, so a value exists before the formula is first
         ' evaluated.
-        _Values.AddValues(Me, New CVValue(CDbl(0)), Depth) 'E100 - Add an initial value for each scenario based on depth
+        _Values.AddValues(Me, New CVValue(CDbl(0)), Depth) ' Add an initial value for each scenario based on depth
         Me.PDecimals = 2
         Me.PFormulaString = FormulaString
         Me.PIsLinked = False
@@ -931,7 +931,6 @@ Public Class CVAttribute : Inherits CVElement : Implements ICVAttribute
         End Set
     End Property
 
-    'J-4025, should a Calculated Field be Boolean?
     Public Property IsBoolean() As Boolean Implements ICVAttribute.IsBoolean
         Get
             ' The getter is derived from the range: it is True only when the range for RangeID

@@ -711,7 +711,7 @@ namespace RenmeLix.WebShots
 
                                 valueNode.AppendChild(MakeXmlElement(doc, "assumptionValue", option.ValueString));
 
-                                //Bug 14627 - WebShots entire AN and B columns showing the same values for a given scenario/value combination.
+                                // Each option gives its own indicator value for the scenario.
                                 value = webShotsIndicators.GetValue(indicator);
                                 valueNode.AppendChild(MakeXmlElement(doc, "itemValue", value));
 

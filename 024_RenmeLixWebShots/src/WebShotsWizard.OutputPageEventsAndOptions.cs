@@ -699,7 +699,7 @@ namespace RenmeLix.WebShots
       if (thisRange == ecv_RangeType.Continuous)
       {
         theOptions = GUIHelper.SplitString(txtbxNewValues.Text);
-        theControl = (Control) txtbxNewValues;
+        theControl = txtbxNewValues;
       }
       // Selections from list
       else
@@ -708,7 +708,7 @@ namespace RenmeLix.WebShots
         {
           theOptions.Add(item.Text);
         }
-        theControl = (Control) lstvwNewValues;
+        theControl = lstvwNewValues;
       }
 
       // Valid selections?

@@ -33,8 +33,7 @@ Friend Class CVScheduler
         ' element.
         Dim FromElements As ArrayList = New ArrayList
         FromElements.Add(Element)
-        Dim TheSchedule As ArrayList = MyScheduler(FromElements, True)
-        Return TheSchedule
+        Return MyScheduler(FromElements, True)
     End Function
 
     ''' <summary>
@@ -44,8 +43,7 @@ Friend Class CVScheduler
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Shared Function Schedule(ByVal Elements As ArrayList) As ArrayList
-        Dim TheSchedule As ArrayList = MyScheduler(Elements, True)
-        Return TheSchedule
+        Return MyScheduler(Elements, True)
     End Function
 #End Region
 
@@ -59,8 +57,7 @@ Friend Class CVScheduler
     Friend Shared Function Trace(ByVal Element As ICVElement) As ArrayList
         Dim FromElements As ArrayList = New ArrayList
         FromElements.Add(Element)
-        Dim Schedule As ArrayList = MyScheduler(FromElements, False)
-        Return Schedule
+        Return MyScheduler(FromElements, False)
     End Function
 
     ''' <summary>
@@ -70,8 +67,7 @@ Friend Class CVScheduler
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Shared Function Trace(ByVal Elements As ArrayList) As ArrayList
-        Dim Schedule As ArrayList = MyScheduler(Elements, False)
-        Return Schedule
+        Return MyScheduler(Elements, False)
     End Function
 #End Region
 

@@ -130,10 +130,8 @@ namespace RenmeLix.HazusRiskAssessment
             }
             clsid.Value = uid;
 
-            IMap map3d = map as IMap;
             // Passing true asks for layers inside group layers too, not only top-level ones.
-            IEnumLayer layers = map3d.get_Layers((UID)clsid, true);
-            return layers;
+            return map.get_Layers(clsid, true);
         }
         /// <summary>
         /// Builds a natural-breaks renderer with simple fill symbols, so it suits polygon layers.

@@ -48,8 +48,7 @@ namespace RenmeLix.HazusRiskAssessment
             string bldgKey = row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.BldgUseFld]).ToString();
             object unitsValue = row.get_Value(_srcLyrFldIndices[BuildOutLayerSchema.DwellingUnitsFld]);
             double numUnits = Convert.IsDBNull(unitsValue) ? 0d : Convert.ToDouble(unitsValue);
-            S360_UDFLookup udfLookup = exportSettings.LandUseCodeMaps.GetLookupItem(lukey, bldgKey, numUnits);
-            return udfLookup;
+            return exportSettings.LandUseCodeMaps.GetLookupItem(lukey, bldgKey, numUnits);
         }
 
         /// <summary>

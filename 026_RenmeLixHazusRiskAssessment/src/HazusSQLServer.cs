@@ -454,8 +454,7 @@ namespace RenmeLix.HazusRiskAssessment
         internal SqlDataReader ExecuteSqlReader(string commandString)
         {
             SqlCommand cmd = new SqlCommand(commandString, _sqlInstance);
-            SqlDataReader rdr = cmd.ExecuteReader();
-            return rdr;
+            return cmd.ExecuteReader();
         }
 
         /// <summary>

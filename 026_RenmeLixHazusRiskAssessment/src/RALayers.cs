@@ -55,14 +55,12 @@ namespace RenmeLix.HazusRiskAssessment
 		{
 			// A description is stored under the layer key plus "_desc", e.g. "str_layer_Rail"
 			// becomes "str_layer_Rail_desc".
-			string key2 = key + "_desc";
-			return RAResourceLoader.LoadString(key2);
+			return RAResourceLoader.LoadString(key + "_desc");
 		}
 
 		internal static string[] GetAllGroupKeys() 
 		{
-			string[] keys = new string[] { TRANSP_SYSTEMS, FACILITIES, SOCIAL_IMPACTS, UTILITY_IMPACTS, BLDG_IMPACTS, GEOHAZ_POTENTIAL, OTHER_GROUP };
-			return keys;
+			return new string[] { TRANSP_SYSTEMS, FACILITIES, SOCIAL_IMPACTS, UTILITY_IMPACTS, BLDG_IMPACTS, GEOHAZ_POTENTIAL, OTHER_GROUP };
 		}
 		internal static int NumberGroupsInFirstHalf()
 		{

@@ -417,7 +417,7 @@ namespace RenmeLix.WebShots
         private ILayer GetParentGroupLayer(IMap map, ILayer layer)
         {
             UID m_GroupLayerUID = new UIDClass();
-            m_GroupLayerUID.Value = "{EDAD6644-1810-11D1-86AE-0000F8751720}";
+            m_GroupLayerUID.Value = ArcID.IGroupLayer;
             // The true argument includes nested groups, so a layer deep in the tree is found
             // through its immediate parent.
             IEnumLayer mlayerEnumLayer = map.get_Layers(m_GroupLayerUID, true);

@@ -29,7 +29,7 @@ namespace RenmeLix.HazusRiskAssessment
  
             IEnumLayer enumLayer;
             //get an enumerator of the group layers in the map.
-            enumLayer = GetEnumLayer(map, "{EDAD6644-1810-11D1-86AE-0000F8751720}");
+            enumLayer = GetEnumLayer(map, ArcID.IGroupLayer);
             // Resetting puts the enumerator at its start, so Next returns the first layer.
             enumLayer.Reset();
             //while there are layer in map, do stuff
@@ -59,7 +59,7 @@ namespace RenmeLix.HazusRiskAssessment
         public static ICompositeLayer GetGroupLayerByName(IMap map, string layerName)
         {
 
-            return GetLayerByName(map, layerName, "{EDAD6644-1810-11D1-86AE-0000F8751720}") as ICompositeLayer;
+            return GetLayerByName(map, layerName, ArcID.IGroupLayer) as ICompositeLayer;
         }
         /// <summary>
         /// Walks the layers of the given UID type and returns the first whose name matches,
@@ -126,7 +126,7 @@ namespace RenmeLix.HazusRiskAssessment
             UIDClass clsid = new UIDClass();
             if (string.IsNullOrEmpty(uid))
             {
-                uid = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}";
+                uid = ArcID.IDataLayer;
             }
             clsid.Value = uid;
 

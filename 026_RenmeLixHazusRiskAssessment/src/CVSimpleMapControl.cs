@@ -230,7 +230,7 @@ namespace RenmeLix.HazusRiskAssessment
         ESRI.ArcGIS.esriSystem.UIDClass uid = new ESRI.ArcGIS.esriSystem.UIDClass();
         // This UID selects data layers only; recursive enumeration also returns layers nested
         // inside group layers.
-        uid.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}";
+        uid.Value = RenmeLix.Analysis.ArcID.IDataLayer;
 
         enLayers = axMapCtrl.Map.get_Layers(uid, true);
       }

@@ -265,7 +265,7 @@ namespace RenmeLix.HazusRiskAssessment
                     // The GUID string acts as a layer-type filter for ArcHelper.GetLayerArray.
                     // Layers that do not implement IFeatureLayer2 are skipped by the type test
                     // below.
-                    System.Collections.ArrayList layerArray = ArcHelper.GetLayerArray((IBasicMap)theMap, "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}");
+                    System.Collections.ArrayList layerArray = ArcHelper.GetLayerArray((IBasicMap)theMap, ArcID.IDataLayer);
 
                     //look at each of the layers
                     foreach (ILayer theLayer in layerArray)

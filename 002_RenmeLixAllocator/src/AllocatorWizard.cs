@@ -1151,17 +1151,17 @@ namespace RenmeLix.Allocator
                     // Operand order matches what Apply writes: 0 budget, 1 result, 2 capacity, 3
                     // score, 4 exponential flag. The layer comes from the score operand and is set
                     // first, because changing the layer refills the field combos.
-                    field = (ICVLookup)form.GetOperand(3).Execute();
+                    field = (ICVLookup)form.GetOperand(CVOpAllocateBase.ArgScoreField).Execute();
                     cboLayer.Text = field.LayerName;
                     cboScore.Text = field.ElementName;
 
-                    field = (ICVLookup)form.GetOperand(2).Execute();
+                    field = (ICVLookup)form.GetOperand(CVOpAllocateBase.ArgCapField).Execute();
                     cboCapacity.Text = field.ElementName;
 
-                    field = (ICVLookup)form.GetOperand(1).Execute();
+                    field = (ICVLookup)form.GetOperand(CVOpAllocateBase.ArgResultField).Execute();
                     cboResult.Text = field.ElementName;
 
-                    op = form.GetOperand(0);
+                    op = form.GetOperand(CVOpAllocateBase.ArgBudget);
                     // A lookup budget (assumption or indicator) is shown as its formula text, e.g.
                     // "[ Indicator:Jobs ]", so it starts with "[" and skips numeric validation; a
                     // constant is shown as its number.
@@ -1179,9 +1179,9 @@ namespace RenmeLix.Allocator
 
                     // The fifth operand may be absent; the probability radio buttons then keep
                     // their current state.
-                    if (form.Operands.Count > 4)
+                    if (form.Operands.Count > CVOpAllocateBase.ArgRequiredCount)
                     {
-                        if (Convert.ToBoolean(form.GetOperand(4).Execute()))
+                        if (Convert.ToBoolean(form.GetOperand(CVOpAllocateBase.ArgExponential).Execute()))
                             rdoExponential.Checked = true;
                         else
                             rdoLinear.Checked = true;

@@ -50,7 +50,7 @@ namespace RenmeLix.Allocator
 
 			_allocList.SortByCapAndScore();
 
-			budget = Convert.ToDouble(this.GetOperand(0).Execute());
+			budget = Convert.ToDouble(this.GetOperand(ArgBudget).Execute());
 			totalAllocation = 0;
 			for (i = 0; i < _allocList.Count; i++)
 			{

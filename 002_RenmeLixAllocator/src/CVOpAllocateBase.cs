@@ -184,7 +184,7 @@ namespace RenmeLix.Allocator
 
 			if( _Operands.Count >= 1 )
 			{
-				formula = GetOperand(0);
+				formula = GetOperand(ArgBudget);
 				if( formula.ReturnType != ecv_FormulaReturnType.Number )
 				{
 					MyThrow(new CVFormulaArgumentTypeException(formula.Position, "", 0, formula.ReturnType, ecv_FormulaReturnType.Number), ErrList);

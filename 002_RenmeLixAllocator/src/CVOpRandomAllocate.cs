@@ -93,7 +93,7 @@ namespace RenmeLix.Allocator
 			}
 
 			scoreused = 0;
-			remainingbudget = Convert.ToDouble(this.GetOperand(0).Execute());
+			remainingbudget = Convert.ToDouble(this.GetOperand(ArgBudget).Execute());
 
 			while( remainingbudget > 0 && possibleIndexes.Count > 0 )
 			{

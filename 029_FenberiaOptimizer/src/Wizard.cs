@@ -1491,13 +1491,13 @@ namespace Fenberia.Optimizer
                 //Try loading previous settings
                 if (op is CVOpSimplex)
                 {
-                    lkp = (ICVLookup)op.GetOperand(0).Execute();
+                    lkp = (ICVLookup)op.GetOperand(CVOpSimplex.ArgLayer).Execute();
                     cboLayer.Text = lkp.LayerName;
 
-                    lkp = (ICVLookup)op.GetOperand(1).Execute();
+                    lkp = (ICVLookup)op.GetOperand(CVOpSimplex.ArgField).Execute();
                     cboField.Text = lkp.ElementName;
 
-                    if (System.Convert.ToInt32(op.GetOperand(2).Execute()) == 1)
+                    if (System.Convert.ToInt32(op.GetOperand(CVOpSimplex.ArgDirection).Execute()) == 1)
                     {
                         rdoMaximize.Checked = true;
                     }
@@ -1507,7 +1507,7 @@ namespace Fenberia.Optimizer
                     }
                     rdoMinimize.Checked = !rdoMaximize.Checked;
 
-                    child = op.GetOperand(3);
+                    child = op.GetOperand(CVOpSimplex.ArgMaxWeight);
                     if (child is CVOpLookup)
                     {
                         lkp = (ICVLookup)child.Execute();
@@ -1515,11 +1515,11 @@ namespace Fenberia.Optimizer
                     }
                     else
                     {
-                        _MaxWeight = Convert.ToString(op.GetOperand(3).Execute());
+                        _MaxWeight = Convert.ToString(op.GetOperand(CVOpSimplex.ArgMaxWeight).Execute());
                         System.Windows.Forms.Application.DoEvents();
                     }
 
-                    lkp = (ICVLookup)op.GetOperand(4).Execute();
+                    lkp = (ICVLookup)op.GetOperand(CVOpSimplex.ArgResultField).Execute();
                     cboResultField.Text = lkp.ElementName;
 
                     // The formula's operands are layer, attribute to optimize, direction, maximum
@@ -1532,7 +1532,7 @@ namespace Fenberia.Optimizer
                     {
                         // Constraint j starts at operand 5 + 3j: attribute lookup, operator code,
                         // then a fixed number or a lookup; for j = 1 that is operands 8, 9 and 10.
-                        i = 5 + j * 3;
+                        i = CVOpSimplex.ArgFirstConstraint + j * 3;
 
                         lkp = (ICVLookup)op.GetOperand(i).Execute();
                         icon = System.Convert.ToInt32(op.GetOperand(i + 1).Execute());

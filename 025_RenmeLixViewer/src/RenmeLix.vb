@@ -355,9 +355,8 @@ Friend Class CVHtmlHelper
 
     Public Shared Function DisplayTopic(ByVal sPage As String) As Integer
         ' The "file::/page>window" form names a page inside the .chm and the window type "mainwin"
-        ' defined in it. Command 0 is HH_DISPLAY_TOPIC. The file name here must stay in step with
-        ' HTML_HELP_FILE.
-        Return HtmlHelp(0, "Scenario_360_help.chm::/" & sPage & ">mainwin", 0, 0)
+        ' defined in it.
+        Return HtmlHelp(0, HTML_HELP_FILE & "::/" & sPage & ">mainwin", HH_DISPLAY_TOPIC, 0)
     End Function
 
     Public Shared Function DisplaySearch(Optional ByVal hwndOwner As Integer = 0) As Integer

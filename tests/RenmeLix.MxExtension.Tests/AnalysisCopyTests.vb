@@ -6,7 +6,7 @@ Imports RenmeLix.Analysis
 Imports RenmeLix.MxExtension
 
 ''' <summary>
-''' The copies of an analysis the program makes (issue 51), through the New Analysis wizard's
+''' The copies of an analysis the program makes, through the New Analysis wizard's
 ''' buttons: Save Analysis As and New Analysis copied from another analysis. The analysis copied,
 ''' Town, has the scenarios Base and Plan, a dynamic parcels layer whose HOMES the program writes
 ''' from the Rate assumption (Base 4, Plan 10), the Doubled indicator (7, 13), an alert, a chart

@@ -3,7 +3,8 @@ Imports RenmeLix.Analysis
 Imports RenmeLix.MxExtension
 
 ''' <summary>
-''' Issue 14's jobs (data, views, alerts, reports) on an open analysis with two
+''' The Data, View, Alerts and Reports commands' jobs (editing, dynamic updates, alerts, the
+''' view and report windows) on an open analysis with two
 ''' scenarios, each through the command or window as ArcMap joins it to the extension.
 ''' </summary>
 Public Class DataViewPresentTests

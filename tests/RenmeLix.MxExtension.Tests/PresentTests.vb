@@ -4,7 +4,8 @@ Imports RenmeLix.Analysis
 Imports RenmeLix.MxExtension
 
 ''' <summary>
-''' Issue 14's Present jobs on an open analysis with the scenarios Base and Plan, each from the
+''' The Present commands' jobs (chart elements on the map, their property page, Select Chart) on
+''' an open analysis with the scenarios Base and Plan, each from the
 ''' command as ArcMap creates it.
 ''' </summary>
 Public Class PresentTests

@@ -4,7 +4,7 @@ Imports RenmeLix.AnalysisUI
 Imports RenmeLix.MxExtension
 
 ''' <summary>
-''' Issue 14's View jobs on an open analysis with the scenarios Base and Plan: saved views and
+''' The View commands' jobs on an open analysis with the scenarios Base and Plan: saved views and
 ''' the view cursor, the scenario chooser, display mode and Compare Scenarios, each from the
 ''' command as ArcMap creates it.
 ''' </summary>

@@ -114,13 +114,13 @@ namespace RenmeLix.Sketch
         private void cbo_SelectedValueChanged(object sender, EventArgs e)
         {
             _Editing = true;
-            ColumnStartedEditing((Control)cbo);
+            ColumnStartedEditing(cbo);
         }
 
         private void cbo_TextChanged(object sender, EventArgs e)
         {
             _Editing = true;
-            ColumnStartedEditing((Control)cbo);
+            ColumnStartedEditing(cbo);
         }
 
         protected override void Abort(int rowNum)

@@ -208,7 +208,7 @@ namespace RenmeLix.Suitability
 				// than parsed as a Guid.
 				if (sLastMeasure.Trim() != "")
 				{
-					LastMeasure = (ICVAttribute)_Analysis.Attributes.GetByID(new Guid(sLastMeasure));
+					LastMeasure = _Analysis.Attributes.GetByID(new Guid(sLastMeasure));
 				}
 			}
 

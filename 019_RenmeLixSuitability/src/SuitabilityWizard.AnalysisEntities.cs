@@ -96,7 +96,7 @@ namespace RenmeLix.Suitability
                 string sChartName = _Analysis.Charts.GetName(this.SuitabilityName,_chartSubTitle);
                 if (this.Analysis.Charts.Contains(sChartName))
                 {
-                        chart = (ICVChart)this.Analysis.Charts[sChartName];
+                        chart = this.Analysis.Charts[sChartName];
                         bExists = true;
                 }
                 else

@@ -74,7 +74,7 @@ namespace RenmeLix.Suitability
 					
 					// The stored layer is looked up by name, so a renamed or removed layer leaves
 					// the tag without a target layer and marks the stored info as not loaded.
-					ICVLayer factorLayer = Analysis.Layers[ factorSummary.TargetLayer ] as ICVLayer;
+					ICVLayer factorLayer = Analysis.Layers[ factorSummary.TargetLayer ];
 					if( factorLayer != null )
 						oFactorSummaryTag.TargetLayer = factorLayer;
 					else
@@ -168,13 +168,13 @@ namespace RenmeLix.Suitability
 						// cut to start at the indicator condition. Taking the first attribute
 						// reference from the rest then finds the factor's own source attribute,
 						// not a reference from the requirement wrapper.
-						if( ( formula.FormulaString as string ).IndexOf(  "If ( ( [ Indicator" ) >= 0 )
+						if( formula.FormulaString.IndexOf(  "If ( ( [ Indicator" ) >= 0 )
 						{
-							sFormula = ( formula.FormulaString as string ).Trim().Substring(( formula.FormulaString as string ).IndexOf(  "If ( ( [ Indicator" ) );
+							sFormula = formula.FormulaString.Trim().Substring(formula.FormulaString.IndexOf(  "If ( ( [ Indicator" ) );
 						}
 						else
 						{
-							sFormula = formula.FormulaString as string;
+							sFormula = formula.FormulaString;
 						}
 
 						match = Regex.Match( sFormula, @"Attribute\:[^\]]*");

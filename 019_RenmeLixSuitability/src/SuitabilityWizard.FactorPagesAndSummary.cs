@@ -373,7 +373,7 @@ namespace RenmeLix.Suitability
 			{
 				//
 				//
-				oSelectedItem = (ListViewItem)this.lstvwDeleteElements.SelectedItems[0];
+				oSelectedItem = this.lstvwDeleteElements.SelectedItems[0];
 		        // The item's Tag is shown as a tooltip only when exactly one item is selected;
 		        // otherwise the tooltip is cleared.
 		        this.tooltipSuitabilityWizard.SetToolTip(this.lstvwDeleteElements,Convert.ToString(oSelectedItem.Tag));

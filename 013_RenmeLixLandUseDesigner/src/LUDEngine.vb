@@ -1678,11 +1678,11 @@ Public Class LUDEngine
                             ' A missing field releases the cursor and throws to the outer Catch.
                             ' That stops the sync for all remaining land uses.
                             If cursorFieldIndex < 0 Then
-                                Dim straggler As String = "Cannot find cursor field (" & cursorFieldName & ") for: " & CType(modelItem.Attribute, ICVElement).ToString() & " in: " & _currentLayer.Name
+                                Dim sMsg As String = "Cannot find cursor field (" & cursorFieldName & ") for: " & CType(modelItem.Attribute, ICVElement).ToString() & " in: " & _currentLayer.Name
                                 If Not cursor Is Nothing Then
                                     Marshal.ReleaseComObject(cursor)
                                 End If
-                                Throw New Exception(straggler)
+                                Throw New Exception(sMsg)
                             Else
                                 ' Sets the index of the modelItem.Attribute to a new layer.
                                 modelItemFieldIndexPairs(modelItem) = cursorFieldIndex

@@ -1624,7 +1624,7 @@ Public Class LandUseDesigner
     Private Sub dgSummaryIndicators_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgSummaryIndicators.MouseMove
         Dim ptMouse As System.Drawing.Point
         Dim grdHitTestInfo As DataGrid.HitTestInfo
-        Dim aabNamesTable As System.Collections.Hashtable = Nothing
+        Dim labelNames As System.Collections.Hashtable = Nothing
         Dim aBindingManager As BindingManagerBase
         Dim aDisplayName As String = Nothing
 
@@ -1640,12 +1640,12 @@ Public Class LandUseDesigner
              AndAlso grdHitTestInfo.Column = 0 Then
 
                 'names attribute names in the datagrid
-                aabNamesTable = _ludAttributeColumn.LabelNames
+                labelNames = _ludAttributeColumn.LabelNames
                 aDisplayName = Convert.ToString(dgSummaryIndicators(grdHitTestInfo.Row, grdHitTestInfo.Column))
 
                 ' The tip shows the full name when the label table maps the displayed text to
                 ' something else or lacks it; a name that maps to itself needs no tip.
-                If aDisplayName = Convert.ToString(aabNamesTable.Item(aDisplayName)) Then
+                If aDisplayName = Convert.ToString(labelNames.Item(aDisplayName)) Then
                     tooltipLUD.SetToolTip(dgSummaryIndicators, "")
                 Else
                     tooltipLUD.SetToolTip(dgSummaryIndicators, aDisplayName)

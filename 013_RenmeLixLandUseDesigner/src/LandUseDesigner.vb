@@ -3687,7 +3687,6 @@ Public Class LandUseDesigner
     Private Sub VerifyComboNumeric(ByVal ctl As ComboBox, ByVal bIgnoreEmpty As Boolean, _
       ByVal dDefaultValue As Double)
         Dim abSelectedItem As Boolean = False
-        Dim char2R As New ArrayList
         Dim startSel As Integer = 0
 
         'PRE:  Receives a combobox whose text was typed in by the user.

@@ -68,7 +68,7 @@ Public Class CVAlerts : Implements ICVAlertCollection
         ClearAlerts()
         _Alerts = Nothing
         _AnalysisEvents = Nothing
-        If Me._bIAmSingleton Then _CVA = Nothing
+        If Me._bIAmSingleton AndAlso _CVA Is Me Then _CVA = Nothing
         Me._bIAmSingleton = False
 
     End Sub
@@ -133,9 +133,9 @@ Public Class CVAlerts : Implements ICVAlertCollection
             For Each element As ICVAlert In _Alerts
                 Select Case Type
                     Case ecv_ElementType.Attribute, ecv_ElementType.Assumption, ecv_ElementType.Indicator
-                        ' Every alert's LinkElement must resolve here. Its getter returns
+                        ' An alert whose LinkElement does not resolve is skipped. Its getter returns
                         ' Nothing when lookup by the stored link ID fails.
-                        If element.LinkElement.Type = Type Then
+                        If element.LinkElement IsNot Nothing AndAlso element.LinkElement.Type = Type Then
                             Alerts.Add(element)
                         End If
                     Case Else
@@ -158,7 +158,7 @@ Public Class CVAlerts : Implements ICVAlertCollection
         SyncLock Me._Alerts.SyncRoot
             For Each alert As ICVAlert In Me._Alerts
                 element = alert.LinkElement
-                If element.Type = ecv_ElementType.Attribute Then
+                If element IsNot Nothing AndAlso element.Type = ecv_ElementType.Attribute Then
                     attribute = CType(element, ICVAttribute)
                     If attribute.Layer Is Layer Then
                         Alerts.Add(alert)
@@ -260,9 +260,9 @@ Public Class CVAlerts : Implements ICVAlertCollection
 
     Private Function RenameIt(ByVal Alert As ICVAlert, ByVal NewName As String) As String
         Dim OldName As String = Alert.Name
-        ' The alert being renamed is still in the list. Renaming "A" to "a" or "A" therefore
-        ' finds itself and yields "a2" or "A2".
-        NewName = GetValidName(NewName)
+        ' The alert being renamed is still in the list, so a name differing only in case
+        ' from its own is kept as given.
+        If NewName.ToLower() <> OldName.ToLower() Then NewName = GetValidName(NewName)
 
         Alert.Name = NewName
         ' The old name is passed so listeners can update anything keyed by it.
@@ -582,8 +582,8 @@ Public Class CVAlert
     End Property
     Private WriteOnly Property PDescription() As String
         Set(ByVal Value As String)
-            _Description = Value
             If Value = "" Then Value = " "
+            _Description = Value
         End Set
     End Property
 
@@ -616,7 +616,8 @@ Public Class CVAlert
 
     <XMLSerialize(-1)> Public Property LinkID() As Guid
         Get
-            ' Returns the ID of the resolved element rather than the stored _LinkID.
+            ' Returns the ID of the resolved element, or the stored _LinkID when it cannot be resolved.
+            If Me.LinkElement Is Nothing Then Return _LinkID
             Return Me.LinkElement.ID
         End Get
         Set(ByVal Value As Guid)

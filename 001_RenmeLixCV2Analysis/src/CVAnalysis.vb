@@ -121,8 +121,8 @@ Public Class CVAnalysis
     End Property
     Private WriteOnly Property PDescription() As String
         Set(ByVal Value As String)
-            _Description = Value
             If Value = "" Then Value = " "
+            _Description = Value
         End Set
     End Property
     Private _Creator As String

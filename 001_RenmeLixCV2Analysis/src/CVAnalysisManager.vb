@@ -48,7 +48,7 @@ Public Class CVAnalysisManager
         ' get rid of access to the analysis
         _CVA = Nothing
         ' if this is the singleton
-        If (_bIAmSingleton) Then
+        If (_bIAmSingleton) AndAlso _AM Is Me Then
             ' no more singleton
             _AM = Nothing
         End If
@@ -96,10 +96,10 @@ Public Class CVAnalysisManager
             ' --- check for version tag in analysis file, a 2.0+ featrue, does not exist in 1.x versions
             ' --- load as doc
             Dim xmlDoc As New XmlDocument
-            ' The version check reads attributes from the document's first node only.
+            ' The version check reads attributes from the document's root element only.
             xmlDoc.Load(sFile)
             ' --- find version attribute
-            If (xmlDoc.FirstChild.Attributes("Version") Is Nothing) Then
+            If (xmlDoc.DocumentElement.Attributes("Version") Is Nothing) Then
                 ' --- if no version specified, this was a 1.x file, so load the old way
                 Dim xmlFile As New XMLSerializer
                 If (xmlFile.LoadFromFile(sFile) = True) Then
@@ -113,7 +113,7 @@ Public Class CVAnalysisManager
             Else
                 ' --- if version specified, this is a 2.0 file, or greater.  Truly incompatible with this version
                 ' --- of the software
-                Throw New CVAnalysisVersionException(xmlDoc.FirstChild.Attributes("Version").Value)
+                Throw New CVAnalysisVersionException(xmlDoc.DocumentElement.Attributes("Version").Value)
             End If
         End If
 

@@ -57,7 +57,7 @@ Public Class CVCategories
         ClearCategories()
         _Events = Nothing
         _Categories = Nothing
-        If _bIAmSingleton Then _CVC = Nothing
+        If _bIAmSingleton AndAlso _CVC Is Me Then _CVC = Nothing
         _bIAmSingleton = False
 	End Sub
         
@@ -148,8 +148,8 @@ Public Class CVCategories
         Dim theCat As CVCategory
         Dim idx As Integer
 
-        ' This test is case-sensitive, but IndexOf below ignores case.
-        If Name = "" Or Name = EMPTY_NAME Then
+        ' Like IndexOf below, this test ignores case and treats a blank name as "General".
+        If Name = "" OrElse Name.Trim = "" OrElse String.Compare(Name, EMPTY_NAME, True) = 0 Then
             Dim s As String = "Cannot rename the empty category"
             Throw New AnalysisException(s, CVErrorLevel.Warning)
         Else
@@ -160,9 +160,9 @@ Public Class CVCategories
             ' without validation.
             If idx >= 0 Then
 
-                ' IndexOf also finds the category being renamed, so changing only the case (for
-                ' example "Roads" to "roads") still makes AppendNumber alter the name.
-                NewName = GetValidName(NewName)
+                ' IndexOf also finds the category being renamed, so a change of case only (for
+                ' example "Roads" to "roads") skips GetValidName and keeps the requested name.
+                If IndexOf(NewName) <> idx Then NewName = GetValidName(NewName)
 
                 theCat = DirectCast(_Categories(idx), CVCategory)
                 theCat.SetName(NewName)

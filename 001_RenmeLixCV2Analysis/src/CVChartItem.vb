@@ -116,9 +116,9 @@ Public Class CVChartItem
             If Value Then
                 _HatchStyle = -1
             Else
-                ' Any earlier pattern is lost: switching to solid and back always yields
+                ' A pattern already set is kept; switching to solid and back always yields
                 ' DiagonalCross.
-                _HatchStyle = Drawing2D.HatchStyle.DiagonalCross
+                If _HatchStyle < 0 Then _HatchStyle = Drawing2D.HatchStyle.DiagonalCross
             End If
         End Set
     End Property

@@ -53,7 +53,7 @@ Public Class CVCharts
     Public Sub Dispose()
         On Error Resume Next
 
-        If _bIAmSingleton Then _CHTS = Nothing
+        If _bIAmSingleton AndAlso _CHTS Is Me Then _CHTS = Nothing
         _bIAmSingleton = False
         ' Charts are released without clearing or deleting their items. After this, members that
         ' touch _Charts throw NullReferenceException.
@@ -163,12 +163,14 @@ Public Class CVCharts
     '-------------------
     Public Sub RenameChart(ByVal Name As String, _
         ByVal NewName As String)
-        ' A missing name throws. Because IndexOf also finds this chart, a case-only rename still
-        ' makes AppendNumber alter the name. The event gets the old name and the chart, which
+        ' A missing name throws. A rename to the chart's own name, in any letter case, keeps that
+        ' name without a numeric suffix. The event gets the old name and the chart, which
         ' already holds the new name.
         Dim theChart As CVChart = GetChart(Name)
 
-        NewName = GetValidName(NewName)
+        If String.Compare(NewName, theChart.Name, True) <> 0 Then
+            NewName = GetValidName(NewName)
+        End If
         theChart.SetName(NewName)
 
         If Not _Events Is Nothing Then _

@@ -175,8 +175,8 @@ Public MustInherit Class CVElement : Implements ICVElement
     End Property
     Private WriteOnly Property PDescription() As String
         Set(ByVal Value As String)
-            _Description = Value
             If Value = "" Then Value = " "
+            _Description = Value
         End Set
     End Property
     <XMLSerialize(-1)> _
@@ -566,7 +566,7 @@ Public Class CVAssumption : Inherits CVElement : Implements ICVAssumption
         Me.PRange = Range
         ' A non-blank Units value is copied onto the range. Units.Trim fails if Units is
         ' Nothing.
-        If Units.Trim = "" Then Units = Range.Units Else Range.Units = Units
+        If Units.Trim = "" Then Me.Units = Range.Units Else Range.Units = Units
         Me.PDepth = Depth
         Me.PIsFixed = IsFixed
         Me.PIsProportional = IsProportional
@@ -1107,6 +1107,7 @@ Public Class CVAttribute : Inherits CVElement : Implements ICVAttribute
                     Description, Units)
         'Link the attribute to a particular dataset
         Me.PLayerID = LayerID
+        Me.FieldProps = DirectCast(FieldProps, ICVFieldProps)
         Me.PDecimals = 2
         Me.PFormulaString = FormulaString
         Me.PIsLinked = False

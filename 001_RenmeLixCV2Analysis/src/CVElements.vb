@@ -42,7 +42,7 @@ Public Class CVElements
 		_Assumptions = Nothing
 		_Indicators = Nothing
 		_TagScValues = Nothing
-		If _bIAmSingleton Then _EM = Nothing
+		If _bIAmSingleton AndAlso _EM Is Me Then _EM = Nothing
 		_bIAmSingleton = False
 	End Sub
 
@@ -308,7 +308,7 @@ Public Class CVElements
 		If Name.Length > 50 Then Name = Name.Substring(0, 50)
 		' ":" and "]" appear in the reference pattern ":name ]" used when matching formulas,
 		' so they are replaced along with the other bracket, comma and quote characters.
-		For Each c In New Char() {"("c, ")"c, "["c, "]"c, "{"c, "}"c, ":"c, ","c, """"c, "'"c, vbCrLf}
+		For Each c In New Char() {"("c, ")"c, "["c, "]"c, "{"c, "}"c, ":"c, ","c, """"c, "'"c, ControlChars.Cr, ControlChars.Lf}
 			Name = Name.Replace(c, "_"c)
 		Next
 		Return Name
@@ -453,9 +453,9 @@ Public Class CVElements
 		Dim oformula As ICVFormula
 		Dim theIndicator As ICVIndicator
 		For Each theIndicator In GetElements(ecv_ElementType.Indicator)
-			' This is a cheap case-sensitive pre-check. A formula whose text lacks OldName
-			' exactly as given is skipped before any parsing.
-			If theIndicator.FormulaString.IndexOf(OldName) < 0 Then Continue For
+			' This is a cheap case-insensitive pre-check. A formula whose text lacks OldName
+			' in any letter case is skipped before any parsing.
+			If theIndicator.FormulaString.ToLower.IndexOf(OldName.ToLower) < 0 Then Continue For
 			oformula = theIndicator.Formula
 			If oformula Is Nothing OrElse oformula.IsEmpty Then Continue For
 			If Not CVFormulaInfo.RenameLookup(oformula, sType, OldName, sLayerName, sName, "") Then Continue For
@@ -469,7 +469,7 @@ Public Class CVElements
 
 		Dim theAttribute As ICVAttribute
 		For Each theAttribute In GetElements(ecv_ElementType.Attribute)
-			If theAttribute.FormulaString.IndexOf(OldName) < 0 Then Continue For
+			If theAttribute.FormulaString.ToLower.IndexOf(OldName.ToLower) < 0 Then Continue For
 			oformula = theAttribute.Formula
 			If oformula Is Nothing OrElse oformula.IsEmpty Then Continue For
 			' The attribute's own layer is passed as context, so a lookup can be resolved

@@ -149,7 +149,7 @@ Public MustInherit Class CVFormula
         Dim f As CVFormula
         For i = iStart To iEnd
             f = DirectCast(_Operands(i), CVFormula)
-            f.Verify()
+            f.Verify(ErrList)
         Next i
 
         If ArgumentCount <> 0 Then
@@ -595,8 +595,12 @@ Public MustInherit Class CVAggregateFormula
         ' LocalVariable searches. The flag is removed right after, so other operands never see
         ' it.
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = DirectCast(itarget.Execute(), CVLookup)
-        _LocalVariables.Remove("[]lookup")
+        Dim cvlu As CVLookup = Nothing
+        Try
+            cvlu = DirectCast(itarget.Execute(), CVLookup)
+        Finally
+            _LocalVariables.Remove("[]lookup")
+        End Try
         Return cvlu
     End Function
 End Class
@@ -632,8 +636,12 @@ Public MustInherit Class CVGridAggregateFormula
         ' convert to CVLookup.
         Dim itarget As ICVFormula = Operand(_iTargetField)
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = CType(itarget.Execute(), CVLookup)
-        _LocalVariables.Remove("[]lookup")
+        Dim cvlu As CVLookup = Nothing
+        Try
+            cvlu = CType(itarget.Execute(), CVLookup)
+        Finally
+            _LocalVariables.Remove("[]lookup")
+        End Try
         Return cvlu
     End Function
 
@@ -690,8 +698,12 @@ Public MustInherit Class CVSpatialAggregateFormula
         ' The flag is set for the same reason as in CVAggregateFormula: the lookup operand can
         ' see it only while it executes.
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = DirectCast(itarget.Execute(), CVLookup)
-        _LocalVariables.Remove("[]lookup")
+        Dim cvlu As CVLookup = Nothing
+        Try
+            cvlu = DirectCast(itarget.Execute(), CVLookup)
+        Finally
+            _LocalVariables.Remove("[]lookup")
+        End Try
         Return cvlu
     End Function
 End Class

@@ -131,6 +131,8 @@ Public Class CVFormulaArgumentTypesException : Inherits CVFormulaVerifyException
     Public Sub New(ByVal iPos As Integer, ByVal sTok As String, ByVal lType As ecv_FormulaReturnType, ByVal rType As ecv_FormulaReturnType)
 
         MyBase.New(iPos, sTok, "")
+        _lType = lType
+        _rType = rType
         _sErrMsg = CVInterfaceResourceLoader.LoadErrorString("err_formula_argumenttypes")
     End Sub
 End Class

@@ -42,7 +42,7 @@ Public Class CVFormulaHelper
 			' The split is at the first " to ", so a unit name that itself contains " to " is
 			' cut there.
 			Dim SFromConv As String = sConversion.Substring(0, sConversion.IndexOf(" to ")).Trim
-			Dim SToConv As String = sConversion.Substring(SFromConv.Length + 4).Trim
+			Dim SToConv As String = sConversion.Substring(sConversion.IndexOf(" to ") + 4).Trim
 			Return Units.GetConversionFactor(SFromConv, SToConv)
 		End If
 	End Function

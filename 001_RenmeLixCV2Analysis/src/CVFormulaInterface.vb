@@ -391,7 +391,7 @@ Public Class CVFormulaInfo
                         sOldPsuedoRef = True
                     End If
                 ElseIf sType = "attribute" Then
-                    If sHostLayer = sLayer Then
+                    If sHostLayer = sLayer AndAlso DirectCast(ReferentStrings(1), String).ToLower() = sOldName Then
                         ReferentStrings(1) = sNewName
                         sOldPsuedoRef = True
                     End If

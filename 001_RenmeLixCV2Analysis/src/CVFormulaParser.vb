@@ -552,7 +552,7 @@ Public Class CVFormulaParser
         ElseIf token.Type = ecv_FormulaTokenType.OpenParen Then
             tokenClose = GetNonWhiteSpace(_Tokens, token.Position + 1)
             If tokenClose IsNot token Then
-                tokenClose = GetClose(token, ecv_FormulaTokenType.CloseParen)
+                tokenClose = GetClose(tokenClose, ecv_FormulaTokenType.CloseParen)
             End If
             crToken.First = token.Start
             crToken.Length = tokenClose.End - token.Start
@@ -607,7 +607,7 @@ Public Class CVFormulaParser
                             End If
                         End If
                     Next
-                    If match Is Nothing Then
+                    If match Is Nothing OrElse Not match.Success OrElse match.Index <> 0 Then
                         'treat next character as an error
                         token = New CVFormulaToken(sFormula.Substring(0, 1), iOffset, 1, ecv_FormulaTokenType.Error)
                         token.Position = .Count
@@ -1086,7 +1086,7 @@ Public Class CVFormulaParser
 
         ' When the close directly follows the open paren, nothing is added, so "f()" yields an
         ' empty list.
-        If iEnd > iStart + 1 Then
+        If iEnd > iStart + 1 OrElse argList.Count > 0 Then
             argList.Add(CreateFormula(tokens, iStart, iEnd - iStart - 1))
         End If
 
@@ -1103,8 +1103,10 @@ Public Class CVFormulaParser
                 Return Constant(token.Text).Clone
             Case ecv_FormulaTokenType.Operator
                 _Errors.Add(New CVFormulaArgumentExpectedException(token.Position, token.Text))
+                Return New CVOpEmpty
             Case ecv_FormulaTokenType.Function
                 _Errors.Add(New CVFormulaExpectedException(token.Position, "("))
+                Return New CVOpEmpty
             Case ecv_FormulaTokenType.Lookup
                 ' The lookup pattern includes spaces, so the name is trimmed and used as both
                 ' text and value.
@@ -1163,7 +1165,7 @@ Public Class CVFormulaParser
 
     ''' <summary>
     ''' Returns the first token at or after iToken that is not whitespace or a comment. If there
-    ''' is none, it returns the token at iToken itself.
+    ''' is none, it returns the token at iToken itself, or the last token when iToken is past the end.
     ''' </summary>
     Private Function GetNonWhiteSpace(ByVal tokens As ArrayList, ByVal iToken As Integer) As CVFormulaToken
         Dim iNext As Integer
@@ -1176,7 +1178,7 @@ Public Class CVFormulaParser
                     Return t
             End Select
         Next
-        Return DirectCast(tokens(iToken), CVFormulaToken)
+        Return DirectCast(tokens(Math.Min(iToken, tokens.Count - 1)), CVFormulaToken)
     End Function
 
     ''' <summary>

@@ -52,7 +52,7 @@ Public Class CVFormulaUnits
         Dim sVal As String
 
         ' Handle special cases
-        If units.Top.Count = 0 OrElse c._Top.Count = 0 Then
+        If units.Top.Count = 0 AndAlso units.Bottom.Count = 0 Then
             c._Top.AddRange(units.Top)
         Else
 
@@ -208,7 +208,7 @@ Public Class CVFormulaUnits
                 a = _Top
                 bOK = False
                 iCount = 0
-                _iDimension = 0
+                _iDimension = -_Bottom.Count
             ElseIf part = "sq" OrElse part = "sq." Then
                 iCount += 1
                 bOK = False

@@ -102,8 +102,8 @@ Public Class CVLayer
 
 	Private WriteOnly Property PDescription() As String
 		Set(ByVal Value As String)
-			_Description = Value
 			If Value = "" Then Value = " "
+			_Description = Value
 		End Set
 	End Property
 
@@ -225,6 +225,7 @@ Public Class CVLayer
 		_LayerSource = Nothing 'do not add this layer to our LayerSource.Layers collection
 		PName = Name
 		PArcLayerID = ArcLayerID
+		PDescription = Description
 		PIsDynamic = Dynamic
 		If Dynamic Then
 		End If
@@ -550,13 +551,23 @@ Friend Class CVLayerSource
 
 	Public Overloads Function GetValidName(ByVal Name As String, ByVal MaxLength As Integer) As String _
 											Implements ICVDatasetAttributeCollection.GetValidName
-		' Appends numbers until the default indexer finds no attribute with that name. The
-		' indexer compares case-sensitively, so a name that differs only by case counts as
-		' free. The one-argument overload passes MaxLength 0.
-		While Not Me(Name) Is Nothing
+		' Appends numbers until no attribute has that name. The check ignores case, so a
+		' name that differs only by case counts as taken. The one-argument overload passes
+		' MaxLength 0.
+		While HasAttributeNamed(Name)
 			Name = StringMod.AppendNumber(Name, MaxLength)
 		End While
 		Return Name
+	End Function
+
+	Private Function HasAttributeNamed(ByVal Name As String) As Boolean
+		Dim Attr As ICVAttribute
+		SyncLock _Attributes.SyncRoot
+			For Each Attr In _Attributes
+				If Attr.Name.ToLower = Name.ToLower Then Return True
+			Next
+		End SyncLock
+		Return False
 	End Function
 
 	Default Public ReadOnly Property Attribute(ByVal AliasName As String) As ICVAttribute
@@ -564,19 +575,23 @@ Friend Class CVLayerSource
 			Dim Attr As ICVAttribute
 			' Exact, case-sensitive match on Name, unlike CVLayer.GetAttribute. Returns
 			' Nothing when nothing matches.
-			For Each Attr In _Attributes
-				If Attr.Name = AliasName Then Return Attr
-			Next
+			SyncLock _Attributes.SyncRoot
+				For Each Attr In _Attributes
+					If Attr.Name = AliasName Then Return Attr
+				Next
+			End SyncLock
 		End Get
 	End Property
 
 	Public Function GetByFieldName(ByVal FieldName As String) As ICVAttribute _
 						Implements ICVDatasetAttributeCollection.GetByFieldName
 		Dim Attr As ICVAttribute
-		For Each Attr In _Attributes
-			' Exact, case-sensitive match on FieldName. Returns Nothing when nothing matches.
-			If Attr.FieldName = FieldName Then Return Attr
-		Next
+		SyncLock _Attributes.SyncRoot
+			For Each Attr In _Attributes
+				' Exact, case-sensitive match on FieldName. Returns Nothing when nothing matches.
+				If Attr.FieldName = FieldName Then Return Attr
+			Next
+		End SyncLock
 	End Function
 
 	Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements System.Collections.ICollection.CopyTo

@@ -53,9 +53,9 @@ Public Class CVLayers
 		If Not _LayerSources Is Nothing Then _LayerSources.Clear()
 		_LayerSources = Nothing
 
-		' _bIAmSingleton is set by every constructor, so Dispose on any instance resets
-		' Instance to Nothing.
-		If _bIAmSingleton Then _CVL = Nothing
+		' _bIAmSingleton is set by every constructor; Dispose resets Instance to Nothing
+		' only when this instance is still the shared one.
+		If _bIAmSingleton AndAlso _CVL Is Me Then _CVL = Nothing
 		_bIAmSingleton = False
 	End Sub
 

@@ -65,7 +65,7 @@ Public Class CVLinks
     Public Sub Dispose()
         ' The shared instance is cleared only on the first Dispose of this object; later calls
         ' only empty the list.
-        If _bIAmSingleton Then
+        If _bIAmSingleton AndAlso _Instance Is Me Then
             _Instance = Nothing
             _bIAmSingleton = False
         End If
@@ -195,8 +195,8 @@ Public Class CVLinks
             LinkEnum = _Links.GetEnumerator
             Do While LinkEnum.MoveNext
                 Link = LinkEnum.Current
-                If Link.ToID.Equals(FromElem.ID) _
-                AndAlso Link.FromID.Equals(ToElem.ID) Then
+                If Link.FromID.Equals(FromElem.ID) _
+                AndAlso Link.ToID.Equals(ToElem.ID) Then
                     Return True
                 End If
             Loop
@@ -248,9 +248,11 @@ Public Class CVLinks
 
 
     Public Overloads Sub Link(ByVal FromElem As ICVElement, ByVal ToElem As ICVElement) Implements ICVLinker.Link
+        SyncLock _Links.SyncRoot
         If Me.HasLink(FromElem, ToElem) = False Then
             _Links.Add(New CVLink(FromElem.ID, FromElem.Type, ToElem.ID, ToElem.Type))
         End If
+        End SyncLock
     End Sub
 
 

@@ -30,6 +30,8 @@ Public Class CVOpColon
             LTArray = CType(FirstLT.Execute, ArrayList)
             If (SecondLT.ReturnType And ecv_FormulaReturnType.List) = ecv_FormulaReturnType.List Then
                 LTArray.AddRange(CType(SecondLT.Execute, ArrayList))
+            Else
+                LTArray.Add(SecondLT.Execute)
             End If
         ElseIf (SecondLT.ReturnType And ecv_FormulaReturnType.List) = ecv_FormulaReturnType.List Then
             LTArray = CType(SecondLT.Execute, ArrayList)

@@ -20,7 +20,7 @@ Public Class CVOpCustomScript
     End Sub
 
     Public Overrides Function Clone() As ICVFormula
-        Return New CVOpCustomScript
+        Return DirectCast(System.Activator.CreateInstance(Me.GetType()), ICVFormula)
     End Function
 
     Public Overrides Function Execute() As Object

@@ -13,7 +13,7 @@ Public Class CVOpGridMost
         Return New CVOpGridMost
     End Function
 
-    Dim _Values As Hashtable
+    Dim _Values As New Hashtable
 
     Public Overrides Function Execute() As Object
 

@@ -32,7 +32,7 @@ Public Class CVOpNotEqual : Inherits CVLogicalOperator
                 Return 0
             End If
         Catch ex As Exception
-            Return 0
+            Return 1
         End Try
     End Function
 

@@ -39,7 +39,7 @@ Public Class CVOpSet
             Dim Value As CVFormula = CType(_Operands.Item(i + 1), CVFormula)
 
             MyBase.VerifySelected(i + 1, 1, CType(ErrList, CVFormulaErrorCollector))
-            Dim Ret As Object
+            Dim Ret As Object = Nothing
             With Value
                 Select Case .ReturnType
                     Case ecv_FormulaReturnType.Boolean

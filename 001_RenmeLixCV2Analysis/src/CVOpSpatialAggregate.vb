@@ -46,7 +46,7 @@ Public Class CVOpContains : Inherits CVSpatialAggregateFormula
 
     Public Overrides ReadOnly Property EnglishString() As String
         Get
-            If _Operands.Count >= 0 Then
+            If _Operands.Count > 0 Then
                 ' GetLookup supplies the layer name shown in the description.
                 Dim Lookup As CVLookup = Me.GetLookup
                 Dim ret As String = "the current feature completely contains a feature in the layer " & Lookup.LayerName
@@ -107,7 +107,7 @@ Public Class CVOpIntersects : Inherits CVSpatialAggregateFormula
 
     Public Overrides ReadOnly Property EnglishString() As String
         Get
-            If _Operands.Count >= 0 Then
+            If _Operands.Count > 0 Then
                 Dim Lookup As CVLookup = Me.GetLookup
                 Dim ret As String = "the current feature overlaps or intersects a feature in the layer " & Lookup.LayerName
                 ' Only operand 1 is described, and any further operands are left out of the text.
@@ -167,7 +167,7 @@ Public Class CVOpIsContainedIn : Inherits CVSpatialAggregateFormula
 
     Public Overrides ReadOnly Property EnglishString() As String
         Get
-            If _Operands.Count >= 0 Then
+            If _Operands.Count > 0 Then
                 Dim Lookup As CVLookup = Me.GetLookup
                 Dim ret As String = "the current feature is completely contained in a feature in the layer " & Lookup.LayerName
                 ' Only operand 1 is described, and any further operands are left out of the text.
@@ -227,7 +227,7 @@ Public Class CVOpCenterContains : Inherits CVSpatialAggregateFormula
 
     Public Overrides ReadOnly Property EnglishString() As String
         Get
-            If _Operands.Count >= 0 Then
+            If _Operands.Count > 0 Then
                 Dim Lookup As CVLookup = Me.GetLookup
                 Dim ret As String = "the current feature contains the center of a feature in the layer " & Lookup.LayerName
                 ' Only operand 1 is described, and any further operands are left out of the text.
@@ -287,7 +287,7 @@ Public Class CVOpIsCenterContainedIn : Inherits CVSpatialAggregateFormula
 
     Public Overrides ReadOnly Property EnglishString() As String
         Get
-            If _Operands.Count >= 0 Then
+            If _Operands.Count > 0 Then
                 Dim Lookup As CVLookup = Me.GetLookup
                 Dim ret As String = "the current feature's center is contained in a feature in the layer " & Lookup.LayerName
                 ' Only operand 1 is described, and any further operands are left out of the text.

@@ -50,7 +50,7 @@ Public Class CVRanges
         On Error Resume Next
         ClearRanges()
         _Ranges = Nothing
-        If _bIAmSingleton Then
+        If _bIAmSingleton AndAlso _CVR Is Me Then
             _CVR = Nothing
         End If
         _bIAmSingleton = False
@@ -295,7 +295,7 @@ Public MustInherit Class CVRange
             Return _Name
         End Get
         Set(ByVal Value As String)
-            _Name = Value
+            PName = Value
         End Set
     End Property
     Private WriteOnly Property PName() As String

@@ -105,8 +105,8 @@ Public Class CVScenario
     End Property
     Private WriteOnly Property PDescription() As String
         Set(ByVal Value As String)
-            _Description = Value
             If Value = "" Then Value = " "
+            _Description = Value
         End Set
     End Property
 

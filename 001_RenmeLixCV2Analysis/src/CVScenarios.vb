@@ -25,7 +25,7 @@ Public Class CVScenarios
     Public Sub Dispose()
         On Error Resume Next
 
-        If _bIAmSingleton Then
+        If _bIAmSingleton AndAlso _CVS Is Me Then
             _CVS = Nothing
         End If
 
@@ -209,9 +209,9 @@ Public Class CVScenarios
             Dim ErrMsg As String = "Cannot find scenario with name: " + Name
             Throw New AnalysisException(ErrMsg, CVErrorLevel.Critical)
         End If
-        ' The scenario still holds its old name at this point. Renaming "Base" to "base" therefore
-        ' counts as taken and gets a number appended.
-        NewName = Me.GetValidName(NewName)
+        ' The scenario still holds its old name at this point, so renaming "Base" to "base" keeps
+        ' the requested name without a number appended.
+        If String.Compare(NewName, Scenario.Name, True) <> 0 Then NewName = Me.GetValidName(NewName)
         Scenario.SetName(NewName)
         If IndexOf(NewName) = 0 Then
         End If
@@ -230,7 +230,7 @@ Public Class CVScenarios
             Throw New AnalysisException(ErrMsg, CVErrorLevel.Critical)
         End If
         Dim Name As String = Scenario.Name
-        NewName = Me.GetValidName(NewName)
+        If String.Compare(NewName, Name, True) <> 0 Then NewName = Me.GetValidName(NewName)
         Scenario.SetName(NewName)
         If IndexOf(NewName) = 0 Then
         End If
@@ -327,6 +327,7 @@ Public Class CVScenarios
 
     Public Function DeleteScenario1(ByVal Name As String) As Boolean Implements RenmeLix.CV2.Analysis.ICVScenarioCollection.DeleteScenario
         DeleteScenario(Name)
+        Return True
     End Function
 
     Public Function NewScenario(ByVal Name As String) As RenmeLix.CV2.Analysis.ICVScenario Implements RenmeLix.CV2.Analysis.ICVScenarioCollection.NewScenario

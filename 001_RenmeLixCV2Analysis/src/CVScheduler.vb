@@ -277,7 +277,7 @@ Friend Class CVScheduler
                     End If
                 End If
                 'A self-referential formula, check to see if user defined or system defined
-                If (HasToBeDelayed) AndAlso oAtt.HasUserFormula Then
+                If (HasToBeDelayed) AndAlso oAtt.HasUserFormula AndAlso (oAtt.Layer.Dataset Is theHostLayer.Dataset) Then
                     bIsUserFormula = True
                 End If
             Else

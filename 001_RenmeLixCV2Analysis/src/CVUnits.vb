@@ -7,6 +7,7 @@ Imports System.Collections
 Public Class CVUnits
     Implements ICVUnitCollection
     Private Shared _Instance As CVUnits
+    Private Shared ReadOnly _InstanceLock As New Object
     Private _Units As System.Collections.ArrayList
 
     ''' <summary>
@@ -14,9 +15,11 @@ Public Class CVUnits
     ''' </summary>
     Public Shared ReadOnly Property Instance() As CVUnits
         Get
-            If _Instance Is Nothing Then
-                _Instance = New CVUnits()
-            End If
+            SyncLock _InstanceLock
+                If _Instance Is Nothing Then
+                    _Instance = New CVUnits()
+                End If
+            End SyncLock
             Return _Instance
         End Get
     End Property
@@ -72,6 +75,8 @@ Public Class CVUnits
         Return True
     End Function
     Public Function IsValidConversion(ByVal sName As String) As Boolean Implements ICVUnitCollection.IsValidConversion
+        Dim sSpaced As String = sName.Replace("_", " ")
+        If sSpaced.IndexOf(" to ") = -1 AndAlso sSpaced.IndexOf(" per ") = -1 Then Return False
         Dim sl As ArrayList = SplitConversion(sName)
         Return IsValidConversion(CType(sl(0), String), CType(sl(1), String))
     End Function

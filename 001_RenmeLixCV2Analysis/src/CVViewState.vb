@@ -33,7 +33,7 @@ Public Class CVViewStates
 
         On Error Resume Next
 
-        If (_bIAmSingleton) Then
+        If (_bIAmSingleton) AndAlso _VSTS Is Me Then
             _VSTS = Nothing
         End If
 
@@ -166,9 +166,9 @@ Public Class CVViewStates
         ' Looked up first, so an unknown old name throws before anything changes.
         Dim vst As CVViewState = Me.GetViewState(Name)
 
-        ' The entry being renamed still counts as a match. Renaming to its own name, even in
-        ' another case, yields a fresh variant rather than the same name.
-        NewName = Me.GetValidName(NewName)
+        ' The entry being renamed still counts as a match, so a rename to its own name, in any
+        ' letter case, keeps that name without a numeric suffix.
+        If String.Compare(NewName, vst.Name, True) <> 0 Then NewName = Me.GetValidName(NewName)
         vst.SetName(NewName)
 
         If Not _Events Is Nothing Then
@@ -211,8 +211,14 @@ Public Class CVViewStates
         ' A 51-character name is cut to 48, while names of 49 or 50 stay as they are. A
         ' Nothing name throws here.
         If Name.Length > 50 Then Name = Name.Substring(0, 48)
+        Dim sBase As String = Name
         Do While Me.IndexOf(Name) >= 0
             Name = StringMod.AppendNumber(Name, 0)
+            ' A numbered name must still fit in 50 characters, so the base is shortened instead.
+            If Name.Length > 50 Then
+                sBase = sBase.Substring(0, sBase.Length - 1)
+                Name = sBase
+            End If
         Loop
 
         Return Name

@@ -79,10 +79,11 @@ Public Class CVWorkspaceProps
 	' same workspace in disk; false otherwise
 	'----------------------------------------------------------------
 	Public Overloads Function Equals(ByVal oWSProps As CVWorkspaceProps) As Boolean
-		' Only the workspace type is compared, so two workspaces of the same type are equal
-		' whatever their paths. A Nothing argument throws NullReferenceException.
+		' The workspace type and the database path (ignoring case) are compared.
+		' A Nothing argument throws NullReferenceException.
 		With oWSProps
 			If .Type <> _eType Then Return False
+			If String.Compare(.Database, Database, True) <> 0 Then Return False
 		End With
 
 		Return True

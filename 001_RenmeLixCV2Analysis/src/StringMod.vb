@@ -2,7 +2,7 @@ Imports System.Collections.Specialized
 Public Class StringMod
 	''' <summary>
 	''' Increments a trailing number or appends one: "Plan9" gives "Plan10", "Plan" gives
-	''' "Plan2", "Plan09" gives "Plan10". A digit run too large for Integer makes CInt throw.
+	''' "Plan2", "Plan09" gives "Plan10".
 	''' </summary>
 	Public Shared Function AppendNumber( _
 	ByVal inString As String, _
@@ -27,7 +27,7 @@ Public Class StringMod
 			End If
 			iPos = iPos - 1
 		End While
-		strIterate = (CInt(strIterate) + 1).ToString("D")
+		strIterate = (System.Numerics.BigInteger.Parse(strIterate) + 1).ToString("D")
 		' Nothing for an Integer is 0, so a MaxLength of 0 means no limit.
 		If MaxLength = Nothing Then
 			inString = inString.Substring(0, iPos) & strIterate
@@ -144,7 +144,9 @@ Public Class StringMod
                _lstKeys.Insert(0, sKey)
                _dctItems.Add(sKey, sItem)
            Else
-               _lstKeys.Remove(sKey)
+               For i As Integer = _lstKeys.Count - 1 To 0 Step -1
+                   If CStr(_lstKeys(i)).ToLowerInvariant() = sKey.ToLowerInvariant() Then _lstKeys.RemoveAt(i)
+               Next
                _lstKeys.Insert(0, sKey)
            End If
        End Sub

@@ -44,9 +44,10 @@ Public Class XMLSerializer
         Catch ex As Exception
             fs.BaseStream.Close()
             fs.Close()
-            ' After a parse failure the document has no root, so SerializeFrom by name returns
-            ' Nothing.
+            ' After a parse failure the document holds only an empty root, so SerializeFrom by
+            ' name returns Nothing.
             _Doc = New Xml.XmlDocument
+            _Doc.AppendChild(_Doc.CreateElement("Objects"))
             Return (False)
         End Try
         Return (True)
@@ -117,7 +118,13 @@ Public Class XMLSerializer
             OrElse TypeOf (val) Is Long) Then
             ' Numbers and dates use the current culture when written and read, so load a file
             ' under the culture it was saved with.
-            el.InnerText = val.ToString
+            If TypeOf (val) Is Double Then
+                el.InnerText = DirectCast(val, Double).ToString("R")
+            ElseIf TypeOf (val) Is Single Then
+                el.InnerText = DirectCast(val, Single).ToString("R")
+            Else
+                el.InnerText = val.ToString
+            End If
         ElseIf TypeOf (val) Is String Then
             el.InnerText = CStr(val)
         ElseIf TypeOf (val) Is Boolean Then

@@ -346,7 +346,8 @@ Namespace RenmeLix.AnalysisUI
             End Get
         End Property
         ''' <summary>
-        ''' Setting Nothing clears the analysis reference only. Any other value gets a new
+        ''' Events of any previous analysis are unhooked first. Setting Nothing then clears the
+        ''' analysis reference only. Any other value gets a new
         ''' CVAnalysisGraph, and its add, change, remove and rename events are wired to keep the
         ''' diagram in step.
         ''' </summary>
@@ -355,6 +356,12 @@ Namespace RenmeLix.AnalysisUI
                 Return _Analysis
             End Get
             Set(ByVal Value As ICVAnalysis)
+                If Not _Analysis Is Nothing Then
+                    RemoveHandler _Analysis.ComponentAdded, AddressOf _Analysis_ComponentAdded
+                    RemoveHandler _Analysis.ComponentChanged, AddressOf _Analysis_ComponentChanged
+                    RemoveHandler _Analysis.ComponentRemoved, AddressOf _Analysis_ComponentRemoved
+                    RemoveHandler _Analysis.ComponentRenamed, AddressOf _Analysis_ComponentRenamed
+                End If
                 If Value Is Nothing Then
                     _Analysis = Nothing
                     Return
@@ -387,6 +394,14 @@ Namespace RenmeLix.AnalysisUI
         ''' in the Analysis setter, and then disposes the editor.
         ''' </summary>
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If Not _ZoomTimer Is Nothing Then
+                _ZoomTimer.Stop()
+                _ZoomTimer.Dispose()
+            End If
+            If Not _BlinkTimer Is Nothing Then
+                _BlinkTimer.Stop()
+                _BlinkTimer.Dispose()
+            End If
             ClearGraph()
 
             If Not _Graph Is Nothing Then
@@ -1000,7 +1015,7 @@ Namespace RenmeLix.AnalysisUI
             Return node.getBoundingRect(False).intersects(lbl.getBoundingRect(False))
         End Function
         Public Function Intersects(ByVal node As TSNode, ByVal edge As TSEdge) As Boolean
-            edge.intersectsRect(node.getBoundingRect(False), Me._Graph.displayPreferences.drawingLayerInfo)
+            Return edge.intersectsRect(node.getBoundingRect(False), Me._Graph.displayPreferences.drawingLayerInfo)
             Return False
         End Function
 
@@ -1885,7 +1900,7 @@ Namespace RenmeLix.AnalysisUI
         Private Sub SetLegendGraphVisible(ByVal bVisible As Boolean)
             If _Legend Is Nothing Then Return
 
-            _LegendNode.visible = False
+            _LegendNode.visible = bVisible
 
 
         End Sub
@@ -2197,7 +2212,7 @@ Namespace RenmeLix.AnalysisUI
                     y = (r.top + r.bottom) \ 2
 
                 End If
-                r = factory.newRect(CType(x - dx, Integer), CType(y - dy, Integer), CType(x + dx, Integer), CType(y + dy, Integer))
+                r = factory.newRect(CType(x - dx, Integer), CType(y + dy, Integer), CType(x + dx, Integer), CType(y - dy, Integer))
             Else
                 ' Fit mode. When the legend is on, the envelope is widened so the legend has free
                 ' space on the left.
@@ -2384,7 +2399,7 @@ Namespace RenmeLix.AnalysisUI
             If _Featured Is Nothing Then
                 state.Remove("FeatureType")
                 state.Remove("FeatureName")
-                state.Remove("FeatureType")
+                state.Remove("FeatureLayer")
             Else
                 state("FeatureType") = _Featured.ComponentType.ToString
                 state("FeatureName") = _Featured.Name
@@ -2575,7 +2590,7 @@ Namespace RenmeLix.AnalysisUI
                             _ZoomRelation = ecv_LinkType.All
                         Case "Dependents"
                             _ZoomRelation = ecv_LinkType.Dependents
-                        Case "Precendents"
+                        Case "Precedents"
                             _ZoomRelation = ecv_LinkType.Precedents
                     End Select
                 End If
@@ -2699,7 +2714,7 @@ Namespace RenmeLix.AnalysisUI
                     y2 = Double.Parse(CStr(state("Y2")).ToString)
                     ' The saved view is restored before the legend and the folds, so ExtendView
                     ' widens the restored view rather than a default one.
-                    Zoom(factory.newRect(CType(x1, Integer), CType(y1, Integer), CType(x2, Integer), CType(y2, Integer)))
+                    Zoom(factory.newRect(CType(x1, Integer), CType(y2, Integer), CType(x2, Integer), CType(y1, Integer)))
                 End If
 
                 If Not state("Legend") Is Nothing Then ShowLegend = Boolean.Parse(CStr(state("Legend")))

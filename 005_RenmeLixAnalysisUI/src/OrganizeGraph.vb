@@ -45,7 +45,8 @@ Public Class OrganizeGraph
             End If
         End Get
         Set(ByVal Value As ICollection)
-            _categories = Value
+            _categories = TryCast(Value, ArrayList)
+            If _categories Is Nothing AndAlso Value IsNot Nothing Then _categories = New ArrayList(Value)
         End Set
     End Property
 
@@ -103,7 +104,7 @@ Public Class OrganizeGraph
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
 
         CreateFlags()
-        ' A list passed to CategoryNames is cleared and refilled in place.
+        ' An ArrayList passed to CategoryNames is cleared and refilled in place.
         If _categories Is Nothing Then
             _categories = New ArrayList()
         Else
@@ -118,6 +119,7 @@ Public Class OrganizeGraph
             End If
         Next
 
+        MyBase.OnClosing(e)
     End Sub
 #End Region
 

@@ -3,7 +3,7 @@ Partial Class TSLayoutView
     Inherits System.Windows.Forms.Form
 
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
-        If (TSEditor IsNot Nothing) Then
+        If disposing AndAlso (TSEditor IsNot Nothing) Then
             RemoveHandler TSEditor.MouseDownOnObject, AddressOf TSEditor_MouseDownOnObject
             RemoveHandler TSEditor.MouseMove, AddressOf TSEditor_MouseMove
             RemoveHandler TSEditor.ZoomChanged, AddressOf TSEditor_ZoomChanged

@@ -247,7 +247,8 @@ Public Class TSLayoutView
             Else
                 cboZoom.Text = System.Math.Round(TSEditor.ZoomPct).ToString & "%"
             End If
-        Catch
+        Catch ex As Exception
+            RenmeLix.BasicUI.MessageBox.Show(Me, ex.Message, "Error Loading Diagram", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
         End Try
 
         If state("Legend") IsNot Nothing Then
@@ -378,10 +379,13 @@ Public Class TSLayoutView
 
         ' The window is disabled while printing so it takes no input until Print returns.
         Me.Enabled = False
-        Dim iWidth As Integer = TSEditor.Width
-        Dim iHeight As Integer = TSEditor.Height
-        TSEditor.Print()
-        Me.Enabled = True
+        Try
+            Dim iWidth As Integer = TSEditor.Width
+            Dim iHeight As Integer = TSEditor.Height
+            TSEditor.Print()
+        Finally
+            Me.Enabled = True
+        End Try
 
     End Sub
 
@@ -389,6 +393,7 @@ Public Class TSLayoutView
         Dim dlg As DiagramSnapshot = New DiagramSnapshot
         Dim DlgImage As SaveFileDialog = Nothing
 
+        Try
         If (dlg.ShowDialog(_FormsMgr.AppWindow) = Windows.Forms.DialogResult.OK) Then
             ' Displays a SaveFileDialog so the user can save the snapshot image.
             DlgImage = New SaveFileDialog()
@@ -476,6 +481,10 @@ Public Class TSLayoutView
                 End If
             End If
         End If
+        Finally
+            If Not (DlgImage Is Nothing) Then DlgImage.Dispose()
+            dlg.Dispose()
+        End Try
 
     End Sub
 
@@ -603,7 +612,11 @@ Public Class TSLayoutView
 
         If Not (fd Is Nothing) Then
             fd.StartPosition = FormStartPosition.CenterScreen
-            fd.ShowDialog(_FormsMgr.AppWindow)
+            Try
+                fd.ShowDialog(_FormsMgr.AppWindow)
+            Finally
+                fd.Dispose()
+            End Try
         End If
     End Sub
 

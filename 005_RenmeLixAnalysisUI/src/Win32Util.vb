@@ -28,6 +28,9 @@ Public Class Win32Printer
     sDefaultPrinter = New String(" "c, 255)
     cchBuffer = 255
     Ret = Win32Printer.GetDefaultPrinterA(sDefaultPrinter, cchBuffer)
+    If Ret = 0 Then Return String.Empty
+    Dim nul As Integer = sDefaultPrinter.IndexOf(ControlChars.NullChar)
+    If nul >= 0 Then sDefaultPrinter = sDefaultPrinter.Substring(0, nul)
 
     Return sDefaultPrinter
 

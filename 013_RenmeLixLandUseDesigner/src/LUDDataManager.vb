@@ -358,6 +358,8 @@ Public Class LUDDataManager
 
             ' clear the hash table in preparation for a save
             DecisionTool.LayerHash.Clear()
+            ' The loader reads this with Convert.ToBoolean.
+            DecisionTool.LayerHash(_sSETUP_PREDEFINED) = LandUseLayerList.PredefinedChecked
 
             SaveLayer = aSaveLayer
             ' Stored as the layer GUID string. The loader compares it with ID.ToString() of each
@@ -883,6 +885,10 @@ Public Class LUDDataManager
                     End If
 
                     If Not aMetaItem Is Nothing Then
+                        bIsModelPerFeature = False
+                        bIsModelPerAC = False
+                        bIsModelPerHH = False
+                        bIsModelPerEE = False
 
                         If aModelProp.ModelPerFeatureCollection.ContainsItem(aMetaItem.Name) Then bIsModelPerFeature = True
                         If aModelProp.ModelPerDUCollection.ContainsItem(aMetaItem.Name) Then bIsModelPerHH = True
@@ -1263,10 +1269,8 @@ Public Class LUDDataManager
             Loop
 
             ' Worked numbers: "Office" has no trailing digits, so sNum stays "1" and the result is
-            ' "Office2". "Office9" gives "Office10", and an all-digit "123" gives "124". A digit
-            ' run too large for Int32 throws OverflowException, and the catch then returns the
-            ' trimmed input unchanged.
-            sNum = (Convert.ToInt32(sNum) + 1).ToString("D")
+            ' "Office2". "Office9" gives "Office10", and an all-digit "123" gives "124".
+            sNum = LUDModelPropertiesList.IncrementDigits(sNum)
             ' MaxLength 0 means no length limit.
             If MaxLength = 0 Then
                 inString = inString.Substring(0, nPos) & sNum
@@ -1485,8 +1489,8 @@ Public Class LUDDataManager
                             If Analysis.Attributes.Contains(gAttrID) Then
                                 aLandUseLayer.ExistingBuildingsAttribute = Analysis.Attributes.GetByID(gAttrID)
                                 ' When a buildings layer was restored, the attribute is kept only
-                                ' if it belongs to aLayer itself. Otherwise it is cleared.
-                                If Not aLandUseLayer.ExistingBuildingsLayer Is Nothing AndAlso Not aLandUseLayer.ExistingBuildingsAttribute.Layer Is aLayer Then
+                                ' if it belongs to that buildings layer. Otherwise it is cleared.
+                                If Not aLandUseLayer.ExistingBuildingsLayer Is Nothing AndAlso Not aLandUseLayer.ExistingBuildingsAttribute.Layer Is aLandUseLayer.ExistingBuildingsLayer Then
                                     aLandUseLayer.ExistingBuildingsAttribute = Nothing
                                 End If
                             End If

@@ -119,6 +119,7 @@ Public Class LUDModelProperties
         Me._reservedPerDUList = aReservedPerHHList
         Me._reservedPerAreaList = aReservedPerAreaList
         Me._reservedPerEmployeeList = aReservedPerEEList
+        Me._reservedPerFeatureList = aReservedPerFeatureList
 
         Me.PopulateMetaCollection(Me._reservedPerDUList, Me._perDUStyles)
         Me.PopulateMetaCollection(Me._reservedPerAreaList, Me._perAreaStyles)
@@ -787,8 +788,7 @@ Public Class LUDModelProperties
     ''' <summary>
     ''' Example: "Model12" becomes "Model13", and "Model" becomes "Model2" because rs starts at
     ''' "1" and is then incremented. "Model 007" becomes "Model 8", since zero padding is lost.
-    ''' An all-digit "123" becomes "124". A trailing digit run above Int32.MaxValue makes
-    ''' Convert.ToInt32 throw OverflowException. MaxLength 0 means no limit.
+    ''' An all-digit "123" becomes "124". MaxLength 0 means no limit.
     ''' </summary>
     Private Function AppendNumber(ByVal inString As String, ByVal MaxLength As Integer) As String
         'Takes inString, looks for numerales at end of string & incr by one.
@@ -810,7 +810,7 @@ Public Class LUDModelProperties
             End If
         Next
         'Increment value of rs by one.
-        rs = (Convert.ToInt32(rs) + 1).ToString("D")
+        rs = LUDModelPropertiesList.IncrementDigits(rs)
         'If max length is 0, then inString is not constrained.
         If MaxLength = 0 Then
             inString = inString.Substring(0, i) + rs
@@ -867,6 +867,7 @@ Public Class LUDModelProperties
                         mi.IncludeInModel = bIncludeInLUD
                     Else
                         sTypeName = Sketch.XmlPersist.GetTypeName(aStyle.GetFieldValue(fieldname))
+                        ItemValueType = New CVAnalysis.ecv_ValueType
                         Select Case sTypeName
                             Case "double", "float", "int", "short", "long", "uint", "ulong", "ushort"
                                 ItemValueType = CVAnalysis.ecv_ValueType.Number
@@ -990,6 +991,7 @@ Public Class LUDModelProperties
             If Not Me.DUPerArea_Units Is Nothing Then
                 MetaModel.DUPerArea_Units = CVAnalysis.CVUnits.Instance(Me.DUPerArea_Units.Name)
             End If
+            MetaModel.DUPerFeature = Me.DUPerFeature
             MetaModel.EEPerFeature = Me.EEPerFeature
             MetaModel.FAR = Me.FAR
 

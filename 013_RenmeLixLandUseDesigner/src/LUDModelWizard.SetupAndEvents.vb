@@ -250,13 +250,13 @@ Partial Public Class LUDModelWizard
     Private Sub SetDataGridItemNameColumn(ByVal aDataGrid As DataGrid, ByVal value As DataGridLUModelLabelColumn)
 
         If aDataGrid.Name = dgPerFeatureValues.Name Then
-            value = _colAttr_Name
+            _colAttr_Name = value
         ElseIf aDataGrid.Name = dgPerHHValues.Name Then
-            value = _colPerHH_Name
+            _colPerHH_Name = value
         ElseIf aDataGrid.Name = dgPerAreaValues.Name Then
-            value = _colPerArea_Name
+            _colPerArea_Name = value
         ElseIf aDataGrid.Name = dgPerEEValues.Name Then
-            value = _colPerEE_Name
+            _colPerEE_Name = value
         End If
     End Sub
 
@@ -618,7 +618,7 @@ Partial Public Class LUDModelWizard
                     ' A sketch style is applied to the current model in place; no new model is
                     ' created.
                     _ludModelProperties.ApplyStyleValues(aStyle)
-                    _ludModelProperties.Name = GetUniqueName(GetCleanName(cboExistingSketchStyle.SelectedText), _ludModelProperties.UniqueNames)
+                    _ludModelProperties.Name = GetUniqueName(GetCleanName(cboExistingSketchStyle.Text), _ludModelProperties.UniqueNames)
                     aPageAfter = wpgLUDModelProps
                 ElseIf rdoFromFile.Checked Then
                     '   'From file' button was selected: dynamically populate.
@@ -654,14 +654,19 @@ Partial Public Class LUDModelWizard
 
         ' The list item's Tag must hold an LUDModelProperties. The selected object itself becomes
         ' the model; unlike the template paths, it is not passed through ExportToNewModel.
-        If TypeOf lstvwLUModels.SelectedItems(0).Tag Is LUDModelProperties Then
-            aModelTemplate = CType(lstvwLUModels.SelectedItems(0).Tag, LUDModelProperties)
-            _ludModelProperties = aModelTemplate
-            InitializeProperties()
-        Else
+        Try
+            If TypeOf lstvwLUModels.SelectedItems(0).Tag Is LUDModelProperties Then
+                aModelTemplate = CType(lstvwLUModels.SelectedItems(0).Tag, LUDModelProperties)
+                _ludModelProperties = aModelTemplate
+                InitializeProperties()
+            Else
+                e.Cancel = True
+                Throw New Exception(LUDResourceLoader.CreateString("err_Properties_wpgSelectModel_NextButtonClick_bonk", New String() {Environment.NewLine}))
+            End If
+        Catch ex As Exception
             e.Cancel = True
-            Throw New Exception(LUDResourceLoader.CreateString("err_Properties_wpgSelectModel_NextButtonClick_bonk", New String() {Environment.NewLine}))
-        End If
+            CVError.ShowError(Me, ex.Message, ex, ecv_ErrorLevel.Critical)
+        End Try
     End Sub
 
 

@@ -429,6 +429,9 @@ Partial Public Class LUDModelWizard
                         wzdLUDModelProperties.NextButtonEnabled = False
                     End If
                 End If
+                ' Every path past Push must reach exactly one Pop; the early exit above pops on
+                ' its own before returning.
+                WaitCursor.Pop()
             Else
                 ' If the file dialog is cancelled, models loaded earlier stay in the list, and
                 ' Next stays enabled only if there are some.
@@ -438,10 +441,8 @@ Partial Public Class LUDModelWizard
                     wzdLUDModelProperties.NextButtonEnabled = False
                 End If
             End If 'ShowDialog
-            ' Every path past Push must reach exactly one Pop; the early exit above pops on
-            ' its own before returning.
-            WaitCursor.Pop()
         Catch ex As Exception
+            If fileStream IsNot Nothing Then fileStream.Close()
             WaitCursor.Pop()
             CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_btnGetFileModel_Click"), ex)
         End Try

@@ -736,7 +736,7 @@ Partial Public Class LUDModelWizard
               (TypeOf CType(theAttrCombo.SelectedItem, ObjectComboItem).Object Is ICVAttribute) Then
                 ' Units come from the attribute's Units text, trimmed. An empty value skips
                 ' straight to the fallback.
-                sUnitPlural = DirectCast(CType(theAttrCombo.SelectedItem, ObjectComboItem).Object, ICVElement).Units.Trim()
+                sUnitPlural = DirectCast(CType(theAttrCombo.SelectedItem, ObjectComboItem).Object, ICVElement).Units.Trim().ToUpper()
 
                 If Not sUnitPlural = "" Then
                     'Reset the units combo using these units, if found
@@ -985,7 +985,7 @@ Partial Public Class LUDModelWizard
         Loop
 
         'Increment strDigits2 by 1, keeping its leading zeroes
-        strDigits2 = (Convert.ToInt32(strDigits2) + 1).ToString("D" & strDigits2.Length)
+        strDigits2 = LUDModelPropertiesList.IncrementDigits(strDigits2).PadLeft(strDigits2.Length, "0"c)
 
         'so if inString is cat01, then i = 3, strDigits1 = 5, strDigits2 = "02"
         If MaxLength = 0 Then

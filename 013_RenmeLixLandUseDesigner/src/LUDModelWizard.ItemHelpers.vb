@@ -167,6 +167,8 @@ Partial Public Class LUDModelWizard
 		Catch ex As Exception
 			RenmeLix.BasicUI.MessageBox.Show(FormsMgr.AppWindow, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, _
 				MessageBoxDefaultButton.Button1, ex.StackTrace, 400, False)
+		Finally
+			frmEditAttribute.Dispose()
 		End Try
 
 	End Sub
@@ -488,6 +490,8 @@ Partial Public Class LUDModelWizard
 
 		Catch ex As Exception
 			CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Properties_NewAttribute"), ex)
+		Finally
+			frmEditAttribute.Dispose()
 		End Try
 
 		Return attribute

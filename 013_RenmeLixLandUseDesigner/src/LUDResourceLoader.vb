@@ -168,7 +168,7 @@ Public Class LUDResourceLoader
     Public Shared Function SaveResource(ByVal sName As String, ByVal sFileName As String) As Boolean
 
         Dim iResourceStream As System.IO.Stream
-        Dim iFileStream As System.IO.FileStream
+        Dim iFileStream As System.IO.FileStream = Nothing
         Dim iData() As Byte
 
         Try
@@ -193,6 +193,8 @@ Public Class LUDResourceLoader
         Catch
             'Error occured
             Return False
+        Finally
+            If iFileStream IsNot Nothing Then iFileStream.Close()
         End Try
 
         'Success...

@@ -23,8 +23,6 @@ Public Class ModelPerFeatureCollection
         ' List.Add runs OnValidate and OnInsert, so a Nothing value throws ArgumentException
         ' before anything is stored.
         index = List.Add(value)
-        lListEventArgs = New ListChangedEventArgs(ListChangedType.ItemAdded, index)
-        OnListChanged(lListEventArgs)
 
         Return index
     End Function 'Add
@@ -37,8 +35,6 @@ Public Class ModelPerFeatureCollection
         Dim lModelItem As ModelAttrItem = New ModelAttrItem(value)
 
         index = List.Add(lModelItem)
-        lListEventArgs = New ListChangedEventArgs(ListChangedType.ItemAdded, index)
-        OnListChanged(lListEventArgs)
 
         Return index
     End Function 'Add
@@ -243,7 +239,7 @@ Public Class ModelPerFeatureCollection
                 End While
 
                 If lItem IsNot Nothing Then
-                    lItem = value
+                    List(index) = value
                 End If
             End If
         End Set
@@ -327,7 +323,7 @@ Public Class ModelPerFeatureCollection
     Protected Overrides Sub OnSetComplete(index As Integer, oldValue As [Object], newValue As [Object])
         ' Invokes OnListChanged
         If oldValue IsNot newValue Then
-            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemAdded, index))
+            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemChanged, index))
         End If
     End Sub
     Protected Overrides Sub OnValidate(value As [Object])
@@ -447,8 +443,6 @@ Public Class ModelMetaCollection
         Dim index As Integer = 0
 
         index = List.Add(value)
-        lListEventArgs = New ListChangedEventArgs(ListChangedType.ItemAdded, index)
-        OnListChanged(lListEventArgs)
 
         Return index
     End Function 'Add
@@ -463,8 +457,6 @@ Public Class ModelMetaCollection
         lMetaAttr = New ModelMetaItem(value)
 
         index = List.Add(lMetaAttr)
-        lListEventArgs = New ListChangedEventArgs(ListChangedType.ItemAdded, index)
-        OnListChanged(lListEventArgs)
 
         Return index
     End Function 'Add
@@ -648,7 +640,7 @@ Public Class ModelMetaCollection
                 End While
 
                 If lItem IsNot Nothing Then
-                    lItem = value
+                    List(index) = value
                 End If
             End If
         End Set
@@ -718,7 +710,7 @@ Public Class ModelMetaCollection
     Protected Overrides Sub OnSetComplete(index As Integer, oldValue As [Object], newValue As [Object])
         ' Invokes OnListChanged
         If oldValue IsNot newValue Then
-            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemAdded, index))
+            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemChanged, index))
         End If
     End Sub
 
@@ -857,8 +849,6 @@ Public Class LandUseAttributeCollection
         Dim index As Integer = 0
 
         index = List.Add(value)
-        lListEventArgs = New ListChangedEventArgs(ListChangedType.ItemAdded, index)
-        OnListChanged(lListEventArgs)
 
         Return index
     End Function 'Add
@@ -922,10 +912,10 @@ Public Class LandUseAttributeCollection
             ' this into the first loop would exclude a shared chart before a later item had
             ' the chance to retain it.
             For Each lItem As LandUseAttributeItem In Me
-                If lItem.LUsMedianChart IsNot Nothing AndAlso Not lLUsMedianChartList_Working.Contains(lItem.LUsMedianChart) Then
+                If lItem.LUsMedianChart IsNot Nothing AndAlso Not lLUsMedianChartList_Working.Contains(lItem.LUsMedianChart) AndAlso Not lResultList.Contains(lItem.LUsMedianChart) Then
                     lResultList.Add(lItem.LUsMedianChart)
                 End If
-                If lItem.LUsSumChart IsNot Nothing AndAlso Not lLUsSumChartList_Working.Contains(lItem.LUsSumChart) Then
+                If lItem.LUsSumChart IsNot Nothing AndAlso Not lLUsSumChartList_Working.Contains(lItem.LUsSumChart) AndAlso Not lResultList.Contains(lItem.LUsSumChart) Then
                     lResultList.Add(lItem.LUsSumChart)
                 End If
             Next
@@ -1111,7 +1101,7 @@ Public Class LandUseAttributeCollection
     Protected Overrides Sub OnSetComplete(index As Integer, oldValue As [Object], newValue As [Object])
         ' Invokes OnListChanged
         If oldValue IsNot newValue Then
-            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemAdded, index))
+            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemChanged, index))
         End If
     End Sub
     Protected Overrides Sub OnValidate(value As [Object])

@@ -702,6 +702,7 @@ Public Class ModelAttrItem
                 If Not _layerID.Equals(System.Guid.Empty) Then
                     If (_layer.ID.Equals(_layerID) = False) Then
                         _layer = Nothing
+                        _attribute = Nothing
                     End If
                 End If
             End If
@@ -1138,7 +1139,8 @@ Public Class ModelAttrItem
                     Next
                 ElseIf Not _layer Is Nothing AndAlso
                    _layer.Attributes.Contains(_attributeName) AndAlso
-                   _canRename Then
+                   _canRename AndAlso
+                   IsCompatibleAttribute(_layer.Attributes.Item(_attributeName)) Then
                     ' search in layer attemtes for matching attr name value
                     _attribute = _layer.Attributes.Item(_attributeName)
                     ' Storing the found attribute's ID makes later lookups go by ID, so the
@@ -1539,6 +1541,14 @@ Public Class ModelAttrItem
             ValueType = eRet
         End Get
     End Property
+
+    ' Same compatibility rule as ResetAttribute, based on the stored value type.
+    Private Function IsCompatibleAttribute(ByVal attr As ICVAttribute) As Boolean
+        Return ((_valueType = ecv_ValueType.Boolean AndAlso attr.IsBoolean = True) OrElse
+            (_valueType = ecv_ValueType.Number AndAlso (attr.DataType = ecv_FieldType.Double OrElse
+            attr.DataType = ecv_FieldType.Integer OrElse attr.DataType = ecv_FieldType.Single OrElse
+            attr.DataType = ecv_FieldType.SmallInteger)) OrElse (_valueType = ecv_ValueType.String AndAlso attr.DataType = ecv_FieldType.String))
+    End Function
 
     'private members
     Private _analysis As ICVAnalysis = Nothing

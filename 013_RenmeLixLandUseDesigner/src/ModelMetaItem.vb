@@ -49,6 +49,8 @@ Public Class ModelMetaItem
            End If
 
            ' An item without a layer becomes a template item and is not bound to any field.
+           _ValueType = anLUDItem.ValueType
+           _bFormulaBased = anLUDItem.IsFormulaBased
            If Not _Layer Is Nothing Then
                _bIsTemplateItem = False
                Initialize(Layer.Analysis)
@@ -994,7 +996,7 @@ Public Class ModelMetaItem
                Return sReturn
            End Get
            Set(ByVal value As String)
-               If value = _sNONE Then
+               If value Is _sNONE Then
 
                    value = "0"
                End If

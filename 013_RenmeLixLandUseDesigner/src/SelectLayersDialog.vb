@@ -168,6 +168,8 @@ Public Class SelectLayersDialog
         Catch ex As Exception
             'Standard Practice
             CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectLayers_Show"), ex, ecv_ErrorLevel.Critical)
+        Finally
+            If frm IsNot Nothing Then frm.Dispose()
         End Try
         ' Returns Nothing when the dialog is cancelled, closed without OK, or fails.
         Return retVal

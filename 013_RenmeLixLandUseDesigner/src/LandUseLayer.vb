@@ -998,9 +998,8 @@ Public Class LandUseLayer
             ' is found below, the new ID is kept and is what the getter returns afterwards.
             _EBLayerID = gdLayer
             If Not (_ExistingBuildingsLayer Is Nothing) AndAlso Not (_EBLayerID = Guid.Empty) Then
-                If Not (_ExistingBuildingsLayer.ID.Equals(_Layer.ID)) Then
+                If Not (_ExistingBuildingsLayer.ID.Equals(_EBLayerID)) Then
                     _ExistingBuildingsLayer = Nothing
-                    Exit Property
                 End If
             End If
             ' Looks up the layer object by ID only when none is held and the ID is not empty;

@@ -308,15 +308,18 @@ Public Class AlertsMapManager
 
                     ' Map events are held while elements are unselected and released afterwards.
                     DirectCast(map, IMap).DelayEvents(True)
-                    For Each ag As Object In _alertGraphics
-                        If (DirectCast(ag, AlertGraphic)).UnselectElement(pGCSelect) Then
-                            'keep unselecting
-                            bResult = True
-                        End If
-                    Next
-                    DirectCast(map, IMap).DelayEvents(False)
+                    Try
+                        For Each ag As Object In _alertGraphics
+                            If (DirectCast(ag, AlertGraphic)).UnselectElement(pGCSelect) Then
+                                'keep unselecting
+                                bResult = True
+                            End If
+                        Next
+                    Finally
+                        DirectCast(map, IMap).DelayEvents(False)
 
-                    _analysis.ActiveDocumentEvents = docEvts
+                        _analysis.ActiveDocumentEvents = docEvts
+                    End Try
                 End If
             End If
         Catch ex As System.Exception
@@ -446,6 +449,11 @@ Public Class AlertsMapManager
 
     Public Sub DrawAlerts(ByVal map As IMap) Implements RenmeLix.Analysis.ICVAlertsDrawingManager.DrawAlerts
         Dim cvMap As IBasicMap
+
+        ' Calls before any analysis is loaded are ignored.
+        If _analysis Is Nothing Then
+            Return
+        End If
 
         ' Visibility is tested on the active scenario map if there is one, else on the scenario
         ' with the same name, else on the passed map. Drawing always goes to the passed map.

@@ -42,8 +42,9 @@ Public Class CVAboutCmd
   ''' window its owner.
   ''' </summary>
   Public Overrides Sub OnClick()
-    Dim about As New AboutCV
-    about.ShowDialog(Extension.FormsManager.AppWindow)
+    Using about As New AboutCV
+      about.ShowDialog(Extension.FormsManager.AppWindow)
+    End Using
   End Sub
 
   ''' <summary>

@@ -264,6 +264,7 @@ Partial Public Class CVAnalysisManagementPanel
       _BaseNode.Nodes.Add(_IndicatorsNode)
       _BaseNode.Nodes.Add(_AlertsNode)
       _BaseNode.Nodes.Add(_ChartsNode)
+      _BaseNode.Nodes.Add(_ReportsNode)
       _BaseNode.Expand()
 
       ' The alerts folder gets fixed sub-folders per alerted element type. Their tags match the

@@ -531,6 +531,25 @@ Partial Public Class CVAnalysisManagementPanel
             End If
         Next
 
+        '-- Every layer is a category: move attribute nodes from each layer's old category
+        For Each layer As TreeNode In _AttributesNode.Nodes
+            Dim layerFrom As TreeNode = Nothing, layerTo As TreeNode = Nothing
+            For Each cat As TreeNode In layer.Nodes
+                If cat.Text = sCategoryFrom Then
+                    layerFrom = cat
+                ElseIf cat.Text = sCategoryTo Then
+                    layerTo = cat
+                End If
+            Next
+            If Not (layerFrom Is Nothing Or layerTo Is Nothing) Then
+                For i = layerFrom.Nodes.Count - 1 To 0 Step -1
+                    node = layerFrom.Nodes(i)
+                    layerFrom.Nodes.Remove(node)
+                    layerTo.Nodes.Add(node)
+                Next
+            End If
+        Next
+
         '-- Handle map category nodes (located under main category node): setting nodeFrom and nodeTo on the categories subject to nodes with that name
         For Each cat As TreeNode In _CategoryBaseNode.Nodes
             If (cat.Text = sCategoryFrom) Then

@@ -246,7 +246,8 @@ Partial Public Class CVAnalysisManagementPanel
         If (_bDragging) Then
             ' The drag uses _DragObject as its data, and the call goes through Tree_DragOver, so
             ' the hovered category is selected by the same rules as in a normal drag-over.
-            Dim dragArgs As New DragEventArgs(_DragObject, 0, e.X, e.Y, DragDropEffects.Move, DragDropEffects.None)
+            Dim screenPt As Point = Tree.PointToScreen(New Point(e.X, e.Y))
+            Dim dragArgs As New DragEventArgs(_DragObject, 0, screenPt.X, screenPt.Y, DragDropEffects.Move, DragDropEffects.None)
             Tree_DragOver(Tree, dragArgs)
         End If
 

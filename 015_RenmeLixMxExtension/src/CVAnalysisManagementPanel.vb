@@ -106,6 +106,9 @@ Partial Public Class CVAnalysisManagementPanel
             End If
             ' The panel is marked inactive only on an explicit Dispose, not during finalization.
             _bActivated = False
+            If _Extension IsNot Nothing Then
+                RemoveHandler _Extension.AnalysisLoaded, AddressOf _AppMan_AnalysisLoaded
+            End If
         End If
         MyBase.Dispose(disposing)
     End Sub

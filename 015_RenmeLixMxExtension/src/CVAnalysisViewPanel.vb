@@ -77,7 +77,7 @@ Public Class CVAnalysisViewPanel
         _FormsMgr = _Extension.FormsManager
         AddFormsMgrHandlers()
 
-        If _State.IsAnalysis AndAlso Not Analysis Is Nothing Then
+        If _State.IsAnalysis AndAlso Not _Extension.ActiveAnalysis Is Nothing Then
             Me._AppMan_AnalysisLoaded(Me, New Analysis.AnalysisEventArgs(Me._Extension.ActiveAnalysis))
         End If
 
@@ -465,10 +465,14 @@ Public Class CVAnalysisViewPanel
     End Sub
 
     ''' <summary>
-    ''' Each remove runs before its field is cleared, for the same reason. The timer is not stopped
-    ''' here.
+    ''' Each remove runs before its field is cleared, for the same reason. The timer is stopped
+    ''' first.
     ''' </summary>
     Private Sub _FormsMgr_ExtensionClosing()
+        _Timer.Enabled = False
+        RemoveHandler _Extension.AnalysisLoaded, AddressOf _AppMan_AnalysisLoaded
+        RemoveHandler _Editor.EditingStarted, AddressOf _Editor_EditingStarted
+        RemoveHandler _Editor.EditingStopped, AddressOf _Editor_EditingStopped
         _Extension = Nothing
         _State = Nothing
         RemoveFormsMgrHandlers()
@@ -550,11 +554,10 @@ Public Class CVAnalysisViewPanel
             Dim nIndex As Integer = 0
             nIndex = Me.cboActiveScenario.Items.IndexOf(e.Component.Name)
             If nIndex >= 0 Then
-                If Me.cboActiveScenario.Text = e.Component.Name Then
+                If Me.cboActiveScenario.Text = e.Component.Name AndAlso Me.cboActiveScenario.Items.Count > 1 Then
                     ' The removed scenario is the selected one, so selection moves to another
                     ' entry first, which activates that map through the handler above. If the
-                    ' removed entry is the only one, index 1 does not exist and the assignment
-                    ' throws.
+                    ' removed entry is the only one, the selection is not moved.
                     If Me.cboActiveScenario.SelectedIndex = 0 Then
                         Me.cboActiveScenario.SelectedIndex = 1
                     Else

@@ -23,6 +23,7 @@ Public MustInherit Class CVBaseCommand
     ''' </summary>
     Protected f As Boolean
     Protected _Bitmap As Bitmap
+    Private _hBitmap As IntPtr = IntPtr.Zero
     Protected _iHelpContextId As Integer
     Protected _Application As IApplication
     ''' <summary>
@@ -216,8 +217,11 @@ Public MustInherit Class CVBaseCommand
             If _Bitmap Is Nothing Then
                 Return 0
             End If
-            ' Each read creates a new GDI bitmap handle from _Bitmap.
-            Return _Bitmap.GetHbitmap().ToInt32()
+            ' The GDI bitmap handle is created from _Bitmap on the first read and reused afterwards.
+            If _hBitmap = IntPtr.Zero Then
+                _hBitmap = _Bitmap.GetHbitmap()
+            End If
+            Return _hBitmap.ToInt32()
         End Get
     End Property
 

@@ -104,6 +104,8 @@ Public Class CVLoadTemplateCmd
                  System.Windows.Forms.MessageBoxButtons.OK, _
                  System.Windows.Forms.MessageBoxIcon.Exclamation, _
                  MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
+        Finally
+            fd.Dispose()
         End Try
     End Sub
 

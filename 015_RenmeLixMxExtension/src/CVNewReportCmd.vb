@@ -46,8 +46,9 @@ Public Class CVNewReportCmd
   ''' </summary>
   Public Overrides Sub OnClick()
     Try
-      Dim r As New NewReportWizard(Extension.FormsManager)
-      r.ShowDialog(Extension.FormsManager.AppWindow)
+      Using r As New NewReportWizard(Extension.FormsManager)
+        r.ShowDialog(Extension.FormsManager.AppWindow)
+      End Using
     Catch ex As Exception
       CVError.ShowError(AppWindow, "NewReportWizardCmd Error:", ex)
     End Try

@@ -237,7 +237,11 @@ Public Class CVRepairAnalysisCmd
                 mb.Display(AppWindow)
 
                 layer2 = DirectCast(DirectCast(combo.SelectedItem, ComboItem).Value, RenmeLix.Analysis.ICVLayer)
-                layer2.Name = layer2.Name & "_2"
+                Dim iSuffix As Integer = 2
+                Do While an.Layers.Item(layer2.Name & "_" & iSuffix.ToString()) IsNot Nothing
+                    iSuffix += 1
+                Loop
+                layer2.Name = layer2.Name & "_" & iSuffix.ToString()
                 ' The new name is also written to the matching map layers, so the map and the
                 ' analysis keep the same name.
                 UpdateMapLayerNames(layer2)
@@ -517,6 +521,8 @@ Public Class CVRepairAnalysisCmd
 
         linker = elem.Analysis.Links
 
+        Try
+
         ' The formula is read while IsLinked is True, and IsLinked is False while links are
         ' created. layername stays Nothing for indicators.
         If TypeOf elem Is ICVAttribute Then
@@ -565,13 +571,14 @@ Public Class CVRepairAnalysisCmd
             Next
         End If
 
-        ' IsLinked is restored only when linking finishes. If a Link call throws, IsLinked stays
-        ' False.
-        If TypeOf elem Is ICVAttribute Then
-            DirectCast(elem, ICVAttribute).IsLinked = True
-        ElseIf TypeOf elem Is ICVIndicator Then
-            DirectCast(elem, ICVIndicator).IsLinked = True
-        End If
+        Finally
+            ' IsLinked is restored when linking finishes, including when a Link call throws.
+            If TypeOf elem Is ICVAttribute Then
+                DirectCast(elem, ICVAttribute).IsLinked = True
+            ElseIf TypeOf elem Is ICVIndicator Then
+                DirectCast(elem, ICVIndicator).IsLinked = True
+            End If
+        End Try
     End Sub
 
     Private Function GetElement(ByVal an As ICVAnalysis, ByVal type As ecv_ComponentType, ByVal id As Guid) As ICVAnalysisComponent
@@ -638,6 +645,7 @@ Public Class CVRepairAnalysisCmd
 
         ' The report is shown in a modal 700x700 window with a read-only text box.
         md.ShowDialog(Extension.FormsManager.AppWindow)
+        md.Dispose()
     End Sub
 
     Private Function GetCVLayer(ByVal layer As ESRI.ArcGIS.Carto.ILayer, ByVal analysis As RenmeLix.Analysis.ICVAnalysis) As RenmeLix.Analysis.ICVLayer

@@ -58,6 +58,8 @@ Public Class CVSaveTemplateCmd
                  MessageBoxButtons.OK, _
                  MessageBoxIcon.Exclamation, _
                  MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
+        Finally
+            w.Dispose()
         End Try
     End Sub
 

@@ -91,6 +91,7 @@ Public Class CVSplitterArea
         End Try
         Try
             If _Splitter IsNot Nothing Then
+                RemoveHandler _Splitter.SplitterMoved, AddressOf _Splitter_SplitterMoved
                 _Splitter.Dispose()
                 _Splitter = Nothing
             End If
@@ -103,6 +104,7 @@ Public Class CVSplitterArea
             End If
         Catch
         End Try
+        If _Control IsNot Nothing Then RemoveHandler _Control.SizeChanged, AddressOf _Control_SizeChanged
         _Control = Nothing
         _Joined = Nothing
         Try
@@ -165,12 +167,15 @@ Public Class CVSplitterArea
         End Get
         Set(ByVal value As Integer)
             _iAreas = value
-            ' Going back to two areas restores the original three controls and drops the
-            ' references to the third panel, its splitter and its sub-area.
+            ' Going back to two areas restores the original three controls and disposes the
+            ' third panel, its splitter and its sub-area.
             If _iAreas = 2 Then
                 If _Panel3 IsNot Nothing Then
                     _Control.Controls.Clear()
                     _Control.Controls.AddRange(New Control() {_Panel2, _Splitter, _Panel1})
+                    If _Area3 IsNot Nothing Then _Area3.Dispose()
+                    _Panel3.Dispose()
+                    If _Splitter2 IsNot Nothing Then _Splitter2.Dispose()
                     _Panel3 = Nothing
                     _Splitter2 = Nothing
                     _Area3 = Nothing
@@ -272,7 +277,7 @@ Public Class CVSplitterArea
             If _bIgnoreJoin = False Then
                 _Joined = value
                 _bIgnoreJoin = True
-                _Joined.Joined = Me
+                If _Joined IsNot Nothing Then _Joined.Joined = Me
                 _bIgnoreJoin = False
                 JoinValues()
             End If

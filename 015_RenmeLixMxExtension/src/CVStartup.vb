@@ -48,8 +48,9 @@ Public Class CVStartup
             Dim retUID As New UIDClass
             retUID.Value = "RenmeLix.MxExtension.StartCmd2"
             Try
-                Dim cvKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE").OpenSubKey("RenmeLix").OpenSubKey("Scenario 360", True)
-                cvKey.SetValue("StartingUp", 0)
+                Using cvKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\RenmeLix\Scenario 360", True)
+                    cvKey.SetValue("StartingUp", 0)
+                End Using
             Catch
             End Try
             Return retUID

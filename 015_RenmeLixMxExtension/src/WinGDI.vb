@@ -55,6 +55,7 @@ Public Structure COLORREF
   End Sub
 
   Public Sub New(ByVal r As Byte, ByVal g As Byte, ByVal b As Byte, ByVal a As Byte)
+    ' GDI reads a COLORREF as 0x00BBGGRR and needs its high byte to be 0, so alpha is not kept.
     Me.a = 0
     Me.b = b
     Me.g = g
@@ -63,13 +64,15 @@ Public Structure COLORREF
 
   Public ReadOnly Property IsValid() As Boolean
     Get
-      Return Equals(CLR_INVALID)
+      Return Not Equals(CLR_INVALID)
     End Get
   End Property
 
   Public Shared ReadOnly Property CLR_INVALID() As COLORREF
     Get
-      Return New COLORREF(255, 255, 255, 255)
+      Dim cr As New COLORREF(255, 255, 255)
+      cr.a = 255
+      Return cr
     End Get
   End Property
 

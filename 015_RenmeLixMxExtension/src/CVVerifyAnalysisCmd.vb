@@ -330,6 +330,7 @@ Public Class CVVerifyAnalysisCmd
         ' Modal and owned by the application window, so the click returns only after the report is
         ' closed.
         frm.ShowDialog(Extension.FormsManager.AppWindow)
+        frm.Dispose()
 
     End Sub
 

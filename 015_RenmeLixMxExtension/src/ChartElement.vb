@@ -56,8 +56,8 @@ Public Class ChartElement
         ElementName = "Chart"
         ElementType = "Chart"
 
-        ' If no extension was found here, no AnalysisLoaded handler is registered and the element
-        ' never picks up a later analysis.
+        ' If no extension was found here, no AnalysisLoaded handler is registered until the element
+        ' is activated.
         Me.defineEventHandlers()
     End Sub
 
@@ -106,6 +106,17 @@ Public Class ChartElement
         Catch
 
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' remove extension and analysis event handlers
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub RemoveEventHandlers()
+        If _Ext IsNot Nothing Then
+            RemoveHandler _Ext.AnalysisLoaded, AddressOf _ExtEvents_AnalysisLoaded
+        End If
+        RemoveAnalysisEventHandlers()
     End Sub
 
     ''' <summary>
@@ -257,8 +268,9 @@ Public Class ChartElement
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub _ExtEvents_AnalysisLoaded(ByVal sender As Object, ByVal e As RenmeLix.Analysis.AnalysisEventArgs)
-        ' The new analysis is adopted only when none is held, so handlers are never added twice.
-        If _Analysis Is Nothing Then
+        ' A different analysis replaces the held one, and the handlers move to it.
+        If _Analysis IsNot e.Analysis Then
+            RemoveAnalysisEventHandlers()
             Me._Analysis = e.Analysis
             DefineAnalysisEventHanlders()
         End If
@@ -296,6 +308,7 @@ Public Class ChartElement
             If _Chart Is e.Component Then
                 Me._ChartCtrl.Dispose()
                 Me._ChartCtrl = Nothing
+                Me._Chart = Nothing
             End If
         ElseIf e.ComponentType = ecv_ComponentType.Scenario Then
             ' ArrayList.Remove does nothing when the scenario is not in the list.
@@ -354,6 +367,14 @@ Public Class ChartElement
     ''' <remarks></remarks>
     Public Overrides Sub SaveElement(ByVal settings As System.Collections.IDictionary)
 
+        If Me._ChartCtrl Is Nothing AndAlso Me._Settings IsNot Nothing Then
+            ' Settings not yet applied to a control are saved as they were loaded.
+            For Each key As Object In New ArrayList(Me._Settings.Keys)
+                settings.Item(key) = Me._Settings.Item(key)
+            Next
+            Exit Sub
+        End If
+
         If Me._Chart IsNot Nothing Then
             settings.Item("ChartID") = Me._Chart.ID.ToString
         End If
@@ -410,8 +431,11 @@ Public Class ChartElement
     ''' </summary>
     ''' <remarks></remarks>
     Public Overrides Sub ActivateElement()
-        ' This re-fetches the extension and analysis that DeactivateElement cleared.
+        ' This re-fetches the extension and analysis that DeactivateElement cleared, and
+        ' registers their handlers again.
+        Me.RemoveEventHandlers()
         Me.FindS360Extension()
+        Me.defineEventHandlers()
 
         If Me._Chart Is Nothing Then
             ' Guid.Empty means no chart was ever assigned, so there is nothing to look up.
@@ -432,6 +456,7 @@ Public Class ChartElement
     ''' </summary>
     ''' <remarks></remarks>
     Public Overrides Sub DeactivateElement()
+        Me.RemoveEventHandlers()
         Me._Ext = Nothing
         Me._Analysis = Nothing
     End Sub
@@ -468,9 +493,10 @@ Public Class ChartElement
             Dim hBitmap As IntPtr = New IntPtr
             Dim hBMDC As IntPtr = New IntPtr
 
-            ' The chart shows the scenario named by the active map. This requires an analysis to
-            ' be held.
-            Me._ChartCtrl.Scenario = Me.Analysis.Scenarios(Me.Analysis.ActiveMapName)
+            ' The chart shows the scenario named by the active map when an analysis is held.
+            If Me.Analysis IsNot Nothing Then
+                Me._ChartCtrl.Scenario = Me.Analysis.Scenarios(Me.Analysis.ActiveMapName)
+            End If
             ' The control is sized to the target area so the rendered bitmap copies 1:1.
             Me._ChartCtrl.Size = New System.Drawing.Size(area.Width, area.Height)
 
@@ -497,6 +523,8 @@ Public Class ChartElement
             BmImage.Dispose()
             ' GetHbitmap creates a new GDI bitmap that the caller must delete.
             WinGDI.DeleteObject(hBitmap)
+            bmMap.Dispose()
+            PlotStream.Dispose()
         End If
     End Sub
 
@@ -523,10 +551,14 @@ Public Class ChartElement
     ''' <remarks></remarks>
     Public Overrides Property BackColor() As System.Drawing.Color
         Get
-            ' The getter needs a control, while the setter silently ignores the value without one.
+            ' Without a control the colour kept by the base class is returned.
+            If Me._ChartCtrl Is Nothing Then
+                Return MyBase.BackColor
+            End If
             Return Me._ChartCtrl.BackColor
         End Get
         Set(ByVal value As System.Drawing.Color)
+            MyBase.BackColor = value
             If Not Me._ChartCtrl Is Nothing Then
                 Me._ChartCtrl.BackColor = value
             End If

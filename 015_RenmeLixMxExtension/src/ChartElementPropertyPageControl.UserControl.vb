@@ -116,6 +116,7 @@ Public Class ChartElementPropertyPageControl
             elem.ShowLegend = chkLegend.Checked
             elem.ShowPreviousValues = chkPrevValues.Checked
         Next
+        _bDirty = False
     End Sub
 
     Private Sub ListCharts(ByVal an As Analysis.ICVAnalysis)
@@ -137,6 +138,11 @@ Public Class ChartElementPropertyPageControl
         Dim scen As Analysis.ICVScenario
 
         item = Nothing
+        lstScenarios.Items.Clear()
+
+        If elem.Analysis Is Nothing Then
+            Return
+        End If
 
         For Each scen In elem.Analysis.Scenarios
             item = lstScenarios.Items.Add(scen.Name)

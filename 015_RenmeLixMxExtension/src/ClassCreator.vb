@@ -105,6 +105,8 @@ Public MustInherit Class ClassCreator
                 Catch
                 Finally
                     Marshal.ReleaseComObject(wksp2) : wksp2 = Nothing
+                    ' obj is the same wrapper as wksp2, so it has already been released.
+                    obj = Nothing
                 End Try
             End If
         Catch
@@ -225,6 +227,9 @@ Public Class ObjectClassCreator
         If TypeOf obj Is IFeatureWorkspace Then
             aFWksp = DirectCast(obj, IFeatureWorkspace)
         Else
+            If obj IsNot Nothing Then
+                Marshal.ReleaseComObject(obj)
+            End If
             Throw New InvalidWorkspaceNameException()
         End If
 
@@ -237,6 +242,8 @@ Public Class ObjectClassCreator
             If obj IsNot Nothing Then
                 Marshal.ReleaseComObject(obj)
                 obj = Nothing
+                ' aFWksp is the same wrapper as obj, so it has already been released.
+                aFWksp = Nothing
             End If
             If aFWksp IsNot Nothing Then
                 Marshal.ReleaseComObject(aFWksp)

@@ -80,6 +80,9 @@ Public Class FeatureClassCreator
         If TypeOf oObject Is IFeatureWorkspace Then
             ofWksp = CType(oObject, IFeatureWorkspace)
         Else
+            If oObject IsNot Nothing Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oObject)
+            End If
             Throw New InvalidWorkspaceNameException()
         End If
 
@@ -94,6 +97,8 @@ Public Class FeatureClassCreator
             If oObject IsNot Nothing Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oObject)
                 oObject = Nothing
+                ' ofWksp is the same wrapper as oObject, so it has already been released.
+                ofWksp = Nothing
             End If
 
             If ofWksp IsNot Nothing Then

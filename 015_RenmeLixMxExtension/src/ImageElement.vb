@@ -659,17 +659,42 @@ Public MustInherit Class ImageElement
 
 #Region "IClone Implementation"
     Public Sub Assign(ByVal src As ESRI.ArcGIS.esriSystem.IClone) Implements ESRI.ArcGIS.esriSystem.IClone.Assign
-        src = Me
+        Dim srcElem As ImageElement = CType(src, ImageElement)
+        Me.SpatialReference = srcElem.SpatialReference
+        If srcElem.Geometry Is Nothing Then
+            Me.Geometry = Nothing
+        Else
+            Me.Geometry = CType(CType(srcElem.Geometry, ESRI.ArcGIS.esriSystem.IClone).Clone(), IGeometry)
+        End If
+        Me.ReferenceScale = srcElem.ReferenceScale
+        Me.ElementName = srcElem.ElementName
+        Me.ElementType = srcElem.ElementType
+        Me.BorderColor = srcElem.BorderColor
+        Me.BorderWidth = srcElem.BorderWidth
+        Me.Opacity = srcElem.Opacity
+        Me.ShowBorder = srcElem.ShowBorder
+        Me.BackColor = srcElem.BackColor
+        AssignElement(srcElem)
     End Sub
 
     Public Function Clone() As ESRI.ArcGIS.esriSystem.IClone Implements ESRI.ArcGIS.esriSystem.IClone.Clone
-        ' CloneElement builds the copy, and border colour, width and opacity are then copied
-        ' onto it from this element. The cast holds when the copy derives from ImageElement,
-        ' which implements IClone.
+        ' CloneElement builds the copy, and border, background, opacity, name and a clone of
+        ' the geometry are then copied onto it from this element. The cast holds when the copy
+        ' derives from ImageElement, which implements IClone.
         Dim c As IImageElement = Me.CloneElement()
         c.BorderColor = Me.BorderColor
         c.BorderWidth = Me.BorderWidth
         c.Opacity = Me.Opacity
+        c.ShowBorder = Me.ShowBorder
+        c.BackColor = Me.BackColor
+        Dim ce As ImageElement = TryCast(c, ImageElement)
+        If ce IsNot Nothing Then
+            ce.ElementName = Me.ElementName
+            ce.SpatialReference = Me.SpatialReference
+            If _Geometry IsNot Nothing Then
+                ce.Geometry = CType(CType(_Geometry, ESRI.ArcGIS.esriSystem.IClone).Clone(), IGeometry)
+            End If
+        End If
         Return CType(c, ESRI.ArcGIS.esriSystem.IClone)
     End Function
 

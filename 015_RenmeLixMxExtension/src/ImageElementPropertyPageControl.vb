@@ -71,6 +71,7 @@ Public Class ImageElementPropertyPageControl
             elem.BorderWidth = CType(udBorderWidth.Value, Integer)
             elem.BackColor = _BackBrush.Color
         Next
+        _bDirty = False
     End Sub
 
 #Region "private methods"
@@ -81,7 +82,9 @@ Public Class ImageElementPropertyPageControl
 
         ' Opacity must be within 0 to 1, or the track bar rejects the value; e.g. 0.4 becomes 40.
         trkTransparency.Value = CType(elem.Opacity * 100, Integer)
+        If _BorderBrush IsNot Nothing Then _BorderBrush.Dispose()
         _BorderBrush = New SolidBrush(elem.BorderColor)
+        If _BackBrush IsNot Nothing Then _BackBrush.Dispose()
         _BackBrush = New SolidBrush(elem.BackColor)
         ' Must lie within the spin box range, 0 to 100 by default, or the assignment throws.
         udBorderWidth.Value = elem.BorderWidth
@@ -119,6 +122,7 @@ Public Class ImageElementPropertyPageControl
             Dim dr As DialogResult
             dr = colorDlg.ShowDialog(Me)
             If dr = DialogResult.OK Then
+                _BorderBrush.Dispose()
                 _BorderBrush = New SolidBrush(colorDlg.Color)
                 Me.Refresh()
                 PageChanged()
@@ -139,6 +143,7 @@ Public Class ImageElementPropertyPageControl
         Dim dr As DialogResult
         dr = colorDlg.ShowDialog(Me)
         If dr = DialogResult.OK Then
+            _BackBrush.Dispose()
             _BackBrush = New SolidBrush(colorDlg.Color)
             Me.Refresh()
             PageChanged()

@@ -25,7 +25,7 @@
                 mPremierToolBarKey = mSettingsKey.CreateSubKey(mValueName)
             End If
             ' CreateSubKey opens an existing key, so registering again leaves a single entry.
-            mPremierToolBarKey.CreateSubKey(sKey)
+            mPremierToolBarKey.CreateSubKey(sKey).Close()
             mPremierToolBarKey.Close() : mPremierToolBarKey = Nothing
             mSettingsKey.Close() : mSettingsKey = Nothing
         End If
@@ -42,7 +42,7 @@
         ' Exits quietly when the key or entry is missing, so unregistering can be repeated.
         If mPremierToolBarKey Is Nothing Then Exit Sub
         Dim mSubKeyList As New System.Collections.ArrayList(mPremierToolBarKey.GetSubKeyNames())
-        If Not mSubKeyList.Contains(sKey) Then Exit Sub
+        If Not mSubKeyList.Contains(sKey) Then mPremierToolBarKey.Close() : Exit Sub
         mPremierToolBarKey.DeleteSubKey(sKey)
         mPremierToolBarKey.Close() : mPremierToolBarKey = Nothing
     End Sub

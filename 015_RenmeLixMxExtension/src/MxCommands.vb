@@ -319,6 +319,8 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
   Private _sTooltip_Stop As String
   Private _bmpStart As System.Drawing.Bitmap
   Private _bmpStop As System.Drawing.Bitmap
+  Private _hbmpStart As IntPtr = IntPtr.Zero
+  Private _hbmpStop As IntPtr = IntPtr.Zero
   Private refreshCmd As Boolean
   Private cmdUID As UID
   Public Const ClassId As String = "769cf49a-909f-4a71-9790-67be2aeab7fa"
@@ -522,11 +524,13 @@ Public Class CVEditingCmd : Inherits CVBaseCommand
 
   Public Overrides ReadOnly Property Bitmap() As Integer
     Get
-      ' A new bitmap handle is created on every call.
+      ' Each bitmap handle is created once and reused on later calls.
       If _bChecked = True Then
-        Return _bmpStop.GetHbitmap.ToInt32
+        If _hbmpStop = IntPtr.Zero Then _hbmpStop = _bmpStop.GetHbitmap
+        Return _hbmpStop.ToInt32
       Else
-        Return _bmpStart.GetHbitmap.ToInt32
+        If _hbmpStart = IntPtr.Zero Then _hbmpStart = _bmpStart.GetHbitmap
+        Return _hbmpStart.ToInt32
       End If
 
     End Get

@@ -8,6 +8,7 @@ Imports System
 Public Class SavedViewsCtrl
     Private _cvApp As RenmeLix.Analysis.ICVApplication
     Private _fullDisplayedName As String
+    Private _curFont As System.Drawing.Font
 
     Public Sub New(ByVal cvApplication As RenmeLix.Analysis.ICVApplication)
         MyBase.New()
@@ -16,6 +17,7 @@ Public Class SavedViewsCtrl
         InitializeComponent()
         _cvApp = cvApplication
         AddHandler _cvApp.ViewBrowser.BrowserViewChanged, AddressOf ViewBrowser_ViewChanged
+        AddHandler Me.Disposed, AddressOf SavedViewsCtrl_Disposed
         ' Called once directly so that the label shows the current name at once, not after the
         ' first change.
         ViewBrowser_ViewChanged(Nothing, Nothing)
@@ -36,30 +38,43 @@ Public Class SavedViewsCtrl
         End Try
     End Sub
 
+    Private Sub SavedViewsCtrl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs)
+        If (Not _cvApp Is Nothing) Then
+            RemoveHandler _cvApp.ViewBrowser.BrowserViewChanged, AddressOf ViewBrowser_ViewChanged
+        End If
+    End Sub
+
     Private Sub ViewBrowser_ViewChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The full name is kept for the tooltip, while the label may show a shortened form.
         _fullDisplayedName = _cvApp.ViewBrowser.CurrentViewName
         Dim cvName As String = _fullDisplayedName
         Dim fontFam As System.Drawing.FontFamily = New System.Drawing.FontFamily(Me.lblCurViewName.Font.Name)
         ' The font is reset to 8.25 pt on every change before display mode may replace it.
-        Me.lblCurViewName.Font = New System.Drawing.Font(fontFam, System.Convert.ToSingle(8.25))
+        Dim oldFont As System.Drawing.Font = _curFont
+        _curFont = New System.Drawing.Font(fontFam, System.Convert.ToSingle(8.25))
+        fontFam.Dispose()
+        Me.lblCurViewName.Font = _curFont
+        If (Not oldFont Is Nothing) Then
+            oldFont.Dispose()
+        End If
         If (RenmeLix.AnalysisUI.GUIHelper.DisplayMode) Then
             RenmeLix.AnalysisUI.GUIHelper.SetDisplayModeFont(Me.lblCurViewName)
         End If
         ' Usable width is the label width minus its horizontal padding.
         Dim fullWidth As Integer = (Me.lblCurViewName.Width - Me.lblCurViewName.Padding.Horizontal)
         Try
-            Dim gfx As System.Drawing.Graphics = Me.lblCurViewName.CreateGraphics
+            Using gfx As System.Drawing.Graphics = Me.lblCurViewName.CreateGraphics
             If gfx.MeasureString(_fullDisplayedName, Me.lblCurViewName.Font).Width > fullWidth Then
                 ' Drops one character at a time until the name plus "..." fits. For example,
                 ' "Downtown Growth Plan" may become "Downtown Gro...".
-                While gfx.MeasureString(cvName & "...", Me.lblCurViewName.Font).Width > fullWidth
+                While cvName.Length > 0 AndAlso gfx.MeasureString(cvName & "...", Me.lblCurViewName.Font).Width > fullWidth
                     cvName = cvName.Substring(0, cvName.Length - 1)
                 End While
                 cvName = cvName & "..."
             End If
-            gfx.Dispose()
+            End Using
         Catch
+            cvName = _fullDisplayedName
         End Try
         Me.lblCurViewName.Text = cvName
     End Sub

@@ -816,6 +816,8 @@ Public Class ScenarioComparison
   Private Sub mnu11V_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu11V.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.V11)
+      btnSelectLayout.ImageIndex = 2
+      ActivateScenarioControls(2)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -824,6 +826,8 @@ Public Class ScenarioComparison
   Private Sub mnu11H_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu11H.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.H11)
+      btnSelectLayout.ImageIndex = 1
+      ActivateScenarioControls(2)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -832,6 +836,8 @@ Public Class ScenarioComparison
   Private Sub mnu12V_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu12V.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.V12)
+      btnSelectLayout.ImageIndex = 4
+      ActivateScenarioControls(3)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -840,6 +846,8 @@ Public Class ScenarioComparison
   Private Sub mnu12H_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu12H.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.H12)
+      btnSelectLayout.ImageIndex = 3
+      ActivateScenarioControls(3)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -848,6 +856,8 @@ Public Class ScenarioComparison
   Private Sub mnu13V_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu13V.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.V13)
+      btnSelectLayout.ImageIndex = 6
+      ActivateScenarioControls(4)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -856,6 +866,8 @@ Public Class ScenarioComparison
   Private Sub mnu13H_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu13H.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.H13)
+      btnSelectLayout.ImageIndex = 5
+      ActivateScenarioControls(4)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -864,6 +876,8 @@ Public Class ScenarioComparison
   Private Sub mnu22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu22.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.Cross)
+      btnSelectLayout.ImageIndex = 7
+      ActivateScenarioControls(4)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try
@@ -872,6 +886,8 @@ Public Class ScenarioComparison
   Private Sub mnu1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu1.Click
     Try
       DoLayout(ecv_ScenarioViewLayout.Single)
+      btnSelectLayout.ImageIndex = 0
+      ActivateScenarioControls(1)
     Catch ex As Exception
       CVError.ShowError(Me, New GuiException("", ex, ecv_ErrorLevel.Fatal))
     End Try

@@ -359,6 +359,17 @@ Public Class WindowModifier
                     End If
                 End If
             End If
+            Dim tblUid As ESRI.ArcGIS.esriSystem.UID = New ESRI.ArcGIS.esriSystem.UIDClass
+            tblUid.Value = "ArcMapUI.TableDockWindow"
+            Dim tblDockWin As ESRI.ArcGIS.Framework.IDockableWindow = docWinMgr.GetDockableWindow(tblUid)
+            If tblDockWin IsNot Nothing Then
+                If reopenTableWindow Then
+                    If Not tblDockWin.IsVisible Then
+                        tblDockWin.Show(True)
+                    End If
+                    reopenTableWindow = False
+                End If
+            End If
         End If
 
     End Sub
@@ -432,7 +443,7 @@ Public Class ToolbarModifier
                             End If
                         End If
                     Else
-                        If tb.IsVisible AndAlso Not _visibleToolbars.ContainsKey("RenmeLix_SavedViewsBrowserToolbar") Then
+                        If tb IsNot Nothing AndAlso tb.IsVisible AndAlso Not _visibleToolbars.ContainsKey("RenmeLix_SavedViewsBrowserToolbar") Then
                             tb.Dock(ESRI.ArcGIS.Framework.esriDockFlags.esriDockNone, Nothing)
                         End If
                     End If

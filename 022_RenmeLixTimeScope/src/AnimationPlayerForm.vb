@@ -150,7 +150,7 @@ Public Class AnimationPlayerForm
         SetupProgressFeedback()
 
         ' Play this each time
-        agEnvironment.PlayType = ESRI.ArcGIS.Animation.esriAnimationPlayType.esriAnimationPlayTypeOscillate
+        agEnvironment.PlayType = ESRI.ArcGIS.Animation.esriAnimationPlayType.esriAnimationPlayTypeDuration
         agEnvironment.IsIntervalPlay = False
         agEnvironment.PlayMode = ESRI.ArcGIS.Animation.esriAnimationPlayMode.esriAnimationPlayModeBackground
         agEnvironment.RestoreState = True

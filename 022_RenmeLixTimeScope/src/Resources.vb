@@ -110,16 +110,17 @@ Public Class Resources
 
   Public Shared Function SaveResource(ByVal sName As String, ByVal sFileName As String) As Boolean
     Try
-      Dim stream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("RenmeLix.TimeScope." & sName)
-      ' FileMode.Create overwrites an existing file. A missing resource leaves stream as Nothing,
-      ' which throws and returns False.
-      Dim fs As New IO.FileStream(sFileName, IO.FileMode.Create)
+      Dim bData() As Byte
+      Using stream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("RenmeLix.TimeScope." & sName)
+        ' FileMode.Create overwrites an existing file. A missing resource leaves stream as Nothing,
+        ' which throws and returns False.
+        ReDim bData(CType(stream.Length, Integer) - 1)
+        stream.Read(bData, 0, bData.Length)
+      End Using
 
-      Dim bData(CType(stream.Length, Integer) - 1) As Byte
-      stream.Read(bData, 0, bData.Length)
-      fs.Write(bData, 0, bData.Length)
-      stream.Close()
-      fs.Close()
+      Using fs As New IO.FileStream(sFileName, IO.FileMode.Create)
+        fs.Write(bData, 0, bData.Length)
+      End Using
     Catch ex As Exception
       Return False
     End Try

@@ -287,6 +287,7 @@ Partial Public Class SettingsWindow
             End If
             ListLayers()
         End If
+        w.Dispose()
     End Sub
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         MyBase.OnLoad(e)

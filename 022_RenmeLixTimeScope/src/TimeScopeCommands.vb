@@ -99,6 +99,7 @@ Public Class TimeScopeSettingsCmd
                 ' ShowDialog blocks until the window closes, so the Finally block runs after
                 ' the settings work is done.
                 settingsUI.ShowDialog()
+                settingsUI.Dispose()
             End If
 
         Catch ex As Exception
@@ -191,6 +192,7 @@ Public Class TimeScopeAnimationPlayerCmd
                 ' The player is modal to the application window.
                 PlayerWindow = New AnimationPlayerForm(Extension.ActiveAnalysis)
                 PlayerWindow.ShowDialog(AppWindow)
+                PlayerWindow.Dispose()
             End If
         Catch ex As Exception
             Util.ShowError(ex)

@@ -174,7 +174,7 @@ Public Class TimeScopeLayer
         End Get
 
         Set(ByVal d As Double)
-            If _Rate <= 0 Then _Rate = 1
+            If d <= 0 Then d = 1
             _Rate = d
         End Set
     End Property

@@ -176,7 +176,7 @@ Public Class TimeScopeLayerCollection
     Protected Overrides Sub OnSetComplete(ByVal index As Integer, ByVal oldValue As Object, ByVal newValue As Object)
         ' Assigning the same instance back raises no event.
         If Not oldValue Is newValue Then
-            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemAdded, index))
+            OnListChanged(New ListChangedEventArgs(ListChangedType.ItemChanged, index))
         End If
     End Sub
 

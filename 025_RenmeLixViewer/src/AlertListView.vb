@@ -209,6 +209,7 @@ Friend Class AlertListView
     ''' for this scenario are marked inactive. Otherwise only recorded alerts get rows.
     ''' </summary>
     Private Sub ShowScenario(ByVal scenario As ICVScenario)
+        If scenario Is Nothing Then Exit Sub
         _Scenario = scenario
         Dim alert As ICVAlert
         Dim alerts As ArrayList = CType(_Alerts(_Scenario), ArrayList)
@@ -269,7 +270,7 @@ Friend Class AlertListView
         End If
         For Each alert In alerts
             If Not existing.Contains(alert) Then existing.Add(alert)
-            row = GetRow(alert)
+            If scenario Is _Scenario Then row = GetRow(alert) Else row = Nothing
             If row Is Nothing Then
                 alertstoadd.Add(alert)
             Else

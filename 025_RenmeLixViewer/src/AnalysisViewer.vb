@@ -502,9 +502,8 @@ Public Class AnalysisViewer
 
     Try
       ProgressBarWindow.ShowProgressBar(Me, "Open Analysis", String.Format("Loading {0}", filename), "Extracting files...", 0, 2)
-      ' The comparison is case-sensitive. A name ending in ".PSC" skips extraction and goes
-      ' straight to CheckDocument.
-      If (System.IO.Path.GetExtension(filename) = ".psc") Then
+      ' The comparison ignores case, so a name ending in ".PSC" is also extracted.
+      If String.Equals(System.IO.Path.GetExtension(filename), ".psc", StringComparison.OrdinalIgnoreCase) Then
         Try
           ' GetTempFileName creates a unique empty file. It is deleted and replaced by a
           ' directory of the same name to get a unique extraction folder.
@@ -907,7 +906,7 @@ Public Class AnalysisViewer
     If btnZoomOut.Checked Then
       Reader.CurrentARTool = esriARTool.esriARToolNoneSelected
     Else
-      Reader.CurrentARTool = esriARTool.esriARToolLayoutZoomOut
+      Reader.CurrentARTool = esriARTool.esriARToolMapZoomOut
       CheckToolButton(btnZoomOut)
     End If
   End Sub

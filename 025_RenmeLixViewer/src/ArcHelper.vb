@@ -186,7 +186,8 @@ Friend MustInherit Class ArcHelper
     Shared Function GroupLayers(ByVal map As ARMap) As ArrayList
         Dim layers As ArrayList = GetLayerArray(map)
         Dim groups As New ArrayList
-        For Each layer As ARLayer In layers
+        For Each entry As ArrayList In layers
+            Dim layer As ARLayer = CType(entry(0), ARLayer)
             If layer.IsGroupLayer Then
                 groups.Add(layer)
             End If

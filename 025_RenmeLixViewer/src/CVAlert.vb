@@ -515,7 +515,7 @@ Friend Class CVAlert
                         MaxString = attName & " >"
                         If Not Range.MaxInRange Then MaxString &= "="
                     End If
-                    MaxString &= " " & Range.Maximum.ToString
+                    MaxString &= " " & Range.Maximum.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 If Range.MinActive Then
                     If Me._AlertInRange Then
@@ -525,7 +525,7 @@ Friend Class CVAlert
                         MinString = attName & " <"
                         If Not Range.MinInRange Then MinString &= "="
                     End If
-                    MinString &= " " & Range.Minimum.ToString
+                    MinString &= " " & Range.Minimum.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 ' Inside the range both bounds must hold (AND). Outside it, breaking either bound
                 ' is enough (OR).
@@ -601,17 +601,26 @@ Friend Class CVAlert
             ElseIf _LinkElement.ComponentType = ecv_ComponentType.Indicator Then
                 Result = "Indicator:" & Me._LinkElement.Name
             End If
+            Dim EqualsString As String
+            Dim OrString As String
+            If _AlertInRange Then
+                EqualsString = " equals "
+                OrString = " or "
+            Else
+                EqualsString = " does not equal "
+                OrString = " nor "
+            End If
             ' The first choice decides Yes or No. With no choices the text says No.
             If Me._Range.Type = ecv_RangeType.ChoiceBoolean Then
                 Dim range As ICVDiscreteRange = Me._Range
                 If range.Choices.Count > 0 Then
                     If CType(range.Choices(0), Boolean) Then
-                        Result &= " equals Yes"
+                        Result &= EqualsString & "Yes"
                     Else
-                        Result &= " equals No"
+                        Result &= EqualsString & "No"
                     End If
                 Else
-                    Result &= " equals No"
+                    Result &= EqualsString & "No"
                 End If
             ElseIf Me._Range.Type = ecv_RangeType.ChoiceNumber _
             OrElse Me._Range.Type = ecv_RangeType.ChoiceString Then
@@ -623,10 +632,10 @@ Friend Class CVAlert
                 If Me._Range.Type = ecv_RangeType.ChoiceNumber Then delim = "" Else delim = "'"
                 For Each Choice In range.Choices
                     If first Then
-                        Result &= " equals " & delim & Choice.ToString & delim
+                        Result &= EqualsString & delim & Choice.ToString & delim
                         first = False
                     Else
-                        Result &= " or " & delim & Choice.ToString & delim
+                        Result &= OrString & delim & Choice.ToString & delim
                     End If
                 Next
             ElseIf Me._Range.Type = ecv_RangeType.Continuous Then
@@ -669,7 +678,7 @@ Friend Class CVAlert
                             Else
                                 Result &= " <= " & range.Minimum.ToString
                             End If
-                            AndString = " and "
+                            AndString = " or "
                         Else
                             AndString = ""
                         End If

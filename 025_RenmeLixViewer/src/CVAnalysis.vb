@@ -268,21 +268,21 @@ Friend Class CVAnalysis
            ' Header and data rows both iterate Scenarios, so a scenario's column position matches
            ' in every row.
            For Each sc As ICVScenario In Scenarios
-               out.Write(sDelim & """" & sc.Name & """")
+               out.Write(sDelim & """" & Replace(sc.Name, """", """""") & """")
            Next
            out.Write(vbNewLine)
            For Each elm As ICVElement In elements
-               out.Write("""" & elm.Name & """")
+               If TypeOf elm Is ICVAssumption OrElse TypeOf elm Is ICVIndicator Then out.Write("""" & Replace(elm.Name, """", """""") & """")
                If TypeOf elm Is ICVAssumption Then
                    Dim assump As ICVAssumption = CType(elm, ICVAssumption)
                    For Each sc As ICVScenario In Scenarios
-                       out.Write(sDelim & """" & assump(sc).AsString & """")
+                       out.Write(sDelim & """" & Replace(assump(sc).AsString, """", """""") & """")
                    Next
                    out.Write(vbNewLine)
                ElseIf TypeOf elm Is ICVIndicator Then
                    Dim ind As ICVIndicator = CType(elm, ICVIndicator)
                    For Each sc As ICVScenario In Scenarios
-                       out.Write(sDelim & """" & ind(sc).AsString & """")
+                       out.Write(sDelim & """" & Replace(ind(sc).AsString, """", """""") & """")
                    Next
                    out.Write(vbNewLine)
                End If

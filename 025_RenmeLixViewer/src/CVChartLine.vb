@@ -191,7 +191,7 @@ Friend Class CVChartLine
             Else
                 If _Element Is Nothing Then
                     _Element = _Chart.Analysis.FindComponent(_ElementID, ecv_ComponentType.All)
-                    If Not (TypeOf (_Element) Is ICVAssumption OrElse TypeOf (_Element) Is ICVIndicator) Then Element = Nothing
+                    If Not (TypeOf (_Element) Is ICVAssumption OrElse TypeOf (_Element) Is ICVIndicator) Then _Element = Nothing
                 End If
                 Return _Element
             End If
@@ -206,6 +206,7 @@ Friend Class CVChartLine
             Else
                 _ElementID = Guid.Empty
             End If
+            _Element = Nothing
         End Set
     End Property
 
@@ -222,6 +223,7 @@ Friend Class CVChartLine
         End Get
         Set(Value As Guid)
             _ElementID = Value
+            _Element = Nothing
         End Set
     End Property
 

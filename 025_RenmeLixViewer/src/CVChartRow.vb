@@ -48,6 +48,7 @@ Friend Class CVChartRow
             Me._ChartCtrl.Dispose()
         End If
         Me._ChartCtrl = Nothing
+        Me.pnlHeader.Dispose()
         Me.Controls.Clear()
         MyBase.Dispose()
     End Sub
@@ -95,8 +96,8 @@ Friend Class CVChartRow
 
             Me._ChartCtrl = New CVChartControl(Me._Chart, Me._FormsMgr)
             Me.Controls.Add(Me._ChartCtrl)
-            Me.LayoutControls()
             Me.lblName.Text = Value.Name
+            Me.LayoutControls()
         End Set
     End Property
 
@@ -222,10 +223,15 @@ Friend Class CVChartRow
         Dim g As Graphics = Graphics.FromImage(bmp)
         g.DrawString(lblName.Text, lblName.Font, br, 0, 0)
         g.Dispose()
+        br.Dispose()
         ' Rotate the image so it takes less horizontal space
         bmp.RotateFlip(RotateFlipType.Rotate270FlipNone)
 
+        Dim oldImage As Image = Me.pctName.Image
         Me.pctName.Image = bmp
+        If Not oldImage Is Nothing Then
+            oldImage.Dispose()
+        End If
         pctName.Refresh()
 
     End Sub

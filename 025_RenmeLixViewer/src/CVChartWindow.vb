@@ -40,7 +40,7 @@ Friend Class CVChartWindow
 
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
         MyBase.OnSizeChanged(e)
-        Dim font As System.Drawing.Font
+        Dim font As System.Drawing.Font = Me.Font
         If Me._Chart IsNot Nothing AndAlso Me._Chart.ChartControl IsNot Nothing Then
             Dim min As Integer = Math.Min(Me.Width, Me.Height)
             ' Scaling starts once the smaller side reaches 440 px (440 / 55 = 8). For example, at
@@ -56,7 +56,7 @@ Friend Class CVChartWindow
                     font = New System.Drawing.Font(font.FontFamily, min / 25, font.Style, System.Drawing.GraphicsUnit.Point)
                     Me._Chart.ChartControl.Titles(1).Font = font
                 End If
-                ' Family and style come from the last title font read.
+                ' Family and style come from the last title font read, or the window font if none.
                 font = New System.Drawing.Font(font.FontFamily, min / 55, font.Style, System.Drawing.GraphicsUnit.Point)
                 For i As Integer = 0 To Me._Chart.ChartControl.ChartAreas.Count - 1
                     Me._Chart.ChartControl.ChartAreas(i).AxisX.TitleFont = font

@@ -185,6 +185,7 @@ Friend Class CVChart
                 ChartItem.TargetElement = Element
                 ChartItem.TargetColor = color
                 ChartItem.HasTarget = True
+                NewTargetLine = True
             End If
         Catch ex As Exception
 

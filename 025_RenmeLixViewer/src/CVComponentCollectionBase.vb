@@ -36,9 +36,11 @@ Friend MustInherit Class CVComponentCollectionBase
     ' /Adds a component to the collection
     Public Overridable Sub Add(Item As ICVAnalysisComponent) Implements ICVCollection.Add
         ' Duplicates are skipped; ArrayList.Contains compares with Equals.
-        If Not Me._Items.Contains(Item) Then
-            Me._Items.Add(Item)
-        End If
+        SyncLock Me._Items.SyncRoot
+            If Not Me._Items.Contains(Item) Then
+                Me._Items.Add(Item)
+            End If
+        End SyncLock
     End Sub
 
     ' /Checks whether the collection contains a given item.
@@ -128,7 +130,7 @@ Friend MustInherit Class CVComponentCollectionBase
     End Function
 
     Private Function AppendNumber(ByVal inString As String, Optional ByVal MaxLength As Integer = 0) As String
-        Dim i, iNameLength, iCurrentNumber As Integer
+        Dim i, iNameLength As Integer
         Dim sOriginalNumber As String = "1"
 
         ' The string is trimmed first so trailing spaces do not hide a number. The loop below
@@ -146,10 +148,8 @@ Friend MustInherit Class CVComponentCollectionBase
             sOriginalNumber = Right(inString, iNameLength - i + 1)
         Next i
         ' With no trailing digits the count starts at 1, so the first suffix is 2. "Road5"
-        ' gives "Road6" and "12" gives "13". A digit run too large for Integer makes CInt
-        ' throw OverflowException.
-        iCurrentNumber = CInt(sOriginalNumber) + 1
-        sOriginalNumber = iCurrentNumber.ToString("D")
+        ' gives "Road6" and "12" gives "13".
+        sOriginalNumber = (System.Numerics.BigInteger.Parse(sOriginalNumber) + 1).ToString("D")
 
         ' With MaxLength 6, "Roads9" becomes "Road10": the base is cut to 6 - 2 = 4
         ' characters. MaxLength must be at least the digit count, or Substring gets a negative

@@ -536,7 +536,7 @@ Friend Class CVAttribute
         Try
             Return "(" + stype + ": " + Layer.Name + ") " + Name
         Catch e As Exception
-            Return "(" + stype + ":" + Name
+            Return "(" + stype + ") " + Name
         End Try
 
     End Function

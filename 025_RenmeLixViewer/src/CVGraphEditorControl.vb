@@ -291,6 +291,14 @@ Friend Class CVGraphEditorControl
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
 
+        If Not _ZoomTimer Is Nothing Then
+            _ZoomTimer.Stop()
+            _ZoomTimer.Dispose()
+        End If
+        If Not _BlinkTimer Is Nothing Then
+            _BlinkTimer.Stop()
+            _BlinkTimer.Dispose()
+        End If
         ' Runs while _Graph still exists, because ClearGraph empties its topology.
         ClearGraph()
         _Graph.Dispose()
@@ -890,7 +898,7 @@ Friend Class CVGraphEditorControl
 
 
     Public Function Intersects(ByVal node As TomSawyer.TSNode, ByVal edge As TomSawyer.TSEdge) As Boolean
-        edge.intersectsRect(node.getBoundingRect(False), _Graph.displayPreferences.drawingLayerInfo)
+        Return edge.intersectsRect(node.getBoundingRect(False), _Graph.displayPreferences.drawingLayerInfo)
     End Function
 
 
@@ -990,8 +998,11 @@ Friend Class CVGraphEditorControl
         End Select
 
         With Image.FromFile(InFileName)
-            .Save(OutFileName, ImgFormat)
-            .Dispose()
+            Try
+                .Save(OutFileName, ImgFormat)
+            Finally
+                .Dispose()
+            End Try
         End With
 
         Return True
@@ -1440,6 +1451,7 @@ Friend Class CVGraphEditorControl
             Me.RedrawWindow()
 
         Catch ex
+            CVMessageBox.Show(Me, "Error refreshing diagram: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
         Finally
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Try
@@ -1675,7 +1687,7 @@ Friend Class CVGraphEditorControl
     Private Sub SetLegendGraphVisible(ByVal bVisible As Boolean)
 
         If Not _Legend Is Nothing Then
-            _LegendNode.visible = False
+            _LegendNode.visible = bVisible
         End If
     End Sub
 
@@ -1984,7 +1996,7 @@ Friend Class CVGraphEditorControl
                 x = (r.left + r.right) / 2
                 y = (r.top + r.bottom) / 2
             End If
-            r = factory.newRect(x - dx, y - dy, x + dx, y + dy)
+            r = factory.newRect(x - dx, y + dy, x + dx, y - dy)
 
         Else
             r = Me.GetVisibleEnvelope
@@ -2181,7 +2193,7 @@ Friend Class CVGraphEditorControl
         If _Featured Is Nothing Then
             state.Remove("FeatureType")
             state.Remove("FeatureName")
-            state.Remove("FeatureType")
+            state.Remove("FeatureLayer")
         Else
             state("FeatureType") = _Featured.ComponentType.ToString
             state("FeatureName") = _Featured.Name
@@ -2482,7 +2494,7 @@ Friend Class CVGraphEditorControl
                 tx = Double.Parse(state("X2"))
                 ty = Double.Parse(state("Y2"))
 
-                Zoom(_Graph.factory.newRect(x, y, tx, ty))
+                Zoom(_Graph.factory.newRect(x, ty, tx, y))
             End If
 
             If Not state("Legend") Is Nothing Then
@@ -2498,6 +2510,7 @@ Friend Class CVGraphEditorControl
             Next
 
         Catch ex
+            CVMessageBox.Show(Me, "Error loading diagram: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, ex.StackTrace, 400, True)
         End Try
 
         ' Outside the Try, so _bCreated comes back even if the restore stops partway.

@@ -88,13 +88,18 @@ Friend Class CVGridControl
     End Sub
 
     ''' <summary>
-    ''' Only drops the references to the data and scenarios; those objects are not disposed here.
+    ''' Drops the references to the data and scenarios; those objects are not disposed here.
     ''' </summary>
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         _Data = Nothing
         _Scenarios = Nothing
         _Scenario = Nothing
         MyBase.Dispose(disposing)
+        If disposing Then
+            If Not _Images Is Nothing Then _Images.Dispose()
+            If Not _bmpUp Is Nothing Then _bmpUp.Dispose()
+            If Not _bmpDown Is Nothing Then _bmpDown.Dispose()
+        End If
     End Sub
 
 #Region "Properties"
@@ -1267,6 +1272,7 @@ Friend Class CVGridControl
         ' With no row, the controls are only hidden.
         If item Is Nothing Then
             HideControls()
+            _SelectedItem = Nothing
             Exit Sub
         End If
         DisplayControls(item)
@@ -1290,6 +1296,7 @@ Friend Class CVGridControl
         For iColPos = 0 To _List.Columns.Count - 1
             If CType(collColumnOrder(iColPos), Integer) = iColumn Then
                 iColumn = iColPos
+                Exit For
             End If
         Next
 
@@ -1992,7 +1999,7 @@ Friend Class CVGridControl
         rectBounds = item.GetBounds(ItemBoundsPortion.Entire)
 
         iColPos = 0
-        iLeft = 0
+        iLeft = rectBounds.Left
 
         Select Case _ControlOrientation
             Case CVGridControlOrientation.Row
@@ -2006,7 +2013,7 @@ Friend Class CVGridControl
                         ctl.Height = rectBounds.Height
                         ctl.Visible = True
                     End If
-                    iLeft = iLeft + column.Width
+                    iLeft = iLeft + _List.GetColumnWidth(iColumn)
                     iColPos += 1
                 Next
             Case Else
@@ -2084,10 +2091,14 @@ Friend Class CVGridControl
                 Case CVGridControlType.Button, CVGridControlType.Combo
                     ctl.Text = sText
                 Case CVGridControlType.CheckBox
-                    ' VB conversion accepts "True", "False" and numeric text, so "1" checks the
-                    ' box and "0" clears it. Any other text, including an empty cell, makes the
-                    ' conversion throw.
-                    CType(ctl, CheckBox).Checked = CType(sText, Boolean) Or ((sText = "True") And (Not sText = "False"))
+                    ' "True", "False" and numeric text are accepted, so "1" checks the box and
+                    ' "0" clears it. Any other text, including an empty cell, clears the box.
+                    Dim bVal As Boolean
+                    Dim dVal As Double
+                    If Not Boolean.TryParse(sText, bVal) Then
+                        bVal = Double.TryParse(sText, dVal) AndAlso dVal <> 0
+                    End If
+                    CType(ctl, CheckBox).Checked = bVal
             End Select
         End If
     End Sub

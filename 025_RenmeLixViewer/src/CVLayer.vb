@@ -159,6 +159,7 @@ Friend Class CVLayer
         Me.New(analysis)
         PName = Name
         PArcLayerID = ArcLayerID
+        PDescription = Description
         PIsDynamic = Dynamic
         PID = Guid.NewGuid()
     End Sub

@@ -59,6 +59,7 @@ Class CVLinks
     ''' FromElem and ToElem must not be Nothing.
     ''' </summary>
     Public Sub Link(ByVal FromElem As ICVAnalysisComponent, ByVal FromScenario As ICVScenario, ByVal ToElem As ICVAnalysisComponent, ByVal ToScenario As ICVScenario) Implements ICVLinker.Link
+        SyncLock SyncRoot
         If HasLink(FromElem, FromScenario, ToElem, ToScenario) Then
         Else
             Dim ToScenarioID, FromScenarioID As Guid
@@ -67,6 +68,7 @@ Class CVLinks
 
             AddLink(New CVLink(FromElem.ID, FromElem.ComponentType, FromScenarioID, ToElem.ID, ToElem.ComponentType, ToScenarioID))
         End If
+        End SyncLock
     End Sub
 
     Private Sub AddLink(ByVal Link As ICVLink)

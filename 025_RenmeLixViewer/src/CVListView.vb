@@ -77,10 +77,10 @@ Public Class CVListView
       Case WM_NOTIFY
         Dim hdr As NMHDR = DirectCast(m.GetLParam(GetType(NMHDR)), NMHDR)
         ' Code -16 only raises ColumnHeaderEndDrag once an HDN_ENDDRAG has set the flag. The flag
-        ' is never cleared, so every later -16 notification raises the event again with the last
-        ' dragged column.
+        ' is cleared once the event has been raised, so each drag raises it only once.
         If hdr.code = -16 Then
           If _bColumnEndDrag Then
+            _bColumnEndDrag = False
             RaiseEvent ColumnHeaderEndDrag(_iDraggedColumn)
           End If
         ElseIf hdr.code < -300 Then
@@ -229,7 +229,7 @@ Public Class CVListView
     Else
 
       'find out what column of that item is under the mouse
-      Dim iColumn As Int32 = GetColumnAt(e.X)
+      Dim iColumn As Int32 = GetColumnAt(e.X + GetHScrollPos())
 
       If (iColumn <> -1) AndAlso (iColumn < objItem.SubItems.Count) Then
         'if there is no current tool tip active or the last non-null cell is not the same as the current cell
@@ -239,7 +239,11 @@ Public Class CVListView
           _CurrentCell.Y = objItem.Index
           _CurrentCell.X = iColumn
           ' The tip is shown only when the text is wider than the column minus 18 pixels.
-          If (CreateGraphics.MeasureString(strText, Font).Width > Columns(iColumn).Width - 18) Then
+          Dim fTextWidth As Single
+          Using g As System.Drawing.Graphics = CreateGraphics()
+            fTextWidth = g.MeasureString(strText, Font).Width
+          End Using
+          If (fTextWidth > Columns(iColumn).Width - 18) Then
             _ItemTip.Active = False
             _ItemTip.Active = True
             _ItemTip.SetToolTip(Me, objItem.SubItems(iColumn).Text)

@@ -374,6 +374,7 @@ Friend Class CVMessageBox
             sz = g.MeasureString(_sMessage, lblMessage.Font, New SizeF(CSng(lblMessage.Width), 10000))
             lblMessage.Height = CInt(Math.Ceiling(sz.Height) + 10)
         End If
+        g.Dispose()
         If (lblMessage.Height < imgImage.Height) Then
             lblMessage.Height = imgImage.Height
         End If
@@ -593,7 +594,12 @@ Friend Class CVMessageBox
         cvMessage.ForceWidth = forcewidth
         cvMessage.CenterMode = ecv_CenterButtonsMode.CenterInForm
 
-        Show = CType(cvMessage.Display(owner), System.Windows.Forms.DialogResult)
+        Dim iResult As Integer = cvMessage.Display(owner)
+        If (iResult = -1) AndAlso (cvMessage.CancelButton IsNot Nothing) Then
+            iResult = CInt(CType(cvMessage.CancelButton, Button).Tag)
+        End If
+        cvMessage.Dispose()
+        Show = CType(iResult, System.Windows.Forms.DialogResult)
     End Function
 
     Public Shared Function ShowRes(ByVal owner As System.Windows.Forms.IWin32Window, ByVal sMsgName As String, ByVal sTitleName As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon, Optional ByVal defbtn As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1, Optional ByVal details As String = Nothing, Optional ByVal forcewidth As Integer = 400, Optional ByVal bLeftAlign As Boolean = False) As System.Windows.Forms.DialogResult

@@ -82,8 +82,12 @@ Partial Class CVReport
     End Property
 
     Public Function Clone() As ICVReport Implements ICVReport.Clone
-        ' The clone carries only the analysis. Name, ID, type, description and fields start empty.
-        Return New CVReport(_analysis)
+        ' The clone carries the analysis, report type and a copy of the fields. Name, ID and
+        ' description start empty.
+        Dim copy As New CVReport(_analysis)
+        copy.ReportType = _reportType
+        If _fields IsNot Nothing Then copy.Fields = New Hashtable(_fields)
+        Return copy
     End Function
 
     Public Property Field(ByVal Name As String) As String

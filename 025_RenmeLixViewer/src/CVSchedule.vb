@@ -19,9 +19,9 @@ Friend Class CVSchedule
     Public Overloads Overrides Function AddComponent(ByVal comp As ICVAnalysisComponent, ByVal scenarios As ICollection) As Integer
         ' Nothing or an empty collection stands for all scenarios in the component's analysis.
         If scenarios Is Nothing OrElse scenarios.Count = 0 Then
-            MyBase.AddComponent(comp, comp.Analysis.Scenarios)
+            Return MyBase.AddComponent(comp, comp.Analysis.Scenarios)
         Else
-            MyBase.AddComponent(comp, scenarios)
+            Return MyBase.AddComponent(comp, scenarios)
         End If
     End Function
 

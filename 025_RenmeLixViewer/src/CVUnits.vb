@@ -232,7 +232,10 @@ Friend Class CVUnits
 
     Public Function IsValidConversion(ByVal sName As String) As Boolean Implements ICVUnitCollection.IsValidConversion
         Dim l As ArrayList
+        Dim sSpaced As String = sName.Replace("_", " ")
 
+        ' A name with neither separator is no conversion.
+        If sSpaced.IndexOf(" to ") = -1 AndAlso sSpaced.IndexOf(" per ") = -1 Then Return False
         l = SplitConversion(sName)
         ' Only looks at the two parts returned by SplitConversion. The order of those parts does
         ' not affect whether the units match.

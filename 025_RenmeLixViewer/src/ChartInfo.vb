@@ -77,6 +77,7 @@ Partial Friend Class ChartInfo
 
         Me.SuspendLayout()
 
+        lstItems.Items.Clear()
         Dim memitem As System.Windows.Forms.ListViewItem
         Dim mem As ICVChartItem
         For Each mem In _Chart.Items
@@ -271,13 +272,13 @@ Partial Friend Class ChartInfo
 
     Private Sub btnViewItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If lstItems.SelectedItems.Count > 0 Then
+            ' Row index equals position in _Chart.Items, because ShowItems adds one row per item
+            ' in enumeration order.
+            Dim elem As ICVElement = CType((New ArrayList(_Chart.Items))(lstItems.SelectedItems(0).Index), ICVChartItem).Element
             Me.Close()
             ' Processes pending window messages so the close is handled before the element view
             ' opens.
             System.Windows.Forms.Application.DoEvents()
-            ' Row index equals position in _Chart.Items, because ShowItems adds one row per item
-            ' in enumeration order.
-            Dim elem As ICVElement = CType((New ArrayList(_Chart.Items))(lstItems.SelectedItems(0).Index), ICVChartItem).Element
             AnalysisViewer.Instance.ViewInfo(elem)
         End If
     End Sub

@@ -304,7 +304,9 @@ Friend Class ColorSchemeCombo
     ' Color property's fallback.
     For i = 0 To 5
       ' simply fill each color at its position
-      e.Graphics.FillRectangle(New SolidBrush(scheme.Color(i)), rectColor)
+      Using br As New SolidBrush(scheme.Color(i))
+        e.Graphics.FillRectangle(br, rectColor)
+      End Using
       e.Graphics.DrawRectangle(System.Drawing.Pens.Black, rectColor)
       rectColor.X += iSize
     Next
@@ -351,7 +353,7 @@ Friend Class ColorSchemeCombo
     Set(value As CVColorScheme)
       ' Matching goes by colors, so an existing scheme with a different name or object may be
       ' selected instead of value.
-      If ContainsScheme(value) Then
+      If value IsNot Nothing AndAlso ContainsScheme(value) Then
         SelectedIndex = IndexOf(value)
       ElseIf value IsNot Nothing Then
         ' AddScheme sets SelectedScheme again. That call finds the added scheme, because a scheme
@@ -416,16 +418,18 @@ Friend Class ColorSchemeCombo
       If index = SelectedIndex Then
         If index = 0 Then
           ' this is the first item.  If it's removed, select the next one
-          SelectedIndex = 1
+          If _Schemes.Count > 1 Then SelectedIndex = 1 Else SelectedIndex = -1
         Else
           ' otherwise, select the previous one
           SelectedIndex = index - 1
         End If
       End If
+      Dim iSel As Integer = SelectedIndex
       ' CheckItemCount then trims the last placeholder item, keeping Items and _Schemes the same
       ' length.
       _Schemes.RemoveAt(index)
       CheckItemCount()
+      If index < iSel Then SelectedIndex = iSel - 1
     End If
   End Sub
 

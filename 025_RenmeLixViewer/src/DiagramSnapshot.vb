@@ -57,9 +57,9 @@ Friend Class DiagramSnapshot
             sZoom = sZoom.Substring(0, sZoom.Length - 1)
         End If
 
-        If Not IsNumeric(sZoom) Then
-            ' Save stays disabled while the text is not a number; _Zoom keeps its last parsed
-            ' value.
+        If Not IsNumeric(sZoom) OrElse Double.Parse(sZoom) <= 0 Then
+            ' Save stays disabled while the text is not a positive number; _Zoom keeps its last
+            ' parsed value.
             btnSave.Enabled = False
         Else
             _Zoom = Double.Parse(sZoom)

@@ -448,12 +448,14 @@ Friend Class InfoViewer
 
     Private Sub Viewer_LinkClicked(ByVal sender As Object, ByVal e As LinkEventArgs) Handles Viewer.LinkClicked
         ' _Current is Nothing only before the first page is shown.
-        If _Current IsNot Nothing Then
-            PushBack(_Current)
-        End If
-        ClearNext()
+        Dim prevObj As ICVAnalysisComponent = _Current
         If FollowLink(e.LinkTarget) Is Nothing Then
             MessageBox.Show("Couldn't find link target: " & e.LinkTarget, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Else
+            ClearNext()
+            If prevObj IsNot Nothing Then
+                PushBack(prevObj)
+            End If
         End If
         EnableHistoryButtons()
     End Sub

@@ -8,8 +8,8 @@ Imports System.Xml
 ''' <remarks></remarks>
 Class ListDictionarySerializer
     ''' <summary>
-    ''' The output has one root Value element. Every node records its runtime type's full name so
-    ''' UnSerialize can rebuild it.
+    ''' The output has one root Value element. Every node except one for Nothing records its runtime
+    ''' type's full name so UnSerialize can rebuild it.
     ''' </summary>
     Public Shared Function Serialize(ByVal d As System.Collections.Specialized.ListDictionary) As String
         Dim doc = New System.Xml.XmlDocument()
@@ -21,6 +21,7 @@ Class ListDictionarySerializer
 
     Private Shared Function ToXML(ByVal obj As Object, ByVal doc As System.Xml.XmlDocument) As System.Xml.XmlNode
         Dim node = doc.CreateElement("Value")
+        If obj Is Nothing Then Return node
         node.SetAttribute("Type", obj.GetType().FullName)
 
         ' IDictionary is tested before ICollection because dictionaries are also collections. The
@@ -77,6 +78,7 @@ Class ListDictionarySerializer
         Dim retVal
 
         If node.Name = "Value" Then
+            If Not node.HasAttribute("Type") Then Return Nothing
             Dim tString = node.GetAttribute("Type")
             Dim t = Type.GetType(tString)
             ' A type that is unknown or refused by IsCreatable leaves retVal as Nothing. It then
@@ -115,10 +117,22 @@ Class ListDictionarySerializer
                 For Each child As XmlElement In node.ChildNodes
                     il.Add(FromXML(child))
                 Next
-            ElseIf TypeOf retVal Is Integer Or TypeOf retVal Is Int16 Or TypeOf retVal Is Int64 Then
+            ElseIf TypeOf retVal Is Integer Then
                 retVal = CInt(node.InnerText)
-            ElseIf TypeOf retVal Is Double Or TypeOf retVal Is Single Then
+            ElseIf TypeOf retVal Is Int16 Then
+                retVal = CShort(node.InnerText)
+            ElseIf TypeOf retVal Is Int64 Then
+                retVal = CLng(node.InnerText)
+            ElseIf TypeOf retVal Is Double Then
                 retVal = CDbl(node.InnerText)
+            ElseIf TypeOf retVal Is Single Then
+                retVal = CSng(node.InnerText)
+            ElseIf TypeOf retVal Is Boolean Then
+                retVal = CBool(node.InnerText)
+            ElseIf TypeOf retVal Is Byte Then
+                retVal = CByte(node.InnerText)
+            ElseIf TypeOf retVal Is Char Then
+                retVal = CChar(node.InnerText)
             ElseIf TypeOf retVal Is Decimal Then
                 retVal = CDec(node.InnerText)
             ElseIf TypeOf retVal Is String Then

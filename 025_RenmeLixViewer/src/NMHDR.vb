@@ -6,6 +6,15 @@ Imports System.Runtime.InteropServices
 <StructLayout(LayoutKind.Sequential)> _
 Public Structure NMHDR
     Public hwndFrom As IntPtr
-    <MarshalAs(UnmanagedType.U4)> Public idFrom As Integer
+    Private idFromValue As IntPtr
     <MarshalAs(UnmanagedType.U4)> Public code As Integer
+
+    Public Property idFrom() As Integer
+        Get
+            Return idFromValue.ToInt32()
+        End Get
+        Set(ByVal value As Integer)
+            idFromValue = New IntPtr(value)
+        End Set
+    End Property
 End Structure

@@ -49,7 +49,7 @@ Friend Class OrganizeAssumptions
         Set(ByVal Value As ICVAttribute)
             _Attribute = Value
             If _Attribute Is Nothing Then
-                cboAttribute.SelectedIndex = 0
+                If cboAttribute.Items.Count > 0 Then cboAttribute.SelectedIndex = 0
             Else
                 ' For a drop-down list, assigning Text selects an item only if its text matches
                 ' exactly. Otherwise the selection is left as it was.
@@ -65,7 +65,7 @@ Friend Class OrganizeAssumptions
         Set(ByVal Value As ICVIndicator)
             _Indicator = Value
             If _Indicator Is Nothing Then
-                cboIndicator.SelectedIndex = 0
+                If cboIndicator.Items.Count > 0 Then cboIndicator.SelectedIndex = 0
             Else
                 cboIndicator.Text = _Indicator.Name
             End If
@@ -80,7 +80,7 @@ Friend Class OrganizeAssumptions
             _sCategory = Value
             ' An empty string selects the "All" entry at index 0.
             If _sCategory.Length = 0 Then
-                cboCategory.SelectedIndex = 0
+                If cboCategory.Items.Count > 0 Then cboCategory.SelectedIndex = 0
             Else
                 cboCategory.Text = _sCategory
             End If

@@ -49,7 +49,7 @@ Friend Class OrganizeCharts
         Set(ByVal value As ICVAssumption)
             _Assumption = value
             If value Is Nothing Then
-                cboAssumption.SelectedIndex = 0
+                If cboAssumption.Items.Count > 0 Then cboAssumption.SelectedIndex = 0
             Else
                 cboAssumption.Text = value.Name
             End If
@@ -63,7 +63,7 @@ Friend Class OrganizeCharts
         Set(ByVal value As ICVIndicator)
             _Indicator = value
             If value Is Nothing Then
-                cboIndicator.SelectedIndex = 0
+                If cboIndicator.Items.Count > 0 Then cboIndicator.SelectedIndex = 0
             Else
                 cboIndicator.Text = value.Name
             End If
@@ -82,7 +82,7 @@ Friend Class OrganizeCharts
                 _sCategory = value
             End If
             If value Is Nothing OrElse value.Length = 0 Then
-                cboCategory.SelectedIndex = 0
+                If cboCategory.Items.Count > 0 Then cboCategory.SelectedIndex = 0
             Else
                 cboCategory.Text = value
             End If

@@ -24,11 +24,11 @@ Public Class ProgressBarWindow
 		' Minimum and Maximum are set before Position so that the position falls inside the bar's
 		' range.
 		_Instance.Position = min
+		' However the form closes, this clears Instance so later calls do nothing.
+		AddHandler _Instance.FormClosed, AddressOf Instance_FormClosed
 		_Instance.Show(parent)
 		' Lets the window paint before the caller's long task holds the UI thread.
 		Application.DoEvents()
-		' However the form closes, this clears Instance so later calls do nothing.
-		AddHandler _Instance.FormClosed, AddressOf Instance_FormClosed
 	End Sub
 
 	Public Shared Sub HideProgressBar()

@@ -63,16 +63,19 @@ Friend Class CVReportInfo
       Try
         ' Removes the whole report folder recursively. An empty folder path skips the disk delete.
         If sDir.Length > 0 Then Directory.Delete(sDir, True)
+      Catch ex As DirectoryNotFoundException
+        ' The folder is already gone, so only the entry is left to remove.
       Catch ex As Exception
+        Return False
       End Try
-      ' Kept in a separate Try so the entry is dropped from the analysis even if the folder delete
-      ' failed.
+      ' Kept in a separate Try. Reached only when the folder delete succeeded, so the entry stays
+      ' in the analysis if it failed.
       Try
         _Analysis.Reports.Remove(Name)
       Catch ex As Exception
       End Try
     End If
-    ' Returns True whether or not the user confirmed and whether or not deletion succeeded.
+    ' Returns True whether or not the user confirmed, unless the folder delete failed.
     Return True
   End Function
 
@@ -150,6 +153,7 @@ Friend Class CVWebShotInfo
     Try
       If Folder.Length > 0 Then Directory.Delete(Folder, True)
     Catch ex As Exception
+      Return False
     End Try
     Return True
   End Function

@@ -126,19 +126,24 @@ Friend Class ResourceLoader
 	End Function
 
 	Public Shared Function SaveResource(ByVal sName As String, ByVal sFileName As String) As Boolean
+        Dim fs As FileStream = Nothing
         Try
             Dim bFrom As Stream = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("RenmeLix.Viewer." & sName)
-            ' FileMode.Create overwrites an existing file.
-            Dim fs As New FileStream(sFileName, FileMode.Create)
             Dim buf(CInt(bFrom.Length) - 1) As Byte
 
             bFrom.Read(buf, 0, buf.Length)
+            ' FileMode.Create overwrites an existing file.
+            fs = New FileStream(sFileName, FileMode.Create)
             fs.Write(buf, 0, buf.Length)
             bFrom.Close()
             fs.Close()
 
             Return True
         Catch ex As Exception
+            If fs IsNot Nothing Then
+                fs.Close()
+                File.Delete(sFileName)
+            End If
             Return False
         End Try
 	End Function

@@ -17,7 +17,7 @@ Friend Class CVValue
         _ValueType = ecv_ValueType.Number
         ' Formatted with the current culture, which CDbl in AsNumber also reads, so the text
         ' parses back to the same number.
-        _ValString = NumberVal.ToString
+        _ValString = NumberVal.ToString("R")
     End Sub
     Sub New(ByVal StringVal As String)
         _ID = System.Guid.NewGuid

@@ -52,6 +52,7 @@ Friend Class ShowValues
 		Me.lblScreenTitle.Text = "Current Values for " & GUIHelper.GetComponentTypeString(_Object, True) & " '" & _Object.Name & "'"
 		'Load the listview with all the scenarios/values.
         Me.LoadValues()
+        MyBase.OnLoad(e)
     End Sub
 
 End Class

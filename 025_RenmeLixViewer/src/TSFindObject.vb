@@ -269,6 +269,7 @@ Friend Class TSFindObject
         If _Component Is Nothing Then
             DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
+        MyBase.OnClosing(e)
     End Sub
 
 #End Region ' Overrides

@@ -6,10 +6,10 @@ Partial Class TSLayoutView
 #Region " Windows Form Designer generated code "
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If Not TSEditor Is Nothing Then
-            TSEditor.Dispose()
-        End If
         If disposing Then
+            If Not TSEditor Is Nothing Then
+                TSEditor.Dispose()
+            End If
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If

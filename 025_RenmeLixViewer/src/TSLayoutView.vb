@@ -64,8 +64,8 @@ Partial Class TSLayoutView
         ' Setting WithEvents fields to Nothing detaches their handlers, so no further state or
         ' closing events reach this form.
         _FormsMgr = Nothing
-        _Analysis = Nothing
         Me.Close()
+        _Analysis = Nothing
     End Sub
     ''' <summary>
     ''' Clears any selection and shows every component of the analysis, laid out and zoomed to
@@ -254,8 +254,11 @@ Partial Class TSLayoutView
         ' The form is disabled while Print runs, so no other window input is handled until it
         ' returns.
         Me.Enabled = False
-        TSEditor.Print()
-        Me.Enabled = True
+        Try
+            TSEditor.Print()
+        Finally
+            Me.Enabled = True
+        End Try
     End Sub
     Private Sub mnuCollapse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCollapse.Click
         TSEditor.SuspendUpdate = True
@@ -286,7 +289,8 @@ Partial Class TSLayoutView
             TSEditor.ZoomToCurrentGraph()
             SetupMagnifier()
         Catch exp As Exception
-
+            CVMessageBox.Show(Me, "Error displaying analysis diagram: " & exp.Message, "Error", _
+                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, exp.StackTrace, 400, True)
         End Try
     End Sub
     Private Sub mnuIn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuIn.Click
@@ -365,6 +369,7 @@ Partial Class TSLayoutView
             If Not form Is Nothing Then
                 form.StartPosition = FormStartPosition.CenterScreen
                 form.ShowDialog(_FormsMgr.AppWindow)
+                form.Dispose()
             End If
         End If
     End Sub
@@ -457,6 +462,7 @@ Partial Class TSLayoutView
             TSEditor.FilterCategory = DisplayOptions.CategoryName
             RefreshGraph()
         End If
+        DisplayOptions.Dispose()
     End Sub
     Private Sub chkLegend_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkLegend.CheckedChanged
         Try
@@ -602,7 +608,7 @@ Partial Class TSLayoutView
     Private Sub TSEditor_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSEditor.SizeChanged
         ' In a short editor the legend shrinks to leave a 16-pixel margin, for example 300 →
         ' 284. Otherwise it stays at its full 400.
-        If TSEditor.Height < 418 Then
+        If TSEditor.Height < 416 Then
             pnlLegend.Height = TSEditor.Height - 16
         ElseIf pnlLegend.Height <> 400 Then
             pnlLegend.Height = 400

@@ -129,7 +129,7 @@ Partial Friend Class ViewAssumptions
         End If
     End Sub
     Private Sub cboScenario_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboScenario.SelectedIndexChanged
-        If Me.cboScenario.SelectedIndex = 0 Then
+        If Me.cboScenario.SelectedIndex <= 0 Then
             MyShowAssumptions(_Assumptions, Nothing)
         ElseIf Me.cboScenario.SelectedIndex = 1 Then
             MyShowAssumptions(_Assumptions, Me.Analysis.Scenarios(Me.Analysis.ActiveMapName))
@@ -145,5 +145,6 @@ Partial Friend Class ViewAssumptions
         If dlg.ShowDialog(Me) = DialogResult.OK Then
             Me.ShowAssumptions(dlg.Assumptions)
         End If
+        dlg.Dispose()
     End Sub
 End Class

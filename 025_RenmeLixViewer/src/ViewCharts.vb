@@ -126,6 +126,11 @@ Friend Class ViewCharts
 
     Private Sub ClearRows()
         pnlCharts.Controls.Clear()
+        Dim row As CVChartRow
+        For Each row In _Rows
+            RemoveHandler row.ExpandedChanged, AddressOf Row_ExpandedChanged
+            row.Dispose()
+        Next
         _Rows.Clear()
     End Sub
 
@@ -199,6 +204,7 @@ Friend Class ViewCharts
 #End Region
 
     Private Sub cboScenario_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboScenario.SelectedIndexChanged
+        If cboScenario.SelectedIndex < 0 Then Return
         If cboScenario.SelectedIndex = 0 Then
             _Mode = ecv_ChartMode.ActiveScenario
             If Analysis.ActiveMapIsScenario Then
@@ -223,11 +229,12 @@ Friend Class ViewCharts
     End Sub
 
     Private Sub btnOrganize_Click(sender As Object, e As EventArgs) Handles btnOrganize.Click
-        Dim org As New OrganizeCharts(_Analysis)
-        org.Charts = _Charts
-        ' The new order applies only if the dialog returns OK.
-        If org.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-            ShowCharts(org.Charts)
-        End If
+        Using org As New OrganizeCharts(_Analysis)
+            org.Charts = _Charts
+            ' The new order applies only if the dialog returns OK.
+            If org.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+                ShowCharts(org.Charts)
+            End If
+        End Using
     End Sub
 End Class

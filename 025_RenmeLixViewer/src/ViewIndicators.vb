@@ -121,7 +121,7 @@ Partial Friend Class ViewIndicators
 
     Private Sub cboScenario_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboScenario.SelectedIndexChanged
 
-        If Me.cboScenario.SelectedIndex = 0 Then
+        If Me.cboScenario.SelectedIndex <= 0 Then
             Me.MyShowIndicators(_Indicators, Nothing)
         ElseIf Me.cboScenario.SelectedIndex = 1 Then
             Me.MyShowIndicators(_Indicators, Analysis.Scenarios(Analysis.ActiveMapName))
@@ -131,11 +131,12 @@ Partial Friend Class ViewIndicators
     End Sub
 
     Private Sub btnOrganize_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOrganize.Click
-        Dim dlg As New OrganizeIndicators(_Analysis)
-        dlg.Indicators = _Indicators
-        ' The list is redrawn only on OK, so cancelling leaves the view unchanged.
-        If dlg.ShowDialog(Me) = DialogResult.OK Then
-            Me.ShowIndicators(dlg.Indicators)
-        End If
+        Using dlg As New OrganizeIndicators(_Analysis)
+            dlg.Indicators = _Indicators
+            ' The list is redrawn only on OK, so cancelling leaves the view unchanged.
+            If dlg.ShowDialog(Me) = DialogResult.OK Then
+                Me.ShowIndicators(dlg.Indicators)
+            End If
+        End Using
     End Sub
 End Class

@@ -142,8 +142,11 @@ Friend Class ViewerDocument
 
     Public Function ActivateMap(ByVal sName As String) As Boolean Implements ICVDocument.ActivateMap
         Dim oMap As ARMap = Me.GetARMap(sName)
+        If oMap Is Nothing Then Return False
         CType(_Page, IARPageLayout).FocusARMap = oMap
         CType(_Page, IARPageLayout).Refresh(True)
+        RaiseEvent FocusMapChanged(Me, EventArgs.Empty)
+        Return True
     End Function
 
     ''' <summary>

@@ -146,10 +146,11 @@ Friend Class HTMLViewer
 		_Links = New ArrayList
 
 		' Removes text that takes up no characters in the control, so offsets found here line up
-		' with the displayed text. Each <br> becomes one paragraph mark in the control, so it
-		' stands in as one space.
+		' with the displayed text. Each <br> or </p> becomes one paragraph mark in the control, so
+		' each stands in as one space.
 		sHTML = sHTML.Replace(ControlChars.CrLf, "")
 		sHTML = sHTML.Replace("<br>", " ")
+		sHTML = sHTML.Replace("</p>", " ")
 
 		'Get rid of all of the tags that we aren't going to parse out.  We can do 
 		'a quick elete <tag> with a regex, though it's purely an aesthetic win
@@ -182,11 +183,12 @@ Friend Class HTMLViewer
 		colors = New ArrayList
 		' Red is entry 1 of the table (entry 0 is the default from the leading ';'). Links use
 		' \cf1, which depends on this order.
-		colors.Add(RGB(255, 0, 0))
+		colors.Add(&HFF0000)
 
 		' Has to run before any control words are inserted, or their backslashes would be doubled
 		' too.
 		sReturn = sReturn.Replace("\", "\\")
+		sReturn = sReturn.Replace("{", "\{").Replace("}", "\}")
 
 		'We keep the HTML line break tag, and I tempted to also have an
 		' rtf="\line" option here, but not sure you can put RTF inside of
@@ -224,7 +226,7 @@ Friend Class HTMLViewer
 			End If
 
 			' The loop ends because each pass removes the opening tag it matched.
-			sReturn = sReturn.Replace(matchFont.Value, sColor + " ")
+			sReturn = sReturn.Substring(0, matchFont.Index) + sColor + " " + sReturn.Substring(matchFont.Index + matchFont.Length)
 			Dim iClose As Integer = sReturn.IndexOf("</font>", matchFont.Index)
 			sReturn = sReturn.Substring(0, iClose) + sAfter + " " + sReturn.Substring(iClose + 7)
 		Loop While matchFont.Success

@@ -103,7 +103,7 @@ namespace RenmeLix.Analysis
             }
             catch
             {
-                return 0;
+                return 1;
             }
         }
     }

@@ -189,10 +189,12 @@ namespace RenmeLix.Analysis
 			// evaluation's flag alone.
 			bool old_lookup = _LocalVariables.Contains("[]lookup") && Convert.ToBoolean(_LocalVariables["[]lookup"]);
 			_LocalVariables["[]lookup"] = true;
-			ICVLookup ret = (ICVLookup)op.Execute();
-			if (!old_lookup)
-				_LocalVariables.Remove("[]lookup");
-			return ret;
+			try { return (ICVLookup)op.Execute(); }
+			finally
+			{
+				if (!old_lookup)
+					_LocalVariables.Remove("[]lookup");
+			}
 		}
 
 		/// <summary>

@@ -572,8 +572,8 @@ namespace RenmeLix.Analysis
           //          could move this bit somewhere else.
           this.SetLocalVariable("[]lookup", true);
           // The operand's result must be a CVLookup, or the cast throws.
-          look = (CVLookup)this.GetOperand(0).Execute();
-          this.SetLocalVariable("[]lookup", null);
+          try { look = (CVLookup)this.GetOperand(0).Execute(); }
+          finally { this.SetLocalVariable("[]lookup", null); }
 
           ICVLayer vLayer = null;
           string SFName = null;

@@ -65,9 +65,8 @@ namespace RenmeLix.Analysis
 			if (!(target is CVOpLookup))
 				throw new CVFormulaInvalidLookupException(target.Position, ecv_InvalidLookupReason.SyntaxError, "");
 			_LocalVariables["[]lookup"] = true;
-			ICVLookup lookup = (ICVLookup)target.Execute();
-			_LocalVariables.Remove("[]lookup");
-			return lookup;
+			try { return (ICVLookup)target.Execute(); }
+			finally { _LocalVariables.Remove("[]lookup"); }
 		}
 
 		public override void Verify()

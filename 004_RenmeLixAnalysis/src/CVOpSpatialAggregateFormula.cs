@@ -484,10 +484,12 @@ namespace RenmeLix.Analysis
                 old_lookup = false;
             }
             _LocalVariables["[]lookup"] = true;
-            CVLookup ret = (CVLookup)op.Execute();
-            if (!old_lookup)
-                _LocalVariables.Remove("[]lookup");
-            return ret;
+            try { return (CVLookup)op.Execute(); }
+            finally
+            {
+                if (!old_lookup)
+                    _LocalVariables.Remove("[]lookup");
+            }
         }
         protected ICVLookup GetLookup()
         {
@@ -498,9 +500,8 @@ namespace RenmeLix.Analysis
             // This overload always removes the flag afterwards, even if it was set before the
             // call.
             _LocalVariables["[]lookup"] = true;
-            ICVLookup lookup = (CVLookup)cForm.Execute();
-            _LocalVariables.Remove("[]lookup");
-            return lookup;
+            try { return (CVLookup)cForm.Execute(); }
+            finally { _LocalVariables.Remove("[]lookup"); }
         }
 
         protected void BuildSpatialCache(ICVLayer layer)

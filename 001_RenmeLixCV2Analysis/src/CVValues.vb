@@ -26,7 +26,7 @@ Public Class CVValues
 
 	Public Sub Dispose()
 		On Error Resume Next
-		If _bIAmSingleton Then
+		If _bIAmSingleton AndAlso _CVV Is Me Then
 			_CVV = Nothing
 		End If
 		_bIAmSingleton = False

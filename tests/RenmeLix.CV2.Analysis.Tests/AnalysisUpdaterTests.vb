@@ -105,6 +105,23 @@ Public Class AnalysisUpdaterTests
     End Sub
 
     <Fact>
+    Public Sub VersionedFileWithDeclaration_IsRefusedAndItsBackupRemoved()
+        Assert.Equal(0, Run({_File}, DialogDriver.Click(Title, "Yes"), DialogDriver.Click(Title, "OK")))
+        File.WriteAllText(_File, "<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf & File.ReadAllText(_File))
+        Dim Updated As Byte() = File.ReadAllBytes(_File)
+        Assert.Equal(-2, Run({_File}, DialogDriver.Click(Title, "Yes"), DialogDriver.Click(Title, "OK")))
+        Assert.Equal(Updated, File.ReadAllBytes(_File))
+        Assert.False(File.Exists(_File & ".2.0 (2)"))
+    End Sub
+
+    <Fact>
+    Public Sub FormulaUnits_DivideKeepsTheDivisor()
+        Dim Speed As ICVFormulaUnits = New CVFormulaUnits("foot").Divide(New CVFormulaUnits("second"))
+        Assert.Equal("feet per second", Speed.ToString())
+        Assert.Equal(0, Speed.Dimension)
+    End Sub
+
+    <Fact>
     Public Sub Backup_NeverOverwritesAnEarlierOne()
         File.WriteAllText(_File & ".2.0", "first")
         File.WriteAllText(_File & ".2.0 (2)", "second")

@@ -865,7 +865,7 @@ namespace RenmeLix.Analysis
 						if(!c_range.MaxInRange)
 							MaximumClause += "=";
 					}
-					MaximumClause += " " + c_range.Maximum.ToString();
+					MaximumClause += " " + c_range.Maximum.ToString(System.Globalization.CultureInfo.InvariantCulture);
 				}
 				string MinimumClause = "";
 				if(c_range.MinActive)
@@ -882,7 +882,7 @@ namespace RenmeLix.Analysis
 						if(!c_range.MinInRange)
 							MinimumClause += "=";
 					}
-					MinimumClause += " " + c_range.Minimum.ToString();
+					MinimumClause += " " + c_range.Minimum.ToString(System.Globalization.CultureInfo.InvariantCulture);
 				}
 
 				// In range both bounds must hold, so they are joined with AND. Out of range either
@@ -990,6 +990,8 @@ namespace RenmeLix.Analysis
 					str = "Indicator:" + _LinkElement.Name;
 				}
 				
+				string equalsText = _AlertInRange ? " equals " : " does not equal ";
+				string orText = _AlertInRange ? " or " : " nor ";
 				if(_Range.Type == ecv_RangeType.ChoiceBoolean)
 				{
 					ICVDiscreteRange r = (ICVDiscreteRange)_Range;
@@ -998,12 +1000,12 @@ namespace RenmeLix.Analysis
 						// Only the first boolean choice is described, and an empty choice list
 						// reads as No.
 						if(Convert.ToBoolean(r.Choices[0]) == true)
-							str += " equals Yes";
+							str += equalsText + "Yes";
 						else
-							str += " equals No";
+							str += equalsText + "No";
 					}
 					else
-						str += " equals No";
+						str += equalsText + "No";
 				}
 				else if(_Range.Type == ecv_RangeType.ChoiceNumber || _Range.Type == ecv_RangeType.ChoiceString)
 				{
@@ -1018,11 +1020,11 @@ namespace RenmeLix.Analysis
 					{
 						if(isFirst)
 						{
-							str += " equals " + quoteMark + o.ToString() + quoteMark;
+							str += equalsText + quoteMark + o.ToString() + quoteMark;
 							isFirst = false;
 						}
 						else
-							str += " or " + quoteMark + o.ToString() + quoteMark;
+							str += orText + quoteMark + o.ToString() + quoteMark;
 					}
 				}
 				else if(_Range.Type == ecv_RangeType.Continuous)
@@ -1063,12 +1065,12 @@ namespace RenmeLix.Analysis
 						if(r.MinActive)
 						{
 							// The out-of-range text inverts each bound. Example: min 5 inclusive
-							// and max 10 exclusive gives " < 5 and  >= 10".
+							// and max 10 exclusive gives " < 5 or  >= 10".
 							if(r.MinInRange)
 								str += " < " + r.Minimum.ToString();
 							else
 								str += " <= " + r.Minimum.ToString();
-							conjunction = " and ";
+							conjunction = " or ";
 						}
 						else
 							conjunction = "";

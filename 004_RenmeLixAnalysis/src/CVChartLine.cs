@@ -303,9 +303,9 @@ namespace RenmeLix.Analysis
             {
                 if (value == null)
                 {
-                    // Unlike the item, this setter does not clear _Element or dirty the analysis,
-                    // so a previously cached element can persist.
+                    // Unlike the item, this setter does not dirty the analysis.
                     this._ElementID = Guid.Empty;
+                    this._Element = null;
                     return;
                 }
 

@@ -826,18 +826,19 @@ namespace RenmeLix.Analysis
 			@out.Write("\"Name\"");
 			foreach(ICVScenario scenario in this.Scenarios)
 			{
-				@out.Write(sDelim + "\"" + scenario.Name + "\"");
+				@out.Write(sDelim + "\"" + scenario.Name.Replace("\"", "\"\"") + "\"");
 			}
 			@out.Write(Environment.NewLine);
 			foreach(ICVElement element in elements)
 			{
-				@out.Write("\"" + element.Name + "\"");
+				if(element is ICVAssumption || element is ICVIndicator)
+					@out.Write("\"" + element.Name.Replace("\"", "\"\"") + "\"");
 				if(element is ICVAssumption)
 				{
 					assumption = (ICVAssumption)element;
 					foreach(ICVScenario scenario in this.Scenarios)
 					{
-						@out.Write(sDelim + "\"" + assumption.GetValue(scenario).AsString() + "\"");
+						@out.Write(sDelim + "\"" + (assumption.GetValue(scenario).AsString() ?? "").Replace("\"", "\"\"") + "\"");
 					}
 					@out.Write(Environment.NewLine);
 				}else if(element is ICVIndicator)
@@ -845,7 +846,7 @@ namespace RenmeLix.Analysis
 					indicator = (ICVIndicator)element;
 					foreach(ICVScenario scenario in this.Scenarios)
 					{
-						@out.Write(sDelim + "\"" + indicator.GetValue(scenario).AsString() + "\"");
+						@out.Write(sDelim + "\"" + (indicator.GetValue(scenario).AsString() ?? "").Replace("\"", "\"\"") + "\"");
 					}
 					@out.Write(Environment.NewLine);
 				}

@@ -60,6 +60,8 @@ namespace RenmeLix.Analysis
     {
         // Duplicates are skipped only when element pair and both scenarios match, so one element
         // pair may hold several links differing by scenario.
+        lock (SyncRoot)
+        {
         if (!HasLink(FromElem, FromScenario, ToElem, ToScenario))
         {
             // A null scenario is stored as Guid.Empty, which CVLink later reads back as "no
@@ -80,6 +82,7 @@ namespace RenmeLix.Analysis
             AddLink(new CVLink(FromElem.ID, FromElem.ComponentType,
             FromScenID, ToElem.ID,
             ToElem.ComponentType, ToScenID, includeActiveScen));
+        }
         }
     }
 		

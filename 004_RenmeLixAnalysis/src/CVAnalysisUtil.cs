@@ -57,8 +57,11 @@ namespace RenmeLix.Analysis
         /// </summary>
         public virtual void Add(ICVAnalysisComponent Item)
         {
-            if (!_Items.Contains(Item))
-                _Items.Add(Item);
+            lock (_Items.SyncRoot)
+            {
+                if (!_Items.Contains(Item))
+                    _Items.Add(Item);
+            }
         }
 
         public virtual void AddRange(ArrayList items)

@@ -259,6 +259,7 @@ namespace RenmeLix.AnalysisUI
                 _ChartCtrl.Dispose();
             }
             _ChartCtrl = null;
+            pnlHeader.Dispose();
             this.Controls.Clear();
             base.Dispose();
         }
@@ -460,10 +461,15 @@ namespace RenmeLix.AnalysisUI
             g.DrawString(lblName.Text, lblName.Font, textSB, new PointF(0, 0));
 
             g.Dispose();
+            textSB.Dispose();
+            bitmapSB.Dispose();
 
             // Rotate for vertical and set as PictureBox Image
             myBitmap.RotateFlip(RotateFlipType.Rotate270FlipNone);
+            Image oldImage = pctName.Image;
             pctName.Image = myBitmap;
+            if (oldImage != null)
+                oldImage.Dispose();
             pctName.Refresh();
         }
 

@@ -384,7 +384,10 @@ namespace RenmeLix.BasicUI
 			}
 			// With no item hit, text is empty and the space is 0, so the check fails and any
 			// tooltip is hidden.
-			if (isIconTooltip || CreateGraphics().MeasureString(text, this.Font).Width > availableTextSpace - 5)
+			float textWidth;
+			using (Graphics g = CreateGraphics())
+				textWidth = g.MeasureString(text, this.Font).Width;
+			if (isIconTooltip || textWidth > availableTextSpace - 5)
 
 			{
 				// Items are considered the same if they are the same listview item, sub item.

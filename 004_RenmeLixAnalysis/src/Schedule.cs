@@ -33,13 +33,12 @@ namespace RenmeLix.Analysis
         {
             if ((scenarios == null) || (scenarios.Count == 0))
             {
-                base.AddComponent(comp, comp.Analysis.Scenarios);
+                return base.AddComponent(comp, comp.Analysis.Scenarios);
             }
             else
             {
-                base.AddComponent(comp, scenarios);
+                return base.AddComponent(comp, scenarios);
             }
-            return 0;
         }
 
         public override void InsertComponent(int index, ICVAnalysisComponent comp, ICollection scenarios)

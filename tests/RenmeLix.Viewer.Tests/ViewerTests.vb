@@ -326,4 +326,36 @@ Public Class ViewerTests
             End Using
         End Using
     End Sub
+
+    <Fact>
+    Public Sub OpenPublishedAnalysisWithUpperCaseExtension_IsExtracted()
+        Using data As New TestAnalysis
+            Dim upper As String = Path.Combine(data.Folder, "Upper.PSC")
+            File.Copy(data.PscFile, upper)
+            Using viewer As AnalysisViewer = OpenViewer(upper)
+                Assert.NotNull(Analysis(viewer))
+                Assert.Equal(2, viewer.Reader.ARPageLayout.ARMapCount)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ZoomOutButton_PicksTheMapZoomOutTool()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnZoomOut.PerformClick()
+                Assert.Equal(esriARTool.esriARToolMapZoomOut, viewer.Reader.CurrentARTool)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MessageBoxClosedWithoutAButton_AnswersCancel()
+        Dim seen As List(Of Form) = AnswerDialog(Function(f) f.Text = "Close Me", DialogResult.Cancel)
+        Dim result As DialogResult = CVMessageBox.Show(Nothing, "Continue?", "Close Me", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
+        Assert.Single(seen)
+        Assert.Equal(DialogResult.Cancel, result)
+    End Sub
 End Class

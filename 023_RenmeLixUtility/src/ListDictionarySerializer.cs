@@ -26,6 +26,8 @@ namespace RenmeLix.Utility
 		private static XmlNode ToXML(object obj, XmlDocument doc)
 		{
 			XmlElement node = doc.CreateElement("Value");
+			if (obj == null)
+				return node;
 			node.SetAttribute("Type", obj.GetType().FullName);
 
 			// IDictionary is tested before ICollection because dictionaries are also collections.
@@ -84,7 +86,7 @@ namespace RenmeLix.Utility
 
 		private static object FromXML(XmlElement node)
 		{
-			if (node == null || node.Name != "Value")
+			if (node == null || node.Name != "Value" || !node.HasAttribute("Type"))
 				return null;
 
 			object retVal;
@@ -127,10 +129,22 @@ namespace RenmeLix.Utility
 				foreach (XmlNode child in node.ChildNodes)
 					il.Add(FromXML(child as XmlElement));
 			}
-			else if (retVal is int || retVal is short || retVal is long)
+			else if (retVal is int)
 				retVal = Convert.ToInt32(node.InnerText);
-			else if (retVal is double || retVal is float)
+			else if (retVal is short)
+				retVal = Convert.ToInt16(node.InnerText);
+			else if (retVal is long)
+				retVal = Convert.ToInt64(node.InnerText);
+			else if (retVal is double)
 				retVal = Convert.ToDouble(node.InnerText);
+			else if (retVal is float)
+				retVal = Convert.ToSingle(node.InnerText);
+			else if (retVal is bool)
+				retVal = Convert.ToBoolean(node.InnerText);
+			else if (retVal is byte)
+				retVal = Convert.ToByte(node.InnerText);
+			else if (retVal is char)
+				retVal = node.InnerText.Length > 0 ? node.InnerText[0] : '\0';
 			else if (retVal is decimal)
 				retVal = Convert.ToDecimal(node.InnerText);
 			else

@@ -120,7 +120,7 @@ namespace RenmeLix.BasicUI
 	public struct NMHDR
 	{
 		public IntPtr hwndFrom;
-		[MarshalAs(UnmanagedType.U4)] public int idFrom;
+		public IntPtr idFrom;
 		[MarshalAs(UnmanagedType.U4)] public int code;
 	}
 

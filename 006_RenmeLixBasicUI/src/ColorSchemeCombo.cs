@@ -106,7 +106,8 @@ namespace RenmeLix.BasicUI
 			// Draws scheme colors 0 to 5, so the scheme must supply at least six colors.
 			for (i = 0; i <= 5; i ++)
 			{
-				g.FillRectangle(new SolidBrush(scheme.GetColor(i)), rect);
+				using (SolidBrush br = new SolidBrush(scheme.GetColor(i)))
+					g.FillRectangle(br, rect);
 				g.DrawRectangle(Pens.Black, rect);
 				rect.X += wdTotal;
 			}
@@ -203,7 +204,7 @@ namespace RenmeLix.BasicUI
 			{
 				// A scheme that is not yet listed is appended and selected; null is ignored and
 				// leaves the selection as it was.
-				if (ContainsScheme(value))
+				if (value != null && ContainsScheme(value))
 				{
 					SelectedIndex = IndexOf(value);
 				}

@@ -1047,10 +1047,15 @@ namespace RenmeLix.AnalysisUI
                     if (sFolder.Length > 0)
                         System.IO.Directory.Delete(sFolder, true);
                 }
+                catch (DirectoryNotFoundException)
+                {
+                    // The folder is already gone, so only the entry is left to remove.
+                }
                 catch (Exception e)
                 {
+                    return false;
                 }
-                // The report is unregistered even if removing the folder failed.
+                // Reached only when the folder is gone, so a failed delete keeps the report.
                 try
                 {
                     // Unregister the report from the analysis.
@@ -1060,7 +1065,7 @@ namespace RenmeLix.AnalysisUI
                 {
                 }
             } // end if deletion is confirmed.
-            // The result is true even when the user declines or a step fails.
+            // The result is true when the user declines; only a failed folder delete gives false.
             return true;
 
         } // CVreportInfo - Delete

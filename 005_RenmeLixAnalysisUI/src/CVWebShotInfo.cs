@@ -120,14 +120,13 @@ namespace RenmeLix.AnalysisUI
                 if (Folder.Length != 0)
                 {
                     // The recursive delete removes the snapshot's whole folder, subfolders
-                    // included. Every exception is swallowed, so the method returns true even when
-                    // nothing was removed.
+                    // included. A failure gives false.
                     System.IO.Directory.Delete(Folder,true);
                 }
             } 
             catch (Exception)
             {
-                // Okay
+                return false;
             }
 
             return true;

@@ -58,7 +58,7 @@ Public Class DiagramSnapshot
         If (sZoom.EndsWith("%")) Then
             sZoom = sZoom.Substring(0, sZoom.Length - 1)
         End If
-        If (Not IsNumeric(sZoom)) Then
+        If (Not IsNumeric(sZoom)) OrElse Double.Parse(sZoom) <= 0 Then
             ' _Zoom keeps its last parsed value while Save is disabled.
             btnSave.Enabled = False
             Exit Sub    ' exit

@@ -56,6 +56,7 @@ Public Class ShowValues
 		Me.lblScreenTitle.Text = "Current Values for " & GUIHelper.GetComponentTypeString(_Object, True) & " '" & _Object.Name & "'"
 		'Load the listview with all the scenarios/values.
         Me.LoadValues()
+        MyBase.OnLoad(e)
     End Sub
 
 End Class

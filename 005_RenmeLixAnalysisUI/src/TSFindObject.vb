@@ -373,6 +373,7 @@ Public Class TSFindObject
         If _Component Is Nothing Then
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
+        MyBase.OnClosing(e)
     End Sub
 
     Private Sub btnFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFind.Click

@@ -177,19 +177,25 @@ namespace RenmeLix.WebShots
 
 		public static bool SaveResource(string sName, string sFileName)
 		{
+			FileStream F = null;
 			try
 			{
 				// Any failure, including a missing resource, returns false.
 				Stream sStream = Assembly.GetExecutingAssembly().GetManifestResourceStream(_NameSpace + "." + sName);
-				FileStream F = new FileStream(sFileName, FileMode.Create);
 				byte[] buffer = new byte[Convert.ToInt32(sStream.Length)];
 				sStream.Read(buffer, 0, buffer.Length);
+				F = new FileStream(sFileName, FileMode.Create);
 				F.Write(buffer, 0, buffer.Length);
 				sStream.Close();
 				F.Close();
 			}
 			catch(Exception)
 			{
+				if (F != null)
+				{
+					F.Close();
+					File.Delete(sFileName);
+				}
 				return false;
 			}
 			return true;

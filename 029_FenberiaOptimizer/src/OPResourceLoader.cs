@@ -124,20 +124,26 @@ public class OPResourceLoader
 
     public static bool SaveResource(string sName, string sFileName)
     {
+        System.IO.FileStream oFileStream = null;
         try
         {
             System.IO.Stream oResourceStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(_NameSpace + "." + sName);
-            // FileMode.Create overwrites an existing file. Any failure, including a missing
-            // resource, returns false.
-            System.IO.FileStream oFileStream = new System.IO.FileStream(sFileName, System.IO.FileMode.Create);
             byte[] oBytes = new byte[Convert.ToInt32(oResourceStream.Length)];
             oResourceStream.Read(oBytes, 0, oBytes.Length);
+            // FileMode.Create overwrites an existing file. Any failure, including a missing
+            // resource, returns false.
+            oFileStream = new System.IO.FileStream(sFileName, System.IO.FileMode.Create);
             oFileStream.Write(oBytes, 0, oBytes.Length);
             oResourceStream.Close();
             oFileStream.Close();
         }
         catch (Exception)
         {
+            if (oFileStream != null)
+            {
+                oFileStream.Close();
+                System.IO.File.Delete(sFileName);
+            }
             return false;
         }
         return true;

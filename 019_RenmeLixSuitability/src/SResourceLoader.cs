@@ -130,18 +130,23 @@ namespace RenmeLix.Suitability
 
 		public static bool SaveResource(string sName, string sFileName)
 		{
+			System.IO.FileStream oFileStream = null;
 			try {
 				System.IO.Stream oStr = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("RenmeLix.Suitability." + sName);
-				System.IO.FileStream oFileStream = new System.IO.FileStream(sFileName, FileMode.Create);
 
 				//Read the whole resource and save it to the file
 				Byte[] b = new byte[Convert.ToInt32(oStr.Length)];
 				oStr.Read(b, 0, b.Length);
+				oFileStream = new System.IO.FileStream(sFileName, FileMode.Create);
 				oFileStream.Write(b, 0, b.Length);
 				//Close the files
 				oStr.Close();
 				oFileStream.Close();
 			} catch (Exception exc) {
+				if (oFileStream != null) {
+					oFileStream.Close();
+					File.Delete(sFileName);
+				}
 				return false;
 			}
 			return true;

@@ -137,21 +137,26 @@ namespace RenmeLix.CommonImpacts
         }
         public static bool SaveResource(string sName, string sFileName)
         {
+            System.IO.FileStream sw = null;
             try
             {
                 System.IO.Stream st;
-                System.IO.FileStream sw;
                 byte[] b;
                 st = Assembly.GetExecutingAssembly().GetManifestResourceStream(CIResourceLoader._NameSpace + "." + sName);
-                sw = new System.IO.FileStream(sFileName, System.IO.FileMode.Create);
                 b = new byte[System.Convert.ToInt32(st.Length) + 1];
                 int iRead = st.Read(b, 0, b.Length);
+                sw = new System.IO.FileStream(sFileName, System.IO.FileMode.Create);
                 sw.Write(b, 0, iRead);
                 st.Close();
                 sw.Close();
             }
             catch (Exception)
             {
+                if (sw != null)
+                {
+                    sw.Close();
+                    System.IO.File.Delete(sFileName);
+                }
                 return false;
             }
             return true;

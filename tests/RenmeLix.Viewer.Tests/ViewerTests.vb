@@ -358,4 +358,45 @@ Public Class ViewerTests
         Assert.Single(seen)
         Assert.Equal(DialogResult.Cancel, result)
     End Sub
+
+    <Fact>
+    Public Sub SavedViewState_RoundTripsLongAndNothingValues()
+        Dim state As New Specialized.ListDictionary
+        state("Zoom") = 5000000000L
+        state("Category") = Nothing
+        Dim back As Specialized.ListDictionary = ListDictionarySerializer.UnSerialize(ListDictionarySerializer.Serialize(state))
+        Assert.Equal(CObj(5000000000L), back("Zoom"))
+        Assert.True(back.Contains("Category"))
+        Assert.Null(back("Category"))
+    End Sub
+
+    <Fact>
+    Public Sub ColorSchemeCombo_RemovingAnEarlierScheme_KeepsTheSelectedScheme()
+        Using combo As New ColorSchemeCombo
+            combo.Initialize()
+            combo.SelectedIndex = 2
+            Dim selected As CVColorScheme = combo.SelectedScheme
+            combo.RemoveScheme(CType(CVColorSchemes.GetSchemes()(0), CVColorScheme))
+            Assert.Same(selected, combo.SelectedScheme)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ChartMenu_ShowAssumptionsForAllScenarios_ListsEveryScenario()
+        Using data As New TestAnalysis
+            Using viewer As AnalysisViewer = OpenViewer(data.PscFile)
+                viewer.btnCharts.PerformClick()
+                Dim frm As ViewCharts = Application.OpenForms.OfType(Of ViewCharts)().Single()
+                ' All Scenarios (by item)
+                frm.cboScenario.SelectedIndex = 1
+                Dim row As CVChartRow = frm.pnlCharts.Controls.OfType(Of CVChartRow)().Single()
+                Dim chart As CVChartControl = row.Controls.OfType(Of CVChartControl)().Single()
+                chart.mnuShowAssumptions.PerformClick()
+                Dim assumptions As ViewAssumptions = Application.OpenForms.OfType(Of ViewAssumptions)().Single()
+                Dim columns As String() = assumptions.lstData.Columns.Cast(Of ColumnHeader)().Select(Function(c) c.Text).ToArray()
+                Assert.Equal(New String() {"Assumption", "Units", "Baseline", "Growth"}, columns)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
 End Class

@@ -201,14 +201,13 @@ namespace RenmeLix.Scene
             try
             {
                 myStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("RenmeLix.Scene." + sName);
-                myFile = new System.IO.FileStream(sFileName,
-                    System.IO.FileMode.Create);
                 b = new byte[System.Convert.ToInt32(myStream.Length)];
                 myStream.Read(b, 0, b.Length);
-                myFile.Write(b, 0, b.Length);
+                using (myFile = new System.IO.FileStream(sFileName,
+                    System.IO.FileMode.Create))
+                    myFile.Write(b, 0, b.Length);
 
                 myStream.Close();
-                myFile.Close();
             }
             catch (Exception)
             {

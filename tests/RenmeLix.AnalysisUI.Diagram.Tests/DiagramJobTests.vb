@@ -138,6 +138,23 @@ Public Class DiagramJobTests
     End Sub
 
     <Fact>
+    Public Sub RefreshAfterLoadingASavedInputsLayoutStillShowsOnlyTheInputs()
+        Using host As New DiagramHost()
+            Dim editor As CVGraphEditorControl = host.ShowEditor()
+            editor.FeatureObject(host.Doubled, -1, ecv_LinkType.Precedents)
+            Layout(editor)
+            Dim saved As New ListDictionary
+            editor.SaveState(saved)
+
+            editor.FeatureObject(host.Rate, -1, ecv_LinkType.Dependents)
+            editor.LoadState(saved)
+            ' the Refresh button: the featured component again, on the side the layout was saved with
+            editor.RefreshGraph()
+            Assert.Equal(New String() {"Doubled", "Rate"}, host.NodeNames())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SaveImageWritesThePngOfTheWholeDiagram()
         Using host As New DiagramHost()
             Dim editor As CVGraphEditorControl = host.ShowEditor()

@@ -187,4 +187,33 @@ Public Class TimeScopeTests
             Assert.Equal(sOwnQuery, planLayer.DefinitionExpression)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub A_play_ends_by_itself_at_the_last_year_and_puts_the_layers_own_query_back()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            EditParcels(host, Sub(w) FillWizard(w, True))
+            Dim planLayer As IFeatureLayerDefinition2 = CType(analysis.Layers("parcels").GetArcLayer(analysis.ActiveMapName), IFeatureLayerDefinition2)
+            Dim sOwnQuery As String = planLayer.DefinitionExpression
+            Dim sShown As String = Nothing, sYear As String = Nothing, sEnd As String = Nothing
+            ModalAnswers.Run(AddressOf host.Command(Of TimeScopeAnimationPlayerCmd)().OnClick,
+                Function(f As Form)
+                    Dim form As AnimationPlayerForm = TryCast(f, AnimationPlayerForm)
+                    If form Is Nothing Then Return False
+                    form.btnPlay.PerformClick()
+                    ' Stop is not pressed: the play ends after its last frame and Play is offered again.
+                    Dim until As DateTime = DateTime.Now.AddSeconds(10)
+                    Do While Not form.btnPlay.Enabled AndAlso DateTime.Now < until
+                        Application.DoEvents()
+                    Loop
+                    sShown = planLayer.DefinitionExpression
+                    sYear = form.lblCurrentDate.Text
+                    sEnd = form.lblEndDate.Text
+                    form.Close()
+                    Return True
+                End Function)
+            Assert.Equal(sEnd, sYear)
+            Assert.Equal(sOwnQuery, sShown)
+        End Using
+    End Sub
 End Class

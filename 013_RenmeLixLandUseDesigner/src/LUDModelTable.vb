@@ -1069,7 +1069,7 @@ Public Class LUDModelTable
             End While
 
             ' With no trailing digits NumberString is still "1", so 2 is appended.
-            NumberString = (Convert.ToInt32(NumberString) + 1).ToString("D")
+            NumberString = LUDModelPropertiesList.IncrementDigits(NumberString)
             If MaxLength = 0 Then
                 inString = inString.Substring(0, index) & NumberString
             Else
@@ -1087,8 +1087,7 @@ Public Class LUDModelTable
             CVError.ShowError(Me, LUDResourceLoader.CreateString("err_Setup_AppendNumber", inString), ex, ecv_ErrorLevel.Critical)
         End Try
 
-        ' On failure, such as a run of digits too long for Int32, the trimmed input comes back
-        ' unchanged.
+        ' On failure, the trimmed input comes back unchanged.
         Return inString
 
     End Function

@@ -3085,11 +3085,10 @@ Public Class LandUseDesigner
             End While
 
             '-- Increment the Number
-            ModifiedNumber = (Convert.ToInt32(ModifiedNumber) + 1).ToString("D")
+            ModifiedNumber = LUDModelPropertiesList.IncrementDigits(ModifiedNumber)
 
             ' ModifiedNumber now holds the incremented value: "Zone12" gives "13", and a name
-            ' without trailing digits gives "2". A digit run too large for Int32 throws, and the
-            ' catch below then returns the trimmed input unchanged.
+            ' without trailing digits gives "2".
             If MaxLength = 0 Then
 
                 '-- Recreate the Name
@@ -3174,6 +3173,7 @@ Public Class LandUseDesigner
                      MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, Nothing, 0, True)
 
                 Else
+                    modelsFile.Close()
                     WaitCursor.Pop()
                     RenmeLix.BasicUI.MessageBox.Show(Me, LUDResourceLoader.CreateString("msg_msg_NoModels2Export", _
                      Environment.NewLine, CurrentLayer.Name), LUDResourceLoader.LoadString("msg_title_NoModels2Export"), _
@@ -3182,6 +3182,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
+            If modelsFile IsNot Nothing Then modelsFile.Close()
             WaitCursor.Pop()
             CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ExportLUModels2File"), ex, ecv_ErrorLevel.Critical)
         End Try
@@ -3343,6 +3344,7 @@ Public Class LandUseDesigner
                 readerSettings.DtdProcessing = DtdProcessing.Prohibit
                 readerSettings.XmlResolver = Nothing
                 newLUDModelProps = CType(readModels.Deserialize(XmlReader.Create(modelsFile, readerSettings)), LUDModelPropertiesList)
+                modelsFile.Close()
                 ' The forms manager is passed to the read list before it is counted or shown.
                 newLUDModelProps.Initialize(FormsManager)
 
@@ -3395,6 +3397,7 @@ Public Class LandUseDesigner
             End If
 
         Catch ex As Exception
+            If modelsFile IsNot Nothing Then modelsFile.Close()
             CVError.ShowError(Me, LUDResourceLoader.LoadString("err_Setup_ImportLUModelFile"), ex, ecv_ErrorLevel.Critical)
         End Try
     End Sub

@@ -334,6 +334,8 @@ Public Class SelectModelsDialog
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectModels_Show_File"), ex, _
                 Utility.ecv_ErrorLevel.Critical)
+        Finally
+            If theDialog IsNot Nothing Then theDialog.Dispose()
         End Try
         Return theModels
 
@@ -355,6 +357,8 @@ Public Class SelectModelsDialog
         Catch ex As Exception
             RenmeLix.BasicUI.CVError.ShowError(FormsMgr.AppWindow, LUDResourceLoader.LoadString("err_SelectModels_Show_Layer"), ex, _
                 Utility.ecv_ErrorLevel.Critical)
+        Finally
+            If theDialog IsNot Nothing Then theDialog.Dispose()
         End Try
         Return theModels
 

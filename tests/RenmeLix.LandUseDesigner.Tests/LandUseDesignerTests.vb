@@ -131,4 +131,34 @@ Public Class LandUseDesignerTests
         Assert.Equal("hectares", ToolConfiguration.InNextSession()("Land-Use Model Properties")("Dwelling units per area units"))
         Assert.True(defaults("Dwelling units per area units") = "acres" AndAlso defaults("Space per employee units") = "sq feet", String.Join("|", defaults.Select(Function(kv) kv.Key & "=" & kv.Value)))
     End Sub
+    <Fact>
+    Public Sub A_models_template_keeps_the_reserved_per_feature_items_and_its_dwelling_units()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
+            dm.LoadLandUseSettings()
+            Dim model As LUDModelProperties = AddModel(host, dm, analysis.Layers("parcels"), "LU Office")
+            model.DUPerFeature = "3"
+
+            Dim template As LUDModelProperties = model.ExportToTemplate()
+            For Each p As AttributeParams In dm.ReservedPerFeatureList
+                Assert.True(template.ModelPerFeatureCollection.ContainsItem(p.Name), p.Name)
+            Next
+            Assert.Equal("3", template.DUPerFeature)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_unique_model_name_counts_on_past_a_long_trailing_number()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
+            dm.LoadLandUseSettings()
+            AddModel(host, dm, parcels, "LU Office").Name = "Plan 20261217120000"
+            Dim other As LUDModelProperties = AddModel(host, dm, parcels, "LU Res Med Density")
+
+            Assert.Equal("Plan 20261217120001", dm.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.GetUniqueModelName("Plan 20261217120000", other))
+        End Using
+    End Sub
 End Class

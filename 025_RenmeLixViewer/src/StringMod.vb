@@ -27,8 +27,7 @@ Class StringMod
             End If
             NewNum = Right(inString, SLen - i + 1)
         Next i
-        ' More trailing digits than an Integer holds make CInt overflow.
-        NewNum = (CInt(NewNum) + 1).ToString("D")
+        NewNum = (System.Numerics.BigInteger.Parse(NewNum) + 1).ToString("D")
 
         If MaxLength = 0 Then
             inString = inString.Substring(0, i) + NewNum

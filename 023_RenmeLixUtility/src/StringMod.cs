@@ -48,9 +48,8 @@ namespace RenmeLix.Utility
                 sEndNum = inString.Substring(inString.Length - (lLen - lNumStart + 1));
             }
 
-            // A name with no trailing digits keeps the default "1" and gets "2"; a suffix too long
-            // for Int32 makes Convert.ToInt32 throw.
-            sEndNum = (Convert.ToInt32(sEndNum) + 1).ToString("D");
+            // A name with no trailing digits keeps the default "1" and gets "2".
+            sEndNum = (System.Numerics.BigInteger.Parse(sEndNum) + 1).ToString("D");
 
             if (MaxLength == 0)
             {

@@ -348,7 +348,7 @@ namespace RenmeLix.Allocator5
                 append = inString.Substring(inString.Length - (strLen - i + 1));
             }
 
-            append = (Convert.ToInt32(append) + 1).ToString("D");
+            append = (System.Numerics.BigInteger.Parse(append) + 1).ToString("D");
 
             if (MaxLength == 0)
             {

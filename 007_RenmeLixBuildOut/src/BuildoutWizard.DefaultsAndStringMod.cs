@@ -148,9 +148,7 @@ namespace RenmeLix.BuildOut
                 iStr = inString.Substring((inString.Length - (slen - n + 1)));
                 n -= 1;
             }
-            // Convert.ToInt32 throws OverflowException when the digit run exceeds int range, so
-            // very long numeric suffixes fail here.
-            iStr = (Convert.ToInt32(iStr) + 1).ToString("D");
+            iStr = (System.Numerics.BigInteger.Parse(iStr) + 1).ToString("D");
             if (MaxLength == 0)
             {
                 inString = inString.Substring(0, n) + iStr;

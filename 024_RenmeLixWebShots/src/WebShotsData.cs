@@ -835,7 +835,7 @@ namespace RenmeLix.WebShots
 			}
 
 			// Increment the number found at the end of the string
-			sNumStr = (Convert.ToInt32(sNumStr) + 1).ToString("D");
+			sNumStr = (System.Numerics.BigInteger.Parse(sNumStr) + 1).ToString("D");
 
 			// Add the number to the end of the string
 			if (MaxLength == 0)

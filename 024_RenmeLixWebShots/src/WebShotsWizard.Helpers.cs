@@ -257,7 +257,7 @@ namespace RenmeLix.WebShots
         outString = inString.Substring(inString.Length - (j - k + 1));
       }
 
-      outString = (Convert.ToInt32(outString) + 1).ToString("D");
+      outString = (System.Numerics.BigInteger.Parse(outString) + 1).ToString("D");
       if (MaxLength == 0)
       {
         inString = inString.Substring(0, k) + outString;

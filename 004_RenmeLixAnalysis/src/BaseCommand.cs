@@ -45,6 +45,7 @@ namespace RenmeLix.Analysis
 
     protected        bool              _bChecked = false;
     protected Bitmap                   _Bitmap = null;
+    private          IntPtr            _hBitmap = IntPtr.Zero;
     protected        int               _iHelpContextId = 0;
     protected        string            _sCaption = "";
     protected        string            _sCategory = "";
@@ -154,15 +155,17 @@ namespace RenmeLix.Analysis
     {
       get
       {
-        // No bitmap gives 0, meaning no image; otherwise each call creates a new GDI bitmap
-        // handle.
+        // No bitmap gives 0, meaning no image; otherwise the GDI bitmap handle is created on
+        // the first call and reused afterwards.
         if ( _Bitmap == null )
         {
           return 0;
         }
         else
         {
-          return _Bitmap.GetHbitmap().ToInt32();
+          if ( _hBitmap == IntPtr.Zero )
+            _hBitmap = _Bitmap.GetHbitmap();
+          return _hBitmap.ToInt32();
         }
       }
     }

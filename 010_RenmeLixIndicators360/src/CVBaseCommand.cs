@@ -39,6 +39,7 @@ namespace RenmeLix.Indicators360
         protected string _sHelpFile = "Scenario_360_WhatsThis.HLP";
         protected bool _bChecked = false;
         protected System.Drawing.Bitmap _Bitmap = null;
+        private IntPtr _hBitmap = IntPtr.Zero;
         protected int _iHelpContextId = 0;
         protected IApplication _Application = null;
 
@@ -215,8 +216,13 @@ namespace RenmeLix.Indicators360
         /// </summary>
         public virtual int Bitmap
         {
-            // Each call creates a new GDI bitmap handle, and nothing here frees it.
-            get { return _Bitmap.GetHbitmap().ToInt32(); }
+            // The GDI bitmap handle is created on the first call and reused afterwards.
+            get
+            {
+                if (_hBitmap == IntPtr.Zero)
+                    _hBitmap = _Bitmap.GetHbitmap();
+                return _hBitmap.ToInt32();
+            }
         }
 
         public abstract bool Enabled

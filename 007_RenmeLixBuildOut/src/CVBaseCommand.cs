@@ -25,6 +25,7 @@ namespace RenmeLix.BuildOut
     {
         #region class protected members
         protected bool _bChecked = false;
+        private IntPtr _hBitmap = IntPtr.Zero;
         protected Bitmap _Bitmap;													// the image/icon for the tool
         protected int _iHelpContextId = 0;											// help context id for contecxt sensitive What's This help object
         protected IApplication _Application;										// the ArcMap application object
@@ -204,9 +205,11 @@ namespace RenmeLix.BuildOut
         {
             get
             {
-                // A new GDI bitmap handle is created on every call and never freed here, and
+                // The GDI bitmap handle is created on the first call and reused afterwards, and
                 // _Bitmap must be non-null.
-                return _Bitmap.GetHbitmap().ToInt32();
+                if (_hBitmap == IntPtr.Zero)
+                    _hBitmap = _Bitmap.GetHbitmap();
+                return _hBitmap.ToInt32();
             }
         }
         public virtual string Category

@@ -29,6 +29,7 @@ namespace RenmeLix.Allocator5
         protected string _sHelpFile = "Scenario_360_WhatsThis.HLP";
         protected bool _bChecked;
         protected Bitmap _Bitmap;
+        private IntPtr _hBitmap = IntPtr.Zero;
         protected int _iHelpContextId;
         protected IApplication _Application;
 
@@ -189,8 +190,13 @@ namespace RenmeLix.Allocator5
 
 		public virtual int Bitmap
 		{
-            // Each call creates a new GDI bitmap handle from the loaded image.
-            get { return _Bitmap.GetHbitmap().ToInt32(); }
+            // The GDI bitmap handle is created from the loaded image on the first call and reused.
+            get
+            {
+                if (_hBitmap == IntPtr.Zero)
+                    _hBitmap = _Bitmap.GetHbitmap();
+                return _hBitmap.ToInt32();
+            }
 		}
 
         public virtual string Category

@@ -27,6 +27,7 @@ namespace RenmeLix.Scene
 		protected string _sMessage = "";
 		protected string _sToolTip = "";
 		protected System.Drawing.Bitmap _Bitmap = null;
+		private IntPtr _hBitmap = IntPtr.Zero;
 		protected string _sName = "";
 		protected string _sHelpFile = "Scenario_360_WhatsThis.HLP";
 
@@ -176,8 +177,13 @@ namespace RenmeLix.Scene
 
 		public virtual int Bitmap
 		{
-			// Creates a new GDI bitmap handle on every call. The handle is truncated to 32 bits.
-			get {return (_Bitmap == null) ? 0 : _Bitmap.GetHbitmap().ToInt32();}
+			// Creates the GDI bitmap handle on the first call and reuses it. The handle is truncated to 32 bits.
+			get
+			{
+				if (_Bitmap == null) return 0;
+				if (_hBitmap == IntPtr.Zero) _hBitmap = _Bitmap.GetHbitmap();
+				return _hBitmap.ToInt32();
+			}
 		}
 
 		public virtual string Category

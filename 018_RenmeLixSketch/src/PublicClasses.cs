@@ -340,6 +340,8 @@ namespace RenmeLix.Sketch
 		private bool _enabled = false;
 		private System.Drawing.Bitmap _bmpSuspend;
 		private System.Drawing.Bitmap _bmpResume;
+		private IntPtr _hbmpSuspend = IntPtr.Zero;
+		private IntPtr _hbmpResume = IntPtr.Zero;
 		UID cmdUID;
 
 		public SuspendDynamicUpdatesCmd() : base("SuspendDynamicUpdatesCmd", "Suspend/Resume Updates")
@@ -440,11 +442,17 @@ namespace RenmeLix.Sketch
 		{
 			get
 			{
-				// GetHbitmap creates a new GDI handle on each call.
+				// Each GDI handle is created on the first call and reused afterwards.
 				if (_suspended)
-					return _bmpResume.GetHbitmap().ToInt32();
+				{
+					if (_hbmpResume == IntPtr.Zero) _hbmpResume = _bmpResume.GetHbitmap();
+					return _hbmpResume.ToInt32();
+				}
 				else
-					return _bmpSuspend.GetHbitmap().ToInt32();
+				{
+					if (_hbmpSuspend == IntPtr.Zero) _hbmpSuspend = _bmpSuspend.GetHbitmap();
+					return _hbmpSuspend.ToInt32();
+				}
 			}
 		}
 

@@ -242,4 +242,21 @@ Public Class ViewCommandTests
             form.ScenarioViewCtl1.pbxScenario.Image.Dispose()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Compare_scenarios_layout_menu_shows_a_pane_for_each_view_of_the_layout()
+        Using host As New HostSession()
+            OpenTwoScenarios(host)
+            Dim cmd As CVCompareScenariosCmd = host.Command(Of CVCompareScenariosCmd)()
+            cmd.OnClick()
+            Dim form As ScenarioComparison = CType(CVFormsManager.Instance.GetForm("ScenarioComparison"), ScenarioComparison)
+
+            ' The user picks "one and two, side by side" from the layout menu.
+            form.mnu12V.PerformClick()
+            Assert.NotEqual(ecv_ScenarioViewMode.Inactive, form.ScenarioViewCtl3.CurrentViewMode)
+            Assert.Equal(ecv_ScenarioViewMode.Inactive, form.ScenarioViewCtl4.CurrentViewMode)
+            Assert.Equal(4, form.btnSelectLayout.ImageIndex)
+            cmd.OnClick()
+        End Using
+    End Sub
 End Class

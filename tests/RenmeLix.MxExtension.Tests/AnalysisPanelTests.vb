@@ -143,6 +143,18 @@ Public Class AnalysisPanelTests
         Return shown
     End Function
 
+    <Fact>
+    Public Sub The_view_panel_made_while_an_analysis_is_open_lists_its_scenarios()
+        Using host As New HostSession()
+            ViewCommandTests.OpenTwoScenarios(host)
+            ' The dockable window makes its panels when it is first shown, here after the analysis opened.
+            Using p As New CVAnalysisViewPanel(host.Extension)
+                Dim cbo As ComboBox = Find(Of ComboBox)(p, "cboActiveScenario")
+                Assert.Equal({"Base", "Plan"}, cbo.Items.Cast(Of String)().OrderBy(Function(x) x).ToArray())
+            End Using
+        End Using
+    End Sub
+
     Private Shared Function PressOK(ByVal f As Form) As Boolean
         Dim ok As Button = TryCast(f.AcceptButton, Button)
         If ok Is Nothing Then Return False

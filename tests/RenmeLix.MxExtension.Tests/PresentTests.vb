@@ -125,6 +125,37 @@ Public Class PresentTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Chart_element_saved_again_before_it_is_drawn_keeps_its_chart_and_settings()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = ViewCommandTests.OpenTwoScenarios(host)
+            analysis.Charts.NewChart("Homes", ecv_ChartType.Column)
+            Dim placed As ChartElement = PlaceChart(host, analysis)
+
+            ' Read into a new element, as a document opens, and saved again before it is drawn.
+            Dim copy As New ChartElement()
+            CType(copy, ESRI.ArcGIS.esriSystem.IPersistStream).Load(Saved(placed))
+            Dim again As New ChartElement()
+            CType(again, ESRI.ArcGIS.esriSystem.IPersistStream).Load(Saved(copy))
+
+            again.ActivateElement()
+            Assert.Equal("Homes", again.Chart.Name)
+            Assert.Equal(ecv_ChartMode.AllByScenario, again.ChartMode)
+            Assert.Equal(2, again.Scenarios.Count)
+        End Using
+    End Sub
+
+    ''' <summary>What the element writes when the document is saved, ready to be read back.</summary>
+    Private Shared Function Saved(ByVal elem As ChartElement) As ESRI.ArcGIS.esriSystem.MemoryBlobStreamClass
+        Dim s As New ESRI.ArcGIS.esriSystem.MemoryBlobStreamClass()
+        CType(elem, ESRI.ArcGIS.esriSystem.IPersistStream).Save(s, 0)
+        Dim bytes As Object = Nothing
+        s.ExportToVariant(bytes)
+        Dim back As New ESRI.ArcGIS.esriSystem.MemoryBlobStreamClass()
+        back.ImportFromVariant(bytes)
+        Return back
+    End Function
+
     ''' <summary>The properties sheet the page sits on in ArcMap.</summary>
     Private NotInheritable Class Site
         Implements ESRI.ArcGIS.Framework.IComPropertyPageSite

@@ -595,13 +595,11 @@ Public MustInherit Class CVAggregateFormula
         ' LocalVariable searches. The flag is removed right after, so other operands never see
         ' it.
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = Nothing
         Try
-            cvlu = DirectCast(itarget.Execute(), CVLookup)
+            Return DirectCast(itarget.Execute(), CVLookup)
         Finally
             _LocalVariables.Remove("[]lookup")
         End Try
-        Return cvlu
     End Function
 End Class
 
@@ -636,13 +634,11 @@ Public MustInherit Class CVGridAggregateFormula
         ' convert to CVLookup.
         Dim itarget As ICVFormula = Operand(_iTargetField)
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = Nothing
         Try
-            cvlu = CType(itarget.Execute(), CVLookup)
+            Return CType(itarget.Execute(), CVLookup)
         Finally
             _LocalVariables.Remove("[]lookup")
         End Try
-        Return cvlu
     End Function
 
 End Class
@@ -698,12 +694,10 @@ Public MustInherit Class CVSpatialAggregateFormula
         ' The flag is set for the same reason as in CVAggregateFormula: the lookup operand can
         ' see it only while it executes.
         _LocalVariables.Item("[]lookup") = True
-        Dim cvlu As CVLookup = Nothing
         Try
-            cvlu = DirectCast(itarget.Execute(), CVLookup)
+            Return DirectCast(itarget.Execute(), CVLookup)
         Finally
             _LocalVariables.Remove("[]lookup")
         End Try
-        Return cvlu
     End Function
 End Class

@@ -1270,7 +1270,7 @@ Public Class LUDDataManager
 
             ' Worked numbers: "Office" has no trailing digits, so sNum stays "1" and the result is
             ' "Office2". "Office9" gives "Office10", and an all-digit "123" gives "124".
-            sNum = LUDModelPropertiesList.IncrementDigits(sNum)
+            sNum = (System.Numerics.BigInteger.Parse(sNum) + 1).ToString("D")
             ' MaxLength 0 means no length limit.
             If MaxLength = 0 Then
                 inString = inString.Substring(0, nPos) & sNum

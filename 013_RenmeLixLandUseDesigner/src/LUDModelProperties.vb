@@ -810,7 +810,7 @@ Public Class LUDModelProperties
             End If
         Next
         'Increment value of rs by one.
-        rs = LUDModelPropertiesList.IncrementDigits(rs)
+        rs = (System.Numerics.BigInteger.Parse(rs) + 1).ToString("D")
         'If max length is 0, then inString is not constrained.
         If MaxLength = 0 Then
             inString = inString.Substring(0, i) + rs

@@ -81,7 +81,7 @@ Public Class LUDModelPropertiesList
         Next a
 
         ' increment number
-        sNumber = IncrementDigits(sNumber)
+        sNumber = (System.Numerics.BigInteger.Parse(sNumber) + 1).ToString("D")
 
         If MaxLength = 0 Then
             inString = inString.Substring(0, a) & sNumber
@@ -98,18 +98,6 @@ Public Class LUDModelPropertiesList
         End If
         Return inString
     End Function 'AppendNumber         
-
-    Friend Shared Function IncrementDigits(ByVal sDigits As String) As String
-        Dim chars As Char() = sDigits.TrimStart("0"c).ToCharArray()
-        Dim i As Integer = chars.Length - 1
-        While i >= 0 AndAlso chars(i) = "9"c
-            chars(i) = "0"c
-            i -= 1
-        End While
-        If i < 0 Then Return "1" & New String(chars)
-        chars(i) = ChrW(AscW(chars(i)) + 1)
-        Return New String(chars)
-    End Function
 
     Public Function GetChecked() As LUDModelPropertiesList
         ' The new list holds the same model objects and the same forms manager as this one.

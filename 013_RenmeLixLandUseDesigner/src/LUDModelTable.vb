@@ -1069,7 +1069,7 @@ Public Class LUDModelTable
             End While
 
             ' With no trailing digits NumberString is still "1", so 2 is appended.
-            NumberString = LUDModelPropertiesList.IncrementDigits(NumberString)
+            NumberString = (System.Numerics.BigInteger.Parse(NumberString) + 1).ToString("D")
             If MaxLength = 0 Then
                 inString = inString.Substring(0, index) & NumberString
             Else

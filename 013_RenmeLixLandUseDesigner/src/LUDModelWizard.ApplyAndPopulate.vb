@@ -985,7 +985,7 @@ Partial Public Class LUDModelWizard
         Loop
 
         'Increment strDigits2 by 1, keeping its leading zeroes
-        strDigits2 = LUDModelPropertiesList.IncrementDigits(strDigits2).PadLeft(strDigits2.Length, "0"c)
+        strDigits2 = (System.Numerics.BigInteger.Parse(strDigits2) + 1).ToString("D" & strDigits2.Length)
 
         'so if inString is cat01, then i = 3, strDigits1 = 5, strDigits2 = "02"
         If MaxLength = 0 Then

@@ -3085,7 +3085,7 @@ Public Class LandUseDesigner
             End While
 
             '-- Increment the Number
-            ModifiedNumber = LUDModelPropertiesList.IncrementDigits(ModifiedNumber)
+            ModifiedNumber = (System.Numerics.BigInteger.Parse(ModifiedNumber) + 1).ToString("D")
 
             ' ModifiedNumber now holds the incremented value: "Zone12" gives "13", and a name
             ' without trailing digits gives "2".

@@ -95,17 +95,11 @@ Partial Public Class CVArcMapDocument
             End If
         End If
 
-        ' Exactly one scenario is conformed to the last active map: the first one whose ID differs
-        ' from it. Continue For means that scenario skips the dynamic layer update below. Every
-        ' other scenario, including the active one, gets that update.
-        Dim bConformed As Boolean = False
+        ' Every scenario whose ID differs from the last active one is conformed to its map, and
+        ' every scenario, including the active one, gets the dynamic layer update.
         For Each scenario As ICVScenario In Analysis.Scenarios
-            If Not bConformed Then
-                If Not scenario.ID.Equals(_lastActiveScenario) Then
-                    ArcHelper.ConformDataFrame(Analysis, scenario.Map, Analysis.Scenarios(_lastActiveScenario).Map)
-                    bConformed = True
-                    Continue For
-                End If
+            If Not scenario.ID.Equals(_lastActiveScenario) Then
+                ArcHelper.ConformDataFrame(Analysis, scenario.Map, Analysis.Scenarios(_lastActiveScenario).Map)
             End If
 
             RenmeLix.Analysis.ArcHelper.UpdateDynamicLayerDefinitions(Analysis, scenario.Map)

@@ -228,6 +228,27 @@ Public Class AnalysisLifecycleTests
     End Sub
 
     <Fact>
+    Public Sub Opening_an_analysis_conforms_every_other_scenario_to_the_active_one()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            ModalAnswers.Run(Sub() analysis.Scenarios.NewScenario("Later", False, analysis.Scenarios("Base")))
+            ' The wells layer is added to Base's frame alone, with the document's events off, and the analysis saved so.
+            analysis.Document.ActivateMap("Base")
+            Dim events As ecv_DocumentEvents = analysis.ActiveDocumentEvents
+            analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
+            Dim ws As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(host.Folder, 0), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
+            CType(analysis.Scenarios("Base").Map, ESRI.ArcGIS.Carto.IMap).AddLayer(New ESRI.ArcGIS.Carto.FeatureLayerClass With {.FeatureClass = ws.OpenFeatureClass("wells"), .Name = "wells"})
+            analysis.ActiveDocumentEvents = events
+            analysis.Save(True)
+
+            ' Opened again from Base, every other scenario's frame takes Base's layers.
+            Dim reopened As ICVAnalysis = host.Extension.OpenAnalysis(analysis.Path)
+            Dim counts = {"Base", "Plan", "Later"}.Select(Function(s) CType(reopened.Scenarios(s).Map, ESRI.ArcGIS.Carto.IMap).LayerCount).ToArray()
+            Assert.Equal({2, 2, 2}, counts)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub No_leaves_the_analysis_folder_as_last_saved()
         Using host As New HostSession()
             Dim town As ICVAnalysis = AnalysisCopyTests.Town(host)

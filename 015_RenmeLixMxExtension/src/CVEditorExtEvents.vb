@@ -43,10 +43,9 @@ Partial Friend Class CVEditorExtEvents
 
     Private Sub _Editor_EditingStarted()
         Try
-            ' The whole session setup runs only when the EditsSaved bit is set in _Events, not
-            ' on a started bit. This includes the scenario flag, the stored edit database and
-            ' the CVA workspace.
-            If CBool(_Events And ecv_EditEvents.EditingStopped) Then
+            ' The whole session setup runs only when the EditingStarted bit is set in _Events.
+            ' This includes the scenario flag, the stored edit database and the CVA workspace.
+            If CBool(_Events And ecv_EditEvents.EditingStarted) Then
 
                 ' This is an overkill to set the focus to the database
                 ' however it has been very stable.  If errors occur in the feature injection we

@@ -69,6 +69,17 @@ Public Class DataCommandTests
     End Sub
 
     <Fact>
+    Public Sub Editing_with_the_stopped_notification_off_still_sets_up_the_scenario_session()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = OpenDynamicParcels(host)
+            ' Every editor notification but EditingStopped: editing Plan is a scenario session on the analysis data.
+            analysis.ActiveEditEvents = ecv_EditEvents.All And Not ecv_EditEvents.EditingStopped
+            EditPlan(host, analysis)
+            Assert.True(host.Extension.EditorEvents.IsEditingCVWksp)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Update_analysis_forces_the_formulas_again_in_every_scenario()
         Using host As New HostSession()
             Dim analysis As ICVAnalysis = OpenDynamicParcels(host)

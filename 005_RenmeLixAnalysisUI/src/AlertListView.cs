@@ -633,7 +633,9 @@ namespace RenmeLix.AnalysisUI {
 				row = this.GetRow(alert);
 			}
 
-			VScroll.Value = row.ScrollValue;
+			if (row != null) {
+				VScroll.Value = row.ScrollValue;
+			}
 		}
 
 		private void OnHelp(int iTopic)

@@ -88,7 +88,7 @@ Friend Class AlertListView
             AddAlert(alert, scenario)
             row = GetRow(alert)
         End If
-        VScroll.Value = row.ScrollValue
+        If row IsNot Nothing Then VScroll.Value = row.ScrollValue
     End Sub
     '=========================================================================
     ' PRIVATE METHODS

@@ -863,6 +863,7 @@ namespace RenmeLix.AnalysisUI
     {
       System.Windows.Forms.DragEventArgs evnt = new System.Windows.Forms.DragEventArgs(e.Data, e.KeyState, e.X + _fxChart.Left, e.Y + _fxChart.Top, e.AllowedEffect, e.Effect);
       base.OnDragEnter(evnt);
+      e.Effect = evnt.Effect;
     }
 
     private void _ChartCtrl_DragLeave(object sender, EventArgs e)
@@ -875,6 +876,7 @@ namespace RenmeLix.AnalysisUI
     {
       System.Windows.Forms.DragEventArgs evnt = new System.Windows.Forms.DragEventArgs(e.Data, e.KeyState, e.X + _fxChart.Left, e.Y + _fxChart.Top, e.AllowedEffect, e.Effect);
       base.OnDragOver(evnt);
+      e.Effect = evnt.Effect;
     }
 
     private void _ChartCtrl_PostPaint(object sender, ChartPaintEventArgs e)

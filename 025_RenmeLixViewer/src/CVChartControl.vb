@@ -2953,6 +2953,7 @@ jmpend:
     Private Sub _ChartCtrl_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _ChartCtrl.DragEnter
         Dim args As New System.Windows.Forms.DragEventArgs(e.Data, e.KeyState, e.X + _ChartCtrl.Left, e.Y + _ChartCtrl.Top, e.AllowedEffect, e.Effect)
         MyBase.OnDragEnter(args)
+        e.Effect = args.Effect
     End Sub
 
     Private Sub _ChartCtrl_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles _ChartCtrl.DragLeave
@@ -2962,6 +2963,7 @@ jmpend:
     Private Sub _ChartCtrl_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _ChartCtrl.DragOver
         Dim args As New System.Windows.Forms.DragEventArgs(e.Data, e.KeyState, e.X + _ChartCtrl.Left, e.Y + _ChartCtrl.Top, e.AllowedEffect, e.Effect)
         MyBase.OnDragOver(args)
+        e.Effect = args.Effect
     End Sub
 
     ''' <summary>

@@ -300,5 +300,38 @@ namespace RenmeLix.AnalysisUI.Tests
 				analysis.Dispose();
 			}
 		}
+
+		/// <summary>
+		/// Data dragged over the chart is taken as its view (the chart's parent) takes it.
+		/// </summary>
+		[Fact]
+		public void ChartControlTakesTheDragAsItsViewDoes()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				analysis.Scenarios.NewScenarioWrapper("Base", "Today");
+				ICVChart chart = analysis.Charts.NewChart("Homes", ecv_ChartType.Column);
+				using (CVChartControl control = new CVChartControl(chart, null))
+				{
+					control.DragEnter += (s, e) => e.Effect = DragDropEffects.Copy;
+					control.DragOver += (s, e) => e.Effect = DragDropEffects.Copy;
+					// the events the chart gets as the data comes over it
+					foreach (string sEvent in new[] { "OnDragEnter", "OnDragOver" })
+					{
+						DragEventArgs args = new DragEventArgs(new DataObject("Plan"), 0, 10, 10, DragDropEffects.Copy | DragDropEffects.Move, DragDropEffects.None);
+						typeof(Control).GetMethod(sEvent, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(control.ChartControl, new object[] { args });
+						Assert.Equal(DragDropEffects.Copy, args.Effect);
+					}
+				}
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
 	}
 }

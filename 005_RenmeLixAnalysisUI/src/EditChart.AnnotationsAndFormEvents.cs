@@ -843,8 +843,8 @@ namespace RenmeLix.AnalysisUI
 			}
 			else
 			{
-				// This throws if the subtitle text is cleared while there is no second title.
-				this._TempChart.Titles.RemoveAt(1);
+				if (this._TempChart.Titles.Count > 1)
+					this._TempChart.Titles.RemoveAt(1);
 			}
 		}
 

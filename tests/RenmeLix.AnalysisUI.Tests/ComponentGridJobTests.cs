@@ -306,6 +306,30 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// A subtitle typed for a chart and cleared again leaves the chart without one.
+		/// </summary>
+		[Fact]
+		public void ChartSubtitleIsTypedAndClearedAgain()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				ICVAssumption rate = analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				ICVChart chart = analysis.Charts.NewChart("Chart", "", ecv_ChartType.Column);
+				chart.NewItem(rate, System.Drawing.Color.Red, "Rate");
+				host.When<EditChart>(d =>
+				{
+					HostedSession.SetText(d, "txtSubtitle", "Growth");
+					HostedSession.SetText(d, "txtSubtitle", "");
+					HostedSession.Click(d, "btnOK");
+				});
+				ChartsGrid.EditChart(chart, host.FormsManager);
+				Assert.Empty(host.Unexpected);
+				Assert.Equal("", chart.Subtitle);
+			}
+		}
+
 		[Fact]
 		public void LayerIsRenamedThroughTheGrid()
 		{

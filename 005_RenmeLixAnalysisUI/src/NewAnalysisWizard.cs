@@ -875,8 +875,7 @@ namespace RenmeLix.AnalysisUI
 			// If a radio is already checked, setting it again raises no CheckedChanged. The button
 			// and enabled states are set here directly.
 			W2CoordControls();
-			base.ShowDialog();
-			return DialogResult.None;
+			return base.ShowDialog();
 		}
 
 		public new DialogResult ShowDialog(System.Windows.Forms.IWin32Window owner)

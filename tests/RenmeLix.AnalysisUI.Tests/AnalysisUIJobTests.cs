@@ -95,6 +95,26 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>The wizard shown without an owner hands back how it was closed.</summary>
+		[Fact]
+		public void NewAnalysisWizardShownWithoutAnOwnerHandsBackCancel()
+		{
+			NewAnalysisWizard wizard = new NewAnalysisWizard();
+			wizard.Method = ecv_NewAnalysisMethod.NewBlank;
+			wizard.Folder = _folder;
+			wizard.AnalysisName = "Town";
+			wizard.BaseName = "Base";
+			wizard.Shown += delegate { wizard.CancelButton.PerformClick(); };	// Escape
+			try
+			{
+				Assert.Equal(DialogResult.Cancel, wizard.ShowDialog());
+			}
+			finally
+			{
+				wizard.Dispose();
+			}
+		}
+
 		[Fact]
 		public void ChartControlDrawsEachModeAsTheReportDoes()
 		{

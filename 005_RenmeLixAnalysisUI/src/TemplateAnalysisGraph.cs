@@ -79,7 +79,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.OutLinks)
 			{
-				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == ecv_ComponentType.Alert))
+				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == type))
 				{
 					if (!dependents.Contains(node2))
 						dependents.Add(node2);
@@ -114,7 +114,7 @@ namespace RenmeLix.AnalysisUI
 		{
 			foreach (TemplateGraphNode node2 in node.InLinks)
 			{
-				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == ecv_ComponentType.Alert))
+				if ((type==ecv_ComponentType.All)||(node2.Component.ComponentType == type))
 				{
 					if (!precedents.Contains(node2))
 						precedents.Add(node2);

@@ -353,5 +353,34 @@ namespace RenmeLix.AnalysisUI.Tests
 				analysis.Dispose();
 			}
 		}
+
+		/// <summary>
+		/// The template's graph gives the dependents and the precedents of a component of the type asked.
+		/// </summary>
+		[Fact]
+		public void TemplateGraphGivesTheDependentsAndPrecedentsOfTheTypeAsked()
+		{
+			AnalysisWorkspace.CreateFileGeodatabase(_folder, "CVAnalysis");
+			CVAnalysis analysis = new CVAnalysis(null, null);
+			try
+			{
+				analysis.LoadAnalysis(null, _folder, "Town", "Planner", "A test analysis");
+				analysis.ComputationsSuspended = true;
+				analysis.Scenarios.NewScenarioWrapper("Base", "Today");
+				ICVAssumption rate = analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				ICVIndicator doubled = analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+				analysis.Alerts.NewAlert("High rate", ecv_RangeType.Continuous, rate);
+				analysis.Alerts.NewAlert("High doubled", ecv_RangeType.Continuous, doubled);
+				TemplateAnalysisGraph graph = new TemplateAnalysisGraph(analysis, true, analysis);
+				Func<System.Collections.ArrayList, string[]> names = nodes => nodes.Cast<TemplateGraphNode>().Select(n => n.Component.Name).OrderBy(n => n).ToArray();
+				Assert.Equal(new[] { "Doubled" }, names(graph.GetDependents(rate, null, ecv_ComponentType.Indicator)));
+				Assert.Equal(new[] { "High doubled", "High rate" }, names(graph.GetDependents(rate, null, ecv_ComponentType.Alert)));
+				Assert.Equal(new[] { "Rate" }, names(graph.GetPrecedents(analysis.Alerts["High doubled"], null, ecv_ComponentType.Assumption)));
+			}
+			finally
+			{
+				analysis.Dispose();
+			}
+		}
 	}
 }

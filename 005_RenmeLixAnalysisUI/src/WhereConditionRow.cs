@@ -512,7 +512,7 @@ namespace RenmeLix.AnalysisUI
                 {
                     value = row.get_Value(iFieldId);
                     if (value != null && !Convert.IsDBNull(value)){
-                        if (!_Values.Contains(value)) {
+                        if (_Values.Contains(value)) {
                             iCount++;
                         }
                     }

@@ -379,6 +379,42 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// A where condition offers the first 20 values of an attribute, and 20 more each time
+		/// more are asked for.
+		/// </summary>
+		[Fact]
+		public void WhereConditionOffersTheNextValuesWhenMoreAreAsked()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVLayer lots = analysis.Layers.NewLayer("lots", ecv_GeometryType.Point, false);
+				ICVAttribute homes = lots.Attributes.NewAttribute("HOMES", ecv_FieldType.Integer);
+				ESRI.ArcGIS.Geodatabase.IFeatureClass fc = ((ESRI.ArcGIS.Carto.IFeatureLayer)lots.GetArcLayer()).FeatureClass;
+				for (int i = 1; i <= 45; i++)
+				{
+					ESRI.ArcGIS.Geodatabase.IFeature f = fc.CreateFeature();
+					f.set_Value(fc.FindField("HOMES"), i);
+					f.Store();
+				}
+				using (Form form = new Form())
+				{
+					WhereConditionRow row = new WhereConditionRow(host.FormsManager);
+					form.Controls.Add(row);
+					form.Show();
+					row.Attributes = new System.Collections.ArrayList { homes };
+					ComboBox values = HostedSession.Field<ComboBox>(row, "cboValue");
+					Func<string[]> offered = () => values.Items.Cast<object>().Skip(3).Select(v => v.ToString()).ToArray();
+					Assert.Equal(Enumerable.Range(1, 20).Select(i => i.ToString()).Concat(new[] { "Show More Values..." }), offered());
+					// the user picks "Show More Values..."
+					values.SelectedIndex = values.Items.Count - 1;
+					typeof(ComboBox).GetMethod("OnSelectionChangeCommitted", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(values, new object[] { EventArgs.Empty });
+					Assert.Equal(Enumerable.Range(1, 40).Select(i => i.ToString()).Concat(new[] { "Show More Values..." }), offered());
+				}
+			}
+		}
+
 		/// <summary>A point shapefile with one feature.</summary>
 		private static void WritePoints(string sFolder, string sName)
 		{

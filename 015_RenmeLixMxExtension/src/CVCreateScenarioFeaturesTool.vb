@@ -137,8 +137,9 @@ Public NotInheritable Class CVCreateScenarioFeaturesTool
     End Sub
 
     Private Sub EditorEvents_RecordCreated(ByVal sender As Object, ByVal e As RecordEventArgs)
-        ' Guards against re-entry, because CreateFeature and Store below raise this same event.
-        If _Editing Then Exit Sub
+        ' Guards against re-entry, because CreateFeature and Store below raise this same event,
+        ' and skips the features the all-scenarios edit task creates in every scenario itself.
+        If _Editing OrElse CVCreateScenarioFeatures.Editing Then Exit Sub
 
         ' -- default values won't be set when using this tool, also sketch won't be valid until tool is finished.
         CreateFeaturesOtherScenarios(TryCast(e.Row, IFeature))

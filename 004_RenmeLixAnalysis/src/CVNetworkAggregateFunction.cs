@@ -708,6 +708,15 @@ namespace RenmeLix.Analysis
         /// </summary>
         protected virtual void PrepNAOutputs(int originsCount, int destinationsCount)
         {
+            // The tables of the last solve are stale: exported copies are deleted, NA classes dropped.
+            foreach (IDataset old in new IDataset[] { _originsTbl as IDataset, _linesTbl as IDataset })
+            {
+                try { if (old != null && !(old is INAClass)) { old.Delete(); Marshal.ReleaseComObject(old); } }
+                catch { }
+            }
+            _originsTbl = null;
+            _linesTbl = null;
+
             if (originsCount > _minNumExport)
             {
                 string field;

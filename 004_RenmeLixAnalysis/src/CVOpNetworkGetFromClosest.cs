@@ -233,6 +233,11 @@ namespace RenmeLix.Analysis
 
 		protected override void PrepNAOutputs(int originsCount, int destinationsCount)
 		{
+			// The destinations of the last solve are stale, as the base's tables are.
+			IDataset old = _destinationsTbl as IDataset;
+			try { if (old != null && !(old is INAClass)) { old.Delete(); Marshal.ReleaseComObject(old); } }
+			catch {}
+			_destinationsTbl = null;
 			base.PrepNAOutputs (originsCount, destinationsCount);
 
 			// Export Destinations, to utilize as 'zones'

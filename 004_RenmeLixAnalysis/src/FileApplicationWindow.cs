@@ -87,8 +87,8 @@ namespace RenmeLix.Analysis {
           ReturnCode = true;
           // Waits up to 500 ms, plus one 500 ms retry, so opening a file can block the caller for
           // about a second.
-          MyProcess.WaitForInputIdle(500);  //Give the app a change to display its main window
           try {
+            MyProcess.WaitForInputIdle(500);  //Give the app a change to display its main window
             handle = MyProcess.MainWindowHandle;
             if (handle == new IntPtr(0)) {
               Thread.Sleep(500);  //Wait and try again just to be sure

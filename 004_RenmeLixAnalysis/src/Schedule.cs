@@ -523,6 +523,7 @@ namespace RenmeLix.Analysis
             {
                 Component = sched.Component;
                 componentScenarios = sched.Scenarios;
+                isPreSelect = false;
                 // With no host layer, every scheduled item is delayed.
                 if (HostLayer == null)
                 {

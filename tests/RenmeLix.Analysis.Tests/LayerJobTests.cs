@@ -88,6 +88,20 @@ namespace RenmeLix.Analysis.Tests
 		}
 
 		[Fact]
+		public void AnAttributeAskedOfTheUserEarlyLeavesTheAttributesScheduledAfterIt()
+		{
+			ICVLayer layer = _analysis.Layers["Parcels"];
+			_parcels.AddField(new FieldClass { Name = "HOMES", Type = esriFieldType.esriFieldTypeDouble, IsNullable = true });
+			ICVAttribute homes = layer.Dataset.Attributes.NewAttributeWrapper("Homes", new CVFieldProps(_parcels.Fields.get_Field(_parcels.FindField("HOMES"))));
+			homes.FormulaString = "UserInput(\"Homes?\", Count([Layer:Parcels]))";
+			_value.FormulaString = "[Attribute:Homes] * 2";
+
+			CVDependencyList delayed = new CVDependencyList();
+			CVSchedule schedule = _analysis.Scheduler.DelayScheduleElements(new[] { homes, _value }, new CVScenarioList(_base), layer, ref delayed);
+			Assert.True(schedule.ContainsComponent(_value, new CVScenarioList(_base)));
+		}
+
+		[Fact]
 		public void AFailingRowFormulaIsReportedAndLeavesTheField()
 		{
 			_value.FormulaString = "[Assumption:Rate] * 10";

@@ -15,13 +15,10 @@ namespace RenmeLix.CommonImpacts
         {
             ListChangedEventArgs ev = null;
             int ret = 0;
-            // List.Add already triggers OnInsertComplete, which raises ItemAdded, so this method
-            // raises ItemAdded a second time for the same index.
+            // List.Add triggers OnInsertComplete, which raises ItemAdded for this addition.
             ret = List.Add(value);
 
-            // Generate the event for this addition.
             ev = new ListChangedEventArgs(ListChangedType.ItemAdded, ret);
-            OnListChanged(ev);
 
             return ret;
         }

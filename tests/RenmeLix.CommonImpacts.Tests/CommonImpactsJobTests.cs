@@ -361,6 +361,20 @@ namespace RenmeLix.CommonImpacts.Tests
 		}
 
 		[Fact]
+		public void A_layer_item_added_to_a_layer_list_is_announced_once()
+		{
+			ICVAnalysis analysis;
+			using (HostSession host = Start(out analysis))
+			{
+				CommonImpactsCollection layers = new CommonImpactsCollection();
+				List<int> added = new List<int>();
+				layers.ListChanged += (s, e) => { if (e.ListChangedType == System.ComponentModel.ListChangedType.ItemAdded) added.Add(e.NewIndex); };
+				layers.Add(new CILayerItem("schools", analysis.Layers["schools"], "buildings", null, null));
+				Assert.Equal(new[] { 0 }, added);
+			}
+		}
+
+		[Fact]
 		public void A_click_on_a_sensitive_lands_box_ticks_that_layer_alone_and_holds()
 		{
 			ICVAnalysis analysis;

@@ -123,6 +123,7 @@ Public Class CVValues
 		Dim ForElement As Hashtable = _Values.Item(Element)
 		For Each Scenario As CVScenario In CVScenarios.Instance().GetScenarios()
 			Dim Value As New CVValue(InitValue)
+			Value.Depth = Depth
 
 			' Make sure we don't clobber existing values.
 			If ForElement.Item(Scenario) Is Nothing Then

@@ -137,4 +137,21 @@ Public Class AnalysisUpdaterTests
         Assert.Equal("a.2.0 (13)", AnalysisConverter.GetNextFileName("a.2.0 (12)"))
         Assert.Equal("a.2.0 () (2)", AnalysisConverter.GetNextFileName("a.2.0 ()"))
     End Sub
+
+    <Fact>
+    Public Sub AddValues_GivesEveryScenarioTheDepth()
+        Dim Values As New CVValues()
+        Dim Scenarios As New CVScenarios()
+        Try
+            Scenarios.NewScenario("Base", "")
+            Scenarios.NewScenario("Growth", "")
+            Dim Element As New CVIndicator()
+            GetType(CVValues).GetMethod("AddValues", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing,
+                {GetType(ICVElement), GetType(ICVValue), GetType(Integer)}, Nothing).Invoke(Values, New Object() {Element, New CVValue(CDbl(0)), 3})
+            Assert.Equal({3, 3}, Values.GetValues(Element).Cast(Of CVValue).Select(Function(v) v.Depth).ToArray())
+        Finally
+            Scenarios.Dispose()
+            Values.Dispose()
+        End Try
+    End Sub
 End Class

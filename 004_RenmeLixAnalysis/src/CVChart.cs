@@ -875,7 +875,6 @@ namespace RenmeLix.Analysis
 			returnedChart.Title = original.Title;
 			returnedChart.Subtitle = original.Subtitle;
 			returnedChart.AutoYSize = original.AutoYSize;
-			returnedChart.Chart3D = original.Chart3D;
 			returnedChart.Decimals = original.Decimals;
 			returnedChart.Description = original.Description;
 			if (copyID)
@@ -884,6 +883,7 @@ namespace RenmeLix.Analysis
 			returnedChart.ShowLegend = original.ShowLegend;
 			returnedChart.ShowValues = original.ShowValues;
 			returnedChart.Type = original.Type;
+			returnedChart.Chart3D = original.Chart3D;
 			returnedChart.VerticalLabels = original.VerticalLabels;
 			returnedChart.XLabel = original.XLabel;
 			returnedChart.XShowGrid = original.XShowGrid;

@@ -165,6 +165,18 @@ namespace RenmeLix.Analysis.Tests
 		}
 
 		[Fact]
+		public void ClonedChartKeeps3D()
+		{
+			ICVChart chart = _analysis.Charts.NewChart("Homes", ecv_ChartType.Column);
+			chart.Chart3D = true;
+
+			ICVChart copy = AnalysisCopier.CloneChart(chart, _analysis);
+
+			Assert.True(copy.Chart3D);
+			Assert.Equal(ecv_ChartType.Column, copy.Type);
+		}
+
+		[Fact]
 		public void ArchivedEventsLoadBackOnceAndKeepTheLogSettings()
 		{
 			ICVAnalysisEventLog log = _analysis.EventLog;

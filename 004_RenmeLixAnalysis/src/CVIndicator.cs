@@ -164,13 +164,13 @@ namespace RenmeLix.Analysis
 
       double	UpdatedValue = 0;
       CVOpParen op = new CVOpParen(Analysis);
-      // A missing formula is reported as fatal but the method continues, and the reads of Formula
-      // below then use null.
+      // A missing formula is reported as fatal and the update fails.
       if (Formula == null)
       {
         string msg = "Faulty formula in: " + this.ToString() + 
                             Environment.NewLine + "--> " + this.FormulaString;
         ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.Fatal));
+        return (ecv_UpdateResult.Failed);
       }
       else if (Formula.IsEmpty)
         return (ecv_UpdateResult.Failed);
@@ -250,6 +250,7 @@ namespace RenmeLix.Analysis
         string msg = "Faulty formula in: " + this.ToString() + 
           System.Environment.NewLine + "--> " + this.FormulaString;
         ReportFormulaError(new AnalysisException(msg, ecv_ErrorLevel.Fatal));
+        return (ecv_UpdateResult.Failed);
       }
       else if (Formula.IsEmpty)
         return (ecv_UpdateResult.Failed);

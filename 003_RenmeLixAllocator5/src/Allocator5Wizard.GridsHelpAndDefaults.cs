@@ -75,8 +75,8 @@ namespace RenmeLix.Allocator5
                                 string selectedComponentName = selectedGrowthString.Substring(selectedGrowthString.IndexOf(":") + 1);
                                 selectedComponentName = selectedComponentName.Substring(0, selectedComponentName.Length - 2);
                                 // SetComponentGrowthValue creates the component. Only its string
-                                // value is kept as the growth amount.
-                                growthAmountSelection = SetComponentGrowthValue(selectedGrowthString, selectedComponentName).AsString();
+                                // value is kept as the growth amount, null when it is not a number.
+                                growthAmountSelection = SetComponentGrowthValue(selectedGrowthString, selectedComponentName)?.AsString();
 
                                 //setting this so that we know what the new CV component is that was created, that way if we need to delete it
                                 //due to changing the land use selected, we know which had been used and so which to delete

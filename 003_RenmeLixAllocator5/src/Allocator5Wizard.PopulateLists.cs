@@ -843,8 +843,9 @@ namespace RenmeLix.Allocator5 {
                                         if (!growthAmountsByLandUse.ContainsKey(landUse))
                                         {
                                             // The stored amount is the component's current value
-                                            // as text, which may already be rounded.
-                                            growthAmountsByLandUse.Add(landUse, component.AsString());
+                                            // as text, which may already be rounded, or null
+                                            // when it is not a number.
+                                            growthAmountsByLandUse.Add(landUse, component?.AsString());
                                         }
 
                                         if (!growthCVComponentsByLandUse.ContainsKey(landUse))

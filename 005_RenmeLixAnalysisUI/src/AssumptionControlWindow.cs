@@ -103,8 +103,9 @@ namespace RenmeLix.AnalysisUI
                 row.Dock = DockStyle.Top;
                 // The slider's own height (44) and the row's divider line.
                 row.Height = 45;
-                row.Assumption = assumption;
+                // The scenario first: a choice assumption's list reads its value in the scenario.
                 if (scenario != null) row.Scenario = scenario;
+                row.Assumption = assumption;
                 row.DelayedAssumptionUpdate += new CVAssumptionRow.DelayedAssumptionUpdateEventHandler(row_DelayedAssumptionUpdate);
                 row.AssumptionValueChanged += new CVAssumptionRow.AssumptionValueChangedEventHandler(row_AssumptionValueChanged);
                 pnlRows.Controls.Add(row);

@@ -149,6 +149,9 @@ Public Class DataViewPresentTests
             Dim window As System.Windows.Forms.Control = CType(host.Extension.FormsManager.GetDockableForm(ecv_Form.AssumptionControl).UserData, System.Windows.Forms.Control)
             Assert.NotNull(FindControl(window, "Growth Rate"))
             Assert.Same(reopened.Assumptions("Growth Rate"), CType(window, RenmeLix.AnalysisUI.AssumptionControlWindow).DisplayedAssumptions.Cast(Of Object).Single())
+            ' A choice assumption made while the window shows gets its row too.
+            reopened.Assumptions.NewAssumption("Density Level", ecv_RangeType.ChoiceNumber)
+            Assert.NotNull(FindControl(window, "Density Level"))
             ' A scenario made after the window showed can be chosen in it.
             reopened.Scenarios.NewScenario("Plan", False, reopened.Scenarios("Base"))
             Dim scenarios As System.Windows.Forms.ComboBox = CType(FindControl(window, "cboScenario"), System.Windows.Forms.ComboBox)

@@ -611,6 +611,10 @@ namespace RenmeLix.BuildOut
                                 dddModelPathIndex = mapping;
                                 break;
 
+                            case ecv_BuildOutValueType.RoadLayer:
+                                roadsLayerIndex = mapping;
+                                break;
+
                             case ecv_BuildOutValueType.RoadSetback:
                                 roadSetbackDistanceIndex = mapping;
                                 break;

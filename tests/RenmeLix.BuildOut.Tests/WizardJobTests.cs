@@ -53,14 +53,15 @@ namespace RenmeLix.BuildOut.Tests
 			Analysis = Host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(Host.Folder, "Plan"), "Plan", "", "Base", "", true, utm, "", ecv_SaveAnalysis.NoAction);
 			foreach (IFeatureClass fc in new[] { landuse, roads, buildings, wetland })
 				Analysis.Layers.AddLayer(((IDataset)fc).Name, (IDataset)fc);
-			// a table of densities to import: R 12 DU per acre, C a FAR of 0.4
+			// a table of densities to import: R 12 DU per acre, C a FAR of 0.4, both along the roads
 			IFieldsEdit fields = new FieldsClass();
 			fields.AddField(new FieldClass { Name = "OID", Type = esriFieldType.esriFieldTypeOID });
 			fields.AddField(new FieldClass { Name = "ZONE", Type = esriFieldType.esriFieldTypeString });
 			fields.AddField(new FieldClass { Name = "DUA", Type = esriFieldType.esriFieldTypeDouble });
 			fields.AddField(new FieldClass { Name = "FAR", Type = esriFieldType.esriFieldTypeDouble });
+			fields.AddField(new FieldClass { Name = "ROADS", Type = esriFieldType.esriFieldTypeString });
 			ITable rules = ws.CreateTable("rules", fields, null, null, "");
-			foreach (object[] row in new[] { new object[] { "R", 12.0, 0.0 }, new object[] { "C", 0.0, 0.4 } })
+			foreach (object[] row in new[] { new object[] { "R", 12.0, 0.0, "roads" }, new object[] { "C", 0.0, 0.4, "roads" } })
 			{
 				IRow r = rules.CreateRow();
 				for (int i = 0; i < row.Length; i++)
@@ -469,6 +470,33 @@ namespace RenmeLix.BuildOut.Tests
 				LandUseRulesCollection rules = plan.Environment(tool).LandUseRules;
 				Assert.Equal(12.0, rules["R"].ResidentialDensityValue);
 				Assert.Equal(0.4, rules["C"].NonResidentialDensityValue);
+			}
+		}
+
+		[Fact]
+		public void Import_reads_the_roads_layer_of_each_land_use_from_a_table_of_the_map()
+		{
+			using (BuildOutPlan plan = new BuildOutPlan())
+			{
+				BuildOutDecisionTool tool = plan.StartTool();
+				List<string> seen = Drive(plan, dialog =>
+				{
+					ImportTable import = dialog as ImportTable;
+					if (import == null) return false;
+					Field<ComboBox>(import, "cboTable").SelectedItem = Field<ComboBox>(import, "cboTable").Items.Cast<object>().First(o => o.ToString() == "rules");
+					Field<ComboBox>(import, "cboLandUseField").SelectedItem = "ZONE";
+					import.Fields.Cast<ParameterFieldMap>().Single(m => m.FromParam == ecv_BuildOutValueType.RoadLayer).ToName = "ROADS";
+					return ClickLater(dialog, "OK");
+				},
+					f => Click(f, "btnAdvanced"),
+					f => Click(f, "btnNumeric"),
+					f => Field<ComboBox>(f, "cboLandUseField").SelectedItem = "LU",
+					f => Press(f, "Next >"),
+					f => Click(f, "btnImport"),
+					f => Press(f, "Cancel"));
+				Assert.True(seen.Count == 2 && seen[0].StartsWith("ImportTable") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
+				LandUseParameter r = plan.Environment(tool).LandUseRules["R"];
+				Assert.Equal("roads", r.SpatialLayoutRoadsLayer?.LayerName);
 			}
 		}
 

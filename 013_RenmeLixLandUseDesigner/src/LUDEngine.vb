@@ -941,7 +941,7 @@ Public Class LUDEngine
                 'TotalEE  = If ( UsageMode = 0, Then ( ComArea / EEDensity ), Else ( ModelEECount ) )
                 _processData.TotalEE_FormulaString = String.Format("If ( [ Attribute:{0}:LU Usage Mode ] = 0, " & _
                 "Then (If ( IsNull ( [ Attribute:{0}:LU Com Floor Area ] ) Or ( [ Attribute:{0}:LU Com Floor Area ]  <= 0 ) Or IsNull ( [ Attribute:{0}:LU Employee Density ] ) Or ( [ Attribute:{0}:LU Employee Density ] <= 0 ), Then ( 0 ), " & _
-                "Else ( [ Attribute:{0}:LU Com Floor Area ] / [ Attribute:{0}:LU Employee Density ]{1} ))), Else ( If ( IsNull ( [ Attribute:{0}:LU Employee Count ] ), Then ( 0 ), Else ( [ Attribute:{0}:LU Employee Count ] ) ) ) )", _currentLayer.Name, totalParamUnits)
+                "Else ( [ Attribute:{0}:LU Com Floor Area ] / ( [ Attribute:{0}:LU Employee Density ]{1} ) ))), Else ( If ( IsNull ( [ Attribute:{0}:LU Employee Count ] ), Then ( 0 ), Else ( [ Attribute:{0}:LU Employee Count ] ) ) ) )", _currentLayer.Name, totalParamUnits)
                 ' Employees are floor area divided by the space per employee. For example, 10,000
                 ' sq feet at 250 sq feet per employee gives 40. A null or non-positive area or
                 ' density yields 0 instead of a division by zero.

@@ -80,6 +80,35 @@ Public Class LandUseDesignerTests
         End Using
     End Sub
     <Fact>
+    Public Sub The_engine_gives_the_employees_of_a_space_per_employee_in_other_area_units()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
+            dm.LoadLandUseSettings()
+            Dim model As LUDModelProperties = AddModel(host, dm, parcels, "LU Office")
+            model.SpacePerEE = "35"
+            model.SpacePerEE_Units = CVUnits.Instance("sq meters")
+            Dim answers As ModalAnswers = ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse())
+
+            ' Parcel A is given the land use.
+            Dim fc As IFeatureClass = CType(parcels.GetArcLayer("Base"), IFeatureLayer).FeatureClass
+            Dim iName As Integer = fc.FindField(parcels.Attributes("LU Land Use Name").FieldName)
+            Dim cursor As ICursor = CType(fc, ITable).Update(New QueryFilterClass With {.WhereClause = "LABEL = 'A'"}, False)
+            Dim row As IRow = cursor.NextRow
+            Do Until row Is Nothing
+                row.set_Value(iName, "LU Office")
+                cursor.UpdateRow(row)
+                row = cursor.NextRow
+            Loop
+            answers.Seen.AddRange(ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse()).Seen)
+
+            ' A FAR of 0.3 on 25 square meters is 7.5 square meters of floor; at 35 square meters an employee, 0.214.
+            Dim ee As Object = Values(analysis, "Base", parcels.Attributes("LU Employees").FieldName)("A")
+            Assert.True(Math.Abs(Convert.ToDouble(ee) - 7.5 / 35) < 0.001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "A=" & Convert.ToString(ee))
+        End Using
+    End Sub
+    <Fact>
     Public Sub Models_are_saved_with_the_analysis_and_shown_by_the_designer_from_its_command()
         Dim defaults As Dictionary(Of String, String)
         Using host As HostSession = StartHost()

@@ -979,11 +979,9 @@ Public Class LUDModelTable
                         If Not dgRow Is Nothing Then
                             ' Get the attribute name that we are dealing with here.
                             sAttributeName = Convert.ToString(dgRow(LAYERNAMECOLUMN))
-                            ' Every model in the layer's full LUDModelPropList must have a value
-                            ' column of the same name. The table only has columns for the models
-                            ' that were checked when it was built, and a missing column throws,
-                            ' which makes this method return False.
-                            For Each mt As LUDModelProperties In aLandUseLayer.LUDModelPropList
+                            ' The table only has columns for the checked models, so only those
+                            ' are copied back; unchecked models keep their values.
+                            For Each mt As LUDModelProperties In aLandUseLayer.LUDModelPropList.GetChecked
 
                                 ' Get the modelItem from the modeltype
                                 lumi = mt.GetModelItem(sAttributeName)

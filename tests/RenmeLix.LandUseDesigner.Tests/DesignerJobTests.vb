@@ -290,6 +290,46 @@ Public Class DesignerJobTests
     End Sub
 
     <Fact>
+    Public Sub Models_table_saves_a_layer_whose_unticked_model_has_no_column()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            ' Two template models on the parcels, the second unticked, saved with the analysis.
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            dm.LoadLandUseSettings()
+            LandUseDesignerTests.AddModel(host, dm, parcels, "LU Office")
+            LandUseDesignerTests.AddModel(host, dm, parcels, "LU Res Med Density").Checked = False
+            dm.SaveAnalysisSettings(parcels)
+
+            ' The user types 7 into the ticked model's cell of the first row and presses Apply (Run).
+            Dim sItem As String = Nothing
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+                Function(f As Form)
+                    If Not TypeOf f Is LUDModelTable Then Return False
+                    f.BeginInvoke(New MethodInvoker(
+                        Sub()
+                            Dim grid As DataGrid = CType(f.Controls.Find("dgLUModels", True)(0), DataGrid)
+                            Dim column As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(1), DataGridTextBoxColumn)
+                            sItem = Convert.ToString(grid(0, 0))
+                            grid.BeginEdit(column, 0)
+                            column.TextBox.Text = "7"
+                            grid.EndEdit(column, 0, False)
+                            CType(f.Controls.Find("btnApplyChanges", True)(0), Button).PerformClick()
+                            ' A refused Apply leaves the table open: the user closes it.
+                            If f.Visible Then f.Close()
+                        End Sub))
+                    Return True
+                End Function)
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.False(answers.Has("MessageBox", "could not be saved"), seen)
+            Dim saved As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            saved.LoadLandUseSettings()
+            Dim model As LUDModelProperties = saved.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "LU Office")
+            Assert.Equal("7", model.GetModelItem(sItem).Value)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Tool_configuration_saves_the_land_use_unit_defaults_the_designer_starts_with()
         Using host As HostSession = LandUseDesignerTests.StartHost()
             OpenTwoLayers(host)

@@ -2726,7 +2726,7 @@ Public Class LandUseDesigner
                         If Not numFlag AndAlso aSyncModel.EEPerFeature <> "" AndAlso Not aSyncModel.GetAttribute(aSyncModel.EEPerFeature, aSyncModel.Layer) Is Nothing Then
                             aTargetModel.EEPerFeature = aSyncModel.EEPerFeature
                         ElseIf numFlag AndAlso aSyncModel.EEPerFeature <> "" AndAlso Not aTargetModel.IsNumeric(aTargetModel.EEPerFeature) Then
-                            aTargetModel.FAR = "0"
+                            aTargetModel.EEPerFeature = "0"
                         End If
 
                         numFlag = aSyncModel.IsNumeric(aSyncModel.SpacePerEE)
@@ -2734,7 +2734,7 @@ Public Class LandUseDesigner
                         If Not numFlag AndAlso aSyncModel.SpacePerEE <> "" AndAlso Not aSyncModel.GetAttribute(aSyncModel.SpacePerEE, aSyncModel.Layer) Is Nothing Then
                             aTargetModel.SpacePerEE = aSyncModel.SpacePerEE
                         ElseIf numFlag AndAlso aSyncModel.SpacePerEE <> "" AndAlso Not aTargetModel.IsNumeric(aTargetModel.SpacePerEE) Then
-                            aTargetModel.DUPerArea = "1"
+                            aTargetModel.SpacePerEE = "1"
                         End If
                         aTargetModel.SpacePerEE_Units = aSyncModel.SpacePerEE_Units
 

@@ -165,6 +165,42 @@ Public Class DesignerJobTests
     End Sub
 
     <Fact>
+    Public Sub New_model_with_numbers_syncs_a_model_that_reads_its_employees_from_fields()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            ' A model on the parcels whose employees and space per employee are read from a field.
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            dm.LoadLandUseSettings()
+            Dim fromFields As LUDModelProperties = LandUseDesignerTests.AddModel(host, dm, parcels, "LU Office")
+            fromFields.Name = "Offices"
+            fromFields.EEPerFeature = "LABEL"
+            fromFields.SpacePerEE = "LABEL"
+            dm.SaveAnalysisSettings(parcels)
+
+            ' New: from the "LU Office" template, whose values are numbers; then Save and Exit.
+            Dim answers As ModalAnswers = Designer(host, "",
+                Sub(w)
+                    w.rdoCreateLUModelFrom.Checked = True
+                    w.rdoFromTemplate.Checked = True
+                    w.cboTemplate.SelectedIndex = w.cboTemplate.FindStringExact("LU Office")
+                    w.wzdLUDModelProperties.PerformNextButtonClick()
+                    w.wzdLUDModelProperties.PerformFinishButtonClick()
+                End Sub,
+                Sub(d) d.tsbtnNew.PerformClick(),
+                Sub(d) d.btnSaveExit.PerformClick())
+
+            ' The synced model takes numbers for its employee values and keeps its ratio and density.
+            Dim saved As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            saved.LoadLandUseSettings()
+            Dim model As LUDModelProperties = saved.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "Offices")
+            Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
+            Assert.True(model.EEPerFeature = "0" AndAlso model.SpacePerEE = "1", seen & Environment.NewLine & model.EEPerFeature & "|" & model.SpacePerEE)
+            Assert.True(model.FAR = "0.3" AndAlso model.DUPerArea = "0", model.FAR & "|" & model.DUPerArea)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Models_exported_to_a_file_and_imported_from_it_from_a_layer_and_from_the_templates()
         Using host As HostSession = LandUseDesignerTests.StartHost()
             OpenTwoLayers(host)

@@ -13,12 +13,9 @@ namespace RenmeLix.CommonImpacts
     {
         public int Add(CILayerItem value)
         {
-            ListChangedEventArgs ev = null;
             int ret = 0;
             // List.Add triggers OnInsertComplete, which raises ItemAdded for this addition.
             ret = List.Add(value);
-
-            ev = new ListChangedEventArgs(ListChangedType.ItemAdded, ret);
 
             return ret;
         }

@@ -87,6 +87,31 @@ Public Class DesignerJobTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The models table: the user types 7 into the first model's cell of the first row and presses
+    ''' Apply (Run); sItem is that row's item. A refused Apply leaves the table open: the user closes it.
+    ''' </summary>
+    Private Shared Function TypeSevenAndApply(ByVal host As HostSession, ByRef sItem As String) As ModalAnswers
+        Dim sRowItem As String = Nothing
+        Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+            Function(f As Form)
+                If Not TypeOf f Is LUDModelTable Then Return False
+                f.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Dim grid As DataGrid = CType(f.Controls.Find("dgLUModels", True)(0), DataGrid)
+                        Dim column As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(1), DataGridTextBoxColumn)
+                        sRowItem = Convert.ToString(grid(0, 0))
+                        grid.BeginEdit(column, 0)
+                        column.TextBox.Text = "7"
+                        grid.EndEdit(column, 0, False)
+                        CType(f.Controls.Find("btnApplyChanges", True)(0), Button).PerformClick()
+                        If f.Visible Then f.Close()
+                    End Sub))
+                Return True
+            End Function)
+        sItem = sRowItem
+        Return answers
+    End Function
     Private Shared Sub ShowLayer(ByVal d As LandUseDesigner, ByVal sLayer As String)
         For Each item As Object In d.tscboLandUseLayer.Items
             If item.ToString() = sLayer Then d.tscboLandUseLayer.SelectedItem = item
@@ -295,21 +320,7 @@ Public Class DesignerJobTests
 
             ' The user types 7 into the model's cell of the first row and presses Apply (Run).
             Dim sItem As String = Nothing
-            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
-                Function(f As Form)
-                    If Not TypeOf f Is LUDModelTable Then Return False
-                    f.BeginInvoke(New MethodInvoker(
-                        Sub()
-                            Dim grid As DataGrid = CType(f.Controls.Find("dgLUModels", True)(0), DataGrid)
-                            Dim column As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(1), DataGridTextBoxColumn)
-                            sItem = Convert.ToString(grid(0, 0))
-                            grid.BeginEdit(column, 0)
-                            column.TextBox.Text = "7"
-                            grid.EndEdit(column, 0, False)
-                            CType(f.Controls.Find("btnApplyChanges", True)(0), Button).PerformClick()
-                        End Sub))
-                    Return True
-                End Function)
+            Dim answers As ModalAnswers = TypeSevenAndApply(host, sItem)
             Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
             Assert.False(answers.Has("MessageBox", "model table"), seen)
             ' The layer's text fields come back to the summary list when it is loaded, so the
@@ -339,23 +350,7 @@ Public Class DesignerJobTests
 
             ' The user types 7 into the ticked model's cell of the first row and presses Apply (Run).
             Dim sItem As String = Nothing
-            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
-                Function(f As Form)
-                    If Not TypeOf f Is LUDModelTable Then Return False
-                    f.BeginInvoke(New MethodInvoker(
-                        Sub()
-                            Dim grid As DataGrid = CType(f.Controls.Find("dgLUModels", True)(0), DataGrid)
-                            Dim column As DataGridTextBoxColumn = CType(grid.TableStyles(0).GridColumnStyles(1), DataGridTextBoxColumn)
-                            sItem = Convert.ToString(grid(0, 0))
-                            grid.BeginEdit(column, 0)
-                            column.TextBox.Text = "7"
-                            grid.EndEdit(column, 0, False)
-                            CType(f.Controls.Find("btnApplyChanges", True)(0), Button).PerformClick()
-                            ' A refused Apply leaves the table open: the user closes it.
-                            If f.Visible Then f.Close()
-                        End Sub))
-                    Return True
-                End Function)
+            Dim answers As ModalAnswers = TypeSevenAndApply(host, sItem)
             Dim seen As String = String.Join(Environment.NewLine, answers.Seen)
             Assert.False(answers.Has("MessageBox", "could not be saved"), seen)
             Dim saved As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))

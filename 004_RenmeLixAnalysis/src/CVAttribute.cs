@@ -786,9 +786,11 @@ namespace RenmeLix.Analysis
 				}
                 try
                 {
-                    // The row is released on every iteration, even after an error, so COM row
-                    // objects do not pile up across large tables. A failed release is ignored.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(row);
+                    // The row is released before the cursor moves on, even after an error, so COM
+                    // row objects do not pile up across large tables; a row kept for Retry is not
+                    // released. A failed release is ignored.
+                    if (bErrors != ecv_FormulaErrorStatus.Retry)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(row);
                 }
                 catch {}
                 // A Retry answer from the error dialog keeps the same row and runs it again,
@@ -1101,7 +1103,8 @@ namespace RenmeLix.Analysis
                 }
                 try
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(row);
+                    if (bErrors != ecv_FormulaErrorStatus.Retry)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(row);
                 }
                 catch { }
                 if (bErrors == ecv_FormulaErrorStatus.Retry)

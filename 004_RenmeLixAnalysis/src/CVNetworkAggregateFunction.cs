@@ -237,14 +237,16 @@ namespace RenmeLix.Analysis
                         catch (Exception) { pCursor = null; }
                     }
 
-                    // When no where clause can be built or the query fails, the base aggregation
-                    // walks the rows and ProcessRow adds each one to Destinations individually.
-                    // destinationsCount stays 0, so the bulk load below is skipped.
+                    // When no where clause can be built or the query fails, the destinations are
+                    // cleared and the base aggregation walks the rows and ProcessRow adds each one
+                    // to Destinations individually. destinationsCount stays 0, so the bulk load
+                    // below is skipped.
                     if (pCursor == null)
                     {
                         InitProgressDialog("Loading " + pNetworkLayer.Name + "...");
                         _statusBar.ShowProgressBar("Loading " + pNetworkLayer.Name + "...", 0, destinationsCount, 1, true);
 
+                        ((INAClass)_odMatrixContext.NAClasses.get_ItemByName("Destinations")).DeleteAllRows();
                         base.Aggregate();
 
                         _statusBar.HideProgressBar();

@@ -49,7 +49,7 @@ namespace RenmeLix.Analysis {
 
     /// <summary>
     /// A component is valid when all of its type flags fall within the allowed flags; for example,
-    /// Layer passes All but not Value.
+    /// Layer passes All but not Value. A plain value is valid where all component types are allowed.
     /// </summary>
     public virtual bool IsValid(object obj) {
       if (obj is ICVAnalysisComponent) {
@@ -58,8 +58,8 @@ namespace RenmeLix.Analysis {
           return true;
         }
       }
-      else if ((_ComponentType & ecv_ComponentType.All) == _ComponentType) {
-        return false;
+      else if ((_ComponentType & ecv_ComponentType.All) == ecv_ComponentType.All) {
+        return true;
       }
       return false;
     }

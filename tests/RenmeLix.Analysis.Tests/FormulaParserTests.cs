@@ -145,6 +145,15 @@ namespace RenmeLix.Analysis.Tests
 			Assert.Equal(errorCount, errors.Errors.Count);
 		}
 
+		// an argument of any component type, as a value argument is, takes a plain value; one that
+		// asks for a layer does not
+		[Fact]
+		public void APlainValueFitsAnArgumentOfAnyComponentType()
+		{
+			Assert.True(new CVArgumentInformation(ecv_FormulaReturnType.Number).IsValid(5.0));
+			Assert.False(new CVArgumentInformation(ecv_ComponentType.Layer).IsValid(5.0));
+		}
+
 		[Fact]
 		public void LookupOfAMissingElementIsAnError()
 		{

@@ -1052,8 +1052,9 @@ Friend Class XMLAnalysisReader
 
         Label = ""
 
-        ' At most two passes are made. Found is set as soon as an Element child has been read,
-        ' whichever type that element resolved to.
+        ' At most two passes are made. Found is set once an Element child has been read after
+        ' an assumption or indicator LinkType, so an Element listed before its LinkType is
+        ' resolved on the second pass.
         Do While Found = False AndAlso Passes < 2
             Passes += 1
             For Each Child In Node.ChildNodes
@@ -1070,11 +1071,11 @@ Friend Class XMLAnalysisReader
                         Select Case ElemType
                             Case ecv_ComponentType.Assumption
                                 Element = _Analysis.Assumptions.ItemByID(ID)
+                                Found = True
                             Case ecv_ComponentType.Indicator
                                 Element = _Analysis.Indicators.ItemByID(ID)
+                                Found = True
                         End Select
-
-                        Found = True
 
                     Case "Color"
                         Color = System.Drawing.Color.FromArgb(Integer.Parse(Child.InnerText))

@@ -267,6 +267,23 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub ChartsWindow_ChartItemWithElementBeforeLinkType_IsShown()
+        Using data As New TestAnalysis
+            Dim info As String = Path.Combine(Path.GetDirectoryName(data.PmfFile), "CVAnalysisInfo.xml")
+            File.WriteAllText(info, File.ReadAllText(info).Replace(
+                "<LinkType>Indicator</LinkType><Element>33333333-0000-0000-0000-000000000001</Element>",
+                "<Element>33333333-0000-0000-0000-000000000001</Element><LinkType>Indicator</LinkType>"))
+            Using viewer As AnalysisViewer = OpenViewer(data.PmfFile)
+                viewer.btnCharts.PerformClick()
+                Dim frm As ViewCharts = Application.OpenForms.OfType(Of ViewCharts)().Single()
+                Dim row As CVChartRow = frm.pnlCharts.Controls.OfType(Of CVChartRow)().Single()
+                Assert.Equal("Population", row.Chart.Items.Cast(Of ICVChartItem)().Single().Element.Name)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChartMenu_SaveImagePropertiesAndValues()
         Using data As New TestAnalysis
             Using viewer As AnalysisViewer = OpenViewer(data.PscFile)

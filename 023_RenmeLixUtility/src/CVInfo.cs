@@ -139,11 +139,11 @@ namespace RenmeLix.Utility
         catch (Exception)
         {
           // If the registry entry is missing, use the Templates folder under the data folder.
+          _sTemplateFolder = Path.Combine(_sDefaultFolder, "Templates");
           if (bWritable)
           {
             try
             {
-              _sTemplateFolder = Path.Combine(_sDefaultFolder, "Templates");
               S360RegKey.SetValue(S360RegTemplateDirValue, _sTemplateFolder);
             }
             catch (Exception)
@@ -151,8 +151,8 @@ namespace RenmeLix.Utility
           }
         }
 
-        // Directory.Exists(null) is false, and CreateDirectory(null) throws, so a missing template
-        // folder is reported as a missing registry entry.
+        // A template folder that is missing and cannot be created is reported as a missing
+        // registry entry.
         if (!Directory.Exists(_sTemplateFolder))
         {
 

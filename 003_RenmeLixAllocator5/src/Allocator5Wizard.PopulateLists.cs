@@ -921,7 +921,7 @@ namespace RenmeLix.Allocator5 {
         /// <summary>
         /// Resolves a saved assumption or indicator by name for the active scenario and returns its
         /// value. A decimal value is rounded to an integer, with a message to the user. A
-        /// non-numeric value returns null after a message.
+        /// non-numeric value, or a component that is not found, returns null after a message.
         /// </summary>
         private ICVValue SetComponentGrowthValue(string compFullName, string compName)
         {
@@ -944,7 +944,7 @@ namespace RenmeLix.Allocator5 {
                 }
             }
 
-            if (comp.ValueType == ecv_ValueType.Number)
+            if (comp?.ValueType == ecv_ValueType.Number)
             {
                 // If the text already parses as an integer, the value is left unchanged.
                 if (!int.TryParse(comp.AsString(), out number))

@@ -2428,7 +2428,7 @@ namespace RenmeLix.Allocator5
 							allocItem.ScenarioName = af.get_Value(scenarioField) as string;
 							if (af.get_Value(remCapField) == System.DBNull.Value)
 							{
-								return;
+								continue;
 							}
 							allocItem.RemainingCapacity = System.Convert.ToInt32(af.get_Value(remCapField));
 						}

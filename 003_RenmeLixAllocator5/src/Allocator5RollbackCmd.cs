@@ -232,8 +232,8 @@ namespace RenmeLix.Allocator5
           IRow rollbackRow = null;
           IFeature feature = null;
           // Both cursors advance in step, so the nth rollback row pairs with the nth feature. A
-          // field is copied only when the OIDs match and the target has a field of the same name.
-          // Other fields are skipped.
+          // field is copied only when the target has a field of the same name. Other fields are
+          // skipped.
           while ((rollbackRow = rollbackCursor.NextRow()) != null)
           {
             feature = fCursor.NextFeature();
@@ -244,7 +244,7 @@ namespace RenmeLix.Allocator5
               IField fld = rollbackFields.get_Field(i);
 
               //Iterate through list of attribute field names
-              if (targetFields.FindField(fld.Name) > -1 && rollbackRow.OID == feature.OID)
+              if (targetFields.FindField(fld.Name) > -1)
               {
                 //Copy corresponding field to current results
                 object val = rollbackRow.get_Value(i);

@@ -687,11 +687,10 @@ namespace RenmeLix.Allocator5
                         IRow rwNew = rollbackTable.CreateRow();
                         foreach (string att in _attributeNames)
                         {                            
-                            // A value is copied only when the source OID matches the new row's
-                            // OID. This relies on the new table handing out OIDs in the same
-                            // sequence the source cursor returns them. Rows whose OIDs differ get
-                            // a row with no copied values.
-                            if (rwOld.OID == rwNew.OID && origFieldIndexes.ContainsKey(att))
+                            // The new row stands for the source row by its place in the
+                            // sequence the source cursor returns, not by OID, as a layer's OIDs
+                            // may have gaps.
+                            if (origFieldIndexes.ContainsKey(att))
                             {
                                 object oldValue = rwOld.get_Value(origFieldIndexes[att]);
                                 int newIndex = newFieldIndexes[att];

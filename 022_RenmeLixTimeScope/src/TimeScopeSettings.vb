@@ -1115,7 +1115,7 @@ Public Class TimeScopeSettings
             'Step 2c: Check if catorder field exists
             oCatAttr = oLayer.Attributes.GetByFieldName(TS_ORDER_NAME)
             If oCatAttr Is Nothing Then
-                oCatAttr = oLayer.Attributes.NewAttribute(TS_ORDER_NAME, ecv_FieldType.SmallInteger, 4, 0, True)
+                oCatAttr = oLayer.Attributes.NewAttribute(TS_ORDER_NAME, ecv_FieldType.Double, 4, 0, True)
                 oCatAttr.Category = TS_CATEGORY
                 Analysis.RaiseComponentChanged(New ComponentEventArgs(oCatAttr))
             End If

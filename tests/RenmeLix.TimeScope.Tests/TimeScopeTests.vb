@@ -149,6 +149,23 @@ Public Class TimeScopeTests
     End Sub
 
     <Fact>
+    Public Sub A_custom_order_formula_builds_in_the_order_of_its_values()
+        Using host As HostSession = StartHost()
+            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim tool As TimeScopeDecisionTool = CType(analysis.Tools(TimeScopeDecisionTool.ToolName), TimeScopeDecisionTool)
+            ' One feature a year from 2020; B's order value is the lower, so B is built first.
+            Dim layer As New TimeScopeLayer(tool.Settings) With {.ArcLayerID = analysis.Layers("parcels").ArcLayerID, .StartDate = 2020, .EndDate = 2022,
+                .RateType = ecv_TSRateType.Linear, .Rate = 1, .OrderType = ecv_TSOrderType.Custom, .OrderFormula = "IfThenElse ( [ Attribute:parcels:LABEL ] = ""A"", 0.75, 0.6 )"}
+            tool.Settings.Layers.Add(layer)
+            Assert.True(tool.Settings.RunLayer(layer), tool.Settings.ErrorMessage)
+
+            Dim base As Dictionary(Of String, Double) = BuildDates(analysis, "Base")
+            Assert.Equal(2021.0, base("B"))
+            Assert.Equal(2022.0, base("A"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub The_animation_player_plays_the_tracks_of_a_layer_run_with_animation()
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)

@@ -302,12 +302,10 @@ namespace RenmeLix.Scene
 			{
 				if ((string.IsNullOrEmpty(operationName)) || (bDoc2.OperationStack.UndoOperation.MenuString.Contains(operationName)))
 				{
-					// After the stack's own undo, the last entry is removed and undone again
-					// directly, so it cannot be redone from the stack.
+					// After the stack's own undo, the last entry is removed, so it cannot be
+					// redone from the stack.
 					bDoc2.OperationStack.Undo();
-					ESRI.ArcGIS.SystemUI.IOperation op = bDoc2.OperationStack[bDoc2.OperationStack.Count - 1];
 					bDoc2.OperationStack.Remove(bDoc2.OperationStack.Count - 1);
-					op.Undo();
 					return true;
 				}
 			}

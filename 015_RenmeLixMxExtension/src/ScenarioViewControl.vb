@@ -451,8 +451,8 @@ Public Class ScenarioViewControl
     Private Sub MapContentsChanged()
         Try
             If _Mode = ecv_ScenarioViewMode.D2 Then
-                ' Recopies using the active scenario map's name, not the name in the combo box.
-                CopyAndOverwriteDataframe(Analysis.Document.ActiveScenarioMap.Name)
+                ' Recopies the scenario named in the combo box, as the layer events do.
+                CopyAndOverwriteDataframe(ScenarioComboBox1.Text)
             End If
         Catch x As System.Exception
             CVError.ShowError(Me, New GuiException("", x, ecv_ErrorLevel.Critical))

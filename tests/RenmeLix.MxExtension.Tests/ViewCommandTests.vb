@@ -220,6 +220,9 @@ Public Class ViewCommandTests
             Dim extent As ESRI.ArcGIS.Geometry.IEnvelope = form.ScenarioViewCtl2.CurrentExtent
             Assert.Equal(50.0, (extent.XMin + extent.XMax) / 2, 6)
             Assert.True(extent.Width >= 100 AndAlso extent.Height >= 100)
+            ' The main map's contents change: the Base pane is copied again as Base, not as the active Plan.
+            analysis.Document.MapContentsChanged("Plan", False)
+            Assert.Equal("Base", form.ScenarioViewCtl2.mpcScenario.Map.Name)
 
             ' A chart of the analysis in one pane, an image from Compare Images in the other.
             Dim chart As ICVChart = analysis.Charts.NewChart("Homes", ecv_ChartType.Column)

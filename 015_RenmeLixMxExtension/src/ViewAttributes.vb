@@ -422,11 +422,8 @@ Public Class ViewAttributes
             lstUser.BeginUpdate()
             lstUser.Items.Clear()
             alCats = New ArrayList(Analysis.Categories.CategoryNames)
-            ' Fields without a matching attribute leave Nothing entries, which are removed before
-            ' listing.
-            While _Attributes.Contains(Nothing)
-                _Attributes.Remove(Nothing)
-            End While
+            ' Fields without a matching attribute leave Nothing entries, which keep the other
+            ' entries at their field positions and are skipped when listing.
             For Each oExtAttrib As ICVAttribute In _Attributes
                 If Not oExtAttrib Is Nothing Then 'catch bug with featureclass
                     If Not alAllCats.Contains(oExtAttrib.Category) Then alAllCats.Add(oExtAttrib.Category)
@@ -481,7 +478,7 @@ Public Class ViewAttributes
                 ' Within a category, formula attributes are listed first with the dynamic icon and
                 ' the rest follow. alAllAttribs keeps an attribute from being listed twice.
                 For Each attr As ICVAttribute In _Attributes
-                    If attr.Category = sCat AndAlso attr.HasFormula AndAlso Not alAllAttribs.Contains(attr) Then
+                    If attr IsNot Nothing AndAlso attr.Category = sCat AndAlso attr.HasFormula AndAlso Not alAllAttribs.Contains(attr) Then
                         oitem = New ListTreeChild
                         oitem.Text = attr.Name
                         oitem.SubItems.Add("")
@@ -498,7 +495,7 @@ Public Class ViewAttributes
                 Next
                 i = 0
                 For Each attr As ICVAttribute In _Attributes
-                    If attr.Category = sCat AndAlso Not alAllAttribs.Contains(attr) Then
+                    If attr IsNot Nothing AndAlso attr.Category = sCat AndAlso Not alAllAttribs.Contains(attr) Then
                         oitem = New ListTreeChild
                         oitem.Text = attr.Name
                         oitem.SubItems.Add("")

@@ -65,6 +65,14 @@ Public Class DataCommandTests
             Dim label As ListViewItem = Lists(inspector).SelectMany(Function(l) l.Items.Cast(Of ListViewItem)()).First(Function(i) i.Text.Trim() = "LABEL")
             Assert.Equal("B", label.SubItems(1).Text)
             window.Dispose()
+
+            ' With the first field's attribute removed from the analysis, the others still show their own fields.
+            analysis.Attributes.Remove(analysis.Layers("parcels").Attributes.GetByFieldName("FID"))
+            host.Command(Of CVAttributeCmd)().OnClick()
+            window = host.App.Editor.AttributesWindow
+            label = Lists(window.Controls(0)).SelectMany(Function(l) l.Items.Cast(Of ListViewItem)()).First(Function(i) i.Text.Trim() = "LABEL")
+            Assert.Equal("B", label.SubItems(1).Text)
+            window.Dispose()
         End Using
     End Sub
 

@@ -861,10 +861,7 @@ Partial Public Class CVArcMapDocument
             'undo the last operation
             _Doc.OperationStack.Undo()
             'remove last event from the stack
-            Dim operation As IOperation = _Doc.OperationStack.Item(_Doc.OperationStack.Count - 1)
             _Doc.OperationStack.Remove(_Doc.OperationStack.Count - 1)
-            'remove last event from the arcobjects editor
-            operation.Undo()
             Return True
         End If
         Return False

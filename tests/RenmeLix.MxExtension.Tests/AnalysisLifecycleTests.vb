@@ -265,4 +265,31 @@ Public Class AnalysisLifecycleTests
             Assert.Equal({"~Backup"}, Directory.GetDirectories(sTown, "~*").Select(AddressOf Path.GetFileName).ToArray())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Undoing_the_last_operation_undoes_it_once()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Plan"), "Plan", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            Dim op As New CountedOperation()
+            host.App.HostDoc.Operations.Do(op)
+            Assert.True(analysis.Document.UndoLastOperation("Counted"))
+            Assert.Equal(1, op.Undone)
+        End Using
+    End Sub
+
+    ''' <summary>An operation that counts its undos.</summary>
+    Private NotInheritable Class CountedOperation
+        Implements ESRI.ArcGIS.SystemUI.IOperation
+        Public Undone As Integer
+        Public ReadOnly Property MenuString As String = "Counted" Implements ESRI.ArcGIS.SystemUI.IOperation.MenuString
+        Public ReadOnly Property CanUndo As Boolean = True Implements ESRI.ArcGIS.SystemUI.IOperation.CanUndo
+        Public ReadOnly Property CanRedo As Boolean = True Implements ESRI.ArcGIS.SystemUI.IOperation.CanRedo
+        Public Sub [Do]() Implements ESRI.ArcGIS.SystemUI.IOperation.Do
+        End Sub
+        Public Sub Undo() Implements ESRI.ArcGIS.SystemUI.IOperation.Undo
+            Undone += 1
+        End Sub
+        Public Sub Redo() Implements ESRI.ArcGIS.SystemUI.IOperation.Redo
+        End Sub
+    End Class
 End Class

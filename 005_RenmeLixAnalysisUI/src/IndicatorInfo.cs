@@ -236,8 +236,8 @@ namespace RenmeLix.AnalysisUI
 			set
 			{
 				_Indicator = value;
-				// Setting the indicator repaints at once, but it does not update _element, and
-				// ShowElement reads _element. Set Element first when switching to another item.
+				_element = value;
+				// Setting the indicator repaints at once.
 				ShowElement();
 			}
 			get
@@ -252,6 +252,7 @@ namespace RenmeLix.AnalysisUI
 			{
 				// Unlike Indicator, this setter does not refresh the display.
 				_element = value;
+				_Indicator = value as ICVIndicator;
 			}
 			get
 			{

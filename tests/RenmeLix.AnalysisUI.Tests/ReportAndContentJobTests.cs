@@ -246,6 +246,30 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// The indicator info given another indicator shows that one's name, description and
+		/// formula, and given none shows nothing more.
+		/// </summary>
+		[Fact]
+		public void IndicatorInfoShowsTheIndicatorItIsGivenAfterwards()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				ICVIndicator doubled = analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+				ICVIndicator tripled = analysis.Indicators.NewIndicator("Tripled", "", "Three times the rate", "", "[Assumption:Rate] * 3");
+				using (IndicatorInfo info = new IndicatorInfo(doubled, host.FormsManager))
+				{
+					info.Indicator = tripled;
+					Assert.Equal("Tripled", HostedSession.Field<Label>(info, "lblIndicatorName").Text);
+					Assert.Equal("Three times the rate", HostedSession.Field<Control>(info, "lblDescription").Text);
+					Assert.Contains("3", HostedSession.Field<Control>(info, "txtFormula").Text);
+					info.Indicator = null;
+				}
+			}
+		}
+
+		/// <summary>
 		/// A Range chart in the charts window: with values shown each point is labelled with its low
 		/// and high values, an item's line is drawn at its target, and the chart's options menus
 		/// offer Range Markers, whose tick draws the markers; a Bar chart's menus hide the item.

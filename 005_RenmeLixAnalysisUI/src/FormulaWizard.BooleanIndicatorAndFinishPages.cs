@@ -547,13 +547,21 @@ namespace RenmeLix.AnalysisUI
 			}
 			// MinDistance alone yields a distance rather than a yes/no answer, so it is wrapped as
 			// "MinDistance(...) <= distance" to give a Boolean test; the other five tests are
-			// already Boolean.
+			// already Boolean. A distance that is no number, such as the empty box the page opens
+			// with, is taken as 0.
 			if ( _MyFormula.OperatorName == "MinDistance" )
 			{
 				ICVFormula temp = _MyFormula;
 				_MyFormula = Engine.CreateOperator("<=");
 				_MyFormula.SetOperand( 0, temp );
-				_MyFormula.SetOperand( 1, MakeVariable( Convert.ToDouble( txtDistance.Text ) ) );
+				try
+				{
+					_MyFormula.SetOperand( 1, MakeVariable( Convert.ToDouble( txtDistance.Text ) ) );
+				}
+				catch
+				{
+					_MyFormula.SetOperand( 1, MakeVariable( 0.0 ) );
+				}
 			}
 			_Formula.SetOperand(_iArgNum, _MyFormula);
 			InProgress(_BaseFormula);

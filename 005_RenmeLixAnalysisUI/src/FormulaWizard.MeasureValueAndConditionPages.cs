@@ -488,7 +488,13 @@ namespace RenmeLix.AnalysisUI {
 					}
 				}
 				else if (_AttributeType == ecv_DataType.Number) {
-					_MyFormula = MakeVariable(Convert.ToDouble(txtEnterValue.Text));
+					// Text that is no number, such as an emptied box, becomes 0.
+					try {
+						_MyFormula = MakeVariable(Convert.ToDouble(txtEnterValue.Text));
+					}
+					catch {
+						_MyFormula = MakeVariable(0.0);
+					}
 				}
 				else if (_AttributeType == ecv_DataType.String) {
 					_MyFormula = MakeVariable(txtEnterValue.Text);

@@ -246,6 +246,52 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// The formula wizard takes an empty number box as 0: a numeric attribute's value, given
+		/// when a condition holds, emptied; a yes/no attribute's proximity test, whose distance box
+		/// opens empty.
+		/// </summary>
+		[Fact]
+		public void FormulaWizardTakesAnEmptyNumberBoxAsZero()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVAttribute homes = analysis.Layers["parcels"].Attributes.NewAttribute("HOMES", ecv_FieldType.Double);
+				using (FormulaWizard wizard = new FormulaWizard(host.FormsManager))
+				{
+					wizard.HostElement = homes;
+					wizard.Show();
+					Wizard steps = HostedSession.Field<Wizard>(wizard, "wzdFormulaWizard");
+					Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
+					HostedSession.Field<RadioButton>(wizard, "rdoGetNumericConditional").Checked = true;
+					next.PerformClick();		// -> the condition
+					next.PerformClick();		// -> what it gives
+					HostedSession.Field<RadioButton>(wizard, "rdoAssignSpecificValue").Checked = true;
+					next.PerformClick();		// -> the value
+					Assert.Equal("SelectValue", steps.SelectedPage.Name);
+					HostedSession.Field<RadioButton>(wizard, "rdoEnterSpecificValue").Checked = true;
+					HostedSession.SetText(wizard, "txtEnterValue", "12");
+					HostedSession.SetText(wizard, "txtEnterValue", "");
+					Assert.Contains("Then ( 0 )", HostedSession.Field<Control>(wizard, "txtFormulaInProgress").Text);
+				}
+				ICVAttribute near = analysis.Layers["parcels"].Attributes.NewAttribute("NEAR", ecv_FieldType.SmallInteger);
+				near.IsBoolean = true;
+				using (FormulaWizard wizard = new FormulaWizard(host.FormsManager))
+				{
+					wizard.HostElement = near;
+					wizard.Show();
+					Wizard steps = HostedSession.Field<Wizard>(wizard, "wzdFormulaWizard");
+					Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
+					HostedSession.Field<RadioButton>(wizard, "rdoProximity").Checked = true;
+					next.PerformClick();		// -> the proximity test, MinDistance first
+					Assert.Equal("AttribTestForProximity", steps.SelectedPage.Name);
+					Assert.EndsWith("<= 0", HostedSession.Field<Control>(wizard, "txtFormulaInProgress").Text);
+				}
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
 		/// The assumption dialog refuses an existing name, an empty name and a default outside the
 		/// range, telling the user and staying open; nothing is created.
 		/// </summary>

@@ -943,11 +943,11 @@ namespace RenmeLix.AnalysisUI
 				(rdoW2CopyMapDoc.Checked && txtW2MapDocPath.Text.Length > 0));
 			if (bEnableNext)
 			{
-				wzdMethod.NextButtonEnabled = WizardButtonEnabledDefault.False;
+				wzdMethod.NextButtonEnabled = WizardButtonEnabledDefault.True;
 			}
 			else
 			{
-				wzdMethod.NextButtonEnabled = WizardButtonEnabledDefault.True;
+				wzdMethod.NextButtonEnabled = WizardButtonEnabledDefault.False;
 			}
 
 			wzdNewAnalysis.NextButtonEnabled = bEnableNext;
@@ -1170,11 +1170,11 @@ namespace RenmeLix.AnalysisUI
 			//enable nextbutton if appropriate
 			if (bEValid)
 			{
-				wzdProps.NextButtonEnabled = WizardButtonEnabledDefault.False;
+				wzdProps.NextButtonEnabled = WizardButtonEnabledDefault.True;
 			}
 			else
 			{
-				wzdProps.NextButtonEnabled = WizardButtonEnabledDefault.True;
+				wzdProps.NextButtonEnabled = WizardButtonEnabledDefault.False;
 			}
 			wzdNewAnalysis.NextButtonEnabled = bEValid;
 

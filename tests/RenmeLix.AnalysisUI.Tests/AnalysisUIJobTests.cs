@@ -95,6 +95,37 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>Back to the source page finds Next on for the new empty analysis chosen there.</summary>
+		[Fact]
+		public void NewAnalysisWizardKeepsNextOnGoingBack()
+		{
+			NewAnalysisWizard wizard = new NewAnalysisWizard();
+			wizard.Method = ecv_NewAnalysisMethod.NewBlank;
+			wizard.Folder = _folder;
+			wizard.AnalysisName = "Town";
+			wizard.BaseName = "Base";
+			bool bEnabled = false;
+			wizard.Shown += delegate
+			{
+				Wizard steps = Find<Wizard>(wizard);
+				Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
+				Button back = steps.Controls.OfType<Button>().Single(b => b.Text == steps.BackButtonText);
+				next.PerformClick();			// method -> properties
+				back.PerformClick();			// -> method
+				bEnabled = next.Enabled;
+				wizard.Close();
+			};
+			try
+			{
+				wizard.ShowDialog();
+				Assert.True(bEnabled);
+			}
+			finally
+			{
+				wizard.Dispose();
+			}
+		}
+
 		/// <summary>The wizard shown without an owner hands back how it was closed.</summary>
 		[Fact]
 		public void NewAnalysisWizardShownWithoutAnOwnerHandsBackCancel()

@@ -122,7 +122,9 @@ namespace RenmeLix.AnalysisUI
                     _Attribute.FieldProps.DataType == ecv_FieldType.Single || 
                     _Attribute.FieldProps.DataType == ecv_FieldType.Integer ||
                     _Attribute.FieldProps.DataType == ecv_FieldType.Integer) {
-                    if (!Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text.Length))
+                    // A bracketed value looks up an assumption, indicator or attribute, as in
+                    // cboValue_TextChanged.
+                    if (!Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text) && (!cboValue.Text.StartsWith("[") || !cboValue.Text.EndsWith("]")))
                         return false;
                 }
 

@@ -415,6 +415,34 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// A where condition on a numeric attribute is valid with a number or a lookup, and not with
+		/// other text.
+		/// </summary>
+		[Fact]
+		public void WhereConditionOnANumberTakesANumberOrALookup()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVAttribute homes = analysis.Layers["parcels"].Attributes.NewAttribute("HOMES", ecv_FieldType.Integer);
+				using (Form form = new Form())
+				{
+					WhereConditionRow row = new WhereConditionRow(host.FormsManager);
+					form.Controls.Add(row);
+					form.Show();
+					row.Attributes = new System.Collections.ArrayList { homes };
+					ComboBox values = HostedSession.Field<ComboBox>(row, "cboValue");
+					values.Text = "many";
+					Assert.False(row.IsValid);
+					values.Text = "12";
+					Assert.True(row.IsValid);
+					values.Text = "[ Assumption:Rate ]";
+					Assert.True(row.IsValid);
+				}
+			}
+		}
+
 		/// <summary>A point shapefile with one feature.</summary>
 		private static void WritePoints(string sFolder, string sName)
 		{

@@ -839,7 +839,12 @@ namespace RenmeLix.AnalysisUI
 				if (this._TempChart.Titles.Count > 1)
 					this._TempChart.Titles[1].Text = this.txtSubtitle.Text;
 				else
+				{
+					// The subtitle is the second title, so the first is made for the name if it is missing.
+					if (this._TempChart.Titles.Count == 0)
+						this._TempChart.Titles.Add(this.txtChartName.Text);
 					this._TempChart.Titles.Add(this.txtSubtitle.Text);
+				}
 			}
 			else
 			{

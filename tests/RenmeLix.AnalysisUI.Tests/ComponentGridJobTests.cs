@@ -307,7 +307,8 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
-		/// A subtitle typed for a chart and cleared again leaves the chart without one.
+		/// A subtitle typed for a chart, also while its name is emptied, is the preview's second
+		/// title; cleared again it leaves the chart without one.
 		/// </summary>
 		[Fact]
 		public void ChartSubtitleIsTypedAndClearedAgain()
@@ -318,14 +319,20 @@ namespace RenmeLix.AnalysisUI.Tests
 				ICVAssumption rate = analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
 				ICVChart chart = analysis.Charts.NewChart("Chart", "", ecv_ChartType.Column);
 				chart.NewItem(rate, System.Drawing.Color.Red, "Rate");
+				string[] titles = null;
 				host.When<EditChart>(d =>
 				{
+					HostedSession.SetText(d, "txtChartName", "");
+					HostedSession.SetText(d, "txtSubtitle", "Gr");
 					HostedSession.SetText(d, "txtSubtitle", "Growth");
+					titles = HostedSession.Field<System.Windows.Forms.DataVisualization.Charting.Chart>(d, "_TempChart").Titles.Select(t => t.Text).ToArray();
+					HostedSession.SetText(d, "txtChartName", "Chart");
 					HostedSession.SetText(d, "txtSubtitle", "");
 					HostedSession.Click(d, "btnOK");
 				});
 				ChartsGrid.EditChart(chart, host.FormsManager);
 				Assert.Empty(host.Unexpected);
+				Assert.Equal(new[] { "", "Growth" }, titles);
 				Assert.Equal("", chart.Subtitle);
 			}
 		}

@@ -576,8 +576,10 @@ namespace RenmeLix.AnalysisUI {
 			if (cboSelectFixedVariable.SelectedIndex > 0)
 				_Grid.FilterItems(CVGridControlAssumptionColumn.FixedVariable, cboSelectFixedVariable.Text);
 
-			// Filter by indicator
-			if (cboSelectIndicator.SelectedIndex > 0)
+			// Filter by indicator; "None" (index 1) keeps the assumptions that no indicator uses.
+			if (cboSelectIndicator.SelectedIndex == 1)
+				_Grid.FilterUnlinked(ecv_LinkType.Dependents, ecv_ComponentType.Indicator);
+			else if (cboSelectIndicator.SelectedIndex > 0)
 			{
 
 				// A failed indicator lookup leaves the list filtered only by category and type,

@@ -459,6 +459,28 @@ namespace RenmeLix.AnalysisUI
             if (bRemoved) OnItemCountChanged();
         }
 
+        /// <summary>
+        /// Keeps the rows whose component has no link by linkType to a component of linkToType.
+        /// </summary>
+        public void FilterUnlinked(ecv_LinkType linkType, ecv_ComponentType linkToType)
+        {
+            bool bRemoved = false;
+            _List.BeginUpdate();
+            for (int i = _List.Items.Count - 1; i >= 0; i--)
+            {
+                ListViewItem row = _List.Items[i];
+                ICVElement element = row.Tag as ICVElement;
+                if (element != null && GUIHelper.HasLinks(element, linkType, linkToType))
+                {
+                    _RemovedItems.Add(row);
+                    _List.Items.RemoveAt(i);
+                    bRemoved = true;
+                }
+            }
+            _List.EndUpdate();
+            if (bRemoved) OnItemCountChanged();
+        }
+
         public void ClearItemFilter()
         {
             if (_RemovedItems.Count == 0) return;

@@ -272,6 +272,29 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// The assumptions window filtered by the indicator entry "None" lists the assumptions that
+		/// no indicator uses.
+		/// </summary>
+		[Fact]
+		public void AssumptionsFilteredByNoIndicatorAreThoseNoIndicatorUses()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(false);
+				analysis.Assumptions.NewAssumption("Rate", ecv_RangeType.Continuous);
+				analysis.Assumptions.NewAssumption("Spare", ecv_RangeType.Continuous);
+				analysis.Indicators.NewIndicator("Doubled", "", "", "", "[Assumption:Rate] * 2");
+				host.FormsManager.ShowForm(ecv_Form.AssumptionsGrid);
+				AssumptionsGrid grid = (AssumptionsGrid)host.FormsManager.GetForm(ecv_Form.AssumptionsGrid);
+				HostedSession.Field<ComboBox>(grid, "cboSelectIndicator").SelectedIndex = 1;
+				HostedSession.Click(grid, "btnFilter");
+				Assert.Equal(new[] { "Spare" }, HostedSession.Field<CVGridControl>(grid, "_Grid").ListView.Items.Cast<ListViewItem>().Select(i => i.Text));
+				grid.Close();
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
 		/// The alert list shows the alerts active in the scenario, and all of them when asked.
 		/// </summary>
 		[Fact]

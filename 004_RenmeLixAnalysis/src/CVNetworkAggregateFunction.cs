@@ -79,8 +79,9 @@ namespace RenmeLix.Analysis
 
         /// <summary>
         /// Rebuilds the solver only when the network dataset changes, and reloads origins and
-        /// destinations only when the scenario changes or a single row is being updated. When
-        /// nothing needs reloading, ProcessResults runs again against the last solve.
+        /// destinations only when the solver is rebuilt, the scenario changes or a single row is
+        /// being updated. When nothing needs reloading, ProcessResults runs again against the last
+        /// solve.
         /// </summary>
         protected void Aggregate()
         {
@@ -123,6 +124,7 @@ namespace RenmeLix.Analysis
                 cutoff = Convert.ToDouble(GetOperand(_searchDistanceArg).Execute());
 
                 _odMatrixContext = CreateODCostMatrixSolver(pNDS);
+                _lastScenario = Guid.Empty;
                 SetSolverSettings(_odMatrixContext, pNetworkAttr.FieldName, snapDist, cutoff);
                 // The status bar and progress dialog are created alongside the context, so every
                 // later loading step assumes both exist.
@@ -158,9 +160,9 @@ namespace RenmeLix.Analysis
             if (singleRowUpdateObj != null) { singleRowUpdate = System.Convert.ToBoolean(singleRowUpdateObj); }
             
 
-            // On the first call everything is loaded. After a scenario switch, only layers whose
-            // contents can differ between scenarios (dynamic and not linked) are reloaded; static
-            // layers keep the locations already loaded.
+            // On the first call and on a new solver everything is loaded. After a scenario switch,
+            // only layers whose contents can differ between scenarios (dynamic and not linked) are
+            // reloaded; static layers keep the locations already loaded.
             if (_lastScenario.Equals(Guid.Empty))
             {
                 loadOrigin = true;

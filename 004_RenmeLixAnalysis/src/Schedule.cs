@@ -926,7 +926,8 @@ namespace RenmeLix.Analysis
                         }
 
                         // Failures inside a single component are collected into errMessage, and
-                        // the loop continues. Only errors outside this block abort the whole run.
+                        // the loop continues; they are shown when the run ends. Only errors
+                        // outside this block abort the whole run.
                         try
                         {
                             // might want a better heuristic.
@@ -1036,6 +1037,11 @@ namespace RenmeLix.Analysis
                     this.Analysis.RaiseAfterAttributeUpdates(scn);  // end attribute event.
                 }
                 this.Analysis.RaiseAfterUpdates(scn); // replaced "end update" event.
+            }
+
+            if (errMessage != "")
+            {
+                MessageBox.Show(parentForm, errMessage, "Dynamic Update", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
             LogFile.Log("Schedule Finished");

@@ -46,7 +46,8 @@ namespace RenmeLix.Analysis
 		/// <summary>
 		/// Reads the file and overwrites the layer's rows in order: existing rows are updated from
 		/// file rows by position, surplus layer rows are deleted, and extra file rows are appended.
-		/// Does nothing to the layer if the file cannot be read.
+		/// Does nothing to the layer if the file cannot be read; an error while writing the rows
+		/// undoes the import and is shown.
 		/// </summary>
 		public void UpdateFromSource()
 		{
@@ -224,8 +225,15 @@ namespace RenmeLix.Analysis
 						}
 					}
 				}
-				catch (Exception)
+				catch (Exception e)
 				{
+					workspace.AbortOperation();
+					if (!wasEditing)
+					{
+						workspace.StopEditing(false);
+					}
+					RenmeLix.BasicUI.CVError.ShowError(_Analysis.Application.FormsManager.AppWindow, "The file " + _SourceFile + " could not be imported into " + _Layer.Name + ".", e);
+					return;
 				}
 				finally
 				{

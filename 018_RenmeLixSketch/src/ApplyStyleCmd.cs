@@ -71,6 +71,7 @@ namespace RenmeLix.Sketch
 			IEnvelope dirtyBox;
 			IFeature feature;
 			ICursor cursor = null;
+			bool savedAlerts = this.Analysis.AlertsSuspended;
 
 			try
 			{
@@ -84,10 +85,8 @@ namespace RenmeLix.Sketch
 
 					DisableUserFormulas(CurrentEditTemplate);
 
-					// User formulas are disabled before the operation starts and restored only
-					// after StopOperation. An exception inside the loop skips StopOperation,
-					// RestoreUserFormulas and the alert restore, because the finally block only
-					// releases the cursor and resets the wait cursor.
+					// User formulas are disabled before the operation starts and restored after
+					// StopOperation, or after AbortOperation when a feature fails.
 					_editor.StartOperation();
 
 					int originalSelectionCount = selectedFeatures.Count;
@@ -100,7 +99,6 @@ namespace RenmeLix.Sketch
 						this.Analysis.Application.EditorEvents.RaiseBeforeMultipleRecordsCreated((IDataset)CurrentEditLayer);
 					}
 
-					bool savedAlerts = this.Analysis.AlertsSuspended;
 					if (originalSelectionCount > 0)
 					{
 						this.Analysis.AlertsSuspended = true;
@@ -133,6 +131,13 @@ namespace RenmeLix.Sketch
 
 					_mxDoc.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, ((IEditLayers)_editor).CurrentLayer, dirtyBox);
 				}
+			}
+			catch
+			{
+				_editor.AbortOperation();
+				RestoreUserFormulas();
+				this.Analysis.AlertsSuspended = savedAlerts;
+				throw;
 			}
 			finally
 			{

@@ -146,6 +146,16 @@ namespace RenmeLix.Sketch.Tests
 
 				Assert.Equal("Park", s.Label("Plan", b));
 				Assert.Equal("A", s.Label("Plan", a));
+
+				// A style whose height is no number fails on the first of both parcels: the edit operation
+				// is aborted and the alerts run again.
+				s.Parcels.Attributes.NewAttribute("HEIGHT", ecv_FieldType.Double);
+				s.AddStyle("Tall", "Tall").SetFieldValue("HEIGHT", "very", true);
+				s.PickTemplate("Tall");
+				((IFeatureSelection)s.PlanLayer).SelectFeatures(new QueryFilterClass(), esriSelectionResultEnum.esriSelectionResultNew, false);
+				Assert.ThrowsAny<Exception>(() => cmd.OnClick());
+				Assert.False(((IWorkspaceEdit2)s.Editor.EditWorkspace).IsInEditOperation);
+				Assert.False(s.Analysis.AlertsSuspended);
 			}
 		}
 

@@ -597,10 +597,10 @@ namespace RenmeLix.Suitability
         {
             if (factorSummary != null)
             {
-                // Matching uses the Guid indexer, so a summary counts as existing when its
-                // Attribute id matches, not its Name. Without replaceIfExisting a duplicate is
-                // silently dropped.
-                StoredFactorSummary storedFactorSummary = this[factorSummary.Attribute];
+                // Matching uses the string indexer, so a summary counts as existing when its
+                // Name, the key it is saved under, matches, not its Attribute id (empty for every
+                // factor without one). Without replaceIfExisting a duplicate is silently dropped.
+                StoredFactorSummary storedFactorSummary = this[factorSummary.Name];
                 if (storedFactorSummary != null)
                 {
                     if (replaceIfExisting)

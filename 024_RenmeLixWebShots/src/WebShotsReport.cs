@@ -42,11 +42,11 @@ namespace RenmeLix.WebShots
             myAssembly = System.Reflection.Assembly.GetExecutingAssembly(); ;
         }
         /// <summary>
-        /// Uses "WebShots.htm" as the report name, and that name forms the path returned by
+        /// Uses "WebShots.html" as the report name, and that name forms the path returned by
         /// MakeReport.
         /// </summary>
         public WebShotsReport(ICVAnalysis analysis, WebShotsWizard Opener, WebShotsData WSData)
-            : this(analysis, Opener, WSData, "WebShots.htm", ecv_ReportType.WebShots)
+            : this(analysis, Opener, WSData, "WebShots.html", ecv_ReportType.WebShots)
         {
             myAssembly = System.Reflection.Assembly.GetExecutingAssembly(); ;
         }

@@ -2979,9 +2979,10 @@ jmpend:
                 SetPrevValueTags()
             End If
             'For chart opened from list populate the alertsListview
-            If _ChartMode = ecv_ChartMode.ActiveScenario Then
+            ' Lists still Nothing (the source control had no alert event yet) are not re-raised.
+            If _ChartMode = ecv_ChartMode.ActiveScenario AndAlso Not Alerts Is Nothing Then
                 Analysis.RaiseAlertsActivated(Alerts, InnactiveAlerts, Me.ActiveScenario) 'v5 active scenario instead of null scenario
-            ElseIf (_ChartMode = ecv_ChartMode.Scenario) Then
+            ElseIf (_ChartMode = ecv_ChartMode.Scenario) AndAlso Not Alerts Is Nothing Then
                 If Not _Scenario Is Nothing Then
                     Analysis.RaiseAlertsActivated(Alerts, InnactiveAlerts, _Scenario)
 

@@ -32,9 +32,8 @@ namespace RenmeLix.HazusRiskAssessment
 		// updates the existing item if already present
 		public int Add(string s360LUDesignation, string s360BldgUse, int s360DUMin, int s360DUMax, string hazusOccupancyCode)
 		{
-			// Because matching uses a regex and wildcards, "existing" can be a broader entry than
-			// the one passed in. In that case that entry's code is overwritten and no new row is
-			// added.
+			// "existing" is the entry with the same designation, building use and DU bounds. Its
+			// code is overwritten and no new row is added.
 			S360_UDFLookup existingItem = GetLookupItem(s360LUDesignation, s360BldgUse, s360DUMin, s360DUMax);
 
 			if(existingItem == null)
@@ -50,7 +49,7 @@ namespace RenmeLix.HazusRiskAssessment
 		// updates the existing item if already present
 		public int Add(S360_UDFLookup boUDFLookup)
 		{
-            // Same pattern-based duplicate check as above. On a hit, only the four Hazus fields
+            // Same duplicate check as above. On a hit, only the four Hazus fields
             // are copied, and the incoming object is not stored.
             S360_UDFLookup existingItem = GetLookupItem(boUDFLookup.S360LandUseDesignation, boUDFLookup.S360BuildingUse, boUDFLookup.S360DUMinimum, boUDFLookup.S360DUMaximum);
 
@@ -91,22 +90,17 @@ namespace RenmeLix.HazusRiskAssessment
 
             foreach (S360_UDFLookup lookupItem in InnerList)
             {
-                // The stored land-use designation is treated as a regular expression and matched
-                // anywhere in the input code, so an entry such as "R" also matches "AR-2" unless
-                // it is anchored. The first matching entry in list order wins, which means sorting
-                // changes which entry is returned.
-                System.Text.RegularExpressions.Regex rx = new System.Text.RegularExpressions.Regex(lookupItem.S360LandUseDesignation);
-                if (rx.Match(s360Code).Success)
+                // Exact-key lookup: the designation is compared as it is, not as the pattern the
+                // row lookup below uses, so an entry "R" is not found for "R-1".
+                if (lookupItem.S360LandUseDesignation == s360Code)
                 {
-                    // An empty building use on either side acts as a wildcard. Otherwise the
-                    // comparison ignores case.
-                    if (string.IsNullOrEmpty(s360BldgUse) || string.IsNullOrEmpty(lookupItem.S360BuildingUse) || string.Compare(s360BldgUse, lookupItem.S360BuildingUse, true) == 0)
+                    // The building use is compared ignoring case; an empty use is only the same
+                    // as another empty one.
+                    if (string.Compare(s360BldgUse ?? "", lookupItem.S360BuildingUse ?? "", true) == 0)
                     {
-                        // Exact-key lookup: an entry with both DU bounds set matches only
-                        // identical bounds, while an entry without bounds matches any requested
-                        // range. && binds tighter than ||, so this reads as !Uses || (min == &&
-                        // max ==).
-                        if (!lookupItem.UsesDUValues || lookupItem.S360DUMinimum == s360DUMin && lookupItem.S360DUMaximum == s360DUMax)
+                        // Both DU bounds must be the same, so an entry without bounds is not
+                        // found for a bounded one.
+                        if (lookupItem.S360DUMinimum == s360DUMin && lookupItem.S360DUMaximum == s360DUMax)
                         {
                             item = lookupItem;
                             break;
@@ -154,9 +148,9 @@ namespace RenmeLix.HazusRiskAssessment
 
 			foreach (S360_UDFLookup lookupItem in InnerList)
 			{
-                // Unlike GetLookupItem, this compares designation and building use as plain
-                // case-insensitive strings. There is no regex, no wildcard for an empty use, and
-                // no DU filtering.
+                // Unlike the row lookup GetLookupItem(code, use, numDU), this compares designation
+                // and building use as plain case-insensitive strings. There is no regex, no
+                // wildcard for an empty use, and no DU filtering.
                 if (string.Compare(lookupItem.S360LandUseDesignation, landUseCode, true) == 0 &&
                     string.Compare(bldgUse, lookupItem.S360BuildingUse, true) == 0)
 					newList.Add(lookupItem);
@@ -207,8 +201,7 @@ namespace RenmeLix.HazusRiskAssessment
 
 			foreach(S360_UDFLookup luItem in this)
 			{
-				// Because lookup is by pattern, a broader entry in compareCollection may be found
-				// first and cause a mismatch even when an exact twin exists.
+				// The lookup is by exact key, so it finds the twin of the item if there is one.
 				S360_UDFLookup compareItem = compareCollection.GetLookupItem(luItem.S360LandUseDesignation, luItem.S360BuildingUse, luItem.S360DUMinimum, luItem.S360DUMaximum);
 
 				if(compareItem == null || !compareItem.Equals(luItem))

@@ -839,13 +839,13 @@ Public Class LUDEngine
             If _processData.TotalCA IsNot Nothing Then
 
                 ' The map area is converted to the model's commercial area units when those
-                ' differ. Otherwise it is converted to sq feet. With a map in sq meters and no
+                ' differ; with none set, to sq feet. With a map in sq meters and no
                 ' units set, the suffix is " * [ Conversion: sq meters to sq feet ]".
                 If modelProps.PerCommArea_Units IsNot Nothing AndAlso GetAreaUnits() <> modelProps.PerCommArea_Units.PluralName Then
                     ' NOTE The conversion not correct for converting from sq yards to acres as they are of different dimensions.
                     totalParamUnits = String.Format(" * [ Conversion: {0} to {1} ]", GetAreaUnits(), modelProps.PerCommArea_Units.PluralName)
 
-                ElseIf GetAreaUnits() <> "sq feet" Then
+                ElseIf modelProps.PerCommArea_Units Is Nothing AndAlso GetAreaUnits() <> "sq feet" Then
                     totalParamUnits = String.Format(" * [ Conversion: {0} to sq feet ]", GetAreaUnits())
                 Else
                     totalParamUnits = ""
@@ -930,7 +930,7 @@ Public Class LUDEngine
                     ' NOTE The conversion not correct for converting from sq yards to acres as they are of different dimensions.
                     totalParamUnits = String.Format(" * [ Conversion: {0} to {1} ]", modelProps.SpacePerEE_Units.PluralName, modelProps.PerCommArea_Units.PluralName)
 
-                ElseIf modelProps.SpacePerEE_Units.PluralName <> "sq feet" Then
+                ElseIf modelProps.PerCommArea_Units Is Nothing AndAlso modelProps.SpacePerEE_Units.PluralName <> "sq feet" Then
                     ' Unlike the area totals, this conversion starts from the employee-space
                     ' units, not from the map units.
                     totalParamUnits = String.Format(" * [ Conversion: {0} to sq feet ]", modelProps.SpacePerEE_Units.PluralName)

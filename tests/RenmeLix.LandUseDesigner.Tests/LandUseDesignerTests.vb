@@ -106,6 +106,13 @@ Public Class LandUseDesignerTests
             ' A FAR of 0.3 on 25 square meters is 7.5 square meters of floor; at 35 square meters an employee, 0.214.
             Dim ee As Object = Values(analysis, "Base", parcels.Attributes("LU Employees").FieldName)("A")
             Assert.True(Math.Abs(Convert.ToDouble(ee) - 7.5 / 35) < 0.001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "A=" & Convert.ToString(ee))
+
+            ' Floor area counted in the map's own square meters: 7.5, and the employees as before.
+            model.PerCommArea_Units = CVUnits.Instance("sq meters")
+            answers.Seen.AddRange(ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse()).Seen)
+            Dim area As Object = Values(analysis, "Base", parcels.Attributes("LU Com Floor Area").FieldName)("A")
+            ee = Values(analysis, "Base", parcels.Attributes("LU Employees").FieldName)("A")
+            Assert.True(Math.Abs(Convert.ToDouble(area) - 7.5) < 0.001 AndAlso Math.Abs(Convert.ToDouble(ee) - 7.5 / 35) < 0.001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "A=" & Convert.ToString(area) & "|" & Convert.ToString(ee))
         End Using
     End Sub
     <Fact>

@@ -318,7 +318,7 @@ Public Class LUDModelTable
     Private _ignoreSelect As Boolean = True
     Private _tableStyles As Hashtable = New Hashtable
     ''' <summary>
-    ''' Overwritten by CreateTableStyle with 1 plus the model count.
+    ''' Set with the shown layer's style to 1 plus its model count.
     ''' </summary>
     Private _unitsColumn As Integer = 2
 
@@ -928,6 +928,13 @@ Public Class LUDModelTable
             ' Add datatablestyle to layer
             If GetTableStyle(sLayerName) Is Nothing Then
                 SetTableStyle(sLayerName, CreateTableStyle(aList, sLayerName))
+            Else
+                ' A cached style gives back its model columns and the units bound the right-click reads.
+                _htValueColumns = New Hashtable()
+                For iColumn As Integer = 1 To GetTableStyle(sLayerName).GridColumnStyles.Count - 3
+                    SetDataGridModelColumn(iColumn, CType(GetTableStyle(sLayerName).GridColumnStyles(iColumn), DataGridLUTableValueColumn))
+                Next
+                _unitsColumn = GetTableStyle(sLayerName).GridColumnStyles.Count - 2
             End If
 
             ' Check to see if the datagrid contains this tablestyle, if not add it.

@@ -361,6 +361,51 @@ Public Class DesignerJobTests
     End Sub
 
     <Fact>
+    Public Sub Models_table_takes_an_item_out_of_a_model_by_its_menu_on_a_layer_shown_again()
+        Using host As HostSession = LandUseDesignerTests.StartHost()
+            Dim analysis As ICVAnalysis = OpenTwoLayers(host)
+            Dim parcels As ICVLayer = analysis.Layers("parcels")
+            ' Two models on the parcels, one on the lots, saved with the analysis.
+            Dim dm As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            dm.LoadLandUseSettings()
+            LandUseDesignerTests.AddModel(host, dm, parcels, "LU Office")
+            LandUseDesignerTests.AddModel(host, dm, parcels, "LU Res Med Density")
+            LandUseDesignerTests.AddModel(host, dm, analysis.Layers("lots"), "LU Office")
+            dm.SaveAnalysisSettings(parcels)
+
+            ' The user views the parcels, the lots, the parcels again; right-clicks the second model's
+            ' cell of the first row, takes the item out by the menu and saves.
+            Dim sItem As String = Nothing
+            Dim answers As ModalAnswers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+                Function(f As Form)
+                    If Not TypeOf f Is LUDModelTable Then Return False
+                    Dim t As LUDModelTable = CType(f, LUDModelTable)
+                    t.BeginInvoke(New MethodInvoker(
+                        Sub()
+                            For Each sLayer As String In {"parcels", "lots", "parcels"}
+                                t.tscboLULayer.SelectedIndex = t.tscboLULayer.FindStringExact(sLayer)
+                            Next
+                            Dim grid As DataGrid = CType(t.Controls.Find("dgLUModels", True)(0), DataGrid)
+                            sItem = Convert.ToString(grid(0, 0))
+                            Dim cell As Rectangle = grid.GetCellBounds(0, 2)
+                            Cursor.Position = grid.PointToScreen(New Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2))
+                            GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, New Object() {New MouseEventArgs(MouseButtons.Right, 1, cell.X, cell.Y, 0)})
+                            t.miRemoveItem.PerformClick()
+                            t.btnSave.PerformClick()
+                            t.Close()
+                        End Sub))
+                    Return True
+                End Function)
+
+            Dim saved As New LUDDataManager(host.Extension.FormsManager, LandUseDesignerTests.Tool(analysis))
+            saved.LoadLandUseSettings()
+            Dim model As LUDModelProperties = saved.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "LU Res Med Density")
+            Dim before As LUDModelProperties = dm.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "LU Res Med Density")
+            Assert.True(before.GetModelItem(sItem).IncludeInModel AndAlso Not model.GetModelItem(sItem).IncludeInModel, sItem & Environment.NewLine & String.Join(Environment.NewLine, answers.Seen))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Tool_configuration_saves_the_land_use_unit_defaults_the_designer_starts_with()
         Using host As HostSession = LandUseDesignerTests.StartHost()
             OpenTwoLayers(host)

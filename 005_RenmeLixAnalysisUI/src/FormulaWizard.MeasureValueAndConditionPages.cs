@@ -478,13 +478,13 @@ namespace RenmeLix.AnalysisUI {
 				}
 				else if (_AttributeType == ecv_DataType.Boolean) {
 					// Convert.ToBoolean accepts only "True" or "False", ignoring case, and throws
-					// a FormatException for other text such as a localised yes. Any such text
-					// becomes false.
+					// a FormatException for other text such as the localised yes the box opens
+					// on. Such text is true when it is that yes, else false.
 					try {
 						_MyFormula = MakeVariable(Convert.ToBoolean(txtEnterValue.Text));
 					}
 					catch {
-						_MyFormula = MakeVariable(false);
+						_MyFormula = MakeVariable(string.Compare(txtEnterValue.Text, CVResourceLoader.LoadString("str_yes"), true) == 0);
 					}
 				}
 				else if (_AttributeType == ecv_DataType.Number) {

@@ -248,7 +248,7 @@ namespace RenmeLix.AnalysisUI.Tests
 		/// <summary>
 		/// The formula wizard takes an empty number box as 0: a numeric attribute's value, given
 		/// when a condition holds, emptied; a yes/no attribute's proximity test, whose distance box
-		/// opens empty.
+		/// opens empty. A yes/no attribute's value box, opening on yes, gives true.
 		/// </summary>
 		[Fact]
 		public void FormulaWizardTakesAnEmptyNumberBoxAsZero()
@@ -286,6 +286,22 @@ namespace RenmeLix.AnalysisUI.Tests
 					next.PerformClick();		// -> the proximity test, MinDistance first
 					Assert.Equal("AttribTestForProximity", steps.SelectedPage.Name);
 					Assert.EndsWith("<= 0", HostedSession.Field<Control>(wizard, "txtFormulaInProgress").Text);
+				}
+				using (FormulaWizard wizard = new FormulaWizard(host.FormsManager))
+				{
+					wizard.HostElement = near;
+					wizard.Show();
+					Wizard steps = HostedSession.Field<Wizard>(wizard, "wzdFormulaWizard");
+					Button next = steps.Controls.OfType<Button>().Single(b => b.Text == steps.NextButtonText);
+					HostedSession.Field<RadioButton>(wizard, "rdoGetBooleanConditional").Checked = true;
+					next.PerformClick();		// -> the condition
+					next.PerformClick();		// -> what it gives
+					HostedSession.Field<RadioButton>(wizard, "rdoAssignSpecificValue").Checked = true;
+					next.PerformClick();		// -> the value, which opens on yes
+					Assert.Equal("SelectValue", steps.SelectedPage.Name);
+					HostedSession.Field<RadioButton>(wizard, "rdoEnterSpecificValue").Checked = true;
+					next.PerformClick();		// -> the condition's summary
+					Assert.Contains("Then ( True )", HostedSession.Field<Control>(wizard, "txtFormulaInProgress").Text);
 				}
 				Assert.Empty(host.Unexpected);
 			}

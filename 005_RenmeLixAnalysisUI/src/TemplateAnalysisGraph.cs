@@ -855,11 +855,11 @@ namespace RenmeLix.AnalysisUI
 			}
 			else if (type==ecv_FieldType.Blob)
 			{
-				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDate);
+				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeBlob);
 			}
 			else if (type==ecv_FieldType.Date)
 			{
-				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString);
+				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDate);
 			}
 			else if (type==ecv_FieldType.OID)
 			{

@@ -308,6 +308,25 @@ namespace RenmeLix.AnalysisUI.Tests
 		}
 
 		/// <summary>
+		/// A template layer aligned to a geodatabase table takes, for each field, the table's
+		/// field of the same name and type: a date field its date column.
+		/// </summary>
+		[Fact]
+		public void TemplateLayerAlignedToATableTakesItsFieldsOfTheSameType()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVLayer parcels = analysis.Layers["parcels"];
+				ICVAttribute built = parcels.Attributes.NewAttribute("BUILT", ecv_FieldType.Date);
+				TemplateAnalysisGraph graph = new TemplateAnalysisGraph(analysis, false, analysis);
+				graph.SetAlign(graph.GetNode(parcels), ((ESRI.ArcGIS.Carto.IFeatureLayer)parcels.GetArcLayer()).FeatureClass);
+				Assert.Equal("BUILT", graph.GetNode(built).AlignObject);
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
+		/// <summary>
 		/// The assumption dialog refuses an existing name, an empty name and a default outside the
 		/// range, telling the user and staying open; nothing is created.
 		/// </summary>

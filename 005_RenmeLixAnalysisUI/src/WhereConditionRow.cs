@@ -123,8 +123,9 @@ namespace RenmeLix.AnalysisUI
                     _Attribute.FieldProps.DataType == ecv_FieldType.Integer ||
                     _Attribute.FieldProps.DataType == ecv_FieldType.Integer) {
                     // A bracketed value looks up an assumption, indicator or attribute, as in
-                    // cboValue_TextChanged.
-                    if (!Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text) && (!cboValue.Text.StartsWith("[") || !cboValue.Text.EndsWith("]")))
+                    // cboValue_TextChanged. A yes/no attribute takes any text, as in
+                    // GetWhereCondition.
+                    if (!_Attribute.IsBoolean && !Microsoft.VisualBasic.Information.IsNumeric(cboValue.Text) && (!cboValue.Text.StartsWith("[") || !cboValue.Text.EndsWith("]")))
                         return false;
                 }
 

@@ -417,7 +417,7 @@ namespace RenmeLix.AnalysisUI.Tests
 
 		/// <summary>
 		/// A where condition on a numeric attribute is valid with a number or a lookup, and not with
-		/// other text.
+		/// other text; on a yes/no attribute, with its yes.
 		/// </summary>
 		[Fact]
 		public void WhereConditionOnANumberTakesANumberOrALookup()
@@ -438,6 +438,11 @@ namespace RenmeLix.AnalysisUI.Tests
 					values.Text = "12";
 					Assert.True(row.IsValid);
 					values.Text = "[ Assumption:Rate ]";
+					Assert.True(row.IsValid);
+					ICVAttribute sewered = analysis.Layers["parcels"].Attributes.NewAttribute("SEWERED", ecv_FieldType.Integer);
+					sewered.IsBoolean = true;
+					row.Attributes = new System.Collections.ArrayList { sewered };
+					values.Text = "Yes";
 					Assert.True(row.IsValid);
 				}
 			}

@@ -789,7 +789,8 @@ namespace RenmeLix.BuildOut
 
 		/// <summary>
 		/// Rebuilds the result and the formula picture after every input change. The value -1 marks
-		/// "no method applies or inputs don't parse", and it is shown as "Unable to calculate".
+		/// "no method applies, inputs don't parse or setbacks leave no footprint", and it is shown as
+		/// "Unable to calculate".
 		/// </summary>
 		private void CalculateFAR()
 		{
@@ -911,6 +912,12 @@ namespace RenmeLix.BuildOut
 						else 
 						{
 							picMethod = BOResourceLoader.LoadBitmap("Far3.png");
+						}
+						// Setbacks wider or deeper than the side of the lot leave no footprint, so
+						// there is no FAR to apply.
+						if (2 * dblSideSetback > Math.Sqrt(dblLotSize) || dblFrontSetback + dblRearSetback > Math.Sqrt(dblLotSize)) 
+						{
+							dblFAR = -1;
 						}
 					} 
 				}

@@ -507,10 +507,18 @@ namespace RenmeLix.BuildOut.Tests
 			{
 				BuildOutDecisionTool tool = plan.StartTool();
 				double estimate = 0;
+				bool applyPast = true;
 				List<string> seen = Drive(plan, dialog =>
 				{
 					FARCalculator far = dialog as FARCalculator;
 					if (far == null) return false;
+					// setbacks wider and deeper than the lot's side of 100 leave nothing to apply
+					Field<CheckBox>(far, "chkLotSize").Checked = true;
+					Field<TextBox>(far, "txtLotSize").Text = "10000";
+					Field<TextBox>(far, "txtFrontSetback").Text = "120";
+					Field<CheckBox>(far, "chkSideSetback").Checked = true;
+					Field<TextBox>(far, "txtSideSetback").Text = "60";
+					applyPast = Field<Button>(far, "btnApply").Enabled;
 					// two floors on half the lot: a FAR of 1
 					Field<CheckBox>(far, "chkBuildingRatio").Checked = true;
 					Field<TextBox>(far, "txtBuildingRatio").Text = "50";
@@ -526,6 +534,7 @@ namespace RenmeLix.BuildOut.Tests
 					f => Field<DataGrid>(f, "grdDensity").CurrentRowIndex = 0,
 					f => Click(f, "btnFAREstimator"),
 					f => Press(f, "Cancel"));
+				Assert.False(applyPast);
 				Assert.Equal(1.0, estimate);
 				Assert.True(seen.Count == 2 && seen[0].StartsWith("FARCalculator") && seen[1].StartsWith("MessageBox: Build-Out saved"), string.Join(System.Environment.NewLine, seen));
 				LandUseParameter c = plan.Environment(tool).LandUseRules["C"];

@@ -835,6 +835,9 @@ namespace RenmeLix.Allocator5 {
                                         }
                                         else
                                         {
+                                            desGrowth.Items.Add("Type a number, or...");
+                                            desGrowth.Items.Add("Assumption...");
+                                            desGrowth.Items.Add("Indicator...");
                                             desGrowth.Value = _allocator5Settings.GrowthComponentsByLandUse[landUse];
                                         }
 
@@ -868,6 +871,9 @@ namespace RenmeLix.Allocator5 {
                                         }
                                         else
                                         {
+                                            desGrowth.Items.Add("Type a number, or...");
+                                            desGrowth.Items.Add("Assumption...");
+                                            desGrowth.Items.Add("Indicator...");
                                             desGrowth.Value = _allocator5Settings.GrowthAmountsByLandUse[landUse];
                                         }
 

@@ -3527,6 +3527,11 @@ namespace RenmeLix.Allocator5
 						{
 							foreach (string sub in settings.UniqueSubregions)
 							{
+								// Only the row's own subregion counts, so its fields are summed once.
+								if (System.Convert.ToString(updateFeature.get_Value(fClass.FindField(settings.AllocationLayerSubregionAttribute))) != sub)
+								{
+									continue;
+								}
 								foreach (string lu in settings.IncludedLandUses)
 								{
 									string tempLU = lu;
@@ -3559,6 +3564,11 @@ namespace RenmeLix.Allocator5
 						{
 							foreach (string sub in settings.UniqueSubregions)
 							{
+								// Only the row's own subregion counts, so its fields are summed once.
+								if (System.Convert.ToString(updateFeature.get_Value(fClass.FindField(settings.AllocationLayerSubregionAttribute))) != sub)
+								{
+									continue;
+								}
 								foreach (string lu in settings.IncludedLandUses)
 								{
 									string tempLU = lu;

@@ -212,12 +212,17 @@ namespace RenmeLix.LandFragWizard
 
             this._TempFiles = new TempFiles();
 
-            // Reclassifying needs an input layer; the band name from that layer serves as the
-            // reclass field.
+            // The band name of the input serves as the reclass field; a raster given by its path
+            // rather than a layer is opened from that path.
             if (NeedsReclassify())
             {
                 string sOutName = null;
-                sOutName = ((IRasterBandCollection)((IRasterLayer)this.InputLayer.GetArcLayer("")).Raster).Item(0).Bandname;
+                IRasterLayer rasterLayer = this.InputLayer == null ? new RasterLayerClass() : (IRasterLayer)this.InputLayer.GetArcLayer("");
+                if (this.InputLayer == null)
+                {
+                    rasterLayer.CreateFromFilePath(this.InputRaster);
+                }
+                sOutName = ((IRasterBandCollection)rasterLayer.Raster).Item(0).Bandname;
                 sReclassGrid = Reclassify(this.InputRaster, sOutName, this._Reclass, trackCancel);
             }
             else

@@ -137,6 +137,12 @@ namespace RenmeLix.LandFragWizard.Tests
 				Assert.Equal(100.0 / 6, AsciiGrid.Read(cover).Cells[2, 4], 6);
 				Assert.Equal(70.0, AsciiGrid.Read(conn).Cells[1, 2], 6);
 
+				// The same run given the grid's path rather than its layer classifies it alike.
+				string byPath = Path.Combine(host.Folder, "frag2.asc");
+				new LandFragAnalysis(analysis) { InputRaster = Path.Combine(host.Folder, "landcover.asc"), Reclass = tool.LastAnalysis.Reclass, WindowSize = 3,
+					ClassEdgeBias = 0.02, OutputClassRaster = byPath, AddOutputsToMap = false }.Run(new ESRI.ArcGIS.Display.CancelTrackerClass());
+				Assert.Equal(classes.Cells, AsciiGrid.Read(byPath).Cells);
+
 				IMap map = host.App.HostDoc.FocusMap;
 				string[] layers = Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i).Name).ToArray();
 				Assert.Superset(new[] { "frag.asc", "cover.asc", "conn.asc" }.ToHashSet(), layers.ToHashSet());

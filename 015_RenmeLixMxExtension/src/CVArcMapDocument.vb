@@ -655,6 +655,7 @@ Partial Public Class CVArcMapDocument
         Dim dataFrameSelection As ITableSelection
 
         If Me.Analysis.Scenarios.Contains(dataFrameName) Then
+            Dim analysisDocumentEvents As RenmeLix.Analysis.ecv_DocumentEvents = Me.Analysis.ActiveDocumentEvents
             Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
 
             For Each layer As ICVLayer In Me.Analysis.Layers
@@ -675,7 +676,7 @@ Partial Public Class CVArcMapDocument
             Next
 
             Me.Analysis.RaiseMapContentsChanged()
-            Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.All
+            Me.Analysis.ActiveDocumentEvents = analysisDocumentEvents
         End If
     End Sub
 

@@ -130,6 +130,25 @@ Public Class DataCommandTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Conforming_the_selection_copies_it_to_every_scenario_and_keeps_the_callers_events()
+        Using host As New HostSession()
+            Dim analysis As ICVAnalysis = host.Extension.NewAnalysis(ecv_NewAnalysisMethod.NewBlank, Path.Combine(host.Folder, "Town"), "Town", "", "Base", "", True, Nothing, "", ecv_SaveAnalysis.NoAction)
+            MapInput.AddLayers(host.Folder, New MapClass)
+            Dim ws As IFeatureWorkspace = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(host.Folder, 0), IFeatureWorkspace)
+            Dim parcels As ICVLayer = analysis.Layers.AddLayer("parcels", CType(ws.OpenFeatureClass("parcels"), IDataset))
+            analysis.Scenarios.NewScenario("Plan", False, analysis.Scenarios("Base"))
+            ' Parcel B selected on the Base map; the caller has the contents-changed events off.
+            CType(parcels.GetArcLayer("Base"), IFeatureSelection).SelectFeatures(New QueryFilterClass With {.WhereClause = "LABEL = 'B'"}, esriSelectionResultEnum.esriSelectionResultNew, False)
+            Dim events As ecv_DocumentEvents = ecv_DocumentEvents.All And Not ecv_DocumentEvents.ContentsChanged
+            analysis.ActiveDocumentEvents = events
+
+            analysis.Document.ConformSelectionSets("Base")
+            Assert.Equal(1, CType(parcels.GetArcLayer("Plan"), IFeatureSelection).SelectionSet.Count)
+            Assert.Equal(events, analysis.ActiveDocumentEvents)
+        End Using
+    End Sub
+
     ''' <summary>External Tables as the user runs it: zones.csv linked as the new table "zones", its data imported now.</summary>
     Private Shared Sub LinkZones(ByVal host As HostSession)
             Dim sFile As String = Path.Combine(host.Folder, "zones.csv")

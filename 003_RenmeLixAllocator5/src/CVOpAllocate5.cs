@@ -3514,6 +3514,7 @@ namespace RenmeLix.Allocator5
 				updateFeatureCursor = fClass.Update(filter, true) as ICursor;
 				IRow updateFeature = null;
 				int totalField = fClass.FindField("AlctdGrowth_Total");
+				int subregField = fClass.FindField(settings.AllocationLayerSubregionAttribute);
 				int total = 0;
 				Dictionary<string, string> allAllocFields = Allocator5Elements.GetCycles_LU_AllocatedAttributes(settings);
 				while ((updateFeature = updateFeatureCursor.NextRow()) != null)
@@ -3528,7 +3529,7 @@ namespace RenmeLix.Allocator5
 							foreach (string sub in settings.UniqueSubregions)
 							{
 								// Only the row's own subregion counts, so its fields are summed once.
-								if (System.Convert.ToString(updateFeature.get_Value(fClass.FindField(settings.AllocationLayerSubregionAttribute))) != sub)
+								if (System.Convert.ToString(updateFeature.get_Value(subregField)) != sub)
 								{
 									continue;
 								}
@@ -3565,7 +3566,7 @@ namespace RenmeLix.Allocator5
 							foreach (string sub in settings.UniqueSubregions)
 							{
 								// Only the row's own subregion counts, so its fields are summed once.
-								if (System.Convert.ToString(updateFeature.get_Value(fClass.FindField(settings.AllocationLayerSubregionAttribute))) != sub)
+								if (System.Convert.ToString(updateFeature.get_Value(subregField)) != sub)
 								{
 									continue;
 								}

@@ -930,11 +930,12 @@ Public Class LUDModelTable
                 SetTableStyle(sLayerName, CreateTableStyle(aList, sLayerName))
             Else
                 ' A cached style gives back its model columns and the units bound the right-click reads.
+                Dim cachedColumns As GridColumnStylesCollection = GetTableStyle(sLayerName).GridColumnStyles
                 _htValueColumns = New Hashtable()
-                For iColumn As Integer = 1 To GetTableStyle(sLayerName).GridColumnStyles.Count - 3
-                    SetDataGridModelColumn(iColumn, CType(GetTableStyle(sLayerName).GridColumnStyles(iColumn), DataGridLUTableValueColumn))
+                For iColumn As Integer = 1 To cachedColumns.Count - 3
+                    SetDataGridModelColumn(iColumn, CType(cachedColumns(iColumn), DataGridLUTableValueColumn))
                 Next
-                _unitsColumn = GetTableStyle(sLayerName).GridColumnStyles.Count - 2
+                _unitsColumn = cachedColumns.Count - 2
             End If
 
             ' Check to see if the datagrid contains this tablestyle, if not add it.

@@ -807,10 +807,9 @@ namespace RenmeLix.Analysis
                     {
                         rowsCompleted = 0;
                         WaitCursor.Show();
-                        // This is the percent done. If the count came back as 0 while the cursor
-                        // still returns rows, this line divides by zero; that exception is caught
-                        // by the outer catch and rethrown.
-                        pMon.StepValue = totalCompleted * 100 / progressTotal;
+                        // This is the percent done. A count that came back as 0 while the cursor
+                        // still returns rows is taken as 1, so the bar shows full.
+                        pMon.StepValue = totalCompleted * 100 / Math.Max(1, progressTotal);
                         // DoEvents runs at most once every 2 seconds, which keeps the Cancel
                         // button responsive without pumping messages on every refresh.
                         if (System.DateTime.Now.Subtract(dtTimer).TotalSeconds >= 2)
@@ -905,7 +904,7 @@ namespace RenmeLix.Analysis
                         {
                             rowsCompleted = 0;
                             WaitCursor.Show();
-                            pMon.StepValue = totalCompleted * 100 / progressTotal;
+                            pMon.StepValue = totalCompleted * 100 / Math.Max(1, progressTotal);
                             if (System.DateTime.Now.Subtract(dtTimer).TotalSeconds >= 2)
                             {
                                 System.Windows.Forms.Application.DoEvents();

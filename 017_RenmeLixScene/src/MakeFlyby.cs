@@ -500,8 +500,16 @@ namespace RenmeLix.Scene
 
             pAnimation.AddTrack(track);
             track.IsEnabled = true;
-            pAnimation.ApplyTracks(_Scene.SceneGraph.ActiveViewer, 0, 1.0);
-            _Scene.SceneGraph.RefreshViewers();
+            // The tracks are applied again at the time passed since the start, until the
+            // duration of 1 second has run, so the camera moves along the whole path.
+            System.DateTime dtStart = System.DateTime.Now;
+            double dTime = 0;
+            do
+            {
+                dTime = System.Math.Min(System.DateTime.Now.Subtract(dtStart).TotalSeconds, 1.0);
+                pAnimation.ApplyTracks(_Scene.SceneGraph.ActiveViewer, dTime, 1.0);
+                _Scene.SceneGraph.RefreshViewers();
+            } while (dTime < 1.0);
 
             pAnimation.RemoveTrack(track);
             for (i = 0; i < pAnimation.TrackCount; i++)

@@ -201,6 +201,11 @@ Public Class SpatialFormulaTests
             "Length([Attribute:Shape]) = 40 40",
             "IsSelected() = 0 1"),
             Lines(zones))
+
+        ' a definition query that hides every well in the scenario's map: the layer counts no rows,
+        ' the feature class still gives all four, and each takes its value
+        CType(_analysis.Layers("wells").GetArcLayer(_base.Name), ITableDefinition).DefinitionExpression = "DEPTH > 1000"
+        Assert.Equal("Get([Attribute:DEPTH]) * 2 = 20 40 60 80", Lines(Compute("wells", "Get([Attribute:DEPTH]) * 2")))
     End Sub
     <Fact>
     Public Sub Spatial_formulas_are_verified_against_their_host_layer()

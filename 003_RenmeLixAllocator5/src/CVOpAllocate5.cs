@@ -1364,7 +1364,7 @@ namespace RenmeLix.Allocator5
 						if (key == allocItem.CandidateLandUse)
 						{
 							aCol.Add(allocItem);
-							totalCapacity += allocItem.Capacity;
+							totalCapacity += allocItem.RemainingCapacity;
 							if (allocItem.Capacity > 0)
 							{
 								numProps++;

@@ -974,7 +974,7 @@ namespace RenmeLix.BuildOut
 									}
 
 									// Existing building layers must hold point features. Any other
-									// shape throws, and the outer catch returns what was gathered.
+									// shape throws, and the outer catch passes the error on.
 									aBPoint = (ESRI.ArcGIS.Geometry.IPoint)aBFeat.Shape;
 
 									aExBldg.Location = new PointD(aBPoint.X, aBPoint.Y);
@@ -989,8 +989,7 @@ namespace RenmeLix.BuildOut
 							}
 							catch(Exception e)
 							{ 
-								// Caught by the outer handler, so the caller gets the buildings
-								// collected so far and no error.
+								// Caught by the outer handler, which passes it on to the caller.
 								throw new System.Exception("error querying features", e);
 							}
 							finally
@@ -1015,10 +1014,9 @@ namespace RenmeLix.BuildOut
 				}
 			}
 
-			catch (System.Exception)
+			catch (System.Exception e)
 			{
-				// Can't do wat we never could do before...to keep a running estimate of how the
-				// job is going, lets return what we can and not throw
+				throw new BuildoutException("numeric existing buildings failed.", e, ecv_ErrorLevel.Critical);
 			}
 
 			return exBldgs;

@@ -115,6 +115,17 @@ namespace RenmeLix.BuildOut.Tests
 					env.MinLotSizeUnit = CVUnits.Instance["acres"];
 					Run(host, env);
 					Assert.Equal(new[] { "C", "M" }, Results(env).Keys.OrderBy(k => k));
+
+					// dwelling units read from the houses' ID, and a house in C whose ID is empty: C fails
+					// with its error listed, not built out as if it had no house
+					IFeature house = BuildOutInput.Layer(analysis, "houses").FeatureClass.CreateFeature();
+					PointClass spot = new PointClass();
+					spot.PutCoords(BuildOutInput.X0 + 275, BuildOutInput.Y0 + 75);
+					house.Shape = spot;
+					house.Store();
+					houses.DwelllingUnitsAttribute = "ID";
+					Assert.Single(Run(host, env).Errors);
+					Assert.Equal(new[] { "M" }, Results(env).Keys);
 				}
 			}
 			finally

@@ -857,10 +857,7 @@ namespace RenmeLix.Allocator5
             {
                 try
                 {
-                    // Only the user's own choice empties the list: under mono binding the list
-                    // selects its first item ("Not Selected") and raises this event again.
-                    if (cmbGrowthTableLuSubs.Focused)
-                        cmbGrowthTableLuSubs.DataSource = null;
+                    cmbSubregionAttributeLuSubs.DataSource = null;
                 }
                 catch (Exception err)
                 {

@@ -716,6 +716,9 @@ namespace RenmeLix.AnalysisUI
 				{
 					sChartName =CVResourceLoader.CreateString("str_stat_chart", Convert.ToString(alLayernames[0]));
 				}
+				// Cleaned as GetValidName cleaned it for the prompt, so the chart gets the name the user
+				// was offered.
+				sChartName=this.Analysis.GetCleanName(sChartName);
 
 				// Any existing chart with the same full name is removed first, so running
 				// auto-statistics again replaces that chart instead of failing on the name.

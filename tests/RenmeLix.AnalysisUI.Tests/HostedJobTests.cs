@@ -209,6 +209,36 @@ namespace RenmeLix.AnalysisUI.Tests
 			}
 		}
 
+		/// <summary>
+		/// Medians of a long-named layer's attributes, made twice from the attributes window with
+		/// the chart title offered, give two charts: the second does not replace the first.
+		/// </summary>
+		[Fact]
+		public void AttributeMediansMadeTwiceKeepTheFirstChart()
+		{
+			using (HostedSession host = new HostedSession())
+			{
+				ICVAnalysis analysis = host.NewAnalysis(true);
+				ICVLayer layer = analysis.Layers.NewLayer("parcels_of_the_old_town_centre_and_harbour", ecv_GeometryType.Polygon, true);
+				layer.Attributes.NewAttribute("HOMES", ecv_FieldType.Double);
+				layer.Attributes.NewAttribute("JOBS", ecv_FieldType.Double);
+				host.FormsManager.ShowForm(ecv_Form.AttributesGrid);
+				AttributesGrid grid = (AttributesGrid)host.FormsManager.GetForm(ecv_Form.AttributesGrid);
+				HostedSession.Field<ComboBox>(grid, "cboSelectLayer").Text = layer.Name;
+				HostedSession.Click(grid, "btnFilter");
+				CVDataGridView rows = HostedSession.Field<CVDataGridView>(grid, "_Grid");
+				for (int i = 0; i < 2; i++)
+				{
+					foreach (DataGridViewRow row in rows.Rows) row.Selected = true;
+					host.When<BasicUI.InputBox>(d => HostedSession.Click(d, "btnOK"));
+					HostedSession.Click(grid, "btnMedian");
+				}
+				grid.Close();
+				Assert.Equal(2, analysis.Charts.Count);
+				Assert.Empty(host.Unexpected);
+			}
+		}
+
 		[Fact]
 		public void FormulaEditorChecksAValidAndAnInvalidFormula()
 		{

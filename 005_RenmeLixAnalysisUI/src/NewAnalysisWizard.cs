@@ -1205,9 +1205,16 @@ namespace RenmeLix.AnalysisUI
 				else //create the folder
 				{
 					// This creates any missing parent folders too. A path that cannot be created
-					// throws here and is not turned into an error icon.
-					dInfo.Create();
-					ErrorProvider1.SetError(txtW3Folder, "");
+					// leaves its reason on the folder box, which keeps Next blocked.
+					try
+					{
+						dInfo.Create();
+						ErrorProvider1.SetError(txtW3Folder, "");
+					}
+					catch (Exception ex)
+					{
+						ErrorProvider1.SetError(txtW3Folder, "Not a valid location." + Environment.NewLine + ex.Message);
+					}
 				}
 			}
 			else

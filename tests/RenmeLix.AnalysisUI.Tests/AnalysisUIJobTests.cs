@@ -58,6 +58,8 @@ namespace RenmeLix.AnalysisUI.Tests
 			wizard.AnalysisName = "Town";
 			wizard.BaseName = "Base";
 			string[] pages = new string[4];
+			Exception thrown = null;
+			string sStayedOn = null, sFolderError = null;
 			wizard.Shown += delegate
 			{
 				// driven by the wizard's own buttons, and by Return on the last page
@@ -66,6 +68,25 @@ namespace RenmeLix.AnalysisUI.Tests
 				pages[0] = steps.SelectedPage.Name;
 				next.PerformClick();			// method -> properties
 				pages[1] = steps.SelectedPage.Name;
+				// a folder that cannot be made, under a file: Yes to make it keeps the page, with an error
+				File.WriteAllText(Path.Combine(_folder, "plans.txt"), "");
+				Control folder = FindByName(wizard, "txtW3Folder");
+				folder.Text = Path.Combine(_folder, "plans.txt", "Town");
+				Timer yes = new Timer { Interval = 50 };
+				yes.Tick += delegate
+				{
+					BasicUI.MessageBox box = Application.OpenForms.OfType<BasicUI.MessageBox>().FirstOrDefault(f => f.Visible);
+					if (box == null) return;
+					yes.Stop();
+					HostedSession.Answer(box, DialogResult.Yes);
+				};
+				yes.Start();
+				try { next.PerformClick(); }
+				catch (Exception ex) { thrown = ex; }
+				yes.Dispose();
+				sStayedOn = steps.SelectedPage.Name;
+				sFolderError = HostedSession.Field<ErrorProvider>(wizard, "ErrorProvider1").GetError(folder);
+				folder.Text = _folder;
 				FindByName(wizard, "txtW3AnalysisDescript").Text = "A test analysis";
 				next.PerformClick();			// properties -> base scenario
 				pages[2] = steps.SelectedPage.Name;
@@ -78,6 +99,9 @@ namespace RenmeLix.AnalysisUI.Tests
 			try
 			{
 				wizard.ShowDialog();
+				Assert.Null(thrown);
+				Assert.Equal("wzdProps", sStayedOn);
+				Assert.NotEqual("", sFolderError);
 				Assert.Equal(DialogResult.OK, wizard.DialogResult);
 				Assert.NotEqual("Town", wizard.AnalysisName);
 				Assert.StartsWith("Town", wizard.AnalysisName);

@@ -852,6 +852,7 @@ namespace RenmeLix.AnalysisUI
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger);
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSingle);
 				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeSmallInteger);
+				datatypes.Add(ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString);
 			}
 			else if (type==ecv_FieldType.Blob)
 			{

@@ -339,7 +339,8 @@ namespace RenmeLix.AnalysisUI.Tests
 
 		/// <summary>
 		/// A template layer aligned to a geodatabase table takes, for each field, the table's
-		/// field of the same name and type: a date field its date column.
+		/// field of the same name and type: a date field its date column, a string field its
+		/// string column.
 		/// </summary>
 		[Fact]
 		public void TemplateLayerAlignedToATableTakesItsFieldsOfTheSameType()
@@ -349,9 +350,11 @@ namespace RenmeLix.AnalysisUI.Tests
 				ICVAnalysis analysis = host.NewAnalysis(true);
 				ICVLayer parcels = analysis.Layers["parcels"];
 				ICVAttribute built = parcels.Attributes.NewAttribute("BUILT", ecv_FieldType.Date);
+				ICVAttribute owner = parcels.Attributes.NewAttribute("OWNER", ecv_FieldType.String);
 				TemplateAnalysisGraph graph = new TemplateAnalysisGraph(analysis, false, analysis);
 				graph.SetAlign(graph.GetNode(parcels), ((ESRI.ArcGIS.Carto.IFeatureLayer)parcels.GetArcLayer()).FeatureClass);
 				Assert.Equal("BUILT", graph.GetNode(built).AlignObject);
+				Assert.Equal("OWNER", graph.GetNode(owner).AlignObject);
 				Assert.Empty(host.Unexpected);
 			}
 		}

@@ -392,6 +392,7 @@ namespace RenmeLix.BasicUI
 		public void SetRange(double min, double max, double increment, double defaultValue)
 		{
 			int iTicks = 0;
+			int iOldTick = 0;
 			double dOldValue = 0;
 
 			// The old value must be read before _Min and _Scale change, because the getter depends
@@ -407,6 +408,7 @@ namespace RenmeLix.BasicUI
 			trkValue.Minimum = 0;
 			trkValue.Maximum = iTicks;
 			_Default = defaultValue;
+			iOldTick = trkValue.Value;
 			// The old value is kept if it still fits the new range; otherwise the slider jumps to
 			// the default.
 			if ((dOldValue < _Min) || (dOldValue > _Max)) 
@@ -416,6 +418,12 @@ namespace RenmeLix.BasicUI
 			else
 			{
 				Value = dOldValue;
+			}
+			// A value on the tick the trackbar already holds raises no ValueChanged of the
+			// trackbar, so the label is shown and the change reported here.
+			if (trkValue.Value == iOldTick)
+			{
+				trkValue_ValueChanged(trkValue, EventArgs.Empty);
 			}
 			ShowTickMarks();
 			SetDefaultLinePos();

@@ -285,6 +285,27 @@ namespace RenmeLix.BasicUI.Tests
 		}
 	}
 
+	public class CVSliderTests
+	{
+		/// <summary>
+		/// A range set on a new slider shows its default and reports it, though the default falls
+		/// on the trackbar's first tick, where the trackbar already stood.
+		/// </summary>
+		[Fact]
+		public void SetRangeShowsAndReportsTheValue()
+		{
+			using (CVSlider slider = new CVSlider())
+			{
+				int iChanges = 0;
+				slider.ValueChanged += s => iChanges++;
+				slider.SetRange(0.5, 2, 0.25, 0.5);
+				Assert.Equal(0.5, slider.Value);
+				Assert.Equal(0.5.ToString("N2"), Find<Label>(slider, "lblValue").Text);
+				Assert.Equal(1, iChanges);
+			}
+		}
+	}
+
 	public class FolderBrowserTests
 	{
 		[Fact]

@@ -198,6 +198,10 @@ Public Class LUDEngine
             Dim ExecutionOrder As ArrayList
             Dim depList As CVDependencyList
 
+            ' The schedule starts empty once per call, so each layer of the call adds to it.
+            _attributesQueue.Clear()
+            _indicatorsQueue.Clear()
+
             ' ProcessLandUseLayer overwrites _currentLayer. After any run, a later call without a
             ' list takes this branch and processes only the last layer handled.
             If aLayerList Is Nothing AndAlso _currentLayer IsNot Nothing Then
@@ -768,12 +772,7 @@ Public Class LUDEngine
                 _analysis.MakeLayerDynamic(_currentLayer, True)
             End If
 
-            ' Clearing here means each layer starts an empty schedule. When several layers run in
-            ' one call, only the queues of the last one reach the scheduler.
-            _attributesQueue.Clear()
-
-            ' The queue is cleared before this early return, so a layer with nothing checked
-            ' schedules no attributes.
+            ' A layer with nothing checked schedules no attributes.
             If luLayer.LUDModelPropList.GetChecked().Count <= 0 Then
                 Exit Sub
             End If
@@ -1383,9 +1382,9 @@ Public Class LUDEngine
 
             luModelPropList = _luLayerList.GetLandUseLayer(_currentLayer).LUDModelPropList
             Dim aLULayer As LandUseLayer = _luLayerList.GetLandUseLayer(_currentLayer)
-            ' Both queues start empty for every layer.
+            ' The charts queue starts empty for every layer; the indicators queue once per call,
+            ' in ProcessLandUse.
             _chartsQueue.Clear()
-            _indicatorsQueue.Clear()
 
             ' Processes each LUProperty of the LayerLUDList
             For Each lupLuppt As LandUseAttributeItem In aLULayer.LUAttributeCollection

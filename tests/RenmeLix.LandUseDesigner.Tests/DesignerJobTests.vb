@@ -23,7 +23,7 @@ Public Class DesignerJobTests
     End Sub
 
     ''' <summary>The parcels (Town) and the lots, a second dynamic polygon layer, the maps in meters.</summary>
-    Private Shared Function OpenTwoLayers(ByVal host As HostSession) As ICVAnalysis
+    Friend Shared Function OpenTwoLayers(ByVal host As HostSession) As ICVAnalysis
         Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
         Dim sMore As String = Path.Combine(host.Folder, "more")
         Directory.CreateDirectory(sMore)

@@ -54,7 +54,7 @@ Public Class LandUseDesignerTests
     <Fact>
     Public Sub The_engine_gives_each_parcel_the_dwelling_units_of_its_land_use()
         Using host As HostSession = StartHost()
-            Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
+            Dim analysis As ICVAnalysis = DesignerJobTests.OpenTwoLayers(host)
             Dim parcels As ICVLayer = analysis.Layers("parcels")
             Dim dm As New LUDDataManager(host.Extension.FormsManager, Tool(analysis))
             dm.LoadLandUseSettings()
@@ -77,6 +77,16 @@ Public Class LandUseDesignerTests
             Dim du As Dictionary(Of String, Object) = Values(analysis, "Base", parcels.Attributes("LU Dwelling Units").FieldName)
             Assert.True(Math.Abs(Convert.ToDouble(du("A")) - 4 * 25 / 4046.8564224) < 0.0001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "A=" & Convert.ToString(du("A")))
             Assert.Equal(0.0, Convert.ToDouble(If(IsDBNull(du("B")), 0, du("B"))))
+
+            ' B is given the land use too, and the parcels and the lots (a model of its own) run in one call.
+            cursor = CType(fc, ITable).Update(New QueryFilterClass With {.WhereClause = "LABEL = 'B'"}, False)
+            row = cursor.NextRow
+            row.set_Value(iName, "LU Res Med Density")
+            cursor.UpdateRow(row)
+            AddModel(host, dm, analysis.Layers("lots"), "LU Office")
+            answers.Seen.AddRange(ModalAnswers.Run(Sub() Call New LUDEngine(host.Extension.FormsManager, dm.LandUseLayerList, parcels).ProcessLandUse(New List(Of ICVLayer) From {parcels, analysis.Layers("lots")})).Seen)
+            du = Values(analysis, "Base", parcels.Attributes("LU Dwelling Units").FieldName)
+            Assert.True(Math.Abs(Convert.ToDouble(If(IsDBNull(du("B")), 0, du("B"))) - 4 * 25 / 4046.8564224) < 0.0001, String.Join(Environment.NewLine, answers.Seen) & Environment.NewLine & "B=" & Convert.ToString(du("B")))
         End Using
     End Sub
     <Fact>

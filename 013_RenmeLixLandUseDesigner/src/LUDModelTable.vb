@@ -560,8 +560,9 @@ Public Class LUDModelTable
                 ' If the layer selected in the model setup form is still in the list of viable layers select it.
                 If aList.Contains(StartingLayer) Then
                     CurrentLayer = StartingLayer
-                Else
+                ElseIf aList.Count > 0 Then
                     ' If it isn't in the list of table worthy layers, default to the first layer in the combobox.
+                    ' With no such layer none is selected, and the table stays empty.
                     StartingLayer = DirectCast(aList(0), RenmeLix.Analysis.ICVLayer)
                     CurrentLayer = StartingLayer
                 End If
@@ -653,7 +654,7 @@ Public Class LUDModelTable
     End Sub
 
     Private Sub tsLUModels_MouseEnter(ByVal sender As Object, ByVal e As EventArgs)
-        tooltipModelTable.SetToolTip(tsLUModels, CurrentLayer.Name)
+        If CurrentLayer IsNot Nothing Then tooltipModelTable.SetToolTip(tsLUModels, CurrentLayer.Name)
     End Sub
 
     Private Sub tsLUModels_MouseLeave(ByVal sender As Object, ByVal e As EventArgs)
@@ -894,8 +895,8 @@ Public Class LUDModelTable
         Dim sLayerName As String = ""
 
         ' This is True while the combo box selection is changed by code, so the table is not
-        ' rebuilt midway.
-        If _ignoreSelect Then
+        ' rebuilt midway. With no layer offered there is no table to build.
+        If _ignoreSelect OrElse CurrentLayer Is Nothing Then
             Return
         End If
 

@@ -357,6 +357,25 @@ Public Class DesignerJobTests
             saved.LoadLandUseSettings()
             Dim model As LUDModelProperties = saved.LandUseLayerList.GetLandUseLayer(parcels).LUDModelPropList.Cast(Of LUDModelProperties).Single(Function(m) m.Name = "LU Office")
             Assert.Equal("7", model.GetModelItem(sItem).Value)
+
+            ' Both models unticked and saved: no layer is offered, and the table opens empty without
+            ' an error, also when the pointer goes over its layer bar.
+            model.Checked = False
+            saved.SaveAnalysisSettings(parcels)
+            Dim hover As Exception = Nothing
+            answers = ModalAnswers.Run(AddressOf host.Command(Of LandUseModelTableCmd)().OnClick,
+                Function(f As Form)
+                    If Not TypeOf f Is LUDModelTable Then Return False
+                    Try
+                        GetType(Control).GetMethod("OnMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(CType(f, LUDModelTable).tsLUModels, New Object() {EventArgs.Empty})
+                    Catch ex As Exception
+                        hover = ex
+                    End Try
+                    CType(f, LUDModelTable).btnCancel.PerformClick()
+                    Return True
+                End Function)
+            seen = String.Join(Environment.NewLine, answers.Seen)
+            Assert.True(answers.Has("LUDModelTable") AndAlso Not answers.Has("MessageBox") AndAlso hover Is Nothing, seen & Environment.NewLine & Convert.ToString(hover))
         End Using
     End Sub
 

@@ -612,7 +612,7 @@ Public Class LUDModelTable
             MyBase.OnLoad(e)
 
         Catch ex As Exception
-            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_OnLoad", CurrentLayer.Name), ex, ecv_ErrorLevel.Critical)
+            CVError.ShowError(FormsManager.AppWindow, LUDResourceLoader.CreateString("err_ModelTable_OnLoad", If(CurrentLayer Is Nothing, "", CurrentLayer.Name)), ex, ecv_ErrorLevel.Critical)
         End Try
 
     End Sub

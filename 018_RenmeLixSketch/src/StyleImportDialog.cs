@@ -475,7 +475,7 @@ namespace RenmeLix.Sketch
         /// <summary>
         /// Builds one Style per table row. Column 0 is always the name, and the other columns
         /// become field values or the shape. This relies on the layout from CreatePreviewTable,
-        /// where column 0 is "Style".
+        /// where column 0 is "Style", or "(Style)" when the file has a column "Style".
         /// </summary>
         private StyleCollection MakeStyleCollection(DataTable table, FieldMatchItemCollection fields, Dictionary<string, FieldType> fieldTypes)
         {
@@ -1044,6 +1044,12 @@ namespace RenmeLix.Sketch
                 srcRow = source.Rows[0];
                 for (i = 0; i < source.Columns.Count; i++)
                 {
+                    // A file column headed "Style" keeps its name as a style field, and the name
+                    // column gives way as "(Style)", which no layer field name can be.
+                    if (Convert.ToString(srcRow[i]) == preview.Columns[0].ColumnName)
+                    {
+                        preview.Columns[0].ColumnName = "(Style)";
+                    }
                     preview.Columns.Add(Convert.ToString(srcRow[i]));
                 }
             }

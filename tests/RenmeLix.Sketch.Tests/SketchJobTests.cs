@@ -276,6 +276,17 @@ namespace RenmeLix.Sketch.Tests
 				Assert.Equal(new[] { "Park", "Lake" }, fromCsv.Cast<Style>().Select(st => st.Name));
 				Assert.Equal("Park", Convert.ToString(fromCsv["Park"].GetFieldValue("LABEL")));
 
+				// A CSV of the user's own whose name column is headed "Style" imports as well.
+				string own = Path.Combine(s.Host.Folder, "own.csv");
+				File.WriteAllText(own, "Style,LABEL\r\nMeadow,Green\r\n");
+				StyleCollection fromOwn = Import(s, own, f =>
+				{
+					((CheckBox)DataViewPresentTests.FindControl(f, "chkFirstRowContainsField")).Checked = true;
+					Button(f, "Next >").PerformClick();
+				});
+				Assert.Equal("Meadow", Assert.Single(fromOwn.Cast<Style>()).Name);
+				Assert.Equal("Green", Convert.ToString(fromOwn["Meadow"].GetFieldValue("LABEL")));
+
 				// On the styles page the user sorts the list by a value column, goes back to the
 				// settings and on again (an error message would be answered OK).
 				Action<Form> sortAndBack = f =>

@@ -768,7 +768,8 @@ Public Class TimeScopeSettings
                 ' Sorts the OIDs ascending by their keys; arValue itself stays unsorted. Lower
                 ' phase or order values and shorter distances get the earliest build dates.
                 ' Array.Sort is not stable, so features with equal keys come in no fixed order.
-                Array.Sort(arValue.ToArray, OrderArray)
+                ' Features whose phasing value is null come last, as GetPhase places them.
+                Array.Sort(arValue.ToArray, OrderArray, Comparer(Of Object).Create(Function(a, b) If(Convert.IsDBNull(a) OrElse Convert.IsDBNull(b), Convert.IsDBNull(a).CompareTo(Convert.IsDBNull(b)), Comparer.Default.Compare(a, b))))
 
                 arOrder = New ArrayList(OrderArray)
             End If

@@ -145,6 +145,17 @@ Public Class TimeScopeTests
             layer.OrderFieldName = "PHASE"
             Assert.False(tool.Settings.RunLayer(layer))
             Assert.Contains("PHASE", tool.Settings.ErrorMessage)
+
+            ' A phasing field the user fills for B alone in Base: A, with no phase, is built after B.
+            analysis.Layers("parcels").Attributes.NewAttribute("PHASE", ecv_FieldType.Double)
+            Dim fc As IFeatureClass = CType(analysis.Layers("parcels").GetArcLayer("Base"), IFeatureLayer).FeatureClass
+            Dim f As IFeature = fc.Search(New QueryFilterClass With {.WhereClause = AnalysisWorkspace.GetScenarioDefinition("Base") & " AND LABEL = 'B'"}, False).NextFeature
+            f.set_Value(fc.FindField("PHASE"), 1.0)
+            f.Store()
+            Assert.True(tool.Settings.RunLayer(layer), tool.Settings.ErrorMessage)
+            base = BuildDates(analysis, "Base")
+            Assert.Equal(2021.0, base("B"))
+            Assert.Equal(2022.0, base("A"))
         End Using
     End Sub
 

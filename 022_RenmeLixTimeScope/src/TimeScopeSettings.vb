@@ -173,7 +173,7 @@ Public Class TimeScopeSettings
                 ' simple renderer can take the TS field.
                 oBuiltAttribute = layer.Attributes.GetByFieldName(TS_BUILT_NAME)
                 For iField = 0 To uvRend.FieldCount - 1
-                    If uvRend.get_Field(iField) = oBuiltAttribute.FieldName Then
+                    If Not oBuiltAttribute Is Nothing AndAlso uvRend.get_Field(iField) = oBuiltAttribute.FieldName Then
                         bCouldBeUs = True
                     End If
                 Next

@@ -73,8 +73,22 @@ Public Class TimeScopeTests
     Public Sub A_layer_set_up_in_the_wizard_gets_build_dates_in_every_scenario_kept_with_the_analysis()
         Using host As HostSession = StartHost()
             Dim analysis As ICVAnalysis = DataCommandTests.OpenDynamicParcels(host)
-            Dim answers As ModalAnswers = EditParcels(host, Sub(w) FillWizard(w, False))
+            ' The user draws the parcels by three fields of their own: the wizard offers no symbology and theirs stays.
+            analysis.Layers("parcels").Attributes.NewAttribute("ZONE", ecv_FieldType.String)
+            analysis.Layers("parcels").Attributes.NewAttribute("USE", ecv_FieldType.String)
+            Dim uv As New UniqueValueRendererClass With {.FieldCount = 3}
+            uv.set_Field(0, "LABEL")
+            uv.set_Field(1, "ZONE")
+            uv.set_Field(2, "USE")
+            CType(analysis.Layers("parcels").GetArcLayer(), IGeoFeatureLayer).Renderer = uv
+            Dim bSymbology As Boolean = True
+            Dim answers As ModalAnswers = EditParcels(host, Sub(w)
+                                                                bSymbology = w.chkSymbology.Enabled
+                                                                FillWizard(w, False)
+                                                            End Sub)
             Assert.True(answers.Has("SettingsWindow") AndAlso answers.Has("TSLayerWizard"), String.Join(Environment.NewLine, answers.Seen))
+            Assert.False(bSymbology)
+            Assert.Equal(3, uv.FieldCount)
 
             ' One feature a year from 2020 in LABEL order: A is built in 2021, B in 2022.
             For Each sScenario As String In {"Base", "Plan"}

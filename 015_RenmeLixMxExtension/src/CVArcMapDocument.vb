@@ -529,14 +529,17 @@ Partial Public Class CVArcMapDocument
 
         Me.Analysis.ActiveDocumentEvents = ecv_DocumentEvents.None
 
-        For Each scenario As ICVScenario In Me.Analysis.Scenarios
-            If scenario.Map IsNot templateMap Then
-                ArcHelper.ConformDataFrame(Me.Analysis, scenario.Map, templateMap)
-                CType(scenario.Map, IActiveView).Extent = GetExtentEnvelope()
-                CType(scenario.Map, IActiveView).Refresh()
-            End If
-        Next
-        Me.Analysis.ActiveDocumentEvents = analysisDocumentEvents
+        Try
+            For Each scenario As ICVScenario In Me.Analysis.Scenarios
+                If scenario.Map IsNot templateMap Then
+                    ArcHelper.ConformDataFrame(Me.Analysis, scenario.Map, templateMap)
+                    CType(scenario.Map, IActiveView).Extent = GetExtentEnvelope()
+                    CType(scenario.Map, IActiveView).Refresh()
+                End If
+            Next
+        Finally
+            Me.Analysis.ActiveDocumentEvents = analysisDocumentEvents
+        End Try
     End Sub
 
     Public Sub MapContentsChanged(ByVal MapFrameName As String, ByVal conformAllLayers As Boolean) Implements ICVDocument.MapContentsChanged

@@ -302,17 +302,20 @@ Partial Public Class CVArcMapDocument
                 ' does not bounce back into this setter.
                 _bMyExtentChange = True
 
-                Dim e As IEnvelope = New EnvelopeClass
-                e.XMax = _Extent.XMax
-                e.XMin = _Extent.XMin
-                e.YMax = _Extent.YMax
-                e.YMin = _Extent.YMin
+                Try
+                    Dim e As IEnvelope = New EnvelopeClass
+                    e.XMax = _Extent.XMax
+                    e.XMin = _Extent.XMin
+                    e.YMax = _Extent.YMax
+                    e.YMin = _Extent.YMin
 
-                Dim av As IActiveView = _Doc.FocusMap
+                    Dim av As IActiveView = _Doc.FocusMap
 
-                av.Extent = e
-                av.Refresh()
-                _bMyExtentChange = False
+                    av.Extent = e
+                    av.Refresh()
+                Finally
+                    _bMyExtentChange = False
+                End Try
             End If
 
             OnExtentChanged(EventArgs.Empty)

@@ -245,6 +245,11 @@ Public Class AnalysisLifecycleTests
             Dim reopened As ICVAnalysis = host.Extension.OpenAnalysis(analysis.Path)
             Dim counts = {"Base", "Plan", "Later"}.Select(Function(s) CType(reopened.Scenarios(s).Map, ESRI.ArcGIS.Carto.IMap).LayerCount).ToArray()
             Assert.Equal({2, 2, 2}, counts)
+
+            ' Plan is made the active scenario before the map was moved; a document extent set afterwards still moves the map.
+            ModalAnswers.Run(Sub() reopened.Document.ActivateMap("Plan"))
+            reopened.Document.Extent = New CVExtent(0, 0, 60, 60)
+            Assert.Equal(60.0, CType(reopened.Scenarios("Plan").Map, ESRI.ArcGIS.Carto.IActiveView).Extent.XMax)
         End Using
     End Sub
 

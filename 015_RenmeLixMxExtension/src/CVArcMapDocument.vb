@@ -1192,8 +1192,8 @@ Partial Public Class CVArcMapDocument
                     'resync the toc, but don't expand this focus map
                     _Doc.CurrentContentsView.Refresh(Nothing)
                     ' Re-assigning the stored extent pushes the shared extent onto the new focus
-                    ' map and raises ExtentChanged.
-                    Me.Extent = _Extent
+                    ' map and raises ExtentChanged. Before any extent is known there is none to push.
+                    If Not _Extent Is Nothing Then Me.Extent = _Extent
 
                     'Reset VisibleBoundsExtent Handler
                     Dim av As IActiveView = doc.FocusMap

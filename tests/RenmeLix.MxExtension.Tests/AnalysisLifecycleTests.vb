@@ -247,9 +247,13 @@ Public Class AnalysisLifecycleTests
             Assert.Equal({2, 2, 2}, counts)
 
             ' Plan is made the active scenario before the map was moved; a document extent set afterwards still moves the map.
-            ModalAnswers.Run(Sub() reopened.Document.ActivateMap("Plan"))
+            Dim switched As ModalAnswers = ModalAnswers.Run(Sub() reopened.Document.ActivateMap("Plan"))
+            Assert.Empty(switched.Seen)
             reopened.Document.Extent = New CVExtent(0, 0, 60, 60)
             Assert.Equal(60.0, CType(reopened.Scenarios("Plan").Map, ESRI.ArcGIS.Carto.IActiveView).Extent.XMax)
+            ' The user zooms the Plan map in: the document's extent follows.
+            CType(reopened.Scenarios("Plan").Map, ESRI.ArcGIS.Carto.IActiveView).Extent = New ESRI.ArcGIS.Geometry.EnvelopeClass With {.XMin = 10, .YMin = 10, .XMax = 50, .YMax = 50}
+            Assert.Equal(50.0, reopened.Document.Extent.XMax)
         End Using
     End Sub
 

@@ -2690,7 +2690,7 @@ Partial Friend Class CVChartControl
             If Not hit Is Nothing And Not hit.Object Is Nothing Then
                 If hit.ChartElementType = DataVisualization.Charting.ChartElementType.DataPoint Then
 
-                    Me._iSeries = 0
+                    Me._iSeries = _ChartCtrl.Series.IndexOf(hit.Series)
                     Me._iPoint = hit.PointIndex
                     If _ChartMode = ecv_ChartMode.AllByItem Then
                         If _Chart.Type = ecv_ChartType.Doughnut OrElse _
@@ -2703,13 +2703,15 @@ Partial Friend Class CVChartControl
                     If (_ChartMode = ecv_ChartMode.AllByScenario) Then
                         Select Case _Chart.Type
                             'v4 vals add point index
-                            Case ecv_ChartType.Pie, ecv_ChartType.Doughnut
+                            Case ecv_ChartType.Pie, ecv_ChartType.Doughnut, ecv_ChartType.Line
                                 Me._iSelectedPoint = _iPoint
                             Case Else
                                 Me._iSelectedPoint = _iSeries
                         End Select
                     ElseIf _ChartMode = ecv_ChartMode.AllByItem Then
                         Me._iSelectedPoint = _iPoint
+                    ElseIf _Chart.Type = ecv_ChartType.Stacked Then
+                        Me._iSelectedPoint = _iSeries
                     Else
                         Me._iSelectedPoint = _iPoint
                     End If

@@ -311,6 +311,48 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub ChartMenu_RightClickOnTheSecondItemsBar_OffersThatItemsProperties()
+        Using data As New TestAnalysis
+            ' The chart shows the assumption Growth Rate first and the indicator Population second.
+            Dim info As String = Path.Combine(Path.GetDirectoryName(data.PmfFile), "CVAnalysisInfo.xml")
+            File.WriteAllText(info, File.ReadAllText(info).Replace("<ChartItems>",
+                "<ChartItems><ChartItem><LinkType>Assumption</LinkType><Element>33333333-0000-0000-0000-000000000002</Element><Color>-65536</Color><Label>Growth Rate</Label></ChartItem>"))
+            Using viewer As AnalysisViewer = OpenViewer(data.PmfFile)
+                viewer.btnCharts.PerformClick()
+                Dim frm As ViewCharts = Application.OpenForms.OfType(Of ViewCharts)().Single()
+                ' All Scenarios (Group By Scenario): a series of bars for each chart item
+                frm.cboScenario.SelectedIndex = 2
+                Dim row As CVChartRow = frm.pnlCharts.Controls.OfType(Of CVChartRow)().Single()
+                Dim chart As CVChartControl = row.Controls.OfType(Of CVChartControl)().Single()
+                Dim bars As DataVisualization.Charting.Chart = chart.ChartControl
+                ' a point on one of Population's bars
+                Dim at As Point = Point.Empty
+                For y As Integer = bars.Height \ 2 To bars.Height - 1 Step 10
+                    For x As Integer = 0 To bars.Width - 1 Step 3
+                        Dim hit As DataVisualization.Charting.HitTestResult = bars.HitTest(x, y)
+                        If hit.ChartElementType = DataVisualization.Charting.ChartElementType.DataPoint AndAlso hit.Series Is bars.Series(1) Then at = New Point(x, y)
+                        If Not at.IsEmpty Then Exit For
+                    Next
+                    If Not at.IsEmpty Then Exit For
+                Next
+                Assert.False(at.IsEmpty)
+                Dim offered As String = Nothing
+                Dim chooser As New Threading.Thread(Sub()
+                                                        Threading.Thread.Sleep(300)
+                                                        chart.BeginInvoke(New MethodInvoker(Sub()
+                                                                                                offered = If(chart.mnuIndicatorProperties.Visible, "Indicator", "") & If(chart.mnuAssumptionProperties.Visible, "Assumption", "")
+                                                                                                GetType(ContextMenu).GetMethod("Hide", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(chart.PointMenu, Nothing)
+                                                                                            End Sub))
+                                                    End Sub)
+                chooser.Start()
+                Invoke(bars, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+                Assert.Equal("Indicator", offered)
+                viewer.Close()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReportsWindow_ListsPublishedReports()
         Using data As New TestAnalysis
             Using viewer As AnalysisViewer = OpenViewer(data.PscFile)

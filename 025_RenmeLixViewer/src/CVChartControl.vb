@@ -63,8 +63,8 @@ Partial Friend Class CVChartControl
     Private _InnactiveAlerts As ArrayList
     Private _bNewChartWindow As Boolean = False
     ''' <summary>
-    ''' Number of real points per series, fixed by the first StorePrevValues, so appended marker
-    ''' points can be told apart from them.
+    ''' Number of real points per series, fixed by the first StorePrevValues after each baseline
+    ''' draw resets it, so appended marker points can be told apart from them.
     ''' </summary>
     Private originalPtCount As Integer = 0
 
@@ -1546,6 +1546,8 @@ Partial Friend Class CVChartControl
                 If Not _bShown AndAlso _bPrevValuesStored = False AndAlso NewChartWindow = False Then 'v4 added _bPrevValuesStored
                     Dim min As Double = 0
                     Dim max As Double = 0
+                    originalPtCount = 0
+                    _PrevValues.Clear()
                     StorePrevValues(min, max)
                     _bShown = True
                 Else

@@ -305,6 +305,10 @@ Public Class ViewerTests
                 Assert.True(row.Chart.ShowValues)
                 chart.mnuShowValues.PerformClick()
                 Assert.False(row.Chart.ShowValues)
+
+                ' Drawn again grouped by scenario, Population has a bar, and a stored value, for each scenario.
+                chart.ChartMode = ecv_ChartMode.AllByScenario
+                Assert.Equal(New Object() {200.0, 260.0}, CType(chart.PreviousValues(0), ArrayList).ToArray())
                 viewer.Close()
             End Using
         End Using

@@ -566,6 +566,11 @@ namespace RenmeLix.WebShots
                 assumptionNode.AppendChild(MakeXmlElement(doc, "name", assumptionName));
 
                 sourceAssumption = WSData.Analysis.Assumptions[assumptionName];
+                // As with charts, an assumption no longer in the analysis is skipped without any entry.
+                if (sourceAssumption == null)
+                {
+                    continue;
+                }
 
                 // A WebShots description overrides the analysis description only when it has text
                 // other than whitespace.
@@ -666,8 +671,12 @@ namespace RenmeLix.WebShots
             foreach (WSDescriptionComponent component in WSData.ReportIndicators)
             {
                 indicatorName = component.ComponentName;
-                // Unlike charts, a missing indicator is not checked for here.
                 indicator = WSData.Analysis.Indicators[indicatorName];
+                // As with charts, an indicator no longer in the analysis is skipped without any entry.
+                if (indicator == null)
+                {
+                    continue;
+                }
 
                 indicatorNode = doc.CreateElement("Indicator");
 

@@ -182,6 +182,8 @@ namespace RenmeLix.WebShots.Tests
 				ICVAssumption rate = analysis.Assumptions["Rate"];
 				// Relative is a scenario's Rate over Base's, so Base is a scenario the others depend on.
 				analysis.Indicators.NewIndicator("Relative", "", "", "", "[Assumption:Rate] / [Assumption:Rate:Base]");
+				// A fixed assumption, shown in the presentation but not varied.
+				analysis.Assumptions.NewAssumption("Extra", ecv_RangeType.Continuous, true, "", "");
 				// A report made earlier, in the analysis's Reports folder.
 				Directory.CreateDirectory(Path.Combine(analysis.Path, "Reports", "Summary"));
 				File.WriteAllText(Path.Combine(analysis.Path, "Reports", "Summary", "report.htm"), "<html><body>Summary</body></html>");
@@ -247,6 +249,19 @@ namespace RenmeLix.WebShots.Tests
 				Assert.Equal("Shots", tool.WebShotsTitle);
 				Assert.Equal("Planner", tool.WebShotsAuthor);
 				Assert.Equal(new[] { "Base", "Plan" }, tool.Scenarios.Names.Cast<string>().ToArray());
+
+				// Extra, one of the presentation's assumptions, is deleted, and so is the presentation; the next run
+				// leaves Extra out.
+				Assert.Equal(new[] { "Rate", "Extra" }, xml.Element("Assumptions").Elements("Assumption").Select(a => (string)a.Element("name")));
+				reopened.Assumptions.Remove("Extra");
+				Directory.Delete(folder, true);
+				pages.Clear();
+				// An error the export shows once the wizard is hidden is answered as well.
+				When(f => f is RenmeLix.BasicUI.MessageBox, f => { messages.Add(Texts(f)); f.Close(); });
+				WalkToFinish(pages, messages);
+				Assert.True(host.App.Bars.FindCommand(WebShotsWizardCmd.ProgId, true).Click());
+				xml = XElement.Load(Path.Combine(folder, "resources", "WebShotsElementsData.xml"));
+				Assert.Equal(new[] { "Rate" }, xml.Element("Assumptions").Elements("Assumption").Select(a => (string)a.Element("name")));
 			}
 		}
 

@@ -182,7 +182,7 @@ namespace RenmeLix.WebShots
 
         public bool IsSorted
         {
-            get { return false; }
+            get { return _SortProperty != null; }
         }
 
         /// <summary>

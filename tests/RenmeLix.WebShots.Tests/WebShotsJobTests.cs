@@ -135,6 +135,11 @@ namespace RenmeLix.WebShots.Tests
 						Find<TextBox>(w, "txtbxNewValues").Text = v;
 						Find<Button>(w, "btnShiftRight").PerformClick();
 					}
+					// The scenarios' defaults sorted by a click on the Scenario column's header, which the list then reports.
+					DataGrid defaults = Find<DataGrid>(w, "dgScenarioValues");
+					typeof(DataGrid).GetMethod("OnMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+						.Invoke(defaults, new object[] { new MouseEventArgs(MouseButtons.Left, 1, 10, 5, 0) });
+					if (!((System.ComponentModel.IBindingList)defaults.DataSource).IsSorted) pages.Add("defaults not sorted");
 				}
 				if (name == "wzdChooseWebShots")
 				{

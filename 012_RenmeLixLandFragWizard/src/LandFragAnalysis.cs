@@ -217,10 +217,15 @@ namespace RenmeLix.LandFragWizard
             if (NeedsReclassify())
             {
                 string sOutName = null;
-                IRasterLayer rasterLayer = this.InputLayer == null ? new RasterLayerClass() : (IRasterLayer)this.InputLayer.GetArcLayer("");
+                IRasterLayer rasterLayer;
                 if (this.InputLayer == null)
                 {
+                    rasterLayer = new RasterLayerClass();
                     rasterLayer.CreateFromFilePath(this.InputRaster);
+                }
+                else
+                {
+                    rasterLayer = (IRasterLayer)this.InputLayer.GetArcLayer("");
                 }
                 sOutName = ((IRasterBandCollection)rasterLayer.Raster).Item(0).Bandname;
                 sReclassGrid = Reclassify(this.InputRaster, sOutName, this._Reclass, trackCancel);
